@@ -1,0 +1,5 @@
+Imports ClsB_Base
+Imports ClsB_BaseUC
+Partial Public Class OrderLineWindow
+
+End Class

@@ -1,0 +1,340 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports ClsB_Base.DBClass
+Imports ClsB_Base
+Imports ClsB_Base.[Global]
+Imports GarroNor
+Imports ErpData
+<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Public Class PlanProductionWindow
+    Inherits Global.System.Windows.Window
+    Implements Global.System.Windows.Markup.IComponentConnector
+
+    Dim SoloCampi() As String = {"TM_NUMERO", "TM_DATA", "TM_MAGAZ", "AN_ANAG.AN_RAGSOC", "TM_ESEGUITO"}
+    Dim Tipo_Estrazione As String = ""
+
+    Friend WithEvents PROD11_WPF As Global.QuaroBex.PlanProductionWindow
+
+    Friend WithEvents MainBorder As Global.System.Windows.Controls.Border
+
+    Friend WithEvents UC_MenuBar As Global.ClsB_BaseUC.UCWPF_MenuBar
+
+    Friend WithEvents PanelSel As Global.System.Windows.Controls.StackPanel
+
+    Friend WithEvents ComboBoxTipoEstr As Global.System.Windows.Controls.ComboBox
+
+    Friend WithEvents GroupBox1 As Global.System.Windows.Controls.StackPanel
+
+    Friend WithEvents RBEvasiEvasi As Global.System.Windows.Controls.RadioButton
+
+    Friend WithEvents RBEvasiNonEvasi As Global.System.Windows.Controls.RadioButton
+
+    Friend WithEvents RBEvasiTutti As Global.System.Windows.Controls.RadioButton
+
+    Friend WithEvents TextNumero As Global.System.Windows.Controls.TextBox
+
+    Friend WithEvents DateTimeDaDataDoc As Global.ClsB_BaseUC.UCWPF_Date
+
+    Friend WithEvents DateTimeADataDoc As Global.ClsB_BaseUC.UCWPF_Date
+
+    Friend WithEvents LinkTableMagaz As Global.ClsB_BaseUC.UCWPF_LinkTable
+
+    Friend WithEvents LinkTableArticolo As Global.ClsB_BaseUC.UCWPF_LinkTable
+
+    Friend WithEvents SuperTextComandoSQL As Global.ClsB_BaseUC.UCWPF_SuperText
+
+    Friend WithEvents TextNote As Global.System.Windows.Controls.TextBox
+
+    Friend WithEvents UC_ListWiew As Global.ClsB_BaseUC.UCWPF_SuperListView
+
+    Friend WithEvents Label_WarningMod As Global.System.Windows.Controls.TextBlock
+
+    Private _contentLoaded As Boolean
+
+    Sub New()
+        InitializeComponent()
+        UC_MenuBar.Loading_HideControls()
+        PanelSel.Visibility = Windows.Visibility.Hidden
+    End Sub
+
+    Private Sub PROD11_WPF_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        GlobalF35.SetWindow(Me, "Elenco Piani di Produzione", True, True)
+        GeaForm.VerificaCodiceIdentificazione(False)
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.ControlloSel, Nothing, "")
+        AddHandler UC_MenuBar.FGo, Sub() RefreshList()
+        AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
+        AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
+        AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
+
+        ComboBoxTipoEstr.Items.Clear()
+        ComboBoxTipoEstr.Items.Add([Global].Traduci("Piani di Produzione"))
+        ComboBoxTipoEstr.Items.Add([Global].Traduci("Righe"))
+        ComboBoxTipoEstr.SelectedIndex = 0
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino")
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo)
+        LinkTableArticolo.Visibility = Windows.Visibility.Hidden
+
+        DateTimeDaDataDoc.DateValue = Conv("01/01/" & Now.Year.ToString, VariantType.Date)
+        DateTimeADataDoc.DateValue = Conv("31/12/" & Now.Year.ToString, VariantType.Date)
+        RBEvasiTutti.IsChecked = True
+
+        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.Select, "", GlobalFileType.Piano_Prod, New PianoProduzione(0, False))
+        CreaBarraMenu()
+        If GetGBL_MSG_TOOLTIP_SHOW() Then
+            PanelSel.ToolTip = [Global].Traduci("Inserire il valore di filtro sulla selezione")
+            SuperTextComandoSQL.ToolTip = [Global].Traduci("Permette di eseguire una selezione personalizzata inserendo direttamente il comando SQL") & vbCrLf & _
+                [Global].Traduci("Se a destra è visibile il pulsante di generazione, è possibile comporre il comando in modo più semplice")
+        End If
+        PanelSel.Visibility = Windows.Visibility.Visible
+
+        If ClsB_Base.[Global].APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO Then
+            Call RefreshList(False, False)
+        Else
+            UC_ListWiew.SetGrigliaInAttesa()
+        End If
+    End Sub
+
+    Sub CreaBarraMenu()
+        Dim RecuperaDati As Boolean = True
+
+        Dim MI As MenuItem = GlobalF35.Wpf_SetMenuItem("Esporta")
+        MI.Items.Add(GlobalF35.Wpf_SetMenuItem("Crea CSV per produzione", New RoutedEventHandler(AddressOf EsportaCSV), "LW_CSV.gif"))
+        UC_MenuBar.AddMenu(MI)
+
+    End Sub
+
+    Sub EsportaCSV(ByVal sender As Object, ByVal e As EventArgs)
+        Dim ListView As IList = Nothing
+        If UC_ListWiew.ListView1.SelectedItems.Count > 0 Then
+            ListView = UC_ListWiew.ListView1.SelectedItems
+        Else
+            ListView = UC_ListWiew.ListView1.Items
+        End If
+        Dim DRV As System.Data.DataRowView
+        For Each DRV In ListView
+            Form.DoEvents()
+            Dim ID As Long = Nothing
+            Try
+                ID = Conv(DRV("TM_NUMERO"), VariantType.Long)
+            Catch ex As Exception
+                Messaggio("Selezionare la colonna #ID da 'Lista Valori da Visualizzare' per potere eseguire questa funzione ")
+                Exit For
+            End Try
+            Dim Piano As New PianoProduzione(ID, True)
+            Piano.CreaCSV()
+        Next
+        Messaggio(Traduci("Operazione eseguita correttamente") & vbCrLf & vbCrLf & "File creati nella cartella" & vbCrLf & GetPath_Archivio("PRODUZ"))
+    End Sub
+
+    Sub FNewRecord()
+        GestioneRecord(0, True)
+    End Sub
+
+    Sub FOpenRecord()
+        Dim DRV As System.Data.DataRowView
+        If UC_ListWiew.ListView1.SelectedIndex >= 0 Then
+            DRV = UC_ListWiew.ListView1.SelectedItem
+            LV_Selection_Click(DRV)
+        Else
+            Messaggio("Selezionare la riga da gestire")
+            Exit Sub
+        End If
+    End Sub
+
+    Sub LV_Selection_Click(ByVal DRV As System.Data.DataRowView)
+        Dim ID As Long = Nothing
+        Try
+            Try
+                ID = Conv(DRV("TM_NUMERO"), VariantType.Long)
+            Catch ex As Exception
+            End Try
+            Try
+                ID = Conv(DRV("MM_NUMERO"), VariantType.Long)
+            Catch ex As Exception
+            End Try
+            If ID = Nothing Then
+                Messaggio("Selezionare la colonna #ID da 'Lista Valori da Visualizzare' per potere eseguire questa funzione ")
+                Exit Sub
+            End If
+            GestioneRecord(ID, False)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Sub GestioneRecord(ByVal Numero As Long, ByVal IsInsert As Boolean)
+
+        Dim form As New ProductionPlanWindow(Numero, IsInsert)
+        form.Owner = Me
+        If form.ShowDialog() = True Then
+            RefreshList(False, True)
+        End If
+    End Sub
+
+    Function ComponiSELEZ() As String
+        Dim strSQL As String = "WHERE 0 = 0"
+        strSQL &= " AND TM_DATA BETWEEN " & CSQL(Conv(DateTimeDaDataDoc.DateValue, VariantType.Date), ConvSQL.DataSql)
+        strSQL &= " AND " & CSQL(Conv(DateTimeADataDoc.DateValue, VariantType.Date), ConvSQL.DataSql)
+        Tipo_Estrazione = ""
+        Tipo_Estrazione += "dal " & Conv(DateTimeDaDataDoc.DateValue, VariantType.String)
+        Tipo_Estrazione += " al " & Conv(DateTimeADataDoc.DateValue, VariantType.String)
+        Dim strTmp As String = Conv(TextNumero.Text, VariantType.String)
+        If strTmp <> "" Then
+            strSQL &= " AND TM_NUMERO = " & CSQL(strTmp, ConvSQL.Numero)
+            Tipo_Estrazione += ", ID. " & Conv(strTmp, VariantType.String)
+        End If
+        strTmp = LinkTableArticolo.TxtCod.Text
+        If strTmp <> "" Then
+            strSQL &= " AND MM_CODART = " & CSQL(strTmp, ConvSQL.Text)
+            Tipo_Estrazione += ", Cod.Prodotto " & Conv(strTmp, VariantType.String)
+        End If
+        strTmp = LinkTableMagaz.TxtCod.Text
+        If strTmp <> "" Then
+            strSQL &= " AND TM_MAGAZ = " & CSQL(strTmp, ConvSQL.Text)
+            Tipo_Estrazione += ", Magaz. " & Conv(strTmp, VariantType.String)
+        End If
+        If RBEvasiEvasi.IsChecked Then
+            If ComboBoxTipoEstr.SelectedItem = [Global].Traduci("Righe") Then
+                strSQL &= " AND MM_ESEGUITO = " & CSQL(True, ConvSQL.Boolean)
+            Else
+                strSQL &= " AND TM_ESEGUITO = " & CSQL(True, ConvSQL.Boolean)
+            End If
+        End If
+        If RBEvasiNonEvasi.IsChecked Then
+            If ComboBoxTipoEstr.SelectedItem = [Global].Traduci("Righe") Then
+                strSQL &= " AND MM_ESEGUITO = " & CSQL(False, ConvSQL.Boolean)
+            Else
+                strSQL &= " AND TM_ESEGUITO = " & CSQL(False, ConvSQL.Boolean)
+            End If
+        End If
+        strTmp = TextNote.Text
+        If strTmp <> "" Then
+            If ComboBoxTipoEstr.SelectedItem = [Global].Traduci("Righe") Then
+                strSQL &= " AND (TM_NOTE LIKE " & CSQL(strTmp, ConvSQL.Text, True)
+                strSQL &= " OR MM_NOTE LIKE " & CSQL(strTmp, ConvSQL.Text, True) & ") "
+            Else
+                strSQL &= " AND TM_NOTE LIKE " & CSQL(strTmp, ConvSQL.Text, True)
+            End If
+        End If
+        strTmp = Conv(SuperTextComandoSQL.TextBase, VariantType.String)
+        If strTmp <> "" Then
+            strSQL &= " AND (" & strTmp & ")"
+        End If
+        strSQL &= " ORDER BY TM_DATA DESC"
+        ComponiSELEZ = strSQL
+    End Function
+
+    Sub RefreshList(Optional ByVal LoadCollectionManager As Boolean = True, Optional ByVal ReloadDataSetOnly As Boolean = False)
+        Dim Piano As New PianoProduzione(0, False)
+        Dim strSelect As String = ComponiSELEZ()
+
+        If ComboBoxTipoEstr.SelectedItem <> [Global].Traduci("Piani di Produzione") Then
+            Piano.RefreshListView_Righe_FixedColumn(UC_ListWiew, strSelect)
+            UC_ListWiew.SetGrigliaAttiva()
+        Else
+            If ReloadDataSetOnly Then
+                Piano.LoadGridWpf_ReloadDataSet(UC_ListWiew, strSelect, SoloCampi)
+            Else
+                Piano.LoadGridWpf(UC_ListWiew, strSelect, SoloCampi, LoadCollectionManager)
+            End If
+        End If
+    End Sub
+
+    Private Sub ComboBoxTipoEstr_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles ComboBoxTipoEstr.SelectionChanged
+        If ComboBoxTipoEstr.SelectedItem = [Global].Traduci("Righe") Then
+            LinkTableArticolo.Visibility = Windows.Visibility.Visible
+        Else
+            LinkTableArticolo.Visibility = Windows.Visibility.Hidden
+            LinkTableArticolo.TxtCod.Text = ""
+        End If
+    End Sub
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")> _
+    Public Sub InitializeComponent() Implements Global.System.Windows.Markup.IComponentConnector.InitializeComponent
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = True
+        Dim resourceLocater As System.Uri = New System.Uri("/QuaroBex;component/prod11_wpf.xaml", System.UriKind.Relative)
+        System.Windows.Application.LoadComponent(Me, resourceLocater)
+    End Sub
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"), _
+     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
+    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements Global.System.Windows.Markup.IComponentConnector.Connect
+        If (connectionId = 1) Then
+            Me.PROD11_WPF = CType(target, Global.QuaroBex.PlanProductionWindow)
+            Return
+        End If
+        If (connectionId = 2) Then
+            Me.MainBorder = CType(target, Global.System.Windows.Controls.Border)
+            Return
+        End If
+        If (connectionId = 3) Then
+            Me.UC_MenuBar = CType(target, Global.ClsB_BaseUC.UCWPF_MenuBar)
+            Return
+        End If
+        If (connectionId = 4) Then
+            Me.PanelSel = CType(target, Global.System.Windows.Controls.StackPanel)
+            Return
+        End If
+        If (connectionId = 5) Then
+            Me.ComboBoxTipoEstr = CType(target, Global.System.Windows.Controls.ComboBox)
+            Return
+        End If
+        If (connectionId = 6) Then
+            Me.GroupBox1 = CType(target, Global.System.Windows.Controls.StackPanel)
+            Return
+        End If
+        If (connectionId = 7) Then
+            Me.RBEvasiEvasi = CType(target, Global.System.Windows.Controls.RadioButton)
+            Return
+        End If
+        If (connectionId = 8) Then
+            Me.RBEvasiNonEvasi = CType(target, Global.System.Windows.Controls.RadioButton)
+            Return
+        End If
+        If (connectionId = 9) Then
+            Me.RBEvasiTutti = CType(target, Global.System.Windows.Controls.RadioButton)
+            Return
+        End If
+        If (connectionId = 10) Then
+            Me.TextNumero = CType(target, Global.System.Windows.Controls.TextBox)
+            Return
+        End If
+        If (connectionId = 11) Then
+            Me.DateTimeDaDataDoc = CType(target, Global.ClsB_BaseUC.UCWPF_Date)
+            Return
+        End If
+        If (connectionId = 12) Then
+            Me.DateTimeADataDoc = CType(target, Global.ClsB_BaseUC.UCWPF_Date)
+            Return
+        End If
+        If (connectionId = 13) Then
+            Me.LinkTableMagaz = CType(target, Global.ClsB_BaseUC.UCWPF_LinkTable)
+            Return
+        End If
+        If (connectionId = 14) Then
+            Me.LinkTableArticolo = CType(target, Global.ClsB_BaseUC.UCWPF_LinkTable)
+            Return
+        End If
+        If (connectionId = 15) Then
+            Me.SuperTextComandoSQL = CType(target, Global.ClsB_BaseUC.UCWPF_SuperText)
+            Return
+        End If
+        If (connectionId = 16) Then
+            Me.TextNote = CType(target, Global.System.Windows.Controls.TextBox)
+            Return
+        End If
+        If (connectionId = 17) Then
+            Me.UC_ListWiew = CType(target, Global.ClsB_BaseUC.UCWPF_SuperListView)
+            Return
+        End If
+        If (connectionId = 18) Then
+            Me.Label_WarningMod = CType(target, Global.System.Windows.Controls.TextBlock)
+            Return
+        End If
+        Me._contentLoaded = True
+    End Sub
+End Class

@@ -1,0 +1,10 @@
+Imports DocumentFormat.OpenXml
+Imports DocumentFormat.OpenXml.Packaging
+Imports DocumentFormat.OpenXml.Wordprocessing
+Imports DocumentFormat.OpenXml.Vml
+Imports B_APP_LIC
+Imports ClsB_Joiner
+Imports ClsB_MIME
+Imports ClsB_Utils
+Imports ClsB_FilesFolders
+Imports ClsB_Query

@@ -1,0 +1,4 @@
+Partial Public Class SettingsWindow
+    Inherits Global.System.Windows.Window
+
+End Class
