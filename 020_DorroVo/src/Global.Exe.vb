@@ -1,9 +1,9 @@
 Imports VB = Microsoft.VisualBasic
 Imports System.Diagnostics
 Imports ICSharpCode.SharpZipLib.Zip
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 Imports System.IO
-Imports SyneZa_Base
+Imports ClsB_Base
 
 Public Module Zip
 
@@ -21,7 +21,7 @@ Public Module Zip
 										 Optional ByVal iPassword As String = "",
 										 Optional ByVal iCaratteriInternazionali As Boolean = False) As Integer
 
-		If iCaratteriInternazionali Then ZipConstants.DefaultCodePage = Global.System.Text.Encoding.UTF8.CodePage
+		If iCaratteriInternazionali Then ZipStrings.CodePage = Global.System.Text.Encoding.UTF8.CodePage
 
 		If VerificaPresenzaSharpZipLib() = False Then Return 932
 		If File.Exists(FileName) Then	'Se il file di destinazione già esiste...
@@ -39,14 +39,14 @@ Public Module Zip
 			If Mid(Path, 2, 1) = ":" Then strDiskPartenza = Mid(Path, 1, 2) & "\"
 		Else
 			strDiskPartenza = Path
-			If VB.Right(strDiskPartenza, 1) <> "\" Then strDiskPartenza = strDiskPartenza & "\"
+			If VB.Right(strDiskPartenza, 1) <> "\" Then strDiskPartenza = strDiskPartenza & Global.System.IO.Path.DirectorySeparatorChar
 		End If
 
 
 		Dim astrFiles() As String = Directory.GetFiles(Path)
 		Dim astrDirs() As String = Directory.GetDirectories(Path)
 
-		Dim crc As New ICSharpCode.SharpZipLib.Checksums.Crc32
+		Dim crc As New ICSharpCode.SharpZipLib.Checksum.Crc32
 		Dim strmZipOutputStream As ZipOutputStream
 
 		strmZipOutputStream = New ZipOutputStream(File.Create(FileName))
@@ -111,7 +111,7 @@ Public Module Zip
 	Private Function ZipDirectory_Recursive(ByVal strmZipOutputStream As ZipOutputStream, ByVal Path As String, ByVal PathPartenza As String) As ZipOutputStream
 
 		Try
-			Dim crc As New ICSharpCode.SharpZipLib.Checksums.Crc32
+			Dim crc As New ICSharpCode.SharpZipLib.Checksum.Crc32
 
 			Dim astrDirs() As String = Directory.GetDirectories(Path)
 			Dim astrFiles() As String = Directory.GetFiles(Path)
@@ -203,8 +203,6 @@ Public Module Zip
 
 		Dim objZipEntry As New ZipEntry(sNomeFile)
 
-		strmZipOutputStream.PutNextEntry(objZipEntry)
-
 		strmZipOutputStream.SetLevel(nCompressionLevel)
 
 		' Specify the Password (optional) only if you
@@ -213,6 +211,8 @@ Public Module Zip
 			objZipEntry.IsCrypted = True
 			strmZipOutputStream.Password = Conv(iPassword, VariantType.String, "")
 		End If
+
+		strmZipOutputStream.PutNextEntry(objZipEntry)
 
 		Dim abyBuffer(nBlockSize) As Byte
 		Dim nSize As Integer = fsInFile.Read(abyBuffer, 0, abyBuffer.Length)
@@ -317,8 +317,8 @@ Public Module Zip
 	End Function
 
 	Private Function PercorsoInterno(ByVal Base As String, ByVal Percorso As String) As Boolean
-		Dim strBase As String = Path.GetFullPath(Base).TrimEnd("\"c, "/"c) & "\"
-		Dim strPercorso As String = Path.GetFullPath(Percorso).TrimEnd("\"c, "/"c) & "\"
+		Dim strBase As String = Path.GetFullPath(Base).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
+		Dim strPercorso As String = Path.GetFullPath(Percorso).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
 		Return strPercorso.StartsWith(strBase, StringComparison.OrdinalIgnoreCase)
 	End Function
 
