@@ -35,7 +35,7 @@ Partial Public Class PrintSettingsWindow
 
         ClsB_Base.Global.VENDOR_SITE_HELP_PAGETOVIEW = "Base06B"
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.VerySimple, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord

@@ -153,7 +153,7 @@ Partial Public Class TableEditorWindow
         ' An empty description falls back to a fixed title.
         If vTitle = "" Then vTitle = "Gestione Tabella"
         GlobalF35.SetWindow(Me, vTitle, True)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.FormGestione)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 
         ' Handlers are attached here on Loaded, not in the constructor.
         AddHandler UC_MenuBar.FGo, AddressOf Fgo

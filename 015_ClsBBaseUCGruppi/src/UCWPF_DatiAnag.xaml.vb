@@ -12,8 +12,8 @@ Public Class UCWPF_DatiAnag
 
         ClsB_Base.Form.SetComboBox_Nazione(Me.Combo_Naz)
 
-        Me.SuperText_Email.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.EMail, "", Nothing, Nothing)
-        Me.SuperText_Web.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.WWW, "", Nothing, Nothing)
+        Me.SuperText_Email.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.EmailAddress, "", Nothing, Nothing)
+        Me.SuperText_Web.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.WebPage, "", Nothing, Nothing)
 
     End Sub
     Public Sub ShowWebControl(Optional ShowTel As Boolean = True,
