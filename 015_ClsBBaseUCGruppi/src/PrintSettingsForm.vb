@@ -56,7 +56,7 @@ Partial Public Class PrintSettingsForm
 
 
         'controllo permessi utenti
-        If Not IsFormPermit(Me.Name,, FormPermit_Verify.Edit) Then
+        If Not IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) Then
             btnOk.Visibility = Windows.Visibility.Hidden
             Return
         End If

@@ -26,7 +26,7 @@ Public Class TableSelectionWindow
             ListBoxTable.Items.Add(ClsB_Base.Global.Traduci(StrTab.Description, 98, True, True, False))
         Next
         ' Users without permission on this form do not get the cancel button.
-        If Not IsFormPermit(Me.Name, "", FormPermit_Verify.Modalita) Then btnCancel.Visibility = Windows.Visibility.Hidden
+        If Not IsFormPermit(Me.Name, "", FormPermit_Verify.AllowEnter) Then btnCancel.Visibility = Windows.Visibility.Hidden
 
         ' With only one table there is nothing to choose, so it opens at once and this dialog
         ' closes.
