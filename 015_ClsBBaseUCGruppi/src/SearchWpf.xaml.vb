@@ -118,10 +118,10 @@ Public Class SearchWpf
             If InStr(CodeFieldName, ".") = 0 Then
                 tmpWhere = tmpWhere + " AND " + TableName + "." + _
                            Conv(CodeFieldName, VariantType.String) + _
-                           " LIKE " + CSQL(Conv(TextCod.Text, VariantType.String), ConvSQL.String, True)
+                           " LIKE " + CSQL(Conv(TextCod.Text, VariantType.String), ConvSQL.CHAR_CV, True)
             Else
                 tmpWhere = tmpWhere + " AND " + Conv(CodeFieldName, VariantType.String) + _
-                           " LIKE " + CSQL(Conv(TextCod.Text, VariantType.String), ConvSQL.String, True)
+                           " LIKE " + CSQL(Conv(TextCod.Text, VariantType.String), ConvSQL.CHAR_CV, True)
             End If
         End If
 
@@ -129,10 +129,10 @@ Public Class SearchWpf
             If InStr(DescFieldName, ".") = 0 Then
                 tmpWhere = tmpWhere + " AND " + TableName + "." + _
                            Conv(DescFieldName, VariantType.String) + _
-                           " LIKE " + CSQL(Conv(TextDesc.Text, VariantType.String), ConvSQL.String, True)
+                           " LIKE " + CSQL(Conv(TextDesc.Text, VariantType.String), ConvSQL.CHAR_CV, True)
             Else
                 tmpWhere = tmpWhere + " AND " + Conv(DescFieldName, VariantType.String) + _
-                           " LIKE " + CSQL(Conv(TextDesc.Text, VariantType.String), ConvSQL.String, True)
+                           " LIKE " + CSQL(Conv(TextDesc.Text, VariantType.String), ConvSQL.CHAR_CV, True)
             End If
         End If
 

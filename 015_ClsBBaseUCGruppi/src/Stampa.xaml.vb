@@ -119,7 +119,7 @@ Partial Public Class PrintSettingsWindow
         Msg &= Traduci("Si vuole procedere ?")
         ' The second button is the default, so pressing Enter does not delete.
         If GlobalF35.Wpf_MessageBox(Msg, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult)) = Forms.DialogResult.Yes Then
-            Dim Sql As String = "DELETE FROM TA_STAMPE WHERE FNAME = " & CSQL(ClassName, ConvSQL.SQL) & " AND NAMEOFPRINT = " & CSQL(NameOfPrint, ConvSQL.SQL)
+            Dim Sql As String = "DELETE FROM TA_STAMPE WHERE FNAME = " & CSQL(ClassName, ConvSQL.CHAR_CV) & " AND NAMEOFPRINT = " & CSQL(NameOfPrint, ConvSQL.CHAR_CV)
 
             Dim NumRighe As Integer = ExecuteSQL(Sql)
             ' Reload the grid. The deleted print now shows no rows until the report is printed
@@ -198,13 +198,13 @@ Partial Public Class PrintSettingsWindow
         ' With no selection, Val is Nothing. VB treats Nothing as equal to "", so that filter is
         ' skipped.
         If Val <> "" Then
-            Sql &= " AND FNAME = " & CSQL(Val, ConvSQL.SQL)
+            Sql &= " AND FNAME = " & CSQL(Val, ConvSQL.CHAR_CV)
             Tipo_Estrazione = Tipo_Estrazione + ", FNAME " + Conv(Val, VariantType.String, "")
         End If
 
         Val = ComboBoxNAMEOFPRINT.SelectedValue
         If Val <> "" Then
-            Sql &= " AND NAMEOFPRINT = " & CSQL(Val, ConvSQL.SQL)
+            Sql &= " AND NAMEOFPRINT = " & CSQL(Val, ConvSQL.CHAR_CV)
             Tipo_Estrazione = Tipo_Estrazione + ", NAMEOFPRINT " + Conv(Val, VariantType.String, "")
         End If
 
@@ -236,7 +236,7 @@ Partial Public Class PrintSettingsWindow
         ComboBoxNAMEOFPRINT.Items.Clear()
         Dim RsLoc As New ClsB_Base.DBReader
         RsLoc.Open("", Nothing, "SELECT NAMEOFPRINT  FROM TA_STAMPE " & _
-                    " WHERE FNAME = " & CSQL(ComboBoxFNAME.SelectedItem, ConvSQL.SQL) & _
+                    " WHERE FNAME = " & CSQL(ComboBoxFNAME.SelectedItem, ConvSQL.CHAR_CV) & _
                     " GROUP BY NAMEOFPRINT")
         Do While RsLoc.Read
             Dim v As String = Conv(RsLoc.FieldValue("NAMEOFPRINT"), VariantType.String, "")

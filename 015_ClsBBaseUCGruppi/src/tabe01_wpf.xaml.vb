@@ -352,7 +352,7 @@ Partial Public Class TableEditWindow
                                                 SQLInsFields &= [Global].Conv(colName, VariantType.String) & ", "
                                                 ' Every value is quoted as text, whatever the column
                                                 ' type.
-                                                SQLInsValues &= CSQL(value, ConvSQL.ConvSqlTypeText) & ", "
+                                                SQLInsValues &= CSQL(value, ConvSQL.CHAR_CV) & ", "
                                             End If
                                         Next
                                         'tolgo l'ultima virgola
