@@ -49,8 +49,8 @@ Partial Public Class PrintSettingsForm
 
         ' Keys are bound before the other fields so the load uses the keys given to the
         ' constructor.
-        AssociaControlliKey(GlobalIOMode.LoadFromDB_ControlliForm)
-        AssociaControlli(GlobalIOMode.LoadFromDB_ControlliForm)
+        AssociaControlliKey(GlobalIOMode.Input)
+        AssociaControlli(GlobalIOMode.Input)
 
         If Not IsInsert Then PanelKey.IsEnabled = False
 
@@ -94,8 +94,8 @@ Partial Public Class PrintSettingsForm
         ' The window is disabled so a second click cannot start another save. Afterwards its
         ' earlier state is restored rather than simply re-enabled.
         Me.IsEnabled = False
-        AssociaControlliKey(GlobalIOMode.SaveToDB_ControlliForm)
-        Dim bRet As Boolean = AssociaControlli(GlobalIOMode.SaveToDB_ControlliForm, ChiediConferma)
+        AssociaControlliKey(GlobalIOMode.Output)
+        Dim bRet As Boolean = AssociaControlli(GlobalIOMode.Output, ChiediConferma)
         Me.IsEnabled = flgIsEnable
 
         Return bRet
@@ -104,20 +104,20 @@ Partial Public Class PrintSettingsForm
     Public Sub AssociaControlliKey(Direction As GlobalIOMode)
         ' In edit mode the key panel is disabled, so saving leaves the keys as passed to the
         ' constructor; only an insert reads them back from the text boxes.
-        If Direction = GlobalIOMode.LoadFromDB_ControlliForm Or IsInsert Then
+        If Direction = GlobalIOMode.Input Or IsInsert Then
             BindControl(Direction, KeyFNAME, TxtFNAME)
             BindControl(Direction, KeyNAMEOFPRINT, TxtNAMEOFPRINT)
             BindControl(Direction, KeyFIELDNAME, TxtFIELDNAME)
         End If
     End Sub
     Public Function AssociaControlli(Direction As GlobalIOMode, Optional ChiediConferma As Boolean = True) As Boolean
-        If Direction = GlobalIOMode.LoadFromDB_ControlliForm Then
+        If Direction = GlobalIOMode.Input Then
             ' Only a load creates the record object; a save writes into the object loaded when the
             ' window opened, so a load must always come first.
             ClsObj = New TabellaStampe(KeyFNAME, KeyNAMEOFPRINT, KeyFIELDNAME)
         End If
 
-        If Direction = GlobalIOMode.SaveToDB_ControlliForm Then
+        If Direction = GlobalIOMode.Output Then
             ' This fresh object is used only to test whether a record with these keys already
             ' exists.
             Dim objT As New TabellaStampe(KeyFNAME, KeyNAMEOFPRINT, KeyFIELDNAME)
@@ -168,7 +168,7 @@ Partial Public Class PrintSettingsForm
         BindControl(Direction, ClsObj.HEADER_FONTSIZE, TxtHeader_FontSize, 0, , "HEADER_FONTSIZE")
         BindControl(Direction, ClsObj.HEADER_COLOR, TxtHeader_COLOR, 30, , "HEADER_COLOR")
 
-        If Direction = GlobalIOMode.SaveToDB_ControlliForm Then
+        If Direction = GlobalIOMode.Output Then
             Dim err As Integer
             err = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(TxtFNAME.Text, VariantType.String), Conv(TxtNAMEOFPRINT.Text, VariantType.String), Conv(TxtFIELDNAME.Text, VariantType.String))
             ' A positive result means the save failed, so the menu bar is not relinked.
@@ -196,7 +196,7 @@ Partial Public Class PrintSettingsForm
     '28-04-2014
     Sub EliminaRecord()
         'assegna i valori da SOURCE (video) a DEST (memory table, oggetto db o collection)
-        AssociaControlliKey(GlobalIOMode.SaveToDB_ControlliForm)
+        AssociaControlliKey(GlobalIOMode.Output)
         ClsObj = New TabellaStampe(KeyFNAME, KeyNAMEOFPRINT, KeyFIELDNAME)
 
         Dim iErr% = ClsObj.Elimina(KeyFNAME, KeyNAMEOFPRINT, KeyFIELDNAME)
