@@ -9,7 +9,6 @@ Imports ClsB_Base.OleDbClass
 Partial Public Class UCWPF_SuperListView
     Inherits System.Windows.Controls.UserControl
 
-    Public Property ListView1 As System.Windows.Controls.ListView
 
 
     Public Function Print_Colo_IsNumeric(ByVal GVCol As GridViewColumn) As Boolean

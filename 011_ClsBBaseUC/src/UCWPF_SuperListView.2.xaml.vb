@@ -10,7 +10,6 @@ Imports ClsB_Base
 Partial Public Class UCWPF_SuperListView
     Inherits UserControl
 
-    Public Property ListView1 As ListView
 
     ''' <summary>
     ''' Restores a saved width for this column, stored under the names of the parent window and of

@@ -8,6 +8,57 @@ Partial Public Class UCWPF_SuperListView
 
     Private _contentLoaded As Boolean
 
+    ''' <summary>
+    ''' The control's markup is not among the files: it is laid out here, its named elements handed
+    ''' to Connect in the id order Connect expects.
+    ''' </summary>
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
+        If _contentLoaded Then Return
+        _contentLoaded = True
+        Dim Markup = <Grid xmlns="http://schemas.microsoft.com/winfx/2006/xaml/presentation" xmlns:x="http://schemas.microsoft.com/winfx/2006/xaml" x:Name="MainGrid">
+                         <Grid.RowDefinitions><RowDefinition Height="Auto"/><RowDefinition Height="*"/></Grid.RowDefinitions>
+                         <StackPanel Orientation="Horizontal">
+                             <StackPanel x:Name="PanelBtnRows" Orientation="Horizontal">
+                                 <Button x:Name="Btn_LW_InsertRowBelow" Content="+v" ToolTip="Inserisci riga sotto"/>
+                                 <Button x:Name="Btn_LW_InsertRow" Content="+" ToolTip="Inserisci riga"/>
+                                 <Button x:Name="Btn_LW_DeleteRow" Content="-" ToolTip="Elimina riga"/>
+                                 <Button x:Name="BtnInfo1" Content="?"/>
+                                 <TextBlock x:Name="TextInfo1" Width="0" VerticalAlignment="Center"/>
+                             </StackPanel>
+                             <StackPanel x:Name="PanelBtnPrint" Orientation="Horizontal">
+                                 <Button x:Name="Btn_LW_Print" Content="Stampa"/>
+                                 <Button x:Name="Btn_LW_Cerca" Content="Cerca"/>
+                                 <Button x:Name="Btn_LW_Total" Content="Totali"/>
+                             </StackPanel>
+                             <StackPanel x:Name="PanelBtnExport" Orientation="Horizontal">
+                                 <Button x:Name="Btn_LW_EXCEL" Content="XLS"/>
+                                 <Button x:Name="Btn_LW_EXCEL2" Content="XLSX"/>
+                                 <Button x:Name="Btn_LW_CSV" Content="CSV"/>
+                                 <Button x:Name="Btn_LW_HTML" Content="HTML"/>
+                                 <Button x:Name="Btn_LW_XML" Content="XML"/>
+                             </StackPanel>
+                             <StackPanel x:Name="PanelBtnConfig" Orientation="Horizontal">
+                                 <Button x:Name="Btn_LW_SelAll" Content="Tutte"/>
+                                 <Button x:Name="Btn_LW_SAVE_CONFIG" Content="Salva"/>
+                                 <Button x:Name="Btn_LW_GEST_CONFIG" Content="Impostazioni"/>
+                             </StackPanel>
+                             <Label x:Name="LabelAttivita"/>
+                             <StackPanel x:Name="PanelBtnSeparatore" Orientation="Horizontal">
+                                 <Button x:Name="BtnAllowInsRigheVeloce" Content="Righe veloci"/>
+                             </StackPanel>
+                         </StackPanel>
+                         <ListView x:Name="List_View1" Grid.Row="1"/>
+                     </Grid>
+        Dim Root As FrameworkElement = System.Windows.Markup.XamlReader.Parse(Markup.ToString)
+        Me.Content = Root
+        Dim Names() As String = {"MainGrid", "PanelBtnRows", "Btn_LW_InsertRowBelow", "Btn_LW_InsertRow", "Btn_LW_DeleteRow", "BtnInfo1", "TextInfo1",
+            "PanelBtnPrint", "Btn_LW_Print", "Btn_LW_Cerca", "Btn_LW_Total", "PanelBtnExport", "Btn_LW_EXCEL", "Btn_LW_EXCEL2", "Btn_LW_CSV", "Btn_LW_HTML", "Btn_LW_XML",
+            "PanelBtnConfig", "Btn_LW_SelAll", "Btn_LW_SAVE_CONFIG", "Btn_LW_GEST_CONFIG", "LabelAttivita", "PanelBtnSeparatore", "BtnAllowInsRigheVeloce", "List_View1"}
+        For i As Integer = 0 To Names.Length - 1
+            Connect(i + 1, Root.FindName(Names(i)))
+        Next
+    End Sub
+
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"),
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)>

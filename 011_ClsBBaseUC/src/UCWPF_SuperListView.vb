@@ -211,7 +211,6 @@ Partial Public Class UCWPF_SuperListView
 #End Region
 
 
-    Public Property ListView1 As ListView
     Private ClsMagaTC As Object
 
     ' sort

@@ -17,7 +17,6 @@ Partial Public Class UCWPF_SuperListView
 
     '010513
 
-    Public Property ListView1 As ListView
 
 
 #Region "IMPOSTAZIONE STILI ***********************************************************************************"

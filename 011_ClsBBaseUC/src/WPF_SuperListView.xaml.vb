@@ -9,7 +9,6 @@ Imports System.Windows.Input
 Imports System.IO
 Partial Public Class UCWPF_SuperListView : Inherits UserControl
 
-    Public Property ListView1 As System.Windows.Controls.ListView
 
 #Region "Gestione Menu standad grid"
     Private Sub GestioneImpostazioni_Click(sender As Object, e As RoutedEventArgs)
