@@ -91,9 +91,9 @@ Public Class GrigliaTC1
                 .ColumnCount = xmax + 1
                 ' Colori
                 With .ColumnHeadersDefaultCellStyle()
-                    .BackColor = Color.Navy
-                    .ForeColor = Color.White
-                    .Font = New Font(.Font, FontStyle.Bold)
+                    .BackColor = System.Drawing.Color.Navy
+                    .ForeColor = System.Drawing.Color.White
+                    .Font = New System.Drawing.Font(.Font, System.Drawing.FontStyle.Bold)
                 End With
                 .Columns(0).Name = "Colore"
                 For x = 1 To xmax

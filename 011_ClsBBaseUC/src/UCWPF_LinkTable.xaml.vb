@@ -277,6 +277,38 @@ Partial Public Class UCWPF_LinkTable
     End Sub
 
 
+    ''' <summary>
+    ''' Opens the search: the DBClass's search window when ManagerCls names one (it reads
+    ''' GBL_W_PARAMETRI), else the generic search on the table. A code chosen there replaces the
+    ''' current one.
+    ''' </summary>
+    Private Sub Ricerca()
+        If ControllaImpostazioni() = False Then Exit Sub
+        Dim cRs As String
+        Dim cDBWindow As DBClass = TryCast(_ManagerCls, DBClass)
+        If cDBWindow IsNot Nothing AndAlso Conv(cDBWindow.Windowricerca_Nome, VariantType.String, "") <> "" Then
+            cRs = StartFormFromAssembly(cDBWindow.WindowGestione_DLL, cDBWindow.Windowricerca_Nome, GBL_W_PARAMETRI)
+        Else
+            cRs = LoadSearchForm(_TableName, _FieldCod, _FieldDesc, TxtCod.Text, TxtDesc.Text, LabelDesc.Text, cExternalWhere, GetWindow(Me), _SearchForm)
+        End If
+        If Conv(cRs, VariantType.String, "") <> "" Then Txt_Cod.Text = cRs
+    End Sub
+
+    ''' <summary>
+    ''' Opens the management window of the DBClass given as ManagerCls on the current code, then
+    ''' reads the description again.
+    ''' </summary>
+    Private Sub BtnManager_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
+        If ControllaImpostazioni() = False Then Exit Sub
+        Dim cDBWindow As DBClass = TryCast(_ManagerCls, DBClass)
+        If cDBWindow Is Nothing OrElse Conv(cDBWindow.WindowGestione_Nome, VariantType.String, "") = "" Then
+            Messaggio("Operazione non consentita", "", True, False, False)
+            Exit Sub
+        End If
+        StartFormFromAssembly(cDBWindow.WindowGestione_DLL, cDBWindow.WindowGestione_Nome, TxtCod.Text)
+        LeggiDescrizione()
+    End Sub
+
     Private Sub Scorri(ByVal bAvanti As Boolean)
         Dim cOperator As String, cOrdine As String
         If bAvanti = True Then
