@@ -36,7 +36,7 @@ Public Module ALRINO
         Dim nTab_TA_COMUNI As LormeTo.CausaleCBI
         Dim nTab_TA_CAUSCONT As LormeTo.CausaleContabilita
         Dim nTab_TA_CAUSALE As LormeTo.CausaleMagazzino
-        Dim nTab_AN_DALRIVIK As LormeTo.WorkCentreTable
+        Dim nTab_AN_DALRIVIK As LormeTo.DALRIVIK
         Dim nTab_TA_CONTOCORRENTE As LormeTo.ContoCorrente
         Dim nTab_TA_CRM_TIPODIFETTO As LormeTo.TabellaCD
         Dim nTab_TA_VALUTA As LormeTo.Valuta
@@ -76,12 +76,12 @@ Public Module ALRINO
         nTab_TA_CAUSALE = New LormeTo.CausaleMagazzino
         F.CreateTable("Causali di Magazzino", "TA_CAUSALE", "", "TA_DESCRI", "", nTab_TA_CAUSALE)
 
-        nTab_AN_DALRIVIK = New LormeTo.WorkCentreTable
+        nTab_AN_DALRIVIK = New LormeTo.DALRIVIK
         F.CreateTable("Centri di Lavorazione", "AN_DALRIVIK", "", "AN_DESCRI", "", nTab_AN_DALRIVIK)
 
         ' Both branches register CA_ANAG. The start version uses the generic table class, the
         ' others the Dipendente class.
-        If ErpService.IsStartVersion Then
+        If Gea.IsStartVersion Then
             nTab_CA_ANAG = New LormeTo.TabellaCD("CA_ANAG", "")
             F.CreateTable("Collaboratori", "CA_ANAG", "", "AN_COGNOME", "", nTab_CA_ANAG)
         Else
@@ -93,7 +93,7 @@ Public Module ALRINO
         nTab_TA_CONTOCORRENTE = New LormeTo.ContoCorrente
         F.CreateTable("Conti Correnti", "TA_CONTOCORRENTE", "", "TA_COD", "REUPDATEFROMCLASS", nTab_TA_CONTOCORRENTE)
 
-        If ErpService.GetGBL_GRANDE_DISTRIBUZIONE() Then
+        If Gea.GetGBL_GRANDE_DISTRIBUZIONE() Then
             Dim nTab_TA_GD_DIPARTIMENTO As LormeTo.TabellaCD
             nTab_TA_GD_DIPARTIMENTO = New LormeTo.TabellaCD("TA_GD_DIPARTIMENTO", "")
             F.CreateTable("Dipartimento", "TA_GD_DIPARTIMENTO", "", "TA_DESCRI", "", nTab_TA_GD_DIPARTIMENTO)
@@ -132,12 +132,12 @@ Public Module ALRINO
         nTab_TA_REPARTO = New LormeTo.TabellaCD("TA_REPARTO", "")
         F.CreateTable("Reparti", "TA_REPARTO", "", "TA_DESCRI", "", nTab_TA_REPARTO)
 
-        If ErpService.GetGBL_GRANDE_DISTRIBUZIONE() Then
+        If Gea.GetGBL_GRANDE_DISTRIBUZIONE() Then
             nTab_TA_GD_SUBDIPARTIMENTO = New LormeTo.TabellaCD("TA_GD_SUBDIPARTIMENTO", "")
             F.CreateTable("SubDipartimento", "TA_GD_SUBDIPARTIMENTO", "", "TA_DESCRI", "", nTab_TA_GD_SUBDIPARTIMENTO)
         End If
 
-        If ErpService.GetGBL_TAGLIECOLORI() Then
+        If Gea.GetGBL_TAGLIECOLORI() Then
             Dim w_nTab_TE_TAGLIE_T_TAGLIECOLORI As LormeTo.TaglieColori
             w_nTab_TE_TAGLIE_T_TAGLIECOLORI = New LormeTo.TaglieColori("T", "", True)
             F.CreateTable("Taglie e Colori", "TA_TAGLIECOLORI", "", "TA_DESCRI", "", w_nTab_TE_TAGLIE_T_TAGLIECOLORI)
@@ -175,7 +175,7 @@ Public Module ALRINO
     Public Sub SetLinkTables(ByVal LT As Object, ByVal Tipo As GEA_SetLinkTable, Optional ByVal Descri As String = "", Optional ByVal DefaultCodeValue As String = "", Optional ByVal bBtnManagerVisible As Boolean = True, Optional ByVal bBtnSearchVisible As Boolean = True, Optional ByVal bWndSearchStandard As Boolean = False)
         Try
             Dim codFore = Nothing, codClifor = Nothing
-            ErpService.SetLinkTables_Generics(LT, Tipo, Traduci(Descri), codFore, codClifor, DefaultCodeValue, bBtnManagerVisible, bBtnSearchVisible, True)
+            Gea.SetLinkTables_Generics(LT, Tipo, Traduci(Descri), codFore, codClifor, DefaultCodeValue, bBtnManagerVisible, bBtnSearchVisible, True)
         Catch ex As Exception
         End Try
     End Sub
@@ -635,7 +635,7 @@ Public Module ALRINO
     ''' </summary>
     Public Sub FormGestioneDistintaTC_Gen(ByVal CodArt As String)
 
-        If ErpService.GetGBL_TAGLIECOLORI_COD1044() Then
+        If Gea.GetGBL_TAGLIECOLORI_COD1044() Then
             If Len(CodArt) > 10 Then
                 Messaggio("Il generatore di distinta base può essere utilizzato solo con codici non più lunghi di 10 caratteri")
                 Return
@@ -666,7 +666,7 @@ Public Module ALRINO
     ''' packed with ConvSSFixedLength at width 10, so the receiving screen reads them by position.
     ''' </summary>
     Public Sub FormGestionePagamentiDaFatture(ByVal CliFor As String, ByVal IsPassive As Boolean, ByVal RifFatt As Long)
-        If Not LormeTo.PremiumLicense.IsPremiumVersion(False, True, "FormGestionePagamentiDaFatture") Then Exit Sub
+        If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "FormGestionePagamentiDaFatture") Then Exit Sub
         Dim Parametri As String = ""
         Parametri = Parametri & ConvSSFixedLength(CliFor, 10)
         If IsPassive Then
@@ -708,16 +708,16 @@ Public Module ALRINO
     End Sub
     Public Sub FormGestioneToolsImportaDati()
 
-        If Not LormeTo.PremiumLicense.IsPremiumVersion(False, True, "FormGestioneToolsImportaDati") Then Exit Sub
+        If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "FormGestioneToolsImportaDati") Then Exit Sub
 
         StartFormFromAssembly("AlriNo.exe", "UTIL91", "")
     End Sub
 
 
     Public Sub Tools_EseguiUpdateAlriNo()
-        If Not LormeTo.PremiumLicense.GNWebService_SERVICE_AllowConvDB Then
+        If Not LormeTo.GeaPRM.GNWebService_SERVICE_AllowConvDB Then
             Dim str1 As String = Traduci("Inserire codice di autorizzazione")
-            If (LormeTo.PremiumLicense.GNWebService_SERVICE_AllowConvDB_MancaTagServizio = True) Then
+            If (LormeTo.GeaPRM.GNWebService_SERVICE_AllowConvDB_MancaTagServizio = True) Then
                 str1 = Traduci("Tipo servizio non riconosciuto o azienda non identificata") + vbCrLf + str1
             End If
             If Global.ClsB_Base.GlobalF35.Wpf_InputBox(str1) <> "<AUTHORIZATION_CODE>" Then
@@ -739,11 +739,11 @@ Public Module ALRINO
         ' Yes.
         If Wpf_MessageBox(msg, "Aggiornamento", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.Forms.DialogResult.Yes Then
 
-            ErpService.AlriNo_Update_VerificaDisponibilitaNuovaVersioneExe()
+            Gea.AlriNo_Update_VerificaDisponibilitaNuovaVersioneExe()
 
             ' When no new updates are available, the user may still reinstall the last ones.
             ' Answering No stops here.
-            If ErpService.AlriNo_Update_VerificaDisponibilitaNuoviAggiornamenti() = False Then
+            If Gea.AlriNo_Update_VerificaDisponibilitaNuoviAggiornamenti() = False Then
                 Dim myMsg As String = "Gli ultimi aggiornamenti disponibili sono già stati scaricati" & vbCrLf & "Si vuole reinstallarli ?"
                 If Wpf_MessageBox(myMsg, "Aggiornamento", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.Forms.DialogResult.No Then
                     Exit Sub
@@ -753,7 +753,7 @@ Public Module ALRINO
             Dim myCMD() As String
             ' Element 0 is the program to run and element 1 its arguments. An empty program means
             ' nothing is launched.
-            myCMD = ErpService.AlriNo_Update(True, True)
+            myCMD = Gea.AlriNo_Update(True, True)
             If myCMD(0) <> "" Then
                 Tools_Esegui(myCMD(0), myCMD(1))
             End If
@@ -993,7 +993,7 @@ Public Module ALRINO
         ' the year digits then "00042".
         If GetGBL_LOTTI_PREFISSO() = "PP" Then
             Dim LottoProgr As String
-            LottoProgr = ErpService.LeggiScriviTabellaProgressivi("TA_PRGEST", "LT", True, Year(Now), 0)
+            LottoProgr = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "LT", True, Year(Now), 0)
             LottoProgr = ConvNSConZero(Conv(LottoProgr, VariantType.Long, ""), 5)
             wrkLotto = Mid(Conv(Year(Now), VariantType.String, ""), 3, 2) & LottoProgr
         End If
@@ -1077,7 +1077,7 @@ Public Module ALRINO
                                 ' current movement is added, so the lot already accounts for the
                                 ' line being entered.
                                 wLotto.QtaUsata = wLotto.CalcolaQtaUsata
-                                wLotto.QtaUsata = ErpService.GEAQTA_Somma(wLotto.QtaUsata, RicalcolareLottoAcq_QtaUsata)
+                                wLotto.QtaUsata = Gea.GEAQTA_Somma(wLotto.QtaUsata, RicalcolareLottoAcq_QtaUsata)
                             Else
                                 ' For a warehouse transfer the used quantity is left alone. If the
                                 ' movement covers the whole residual, the lot moves to the target
@@ -1138,7 +1138,7 @@ Public Module ALRINO
     End Sub
     Public Sub Importa_EFATT_DaXML(ByVal AttPass As String, ByVal AncheRigheArticoli As Boolean, Optional ByVal LabelCounter As Object = Nothing)
 
-        If Not LormeTo.PremiumLicense.IsPremiumVersion(False, True, "Forn11.Importa_EFATT_DaXML") Then Exit Sub
+        If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "Forn11.Importa_EFATT_DaXML") Then Exit Sub
 
         Dim NomeFile() As String
         NomeFile = Global.ClsB_Base.GlobForm.OpenDialog_Multiselect("", "Importa XML", ClsB_Base.Global.GlobalFileType.TipoXML_EFatt_clone)
@@ -1241,7 +1241,7 @@ Public Module ALRINO
         Selezione = Selezione & "MA_ANAG.MA_DESCRI, "
         Selezione = Selezione & "MA_ANAG.MA_UNMIS1, "
         Selezione = Selezione & "MM_MOV.MM_VAR, "
-        If ErpService.GetGBL_VARIANTI() Then
+        If Gea.GetGBL_VARIANTI() Then
         End If
         If MostraAltriDatiArticolo Then
             Selezione = Selezione & "MA_ANAG.MA_TIPO, "
@@ -1281,7 +1281,7 @@ Public Module ALRINO
             S1 = S1 & " FROM MM_IMPEGNATO "
             S1 = S1 & " WHERE MM_IMPEGNATO.MM_MAGAZ = MM_MOV.MM_MAGAZ "
             S1 = S1 & " AND MM_IMPEGNATO.MM_CODART = MM_MOV.MM_CODART "
-            If ErpService.GetGBL_VARIANTI() Then
+            If Gea.GetGBL_VARIANTI() Then
                 S1 = S1 & " AND MM_IMPEGNATO.MM_VAR = MM_MOV.MM_VAR "
             End If
             S1 = S1 & ")"
@@ -1302,7 +1302,7 @@ Public Module ALRINO
             S2 = S2 & " WHERE DO_QTA_UNMIS1 > DO_QTACONS_UNMIS1 "
             S2 = S2 & " AND TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_ORDINE())
             S2 = S2 & " AND DO_ART = MM_MOV.MM_CODART "
-            If ErpService.GetGBL_VARIANTI() Then
+            If Gea.GetGBL_VARIANTI() Then
                 S2 = S2 & " AND DO_VAR = MM_MOV.MM_VAR "
             End If
             ' The default 31/12/2100 means no delivery-date limit. The filter is added only for an
@@ -1339,7 +1339,7 @@ Public Module ALRINO
             S5 = S5 & " FROM MM_PPROD_D INNER JOIN MM_PPROD_T ON MM_PPROD_T.TM_NUMERO = MM_PPROD_D.MM_NUMERO "
             S5 = S5 & " WHERE MM_PPROD_T.TM_MAGAZ = MM_MOV.MM_MAGAZ "
             S5 = S5 & " AND MM_PPROD_D.MM_CODART = MM_MOV.MM_CODART "
-            If ErpService.GetGBL_VARIANTI() Then
+            If Gea.GetGBL_VARIANTI() Then
                 S5 = S5 & " AND MM_PPROD_D.MM_VAR = MM_MOV.MM_VAR "
             End If
             ' Only production rows with causal "A" that are not yet executed count as in progress.
@@ -1497,7 +1497,7 @@ Public Module ALRINO
         UC_ListWiew.AddColumn("MA_DESCRI", 120, "Articolo", GetType(String), True, "")
         ' The variant column appears only when variants are enabled, although MM_VAR is always
         ' grouped on.
-        If ErpService.GBL_VARIANTI Then UC_ListWiew.AddColumn("MM_VAR", 50, "Variante", GetType(String), True, "")
+        If Gea.GBL_VARIANTI Then UC_ListWiew.AddColumn("MM_VAR", 50, "Variante", GetType(String), True, "")
         UC_ListWiew.AddColumn("MA_UNMIS1", 40, "U.M.", GetType(String), True, "")
         UC_ListWiew.AddColumn("QC", 90, "Qta Caricate", GetType(Single), True, "", Nothing, Nothing, "{0:n2}")
         UC_ListWiew.AddColumn("QS", 90, "Qta Scaricate", GetType(Single), True, "", Nothing, Nothing, "{0:n2}")
@@ -1561,7 +1561,7 @@ Public Module ALRINO
         ' first element of the array GetGiacenza returns. The running balance only adds up if
         ' WHERECMD selects the same article, variant and warehouse and no movements later than
         ' ADATA.
-        Dim MyGiacenzaIniziale As Single = objMaga.GetGiacenza(LormeTo.ErpService.GBL_DATACH_MAGAZ.Date.AddDays(1), ADATA, Conv(iCODVAR, VariantType.String, ""), iMAGAZ)(0)
+        Dim MyGiacenzaIniziale As Single = objMaga.GetGiacenza(LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), ADATA, Conv(iCODVAR, VariantType.String, ""), iMAGAZ)(0)
 
         rsEstrai = New ClsB_Base.DBMaster
         rsEstrai.Open("", Nothing, SQL)
@@ -1612,9 +1612,9 @@ Public Module ALRINO
                     ' causal shows the row note, falling back to the header note when the row note
                     ' is empty.
                     Select Case CStr(rwx("TM_CAUSALE"))
-                        Case ErpService.GBL_CAUSALI_ACQUISTO
+                        Case Gea.GBL_CAUSALI_ACQUISTO
                             R_NoteRighe = Global.ClsB_Base.Global.Traduci("Fornitore") + ":" + rwx("AN_RAGSOC") + " (" + rwx("MM_CONMAGAZ") + ")"
-                        Case ErpService.GBL_CAUSALI_VENDITA
+                        Case Gea.GBL_CAUSALI_VENDITA
                             R_NoteRighe = Global.ClsB_Base.Global.Traduci("Cliente") + ":" + rwx("AN_RAGSOC") + " (" + rwx("MM_CONMAGAZ") + ")"
                         Case Else
                             R_NoteRighe = rwx("MM_NOTE")

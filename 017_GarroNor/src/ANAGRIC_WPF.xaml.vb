@@ -76,11 +76,11 @@ Partial Public Class AnagraficaSearchWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
 
 
-        ErpService.SetComboBox_Settore(ComboSettore)
-        ErpService.SetComboBox_Zona(ComboZona)
-        ErpService.SetComboBox_Tipologia(ComboTipologia)
+        Gea.SetComboBox_Settore(ComboSettore)
+        Gea.SetComboBox_Zona(ComboZona)
+        Gea.SetComboBox_Tipologia(ComboTipologia)
 
-        ErpService.SetComboBox_Pagamento(ComboPagam)
+        Gea.SetComboBox_Pagamento(ComboPagam)
 
         SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", ClsB_Base.Global.GlobalFileType.Nessuno, New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing))
 

@@ -16,7 +16,7 @@ Partial Public Class AccessoriesWindow
     Public Qta_Padre As Single = 1
     Public Valuta As String = GBL_EURO
 
-    Public ImpoACC As GEA_Articoli_Accessori
+    Public ImpoACC As BRINEBEX_Articoli_Accessori
     Public AccessoryList As New Collection
 
     Public TEXTBOX_Accessori As TextBox = Nothing

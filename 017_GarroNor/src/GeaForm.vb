@@ -1,8 +1,8 @@
-Imports SyneZa_Base.[Global]
-Imports SyneZa_Base.GlobalF35
+Imports ClsB_Base.[Global]
+Imports ClsB_Base.GlobalF35
 Imports LormeTo
-Imports LormeTo.ErpService
-Imports SyneZa_Base.FileIO
+Imports LormeTo.Gea
+Imports ClsB_Base.FileIO
 Imports ALRINO
 
 
@@ -22,7 +22,7 @@ Public Module GeaForm
     Public Sub VerificaCodiceIdentificazione(Optional ByVal ShowMsg As Boolean = False)
         Dim XX As String
 
-        If PremiumLicense.IsValid_CodiceIdentificazione() = False Then
+        If GeaPRM.IsValid_CodiceIdentificazione() = False Then
             ' The code is asked for only when a code or optional function already exists. With
             ' both empty, only the registration help can appear, and only when ShowMsg is set.
             If (Conv(APPLICATION_CODIDENT) = "" And Conv(APPLICATION_OPTIONAL_FUNCTION) = "") Then
@@ -44,7 +44,7 @@ Public Module GeaForm
 
                 ' This check runs again after the code and optional function have been replaced by
                 ' the typed input.
-                If PremiumLicense.IsValid_CodiceIdentificazione() Then
+                If GeaPRM.IsValid_CodiceIdentificazione() Then
                     ' The module code is asked for only if one is already set, and the prompt is
                     ' prefilled with it.
                     If APPLICATION_OPTIONAL_MODULE <> "" Then
@@ -100,7 +100,7 @@ Public Module GeaForm
 
         ' The payment request paragraph, plus opening the services page, applies when the version
         ' is not premium, the code is empty, or the code equals "GN5099999".
-        If Not PremiumLicense.IsPremiumVersion(False, False, "VerificaCodiceIdentificazione_EseguiRegistrazione") Or APPLICATION_CODIDENT = "" Or APPLICATION_CODIDENT = "GN5099999" Then
+        If Not GeaPRM.IsPremiumVersion(False, False, "VerificaCodiceIdentificazione_EseguiRegistrazione") Or APPLICATION_CODIDENT = "" Or APPLICATION_CODIDENT = "GN5099999" Then
             ExecuteWinCmd(VENDOR_SITE_SERVICES & "#ASSANN", "", False, True)
 
             MSG &= "Desidero attivare il servizio PREMIUM PACK secondo modalità e costi indicati alla pagina " & VENDOR_SITE_SERVICES & "#ASSANN" & vbCrLf
@@ -138,7 +138,7 @@ Public Module GeaForm
 
         ' The trial check runs before the test-database exit, so it happens even when no prompt
         ' follows.
-        PremiumLicense.IsTrialVersion(False)
+        GeaPRM.IsTrialVersion(False)
 
         If VENDOR_DATABASEDITEST Then Exit Sub
 

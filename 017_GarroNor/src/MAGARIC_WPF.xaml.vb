@@ -28,8 +28,8 @@ Partial Public Class ArticleSearchWindow
         Me.ComboFamiglia.IsEnabled = True
         If InStr(UCase(COMPANY_NAME), "VELTRASPED") > 0 Or InStr(UCase(COMPANY_NAME), "VELTRA'SPED") > 0 Then
             If GBLUSER_ADMIN = False Then
-                If ErpService.Profili_FamigliaDiRiferimento <> "" Then
-                    Form.SetComboBox_Value(Me.ComboFamiglia, ErpService.Profili_FamigliaDiRiferimento)
+                If Gea.Profili_FamigliaDiRiferimento <> "" Then
+                    Form.SetComboBox_Value(Me.ComboFamiglia, Gea.Profili_FamigliaDiRiferimento)
                     Me.ComboFamiglia.IsEnabled = False
                 End If
             End If
@@ -65,9 +65,9 @@ Partial Public Class ArticleSearchWindow
         GeaForm.VerificaCodiceIdentificazione()
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
-        ErpService.SetComboBox_TipoArt(ComboTipoArt)
-        ErpService.SetComboBox_Famiglia(ComboFamiglia)
-        ErpService.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria)
         ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Fornitori, "Fornitore Abituale", "", True, True)
         SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.CmdSQL, , , New LormeTo.Maga)
         ' Registro
@@ -79,7 +79,7 @@ Partial Public Class ArticleSearchWindow
             If MyDef = "True" Then CheckBoxGiac.IsChecked = True
         Catch ex As Exception
         End Try
-        If Not ErpService.VisualizzaPrezziVendita Then
+        If Not Gea.VisualizzaPrezziVendita Then
             CheckBoxPrezzo.Visibility = Windows.Visibility.Collapsed : CheckBoxPrezzo.IsChecked = False
         Else
             Try
@@ -88,7 +88,7 @@ Partial Public Class ArticleSearchWindow
             Catch ex As Exception
             End Try
         End If
-        If Not ErpService.VisualizzaPrezziAcquisto Then
+        If Not Gea.VisualizzaPrezziAcquisto Then
             CheckBoxAcq.Visibility = Windows.Visibility.Collapsed : CheckBoxAcq.IsChecked = False
         Else
             Try
@@ -170,7 +170,7 @@ Partial Public Class ArticleSearchWindow
 
         If Conv(txtDaCod.Text, vbString) <> "" Then
             If Conv(txtACod.Text, vbString) = "ALTERNATIVE" Then
-                Dim MyR = ErpService.GetMagaRead(Conv(txtDaCod.Text, vbString))
+                Dim MyR = Gea.GetMagaRead(Conv(txtDaCod.Text, vbString))
                 If Conv(MyR.LISTA_CodiciSostituzione, vbString) = "" Then
                     Messaggio("Non sono previsti codici alternativi a questo articolo")
                     MySQL = MySQL & " AND MA_ANAG.MA_COD = " & CSQL(Conv(txtDaCod.Text, vbString))
@@ -255,12 +255,12 @@ Partial Public Class ArticleSearchWindow
             Dim MySELECT As String = ""
             MySQL = ComponiSELEZ(False)
             If CheckBoxGiac.IsChecked = True Then
-                MySQL = MySQL & " AND (MM_MOV.MM_DATAMOV is null or MM_MOV.MM_DATAMOV >= " & CSQL(Conv(ErpService.GetGBL_DATACH_MAGAZ().Date.AddDays(1), vbDate), ConvSQL.DateSerial) & ") "
+                MySQL = MySQL & " AND (MM_MOV.MM_DATAMOV is null or MM_MOV.MM_DATAMOV >= " & CSQL(Conv(Gea.GetGBL_DATACH_MAGAZ().Date.AddDays(1), vbDate), ConvSQL.DateSerial) & ") "
             End If
             If CheckBoxPrezzo.IsChecked = True Then
                 MySQL = MySQL & " AND (LS_LIST.LS_TIPO is null or LS_LIST.LS_TIPO = " & CSQL(0, ConvSQL.Numero) & " ) "
                 MySQL = MySQL & " AND (LS_LIST.LS_VAR is null or LS_LIST.LS_VAR = " & CSQL("") & " ) "
-                MySQL = MySQL & " AND (LS_LIST.LS_VALUTA is null or LS_LIST.LS_VALUTA = " & CSQL(ErpService.GBL_EURO) & " ) "
+                MySQL = MySQL & " AND (LS_LIST.LS_VALUTA is null or LS_LIST.LS_VALUTA = " & CSQL(Gea.GBL_EURO) & " ) "
                 MySQL = MySQL & " AND (LS_LIST.LS_NUMLIS is null or LS_LIST.LS_NUMLIS = " & CSQL(1, ConvSQL.Numero) & " ) "
             End If
             MySQL = MySQL & " GROUP BY MA_ANAG.MA_COD, MA_ANAG.MA_DESCRI, MA_ANAG.MA_COSTO, MA_ANAG.MA_CODBAR, AN_ANAG.AN_RAGSOC"
@@ -342,7 +342,7 @@ Partial Public Class ArticleSearchWindow
         Catch ex As Exception
 
         End Try
-        ErpService.SetComboBox_Categoria(ComboCategoria, MyStartFamiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria, MyStartFamiglia)
         ComboCategoria.Text = MyStartCategoria
     End Sub
 

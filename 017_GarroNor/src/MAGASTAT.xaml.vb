@@ -41,7 +41,7 @@ Public Class ItemStatisticsWindow
 
                 ' Index 0 is bound as stock on hand, 1 as loaded and 2 as unloaded. The range
                 ' starts on the day after GBL_DATACH_MAGAZ.
-                giac = .GetGiacenza(ErpService.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, "*", "")
+                giac = .GetGiacenza(Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, "*", "")
                 BindControl(GlobalIOMode.OutPut, giac(0), LabelGiac, 0, "", "")
                 BindControl(GlobalIOMode.OutPut, giac(1), LabelQtaCar, 0, "", "")
                 BindControl(GlobalIOMode.OutPut, giac(2), LabelQtaScar, 0, "", "")
@@ -60,7 +60,7 @@ Public Class ItemStatisticsWindow
 
                     Dim rowDettGiac As String
                     rowDettGiac = ""
-                    For Each rowDettGiac In .GetMagazziniMovim(ErpService.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, True)
+                    For Each rowDettGiac In .GetMagazziniMovim(Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, True)
                         Dim RagSoc As String
                         Dim CodAna As String
 
@@ -68,7 +68,7 @@ Public Class ItemStatisticsWindow
                         ' is unloaded and 4 is the total.
                         CodAna = Conv(CampoMemoRigaColonna(rowDettGiac, 1, 1, ";"), VariantType.String, "")
                         Dim objAna As AnagRead
-                        objAna = ErpService.GetAnagRead(CodAna)
+                        objAna = Gea.GetAnagRead(CodAna)
                         RagSoc = Conv(objAna.DatiAnag.RagSoc, VariantType.String, "")
 
                         Dim Carico, Scarico, Tot As Single
@@ -94,22 +94,22 @@ Public Class ItemStatisticsWindow
     End Sub
     Public Sub CaricaStatistiche()
         Dim Testo As String = ""
-        If ErpService.VisualizzaPrezziVendita = True Then
+        If Gea.VisualizzaPrezziVendita = True Then
             ' The return value is ignored. This call only fills the Statistiche_VendAcq_*
             ' properties read below, so it must run before the labels are bound.
-            ErpService.Statistiche_VendAcq("V", "UA", ClsObj.Codice, "", Date.MinValue, Date.MinValue)
-            BindControl(GlobalIOMode.OutPut, ErpService.Statistiche_VendAcq_TotImpo, LabelVendImpo, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, ErpService.Statistiche_VendAcq_TotQta, LabelVendQta, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, ErpService.Statistiche_VendAcq_StatPrzMedio, LabelVendPrMedio, 0, "", "")
+            Gea.Statistiche_VendAcq("V", "UA", ClsObj.Codice, "", Date.MinValue, Date.MinValue)
+            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotImpo, LabelVendImpo, 0, "", "")
+            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotQta, LabelVendQta, 0, "", "")
+            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_StatPrzMedio, LabelVendPrMedio, 0, "", "")
             LabelVendPrMin.Text = ""
             ' Min and Max are shown only when they are greater than zero. Otherwise the label
             ' stays empty.
-            If ErpService.Statistiche_VendAcq_StatPrzMin > 0 Then LabelVendPrMin.Text = "Min. " + Conv(ErpService.Statistiche_VendAcq_StatPrzMin, VariantType.String, "")
+            If Gea.Statistiche_VendAcq_StatPrzMin > 0 Then LabelVendPrMin.Text = "Min. " + Conv(Gea.Statistiche_VendAcq_StatPrzMin, VariantType.String, "")
             LabelVendPrMax.Text = ""
-            If ErpService.Statistiche_VendAcq_StatPrzMax > 0 Then LabelVendPrMax.Text = "Max. " + Conv(ErpService.Statistiche_VendAcq_StatPrzMax, VariantType.String, "")
+            If Gea.Statistiche_VendAcq_StatPrzMax > 0 Then LabelVendPrMax.Text = "Max. " + Conv(Gea.Statistiche_VendAcq_StatPrzMax, VariantType.String, "")
             Testo = ""
-            Testo &= ErpService.Statistiche_VendAcq("V", "UM", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
-            Testo &= ErpService.Statistiche_VendAcq("V", "UT", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
+            Testo &= Gea.Statistiche_VendAcq("V", "UM", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
+            Testo &= Gea.Statistiche_VendAcq("V", "UT", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
 
             TextVendite.Text = Testo
         Else
@@ -119,20 +119,20 @@ Public Class ItemStatisticsWindow
             TextVendite.Text = ""
         End If
 
-        If ErpService.VisualizzaPrezziAcquisto = True Then
+        If Gea.VisualizzaPrezziAcquisto = True Then
             ' This call overwrites the same properties the sales block read, so the sales labels
             ' must be bound before it.
-            ErpService.Statistiche_VendAcq("A", "UA", ClsObj.Codice, "", Date.MinValue, Date.MinValue)
-            BindControl(GlobalIOMode.OutPut, ErpService.Statistiche_VendAcq_TotImpo, LabelAcqImpo, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, ErpService.Statistiche_VendAcq_TotQta, LabelAcqQta, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, ErpService.Statistiche_VendAcq_StatPrzMedio, LabelAcqPrMedio, 0, "", "")
+            Gea.Statistiche_VendAcq("A", "UA", ClsObj.Codice, "", Date.MinValue, Date.MinValue)
+            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotImpo, LabelAcqImpo, 0, "", "")
+            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotQta, LabelAcqQta, 0, "", "")
+            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_StatPrzMedio, LabelAcqPrMedio, 0, "", "")
             LabelAcqPrMin.Text = ""
-            If ErpService.Statistiche_VendAcq_StatPrzMin > 0 Then LabelAcqPrMin.Text = "Min. " + Conv(ErpService.Statistiche_VendAcq_StatPrzMin, VariantType.String, "")
+            If Gea.Statistiche_VendAcq_StatPrzMin > 0 Then LabelAcqPrMin.Text = "Min. " + Conv(Gea.Statistiche_VendAcq_StatPrzMin, VariantType.String, "")
             LabelAcqPrMax.Text = ""
-            If ErpService.Statistiche_VendAcq_StatPrzMax > 0 Then LabelAcqPrMax.Text = "Max. " + Conv(ErpService.Statistiche_VendAcq_StatPrzMax, VariantType.String, "")
+            If Gea.Statistiche_VendAcq_StatPrzMax > 0 Then LabelAcqPrMax.Text = "Max. " + Conv(Gea.Statistiche_VendAcq_StatPrzMax, VariantType.String, "")
             Testo = ""
-            Testo &= ErpService.Statistiche_VendAcq("A", "UM", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
-            Testo &= ErpService.Statistiche_VendAcq("A", "UT", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
+            Testo &= Gea.Statistiche_VendAcq("A", "UM", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
+            Testo &= Gea.Statistiche_VendAcq("A", "UT", ClsObj.Codice, "", Date.MinValue, Date.MinValue) & vbCrLf
 
             TextAcquisti.Text = Testo
         Else
@@ -148,7 +148,7 @@ Public Class ItemStatisticsWindow
     Dim SelRowListaForn As Collection = Nothing
     Public Sub CaricaFornitori()
         TextFornitori.Text = ""
-        If ErpService.VisualizzaPrezziAcquisto = True Then
+        If Gea.VisualizzaPrezziAcquisto = True Then
             Dim SelCodForn As String
             SelCodForn = ""
 
@@ -192,7 +192,7 @@ Public Class ItemStatisticsWindow
             NoteOfferta = CampoMemoRigaColonna(rowFornRead, 1, 5, ";")
 
             Dim ObjAnag As Anag
-            ObjAnag = ErpService.GetAnag(Conv(SelCodAnagForn, VariantType.String, ""))
+            ObjAnag = Gea.GetAnag(Conv(SelCodAnagForn, VariantType.String, ""))
 
             TextForn = TextForn + Traduci("Importo Unitario Articolo", GlobalLanguage.Corrente, True, True, False) + " : " + String.Format(GBL_FORMAT_DOUBLE_S, ImportoUnitarioAcquisto) + " " + Conv(CodArticoloPrezzo, VariantType.String, "") + vbCrLf
             If Conv(NoteOfferta, VariantType.Empty, "") <> "" Then
@@ -200,15 +200,15 @@ Public Class ItemStatisticsWindow
             End If
 
             Dim Testo As String = ""
-            Testo &= "Acq." & ErpService.Statistiche_VendAcq("A", "UA", CodArt, SelCodAnagForn, Date.MinValue, Date.MinValue) & vbCrLf
-            Testo &= "Acq." & ErpService.Statistiche_VendAcq("A", "UM", CodArt, SelCodAnagForn, Date.MinValue, Date.MinValue) & vbCrLf
+            Testo &= "Acq." & Gea.Statistiche_VendAcq("A", "UA", CodArt, SelCodAnagForn, Date.MinValue, Date.MinValue) & vbCrLf
+            Testo &= "Acq." & Gea.Statistiche_VendAcq("A", "UM", CodArt, SelCodAnagForn, Date.MinValue, Date.MinValue) & vbCrLf
             TextForn &= Testo
 
             TextForn &= ObjAnag.StatisticheVendutoAcquistato("A")
 
             ' The supplier's own code for the item is added only when the global client/supplier
             ' code association is on.
-            If ErpService.GetGBL_ASSOCIA_CODICI_CLIFOR Then
+            If Gea.GetGBL_ASSOCIA_CODICI_CLIFOR Then
                 Dim CodRif As String
                 CodRif = ClsObj.GetCodiceCliFor(ObjAnag.Codice, "")
                 If Conv(CodRif, VariantType.String, "") <> "" Then

@@ -22,7 +22,7 @@ Partial Public Class SerialNumberSearchWindow
     Public ArticleCode As String = ""
     Public CodVar As String = ""
     Public Magaz As String = ""
-    Public Causale As String = ErpService.GBL_CAUSALI_VENDITA
+    Public Causale As String = Gea.GBL_CAUSALI_VENDITA
     Public IsIntervento As Boolean = False
     Dim EleMatr As New Collection
     ''' <summary>
@@ -61,7 +61,7 @@ Partial Public Class SerialNumberSearchWindow
         If IsIntervento Then
             NuovaRicercaAssetCRM()
         Else
-            If Causale = ErpService.GBL_CAUSALI_VENDITA Then
+            If Causale = Gea.GBL_CAUSALI_VENDITA Then
                 NuovaRicercaVendita()
             Else
                 NuovaRicercaProvDaCodCli()

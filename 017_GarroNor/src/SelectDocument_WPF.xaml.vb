@@ -6,7 +6,7 @@ Imports ClsB_Base.GlobForm
 Imports ClsB_Base.GlobalF35
 
 Imports LormeTo
-Imports LormeTo.ErpService
+Imports LormeTo.Gea
 
 ''' <summary>
 ''' This dialog lists open order or quote lines, vision delivery notes, or invoices to compensate,
@@ -67,7 +67,7 @@ Public Class SelectDocumentWindow
 
         Select Case TipoDocumento
 
-            Case GEA_TipoDocumento.ORDINECLI, GEA_TipoDocumento.ORDINEFOR
+            Case GEA_TipoDocumento.OrdineClienti, GEA_TipoDocumento.OrdineFornitori
                 Testata = Traduci("Seleziona Ordini")
                 sFunzFiltroSerieDoc = Traduci("Serie Documento")
                 sFunzFiltroNumDoc = Traduci("Numero Documento")
@@ -86,7 +86,7 @@ Public Class SelectDocumentWindow
                     MsgConferma = "Saranno assegnati i prodotti in ordine"
                 End If
 
-            Case GEA_TipoDocumento.PREVENTIVOCLI, GEA_TipoDocumento.PREVENTIVOFOR
+            Case GEA_TipoDocumento.PreventivoClienti, GEA_TipoDocumento.PreventivoFornitori
                 Testata = Traduci("Seleziona Offerte")
                 sFunzFiltroSerieDoc = Traduci("Serie Documento")
                 sFunzFiltroNumDoc = Traduci("Numero Documento")
@@ -104,7 +104,7 @@ Public Class SelectDocumentWindow
                     MsgConferma = "Saranno assegnati i prodotti su preventivi"
                 End If
 
-            Case GEA_TipoDocumento.BOLLAVE
+            Case GEA_TipoDocumento.DDTClienti
                 If TipoDocumentoModalita = "FATTURA" Then
                     Testata = Traduci("Seleziona DDT")
                     sFunzSelectAll = Traduci("Fatturare Tutto")
@@ -120,7 +120,7 @@ Public Class SelectDocumentWindow
                     MsgConferma = Traduci("Questo comando rende definitiva la vendita dei prodotti in visione.")
                 End If
 
-            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FATTURA
+            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
                 If TipoDocumentoModalita = "DACOMPENSARE" Then
                     Testata = Traduci("Seleziona Fattura")
                     sFunzSelectAll = Traduci("Compensare Tutto")
@@ -134,7 +134,7 @@ Public Class SelectDocumentWindow
 
         ' The header is only marked here. OK itself is blocked by the licence check in
         ' btnOk_Click.
-        If PremiumLicense.IsPremiumVersion(False, False, "SelectDocument_WPF") = False Then
+        If GeaPRM.IsPremiumVersion(False, False, "SelectDocument_WPF") = False Then
             Testata = Testata + " (Funz.PREMIUM non attive)"
         End If
 
@@ -146,7 +146,7 @@ Public Class SelectDocumentWindow
         TextVsRif.Visibility = Visibility.Hidden
 
         Select Case TipoDocumento
-            Case GEA_TipoDocumento.PREVENTIVOCLI, GEA_TipoDocumento.PREVENTIVOFOR, GEA_TipoDocumento.ORDINECLI, GEA_TipoDocumento.ORDINEFOR
+            Case GEA_TipoDocumento.PreventivoClienti, GEA_TipoDocumento.PreventivoFornitori, GEA_TipoDocumento.OrdineClienti, GEA_TipoDocumento.OrdineFornitori
             Case Else
 
         End Select
@@ -372,7 +372,7 @@ Public Class SelectDocumentWindow
 
             Select Case TipoDocumento
 
-                Case GEA_TipoDocumento.PREVENTIVOCLI, GEA_TipoDocumento.ORDINECLI, GEA_TipoDocumento.PREVENTIVOFOR, GEA_TipoDocumento.ORDINEFOR
+                Case GEA_TipoDocumento.PreventivoClienti, GEA_TipoDocumento.OrdineClienti, GEA_TipoDocumento.PreventivoFornitori, GEA_TipoDocumento.OrdineFornitori
                     Dim STR_SQL_VALUE_QTACONS As String
                     Dim STRTC As String
 
@@ -415,7 +415,7 @@ Public Class SelectDocumentWindow
                     DRV("QTACONS") = Conv(fValue_QTACONS, VariantType.Single)
                     DRV("QTACONS_TC") = Conv(STRTC, VariantType.String)
 
-                Case GEA_TipoDocumento.BOLLAVE
+                Case GEA_TipoDocumento.DDTClienti
 
                     If TipoDocumentoModalita = "FATTURA" Then
                         'aggiorno i valori presenti nella colonna scelta da Utente 
@@ -487,7 +487,7 @@ Public Class SelectDocumentWindow
                     End If
 
 
-                Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FATTURA
+                Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
                     If TipoDocumentoModalita = "DACOMPENSARE" Then
                         'aggiorno il valore presente nella colonne scelte da Utente '
                         bValue_TF_FATTURATA = False
@@ -527,7 +527,7 @@ Public Class SelectDocumentWindow
         Dim fValue_QTARESA As Single
 
         'SE sono in premium versione lascio procedere senn esco
-        If PremiumLicense.IsPremiumVersion(False, True, "SelectDocument_WPF") = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "SelectDocument_WPF") = False Then Exit Sub
 
         If VerificaOK() = False Then
             Exit Sub
@@ -539,7 +539,7 @@ Public Class SelectDocumentWindow
         STRMSG = STRMSG & MsgConferma & vbNewLine
         ' The warning that later edits will not restore the current state is left out for delivery
         ' notes only.
-        If TipoDocumento <> GEA_TipoDocumento.BOLLAVE Then
+        If TipoDocumento <> GEA_TipoDocumento.DDTClienti Then
             STRMSG = STRMSG & Traduci("La successiva eliminazione o modifica del documento generato non ripristinerà lo stato attuale") & vbNewLine
         End If
         STRMSG = STRMSG & Traduci("Si vuole procedere ?") & vbNewLine
@@ -557,7 +557,7 @@ Public Class SelectDocumentWindow
             For Each DRV In UC_ListWiew.ListView1.Items
 
                 Select Case TipoDocumento
-                    Case GEA_TipoDocumento.PREVENTIVOCLI, GEA_TipoDocumento.ORDINECLI, GEA_TipoDocumento.PREVENTIVOFOR, GEA_TipoDocumento.ORDINEFOR
+                    Case GEA_TipoDocumento.PreventivoClienti, GEA_TipoDocumento.OrdineClienti, GEA_TipoDocumento.PreventivoFornitori, GEA_TipoDocumento.OrdineFornitori
                         fValue_QTACONS = Conv(DRV("QTACONS"), VariantType.Single)
                         If fValue_QTACONS > 0 Then
                             With ArticoloDaDocumento
@@ -586,7 +586,7 @@ Public Class SelectDocumentWindow
                             End With
                         End If
 
-                    Case GEA_TipoDocumento.BOLLAVE
+                    Case GEA_TipoDocumento.DDTClienti
                         If TipoDocumentoModalita = "FATTURA" Then
                             bValue_TB_FATTURATA = Conv(DRV("TB_FATTURATA"), VariantType.Boolean)
                             If bValue_TB_FATTURATA = True Then
@@ -628,7 +628,7 @@ Public Class SelectDocumentWindow
                             End If
                         End If
 
-                    Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FATTURA
+                    Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
                         If TipoDocumentoModalita = "DACOMPENSARE" Then
                             bValue_TF_FATTURATA = Conv(DRV("TF_FATTURATA"), VariantType.Boolean)
                             If bValue_TF_FATTURATA = True Then
@@ -660,7 +660,7 @@ Public Class SelectDocumentWindow
     Sub PreparaFGo()
 
         Select Case TipoDocumento
-            Case GEA_TipoDocumento.BOLLAVE
+            Case GEA_TipoDocumento.DDTClienti
                 If TipoDocumentoModalita = "FATTURA" Then
                 Else
 
@@ -702,7 +702,7 @@ Public Class SelectDocumentWindow
     Function VerificaOK() As Boolean
 
         Select Case TipoDocumento
-            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FATTURA
+            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
                 If TipoDocumentoModalita = "DACOMPENSARE" Then
                     Dim DRV As DataRowView
                     Dim fSaldoTot As Double = 0
@@ -738,7 +738,7 @@ Public Class SelectDocumentWindow
     Sub FGo()
 
         Select Case TipoDocumento
-            Case GEA_TipoDocumento.PREVENTIVOCLI, GEA_TipoDocumento.ORDINECLI, GEA_TipoDocumento.PREVENTIVOFOR, GEA_TipoDocumento.ORDINEFOR
+            Case GEA_TipoDocumento.PreventivoClienti, GEA_TipoDocumento.OrdineClienti, GEA_TipoDocumento.PreventivoFornitori, GEA_TipoDocumento.OrdineFornitori
 
                 Dim sFunzQtaDaCons_Visuale As String = "Q.DaCons"
                 Dim sFunzQtaAlias As String = "CONSEGNATA"
@@ -781,18 +781,18 @@ Public Class SelectDocumentWindow
                         sWhere &= " AND (TO_STATO <> " & CSQL(GBL_STATOORDINE_EVASO, ConvSQL.Text) & ") "
                 End Select
 
-                If TipoDocumento = GEA_TipoDocumento.ORDINEFOR Then
-                    sWhere &= " AND (TO_TIPO = " & CSQL(ErpService.GetGBL_TIPOORDINE_ORDFOR(), ConvSQL.Text) & ") "
+                If TipoDocumento = GEA_TipoDocumento.OrdineFornitori Then
+                    sWhere &= " AND (TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDFOR(), ConvSQL.Text) & ") "
 
-                ElseIf TipoDocumento = GEA_TipoDocumento.PREVENTIVOFOR Then
+                ElseIf TipoDocumento = GEA_TipoDocumento.PreventivoFornitori Then
                     sWhere &= " AND (TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_PREVENTIVOFORNITORI(), ConvSQL.Text) & ") "
 
-                ElseIf TipoDocumento = GEA_TipoDocumento.PREVENTIVOCLI Then
+                ElseIf TipoDocumento = GEA_TipoDocumento.PreventivoClienti Then
                     sWhere &= " AND (TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_PREVENTIVOCLIENTI(), ConvSQL.Text) & ") "
 
                 Else
                     ' ORDINECLI falls through here and uses the search order type.
-                    sWhere &= " AND (TO_TIPO = " & CSQL(ErpService.GetGBL_TIPOORDINE_ORDINE_PERRICERCA(), ConvSQL.Text) & ") "
+                    sWhere &= " AND (TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDINE_PERRICERCA(), ConvSQL.Text) & ") "
 
                 End If
 
@@ -956,7 +956,7 @@ Public Class SelectDocumentWindow
                 If GetGBL_VARIANTI() = True Then
                     Dim AliasLanciato = "Qta Pronta"
                     Select Case TipoDocumento
-                        Case GEA_TipoDocumento.PREVENTIVOFOR, GEA_TipoDocumento.ORDINEFOR
+                        Case GEA_TipoDocumento.PreventivoFornitori, GEA_TipoDocumento.OrdineFornitori
                             AliasLanciato = "Qta InCons."
                     End Select
                     UC_ListWiew.AddColumn("DO_QTALAN", 65, "Qta in Prod.", GetType(Single), False)
@@ -967,18 +967,18 @@ Public Class SelectDocumentWindow
                     UC_ListWiew.AddQty_TC("DO_ART", "DO_QTAPRO", "DO_QTAPRO_TC", False)
                 End If
 
-                If Conv(ErpService.GBL_MAJOLLY1, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY1", 50, ErpService.GBL_MAJOLLY1, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY2, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY2", 50, ErpService.GBL_MAJOLLY2, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY3, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY3", 50, ErpService.GBL_MAJOLLY3, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY4, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY4", 50, ErpService.GBL_MAJOLLY4, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY5, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY5", 50, ErpService.GBL_MAJOLLY5, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY6, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY6", 50, ErpService.GBL_MAJOLLY6, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY7, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY7", 50, ErpService.GBL_MAJOLLY7, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY8, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY8", 50, ErpService.GBL_MAJOLLY8, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY9, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY9", 50, ErpService.GBL_MAJOLLY9, GetType(String), False)
-                If Conv(ErpService.GBL_MAJOLLY10, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY10", 50, ErpService.GBL_MAJOLLY10, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY1, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY1", 50, Gea.GBL_MAJOLLY1, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY2, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY2", 50, Gea.GBL_MAJOLLY2, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY3, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY3", 50, Gea.GBL_MAJOLLY3, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY4, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY4", 50, Gea.GBL_MAJOLLY4, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY5, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY5", 50, Gea.GBL_MAJOLLY5, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY6, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY6", 50, Gea.GBL_MAJOLLY6, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY7, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY7", 50, Gea.GBL_MAJOLLY7, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY8, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY8", 50, Gea.GBL_MAJOLLY8, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY9, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY9", 50, Gea.GBL_MAJOLLY9, GetType(String), False)
+                If Conv(Gea.GBL_MAJOLLY10, VariantType.String) <> "" Then UC_ListWiew.AddColumn("DO_MA_JOLLY10", 50, Gea.GBL_MAJOLLY10, GetType(String), False)
 
-            Case GEA_TipoDocumento.BOLLAVE
+            Case GEA_TipoDocumento.DDTClienti
                 If TipoDocumentoModalita = "FATTURA" Then
                     'GESIONE DDT
                     Dim sWhere As String
@@ -1035,7 +1035,7 @@ Public Class SelectDocumentWindow
                     ' Vision mode matches InputCodCli against the shipping customer (TB_CLISPED).
                     ' Invoicing mode matches the invoicing customer (TB_CLIFAT).
                     sWhere = "WHERE DB_QTA > 0 "
-                    sWhere = sWhere & " AND TB_CAUSALE = " & CSQL(ErpService.GBL_CAUSALI_VISIONE, ConvSQL.Text)
+                    sWhere = sWhere & " AND TB_CAUSALE = " & CSQL(Gea.GBL_CAUSALI_VISIONE, ConvSQL.Text)
                     If InputCodArt <> "" Then sWhere = sWhere & " AND DB_ART = " & CSQL(InputCodArt, ConvSQL.Text)
                     If InputCodCli <> "" Then sWhere = sWhere & " AND TB_CLISPED = " & CSQL(InputCodCli, ConvSQL.Text)
                     ' This filter takes InputNumero, which PreparaFGo may have filled or asked
@@ -1073,7 +1073,7 @@ Public Class SelectDocumentWindow
                     UC_ListWiew.AddColumn("DB_ART", 100, "Codice Articolo", GetType(String), False)
                     UC_ListWiew.AddColumn("DB_DESCRART", 200, "Articolo", GetType(String), False)
 
-                    If ErpService.GBL_VARIANTI = True Then
+                    If Gea.GBL_VARIANTI = True Then
                         UC_ListWiew.AddColumn("DB_VAR", 35, "Variante", GetType(String), False)
                     End If
 
@@ -1081,8 +1081,8 @@ Public Class SelectDocumentWindow
                     UC_ListWiew.AddColumn("DB_QTA", 80, "Qta in Visione", GetType(Single), False)
                     UC_ListWiew.AddColumn("DB_QTA_TC", 0, "Qta in Visione TC", GetType(String), False)
                     Dim bValue_QTACONS As Boolean = True
-                    If ErpService.GetGBL_TAGLIECOLORI() = True Then
-                        If ErpService.GetGBL_TAGLIECOLORI_BLOCCAINSERTQTA() = True Then
+                    If Gea.GetGBL_TAGLIECOLORI() = True Then
+                        If Gea.GetGBL_TAGLIECOLORI_BLOCCAINSERTQTA() = True Then
                             bValue_QTACONS = False
                         End If
                     End If
@@ -1099,7 +1099,7 @@ Public Class SelectDocumentWindow
 
                 End If
 
-            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FATTURA
+            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
                 If TipoDocumentoModalita = "DACOMPENSARE" Then
                     Dim sWhere As String
                     Dim sSelect As String
@@ -1109,7 +1109,7 @@ Public Class SelectDocumentWindow
                     Dim FF_TFAT As String = "FF_TFAT"
                     Dim TF_FATFORCLI As String = "TF_FORN"
 
-                    If TipoDocumento = GEA_TipoDocumento.FATTURA Then
+                    If TipoDocumento = GEA_TipoDocumento.FatturaClienti Then
                         FF_TFAT = "FA_TFAT"
                         TF_FATFORCLI = "TF_CLIFAT"
                     End If

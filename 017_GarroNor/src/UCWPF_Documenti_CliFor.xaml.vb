@@ -60,7 +60,7 @@ Public Class UCWPF_Documenti_CliFor
     ''' Read once when the control is created; later changes to the global warehouse are not picked
     ''' up.
     ''' </summary>
-    Public CodMagaz_DestOrdiniPassivi As String = LormeTo.ErpService.GetGBL_MAGAZ()
+    Public CodMagaz_DestOrdiniPassivi As String = LormeTo.Gea.GetGBL_MAGAZ()
 
     ''' <summary>
     ''' Every call adds the handlers again, so call this once per control instance.
@@ -112,9 +112,9 @@ Public Class UCWPF_Documenti_CliFor
     Public Sub CodFatChanged(ByVal Cod As String, ByVal DR As System.Data.DataRow)
         ' When a minimum length is configured, shorter codes are ignored and the label keeps its
         ' previous text.
-        If LormeTo.ErpService.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.ErpService.GBL_MINCAR_ANAG Then Exit Sub
+        If LormeTo.Gea.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.Gea.GBL_MINCAR_ANAG Then Exit Sub
 
-        Dim OAnagRead As LormeTo.AnagRead = LormeTo.ErpService.GetAnagRead(Cod)
+        Dim OAnagRead As LormeTo.AnagRead = LormeTo.Gea.GetAnagRead(Cod)
 
         ' The goods recipient defaults to the invoice recipient only while its description is
         ' empty.
@@ -145,12 +145,12 @@ Public Class UCWPF_Documenti_CliFor
                 ' Available plafond is computed only when the customer has a plafond above zero.
                 ' Zero or less left turns the label red.
                 If OAnagRead.PlafondArt8C > 0 Then
-                    Dim OAnag As LormeTo.Anag = LormeTo.ErpService.GetAnag(Cod)
+                    Dim OAnag As LormeTo.Anag = LormeTo.Gea.GetAnag(Cod)
 
                     Dim PlafondDisp As Double = OAnag.CalcolaPlafond
                     If PlafondDisp > 0 Then
                         LabelNoteCliFor.Background = Brushes.Yellow
-                        T &= "Plafond disponibile : " & ClsB_Base.ConvNSFormat(PlafondDisp, 2, , True) & " " & LormeTo.ErpService.GetGBL_EURO & " ; "
+                        T &= "Plafond disponibile : " & ClsB_Base.ConvNSFormat(PlafondDisp, 2, , True) & " " & LormeTo.Gea.GetGBL_EURO & " ; "
                     Else
                         LabelNoteCliFor.Background = Brushes.Red
                         T += "Plafond esaurito (rimuoverlo); "
@@ -183,9 +183,9 @@ Public Class UCWPF_Documenti_CliFor
                 End If
             End If
 
-            If LormeTo.ErpService.GBL_GESTIONE_ANTICIPI And LormeTo.ErpService.GetGBL_CONTABILITA() Then
+            If LormeTo.Gea.GBL_GESTIONE_ANTICIPI And LormeTo.Gea.GetGBL_CONTABILITA() Then
                 If _IsCliente Then
-                    Dim OConto As New LormeTo.Conti(LormeTo.ErpService.GBL_MASTROCLIENTE & Cod, Nothing)
+                    Dim OConto As New LormeTo.Conti(LormeTo.Gea.GBL_MASTROCLIENTE & Cod, Nothing)
                     Dim Saldo As Double = OConto.GetSaldo()
                     ' On a customer account a negative balance is an advance and is shown with its
                     ' sign flipped. For example, -150 shows as 150.
@@ -204,7 +204,7 @@ Public Class UCWPF_Documenti_CliFor
                         End If
                     End If
                 Else
-                    Dim OConto As New LormeTo.Conti(LormeTo.ErpService.GBL_MASTROFORNITORE & Cod, Nothing)
+                    Dim OConto As New LormeTo.Conti(LormeTo.Gea.GBL_MASTROFORNITORE & Cod, Nothing)
                     Dim Saldo As Double = OConto.GetSaldo()
                     ' On a supplier account a positive balance is the advance.
                     If Saldo > 0 Then
@@ -236,7 +236,7 @@ Public Class UCWPF_Documenti_CliFor
     Event CodCliForDestChanged(ByVal NewCode As String)
 
     Public Sub CodDestChanged(ByVal Cod As String, ByVal DR As System.Data.DataRow)
-        If LormeTo.ErpService.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.ErpService.GBL_MINCAR_ANAG Then Exit Sub
+        If LormeTo.Gea.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.Gea.GBL_MINCAR_ANAG Then Exit Sub
 
         ' These are saved only after the length check, so the filter replays the last accepted
         ' code.
@@ -246,7 +246,7 @@ Public Class UCWPF_Documenti_CliFor
         Dim CodAnagXIndAlt As String = ""
 
         If IsCliente Then
-            Dim OAnagRead As LormeTo.AnagRead = LormeTo.ErpService.GetAnagRead(Cod)
+            Dim OAnagRead As LormeTo.AnagRead = LormeTo.Gea.GetAnagRead(Cod)
             UC_DatiAnag1.SetDatiAnag(OAnagRead.DatiAnag)
 
             ' The panel is filled before the Exist check, so an unknown code still updates it, but
@@ -364,8 +364,8 @@ Public Class UCWPF_Documenti_CliFor
 
         ' When the destination warehouse differs from the global warehouse, that code's anagrafica
         ' replaces the company address.
-        If UCase(CodMagaz_DestOrdiniPassivi) <> UCase(LormeTo.ErpService.GBL_MAGAZ) Then
-            Dim OAnagRead As LormeTo.AnagRead = LormeTo.ErpService.GetAnagRead(CodMagaz_DestOrdiniPassivi)
+        If UCase(CodMagaz_DestOrdiniPassivi) <> UCase(LormeTo.Gea.GBL_MAGAZ) Then
+            Dim OAnagRead As LormeTo.AnagRead = LormeTo.Gea.GetAnagRead(CodMagaz_DestOrdiniPassivi)
             UC_DatiAnag1.SetDatiAnag(OAnagRead.DatiAnag)
         End If
 
@@ -390,7 +390,7 @@ Public Class UCWPF_Documenti_CliFor
                 ' as after Items.Clear) changes nothing.
                 If ID = 0 Then
                     If _IsCliente Then
-                        Dim OAnagRead As LormeTo.AnagRead = LormeTo.ErpService.GetAnagRead(LinkTableCliForDest.TxtCod.Text)
+                        Dim OAnagRead As LormeTo.AnagRead = LormeTo.Gea.GetAnagRead(LinkTableCliForDest.TxtCod.Text)
                         UC_DatiAnag1.SetDatiAnag(OAnagRead.DatiAnag)
                     Else
                         SetIndirizzoCompany()

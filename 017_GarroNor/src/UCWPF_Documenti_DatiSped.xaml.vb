@@ -17,13 +17,13 @@ Public Class UCWPF_Documenti_DatiSped
 
         AddHandler UC_Documenti_CliFor1.CodCliForDestChanged, AddressOf CambioCliForDest
 
-        ErpService.SetComboBox_CliFor(ComboBoxVettore, ErpService.GetGBL_LISTE_TIPOLOGIAANAG_VETTORE(), 0)
-        ErpService.SetComboBox_Porto(ComboPorto)
-        ErpService.SetComboBox_Resa(ComboResa)
+        Gea.SetComboBox_CliFor(ComboBoxVettore, Gea.GetGBL_LISTE_TIPOLOGIAANAG_VETTORE(), 0)
+        Gea.SetComboBox_Porto(ComboPorto)
+        Gea.SetComboBox_Resa(ComboResa)
         BtnInsCalcola.ToolTip = "Calcola Peso, Colli, Aspetto Beni"
         ' CambioCliForDest uses MEZZO as an index into the options filled here, so this must run
         ' before the first destination change.
-        ErpService.SetRadioButton_TrasportoACura(SuperRadioButton_TrasportoACura)
+        Gea.SetRadioButton_TrasportoACura(SuperRadioButton_TrasportoACura)
     End Sub
 
     ''' <summary>
@@ -31,7 +31,7 @@ Public Class UCWPF_Documenti_DatiSped
     ''' unknown code every field keeps its current value.
     ''' </summary>
     Public Sub CambioCliForDest(ByVal NewCode As String)
-        Dim Guardia As Anag = ErpService.GetAnag(NewCode)
+        Dim Guardia As Anag = Gea.GetAnag(NewCode)
         If Guardia.Exist Then
             If IsCliente Then
                 ClsB_Base.Form.SetComboBox_Value(ComboBoxVettore, Guardia.Vettore)

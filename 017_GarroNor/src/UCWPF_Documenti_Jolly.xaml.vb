@@ -13,16 +13,16 @@ Partial Public Class UCWPF_Documenti_Jolly
     Public Sub SetControl(ByVal UC_Documenti_CliFor1 As UCWPF_Documenti_CliFor)
 
         ' An empty global caption keeps the "Jolly n" default from the XAML.
-        If ErpService.GBL_ANJOLLY1 <> "" Then LabelANJolly1.Text = ErpService.GBL_ANJOLLY1
-        If ErpService.GBL_ANJOLLY2 <> "" Then LabelANJolly2.Text = ErpService.GBL_ANJOLLY2
-        If ErpService.GBL_ANJOLLY3 <> "" Then LabelANJolly3.Text = ErpService.GBL_ANJOLLY3
-        If ErpService.GBL_ANJOLLY4 <> "" Then LabelANJolly4.Text = ErpService.GBL_ANJOLLY4
-        If ErpService.GBL_ANJOLLY5 <> "" Then LabelANJolly5.Text = ErpService.GBL_ANJOLLY5
-        If ErpService.GBL_ANJOLLY6 <> "" Then LabelANJolly6.Text = ErpService.GBL_ANJOLLY6
-        If ErpService.GBL_ANJOLLY7 <> "" Then LabelANJolly7.Text = ErpService.GBL_ANJOLLY7
-        If ErpService.GBL_ANJOLLY8 <> "" Then LabelANJolly8.Text = ErpService.GBL_ANJOLLY8
-        If ErpService.GBL_ANJOLLY9 <> "" Then LabelANJolly9.Text = ErpService.GBL_ANJOLLY9
-        If ErpService.GBL_ANJOLLY10 <> "" Then LabelANJolly10.Text = ErpService.GBL_ANJOLLY10
+        If Gea.GBL_ANJOLLY1 <> "" Then LabelANJolly1.Text = Gea.GBL_ANJOLLY1
+        If Gea.GBL_ANJOLLY2 <> "" Then LabelANJolly2.Text = Gea.GBL_ANJOLLY2
+        If Gea.GBL_ANJOLLY3 <> "" Then LabelANJolly3.Text = Gea.GBL_ANJOLLY3
+        If Gea.GBL_ANJOLLY4 <> "" Then LabelANJolly4.Text = Gea.GBL_ANJOLLY4
+        If Gea.GBL_ANJOLLY5 <> "" Then LabelANJolly5.Text = Gea.GBL_ANJOLLY5
+        If Gea.GBL_ANJOLLY6 <> "" Then LabelANJolly6.Text = Gea.GBL_ANJOLLY6
+        If Gea.GBL_ANJOLLY7 <> "" Then LabelANJolly7.Text = Gea.GBL_ANJOLLY7
+        If Gea.GBL_ANJOLLY8 <> "" Then LabelANJolly8.Text = Gea.GBL_ANJOLLY8
+        If Gea.GBL_ANJOLLY9 <> "" Then LabelANJolly9.Text = Gea.GBL_ANJOLLY9
+        If Gea.GBL_ANJOLLY10 <> "" Then LabelANJolly10.Text = Gea.GBL_ANJOLLY10
 
         ' This is a one-time copy; later changes on the CliFor control do not reach this
         ' property.
@@ -42,9 +42,9 @@ Partial Public Class UCWPF_Documenti_Jolly
         ' And evaluates both sides, so NewCode must not be Nothing even when the minimum is 0.
         ' A minimum of 0 or less looks up every code. With a minimum of 3, "AB" is skipped and
         ' "ABC" is looked up.
-        If ErpService.GBL_MINCAR_ANAG > 0 And NewCode.Length < ErpService.GBL_MINCAR_ANAG Then Exit Sub
+        If Gea.GBL_MINCAR_ANAG > 0 And NewCode.Length < Gea.GBL_MINCAR_ANAG Then Exit Sub
         Dim ClsAnag As Anag
-        ClsAnag = ErpService.GetAnag(NewCode)
+        ClsAnag = Gea.GetAnag(NewCode)
         ' An unknown code leaves the previous party's values in the boxes; they are not
         ' cleared.
         If ClsAnag.Exist Then

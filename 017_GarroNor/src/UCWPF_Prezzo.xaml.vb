@@ -15,9 +15,9 @@ Partial Public Class UCWPF_Prezzo
         ' In a one-line If, the statement after the colon also belongs to the If, so both label
         ' and box collapse. Only the width changes, so a hidden box's text still counts in every
         ' calculation.
-        If ErpService.GetGBL_NASCONDI_SCONTO_1() Then LabelSc1.Width = 0 : Txt_Sc1.Width = 0
-        If ErpService.GetGBL_NASCONDI_SCONTO_2() Then LabelSc2.Width = 0 : Txt_Sc2.Width = 0
-        If ErpService.GetGBL_NASCONDI_SCONTO_3() Then LabelSc3.Width = 0 : Txt_Sc3.Width = 0
+        If Gea.GetGBL_NASCONDI_SCONTO_1() Then LabelSc1.Width = 0 : Txt_Sc1.Width = 0
+        If Gea.GetGBL_NASCONDI_SCONTO_2() Then LabelSc2.Width = 0 : Txt_Sc2.Width = 0
+        If Gea.GetGBL_NASCONDI_SCONTO_3() Then LabelSc3.Width = 0 : Txt_Sc3.Width = 0
         ' Add any initialization after the InitializeComponent() call.
 
     End Sub
@@ -47,8 +47,8 @@ Partial Public Class UCWPF_Prezzo
 
 
         ' The euro rounding is the default, and only 3, 4 or 5 price decimals replace it.
-        Dim Arr As Single = ErpService.GBL_ARROTONDAMENTO_EURO
-        Select Case ErpService.GBL_DECIMALI_PREZZI
+        Dim Arr As Single = Gea.GBL_ARROTONDAMENTO_EURO
+        Select Case Gea.GBL_DECIMALI_PREZZI
             Case 3
                 Arr = 0.001
             Case 4
@@ -59,8 +59,8 @@ Partial Public Class UCWPF_Prezzo
 
         ' The displayed amount is rounded with Arr, but the host gets a second call with 0 as the
         ' rounding argument, so the two values come from different calls.
-        TxtImporto.Text = ErpService.CalcolaImporto(Pre, 1, Arr).ToString
-        RaiseEvent TotChanged(ErpService.CalcolaImporto(Pre, 1, 0))
+        TxtImporto.Text = Gea.CalcolaImporto(Pre, 1, Arr).ToString
+        RaiseEvent TotChanged(Gea.CalcolaImporto(Pre, 1, 0))
     End Sub
     Public Property Prezzo As GEA_Prezzi
         Set(value As GEA_Prezzi)

@@ -23,7 +23,7 @@ Public Class UCWPF_Quantita
     Dim MagaUNMis2 As String = ""
     Dim MagaCoeffConv As Double = 0
     '*--- Struttura per la Quantità ---*
-    Dim Qta As BRINEBEX_Quantita
+    Dim Qta As GEA_Quantita
 
     ''' <summary>
     ''' Re-entrancy guard shared by Push and Pull. While it is set, writing to the controls fires
@@ -78,7 +78,7 @@ Public Class UCWPF_Quantita
         If CodArt <> "" Then
             ' Unit and conversion data are read only when an item code is given. Otherwise the
             ' values from an earlier call stay in place.
-            Dim MagaParams = ErpService.GetMagaRead(CodArt)
+            Dim MagaParams = Gea.GetMagaRead(CodArt)
             MagaUNMis1 = MagaParams.UnMis1
             MagaUNMis2 = MagaParams.UnMis2
             MagaCoeffConv = MagaParams.CoeffConv
@@ -92,25 +92,25 @@ Public Class UCWPF_Quantita
         '* IF : Gestione Griglia Quantità
         '*-----------
         BtnTC.Visibility = Visibility.Hidden
-        If ErpService.GetGBL_TAGLIECOLORI() Then
+        If Gea.GetGBL_TAGLIECOLORI() Then
             BtnTC.Visibility = Visibility.Visible
             BtnTC.ToolTip = [Global].Traduci("Gestione Griglia Quantità", [Global].GlobalLanguage.Italian, True, True, False)
             '*--- Taglie
             If Taglie <> "" Then
-                EleTag = ErpService.GetLista_TaglieColori(Taglie, "T")
+                EleTag = Gea.GetLista_TaglieColori(Taglie, "T")
             Else
                 ReDim EleTag(1)
                 EleTag(1) = "T.UN."
             End If
             '*--- Colori
             If Colori <> "" Then
-                EleCol = ErpService.GetLista_TaglieColori(Colori, "C")
+                EleCol = Gea.GetLista_TaglieColori(Colori, "C")
             Else
                 ReDim EleCol(1)
                 EleCol(1) = "C.UN."
             End If
             '*--- Verifico se c'è un blocco
-            If ErpService.GetGBL_TAGLIECOLORI_BLOCCAINSERTQTA() Then
+            If Gea.GetGBL_TAGLIECOLORI_BLOCCAINSERTQTA() Then
                 ' Manual entry is locked only when a list has a UBound above 2, so the default
                 ' single-entry lists (UBound 1) never lock it. When the lock setting is off,
                 ' IsEnabled is left as it was.
@@ -129,13 +129,13 @@ Public Class UCWPF_Quantita
         If ViewUM Then
             ' Conversion is offered only with the size/color grid off, a second unit present and a
             ' non-zero coefficient.
-            If ErpService.GBL_TAGLIECOLORI = False Then
+            If Gea.GBL_TAGLIECOLORI = False Then
                 If MagaUNMis2 <> "" And MagaCoeffConv <> 0 Then
                     BtnConvertUM.Visibility = Visibility.Visible
                 End If
             End If
             '*--- Getione Combo
-            ErpService.SetComboBox_UnMis(ComboBox_UnMis)
+            Gea.SetComboBox_UnMis(ComboBox_UnMis)
         Else
             '*--- Getione Combo
             BtnConvertUM.Visibility = Visibility.Hidden
@@ -173,7 +173,7 @@ Public Class UCWPF_Quantita
                 ' A zero coefficient becomes 1, so the quantity is left unchanged.
                 If UnMisCoeff = 0 Then UnMisCoeff = 1
 
-                Qta = ErpService.GEAQTA_Moltiplica(Qta, UnMisCoeff)
+                Qta = Gea.GEAQTA_Moltiplica(Qta, UnMisCoeff)
                 Qta.UnMis = Conv(MagaUNMis2, VariantType.String, "")
 
                 PushQuantityToControls()
@@ -183,7 +183,7 @@ Public Class UCWPF_Quantita
                 Dim UnMisCoeff As Single = Conv(MagaCoeffConv, VariantType.Single, "")
                 If UnMisCoeff = 0 Then UnMisCoeff = 1
 
-                Qta = ErpService.GEAQTA_Moltiplica(Qta, UnMisCoeff)
+                Qta = Gea.GEAQTA_Moltiplica(Qta, UnMisCoeff)
                 Qta.UnMis = Conv(MagaUNMis1, VariantType.String, "")
 
                 PushQuantityToControls()
@@ -202,11 +202,11 @@ Public Class UCWPF_Quantita
     ''' <summary>
     ''' Assegno o leggo la Quantità
     ''' </summary>
-    Public Property Quantita() As BRINEBEX_Quantita
+    Public Property Quantita() As GEA_Quantita
         Get
             Return Qta
         End Get
-        Set(value As BRINEBEX_Quantita)
+        Set(value As GEA_Quantita)
             Qta = value
             PushQuantityToControls()
         End Set
@@ -219,7 +219,7 @@ Public Class UCWPF_Quantita
     Private Sub BtnTC_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
 
         '*--- Controllo Versione Premium
-        If PremiumLicense.IsPremiumVersion(False, True, "UCWPF_Quantita") = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "UCWPF_Quantita") = False Then Exit Sub
 
 
         Dim Form As New GrigliaTC1
@@ -276,8 +276,8 @@ Public Class UCWPF_Quantita
         ' 10 and the user types 12, the detail is replaced by 12 without asking when it has at
         ' most one line, when the grid is off, or when the total is zero. Otherwise the user
         ' chooses.
-        If ErpService.GEAQTA_GetQtaFromTC(Qta) <> Qta.Qta Then
-            If NRigheCampoMemo(Qta.Qta_TC) <= 1 Or ErpService.GBL_TAGLIECOLORI = False Or Qta.Qta = 0 Then
+        If Gea.GEAQTA_GetQtaFromTC(Qta) <> Qta.Qta Then
+            If NRigheCampoMemo(Qta.Qta_TC) <= 1 Or Gea.GBL_TAGLIECOLORI = False Or Qta.Qta = 0 Then
                 Qta.Qta_TC = Qta.Qta
             Else
                 '*--- Dava errore sul titolo MISTERIOSAMENTE questa strana stranezza
@@ -292,7 +292,7 @@ Public Class UCWPF_Quantita
                 Else
                     ' Choosing No restores the total from the detail and writes it back. The guard
                     ' is still set, so that write does not pull again.
-                    Qta.Qta = ErpService.GEAQTA_GetQtaFromTC(Qta)
+                    Qta.Qta = Gea.GEAQTA_GetQtaFromTC(Qta)
                     Txt_Qta.Text = Conv(Qta.Qta, VariantType.Single, "")
                 End If
             End If

@@ -43,7 +43,7 @@ Partial Public Class PaymentScheduleWindow
 
         Dim DisabledAutoSaveClose As Boolean = False
         ' Saving stays disabled without write permission or when GBL_AGGIORNA_LISTINI is off.
-        If Not Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) Or Not ErpService.GBL_AGGIORNA_LISTINI Then
+        If Not Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) Or Not Gea.GBL_AGGIORNA_LISTINI Then
             DisabledAutoSaveClose = True
         End If
 
@@ -61,7 +61,7 @@ Partial Public Class PaymentScheduleWindow
             ' Reading stops at the first empty line, so any lines after it are dropped.
             If R = "" Then Exit For
             eScadenze.ScadRata = [Global].Conv([Global].GetValueFromColumn(R, 1, ";"), VariantType.Date, "")
-            eScadenze.ImpRata = [Global].Arrotonda([Global].Conv([Global].GetValueFromColumn(R, 2, ";"), VariantType.Double, ""), ErpService.GBL_ARROTONDAMENTO_EURO, False)
+            eScadenze.ImpRata = [Global].Arrotonda([Global].Conv([Global].GetValueFromColumn(R, 2, ";"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
             ' Each instalment is keyed by its due date, so there can be only one per date, and the
             ' same key is rebuilt later with CStr(date).
             cScadenze.Add(eScadenze, eScadenze.ScadRata)
@@ -101,7 +101,7 @@ Partial Public Class PaymentScheduleWindow
     Private Sub BtnSelez_Click(sender As Object, e As RoutedEventArgs) Handles BtnSelez_Up.Click
 
         Dim DataPag As Date = [Global].Conv(Me.DT_DataDoc.DateValue, VariantType.Date, "")
-        Dim ImpPags As Single = [Global].Arrotonda([Global].Conv(Me.TextImporto.Text, VariantType.Double, ""), ErpService.GBL_ARROTONDAMENTO_EURO, False)
+        Dim ImpPags As Single = [Global].Arrotonda([Global].Conv(Me.TextImporto.Text, VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
 
         ' The check runs after rounding, so an amount that rounds to zero is refused too.
         If ImpPags = 0 Then
@@ -167,7 +167,7 @@ Partial Public Class PaymentScheduleWindow
             eScadenze = cScadenze(CStr(DataScad))
 
             Me.DT_DataDoc.DateValue = DataScad
-            Me.TextImporto.Text = [Global].Arrotonda(eScadenze.ImpRata, ErpService.GBL_ARROTONDAMENTO_EURO, False)
+            Me.TextImporto.Text = [Global].Arrotonda(eScadenze.ImpRata, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
         Catch ex As Exception
         End Try

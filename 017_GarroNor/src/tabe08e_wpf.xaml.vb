@@ -43,9 +43,9 @@ Public Class TableListWindow
     ''' against, so both texts must match.
     ''' </summary>
     Public Sub CaricaListe()
-        LormeTo.GeaData.SetComboBox_TaglieColori(Me.ComboBoxTC_Taglie, "T")
+        LormeTo.Gea.SetComboBox_TaglieColori(Me.ComboBoxTC_Taglie, "T")
         Me.ComboBoxTC_Taglie.Items(0) = "* NUOVO *"
-        LormeTo.GeaData.SetComboBox_TaglieColori(Me.ComboBoxTC_Colori, "C")
+        LormeTo.Gea.SetComboBox_TaglieColori(Me.ComboBoxTC_Colori, "C")
         Me.ComboBoxTC_Colori.Items(0) = "* NUOVO *"
 
     End Sub
