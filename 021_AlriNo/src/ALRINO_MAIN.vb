@@ -1,7 +1,7 @@
 Imports AlriNo.AlriNoTP
 Imports ClsB_Base
 Imports DorroVo
-Imports GeaModule
+Imports LormeTo
 
 
 Module ALRINO_MAIN
@@ -110,10 +110,10 @@ Module ALRINO_MAIN
         End If
 
 
-        ' Global base setup runs before GeaCore, and both run on every start, not just the first.
+        ' Global base setup runs before Gea, and both run on every start, not just the first.
         [Global].SetBase(Nothing, False)
 
-        GeaCore.SetBase()
+        Gea.SetBase()
 
         Try
             SetTerzeParti()

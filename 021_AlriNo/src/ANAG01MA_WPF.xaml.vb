@@ -6,7 +6,7 @@ Public Class MarketingContactWindow
     ''' The caller must set this before showing the window. It is read on load and written back only
     ''' on confirm.
     ''' </summary>
-    Public Riga As GeaModule.Anag_Marketing
+    Public Riga As LormeTo.Anag_Marketing
 
 #Region "Form & Controls"
 

@@ -2,8 +2,8 @@ Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor.ALRINO
 Imports GarroNor.GeaForm
-Imports GeaModule
-Imports GeaModule.GeaCore
+Imports LormeTo
+Imports LormeTo.Gea
 Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Controls

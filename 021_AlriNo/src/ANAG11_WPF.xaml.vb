@@ -7,7 +7,7 @@ Imports ClsB_Base.FileIO
 Imports ClsB_Base.Form
 Imports ClsB_Base.Reflection
 Imports ClsB_BaseUC
-Imports GeaModule
+Imports LormeTo
 
 Public Class AnagListWindow
 
@@ -46,10 +46,10 @@ Public Class AnagListWindow
 		AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
 		AddHandler UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
 
-		GeaCore.SetComboBox_Settore(ComboSettore)
-		GeaCore.SetComboBox_Zona(ComboZona)
-		GeaCore.SetComboBox_Tipologia(ComboTipologia)
-		GeaCore.SetComboBox_Pagamento(ComboPagam)
+		Gea.SetComboBox_Settore(ComboSettore)
+		Gea.SetComboBox_Zona(ComboZona)
+		Gea.SetComboBox_Tipologia(ComboTipologia)
+		Gea.SetComboBox_Pagamento(ComboPagam)
 
 		' This default is the "no filter" value tested in ComponiSELEZ. Changing one requires
 		' changing the other.
@@ -78,9 +78,9 @@ Public Class AnagListWindow
 	Private Sub ANAG11_WPF_Activated(sender As Object, e As EventArgs) Handles Me.Activated
 		' Activated fires every time the window regains focus. The flag limits the help popup to
 		' once per window instance, for new users with fewer than 3 records.
-		If GeaCore.IsNewUserAlriNo() Then
+		If Gea.IsNewUserAlriNo() Then
 			'è un nuovo utente, fare vedere aiuto come inserire l'anagrafica
-			If GeaCore.GBL_TOTALI_NUMANAG < 3 Then
+			If Gea.GBL_TOTALI_NUMANAG < 3 Then
 				If bVisualizzatoAiutoNuovoUtente = True Then
 					Exit Sub
 				End If
@@ -273,7 +273,7 @@ Public Class AnagListWindow
 		Dim MS_INVIA_EMAIL As System.Windows.Controls.MenuItem = GlobalF35.Wpf_SetMenuItem("Funzioni")
 
 		' Mass mailing is hidden in the start version. The other items in this menu are not.
-		If Not GeaCore.IsStartVersion Then
+		If Not Gea.IsStartVersion Then
 			MS_INVIA_EMAIL.Items.Add(GlobalF35.Wpf_SetMenuItem("Invio Email (Mass Mailing)", Sub() InvioEmailConCOMU11EM(), "mail.png"))
 		End If
 		' This item goes into the Import/Export menu even though that menu was already added to
@@ -356,7 +356,7 @@ Public Class AnagListWindow
 		Dim FileToImport As String = GlobForm.OpenDialog("", "Importa Anagrafica da File QR Code", GlobalFileType.SaveAF7_QR)
 
 		If FileToImport <> "" Then
-			Dim DA As Global_DatiAnag = GeaCore.GetDatiAnagFromQRCode(FileToImport)
+			Dim DA As Global_DatiAnag = Gea.GetDatiAnagFromQRCode(FileToImport)
 			' An empty Naz is treated as "no data read from the QR file".
 			If DA.Naz = "" Then
 				Messaggio("Anagrafica non riconosciuta")
@@ -687,7 +687,7 @@ Public Class AnagListWindow
 
 								' For the GBL_MAGAZ record, each contact's name is written as the
 								' company and the referent is left empty.
-								If Cod = GeaCore.GBL_MAGAZ Then
+								If Cod = Gea.GBL_MAGAZ Then
 									Soc = Conv(MR.Nome, VariantType.String)
 									Referente = ""
 								End If
@@ -861,7 +861,7 @@ Public Class AnagListWindow
 							Messaggio("Selezionare la colonna Codice da 'Lista Valori da Visualizzare' per potere eseguire questa funzione")
 							Exit For
 						End Try
-						Xanag = GeaCore.GetAnag(Codice)
+						Xanag = Gea.GetAnag(Codice)
 
 						ss = ""
 						ss = ss & Xanag.DatiAnag.RagSoc & " ("
@@ -877,7 +877,7 @@ Public Class AnagListWindow
 							' FileWORD is upper-cased here so that the ".DOCX" replace below
 							' always matches. Example: "LETTERA.DOCX" for code C001 becomes prefix
 							' + "LETTERA_C001.DOCX" in the NOTIFICHE folder.
-							Dim FileDocx As String = GetPath_Archivio("NOTIFICHE") & "\" & GeaCore.GED_AddPref2FileName() & IOFileProperty_Name(UCase(FileWORD))
+							Dim FileDocx As String = GetPath_Archivio("NOTIFICHE") & "\" & Gea.GED_AddPref2FileName() & IOFileProperty_Name(UCase(FileWORD))
 
 							FileDocx = FileDocx.Replace(".DOCX", "_" & Conv(Codice, VariantType.String) & ".DOCX")
 
@@ -896,14 +896,14 @@ Public Class AnagListWindow
 								If Conv(Xanag.DatiAnag.EMail, VariantType.String) = "" Then
 									Messaggio(Traduci("Indirizzo email mancante") & " : " & Xanag.Codice)
 								Else
-									GeaCore.InvioEMail_e_LogComunicazione(COMPANY_EMAIL, Xanag.DatiAnag.EMail, Oggetto, CorpoMessaggio, "", "", "", FileDocx, False, False, False)
+									Gea.InvioEMail_e_LogComunicazione(COMPANY_EMAIL, Xanag.DatiAnag.EMail, Oggetto, CorpoMessaggio, "", "", "", FileDocx, False, False, False)
 								End If
 							End If
 						ElseIf TipoStampa = 1 Then
 							If Conv(Xanag.Cellulare, VariantType.String) = "" Then
 								Messaggio("Cellulare mancante : Cod." & Xanag.Codice)
 							Else
-								GeaCore.InvioSMS_e_LogComunicazione(Xanag.Cellulare, Conv(CorpoMessaggio, VariantType.String))
+								Gea.InvioSMS_e_LogComunicazione(Xanag.Cellulare, Conv(CorpoMessaggio, VariantType.String))
 							End If
 						End If
 					Catch ex As Exception
@@ -967,7 +967,7 @@ Public Class AnagListWindow
 							Messaggio("Selezionare la colonna Codice da 'Lista Valori da Visualizzare' per potere eseguire questa funzione")
 							Exit For
 						End Try
-						Xanag = GeaCore.GetAnag(Codice)
+						Xanag = Gea.GetAnag(Codice)
 
 						ss = ""
 						ss = ss & Xanag.DatiAnag.RagSoc & " ("
@@ -1072,7 +1072,7 @@ Public Class AnagListWindow
 				End Try
 
 				If RagSoc = "" Or Contatto = #12/30/1899# Then
-					Dim R As Anag = GeaCore.GetAnag(Cod)
+					Dim R As Anag = Gea.GetAnag(Cod)
 					RagSoc = Conv(R.DatiAnag.RagSoc, VariantType.String)
 					Contatto = Conv(R.ContattareIl, VariantType.Date)
 				End If

@@ -69,7 +69,7 @@ Partial Public Class AnagraficaWindow2
 
         ' Rebuilds the record object from the key just read, so the delete works on the stored
         ' record and not on unsaved edits.
-        Me.ClsObj = New GeaModule.Anag(KeyCod, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+        Me.ClsObj = New LormeTo.Anag(KeyCod, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
         ' A positive return means the delete failed: the errors are shown and the window stays
         ' open on the record.
         Dim i As Integer = Me.ClsObj.Elimina(KeyCod, Nothing, True, Nothing, UC_MenuBar.SaltaControlliValidazione)
@@ -120,8 +120,8 @@ Partial Public Class AnagraficaWindow2
         Select Case s
             ' Only hotel and restaurant sectors preset the purchase cost account; other
             ' sectors leave it as it is.
-            Case GeaModule.GeaCore.GEA_SETTORE_ALBERGHIERO, GeaModule.GeaCore.GEA_SETTORE_RISTORANTI
-                Me.LinkTableContrAcq.TxtCod.Text = GeaModule.GeaCore.GetGBL_CONTOSPESERIST()
+            Case LormeTo.Gea.GEA_SETTORE_ALBERGHIERO, LormeTo.Gea.GEA_SETTORE_RISTORANTI
+                Me.LinkTableContrAcq.TxtCod.Text = LormeTo.Gea.GetGBL_CONTOSPESERIST()
         End Select
     End Sub
 
@@ -192,7 +192,7 @@ Partial Public Class AnagraficaWindow2
         Dim PathFile As String = OpenDialog("", "Importa Anagrafica da File QR Code", GlobalFileType.IMG)
         ' A cancelled file dialog ends the import with no message.
         If PathFile = "" Then Exit Sub
-        Dim DatiAnag As Global_DatiAnag = GeaModule.GeaCore.GetDatiAnagFromQRCode(PathFile)
+        Dim DatiAnag As Global_DatiAnag = LormeTo.Gea.GetDatiAnagFromQRCode(PathFile)
         ' An empty country marks a QR image that gave no usable record, and the form is left
         ' unchanged.
         If DatiAnag.Naz = "" Then

@@ -17,7 +17,7 @@ Partial Public Class AnagraficaWindow2
         If Direction = ClsB_Base.Global.GlobalIOMode.Read Then
             ' ClsObj is created again only on Read. Write fills and saves the object made by an
             ' earlier Read, and does not create a new one.
-            ClsObj = New GeaModule.Anag(KeyCod, _
+            ClsObj = New LormeTo.Anag(KeyCod, _
                         True, Nothing, Nothing, Nothing, , _
                         UC_ListWiewMarketing, UC_ListWiewIndAlt)
             AssociaControlli_Read_IndAlts = ClsObj.IndAlts.Count
@@ -33,7 +33,7 @@ Partial Public Class AnagraficaWindow2
                 ' never looks for the code.
                 If IsInsert = True Then
                     'Insert 
-                    Dim Anag As New GeaModule.AnagRead(KeyCod, "*")
+                    Dim Anag As New LormeTo.AnagRead(KeyCod, "*")
                     If Anag.Exist = True Then
                         ' The confirmation question is dropped, so the user sees only the
                         ' duplicate warning, followed by the offending code on the same line.
@@ -263,7 +263,7 @@ Partial Public Class AnagraficaWindow2
             If Not AssociaControlli_Read_IndAlts = ClsObj.IndAlts.Count Then LoadListView_RowManagement_Accesso_Avvenuto = True
             ' The global setting forces the rows to be rewritten on every save, whatever the list
             ' view holds.
-            If GeaModule.GeaCore.GBL_DB_RISCRIVISEMPRERIGHEDOC = True Then LoadListView_RowManagement_Accesso_Avvenuto = True
+            If LormeTo.Gea.GBL_DB_RISCRIVISEMPRERIGHEDOC = True Then LoadListView_RowManagement_Accesso_Avvenuto = True
 
             ' The code comes from the text in TxtCod at save time, converted to String with "" as
             ' the default. A result above zero counts as a failed save. Zero or a negative value

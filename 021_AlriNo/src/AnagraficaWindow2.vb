@@ -2,8 +2,8 @@ Imports System.Windows.Forms
 Imports ClsB_Base
 Imports ClsB_Base.ClsB_MsgBox
 Imports ClsB_BaseUC
-Imports GeaModule
-Imports GeaModule.Anag
+Imports LormeTo
+Imports LormeTo.Anag
 Imports GarroNor
 Imports System.Windows
 Imports System.Windows.Controls

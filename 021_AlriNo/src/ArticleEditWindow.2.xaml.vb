@@ -18,20 +18,20 @@ Partial Public Class ArticleEditWindow
         Dim MCod As String = Conv(ClsObj.Codice, VariantType.String)
 
         ' Components come from the stored article, so the list always matches what was just saved.
-        Dim mmaga As New GeaModule.Maga(MCod)
+        Dim mmaga As New LormeTo.Maga(MCod)
 
         'aggiunge i componenti a coll
-        For Each dbi As GeaModule.Maga_DistintaBase In mmaga.DistintaBases
-            Dim r As New GeaModule.Documenti_Riga
+        For Each dbi As LormeTo.Maga_DistintaBase In mmaga.DistintaBases
+            Dim r As New LormeTo.Documenti_Riga
             r.SetDefault()
             r.Art = Conv(dbi.CodFiglio, VariantType.String)
 
-            r.Qta = GeaModule.GeaCore.GEAQTA_SetQta(r.Qta, Conv(dbi.Qta, VariantType.Single), Conv(dbi.Qta, VariantType.String))
+            r.Qta = LormeTo.Gea.GEAQTA_SetQta(r.Qta, Conv(dbi.Qta, VariantType.Single), Conv(dbi.Qta, VariantType.String))
             Coll.Add(r)
         Next
 
         Dim Titolo As String = "Lista Prelievo Componenti Cod. " & Conv(ClsObj.Codice, VariantType.String) & " - " & Conv(mmaga.Descri, VariantType.String)
-        Dim ClsDoc As New GeaModule.Documenti()
+        Dim ClsDoc As New LormeTo.Documenti()
         Call ClsDoc.StampaListaPrelievo(Titolo, Coll)
 
     End Sub
@@ -64,7 +64,7 @@ Partial Public Class ArticleEditWindow
         Dim mmaga = ClsObj
         ' The range starts the day after GBL_DATACH_MAGAZ. Only the first element of the returned
         ' array is used as stock.
-        Dim Giacenza As Single = mmaga.GetGiacenza(GeaModule.GeaCore.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 1, 1), "*", "")(0)
+        Dim Giacenza As Single = mmaga.GetGiacenza(LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 1, 1), "*", "")(0)
 
         Dim Msg2 As String = ""
         Msg2 &= "Giacenza : " & Conv(Giacenza, VariantType.String) & vbCrLf
@@ -73,22 +73,22 @@ Partial Public Class ArticleEditWindow
         Dim Prezzo As Double = 0
         Select Case Dmode
             Case 1
-                Dim Val As Double = mmaga.GetValore(GeaModule.GEA_TipoValorizzazione.COSTOCORRENTE, GeaModule.GeaCore.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, GeaModule.GeaCore.ArrotondamentoPrezzi, Nothing, AggRettifiche)
+                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.COSTOCORRENTE, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
                 Prezzo = Val
                 Msg2 &= "Val.Unit. Costo Corrente : " & Conv(Val, VariantType.String) & vbCrLf
 
             Case 2
-                Dim Val As Double = mmaga.GetValore(GeaModule.GEA_TipoValorizzazione.COSTOMEDIO, GeaModule.GeaCore.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, GeaModule.GeaCore.ArrotondamentoPrezzi, Nothing, AggRettifiche)
+                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.COSTOMEDIO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
                 Prezzo = Val
                 Msg2 &= "Val.Unit. Costo Medio : " & Conv(Val, VariantType.String) & vbCrLf
 
             Case 3
-                Dim Val As Double = mmaga.GetValore(GeaModule.GEA_TipoValorizzazione.COSTOLIFO, GeaModule.GeaCore.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, GeaModule.GeaCore.ArrotondamentoPrezzi, Nothing, AggRettifiche)
+                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.COSTOLIFO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
                 Prezzo = Val
                 Msg2 &= "Val.Unit. LIFO : " & Conv(Val, VariantType.String) & vbCrLf
 
             Case 4
-                Dim Val As Double = mmaga.GetValore(GeaModule.GEA_TipoValorizzazione.COSTOFIFO, GeaModule.GeaCore.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, GeaModule.GeaCore.ArrotondamentoPrezzi, Nothing, AggRettifiche)
+                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.COSTOFIFO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
                 Prezzo = Val
                 Msg2 &= "Val.Unit. FIFO : " & Conv(Val, VariantType.String) & vbCrLf
 
@@ -127,7 +127,7 @@ Partial Public Class ArticleEditWindow
         ' Components are attached to the code shown in TxtCod.
         Dim r1 = TxtCod.Text
         ' This Maga has an empty code and is used only to run the import.
-        Dim mmaga As New GeaModule.Maga("", False, False)
+        Dim mmaga As New LormeTo.Maga("", False, False)
         mmaga.ImportaDistintaBase_DaCSV(r, r1)
 
         Me.Cursor = Nothing
@@ -280,7 +280,7 @@ Partial Public Class ArticleEditWindow
     Public Sub NewStampaEtic(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.Cursor = System.Windows.Input.Cursors.Wait
 
-        Dim mmaga As New GeaModule.Maga(ClsObj.Codice)
+        Dim mmaga As New LormeTo.Maga(ClsObj.Codice)
 
         Dim Coll As New Collection
         ' The label is built from the code and sale price as typed on screen, so unsaved edits are
@@ -429,7 +429,7 @@ Partial Public Class ArticleEditWindow
         Dim Id1 As Long = 0
         Dim Id2 As Long = 0
 
-        Dim mMagazzinoVerticale As New GeaModule.MagazzinoVerticale
+        Dim mMagazzinoVerticale As New LormeTo.MagazzinoVerticale
         ' With extraction type "X" nothing is exported and the module's own error text is shown.
         If mMagazzinoVerticale.TipoEstrazione = "X" Then
             Messaggio(mMagazzinoVerticale.MsgErrore_TipoEstrazione)
@@ -450,8 +450,8 @@ Partial Public Class ArticleEditWindow
                 ' Components with zero or negative resulting quantity are not sent.
                 If Conv(MQta, vbSingle) > 0 Then
                     Dim Cli As String = Conv(MCodFiglio, vbString)
-                    Dim vgQ As New GeaModule.GEA_Quantita
-                    vgQ = GeaModule.GeaCore.GEAQTA_SetQta(vgQ, Conv(MQta, vbSingle), Conv(QtaStr, vbString))
+                    Dim vgQ As New LormeTo.GEA_Quantita
+                    vgQ = LormeTo.Gea.GEAQTA_SetQta(vgQ, Conv(MQta, vbSingle), Conv(QtaStr, vbString))
 
                     Id1 = mMagazzinoVerticale.AggiungiRiga_CaricoScarico("P", Cli, vgQ)
                 End If

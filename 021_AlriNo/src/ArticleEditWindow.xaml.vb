@@ -10,7 +10,7 @@ Imports System.Windows.Controls
 
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports GeaModule
+Imports LormeTo
 Imports IxleTro
 Imports System.Drawing.Printing
 
@@ -106,7 +106,7 @@ Partial Public Class ArticleEditWindow
             Dim PrVen As Double = Conv(Me.UC_PrezzoVendita.TxtImporto.Text, VariantType.Double)
             ' VAT is stripped from the sale price so both prices are net before the margin is
             ' computed.
-            PrVen = GeaCore.ListiniIvati_ScorporaIva(PrVen, , , GetIva)
+            PrVen = Gea.ListiniIvati_ScorporaIva(PrVen, , , GetIva)
             Dim PrAcq As Double = (Conv(Me.UC_PrezzoAcquisto.TxtImporto.Text, VariantType.Double))
 
             ' The margin stays blank when either price is zero; any conversion error also
@@ -114,7 +114,7 @@ Partial Public Class ArticleEditWindow
             If PrAcq = 0 Or PrVen = 0 Then Return
 
             Dim iva As Single = (GetIva)
-            TxtMargine.Text = Conv(GeaCore.CalcolaMargine(PrAcq, PrVen, Conv(TextPercCaloPeso.Text, VariantType.Single)), VariantType.String)
+            TxtMargine.Text = Conv(Gea.CalcolaMargine(PrAcq, PrVen, Conv(TextPercCaloPeso.Text, VariantType.Single)), VariantType.String)
         Catch ex As Exception
             Dim Descrizione As String = ""
         End Try
@@ -124,7 +124,7 @@ Partial Public Class ArticleEditWindow
         Dim iva As Single = (Conv(Me.TextPercIVA.Text, VariantType.Single))
         ' A zero or blank VAT field falls back to the global ordinary rate. If that rate were
         ' 22, an empty field gives 22.
-        If iva = 0 Then iva = GeaCore.GetGBL_IVAORD
+        If iva = 0 Then iva = Gea.GetGBL_IVAORD
 
         ' Any selected exemption forces VAT to 0, overriding both the field and the global
         ' rate.
@@ -144,7 +144,7 @@ Partial Public Class ArticleEditWindow
         Catch ex As Exception
 
         End Try
-        GeaCore.SetComboBox_Categoria(ComboCategoria, Cat)
+        Gea.SetComboBox_Categoria(ComboCategoria, Cat)
         ComboCategoria.Text = OldSelectedCat
     End Sub
 #End Region
@@ -164,15 +164,15 @@ Partial Public Class ArticleEditWindow
     End Sub
 
     Private Sub VisuaTC(ByVal TIPO As GEA_MagazCaricoScarico)
-        If GeaCore.GBL_TAGLIECOLORI Then
+        If Gea.GBL_TAGLIECOLORI Then
 
             ' With composite codes (10+4+4) this only warns; the grid is still shown
             ' afterwards.
-            If GeaCore.GBL_TAGLIECOLORI_COD1044 Then Messaggio(Traduci("La gestione Taglie/Colori con Codice Articolo composto (10+4+4) non l'archiviazione per taglie/colori sull'articolo stesso." & vbCrLf & Traduci("Eventuali movimenti che riportano quantità sulla griglia possono essere stati generati da errate configurazioni precedenti.", , True), , True))
+            If Gea.GBL_TAGLIECOLORI_COD1044 Then Messaggio(Traduci("La gestione Taglie/Colori con Codice Articolo composto (10+4+4) non l'archiviazione per taglie/colori sull'articolo stesso." & vbCrLf & Traduci("Eventuali movimenti che riportano quantità sulla griglia possono essere stati generati da errate configurazioni precedenti.", , True), , True))
 
             ' Movements are read from the day after the stock closing date through 31/12/2100,
             ' and the result is indexed by TIPO to pick the load, unload or stock figure.
-            Dim TC As String = ClsObj.GetGiacenza_TC(GeaCore.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#)(TIPO)
+            Dim TC As String = ClsObj.GetGiacenza_TC(Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#)(TIPO)
             Dim Qta As Double = 0
             Dim Desc As String = ""
             Select Case TIPO
@@ -190,7 +190,7 @@ Partial Public Class ArticleEditWindow
             End Select
 
             Dim fTC As New Global.ClsB_BaseUC.GrigliaTC1
-            fTC.SetTaglieColori(Qta, TC, GeaCore.GetLista_TaglieColori(ClsObj.TC_Taglie, "T"), GeaCore.GetLista_TaglieColori(ClsObj.TC_Colori, "C"), Desc)
+            fTC.SetTaglieColori(Qta, TC, Gea.GetLista_TaglieColori(ClsObj.TC_Taglie, "T"), Gea.GetLista_TaglieColori(ClsObj.TC_Colori, "C"), Desc)
             fTC.ShowDialog()
         End If
     End Sub
@@ -235,7 +235,7 @@ Partial Public Class ArticleEditWindow
         Dim Messaggio As String
 
         Messaggio = "Questa funzione :" & vbCrLf
-        If GeaCore.GetGBL_TAGLIECOLORI_COD1044 Then
+        If Gea.GetGBL_TAGLIECOLORI_COD1044 Then
             Messaggio &= "- crea un Articolo per ogni combinazione Taglia/Colore (necessario per gestire il magazzino)" & vbCrLf
         Else
             Messaggio &= "- NON deve creare un articolo per ogni combinazione di Taglia e Colore perchè l'opzione 'Codice Articolo Composto (10+4+4)' non è stata attivata nelle Impostazioni" & vbCrLf
@@ -246,7 +246,7 @@ Partial Public Class ArticleEditWindow
             Return
         End If
 
-        If GeaCore.GetGBL_TAGLIECOLORI_COD1044 Then
+        If Gea.GetGBL_TAGLIECOLORI_COD1044 Then
             ' At least one of the size or colour lists must be filled before child articles
             ' can be generated.
             If Conv(ComboBoxTC_Taglie.Text, VariantType.String) = "" And Conv(ComboBoxTC_Colori.Text, VariantType.String) = "" Then
@@ -375,7 +375,7 @@ Partial Public Class ArticleEditWindow
         Dim Iva As Single = (GetIva)
         ' VAT is passed because the sale price field holds a VAT-inclusive price;
         ' CalcolaMargineInt strips VAT from it the same way.
-        Dim PrVen As Double = GeaCore.CalcolaPrezzoDaMargine(PrAcq, Magg, CaloPeso,, , Iva)
+        Dim PrVen As Double = Gea.CalcolaPrezzoDaMargine(PrAcq, Magg, CaloPeso,, , Iva)
 
         UC_PrezzoVendita.TxtPrezzo.Text = Conv(PrVen, VariantType.String)
         ' Discounts are reset so the computed value is the plain list price (L1).
@@ -385,10 +385,10 @@ Partial Public Class ArticleEditWindow
 
         Dim Mess As String = ""
 
-        Mess &= "Pr.Acquisto Forn.abituale :" & ConvNSFormat(PrAcq, GeaCore.GetGBL_DECIMALI_PREZZI) & " " & GeaCore.GetGBL_EURO & vbCrLf
+        Mess &= "Pr.Acquisto Forn.abituale :" & ConvNSFormat(PrAcq, Gea.GetGBL_DECIMALI_PREZZI) & " " & Gea.GetGBL_EURO & vbCrLf
         Mess &= "Percentuale di ricarico   :" & ConvNSFormat(Magg, 2) & " %" & vbCrLf
         If CaloPeso <> 0 Then Mess &= "Percentuale di calo peso  :" & ConvNSFormat(CaloPeso, 2) & " %" & vbCrLf
-        Mess &= "Pr.Vendita Calcolato (L1) :" & ConvNSFormat(PrVen, GeaCore.GetGBL_DECIMALI_PREZZI) & " " & GeaCore.GetGBL_EURO & vbCrLf
+        Mess &= "Pr.Vendita Calcolato (L1) :" & ConvNSFormat(PrVen, Gea.GetGBL_DECIMALI_PREZZI) & " " & Gea.GetGBL_EURO & vbCrLf
 
         Messaggio(Mess,, True, True)
     End Sub

@@ -1,7 +1,7 @@
 Imports ClsB_Base.Global
 Imports ClsB_Base.GlobalF35
-Imports GeaModule
-Imports GeaModule.GeaCore
+Imports LormeTo
+Imports LormeTo.Gea
 Imports ClsB_BaseUC.BaseUC
 Imports GarroNor.GeaForm
 Imports IxleTro.Office

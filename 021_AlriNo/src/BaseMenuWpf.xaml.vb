@@ -6,8 +6,8 @@ Imports System.Windows.Media.Imaging
 Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.FileIO
-Imports GeaModule
-Imports GeaModule.GeaCore
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor
 
 Partial Public Class BaseMenuWpf
@@ -608,7 +608,7 @@ Partial Public Class BaseMenuWpf
             Step_EseguiStep = 5
             LabelAzienda.Text = GetCOMPANY_NAME()
 
-            GeaModule.GeaPRM.GNWebService_SERVICE_ReadFileAndSaveToLocal(APPLICATION_CODIDENT)
+            LormeTo.GeaPRM.GNWebService_SERVICE_ReadFileAndSaveToLocal(APPLICATION_CODIDENT)
 
             If ClsB_Base.Global.GetCOMPANY_LOGO <> "" Then
                 If ClsB_Base.FileIO.IOExist(ClsB_Base.FileIO.IO_GetFileName_AppPath(ClsB_Base.Global.GetCOMPANY_LOGO)) = False Then
@@ -617,11 +617,11 @@ Partial Public Class BaseMenuWpf
             End If
 
             Step_EseguiStep = 6
-            GeaModule.GeaCore.GBL_TOTALI_AzzeraContatori()
+            LormeTo.Gea.GBL_TOTALI_AzzeraContatori()
             CaricaUtente()
-            If GeaModule.GeaCore.IsNewUserAlriNo() = True Then
+            If LormeTo.Gea.IsNewUserAlriNo() = True Then
                 ' The new-user guide is shown only while fewer than 3 master records exist.
-                If GeaModule.GeaCore.GBL_TOTALI_NUMANAG < 3 Then
+                If LormeTo.Gea.GBL_TOTALI_NUMANAG < 3 Then
                     AiutoNuovoUtente()
                 End If
             End If
@@ -1039,8 +1039,8 @@ Riprova_007:
                     StMsg = "Funzioni Premium non disponibili o in versione monoutenza" & vbCrLf & StMsg & vbCrLf & vbCrLf
                     StMsg = StMsg & "Attiva ora PREMIUM PACK o aggiornalo pagando solo la differenza"
                     Messaggio(StMsg)
-                    GeaModule.GeaPRM.VerifyPREMIUMLicToWebServices(True)
-                    GeaModule.GeaPRM.IsPremiumVersion(False, False, "BaseMenuWpf_VL")
+                    LormeTo.GeaPRM.VerifyPREMIUMLicToWebServices(True)
+                    LormeTo.GeaPRM.IsPremiumVersion(False, False, "BaseMenuWpf_VL")
                     Dim Lates_01 As New CompanySettingsWindow
                     Lates_01.ShowDialog()
                     End
@@ -2124,7 +2124,7 @@ Riprova_007:
             If APPLICATION_COUNTER_USEDTIME > 9999999 Then APPLICATION_COUNTER_USEDTIME = 0
             ' Only this one variable is saved, so the rest of the configuration is not rewritten
             ' on every exit.
-            GeaCore.SaveConfig_SoloUnaVariabile("APPLICATION_COUNTER_USEDTIME", APPLICATION_COUNTER_USEDTIME)
+            Gea.SaveConfig_SoloUnaVariabile("APPLICATION_COUNTER_USEDTIME", APPLICATION_COUNTER_USEDTIME)
         Catch ex As Exception
 
         End Try
@@ -2148,7 +2148,7 @@ Riprova_007:
             ' and only for Access-type databases.
             If ClsB_Base.Global.GetGBLUSER_ADMIN = True Then
 
-                If Now.Date >= GeaCore.GBL_DATA_PROX_BACKUP Then
+                If Now.Date >= Gea.GBL_DATA_PROX_BACKUP Then
 
                     If DBFunct.GetTipo_IsAccessLike = True Then
 

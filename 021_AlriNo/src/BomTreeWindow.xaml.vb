@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports GeaModule
+Imports LormeTo
 Imports GarroNor.ALRINO
 Imports ClsB_BaseUC
 Imports System.Windows.Media.Animation

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaModule
+Imports LormeTo
 Imports System.Data.SqlClient
 
 Partial Public Class ArticleEditWindow
@@ -14,7 +14,7 @@ Partial Public Class ArticleEditWindow
     ''' <summary>
     ''' ClsObj starts as Nothing, so any member reached through it needs an instance assigned first.
     ''' </summary>
-    Private ClsObj As GeaModule.Maga
+    Private ClsObj As LormeTo.Maga
 
     ''' <summary>
     ''' This field has the window's own type. A Handles clause on it reacts to events of whatever

@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports System.Windows.Input
 Imports ClsB_Base
-Imports GeaModule
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 Imports IxleTro

@@ -1,8 +1,8 @@
 Imports ClsB_BaseUC
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports GeaModule
-Imports GeaModule.GeaCore
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor.ALRINO
 Imports GarroNor.GeaForm
 
@@ -30,7 +30,7 @@ Public Class DiscountManagementWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         Dim TipoCliFor As String = "Cliente"
         LabelTipo.Text = "VENDITE"
-        If KeyList.Tipo = Global.GeaModule.GEA_TipoListino.CLIENTI_FORNITORI Then
+        If KeyList.Tipo = Global.LormeTo.GEA_TipoListino.CLIENTI_FORNITORI Then
             TipoCliFor = "Fornitore"
             LabelTipo.Text = "ACQUISTI"
         End If
@@ -76,7 +76,7 @@ Public Class DiscountManagementWindow
             BindControl(Direction, KeyList.Categ, ComboCategoria, 18, , "Categoria" & vbCrLf & "Categoria di prodotti a cui applicare lo sconto (facoltativo)")
         End If
 
-        Dim Cls As New GeaModule.Sconti(KeyList)
+        Dim Cls As New LormeTo.Sconti(KeyList)
 
 
     End Sub
@@ -147,7 +147,7 @@ Public Class DiscountManagementWindow
 
         End Try
 
-        GeaModule.GeaCore.SetComboBox_Categoria(Me.ComboCategoria, tFam)
+        LormeTo.Gea.SetComboBox_Categoria(Me.ComboCategoria, tFam)
 
         Me.ComboCategoria.Text = tCat
     End Sub

@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports ClsB_Base
-Imports GeaModule
+Imports LormeTo
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports IxleTro

@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports GeaModule
+Imports LormeTo
 Imports GarroNor
 Imports StdForm = ClsB_Base.Form
 
@@ -40,16 +40,16 @@ Partial Public Class PriceListWindow2
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        GeaCore.SetComboBox_TipoListino(ComboListino)
+        Gea.SetComboBox_TipoListino(ComboListino)
         GarroNor.ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Articoli, "Articolo / Da Codice Articolo")
         GarroNor.ALRINO.SetLinkTables(LinkTableAdArt, GEA_SetLinkTable.Articoli, "Ad Articolo")
 
-        GeaCore.SetComboBox_Divisa(ComboDivisa)
+        Gea.SetComboBox_Divisa(ComboDivisa)
         GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.AnagClienteFornitore, "Cliente/Fornitore")
 
-        GeaCore.SetComboBox_TipoArt(ComboTipoArt)
-        GeaCore.SetComboBox_Famiglia(ComboFamiglia)
-        GeaCore.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria)
 
         ComboListino.SelectedIndex = 0
 
@@ -73,7 +73,7 @@ Partial Public Class PriceListWindow2
         ListKey = ListKey.GetKeyDefaultValue()
 
 
-        If GeaCore.GBL_VARIANTI = True Then
+        If Gea.GBL_VARIANTI = True Then
             Dim update As Integer = UBound(SoloCampi) + 1
             ReDim Preserve SoloCampi(update)
             For cnt = update To 3 Step -1
@@ -83,7 +83,7 @@ Partial Public Class PriceListWindow2
         End If
         SoloCampi_Salva = SoloCampi
 
-        If GeaCore.GBL_AGGIORNA_LISTINI = False Then
+        If Gea.GBL_AGGIORNA_LISTINI = False Then
             Messaggio("Aggiornamento Listini disabilitato da Configurazione Impostazioni. Da questa funzione non sarà possibile apportare alcuna modifica ai listini")
             CheckBoxAggListino.IsEnabled = False
         End If
@@ -108,12 +108,12 @@ Partial Public Class PriceListWindow2
             SuperTextComandoSQL.ToolTip += Traduci("Se a destra è visibile il pulsante di generazione, è possibile comporre il comando in modo più semplice")
         End If
 
-        GeaCore.W_ClsList = Nothing
-        GeaCore.W_PKList = Nothing
+        Gea.W_ClsList = Nothing
+        Gea.W_PKList = Nothing
 
         PanelSel.Visibility = Windows.Visibility.Visible
 
-        If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO = True And GeaCore.VisualizzaPrezziVendita() = True Then
+        If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO = True And Gea.VisualizzaPrezziVendita() = True Then
             FGo(False)
         Else
             UC_ListWiew.SetGrigliaInAttesa()
@@ -123,7 +123,7 @@ Partial Public Class PriceListWindow2
 
     Private Sub LIST11_WPF_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated
         'Prevenire accessi alla funzione da altre form come importo
-        If GeaCore.VisualizzaPrezziVendita() = False And GeaCore.VisualizzaPrezziAcquisto() = False Then
+        If Gea.VisualizzaPrezziVendita() = False And Gea.VisualizzaPrezziAcquisto() = False Then
             Messaggio("Operazione non consentita")
             Me.Close()
             Exit Sub
@@ -144,29 +144,29 @@ Partial Public Class PriceListWindow2
         VW.Items.Add(GlobalF35.Wpf_SetMenuItem("Esporta XML", AddressOf EsportaXML, "ExpXML.png"))
         UC_MenuBar.AddMenu(VW)
 
-        If GeaCore.VisualizzaPrezziVendita() = True Then
+        If Gea.VisualizzaPrezziVendita() = True Then
             Dim VW5 As MenuItem
             Dim Vt1 As MenuItem
             Dim Vt2 As MenuItem
             VW5 = GlobalF35.Wpf_SetMenuItem("Gestione")
             Vt1 = GlobalF35.Wpf_SetMenuItem("Sconti", AddressOf GestSconti)
             Vt2 = GlobalF35.Wpf_SetMenuItem("Promozioni", AddressOf GestPromozioni)
-            If GeaCore.GetGBL_PROMOZIONI() = False Then
+            If Gea.GetGBL_PROMOZIONI() = False Then
                 Vt1.IsEnabled = False
                 Vt2.IsEnabled = False
             End If
             VW5.Items.Add(Vt1)
             VW5.Items.Add(Vt2)
             VW5.Items.Add(GlobalF35.Wpf_SetMenuItem("Quotazioni Materie Prime", AddressOf GestQuotazioni))
-            If GeaCore.GBL_AGGIORNA_LISTINI = True Then
+            If Gea.GBL_AGGIORNA_LISTINI = True Then
                 VW5.Items.Add(GlobalF35.Wpf_SetMenuItem("Duplica Listino", AddressOf DuplicaListino, "copy.png"))
             End If
             UC_MenuBar.AddMenu(VW5)
         End If
 
-        If GeaCore.VisualizzaPrezziVendita() = True Then
+        If Gea.VisualizzaPrezziVendita() = True Then
             Dim VW1_WPF As MenuItem = GlobalF35.Wpf_SetMenuItem("Stampe")
-            If GeaCore.GetGBL_LISTINI_SCAGLIONI() = True Then
+            If Gea.GetGBL_LISTINI_SCAGLIONI() = True Then
                 VW1_WPF.Items.Add(GlobalF35.Wpf_SetMenuItem("Stampa Listino con Scaglioni", AddressOf StampaConScaglioni))
             End If
 
@@ -304,7 +304,7 @@ Partial Public Class PriceListWindow2
         'Divisa
         Try
             VWOutput.Valuta = StdForm.GetComboBox_Value(ComboDivisa)
-            If VWOutput.Valuta = "" Then VWOutput.Valuta = GeaCore.GBL_EURO
+            If VWOutput.Valuta = "" Then VWOutput.Valuta = Gea.GBL_EURO
             VWOutput.Valuta = Conv(DRV("LS_VALUTA"), VariantType.String)
         Catch ex As Exception
         End Try
@@ -349,12 +349,12 @@ Partial Public Class PriceListWindow2
             If UltimaForceTableName = "LS_PREF" Then
                 PK.CliFor = Conv(LinkTableCliFor.TxtCod.Text, VariantType.String)
                 'Impostare Valuta associata
-                Dim CF As Anag = GeaCore.GetAnag(Conv(PK.CliFor, VariantType.String))
+                Dim CF As Anag = Gea.GetAnag(Conv(PK.CliFor, VariantType.String))
                 PK.Valuta = Conv(CF.VALUTA, VariantType.String)
             Else
                 PK.CliFor = Conv(TxtNLis.Text, VariantType.String)
                 PK.Valuta = StdForm.GetComboBox_Value(ComboDivisa)
-                If PK.Valuta = "" Then PK.Valuta = GeaCore.GBL_EURO
+                If PK.Valuta = "" Then PK.Valuta = Gea.GBL_EURO
             End If
         End If
 
@@ -569,7 +569,7 @@ Partial Public Class PriceListWindow2
             TxtProvvAg.Text = "0"
             TxtProvvSub.Text = "0"
 
-            If GeaCore.GBL_PROVVIGIONI = False Then
+            If Gea.GBL_PROVVIGIONI = False Then
                 BtnAggProvv.Visibility = Windows.Visibility.Hidden
             End If
         Else
@@ -641,7 +641,7 @@ Partial Public Class PriceListWindow2
             'Divisa
             Try
                 Valuta = StdForm.GetComboBox_Value(ComboDivisa)
-                If Valuta = "" Then Valuta = GeaCore.GBL_EURO
+                If Valuta = "" Then Valuta = Gea.GBL_EURO
                 Valuta = Conv(DRV("LS_VALUTA"), VariantType.String)
             Catch ex As Exception
             End Try
@@ -739,7 +739,7 @@ Partial Public Class PriceListWindow2
         Catch ex As Exception
         End Try
 
-        GeaCore.SetComboBox_Categoria(ComboCategoria, FAMIG)
+        Gea.SetComboBox_Categoria(ComboCategoria, FAMIG)
 
         ComboCategoria.Text = CATEG
     End Sub
@@ -965,7 +965,7 @@ Partial Public Class PriceListWindow2
         LabelNLis.Text = ""
         Dim NLISTINO As Integer
         NLISTINO = Conv(TxtNLis.Text, VariantType.Integer)
-        If GeaCore.IsListinoIvato(NLISTINO) = True Then LabelNLis.Text = "con IVA"
+        If Gea.IsListinoIvato(NLISTINO) = True Then LabelNLis.Text = "con IVA"
     End Sub
 #End Region
 
@@ -1049,7 +1049,7 @@ Partial Public Class PriceListWindow2
                             SQL += " AND LS_CODART BETWEEN " + CSQL(Conv(PrefissoCodArt, VariantType.String), ConvSQL.Stringa)
                             SQL += " AND " + CSQL(Conv(PrefissoCodArt + "zzz", VariantType.String), ConvSQL.Stringa)
                             SQL += " AND LS_VAR = " + CSQL("", ConvSQL.Stringa)
-                            SQL += " AND LS_VALUTA = " + CSQL(GeaCore.GetGBL_EURO(), ConvSQL.Stringa)
+                            SQL += " AND LS_VALUTA = " + CSQL(Gea.GetGBL_EURO(), ConvSQL.Stringa)
 
                             Dim MyRecord As New DBReader(Nothing, Nothing, SQL)
                             Do While MyRecord.Read = True
@@ -1065,7 +1065,7 @@ Partial Public Class PriceListWindow2
                                 Key.Tipo = GEA_TipoListino.Acquisti
                                 Key.CliFor = CodFornitore
                                 Key.CodArt = CODICE
-                                Key.Valuta = GeaCore.GBL_EURO
+                                Key.Valuta = Gea.GBL_EURO
                                 Dim LIST As New Listino(Key, Nothing)
 
                                 If LIST.Exist = True Then

@@ -7,8 +7,8 @@ Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.Global
 Imports ClsB_Base.Connection
 Imports GarroNor
-Imports GeaModule
-Imports GeaModule.GeaCore
+Imports LormeTo
+Imports LormeTo.Gea
 Imports ClsB_BaseUC
 
 Partial Public Class DiscountListWindow
@@ -51,11 +51,11 @@ Partial Public Class DiscountListWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
         '-----------fine ParentMenuBar---------
 
-        Call GeaCore.SetComboBox_TipoListino(ComboListino)
+        Call Gea.SetComboBox_TipoListino(ComboListino)
         Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.SoloClienti, "Cliente/Fornitore", "", True, True, False)
-        Call GeaCore.SetComboBox_TipoArt(ComboTipoArt)
-        Call GeaCore.SetComboBox_Famiglia(ComboFamiglia)
-        Call GeaCore.SetComboBox_Categoria(ComboCategoria, "")
+        Call Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Call Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Call Gea.SetComboBox_Categoria(ComboCategoria, "")
 
         ComboListino.SelectedIndex = 0 '"VENDITE"
         SetPanelAggListino()
@@ -277,7 +277,7 @@ Partial Public Class DiscountListWindow
         Catch ex As Exception
         End Try
 
-        Call GeaCore.SetComboBox_Categoria(ComboCategoria, ValueFami)
+        Call Gea.SetComboBox_Categoria(ComboCategoria, ValueFami)
         ComboCategoria.Text = ValueCateg
 
     End Sub

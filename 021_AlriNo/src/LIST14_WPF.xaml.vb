@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
-Imports GeaModule
+Imports LormeTo
 Imports GarroNor.GeaForm
 Imports GarroNor.ALRINO
 Imports System.Windows

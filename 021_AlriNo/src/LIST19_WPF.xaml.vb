@@ -6,7 +6,7 @@ Imports ClsB_Base.Global
 Public Class CommissionTierWindow
 
     Public CodArt As String = "", Var As String = ""
-    Public ClsList As GeaModule.Listino_ProvvXSconti
+    Public ClsList As LormeTo.Listino_ProvvXSconti
 
 #Region " INITIALIZE "
 
@@ -30,7 +30,7 @@ Public Class CommissionTierWindow
         Dim VerIsEdit As Boolean = False
         ' VerIsEdit is True when the user lacks modify permission or price-list updates are
         ' globally off.
-        If Not(IsFormPermit(Me.Name, "", FormPermit_Verify.Modifica)) Or Not(GeaModule.GeaCore.GBL_AGGIORNA_LISTINI) Then
+        If Not(IsFormPermit(Me.Name, "", FormPermit_Verify.Modifica)) Or Not(LormeTo.Gea.GBL_AGGIORNA_LISTINI) Then
             VerIsEdit = True
         End If
 
@@ -38,13 +38,13 @@ Public Class CommissionTierWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf Me.btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf Me.btnCancel_Click
 
-        Dim mrDe As New GeaModule.MagaRead(CodArt, "*", GlobalLanguage.Italiano)
+        Dim mrDe As New LormeTo.MagaRead(CodArt, "*", GlobalLanguage.Italiano)
 
         Dim Txt As String = CodArt + " " + Conv(mrDe.Descri, VariantType.Empty, "")
-        If GeaModule.GeaCore.GBL_VARIANTI And Conv(Var, VariantType.String, "") <> "" Then Txt = Txt + " / Var." + Conv(Var, VariantType.String, "")
+        If LormeTo.Gea.GBL_VARIANTI And Conv(Var, VariantType.String, "") <> "" Then Txt = Txt + " / Var." + Conv(Var, VariantType.String, "")
         Me.LabelCodArt.Text = Txt
         ' The tier list must exist before CaricaListBox reads it.
-        ClsList = New GeaModule.Listino_ProvvXSconti(CodArt, Var)
+        ClsList = New LormeTo.Listino_ProvvXSconti(CodArt, Var)
 
         CaricaListBox()
 
@@ -132,7 +132,7 @@ Public Class CommissionTierWindow
 
         For Each Item As Object In ClsList.cPrezzi
             ' ePrezzo is overwritten on every pass, so after loading it holds the last tier.
-            ClsList.ePrezzo = CType(Item, GeaModule.Listino_ProvvXSconti_Struct)
+            ClsList.ePrezzo = CType(Item, LormeTo.Listino_ProvvXSconti_Struct)
             Dim Txt As String = ""
             Txt += ConvNSFormat(ClsList.ePrezzo.Sconto, 2, 5, True, True, False, False) & "% - Provvigioni "
             Txt += ConvNSFormat(ClsList.ePrezzo.ProvvAg, 2, 5, True, True, False, False) & "% / "
@@ -153,7 +153,7 @@ Public Class CommissionTierWindow
 
             TextSconto.Text = Key
 
-            ClsList.ePrezzo = CType(ClsList.cPrezzi.Item(CStr(Key)), GeaModule.Listino_ProvvXSconti_Struct)
+            ClsList.ePrezzo = CType(ClsList.cPrezzi.Item(CStr(Key)), LormeTo.Listino_ProvvXSconti_Struct)
             TextProvvAg.Text = ClsList.ePrezzo.ProvvAg
             TextProvvSub.Text = ClsList.ePrezzo.ProvvSub
         Catch ex As Exception

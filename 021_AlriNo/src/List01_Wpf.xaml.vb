@@ -2,9 +2,9 @@ Public Class PriceListWindow
 
 #Region "Dichiarazioni"
 
-    Private KeyList As GeaModule.Listino_Chiave
+    Private KeyList As LormeTo.Listino_Chiave
     Private IsInsert As Boolean
-    Private ClsObj As GeaModule.Listino
+    Private ClsObj As LormeTo.Listino
 
 #End Region
 
@@ -28,7 +28,7 @@ Public Class PriceListWindow
 
     End Sub
 
-    Public Sub New(ByVal iKeyList As GeaModule.Listino_Chiave, ByVal iIsInsert As Boolean)
+    Public Sub New(ByVal iKeyList As LormeTo.Listino_Chiave, ByVal iIsInsert As Boolean)
 
         ' La chiamata è richiesta da Progettazione Windows Form.
         InitializeComponent()
@@ -46,11 +46,11 @@ Public Class PriceListWindow
         Dim eReadOnly As Boolean = False
         ' Read-only when the user lacks write permission on this form or when price list updates
         ' are switched off globally.
-        If ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.FP_Write) = False Or GeaModule.GeaCore.GBL_AGGIORNA_LISTINI = False Then
+        If ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.FP_Write) = False Or LormeTo.Gea.GBL_AGGIORNA_LISTINI = False Then
             eReadOnly = True
         End If
 
-        UC_MenuBar.SetControl(IsInsert, New GeaModule.Listino(Nothing, Nothing, #1/1/2000#), False, Nothing, eReadOnly, True, False, eReadOnly)
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.Listino(Nothing, Nothing, #1/1/2000#), False, Nothing, eReadOnly, True, False, eReadOnly)
 
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
@@ -66,38 +66,38 @@ Public Class PriceListWindow
         'Gestisce il controllo LinkTable per il codice cliente o fornitore
         Dim con As String = "Cliente"
         LabelTipo.Text = "VENDITE"
-        If KeyList.Tipo = GeaModule.GEA_TipoListino.TIPO_ACQUISTI Then
+        If KeyList.Tipo = LormeTo.GEA_TipoListino.TIPO_ACQUISTI Then
 
             con = "Fornitore"
             LabelTipo.Text = "ACQUISTI"
         End If
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GeaModule.GEA_SetLinkTable.GEA_LNK_TABLE_ANAGRAFICA, con, "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.GEA_LNK_TABLE_ANAGRAFICA, con, "", True, True, False)
 
         'Inserimento articolo
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GeaModule.GEA_SetLinkTable.GEA_LNK_TABLE_ARTICOLI, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.GEA_LNK_TABLE_ARTICOLI, "", "", True, True, False)
 
         'combo varianti
-        GeaModule.GeaCore.SetComboBox_Variante(ComboVariante)
+        LormeTo.Gea.SetComboBox_Variante(ComboVariante)
 
         'Gestione varianti
-        If GeaModule.GeaCore.GBL_VARIANTI = False Then
+        If LormeTo.Gea.GBL_VARIANTI = False Then
             PanelVariante.Visibility = Windows.Visibility.Hidden
 
         End If
 
         'Nasconde gli sconti se non inseriti nei dati fissi 
-        If GeaModule.GeaCore.GetGBL_NASCONDI_SCONTO_1() Then
+        If LormeTo.Gea.GetGBL_NASCONDI_SCONTO_1() Then
             TextSc1.Visibility = Windows.Visibility.Hidden
         End If
-        If GeaModule.GeaCore.GetGBL_NASCONDI_SCONTO_2() Then
+        If LormeTo.Gea.GetGBL_NASCONDI_SCONTO_2() Then
             TextSc2.Visibility = Windows.Visibility.Hidden
         End If
-        If GeaModule.GeaCore.GetGBL_NASCONDI_SCONTO_3() Then
+        If LormeTo.Gea.GetGBL_NASCONDI_SCONTO_3() Then
             TextSc3.Visibility = Windows.Visibility.Hidden
         End If
 
         'combo divise
-        GeaModule.GeaCore.SetComboBox_Divisa(ComboDivisa)
+        LormeTo.Gea.SetComboBox_Divisa(ComboDivisa)
 
         'Dati per l'inserimento del listino a seconda del tipo primario di cliente o fornitore
         If KeyList.ForceTableName = "LS_PREF" Then
@@ -115,13 +115,13 @@ Public Class PriceListWindow
 
         PanelProvv.Visibility = Windows.Visibility.Hidden
         ' Commissions apply only to sales lists, and only when enabled globally.
-        If KeyList.Tipo = GeaModule.GEA_TipoListino.TIPO_VENDITA Then
-            If GeaModule.GeaCore.GetGBL_PROVVIGIONI() Then
+        If KeyList.Tipo = LormeTo.GEA_TipoListino.TIPO_VENDITA Then
+            If LormeTo.Gea.GetGBL_PROVVIGIONI() Then
                 PanelProvv.Visibility = Windows.Visibility.Visible
             End If
         End If
 
-        If GeaModule.GeaCore.GetGBL_LISTINI_SCAGLIONI() Then
+        If LormeTo.Gea.GetGBL_LISTINI_SCAGLIONI() Then
             PanelPRZXQTA.Visibility = Windows.Visibility.Visible
         End If
 
@@ -145,7 +145,7 @@ Public Class PriceListWindow
 
         ' The common-conditions menu is added only for sales lists and only with write permission
         ' on this form.
-        If KeyList.Tipo = GeaModule.GEA_TipoListino.TIPO_ACQUISTI Then Exit Sub
+        If KeyList.Tipo = LormeTo.GEA_TipoListino.TIPO_ACQUISTI Then Exit Sub
         If ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.FP_Write) = False Then Exit Sub
 
         Dim MenuVarie As System.Windows.Controls.MenuItem = ClsB_Base.GlobalF35.Wpf_SetMenuItem("Condizioni Comuni", Nothing, "", "Definisce valori validi per tutti i listini (orizzontali) se non diversamente definito nel singolo listino", Nothing, Nothing, "", System.Windows.Input.ModifierKeys.None, System.Windows.Input.Key.None)
@@ -170,7 +170,7 @@ Public Class PriceListWindow
         If eSet = True Then
 
 
-            Dim DBKey As New GeaModule.Listino(Nothing, Nothing, #1/1/2000#)
+            Dim DBKey As New LormeTo.Listino(Nothing, Nothing, #1/1/2000#)
             DBKey.Table = KeyList.ForceTableName
             DBKey.SetDefaultListaChiavi()
 
@@ -200,7 +200,7 @@ Public Class PriceListWindow
 
         ' The entry object is built from KeyList, so the key fields must already be read back into
         ' KeyList before this runs (btnOk_Click and EliminaRecord call AssociaControlliKey first).
-        Dim ObjClass As New GeaModule.Listino(KeyList, Nothing, #1/1/2000#)
+        Dim ObjClass As New LormeTo.Listino(KeyList, Nothing, #1/1/2000#)
 
         If Direction = ClsB_Base.Global.GlobalIOMode.OUT_CONTROL Then
 
@@ -273,7 +273,7 @@ Public Class PriceListWindow
 
         AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.OUT_CONTROL)
 
-        Dim ObjClass As New GeaModule.Listino(KeyList, Nothing, #1/1/2000#)
+        Dim ObjClass As New LormeTo.Listino(KeyList, Nothing, #1/1/2000#)
 
         Dim ErrNum As Integer = ObjClass.Elimina(Nothing)
         If ErrNum > 0 Then
@@ -428,7 +428,7 @@ Public Class PriceListWindow
         LabelNLis.Text = ""
         Dim IDListino As Integer = ClsB_Base.Global.Conv(TextNumLis.Text, VariantType.Integer, "")
 
-        If GeaModule.GeaCore.IsListinoIvato(IDListino) Then
+        If LormeTo.Gea.IsListinoIvato(IDListino) Then
             LabelNLis.Text = "con IVA"
         End If
 

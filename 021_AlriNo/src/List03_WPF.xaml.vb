@@ -3,14 +3,14 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports ClsB_BaseUC
 Imports ClsB_Base
-Imports GeaModule
+Imports LormeTo
 
 Public Class PromotionWindow
 #Region "Dichiarazione variabili"
 
     Private KeyCod As String
     Private IsInsert As Boolean
-    Private ClsObj As GeaModule.Promozioni
+    Private ClsObj As LormeTo.Promozioni
 
 #End Region
 
@@ -32,8 +32,8 @@ Public Class PromotionWindow
         Dim SoloVisual As Boolean = False
         ' The window is view-only when the user lacks modify permission or when price-list
         ' updating is turned off globally.
-        If Not Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Modifica) Or Not GeaCore.GBL_AGGIORNA_LISTINI Then SoloVisual = True
-        UC_MenuBar.SetControl(IsInsert, New GeaModule.Promozioni("", False, Nothing, Nothing), False, Nothing, SoloVisual, True, False, SoloVisual)
+        If Not Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Modifica) Or Not Gea.GBL_AGGIORNA_LISTINI Then SoloVisual = True
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.Promozioni("", False, Nothing, Nothing), False, Nothing, SoloVisual, True, False, SoloVisual)
 
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
@@ -183,11 +183,11 @@ Public Class PromotionWindow
     Public Function AssociaControlli(Direction As [Global].GlobalIOMode, Optional ChiediConferma As Boolean = True) As Boolean
 
         If Direction = [Global].GlobalIOMode.Display Then
-            ClsObj = New GeaModule.Promozioni(KeyCod, True, Nothing, UC_ListWiew)
+            ClsObj = New LormeTo.Promozioni(KeyCod, True, Nothing, UC_ListWiew)
         End If
 
         If Direction = [Global].GlobalIOMode.Change Then
-            Dim ClsTst As GeaModule.Promozioni = New GeaModule.Promozioni(KeyCod, False, Nothing, Nothing)
+            Dim ClsTst As LormeTo.Promozioni = New LormeTo.Promozioni(KeyCod, False, Nothing, Nothing)
             ' When ChiediConferma is False, as for printing, both the save prompt and the
             ' overwrite warning are skipped.
             If ChiediConferma Then
@@ -259,7 +259,7 @@ Public Class PromotionWindow
         '-----Associa Controlli Key : Coppia Vedi e Aggiorna dati
         AssociaControlliKey([Global].GlobalIOMode.Change)
 
-        ClsObj = New GeaModule.Promozioni(KeyCod, False, Nothing, Nothing)
+        ClsObj = New LormeTo.Promozioni(KeyCod, False, Nothing, Nothing)
         Dim Errore As Integer = ClsObj.Elimina(KeyCod, Nothing, True, Nothing)
         If Errore > 0 Then
             ClsObj.WPF_VisuaErrore()
@@ -346,7 +346,7 @@ Public Class PromotionWindow
             End If
 
             ' Sostituisce con stringa statica su lista
-            Dim RowR As GeaModule.AnagRead = GeaCore.GetAnagRead(MyLine)
+            Dim RowR As LormeTo.AnagRead = Gea.GetAnagRead(MyLine)
             ' The code is cut or padded to exactly 5 characters because
             ' ListaClienti_SelectionChanged reads it back with Mid(..., 1, 5); for example "C0001
             ' - name" gives back "C0001".

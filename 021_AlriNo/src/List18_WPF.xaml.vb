@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 
 
 ''' <summary>
@@ -12,7 +12,7 @@ Partial Public Class PriceBreakListWindow
     Public Var As String = ""
     Public Valuta As String = ""
     'Class utilzzata per le lavorazioni interne 
-    Public ClsList As GeaModule.Listino_PrezziXQta
+    Public ClsList As LormeTo.Listino_PrezziXQta
 
 
     Private Sub LIST18_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
@@ -46,7 +46,7 @@ Partial Public Class PriceBreakListWindow
 
         '***************************************************************************
         'Carico l'oggetto che mi contiene i valori e caricote nella class 
-        ClsList = New GeaModule.Listino_PrezziXQta(CodArt, Var, Valuta)
+        ClsList = New LormeTo.Listino_PrezziXQta(CodArt, Var, Valuta)
 
         'Carico TextBox e ListBox 
         CaricaListBox()

@@ -12,7 +12,7 @@ Partial Public Class CicliLavorazioneWindow
     ''' The caller must set this before showing the dialog. Loaded reads it, and confirming writes
     ''' back into it.
     ''' </summary>
-    Public Riga As GeaModule.Maga_CicliLavorazione
+    Public Riga As LormeTo.Maga_CicliLavorazione
 
     Public Sub New()
         InitializeComponent()
@@ -31,10 +31,10 @@ Partial Public Class CicliLavorazioneWindow
         AddHandler Me.UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler Me.UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        GeaModule.GeaCore.SetComboBox_Variante(ComboVariante)
-        GeaModule.GeaCore.SetComboBox_DALRIVIK(ComboCDL)
+        LormeTo.Gea.SetComboBox_Variante(ComboVariante)
+        LormeTo.Gea.SetComboBox_DALRIVIK(ComboCDL)
 
-        Call GarroNor.ALRINO.SetLinkTables(Me.LinkTablePPROD_Terzista, GeaModule.GEA_SetLinkTable.Fornitore, "Terzista", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(Me.LinkTablePPROD_Terzista, LormeTo.GEA_SetLinkTable.Fornitore, "Terzista", "", True, True, False)
 
         ' Tipo calcolo is read-only here but is still bound in both directions.
         Me.TxtTipoCalc.IsEnabled = False
@@ -100,13 +100,13 @@ Partial Public Class CicliLavorazioneWindow
     End Sub
 
     Sub CalcolaCosto()
-        Dim Dalrivik As GeaModule.DALRIVIK = GeaModule.GeaCore.GetDALRIVIK(ClsB_Base.Form.GetComboBox_Value(Me.ComboCDL, True))
+        Dim Dalrivik As LormeTo.DALRIVIK = LormeTo.Gea.GetDALRIVIK(ClsB_Base.Form.GetComboBox_Value(Me.ComboCDL, True))
 
         ' Cost is the per-minute rate times the working time, rounded to 0.01. For example, 0.35 ×
         ' 12 gives 4.20.
         Dim Importo As Double = ClsB_Base.Global.Arrotonda(Dalrivik.CostoMinuto * ClsB_Base.Global.Conv(Me.TxtTempoLav.Text, VariantType.Single, ""), 0.01, False)
         Me.TxtTotale.Text = ClsB_Base.Global.Conv(ClsB_Base.Global.ConvNSFormat(Importo, 2, 0, True, True, False, False), VariantType.String, "")
-        Me.TxtTotale_Divisa.Text = GeaModule.GeaCore.GBL_EURO
+        Me.TxtTotale_Divisa.Text = LormeTo.Gea.GBL_EURO
     End Sub
 
     Private Sub ComboCDL_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ComboCDL.SelectionChanged

@@ -4,7 +4,7 @@ Imports GarroNor
 Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 Imports ClsB_Base.DBFunct
-Imports GeaModule
+Imports LormeTo
 
 Partial Public Class ArticleListWindow : Inherits System.Windows.Window
 
@@ -38,17 +38,17 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
 
-        GeaCore.SetComboBox_TipoArt(ComboTipoArt)
-        GeaCore.SetComboBox_Famiglia(ComboFamiglia)
-        GeaCore.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria)
         GarroNor.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.FORN, "Fornitore Abituale")
 
-        If Not GeaCore.VisualizzaPrezziVendita() Then
+        If Not Gea.VisualizzaPrezziVendita() Then
             CheckBoxPrezzo.Visibility = Windows.Visibility.Hidden
             CheckBoxPrezzo.IsChecked = False
         End If
 
-        If Not GeaCore.VisualizzaPrezziAcquisto() Then
+        If Not Gea.VisualizzaPrezziAcquisto() Then
             'solo Prezzi di Vendita
             Dim MyString() As String = {"MA_COD", "MA_DESCRI", "MA_CODBAR"}
             SoloCampi = MyString
@@ -69,7 +69,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
             SuperTextComandoSQL.ToolTip = Traduci("Permette di eseguire una selezione personalizzata inserendo direttamente il comando SQL") & vbCrLf & Traduci("Se a destra è visibile il pulsante di generazione, è possibile comporre il comando in modo più semplice")
         End If
 
-        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.CampoSQL, "", ClsB_Base.Global.GlobalFileType.Maga, New GeaModule.Maga)
+        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.CampoSQL, "", ClsB_Base.Global.GlobalFileType.Maga, New LormeTo.Maga)
 
 
         PanelSel.Visibility = Windows.Visibility.Visible
@@ -84,8 +84,8 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
 
     Private Sub MAGA11_WPF_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated
         'si puo mettere Activated invece di load, se c'e un msg box rilanciato piu volte di seguito
-        If GeaCore.IsNewUserAlriNo() Then
-            If GeaCore.GBL_TOTALI_NUMMAGA < 2 Then
+        If Gea.IsNewUserAlriNo() Then
+            If Gea.GBL_TOTALI_NUMMAGA < 2 Then
                 If bVisualizzatoAiutoNuovoUtente Then Exit Sub
                 bVisualizzatoAiutoNuovoUtente = True
                 ShowInfoHTML("MAGA11_I.HTM", "Per inserire una nuova registrazione premi 'Ctrl-N'" + vbCrLf + "oppure fai click sull'icona qui sopra", True, 3, UC_MenuBar.Btn_New)
@@ -227,8 +227,8 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
             SELEZ = ComponiSELEZ(False)
 
             If CheckBoxGiac.IsChecked Then
-                SELEZ += " AND (MM_MOV.MM_DATAMOV is null or MM_MOV.MM_DATAMOV >= " & CSQL(CDate(GeaCore.GetGBL_DATACH_MAGAZ()).AddDays(1)) & ") "
-                If CheckBoxGiac_MAGAZ.IsChecked Then SELEZ += " AND (MM_MOV.MM_MAGAZ is null or MM_MOV.MM_MAGAZ = " & CSQL(GeaCore.GBL_MAGAZ) & " ) "
+                SELEZ += " AND (MM_MOV.MM_DATAMOV is null or MM_MOV.MM_DATAMOV >= " & CSQL(CDate(Gea.GetGBL_DATACH_MAGAZ()).AddDays(1)) & ") "
+                If CheckBoxGiac_MAGAZ.IsChecked Then SELEZ += " AND (MM_MOV.MM_MAGAZ is null or MM_MOV.MM_MAGAZ = " & CSQL(Gea.GBL_MAGAZ) & " ) "
                 If CheckBoxGiac_Finito.IsChecked Then SELEZ += " AND (MM_MOV.MM_VAR is null or MM_MOV.MM_VAR = " & CSQL("") & " ) "
             End If
 
@@ -236,7 +236,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
             If CheckBoxPrezzo.IsChecked Then
                 SELEZ += " AND (LS_LIST.LS_TIPO is null or LS_LIST.LS_TIPO = " & CSQL(0, ConvSQL.Bit) & " ) "
                 SELEZ += " AND (LS_LIST.LS_VAR is null or LS_LIST.LS_VAR = " & CSQL("") & " ) "
-                SELEZ += " AND (LS_LIST.LS_VALUTA is null or LS_LIST.LS_VALUTA = " & CSQL(GeaCore.GBL_EURO) & " ) "
+                SELEZ += " AND (LS_LIST.LS_VALUTA is null or LS_LIST.LS_VALUTA = " & CSQL(Gea.GBL_EURO) & " ) "
                 SELEZ += " AND (LS_LIST.LS_NUMLIS is null or LS_LIST.LS_NUMLIS = " & CSQL(1, ConvSQL.Bit) & " ) "
             End If
 
@@ -538,7 +538,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
 
         End Try
 
-        GeaCore.SetComboBox_Categoria(ComboCategoria, COD)
+        Gea.SetComboBox_Categoria(ComboCategoria, COD)
         ComboCategoria.Text = COD_Cat
     End Sub
 

@@ -3,7 +3,7 @@ Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBMaster
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 
 '*****************************
 Partial Public Class ArticleCodesWindow

@@ -4,7 +4,7 @@ Imports System.Windows.Controls
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 
 Public Class AlternativeCodesWindow
 

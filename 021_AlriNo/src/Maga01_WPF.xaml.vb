@@ -4,7 +4,7 @@ Imports System.Windows.Threading
 Imports ClsB_Base
 Imports ClsB_Base.Static_Class
 Imports ClsB_BaseUC
-Imports GeaModule
+Imports LormeTo
 Imports GarroNor
 
 Partial Public Class ArticleEditWindow
@@ -68,7 +68,7 @@ Partial Public Class ArticleEditWindow
         ClsB_Base.GlobalF35.SetWindow(Me, "Gestione Articoli", True, True)
 
         Call VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(IsInsert, New GeaModule.Maga("", False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing), False, Nothing, False, False, False, False)
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.Maga("", False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing), False, Nothing, False, False, False, False)
 
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
@@ -88,28 +88,28 @@ Partial Public Class ArticleEditWindow
 
 
         ' ........ SET ComboBox
-        GeaModule.GeaCore.SetComboBox_TipoArt(ComboTipoArt)
+        LormeTo.Gea.SetComboBox_TipoArt(ComboTipoArt)
         ' Every combo and link table is filled before CaricaControlli reads the record into the
         ' controls, near the end of Loaded.
-        GeaModule.GeaCore.SetComboBox_Famiglia(ComboFamiglia)
-        GeaModule.GeaCore.SetComboBox_Categoria(ComboCategoria, "")
-        GeaModule.GeaCore.SetComboBox_GRMERCEOLOGICO(ComboGrMerceologico)
-        GeaModule.GeaCore.SetComboBox_UnMis(ComboBoxUnMis)
-        GeaModule.GeaCore.SetComboBox_UnMis(ComboBoxUnMis2)
-        GeaModule.GeaCore.SetComboBox_Reparto(ComboReparto)
-        GeaModule.GeaCore.SetComboBox_BILANCE(ComboBilancia)
-        GeaModule.GeaCore.SetComboBox_IMBALLO(ComboImballo)
+        LormeTo.Gea.SetComboBox_Famiglia(ComboFamiglia)
+        LormeTo.Gea.SetComboBox_Categoria(ComboCategoria, "")
+        LormeTo.Gea.SetComboBox_GRMERCEOLOGICO(ComboGrMerceologico)
+        LormeTo.Gea.SetComboBox_UnMis(ComboBoxUnMis)
+        LormeTo.Gea.SetComboBox_UnMis(ComboBoxUnMis2)
+        LormeTo.Gea.SetComboBox_Reparto(ComboReparto)
+        LormeTo.Gea.SetComboBox_BILANCE(ComboBilancia)
+        LormeTo.Gea.SetComboBox_IMBALLO(ComboImballo)
 
         ' ........ Setta i PREZZI
-        If GeaModule.GeaCore.VisualizzaPrezziVendita() = False Then
+        If LormeTo.Gea.VisualizzaPrezziVendita() = False Then
             ' Hidden keeps the layout space of the price control, while the tabs below use
             ' Collapsed and drop out completely.
             UC_PrezzoVendita.Visibility = Visibility.Hidden
         End If
-        If GeaModule.GeaCore.VisualizzaPrezziAcquisto() = False Then
+        If LormeTo.Gea.VisualizzaPrezziAcquisto() = False Then
             UC_PrezzoAcquisto.Visibility = Visibility.Hidden
         End If
-        GeaModule.GeaCore.SetComboBox_Esenzione(ComboEsenz)
+        LormeTo.Gea.SetComboBox_Esenzione(ComboEsenz)
 
         ' ........ Collega i LinkTable
         GarroNor.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.AnagraficheFornitori_Choose, "Fornitore Abituale", "", True, True, False)
@@ -122,10 +122,10 @@ Partial Public Class ArticleEditWindow
         SuperTextMultimedia2.SetControl(UCWPF_SuperText.TypeOfText.Multimedia, "Documentazione Articolo", GlobalFileType.All, Nothing)
         SuperTextMultimedia3.SetControl(UCWPF_SuperText.TypeOfText.Multimedia, "Documentazione Articolo", GlobalFileType.All, Nothing)
 
-        GeaModule.GeaCore.SetComboBox_Variante(ComboPPROD_DALRIVIK)
+        LormeTo.Gea.SetComboBox_Variante(ComboPPROD_DALRIVIK)
         GarroNor.ALRINO.SetLinkTables(LinkTablePPROD_TERZISTA, GEA_SetLinkTable.AnagraficheFornitori_Choose, "Terzista Assemblaggio", "", True, True, False)
         GarroNor.ALRINO.SetLinkTables(LinkTableDeriv_Cod, GEA_SetLinkTable.AnagraficheArticoli_Choose, "Codice Prodotto di Derivazione", "", True, True, False)
-        GeaModule.GeaCore.SetComboBox_Variante(ComboDeriv_Variante)
+        LormeTo.Gea.SetComboBox_Variante(ComboDeriv_Variante)
 
         ' 19/04/2021 Rendo visibili i pannelli in base alla configurazione
         If GBL_DISTINTABASE = False Then

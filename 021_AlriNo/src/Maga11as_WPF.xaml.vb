@@ -4,7 +4,7 @@ Imports System.Windows
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 Imports DorroVo
 Imports Global_PMI = ClsB_Base.Global
 
@@ -34,9 +34,9 @@ Partial Public Class AssemblyProductListWindow
 
 
         'SOLO CON MODULO GESTIONE ASSEMBLAGGIO ATTIVABILI
-        GeaCore.SetComboBox_TipoArt(Me.ComboTipoArt)
-        GeaCore.SetComboBox_Famiglia(Me.ComboFamiglia)
-        GeaCore.SetComboBox_Categoria(Me.ComboCategoria, "")
+        Gea.SetComboBox_TipoArt(Me.ComboTipoArt)
+        Gea.SetComboBox_Famiglia(Me.ComboFamiglia)
+        Gea.SetComboBox_Categoria(Me.ComboCategoria, "")
 
 
         GarroNor.ALRINO.SetLinkTables(Me.LinkTableTerzista, GEA_SetLinkTable.Terzista, "Terzista", "", True, True, False)
@@ -169,7 +169,7 @@ Partial Public Class AssemblyProductListWindow
 
         End Try
 
-        GeaCore.SetComboBox_Categoria(Me.ComboCategoria, SELECTEDFAMIGLIA)
+        Gea.SetComboBox_Categoria(Me.ComboCategoria, SELECTEDFAMIGLIA)
         Me.ComboCategoria.Text = SELECTEDCATEG
     End Sub
 

@@ -6,7 +6,7 @@ Imports System.Data.DataTableExtensions
 
 Public Class PermissionEditWindow
 
-    Public Riga As GeaModule.ProfiliUtente_Riga
+    Public Riga As LormeTo.ProfiliUtente_Riga
 
 #Region "FormOverrides"
 

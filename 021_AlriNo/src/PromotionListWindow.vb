@@ -1,13 +1,13 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports GeaModule.Global
+Imports LormeTo.Global
 Imports ClsB_Base.DBClass
 Imports ClsB_Base.DBFunct
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports System.Windows.Controls
 Imports System.Data
-Imports GeaModule
+Imports LormeTo
 
 Public Class PromotionListWindow
     Inherits System.Windows.Window

@@ -86,7 +86,7 @@ Public Class ProfiliWindow
     End Function
 
     Public Sub FGo(Optional ByVal LoadCollectionManager As Boolean = True, Optional ByVal ReloadDataSetOnly As Boolean = False)
-        Dim M_GSC As New GeaModule.ProfiliUtente("", False, Nothing, Nothing)
+        Dim M_GSC As New LormeTo.ProfiliUtente("", False, Nothing, Nothing)
         Dim strSELECT As String = ComponiSELEZ()
 
         If ReloadDataSetOnly Then

@@ -8,7 +8,7 @@ Imports IxleTro
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 Imports ClsB_Base.FileIO
 
 ''' <summary>
@@ -191,7 +191,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
     Dim StrAutorizzazione As String
 
     ' In the trial version, document files only trigger a warning. The import still goes ahead.
-    If GeaModule.GeaPRM.IsTrialVersion(False) Then
+    If LormeTo.GeaPRM.IsTrialVersion(False) Then
       Dim BlnDatiPremium As Boolean = False
       If ClsB_Base.Global.Conv(SuperTextFileOrdini.TextBase, VariantType.String, "") <> "" Then BlnDatiPremium = True
       If ClsB_Base.Global.Conv(SuperTextFileDDT.TextBase, VariantType.String, "") <> "" Then BlnDatiPremium = True
@@ -230,7 +230,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       ' IOExist also covers an empty field, so a blank field simply skips this section.
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim A As New GeaModule.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+        Dim A As New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
 
         ' The extension is compared in uppercase, so ".csv" and ".CSV" both match.
@@ -241,7 +241,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
           ' XML import of customers, items and accounts needs the premium check. A refusal ends
           ' the whole run, not just this section.
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaAnag") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaAnag") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -261,14 +261,14 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFileMaga.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim M As New GeaModule.Maga("", False, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+        Dim M As New LormeTo.Maga("", False, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = M.ImportaDaCSV(StrFile, Me.LabelCounterMaga)
 
         ElseIf UCase(IOFileProperty_Extension(StrFile)) = "XML" Then
 
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaMaga") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaMaga") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -286,14 +286,14 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFilePianoConti.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim C As New GeaModule.Conti("", Nothing, False, Nothing, Nothing)
+        Dim C As New LormeTo.Conti("", Nothing, False, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = C.ImportaDaCSV(StrFile, Me.LabelCounterPianoConti)
 
         ElseIf UCase(IOFileProperty_Extension(StrFile)) = "XML" Then
 
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaPiano") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaPiano") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -311,14 +311,14 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFileOrdini.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim O As New GeaModule.OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
+        Dim O As New LormeTo.OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = O.ImportaDaCSV(StrFile, Me.LabelCounterOrdini)
 
         ElseIf UCase(IOFileProperty_Extension(StrFile)) = "XML" Then
 
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaOrdini") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaOrdini") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -337,7 +337,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFileDDT.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim D As New GeaModule.DDTClienti(0, False, Nothing, Nothing, Nothing, Nothing)
+        Dim D As New LormeTo.DDTClienti(0, False, Nothing, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = D.ImportaDaCSV(StrFile, Me.LabelCounterDDT)
@@ -365,7 +365,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFileFatture.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim F As New GeaModule.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        Dim F As New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = F.ImportaDaCSV(StrFile, Me.LabelCounterFatture)
@@ -391,7 +391,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFileFattForn.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim F As New GeaModule.FatturaFornitore(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        Dim F As New LormeTo.FatturaFornitore(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = F.ImportaDaCSV(StrFile, Me.LabelCounterFattForn)
@@ -417,7 +417,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       StrFile = SuperTextFileMovMag.TextBase
       If ClsB_Base.FileIO.IOExist(StrFile) Then
 
-        Dim M As New GeaModule.MovimentoMagazzino(0, False, Nothing, Nothing, Nothing, Nothing)
+        Dim M As New LormeTo.MovimentoMagazzino(0, False, Nothing, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ' Only the stock movements CSV import passes this extra True argument.

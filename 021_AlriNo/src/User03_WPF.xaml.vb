@@ -1,5 +1,5 @@
-Imports GeaModule
-Imports GeaModule.Wpf
+Imports LormeTo
+Imports LormeTo.Wpf
 Imports GarroNor
 Imports ClsB_Base.Global
 Imports ClsB_Base.FormPermit_Verify

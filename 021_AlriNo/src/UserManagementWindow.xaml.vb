@@ -4,7 +4,7 @@ Imports ClsB_Base.Global
 Imports System.Data
 Imports System.Data.DataTable
 Imports GarroNor.GeaForm
-Imports GeaModule.Global2
+Imports LormeTo.Global2
 Imports ClsB_BaseUC.UCWPF_MenuBar
 Imports ClsB_BaseUC.UCWPF_SuperListView
 
@@ -123,7 +123,7 @@ Partial Public Class UserManagementWindow
         Dim ER As New UserEditWindow(Cod, IsInsert)
         ER.Owner = Me
         If ER.ShowDialog = True Then
-            GeaModule.GeaCore.SaveConfig()
+            LormeTo.Gea.SaveConfig()
             FGo(False, True)
         End If
     End Sub
@@ -144,7 +144,7 @@ Partial Public Class UserManagementWindow
     End Function
 
     Sub FGo(Optional ByVal LoadCollectionManager As Boolean = True, Optional ByVal ReloadDataSetOnly As Boolean = False)
-        Dim DBL As New GeaModule.Permessi("")
+        Dim DBL As New LormeTo.Permessi("")
         Dim COMANDO_SEL As String = ComponiSELEZ()
 
         If ReloadDataSetOnly Then

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaModule
+Imports LormeTo
 
 Imports System.Windows
 Imports System.Windows.Controls
@@ -131,14 +131,14 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice tipo ordine " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.TipoOrdine(Cod)
+                    Dim x As New LormeTo.TipoOrdine(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.TipoOrdine(Cod)
+                    Dim x As New LormeTo.TipoOrdine(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
@@ -157,14 +157,14 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice tipo fattura " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.TipoFatture(Cod)
+                    Dim x As New LormeTo.TipoFatture(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.TipoFatture(Cod)
+                    Dim x As New LormeTo.TipoFatture(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
@@ -183,7 +183,7 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice causale magazzino " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.CausaleMagazzino(Cod)
+                    Dim x As New LormeTo.CausaleMagazzino(Cod)
                     x.Descri = DescNew
                     ' A new stock reason is created as both load and unload and not a sale; the
                     ' translation branch below changes only the description.
@@ -195,7 +195,7 @@ Partial Public Class SettingsWindow
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.CausaleMagazzino(Cod)
+                    Dim x As New LormeTo.CausaleMagazzino(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
@@ -214,14 +214,14 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice causale contabile " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.CausaleContabilita(Cod)
+                    Dim x As New LormeTo.CausaleContabilita(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.CausaleContabilita(Cod)
+                    Dim x As New LormeTo.CausaleContabilita(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
@@ -240,14 +240,14 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice Pagamento " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.Pagamento(Cod)
+                    Dim x As New LormeTo.Pagamento(Cod)
                     x.Descrizione = DescNew
                     x.Salva(True)
                 End If
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.Pagamento(Cod)
+                    Dim x As New LormeTo.Pagamento(Cod)
                     x.Descrizione = DescNew
                     x.Salva(True)
                 End If
@@ -266,14 +266,14 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice assenza " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.Assenze(Cod)
+                    Dim x As New LormeTo.Assenze(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.Assenze(Cod)
+                    Dim x As New LormeTo.Assenze(Cod)
                     x.Descri = DescNew
                     x.Salva(True)
                 End If
@@ -292,7 +292,7 @@ Partial Public Class SettingsWindow
                 MessaggioErrore &= "Codice esenzione " & Conv(Cod, VariantType.String, "") & " non trovato in tabella" & vbCrLf
                 If InsertCodMancanti Then
                     ' inserisco il codice mancante in tabella
-                    Dim x As New GeaModule.Esenzione(Cod)
+                    Dim x As New LormeTo.Esenzione(Cod)
                     x.Descrizione = DescNew
                     ' The nature is set only when the code is created; translating an existing
                     ' exemption leaves its nature unchanged.
@@ -302,7 +302,7 @@ Partial Public Class SettingsWindow
             Else
                 If TraduciDescTabelle Then
                     ' traduco la descrizione nella tabella 
-                    Dim x As New GeaModule.Esenzione(Cod)
+                    Dim x As New LormeTo.Esenzione(Cod)
                     x.Descrizione = DescNew
                     x.Salva(True)
                 End If

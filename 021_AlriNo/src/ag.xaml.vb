@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports ClsB_Base
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 Imports DorroVo
 Imports IxleTro
 Imports System.Windows.Input
@@ -118,7 +118,7 @@ Partial Public Class SettingsWindow
         VisuaBtnRecupero(False)
 
         ' The start version hides the Presenze tab.
-        If GeaCore.IsStartVersion() Then TabPresenze.Visibility = Visibility.Collapsed
+        If Gea.IsStartVersion() Then TabPresenze.Visibility = Visibility.Collapsed
 
         ' This flag is raised only after the controls have been filled in the constructor.
         ModificaImpostazioniConfig = True
@@ -138,7 +138,7 @@ Partial Public Class SettingsWindow
     Public Sub ConsigliPerWebService()
 
         Dim Stringa As String = ""
-        If GeaCore.GBL_GESTIONE_ANTICIPI Then Stringa &= [Global].Traduci("Disattivare la gestione degli anticipi/fidi") & vbCrLf
+        If Gea.GBL_GESTIONE_ANTICIPI Then Stringa &= [Global].Traduci("Disattivare la gestione degli anticipi/fidi") & vbCrLf
         If Stringa <> "" Then
             Stringa = [Global].Traduci("Per migliorare le prestazioni di accesso ai dati si consiglia") & vbCrLf & Stringa
             [Global].Messaggio(Stringa, "", True)
@@ -170,7 +170,7 @@ Partial Public Class SettingsWindow
         Funzioni = True
         ' The Funzioni menu is created only for administrators and never in the start version.
         If Not [Global].GBLUSER_ADMIN Then Funzioni = False
-        If GeaCore.IsStartVersion() Then Funzioni = False
+        If Gea.IsStartVersion() Then Funzioni = False
 
         If Funzioni Then
 
@@ -213,7 +213,7 @@ Partial Public Class SettingsWindow
 
         ' The global is capped at 50 on every confirm, whatever value it held. For example, 80
         ' becomes 50.
-        If GeaCore.GBL_NCHRDESCRBREVE > 50 Then GeaCore.GBL_NCHRDESCRBREVE = 50
+        If Gea.GBL_NCHRDESCRBREVE > 50 Then Gea.GBL_NCHRDESCRBREVE = 50
 
         '------------------------------
         'Per le quantità il controllo è a parte, non può essere su diversi decimali
@@ -320,9 +320,9 @@ Partial Public Class SettingsWindow
             End If
             '-------------------------
             AssociaControlli([Global].GlobalIOMode.SAVING)
-            GeaCore.W_ClsList = Nothing
-            GeaCore.W_PKList = Nothing
-            GeaCore.SaveConfig()
+            Gea.W_ClsList = Nothing
+            Gea.W_PKList = Nothing
+            Gea.SaveConfig()
 
             ' Setting DialogResult closes the window and reports success to the code that opened
             ' it with ShowDialog.

@@ -8,7 +8,7 @@ Public Class AnagraficaWindow
     ''' Must be assigned before the window loads, because Loaded reads every field of it through
     ''' AssociaControlli.
     ''' </summary>
-    Public Riga As GeaModule.Anag_IndAlt
+    Public Riga As LormeTo.Anag_IndAlt
 
 #Region "Window_Loaded"
     Private Sub ANAG01IA_WPF_Loaded(sender As Object, e As RoutedEventArgs) Handles ANAG01IA_WPF.Loaded

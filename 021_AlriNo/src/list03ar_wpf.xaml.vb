@@ -2,7 +2,7 @@ Imports System.Windows
 Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports GarroNor.GeaForm
-Imports GeaModule
+Imports LormeTo
 
 Partial Public Class PromotionRowWindow
     Inherits Window

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaModule
+Imports LormeTo
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
 Imports GarroNor
@@ -20,12 +20,12 @@ Partial Public Class ArticleEditWindow
         If IsFormPermit(Me.Name) Then
             M.Items.Add(Wpf_SetMenuItem("Duplica Articolo", Sub() DuplicaArticolo(), "copy.png"))
 
-            If GeaCore.GetGBL_ASSOCIA_CODICI_CLIFOR Then M.Items.Add(Wpf_SetMenuItem("Associa Codici Articolo Clienti/Fornitori", Sub() AssociaCodArtClFor(), "convert.png"))
+            If Gea.GetGBL_ASSOCIA_CODICI_CLIFOR Then M.Items.Add(Wpf_SetMenuItem("Associa Codici Articolo Clienti/Fornitori", Sub() AssociaCodArtClFor(), "convert.png"))
         End If
 
 
         ' Price lists and statistics are hidden from users who may not see sale prices.
-        If GeaCore.VisualizzaPrezziVendita() Then
+        If Gea.VisualizzaPrezziVendita() Then
             M.Items.Add(Wpf_SetMenuItem("Statistiche Venduto/Acquistato", AddressOf VisuaStatistiche, "grafico.png"))
             M.Items.Add(Wpf_SetMenuItem("Ricalcola Valore Attuale", AddressOf RicalcoloValorizzazione, "LW_TOTAL.gif"))
 
@@ -46,7 +46,7 @@ Partial Public Class ArticleEditWindow
 
         '///////////////////////////////////////////////////////////////////////////////////////////////////////
         'MENU' DISTINTA BASE
-        If GeaCore.GBL_DISTINTABASE Or GeaCore.GBL_VARIANTI Then
+        If Gea.GBL_DISTINTABASE Or Gea.GBL_VARIANTI Then
             F = Wpf_SetMenuItem("Distinta Base e Cicli", , "QuaroBex.png")
 
             F.Items.Add(Wpf_SetMenuItem("Distinta Base valorizzata a più livelli", AddressOf DistintaBaseValorizzata))
@@ -84,13 +84,13 @@ Partial Public Class ArticleEditWindow
 
         '///////////////////////////////////////////////////////////////////////////////////////////////////////
         'TAGLIE E COLORI
-        If GeaCore.GetGBL_TAGLIECOLORI Then
+        If Gea.GetGBL_TAGLIECOLORI Then
             F = Wpf_SetMenuItem("Taglie e Colori", , "IPerson.png")
 
             ' In 10+4+4 mode the generation items need this permission. Without it the Taglie e
             ' Colori submenu is added empty.
             If IsFormPermit(Me.Name) Then
-                If GeaCore.GetGBL_TAGLIECOLORI_COD1044() = True Then
+                If Gea.GetGBL_TAGLIECOLORI_COD1044() = True Then
                     F.Items.Add(Wpf_SetMenuItem("Genera Articoli composti 10+4+4", Sub() BtnCod1044_Gen_Click()))
                     F.Items.Add(Wpf_SetMenuItem("Genera Distinta Base (e Articoli composti 10+4+4)", Sub() BtnDistintaTC_Gen_Click()))
                 End If
@@ -98,7 +98,7 @@ Partial Public Class ArticleEditWindow
 
             ' The quantity totals and the 10+4+4 generation items never appear together, because
             ' they depend on opposite values of the same setting.
-            If GeaCore.GetGBL_TAGLIECOLORI_COD1044() = False Then
+            If Gea.GetGBL_TAGLIECOLORI_COD1044() = False Then
                 F.Items.Add(Wpf_SetMenuItem("Totale quantità caricata", Sub() LabelQtaCar_Click()))
                 F.Items.Add(Wpf_SetMenuItem("Totale quantità scaricata", Sub() LabelQtaScar_Click()))
                 F.Items.Add(Wpf_SetMenuItem("Totale quantità in giacenza", Sub() LabelGiac_Click()))
@@ -118,14 +118,14 @@ Partial Public Class ArticleEditWindow
 
         Dim VnsStampeDistinta = True
         F = Wpf_SetMenuItem("Schede di Produzione", , "QuaroBex.png")
-        If GeaCore.GetGBL_VARIANTI Then
+        If Gea.GetGBL_VARIANTI Then
             F.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio e Lavorazione", AddressOf StampaSchedaLavorazioneAssemblaggio, "SchedaLavoro.png"))
             F.Items.Add(Wpf_SetMenuItem("Schede Lavorazione", AddressOf StampaSchedaLavorazione))
         End If
-        If GeaCore.GetGBL_DISTINTABASE Then F.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio", AddressOf StampaSchedaAssemblaggio))
+        If Gea.GetGBL_DISTINTABASE Then F.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio", AddressOf StampaSchedaAssemblaggio))
         F.Items.Add(Wpf_SetMenuItem("Schede con Immagine", AddressOf StampaSchedaConImmagine))
         F.Items.Add(Wpf_SetMenuItem("Schede Tecniche su stampante predefinita", AddressOf SchedaTecnica_stampa))
-        If GeaCore.GetGBL_DISTINTABASE Then F.Items.Add(Wpf_SetMenuItem("Lista Prelievo Componenti per Ubicazione", AddressOf StampaListaPrelievo, "Acquista.png"))
+        If Gea.GetGBL_DISTINTABASE Then F.Items.Add(Wpf_SetMenuItem("Lista Prelievo Componenti per Ubicazione", AddressOf StampaListaPrelievo, "Acquista.png"))
         M.Items.Add(F)
 
         Dim VnsStampeEtichette = True

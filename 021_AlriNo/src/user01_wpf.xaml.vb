@@ -6,7 +6,7 @@ Imports ClsB_Base.Form
 Imports ClsB_Base.GlobalF35
 Imports GarroNor
 Imports GarroNor.GeaForm
-Imports GeaModule
+Imports LormeTo
 Imports IxleTro
 Imports ClsB_BaseUC
 

@@ -10,9 +10,9 @@ Imports ClsB_Base.DBFunct
 Imports ClsB_Base.FileIO
 Imports ClsB_Base.ToDoList
 Imports ClsB_BaseUC
-Imports GeaModule
-Imports GeaModule.GeaCore
-Imports GeaModule.GeaPRM
+Imports LormeTo
+Imports LormeTo.Gea
+Imports LormeTo.GeaPRM
 Imports GarroNor.GeaForm
 
 Public Class CompanySettingsWindow
