@@ -155,7 +155,7 @@ Module ALRINO_MAIN
                 ' 00000012345 / 100 gives 123.45.
                 article.PrezzoVendita.Prezzo = Arrotonda(Conv(Mid(Row, 109, 11), VariantType.Integer) / 100)
                 article.PrezzoAcquisto.Prezzo = Arrotonda(Conv(Mid(Row, 98, 11), VariantType.Integer) / 100)
-                article.Salva(True)
+                article.Salva(True, , , , , True)
             Catch ex As Exception
                 Messaggio("Non e' stato possibile aggiornare l'articolo con codice " & CodArt)
             End Try

@@ -1,0 +1,28 @@
+Imports ClsB_Base
+Imports Xunit
+
+Public Class StartTests
+
+    <Fact>
+    Public Sub MainWpf_BuildsTheDataFolder_ReadsTheConnectionFromSettings_AndPicksTheEngine()
+        TestDb.NewDatabase()
+        ' First start: no DATI yet; the template DB_Vuoti.zip (holding CONFIG.XML) and SharpZipLib lie beside the program.
+        Dim Folder As String = TestDb.NewProgramFolder(False)
+        Dim Template As String = System.IO.Path.Combine(Folder, "tpl")
+        System.IO.Directory.CreateDirectory(Template)
+        System.IO.File.WriteAllText(System.IO.Path.Combine(Template, "CONFIG.XML"), TestDb.ConfigXml())
+        Call New ICSharpCode.SharpZipLib.Zip.FastZip().CreateZip(System.IO.Path.Combine(Folder, "DB_Vuoti.zip"), Template, False, "")
+        Dim ZipLib As String = GetType(ICSharpCode.SharpZipLib.Zip.FastZip).Assembly.Location
+        System.IO.File.Copy(ZipLib, System.IO.Path.Combine(Folder, "ICSharpCode.SharpZipLib.dll"))
+
+        TestDb.StartProgram(Folder)
+
+        Assert.True(System.IO.Directory.Exists(System.IO.Path.Combine(Folder, "DATI", "IMMAGINI")))
+        Assert.Equal(Folder & "\DATI\CONFIG.XML", [Global].APPLICATION_CONFIG)
+        Assert.Equal(TestDb.ConnString, [Global].APPLICATION_DBCONNSTRING)
+        Assert.Equal(TestDb.ConnString, [Global].CN_GlobalConnectionString)
+        Assert.True(DBFunct.GetTipo_IsMySqlLike())
+        Assert.Equal(ConnectionState.Open, [Global].CN_GlobalConnection.State)
+    End Sub
+
+End Class
