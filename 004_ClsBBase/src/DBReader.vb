@@ -33,7 +33,7 @@ Public Class DBReader
         Open(, CN, QueryString, StoredProcedure, Parameters)
     End Sub
     Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal CN As Object = Nothing, Optional ByVal QueryString As String = "",
-                    Optional ByVal StoredProcedure As Boolean = False, Optional ByVal Parameters() As StoredProcedureParameters = Nothing)
+                    Optional ByVal StoredProcedure As Boolean = False, Optional ByVal Parameters() As StoredProcedureParameters = Nothing) Implements iBF_DataReader.Open
         Try
             Dim _Old_CN As Object = _CN
             IsStoredProcedure = StoredProcedure
@@ -221,7 +221,7 @@ Public Class DBReader
         End If
     End Sub
 
-    Public Overridable Function Read() As Boolean Implements Global.iBF_DataReader.Read
+    Public Overridable Function Read() As Boolean Implements iBF_DataReader.Read
         Dim bTmp As Boolean
         If bConnessioneNonValida Then Return False
         If WS_IsWebService Then
@@ -293,7 +293,7 @@ Public Class DBReader
     Public Overridable Function GetOrdinal(ByVal FieldName As String) As Integer
         Return dr.getOrdinal(FieldName)
     End Function
-    Public Overridable Function FieldValue(ByVal FieldName As Object) As Object Implements Global.iBF_DataReader.FieldValue
+    Public Overridable Function FieldValue(ByVal FieldName As Object) As Object Implements iBF_DataReader.FieldValue
         If WS_IsWebService Then
             Return WS_Dataset.GetFieldValue(FieldName)
         Else
@@ -301,7 +301,7 @@ Public Class DBReader
             Return GetFieldValue(FieldName)
         End If
     End Function
-    Public Function GetFieldValue_SQL(ByVal FieldName As Object, Optional ByVal bLIKE As Boolean = False) As String Implements Global.iBF_DataReader.FieldValue_SQL
+    Public Function GetFieldValue_SQL(ByVal FieldName As Object, Optional ByVal bLIKE As Boolean = False) As String
         Return ConvertSQL(GetFieldValue(FieldName), dr(FieldName).GetType.ToString, bLIKE)
     End Function
     ''' <summary>
@@ -309,7 +309,7 @@ Public Class DBReader
     ''' without its table prefix, TABLE_COLUMN, the name without its AS part, and the full name
     ''' when the flag is off. A form that is not found throws and the next one is tried.
     ''' </summary>
-    Public Overridable Function GetFieldValue(ByVal FieldName As Object) As Object Implements Global.iBF_DataReader.GetFieldValue
+    Public Overridable Function GetFieldValue(ByVal FieldName As Object) As Object Implements iBF_DataReader.GetFieldValue
         Dim Name2 As String
         Dim Name3 As String
         Try
@@ -404,7 +404,7 @@ Public Class DBReader
         GetFieldValue = "???"
     End Function
 
-    Public Overridable Sub Close() Implements Global.iBF_DataReader.Close
+    Public Overridable Sub Close() Implements iBF_DataReader.Close
         If WS_IsWebService Then
             WS_Dataset.Close()
         Else

@@ -195,7 +195,7 @@ Partial Public Class DataGridManager
     ''' at its old 1-based position I, so the column order holds. An unknown key is silently
     ''' ignored.
     ''' </summary>
-    Public Sub FDG_ChangeProperties(ByVal FieldName As String, Optional ByVal TabName As String = "", Optional ByVal IsDetails As Boolean = False, Optional ByVal Description As String = Nothing, Optional ByVal MaxLength = Nothing, Optional ByVal Width = Nothing, Optional ByVal Height = Nothing, Optional ByVal AllowSort = Nothing)
+    Public Sub FDG_ChangeProperties(ByVal FieldName As String, Optional ByVal TabName As String = "", Optional ByVal IsDetails As Boolean = False, Optional ByVal Description As String = Nothing, Optional ByVal MaxLength As Object = Nothing, Optional ByVal Width As Object = Nothing, Optional ByVal Height As Object = Nothing, Optional ByVal AllowSort As Object = Nothing)
         'LEGGE CAMPO FDG
         Dim FieldsDataGrids As New Microsoft.VisualBasic.Collection
         If IsDetails Then

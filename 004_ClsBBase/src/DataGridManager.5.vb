@@ -15,7 +15,7 @@ Partial Public Class DataGridManager
             Return ""
         End Try
     End Function
-    Public Sub SetValueToCell(ByVal Row As Integer, ByVal Col As Integer, Optional ByVal Value = Nothing)
+    Public Sub SetValueToCell(ByVal Row As Integer, ByVal Col As Integer, Optional ByVal Value As Object = Nothing)
         Dim DG As DataGridView = _DG
         ' Without Value, the cell is rewritten with its converted current value. If the cell
         ' rejects that, 0 and then a fixed date string are tried in turn.

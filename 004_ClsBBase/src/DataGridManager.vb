@@ -277,7 +277,7 @@ Partial Public Class DataGridManager
     ''' SetDetails shows from VisuaGriglia.
     ''' </summary>
     Public Sub SetMaster(Optional ByVal FromOption As String = "", Optional ByVal WhereOption As String = "", _
-            Optional ByVal CN = Nothing, Optional ByVal CaptionMaster As String = "", Optional ByVal AutoIncrField As String = "", _
+            Optional ByVal CN As Object = Nothing, Optional ByVal CaptionMaster As String = "", Optional ByVal AutoIncrField As String = "", _
             Optional ByVal StoredProcedure As Boolean = False, Optional ByVal Parameters() As StoredProcedureParameters = Nothing, _
             Optional ByVal DistinctRow As Boolean = False)
         Dim Lancia_GroupBy As Boolean

@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports System.Web
 Imports itextsharp.text
-Imports itextsharp.text.pdf
 Imports System.Configuration
 Imports System.Data.OleDb
 Partial Public Class DBClass

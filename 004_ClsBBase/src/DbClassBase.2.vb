@@ -9,7 +9,6 @@ Imports System.Data.Common
 
 Imports vb = Microsoft.VisualBasic
 Imports iTextSharp.text
-Imports iTextSharp.text.pdf
 
 
 Partial Public Class DBClass

@@ -36,7 +36,7 @@ Public Class DocRtfPdf
 
     Private writer As Object
     Private jpeg As iTextSharp.text.Image = Nothing
-    Private Listajpeg As New Collection
+    Private Listajpeg As New Microsoft.VisualBasic.Collection
 #End Region
 
     ''' <summary>
@@ -434,7 +434,7 @@ Public Class DocRtfPdf
 
     End Sub
 
-    Public Function AddHeaderFooter(ByVal THF As HeaderOrFooter, ByVal Righe As Collection, Optional ByVal FontName As String = "", Optional ByVal FontSize As Single = 12, Optional ByVal InsertPageNumber As Boolean = False, Optional ByVal NoBorder As Boolean = False) As Boolean
+    Public Function AddHeaderFooter(ByVal THF As HeaderOrFooter, ByVal Righe As Microsoft.VisualBasic.Collection, Optional ByVal FontName As String = "", Optional ByVal FontSize As Single = 12, Optional ByVal InsertPageNumber As Boolean = False, Optional ByVal NoBorder As Boolean = False) As Boolean
 
         Dim Testata As New Phrase()
         ' The leading equals the base font size. Lines come from a 1-based Collection and each one

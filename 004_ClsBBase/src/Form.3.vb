@@ -227,7 +227,7 @@ Partial Public Module Form
             Catch ex As Exception
                 ' When the items cannot be read as value/text pairs, the typed code is written
                 ' straight into the control.
-                BindControl(GlobalIOMode.WRITEM, Key, sender, 99, "", "")
+                BindControl(GlobalIOMode.Input, Key, sender, 99, "", "")
             End Try
         End If
     End Sub

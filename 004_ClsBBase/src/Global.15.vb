@@ -100,7 +100,7 @@ Partial Public Module [Global]
     ''' <param name="Control">Controllo oggetto</param>
     ''' <param name="MaxLength">(Opzionale) Numero max caratteri</param>
     ''' <param name="Param">(Opzionale) Parametro passato</param>
-    Public Sub BindControl_DateTimePicker(ByVal Verso As GlobalIOMode, ByRef Variable As Date, ByRef Control As DateTimePicker, Optional ByVal MaxLength As Integer = 0, Optional Param As String = "")
+    Public Sub BindControl_DateTimePicker(ByVal Verso As GlobalIOMode, ByRef Variable As Date, ByRef Control As System.Windows.Forms.DateTimePicker, Optional ByVal MaxLength As Integer = 0, Optional Param As String = "")
         If Verso = GlobalIOMode.Input Then
             BindControl_DateTimePicker_CopyVarToControl(Variable, Control, MaxLength, Param)
         Else
@@ -113,7 +113,7 @@ Partial Public Module [Global]
     ''' <param name="Control">Controllo oggetto</param>
     ''' <param name="MaxLength">(Opzionale) Numero max caratteri</param>
     ''' <param name="Param">(Opzionale) Parametro passato</param>
-    Private Sub BindControl_DateTimePicker_CopyVarToControl(ByRef Variable As Date, ByRef Control As DateTimePicker, Optional ByVal MaxLength As Integer = 0, Optional Param As String = "")
+    Private Sub BindControl_DateTimePicker_CopyVarToControl(ByRef Variable As Date, ByRef Control As System.Windows.Forms.DateTimePicker, Optional ByVal MaxLength As Integer = 0, Optional Param As String = "")
 
         ' Variable must lie between Control.MinDate and MaxDate; an unset Date throws here and is
         ' not caught.
@@ -126,9 +126,9 @@ Partial Public Module [Global]
     ''' <param name="Control">Controllo oggetto</param>
     ''' <param name="MaxLength">(Opzionale) Numero max caratteri</param>
     ''' <param name="Param">(Opzionale) Parametro passato</param>
-    Private Sub BindControl_DateTimePicker_CopyControlToVar(ByRef Variable As Date, ByRef Control As DateTimePicker, Optional ByVal MaxLength As Integer = 0, Optional Param As String = "")
+    Private Sub BindControl_DateTimePicker_CopyControlToVar(ByRef Variable As Date, ByRef Control As System.Windows.Forms.DateTimePicker, Optional ByVal MaxLength As Integer = 0, Optional Param As String = "")
         'SE E' TIME
-        If Control.Format = DateTimePickerFormat.Time Then
+        If Control.Format = System.Windows.Forms.DateTimePickerFormat.Time Then
             'CONVERTO
             Variable = Control.Value
         Else

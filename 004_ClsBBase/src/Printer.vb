@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Drawing.Printing
 ''' <summary>
 ''' Queues rows in text mode (fixed-pitch lines with header and footer) or graphic mode (elements

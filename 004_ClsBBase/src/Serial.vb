@@ -1,7 +1,7 @@
 Public Module Serial
 
-    Public GBL_SERIAL_PARITY As IO.Ports.Parity = IO.Ports.Parity.None
-    Public GBL_SERIAL_STOPBIT As IO.Ports.StopBits = IO.Ports.StopBits.One
+    Public GBL_SERIAL_PARITY As System.IO.Ports.Parity = System.IO.Ports.Parity.None
+    Public GBL_SERIAL_STOPBIT As System.IO.Ports.StopBits = System.IO.Ports.StopBits.One
 
 
     'Uso generico della porta seriale per Bilancia e Termosecchezza 
@@ -15,7 +15,7 @@ Public Module Serial
 
         Try
 
-            Dim SerialPort1 As IO.Ports.SerialPort = New IO.Ports.SerialPort
+            Dim SerialPort1 As System.IO.Ports.SerialPort = New System.IO.Ports.SerialPort
 
             SerialPort1.PortName = GBL_SERIAL_PORTNAME
             SerialPort1.BaudRate = GBL_SERIAL_BAUDRATE

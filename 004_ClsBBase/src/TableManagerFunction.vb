@@ -12,6 +12,6 @@ Public Structure TableManagerFunction
     Dim AListFields() As FieldDataGrid
     Dim DbClassLnk As DBClass
     Dim XMLFile As String
-    Dim PersForm As Form
+    Dim PersForm As System.Windows.Forms.Form
     Dim PersFormWpf As Object
 End Structure

@@ -8,7 +8,7 @@ Imports System.Xml.XPath
 ''' elements are the fields, matched by name ignoring case.
 ''' </summary>
 Public Class XMLXPathReader
-    Implements Global.iBF_DataReader
+    Implements iBF_DataReader
 
     Private _FileName As String = ""
     Private _QueryString As String = ""
@@ -26,13 +26,13 @@ Public Class XMLXPathReader
 
     Private QueryStringContainChild As Boolean
 
-    Public Sub Close() Implements Global.iBF_DataReader.Close
+    Public Sub Close() Implements iBF_DataReader.Close
     End Sub
 
     ''' <summary>
     ''' Call before Open, because the sort is attached when Open compiles the query.
     ''' </summary>
-    Public Sub SortExpression(ByVal SortString As String, Optional ByVal SortOrder As XPath.XmlSortOrder = XPath.XmlSortOrder.Ascending) Implements Global.iBF_DataReader.SortExpression
+    Public Sub SortExpression(ByVal SortString As String, Optional ByVal SortOrder As XPath.XmlSortOrder = XPath.XmlSortOrder.Ascending)
         _SortString = SortString
         _SortOrder = SortOrder
     End Sub
@@ -40,12 +40,12 @@ Public Class XMLXPathReader
     ''' <summary>
     ''' Call before Open. The first call creates the manager and later calls add to it.
     ''' </summary>
-    Public Sub AddNamespace(ByVal Prefix As String, ByVal Url As String) Implements Global.iBF_DataReader.AddNamespace
+    Public Sub AddNamespace(ByVal Prefix As String, ByVal Url As String)
         If IsNothing(_NamespaceManager) Then _NamespaceManager = New XmlNamespaceManager(New NameTable())
         _NamespaceManager.AddNamespace(Prefix, Url)
     End Sub
 
-    Public Sub Open(Optional ByVal FileName As String = "", Optional ByVal NOT_USED As Object = Nothing, Optional ByVal QueryString As String = "", Optional ByVal QueryString_Contain_Child As Boolean = False, Optional ByVal NOT_USED2 As Global.StoredProcedureParameters() = Nothing) Implements Global.iBF_DataReader.Open
+    Public Sub Open(Optional ByVal FileName As String = "", Optional ByVal NOT_USED As Object = Nothing, Optional ByVal QueryString As String = "", Optional ByVal QueryString_Contain_Child As Boolean = False, Optional ByVal NOT_USED2 As StoredProcedureParameters() = Nothing) Implements iBF_DataReader.Open
         _FileName = FileName
         _QueryString = QueryString
         Try
@@ -80,11 +80,11 @@ Public Class XMLXPathReader
         QueryStringContainChild = QueryString_Contain_Child
     End Sub
 
-    Public Overridable Function FieldValue(ByVal FieldName As Object) As Object Implements Global.iBF_DataReader.FieldValue
+    Public Overridable Function FieldValue(ByVal FieldName As Object) As Object Implements iBF_DataReader.FieldValue
         Return GetFieldValue(FieldName)
     End Function
 
-    Public Function GetFieldValue(ByVal FieldName As Object) As Object
+    Public Function GetFieldValue(ByVal FieldName As Object) As Object Implements iBF_DataReader.GetFieldValue
         Dim RowIterator As XPathNodeIterator
         Try
             If QueryStringContainChild = True Then
@@ -109,7 +109,7 @@ Public Class XMLXPathReader
         Return ("")
     End Function
 
-    Public Function Read() As Boolean Implements Global.iBF_DataReader.Read
+    Public Function Read() As Boolean Implements iBF_DataReader.Read
         Try
             ' The iterator starts before the first node, so call Read before the first FieldValue.
             ' It returns False past the last node.

@@ -2,7 +2,6 @@ Imports ClsB_Base
 Imports System.IO
 
 
-Namespace Global.FennoLio
 ''' <summary>
 ''' Holds the print layout of one FName and NameOfPrint pair, taken from TA_STAMPE rows when any
 ''' exist and otherwise from an XML file named after FName.
@@ -458,4 +457,3 @@ Public Class DbClass_Module
         Return Me.drCOLL.Count
     End Function
 End Class
-End Namespace

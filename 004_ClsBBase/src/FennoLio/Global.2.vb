@@ -6,7 +6,6 @@ Imports iTextSharp.text.pdf
 Imports System.Data.SqlClient
 Imports System.Web
 
-Namespace Global.FennoLio
 Partial Public Module [Global]
 
     Private Sub BindControl_CopyControlToVar(ByRef Variable As Object, ByRef Control As Object, Optional ByVal MaxLength As Integer = 0, Optional ByVal Param As String = "")
@@ -202,4 +201,3 @@ Partial Public Module [Global]
 
 
 End Module
-End Namespace

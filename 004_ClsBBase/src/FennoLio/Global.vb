@@ -1,5 +1,4 @@
 Imports ClsB_Base
-Namespace Global.FennoLio
 Partial Public Module [Global]
 
     ''' <summary>
@@ -350,4 +349,3 @@ Partial Public Module [Global]
     End Sub
 
 End Module
-End Namespace

@@ -406,7 +406,7 @@ Namespace ServiceReference1
         
         Private LISTPREFField As Boolean
         
-        Private JollyField As BRINEBEX_Jolly
+        Private JollyField As GEA_Jolly
         
         <System.Runtime.Serialization.OptionalFieldAttribute()>  _
         Private NOTEField As String
@@ -719,7 +719,7 @@ Namespace ServiceReference1
         ''' Same rule as DatiAnag, so Jolly must not be Nothing when sent.
         ''' </summary>
         <System.Runtime.Serialization.DataMemberAttribute(IsRequired:=true, EmitDefaultValue:=false, Order:=20)>  _
-        Public Property Jolly() As BRINEBEX_Jolly
+        Public Property Jolly() As GEA_Jolly
             Get
                 Return Me.JollyField
             End Get
