@@ -1,0 +1,420 @@
+Imports ClsB_Base
+Imports ClsB_Base.Global
+Imports ClsB_Base.Form
+
+''' <summary>
+''' Members of Gea that the entities and the modules above call and that stood nowhere: the
+''' cached readers of the tables (the lists GetXxx_List that the entities refresh on save), the
+''' quantity and amount helpers and the combo boxes filled from their tables.
+''' </summary>
+Partial Public Module Gea
+
+#Region " Cached readers "
+    ''' <summary>Key of a code in the GetXxx_List collections (a Collection key may not be empty).</summary>
+    Public Function GetKeyForClsList(ByVal Codice As Object) As String
+        Return "K_" & UCase(Trim(Conv(Codice, VariantType.String, "")))
+    End Function
+
+    Private Function GetFromList(ByVal Lista As Collection, ByVal Chiave As String) As Object
+        If Lista.Contains(Chiave) Then Return Lista(Chiave)
+        Return Nothing
+    End Function
+
+    Private Sub AddToList(ByVal Lista As Collection, ByVal Obj As Object, ByVal Chiave As String)
+        If Not Lista.Contains(Chiave) Then Lista.Add(Obj, Chiave)
+    End Sub
+
+    Public Function GetAnag(ByVal Cod As String) As Anag
+        If W_CODAnag <> "" And W_CODAnag = Cod And Not W_ClsAnag Is Nothing Then Return W_ClsAnag
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim A As Anag = GetFromList(GetAnag_List, K)
+        If A Is Nothing Then
+            A = New Anag(Cod)
+            AddToList(GetAnag_List, A, K)
+        End If
+        W_CODAnag = Cod
+        W_ClsAnag = A
+        Return A
+    End Function
+
+    Public Function GetAnagRead(ByVal Cod As String) As AnagRead
+        If W_CODAnagRead <> "" And W_CODAnagRead = Cod And Not W_ClsAnagRead Is Nothing Then Return W_ClsAnagRead
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim A As AnagRead = GetFromList(GetAnagRead_List, K)
+        If A Is Nothing Then
+            A = New AnagRead(Cod)
+            AddToList(GetAnagRead_List, A, K)
+        End If
+        W_CODAnagRead = Cod
+        W_ClsAnagRead = A
+        Return A
+    End Function
+
+    ''' <summary>Reads the customer/supplier from the shared list (used for agents and contractors in loops).</summary>
+    Public Function GetAnagFromList(ByVal Cod As String) As Anag
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim A As Anag = GetFromList(GetAnag_List, K)
+        If A Is Nothing Then
+            A = New Anag(Cod)
+            AddToList(GetAnag_List, A, K)
+        End If
+        Return A
+    End Function
+
+    Public Function GetMagaRead(ByVal Cod As String) As MagaRead
+        If W_CODMagaRead <> "" And W_CODMagaRead = Cod And Not W_ClsMagaRead Is Nothing Then Return W_ClsMagaRead
+        W_ClsMagaRead = New MagaRead(Cod)
+        W_CODMagaRead = Cod
+        Return W_ClsMagaRead
+    End Function
+
+    Public Function GetPagam(ByVal Cod As String) As Pagamento
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim P As Pagamento = GetFromList(GetPagam_List, K)
+        If P Is Nothing Then
+            P = New Pagamento(Cod)
+            AddToList(GetPagam_List, P, K)
+        End If
+        Return P
+    End Function
+
+    Public Function GetEsenz(ByVal Cod As String) As Esenzione
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim E As Esenzione = GetFromList(GetEsenz_List, K)
+        If E Is Nothing Then
+            E = New Esenzione(Cod)
+            AddToList(GetEsenz_List, E, K)
+        End If
+        Return E
+    End Function
+
+    Public Function GetValuta(ByVal Cod As String) As Valuta
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim V As Valuta = GetFromList(GetValuta_List, K)
+        If V Is Nothing Then
+            V = New Valuta(Cod)
+            AddToList(GetValuta_List, V, K)
+        End If
+        Return V
+    End Function
+
+    Public Function GetTurno(ByVal Cod As String) As Turni
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim T As Turni = GetFromList(GetTurno_List, K)
+        If T Is Nothing Then
+            T = New Turni(Cod)
+            AddToList(GetTurno_List, T, K)
+        End If
+        Return T
+    End Function
+
+    Public Function GetAssenze(ByVal Cod As String) As Assenze
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim A As Assenze = GetFromList(GetAssenze_List, K)
+        If A Is Nothing Then
+            A = New Assenze(Cod)
+            AddToList(GetAssenze_List, A, K)
+        End If
+        Return A
+    End Function
+
+    Public Function GetDALRIVIK(ByVal Cod As String) As DALRIVIK
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim D As DALRIVIK = GetFromList(GetDALRIVIK_List, K)
+        If D Is Nothing Then
+            D = New DALRIVIK(Cod)
+            AddToList(GetDALRIVIK_List, D, K)
+        End If
+        Return D
+    End Function
+
+    Public Function GetTipoFat(ByVal Cod As String) As TipoFatture
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim T As TipoFatture = GetFromList(GetTipoFat_List, K)
+        If T Is Nothing Then
+            T = New TipoFatture(Cod)
+            AddToList(GetTipoFat_List, T, K)
+        End If
+        Return T
+    End Function
+
+    Public Function GetTipoOrd(ByVal Cod As String) As TipoOrdine
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim T As TipoOrdine = GetFromList(GetTipoOrd_List, K)
+        If T Is Nothing Then
+            T = New TipoOrdine(Cod)
+            AddToList(GetTipoOrd_List, T, K)
+        End If
+        Return T
+    End Function
+
+    ' CausaleMagazzino, CausaleCBI and ContoCorrente keep themselves in their lists under the plain code.
+    Public Function GetCausaleMagazzino(ByVal Cod As String) As CausaleMagazzino
+        Dim C As CausaleMagazzino = Nothing
+        If Cod <> "" Then C = GetFromList(GetCausaleMagazzino_List, Cod)
+        If C Is Nothing Then
+            C = New CausaleMagazzino(Cod)
+            If Cod <> "" Then AddToList(GetCausaleMagazzino_List, C, Cod)
+        End If
+        Return C
+    End Function
+
+    Public Function GetCausaleCBI(ByVal Cod As String) As CausaleCBI
+        Dim C As CausaleCBI = Nothing
+        If Cod <> "" Then C = GetFromList(GetCausaleCBI_List, Cod)
+        If C Is Nothing Then
+            C = New CausaleCBI(Cod)
+            If Cod <> "" Then AddToList(GetCausaleCBI_List, C, Cod)
+        End If
+        Return C
+    End Function
+
+    Public Function GetContoCorrente(ByVal Cod As String) As ContoCorrente
+        Dim C As ContoCorrente = Nothing
+        If Cod <> "" Then C = GetFromList(GetContoCorrente_List, Cod)
+        If C Is Nothing Then
+            C = New ContoCorrente(Cod)
+            If Cod <> "" Then AddToList(GetContoCorrente_List, C, Cod)
+        End If
+        Return C
+    End Function
+#End Region
+
+#Region " Quantities and amounts "
+    Public Function GEAQTA_Somma(ByVal Q1 As GEA_Quantita, ByVal Q2 As GEA_Quantita) As GEA_Quantita
+        Dim R As GEA_Quantita = Q1
+        R.Qta = Q1.Qta + Q2.Qta
+        If Conv(R.UnMis, VariantType.String, "") = "" Then R.UnMis = Q2.UnMis
+        Return R
+    End Function
+
+    ''' <summary>Sums two size/colour quantity lists ("q1;q2;..." one value per size or colour).</summary>
+    Public Function GEAQTA_Somma(ByVal TC1 As String, ByVal TC2 As String) As String
+        Dim A() As String = Split(Conv(TC1, VariantType.String, ""), ";")
+        Dim B() As String = Split(Conv(TC2, VariantType.String, ""), ";")
+        Dim N As Integer = Math.Max(A.Length, B.Length)
+        Dim R(N - 1) As String
+        For i As Integer = 0 To N - 1
+            Dim V1 As Single = 0, V2 As Single = 0
+            If i < A.Length Then V1 = Conv(A(i), VariantType.Single, "")
+            If i < B.Length Then V2 = Conv(B(i), VariantType.Single, "")
+            R(i) = Conv(V1 + V2, VariantType.String, "")
+        Next
+        Return Join(R, ";")
+    End Function
+
+    Public Function GEAQTA_Sottrae(ByVal Q1 As GEA_Quantita, ByVal Q2 As GEA_Quantita) As GEA_Quantita
+        Dim R As GEA_Quantita = Q1
+        R.Qta = Q1.Qta - Q2.Qta
+        Return R
+    End Function
+
+    Public Function GEAQTA_Sottrae(ByVal Q1 As GEA_Quantita, ByVal Qta As Single) As GEA_Quantita
+        Dim R As GEA_Quantita = Q1
+        R.Qta = Q1.Qta - Qta
+        Return R
+    End Function
+
+    Public Function GEAQTA_SoloValoriPositivi(ByVal Q As GEA_Quantita) As GEA_Quantita
+        If Q.Qta < 0 Then Q.Qta = 0
+        Return Q
+    End Function
+
+    ''' <summary>Price x quantity less the three discounts in cascade, rounded to ValRound (0 = two decimals).</summary>
+    Public Function CalcolaImporto(ByVal Pre As GEA_Prezzi, ByVal Qta As Single, Optional ByVal ValRound As Single = 0) As Double
+        Dim Imp As Double = Pre.Prezzo * Qta
+        Imp = Imp * (1 - Pre.Sc1 / 100) * (1 - Pre.Sc2 / 100) * (1 - Pre.Sc3 / 100)
+        Return Arrotonda(Imp, ValRound)
+    End Function
+
+    ''' <summary>Amount in a currency turned into euro with the currency's exchange rate (units per euro).</summary>
+    Public Function ConvertiValutaEuro(ByVal Importo As Double, ByVal CodValuta As String) As Double
+        If Conv(CodValuta, VariantType.String, "") = "" Or UCase(CodValuta) = "EUR" Then Return Importo
+        Dim V As Valuta = GetValuta(CodValuta)
+        If V.Cambio = 0 Then Return Importo
+        Return Arrotonda(Importo / V.Cambio, 0.01)
+    End Function
+
+    ''' <summary>Share of an amount spread evenly over DataIn..DataFin that falls in the year Anno.</summary>
+    Public Function CalcolaImportoCompetenza(ByVal Importo As Double, ByVal DataIn As Date, ByVal DataFin As Date, ByVal Anno As Long) As Double
+        If DataFin < DataIn Then Return 0
+        Dim GGTot As Double = DateDiff(DateInterval.Day, DataIn, DataFin) + 1
+        Dim Da As Date = DataIn
+        Dim A As Date = DataFin
+        If Da < New Date(Anno, 1, 1) Then Da = New Date(Anno, 1, 1)
+        If A > New Date(Anno, 12, 31) Then A = New Date(Anno, 12, 31)
+        If A < Da Then Return 0
+        Return Arrotonda(Importo * (DateDiff(DateInterval.Day, Da, A) + 1) / GGTot, 0.01)
+    End Function
+
+    ''' <summary>Margin percentage of a sale price over the purchase price (the purchase grown by the weight loss %).</summary>
+    Public Function CalcolaMargine(ByVal PrezzoAcquisto As Double, ByVal PrezzoVendita As Double, Optional ByVal PercCaloPeso As Single = 0) As Double
+        Dim Costo As Double = PrezzoAcquisto * (1 + PercCaloPeso / 100)
+        If PrezzoVendita = 0 Then Return 0
+        Return Arrotonda((PrezzoVendita - Costo) / PrezzoVendita * 100, 0.01)
+    End Function
+
+    ''' <summary>Sale price with the margin Margine (% of the sale price) over the purchase price grown by the weight loss %, VAT added when PercIva is given.</summary>
+    Public Function CalcolaPrezzoDaMargine(ByVal PrezzoAcquisto As Double, ByVal Margine As Single, Optional ByVal PercCaloPeso As Single = 0, Optional ByVal NOTUSED_1 As Object = Nothing, Optional ByVal NOTUSED_2 As Object = Nothing, Optional ByVal PercIva As Single = 0) As Double
+        Dim Costo As Double = PrezzoAcquisto * (1 + PercCaloPeso / 100)
+        If Margine >= 100 Then Return 0
+        Dim Prezzo As Double = Costo / (1 - Margine / 100)
+        Prezzo = Prezzo * (1 + PercIva / 100)
+        Return Arrotonda(Prezzo, ArrotondamentoPrezzi())
+    End Function
+
+    ''' <summary>Document number as shown to the user: series/number/extension of the year.</summary>
+    Public Function ConvertiNumDocToDesc(ByVal N As GEA_Numero_Esterno) As String
+        Dim S As String = Conv(N.Numero, VariantType.String, "")
+        If Conv(N.Serie, VariantType.String, "") <> "" Then S = N.Serie & "/" & S
+        If Conv(N.Ext, VariantType.String, "") <> "" Then S = S & "/" & N.Ext
+        Return S & " del " & Format(N.Data, "dd/MM/yyyy")
+    End Function
+#End Region
+
+#Region " Combo boxes filled from their tables "
+    Public Sub SetComboBox_CategoriaCespite(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CATEGCESP", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_CausaleCont(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CAUSCONT", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_CausaleMagaz(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CAUSALE", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_DALRIVIK(ByVal CB As Object)
+        SetComboBox_Table(CB, "AN_DALRIVIK", "AN_DESCRI", "AN_COD")
+    End Sub
+    Public Sub SetComboBox_ContoCorrente(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CONTOCORRENTE", "TA_BANCA", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Dipendente(ByVal CB As Object)
+        SetComboBox_Table(CB, "CA_ANAG", "AN_COGNOME", "AN_COD")
+    End Sub
+    Public Sub SetComboBox_Divisa(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_VALUTA", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Esenzione(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_ESENZ", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Famiglia(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_FAMIGLIA", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_GRMERCEOLOGICO(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_GD_DIPARTIMENTO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_BILANCE(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_GD_BILANCE", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_IMBALLO(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_IMBALLI", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Reparto(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Competenze(ByVal CB As Object)
+        SetComboBox_Table(CB, "CV_COMPET", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Diploma(ByVal CB As Object)
+        SetComboBox_Table(CB, "CV_DIPLOMA", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Laurea(ByVal CB As Object)
+        SetComboBox_Table(CB, "CV_LAUREA", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_ValLing(ByVal CB As Object)
+        SetComboBox_Table(CB, "CV_VALLING", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Ruolo(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_RUOLO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Pres_Orologi(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_OROLOGIO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Pres_Qualifiche(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_QUAL", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Pres_Turni(ByVal CB As Object)
+        SetComboBox_Table(CB, "TU_TURNI", "TU_DESCRI", "TU_COD")
+    End Sub
+    Public Sub SetComboBox_CRM_TIPODIFETTO(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CRM_TIPODIFETTO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Pagamento(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_PAGAM", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Porto(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_PORTO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Resa(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_RESA", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Progetto(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_PROGETTI", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_TipoArt(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_RICAMBIO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_TipoCorrispettivo(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_TIPOCORRISPETTIVI", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Tipologia(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_TIPOLOGIA", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_UnMis(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_UNMIS", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Variante(ByVal CB As Object)
+        SetComboBox_Table(CB, "MA_VARIANTI", "MA_DESCRI", "MA_COD")
+    End Sub
+    Public Sub SetComboBox_Zona(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_ZONA", "TA_DESCRI", "TA_COD")
+    End Sub
+
+    ''' <summary>Invoice types; Tipo ("F" and so on) keeps those whose code starts with it, "" keeps all.</summary>
+    Public Sub SetComboBox_Tipofattura(ByVal CB As Object, Optional ByVal Tipo As String = "")
+        Dim W As String = ""
+        If Tipo <> "" Then W = "WHERE TA_COD LIKE " & CSQL(Tipo & "%", ConvSQL.Stringa, False)
+        SetComboBox_Table(CB, "TA_TIPOFATTURA", "TA_DESCRI", "TA_COD", False, False, Nothing, 0, Nothing, "", W)
+    End Sub
+
+    ''' <summary>Order types; AttiviPassivi "A" keeps customer orders, "P" supplier orders (TA_PASSIVI), "" all.</summary>
+    Public Sub SetComboBox_TipoOrdine(ByVal CB As Object, Optional ByVal AttiviPassivi As String = "")
+        Dim W As String = ""
+        If AttiviPassivi <> "" Then W = "WHERE TA_PASSIVI = " & CSQL(UCase(AttiviPassivi) = "P", ConvSQL.Boolean, False)
+        SetComboBox_Table(CB, "TA_TIPOORDINE", "TA_DESCRI", "TA_COD", False, False, Nothing, 0, Nothing, "", W)
+    End Sub
+
+    ''' <summary>Payment methods as Pagamento.Modalita holds them.</summary>
+    Public Sub SetComboBox_Modalita(ByVal CB As Object)
+        SetComboBox_AddValue(CB, "RB", "Ricevuta Bancaria")
+        SetComboBox_AddValue(CB, "BO", "Bonifico")
+        SetComboBox_AddValue(CB, "RD", "Rimessa Diretta")
+        SetComboBox_AddValue(CB, "AB", "Assegno/Bon.Bancario")
+    End Sub
+#End Region
+
+#Region " Progressive values "
+    ''' <summary>
+    ''' Reads the value kept under Codice in TA_PRCONT/TA_PRGEST without counting it up; with Valore
+    ''' it writes that value instead. With Anno the value is kept as "yyyy-value" and read back only
+    ''' for that year.
+    ''' </summary>
+    Public Function LeggiScriviTabellaProgressivi_NoSomma(ByVal Tabella As String, ByVal Codice As String, Optional ByVal Anno As Long = 0, Optional ByVal Valore As String = "") As String
+        Dim P As Object
+        If Tabella = "TA_PRGEST" Then P = New ProgrGest(Codice) Else P = New ProgrCont(Codice)
+        Dim Stringa As String = Conv(P.Valore, VariantType.String, "")
+        If Valore <> "" Then
+            If Anno > 0 Then Valore = ConvSSFixedLength(Conv(Anno, VariantType.String, ""), 4, False) & "-" & Valore
+            P.Valore = Valore
+            P.Salva(True, Nothing, Nothing, Codice)
+            Stringa = Valore
+        End If
+        If Anno > 0 Then
+            If Mid(Stringa, 5, 1) = "-" AndAlso Conv(Mid(Stringa, 1, 4), VariantType.Long, "") = Anno Then Return Mid(Stringa, 6)
+            Return ""
+        End If
+        Return Stringa
+    End Function
+#End Region
+
+End Module
