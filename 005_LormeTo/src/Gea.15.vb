@@ -417,4 +417,27 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Editions and sizes/colours "
+    Public Function IsStartVersion() As Boolean
+        Return UCase(APPLICATION_NAME_VERSION) = "START"
+    End Function
+
+    ''' <summary>The options (sizes "T" or colours "C") of the list Cod, in their order.</summary>
+    Public Function GetLista_TaglieColori(ByVal Cod As String, Optional ByVal TipoTC As String = "T") As String()
+        Dim Lista As New List(Of String)
+        If Conv(Cod, VariantType.String, "") <> "" Then
+            Dim TC As New TaglieColori(TipoTC, Cod, True)
+            For Each R As TaglieColori_Riga In TC.TaglieColori_Righe
+                Lista.Add(Conv(R.Descri, VariantType.String, ""))
+            Next
+        End If
+        Return Lista.ToArray
+    End Function
+
+    ''' <summary>The size ("T") or colour ("C") lists, by code.</summary>
+    Public Sub SetComboBox_TaglieColori(ByVal CB As Object, Optional ByVal TipoTC As String = "T")
+        SetComboBox_Table(CB, "TA_TAGLIECOLORI", "TA_CODICE", "TA_CODICE", True, False, Nothing, 0, Nothing, "", "WHERE TA_TC = " & CSQL(TipoTC, ConvSQL.Stringa, False))
+    End Sub
+#End Region
+
 End Module
