@@ -227,14 +227,14 @@ Public Module ALRINO
 
         ' The list is downloaded once into the database folder and reused from then on. It is not
         ' refreshed if already present.
-        If Not ClsB_Base.FileIO.IOExist(myLocalFileName) Then
+        If Not ClsB_Base.IO.IOExist(myLocalFileName) Then
             myWebFileName = VENDOR_SITE & "/" & "abicab.txt"
-            If Not ClsB_Base.FileIO.WebDownloadFile(myWebFileName, myLocalFileName, "Download Elenco Banche IT ...") Then
+            If Not ClsB_Base.IO.WebDownloadFile(myWebFileName, myLocalFileName, "Download Elenco Banche IT ...") Then
                 Messaggio(Traduci("Non è stato possibile scaricare") + " " + myWebFileName + vbCrLf + Traduci("Contattare l'assistenza") + " " + VENDOR_EMAIL)
                 Return wrk_Out
             End If
         End If
-        If Not ClsB_Base.FileIO.IOExist(myLocalFileName) Then
+        If Not ClsB_Base.IO.IOExist(myLocalFileName) Then
             Messaggio(Traduci("Ricerca non disponibile") + vbCrLf + Traduci("File non trovato") + " : " + myLocalFileName + vbCrLf + Traduci("Contattare l'assistenza") + " " + VENDOR_EMAIL)
             Return wrk_Out
         End If
@@ -245,10 +245,10 @@ Public Module ALRINO
         Abi = Mid(wIBAN, 6, 5) + "     "
         Cab = Mid(wIBAN, 6, 10)
 
-        If ClsB_Base.FileIO.IOExist(myLocalFileName) Then
+        If ClsB_Base.IO.IOExist(myLocalFileName) Then
 
             Dim line As String
-            Dim myColl As ArrayList = ClsB_Base.FileIO.IOReadTextFile_ArrayList(myLocalFileName)
+            Dim myColl As ArrayList = ClsB_Base.IO.IOReadTextFile_ArrayList(myLocalFileName)
             Dim BancaFind As String = ""
             Dim CabFind As String = ""
 
@@ -299,7 +299,7 @@ Public Module ALRINO
                     Try
                         FullAssembly = APPLICATION_PATH + "\" & "MelviRo.DLL"
                         objAssembly = Global.ClsB_Base.Global.LoadAssembly(FullAssembly)
-                        ClassName = ClsB_Base.FileIO.IOFileProperty_NameWithoutExt(FullAssembly)
+                        ClassName = ClsB_Base.IO.IOFileProperty_NameWithoutExt(FullAssembly)
                         ClassName = ClassName & "." & ClassName
                         ObjType = objAssembly.GetType(ClassName)
                         Dim AddInModule As ClsB_Base.Global.iBF_AddInModule
@@ -681,7 +681,7 @@ Public Module ALRINO
     ''' UTIL90 opens only when BRIREVIO.DLL is present beside the application.
     ''' </summary>
     Public Sub FormGestioneToolsStrutturaDB(ByVal Parametro As String)
-        If ClsB_Base.FileIO.IOExist(APPLICATION_PATH & "\" & "BRIREVIO.DLL") Then
+        If ClsB_Base.IO.IOExist(APPLICATION_PATH & "\" & "BRIREVIO.DLL") Then
             StartFormFromAssembly("BRIREVIO.DLL", "UTIL90", Parametro)
         Else
             Messaggio("Per aggiornare la struttura del database occorre intervenire sul sorgente scommentando la riga che accede a UDB_Import")
@@ -775,7 +775,7 @@ Public Module ALRINO
     ''' application keeps running.
     ''' </summary>
     Public Sub Tools_Esegui(ByVal NomeExe As String, Optional ByVal Arguments As String = "")
-        If ClsB_Base.FileIO.IOExist(NomeExe) Then
+        If ClsB_Base.IO.IOExist(NomeExe) Then
             Messaggio(APPLICATION_NAME & " " & Traduci("sarà ora terminata per evitare conflitti con la utility richiesta"))
             ClsB_Base.DBFunct.GNWebService_WriteLog("Tools_Esegui", NomeExe & " " & Arguments)
             ExecuteWinCmd(NomeExe, Arguments, False, True)
@@ -811,7 +811,7 @@ Public Module ALRINO
         If FileNameIn = "" Then FileNameIn = APPLICATION_DBPATH & "\" & "AZIENDA.MDB"
         FileNameOut = FileNameIn.Replace(".MDB", "_OUT.MDB")
 
-        If Not ClsB_Base.FileIO.IOExist(FileNameIn) Then
+        If Not ClsB_Base.IO.IOExist(FileNameIn) Then
             Messaggio(msgErr)
             Exit Sub
         End If
@@ -1213,7 +1213,7 @@ Public Module ALRINO
             Dim NomeFileP7M As String = NomeFileXML
             NomeFileXML = NomeFileP7M.Replace(".p7m", ".xml")
             DorroVo.Security.ExtractXmlFromP7M(NomeFileP7M, NomeFileXML)
-            If Not ClsB_Base.FileIO.IOExist(NomeFileXML) Then
+            If Not ClsB_Base.IO.IOExist(NomeFileXML) Then
                 Messaggio("File non valido per questa operazione")
                 Return ""
             End If

@@ -6,7 +6,7 @@ Imports LormeTo
 Imports ClsB_BaseUC
 Imports ClsB_Base
 
-Partial Public Class AnagraficaSearchWindow
+Partial Public Class ANAGRIC_WPF
     Public FormRicerca As Boolean = False
     Private TextOut As Object = Nothing
     Dim SoloCampi() As String = {"AN_COD", "AN_RAGSOC", "AN_INDI", "AN_ZIP", "AN_COM", "AN_PROV", "AN_PIVA", "AN_CFIS"}

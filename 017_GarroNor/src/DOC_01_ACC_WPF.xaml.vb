@@ -9,7 +9,7 @@ Imports ClsB_BaseUC
 ''' <summary>
 ''' Logica di interazione per DOC_01_ACC_WPF.xaml
 ''' </summary>
-Partial Public Class AccessoriesWindow
+Partial Public Class DOC_01_ACC_WPF
 
     Public CodCliFor As String = ""
     Public CodAgente As String = ""

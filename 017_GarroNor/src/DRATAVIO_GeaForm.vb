@@ -46,18 +46,18 @@ Public Class DRATAVIO_GeaForm : Implements iBF_AddInModule
         GBL_W_CODICE_MODIFICATO = ""
         Select Case UCase(FormName)
             Case "ANAGRIC_WPF"
-                Dim F As New AnagraficaSearchWindow
+                Dim F As New ANAGRIC_WPF
                 F.FormRicerca = True
                 If F.ShowDialog = True Then Return GBL_W_CODICE_MODIFICATO
             Case "MAGARIC_WPF"
-                Dim F As New ArticleSearchWindow
+                Dim F As New MAGARIC_WPF
                 F.FormRicerca = True
                 If F.ShowDialog = True Then Return GBL_W_CODICE_MODIFICATO
             Case "MAGASTAT"
-                Dim F As New ItemStatisticsWindow(Parameters)
+                Dim F As New MAGASTAT(Parameters)
                 F.ShowDialog()
             Case "RICMATR"
-                Dim F As New SerialNumberSearchWindow
+                Dim F As New RICMATR
                 F.CustomerCode = Parameters
                 If F.ShowDialog = True Then Return Conv(F.EleMatrSel, VariantType.String, "")
             Case "TABE08E_WPF"

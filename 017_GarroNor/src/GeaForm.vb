@@ -2,7 +2,7 @@ Imports ClsB_Base.[Global]
 Imports ClsB_Base.GlobalF35
 Imports LormeTo
 Imports LormeTo.Gea
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports ALRINO
 
 

@@ -8,7 +8,7 @@ Imports ClsB_BaseUC
 Imports Microsoft.Win32
 Imports LormeTo
 
-Partial Public Class ArticleSearchWindow
+Partial Public Class MAGARIC_WPF
     Public FormRicerca As Boolean = False
     Private TextOut = Nothing
     Private SoloCampi() As String = {"MA_COD", "MA_DESCRI", "MA_CODBAR"}

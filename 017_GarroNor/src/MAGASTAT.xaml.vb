@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 Imports ClsB_Base
 Imports LormeTo
 
-Public Class ItemStatisticsWindow
+Public Class MAGASTAT
     Dim CodArt As String = ""
     Dim ClsObj As Maga
     Public Sub New(iCodArt As String)

@@ -4,7 +4,7 @@ Imports ClsB_BaseUC
 Imports LormeTo
 Imports System.Windows.Controls
 
-Partial Public Class SerialNumberSearchWindow
+Partial Public Class RICMATR
 
     Public Sub New()
         ' Visual Basic impone chiamate a InitializeComponent.

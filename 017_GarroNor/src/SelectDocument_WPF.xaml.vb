@@ -13,7 +13,7 @@ Imports LormeTo.Gea
 ''' according to TipoDocumento and TipoDocumentoModalita. The caller sets the Input fields before
 ''' showing it and reads OutputSelected after a True DialogResult.
 ''' </summary>
-Public Class SelectDocumentWindow
+Public Class SelectDocument_WPF
 
     '**************************************************************************************************************
     'Proprieta'
