@@ -1,10 +1,10 @@
 Imports System.Drawing
 Imports System.Runtime.InteropServices.Marshal
-Imports SyneZa_Base
-Imports SyneZa_Base.Global
-Imports FileHelper
+Imports ClsB_Base
+Imports ClsB_Base.Global
+Imports ClsB_Base.IO
 Imports System.Diagnostics.Debug
-Imports SyneZa_Base.MimeTypes_Consts
+Imports ClsB_Base.MimeTypes_Consts
 Imports System.Data.OleDb
 
 Public Class MSOffice

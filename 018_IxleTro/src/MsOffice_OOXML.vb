@@ -45,12 +45,12 @@ Partial Public Class MsOffice_OOXML
         Try
             FileName = FileNameInput.Trim
 
-            Select Case UCase(FileHelper.IOFileProperty_Extension(FileName))
+            Select Case UCase(ClsB_Base.IO.IOFileProperty_Extension(FileName))
                 Case "DOCX" 'WORD
                     OBJWORD = WordprocessingDocument.Open(FileName, IsEditable)
                 Case "XLSX" 'EXCEL
                     Dim bo_OnlyCreate As Boolean = False
-                    If FileHelper.IOExist(FileName) = False Then
+                    If ClsB_Base.IO.IOExist(FileName) = False Then
                         OBJEXCEL = SpreadsheetDocument.Create(FileName, SpreadsheetDocumentType.Workbook)
                         bo_OnlyCreate = True
                     Else
@@ -114,7 +114,7 @@ Partial Public Class MsOffice_OOXML
             ' The result is "00" followed by the lowercased output of ConvColorToRGB. Font and
             ' fill searches compare ToString of this same output, so matching depends on the
             ' prefix and case staying identical when a color is stored and when it is searched.
-            Dim cColorString As String = "00" + LCase(SyneZa_Base.Global.ConvColorToRGB(W_Color))
+            Dim cColorString As String = "00" + LCase(ClsB_Base.Global.ConvColorToRGB(W_Color))
             FN_Return = DocumentFormat.OpenXml.HexBinaryValue.FromString(cColorString)
         Catch ex As Exception
         End Try
@@ -291,13 +291,13 @@ Partial Public Class MsOffice_OOXML
                 Dim Run As New DocumentFormat.OpenXml.Wordprocessing.Run(text)
                 Dim runProperties As New DocumentFormat.OpenXml.Wordprocessing.RunProperties
 
-                If SyneZa_Base.Global.Conv(OB_PAR.FontName, VariantType.String, "") <> "" Then
+                If ClsB_Base.Global.Conv(OB_PAR.FontName, VariantType.String, "") <> "" Then
                     ' Only the Ascii font slot is set, so other scripts keep the default font.
                     Dim fontName = New DocumentFormat.OpenXml.Wordprocessing.RunFonts() With {.Ascii = OB_PAR.FontName}
                     runProperties.Append(fontName)
                 End If
 
-                If SyneZa_Base.Global.Conv(OB_PAR.FontSize, VariantType.Integer, "") <> 0 Then
+                If ClsB_Base.Global.Conv(OB_PAR.FontSize, VariantType.Integer, "") <> 0 Then
                     ' Word font sizes are in half points, so a size of 12 is written as "24".
                     Dim FontSz = New DocumentFormat.OpenXml.Wordprocessing.FontSize() With {.Val = CType(OB_PAR.FontSize * 2, String)}
                     runProperties.Append(FontSz)
@@ -392,7 +392,7 @@ Partial Public Class MsOffice_OOXML
                 Case VariantType.Integer, VariantType.Single, VariantType.Double, VariantType.Long
                     W_NewCell = E_InsertCellInWorksheet(W_CellAddress, Row, wsPart)
                     W_NewCell.DataType = CellValues.Number
-                    Dim W_NumberCob As String = SyneZa_Base.Global.Conv(ValCella, TypeCol, "")
+                    Dim W_NumberCob As String = ClsB_Base.Global.Conv(ValCella, TypeCol, "")
                     ' Cell values use a dot as decimal separator, so a comma from locale
                     ' formatting is swapped: "3,5" becomes "3.5". E_GetCellValue swaps it back for
                     ' untyped cells.
@@ -408,7 +408,7 @@ Partial Public Class MsOffice_OOXML
                     W_NewCell = E_InsertCellInWorksheet(W_CellAddress, Row, wsPart)
                     ' Dates are stored as OLE Automation serial day numbers, which Date.FromOADate
                     ' reverses on reading.
-                    Dim W_GetDate As String = CDate(SyneZa_Base.Global.Conv(ValCella, TypeCol, "")).ToOADate().ToString()
+                    Dim W_GetDate As String = CDate(ClsB_Base.Global.Conv(ValCella, TypeCol, "")).ToOADate().ToString()
                     W_NewCell.CellValue = New CellValue(W_GetDate)
                     W_NewCell.DataType = CellValues.Date
                 Case Else
@@ -450,7 +450,7 @@ Partial Public Class MsOffice_OOXML
         Try
             Dim WsPart As WorkbookStylesPart = OBJEXCEL.WorkbookPart.WorkbookStylesPart
             Dim W_stylesheet = WsPart.Stylesheet
-            Dim W_countb As Integer = SyneZa_Base.Global.Conv(W_stylesheet.Fonts.Count.Value, VariantType.Integer, "")
+            Dim W_countb As Integer = ClsB_Base.Global.Conv(W_stylesheet.Fonts.Count.Value, VariantType.Integer, "")
             Dim W_val As Integer = 0
             ' Criteria left at their defaults are not checked, so a call with all defaults matches
             ' font 0 at once. Boldness is tested only when In_IsBold is True, so a False request
@@ -544,7 +544,7 @@ Partial Public Class MsOffice_OOXML
         Try
             Dim WsPart As WorkbookStylesPart = OBJEXCEL.WorkbookPart.WorkbookStylesPart
             Dim W_stylesheet = WsPart.Stylesheet
-            Dim W_countb As Integer = SyneZa_Base.Global.Conv(W_stylesheet.Fills.Count.Value, VariantType.Integer, "")
+            Dim W_countb As Integer = ClsB_Base.Global.Conv(W_stylesheet.Fills.Count.Value, VariantType.Integer, "")
             Dim W_val As Integer = 0
             For W_val = 0 To W_countb - 1
                 Dim W_ElemXml As Fill = CType(W_stylesheet.Fills.ChildElements(W_val), Fill)
@@ -606,7 +606,7 @@ Partial Public Class MsOffice_OOXML
         Try
             Dim WsPart As WorkbookStylesPart = OBJEXCEL.WorkbookPart.WorkbookStylesPart
             Dim W_stylesheet = WsPart.Stylesheet
-            Dim W_countb As Integer = SyneZa_Base.Global.Conv(W_stylesheet.Borders.Count.Value, VariantType.Integer, "")
+            Dim W_countb As Integer = ClsB_Base.Global.Conv(W_stylesheet.Borders.Count.Value, VariantType.Integer, "")
             Dim W_val As Integer = 0
             For W_val = 0 To W_countb - 1
                 Dim W_ElemXml As Border = CType(W_stylesheet.Borders.ChildElements(W_val), Border)
@@ -643,6 +643,46 @@ Partial Public Class MsOffice_OOXML
                 WsPart.Stylesheet.Save()
                 W_FN_Return = W_stylesheet.Borders.Count.Value - 1
             End If
+        Catch ex As Exception
+
+        End Try
+        Return W_FN_Return
+    End Function
+
+    ''' <summary>
+    ''' Se il formato cella richiesto esiste ritorna l'indice in possesso, altrimenti lo crea e ritorna il nuovo indice.
+    ''' -1 (nessun formato) quando non e' richiesto nulla; -1 per formato numero e bordo significa "non impostato".
+    ''' </summary>
+    Public Function E_GetSetCellFormat(ByVal In_NumberFormat As Integer, ByVal In_Border As Integer, ByVal In_BackColor As System.Drawing.Color, ByVal In_ForeColor As System.Drawing.Color, ByVal In_FontName As String, ByVal In_FontSize As Single, ByVal In_IsBold As Boolean) As Integer
+        Dim W_FN_Return As Integer = -1
+        Try
+            If In_NumberFormat = -1 And In_Border = -1 And In_BackColor = Nothing And In_ForeColor = Nothing And In_FontName = "" And In_FontSize = 0 And In_IsBold = False Then Return W_FN_Return
+            Dim W_FontId As UInteger = E_GetSetFont(In_FontName, In_FontSize, In_ForeColor, In_IsBold)
+            Dim W_FillId As UInteger = E_GetSetFill(In_BackColor)
+            Dim W_BorderId As UInteger = If(In_Border = -1, 0, In_Border)
+            Dim W_NumberFormatId As UInteger = If(In_NumberFormat = -1, 0, In_NumberFormat)
+            Dim WsPart As WorkbookStylesPart = OBJEXCEL.WorkbookPart.WorkbookStylesPart
+            Dim W_stylesheet = WsPart.Stylesheet
+            For W_val As Integer = 0 To W_stylesheet.CellFormats.ChildElements.Count - 1
+                Dim W_ElemXml As CellFormat = CType(W_stylesheet.CellFormats.ChildElements(W_val), CellFormat)
+                If W_ElemXml.NumberFormatId?.Value = W_NumberFormatId And W_ElemXml.FontId?.Value = W_FontId And W_ElemXml.FillId?.Value = W_FillId And W_ElemXml.BorderId?.Value = W_BorderId Then Return W_val
+            Next
+            ' creazione nuovo formato cella
+            Dim cellFormat1 As CellFormat = New CellFormat With {
+                .NumberFormatId = W_NumberFormatId,
+                .FontId = W_FontId,
+                .FillId = W_FillId,
+                .BorderId = W_BorderId,
+                .FormatId = 0,
+                .ApplyNumberFormat = W_NumberFormatId <> 0,
+                .ApplyFont = W_FontId <> 0,
+                .ApplyFill = W_FillId <> 0,
+                .ApplyBorder = W_BorderId <> 0
+            }
+            W_stylesheet.CellFormats.Append(cellFormat1)
+            W_stylesheet.CellFormats.Count = UInt32Value.FromUInt32(CType(W_stylesheet.CellFormats.ChildElements.Count, UInteger))
+            W_stylesheet.Save()
+            W_FN_Return = W_stylesheet.CellFormats.Count.Value - 1
         Catch ex As Exception
 
         End Try
@@ -722,7 +762,7 @@ Partial Public Class MsOffice_OOXML
         If theCell IsNot Nothing Then
             Try
                 ' A cell without a CellValue throws here and reads as empty.
-                value = SyneZa_Base.Global.Conv(theCell.CellValue.Text, VariantType.String, "")
+                value = ClsB_Base.Global.Conv(theCell.CellValue.Text, VariantType.String, "")
                 If value = "" Then value = theCell.InnerText
             Catch ex As Exception
             End Try
@@ -797,7 +837,7 @@ Partial Public Class MsOffice_OOXML
                 Dim SSheet As Stylesheet = styleSheet.Stylesheet
                 ' StyleIndex is a zero-based position in CellFormats.
                 Dim cellFormat As CellFormat = CType(SSheet.CellFormats.ChildElements(CInt(cell.StyleIndex.Value)), CellFormat)
-                Dim numberFormatId As Integer = SyneZa_Base.Global.Conv(CStr(cellFormat.NumberFormatId), VariantType.Integer, "")
+                Dim numberFormatId As Integer = ClsB_Base.Global.Conv(CStr(cellFormat.NumberFormatId), VariantType.Integer, "")
                 ' Ids 14 to 22 are the built-in date and time formats. Custom date formats,
                 ' numbered 164 and up, are not recognised.
                 If numberFormatId >= 14 And numberFormatId <= 22 Then
@@ -855,7 +895,7 @@ Partial Public Class MsOffice_OOXML
                     Else
                         shareStringPart = OBJEXCEL.WorkbookPart.AddNewPart(Of SharedStringTablePart)()
                     End If
-                    Dim W_RigaColonna As String = SyneZa_Base.Global.CampoMemoRigaColonna(OBJSTR, 1, W_col, ";")
+                    Dim W_RigaColonna As String = ClsB_Base.Global.CampoMemoRigaColonna(OBJSTR, 1, W_col, ";")
 
                     W_SharedIndexString = E_InsertSharedStringItem(Convert.ToString(W_RigaColonna), shareStringPart)
                     W_NewCell = E_InsertCellInWorksheet(W_CellAddress, W_conta_row, worksheetPart)
@@ -1097,7 +1137,7 @@ Partial Public Class MsOffice_OOXML
         End Try
         ' The file is opened only after both documents are closed, by passing FileName to
         ' ExecuteWinCmd.
-        If ShowFile = True Then SyneZa_Base.Global.ExecuteWinCmd(FileName, "", False, True)
+        If ShowFile = True Then ClsB_Base.Global.ExecuteWinCmd(FileName, "", False, True)
     End Sub
 
     ''' <summary>
@@ -1122,7 +1162,7 @@ Partial Public Class MsOffice_OOXML
                 Dim sReader As New System.IO.StreamReader(mainPart.GetStream())
                 Dim docText As String = sReader.ReadToEnd()
 
-                For Each item As SyneZa_Base.OFFICE_WORD_ReplaceText In CollReplaceText
+                For Each item As ClsB_Base.OFFICE_WORD_ReplaceText In CollReplaceText
                     Try
                         Dim OldString As String = item.OldString
                         Dim Newstring As String = item.NewString

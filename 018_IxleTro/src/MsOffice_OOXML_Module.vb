@@ -3,7 +3,7 @@ Imports System.Collections
 Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Packaging
 Imports DocumentFormat.OpenXml.Spreadsheet
-Imports SyneZa_Base
+Imports ClsB_Base
 
 Public Module MsOffice_OOXML_Module
 
@@ -15,7 +15,7 @@ Public Module MsOffice_OOXML_Module
                                        Optional ByVal iSheetName As String = "", Optional ByVal iAL_ColDateFormat As ArrayList = Nothing) As Int32
     Try
       If FileCSVOutput = "" Then FileCSVOutput = Replace(FileXLSXInput, ".XLSX", ".CSV", 1, -1, CompareMethod.Text)
-      If FileHelper.IOExist(FileXLSXInput) = False Then Return 1
+      If ClsB_Base.IO.IOExist(FileXLSXInput) = False Then Return 1
       Dim xlsx As New MsOffice_OOXML(FileXLSXInput, False)
       Dim AL As New ArrayList
       For R As Int32 = 1 To MaxRow
@@ -78,7 +78,7 @@ Public Module MsOffice_OOXML_Module
 
       Next
       xlsx.Close(False)
-      FileHelper.IOWriteTextFile(FileCSVOutput, AL, False, False)
+      ClsB_Base.IO.IOWriteTextFile(FileCSVOutput, AL, False, False)
       Return 0
     Catch ex As Exception
       Return 99
