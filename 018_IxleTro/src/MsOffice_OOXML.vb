@@ -12,7 +12,7 @@ Partial Public Class MsOffice_OOXML
         OBJEXCEL = Nothing
     End Sub
 
-    Public Sub New(ByVal FileNameInput As String, ByVal IsEditable As Boolean)
+    Public Sub New(ByVal FileNameInput As String, Optional ByVal IsEditable As Boolean = False)
         OBJWORD = Nothing
         OBJEXCEL = Nothing
         FileName = FileNameInput
