@@ -6,53 +6,6 @@ Partial Public Class AnagraficaWindow2
     Inherits System.Windows.Window
 
     Friend WithEvents ANAG01_WPF As AlriNo.AnagraficaWindow2
-    Friend WithEvents MainBorder As System.Windows.Controls.Border
-    Friend WithEvents UC_MenuBar As ClsB_BaseUC.UCWPF_MenuBarGestione
-    Friend WithEvents PanelKey As System.Windows.Controls.StackPanel
-    Friend WithEvents TxtCod As System.Windows.Controls.TextBox
-    Friend WithEvents LabelRagSoc As System.Windows.Controls.TextBlock
-    Friend WithEvents DateTimeDataUltMod As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents TabControl1 As System.Windows.Controls.TabControl
-    Friend WithEvents UC_DatiAnag1 As ClsB_BaseUC_Gruppi.UCWPF_DatiAnag
-    Friend WithEvents ChkCliente As System.Windows.Controls.CheckBox
-    Friend WithEvents ChkFornitore As System.Windows.Controls.CheckBox
-    Friend WithEvents ChkNonAttivo As System.Windows.Controls.CheckBox
-    Friend WithEvents BtnVerPIVA As System.Windows.Controls.Button
-    Friend WithEvents TextPIVA As System.Windows.Controls.TextBox
-    Friend WithEvents TextCFisc As System.Windows.Controls.TextBox
-    Friend WithEvents DateTimeDataNascita As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents TxtSottoMastro As System.Windows.Controls.TextBox
-    Friend WithEvents TextCodMerc As System.Windows.Controls.TextBox
-    Friend WithEvents TextEmailFattCli As ClsB_BaseUC.UCWPF_SuperText
-    Friend WithEvents TextRifAmmEFatt As System.Windows.Controls.TextBox
-    Friend WithEvents TextIBAN As System.Windows.Controls.TextBox
-    Friend WithEvents Label_Banca As System.Windows.Controls.TextBlock
-    Friend WithEvents BtnRicBanca As System.Windows.Controls.Button
-    Friend WithEvents TextBancaApp As System.Windows.Controls.TextBox
-    Friend WithEvents TextBIC As System.Windows.Controls.TextBox
-    Friend WithEvents PanelABICABCC As System.Windows.Controls.WrapPanel
-    Friend WithEvents TextABI As System.Windows.Controls.TextBox
-    Friend WithEvents TextCAB As System.Windows.Controls.TextBox
-    Friend WithEvents TextNumCC As System.Windows.Controls.TextBox
-    Friend WithEvents UC_DatiAnag_SedeLegale As ClsB_BaseUC_Gruppi.UCWPF_DatiAnag
-    Friend WithEvents ComboSettore As System.Windows.Controls.ComboBox
-    Friend WithEvents TextDescrAtt As System.Windows.Controls.TextBox
-    Friend WithEvents ComboDimensioniAtt As System.Windows.Controls.ComboBox
-    Friend WithEvents SuperTextSkype As ClsB_BaseUC.UCWPF_SuperText
-    Friend WithEvents ComboTipologia As System.Windows.Controls.ComboBox
-    Friend WithEvents ComboZona As System.Windows.Controls.ComboBox
-    Friend WithEvents TextReferente As System.Windows.Controls.TextBox
-    Friend WithEvents TxtCellulare As System.Windows.Controls.TextBox
-    Friend WithEvents PanelProvvAg As System.Windows.Controls.StackPanel
-    Friend WithEvents TxtAgente_ProvvAg As System.Windows.Controls.TextBox
-    Friend WithEvents TxtAgente_ProvvSub As System.Windows.Controls.TextBox
-    Friend WithEvents SuperRadioButtonITES As ClsB_BaseUC.UCWPF_RadioButton
-    Friend WithEvents TextNote As System.Windows.Controls.TextBox
-    Friend WithEvents LabelNoteFatturaEstero As System.Windows.Controls.TextBlock
-    Friend WithEvents TextNoteFatturaEstero As System.Windows.Controls.TextBox
-    Friend WithEvents TxtINTENTO_Protocollo As System.Windows.Controls.TextBox
-    Friend WithEvents DateTimeINTENTO_DataRicevuta As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents TxtCodDeposito As System.Windows.Controls.TextBox
 
     Public Function FPrint() As Boolean
         ' Printing works on the saved record, so it runs only after a successful save;

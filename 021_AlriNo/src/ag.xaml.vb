@@ -20,32 +20,6 @@ Partial Public Class SettingsWindow
     Private TestScreenshot_Enabled As Boolean = False
 #End Region
 
-    Friend WithEvents MenuPrinc As System.Windows.Controls.Menu
-    Friend WithEvents ComboWindowBackGroundColor As System.Windows.Controls.ComboBox
-    Friend WithEvents ComboWindowForeGroundColor As System.Windows.Controls.ComboBox
-    Friend WithEvents CheckBoxAggiornaListini As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxProvvigioni As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxGED As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxTaglieColori As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxContabilita As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxIVAXCassa As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxLiqIVAperDATADOC As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxVariante As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxLotti As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxImballi As System.Windows.Controls.CheckBox
-    Friend WithEvents TxtIVAOrd As System.Windows.Controls.TextBox
-    Friend WithEvents TxtDecimaliQta As System.Windows.Controls.TextBox
-    Friend WithEvents TxtDecimaliPrezzi As System.Windows.Controls.TextBox
-    Friend WithEvents TxtPERCIVA_SUFATTUREATTIVE As System.Windows.Controls.TextBox
-    Friend WithEvents CheckBox_STAMPADOC_TOTALI_SOLO_SU_ULTIMA_PAGINA As System.Windows.Controls.CheckBox
-    Friend WithEvents TxtMAXGGVALIDITACOSTOCORRENTE As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqIntra As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqExtra As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqIntra_Servizi As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqExtra_Servizi As System.Windows.Controls.TextBox
-    Friend WithEvents ComboEticMagaDefault As System.Windows.Controls.ComboBox
-    Friend WithEvents ComboEticPacchiDefault As System.Windows.Controls.ComboBox
-    Friend WithEvents TabPresenze As System.Windows.Controls.TabItem
 
     Public Sub New()
         MyBase.New()
