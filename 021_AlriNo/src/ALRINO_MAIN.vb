@@ -59,25 +59,25 @@ Module ALRINO_MAIN
 
         ' The data folder is built only when DATI does not exist yet. An existing folder is never
         ' overwritten, so deleting DATI is what makes the next start rebuild it from a template.
-        If Not FileIO.IOPathExist(PathCartellaDest) Then
+        If Not ClsB_Base.IO.IOPathExist(PathCartellaDest) Then
 
             ' The zip template is used only if the SharpZipLib assembly is next to the executable.
             ' Otherwise the Access template is tried, then the LocalDB files.
-            If FileIO.IOExist(PathFileOrigIN1) And
-                FileIO.IOExist([Global].APPLICATION_PATH & "\ICSharpCode.SharpZipLib.dll") Then
+            If ClsB_Base.IO.IOExist(PathFileOrigIN1) And
+                ClsB_Base.IO.IOExist([Global].APPLICATION_PATH & "\ICSharpCode.SharpZipLib.dll") Then
 
                 Dim ris As Integer = Zip.Unzip(PathFileOrigIN1, PathCartellaDest, "")
 
-            ElseIf FileIO.IOExist(PathFileOrig1) Then
+            ElseIf ClsB_Base.IO.IOExist(PathFileOrig1) Then
 
-                FileIO.IOFileCopy(PathFileOrig1, PathFileDest1, True)
+                ClsB_Base.IO.IOFileCopy(PathFileOrig1, PathFileDest1, True)
 
             Else
-                If FileIO.IOExist(PathFileOrig2) Then
+                If ClsB_Base.IO.IOExist(PathFileOrig2) Then
 
-                    FileIO.IOFileCopy(PathFileOrig2, PathFileDest2, True)
+                    ClsB_Base.IO.IOFileCopy(PathFileOrig2, PathFileDest2, True)
 
-                    FileIO.IOFileCopy(PathFileOrig3, PathFileDestLog, True)
+                    ClsB_Base.IO.IOFileCopy(PathFileOrig3, PathFileDestLog, True)
 
                     ' Only the LocalDB branch sets the connection string and database name. The
                     ' zip and Access branches keep whatever the global settings already hold.
@@ -96,7 +96,7 @@ Module ALRINO_MAIN
 
                 End If
             End If
-            FileIO.IOCreateDirectory(PathCartellaDest & "\IMMAGINI")
+            ClsB_Base.IO.IOCreateDirectory(PathCartellaDest & "\IMMAGINI")
 
             Dim FILE_LIST_TABLES As String = [Global].APPLICATION_PATH & "\LIST_TABLES.XML"
             Dim FILE_LIST_COLUMNS As String = [Global].APPLICATION_PATH & "\LIST_COLUMNS.XML"
@@ -104,8 +104,8 @@ Module ALRINO_MAIN
 
             ' The previous .OK file is removed first so the rename cannot collide with it. This
             ' only runs when the data folder was just created.
-            FileIO.IOKill(FILE_LIST_COLUMNS & ".OK", True, False)
-            FileIO.IOFileRename(FILE_LIST_COLUMNS, FILE_LIST_COLUMNS & ".OK")
+            ClsB_Base.IO.IOKill(FILE_LIST_COLUMNS & ".OK", True, False)
+            ClsB_Base.IO.IOFileRename(FILE_LIST_COLUMNS, FILE_LIST_COLUMNS & ".OK")
 
         End If
 
@@ -130,7 +130,7 @@ Module ALRINO_MAIN
         APPLICATION_LOG_ENABLED = False
 
         Dim totRowInserite As Integer = 0
-        Dim articoli() As String = FileIO.IOReadTextFile(FileTxt)
+        Dim articoli() As String = ClsB_Base.IO.IOReadTextFile(FileTxt)
 
         Dim Row As String = ""
         Dim DaStampare As String = ""
@@ -180,7 +180,7 @@ Module ALRINO_MAIN
         APPLICATION_LOG_ENABLED = False
 
         Dim totRowInserite As Integer = 0
-        Dim articoli() As String = FileIO.IOReadTextFile(FileTxt)
+        Dim articoli() As String = ClsB_Base.IO.IOReadTextFile(FileTxt)
 
         Dim Row As String = ""
         Dim CodArt As String = ""

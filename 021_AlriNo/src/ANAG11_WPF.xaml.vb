@@ -3,7 +3,7 @@ Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.DBFunct
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports ClsB_Base.Form
 Imports ClsB_Base.Reflection
 Imports ClsB_BaseUC

@@ -144,7 +144,7 @@ Partial Public Class ArticleEditWindow
         ' Only names starting with "HTTP:" skip the existence check. Any other name, including
         ' "https:", is checked as a local file.
         If Mid(UCase(NF), 1, 5) <> "HTTP:" Then
-            If ClsB_Base.FileIO.IOExist(NF) = False Then
+            If ClsB_Base.IO.IOExist(NF) = False Then
                 Messaggio(NF & " : " & ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.L_Base) & vbCrLf & ClsB_Base.Global.Traduci(WMsgFileNotFound, ClsB_Base.Global.GlobalLanguage.L_Base))
                 Exit Sub
             End If
@@ -159,7 +159,7 @@ Partial Public Class ArticleEditWindow
 
         Dim NF As String = ClsObj.GetNomeFile_Immagini
         If Mid(UCase(NF), 1, 5) <> "HTTP:" Then
-            If ClsB_Base.FileIO.IOExist(NF) = False Then
+            If ClsB_Base.IO.IOExist(NF) = False Then
                 Messaggio(NF & " : " & ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.L_Base) & vbCrLf & ClsB_Base.Global.Traduci(WMsgFileNotFound, ClsB_Base.Global.GlobalLanguage.L_Base))
                 Exit Sub
             End If
@@ -182,7 +182,7 @@ Partial Public Class ArticleEditWindow
 
             ' The uploaded name is the article code, a dot and the source extension, so an image
             ' of article A100 is stored under the A100 name whatever its local name was.
-            Dim NomeFile As String = ClsObj.Codice & "." & ClsB_Base.FileIO.IOFileProperty_Extension(NF)
+            Dim NomeFile As String = ClsObj.Codice & "." & ClsB_Base.IO.IOFileProperty_Extension(NF)
 
             Dim r = ClsB_Base.DBFunct.WS_UTL_UploadFile_AppDeskTop(NF, NomeFile, NomeDB)
             ' Only a result of 0 is reported. Any other result shows no message.
@@ -200,7 +200,7 @@ Partial Public Class ArticleEditWindow
 
     Public Sub SchedaTecnica_Mostra(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim NF As String = ClsObj.GetNomeFile_SchedaTecnica
-        If ClsB_Base.FileIO.IOExist(NF) = False Then
+        If ClsB_Base.IO.IOExist(NF) = False Then
             Messaggio(NF & " : " & ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.L_Base) & vbCrLf & ClsB_Base.Global.Traduci(WMsgFileNotFound, ClsB_Base.Global.GlobalLanguage.L_Base))
             Exit Sub
         End If
@@ -210,7 +210,7 @@ Partial Public Class ArticleEditWindow
     Public Sub SchedaTecnica_stampa(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim NF As String = ClsObj.GetNomeFile_SchedaTecnica
-            If ClsB_Base.FileIO.IOExist(NF) = False Then
+            If ClsB_Base.IO.IOExist(NF) = False Then
                 Messaggio(NF & " : " & ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.L_Base) & vbCrLf & ClsB_Base.Global.Traduci(WMsgFileNotFound, ClsB_Base.Global.GlobalLanguage.L_Base))
                 Exit Sub
             End If
@@ -228,7 +228,7 @@ Partial Public Class ArticleEditWindow
     End Sub
     Public Sub SchedaTecnica_InviaWS(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim NF As String = ClsObj.GetNomeFile_SchedaTecnica
-        If ClsB_Base.FileIO.IOExist(NF) = False Then
+        If ClsB_Base.IO.IOExist(NF) = False Then
             Messaggio(NF & " : " & ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.L_Base))
             Exit Sub
         End If
@@ -246,7 +246,7 @@ Partial Public Class ArticleEditWindow
             End If
 
 
-            Dim NomeFile As String = ClsObj.Codice & "." & ClsB_Base.FileIO.IOFileProperty_Extension(NF)
+            Dim NomeFile As String = ClsObj.Codice & "." & ClsB_Base.IO.IOFileProperty_Extension(NF)
 
             Dim r = ClsB_Base.DBFunct.WS_UTL_UploadFile_AppDeskTop(NF, NomeFile, NomeDB)
             If r = 0 Then
@@ -266,7 +266,7 @@ Partial Public Class ArticleEditWindow
         ' The sale price is read from the text box, not from the stored article.
         Dim NF As String = ClsObj.QRCode_CreaFileNote(conv(UC_PrezzoVendita.TxtImporto.Text, vbDouble))
         ' The file is opened only if it was actually created.
-        If ClsB_Base.FileIO.IOExist(NF) Then ExecuteWinCmd(NF)
+        If ClsB_Base.IO.IOExist(NF) Then ExecuteWinCmd(NF)
     End Sub
     Public Sub QRCode_Leggi(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim t As String = ClsB_Base.Reflection.QrCode_LeggiFile(ClsObj.QRCode_GetFileName)

@@ -227,7 +227,7 @@ Partial Public Class ArticleEditWindow
 
     Private Sub BtnDistintaTC_Gen_Click()
         ' This generator needs QuaroBex.dll in the application folder.
-        If Not ClsB_Base.FileIO.IOExist(ClsB_Base.Global.APPLICATION_PATH & "\QuaroBex.dll") Then
+        If Not ClsB_Base.IO.IOExist(ClsB_Base.Global.APPLICATION_PATH & "\QuaroBex.dll") Then
             GlobalF35.Wpf_MessageBox("Produzione Taglie e Colori non gestita")
             Return
         End If

@@ -5,7 +5,7 @@ Imports System.Windows.Media.Effects
 Imports System.Windows.Media.Imaging
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports LormeTo
 Imports LormeTo.Gea
 Imports GarroNor
@@ -143,7 +143,7 @@ Partial Public Class BaseMenuWpf
             ' The key includes APPLICATION_PATH, so separate installations on one machine keep
             ' separate company choices.
             Dim StrTmp As String = Conv(ClsB_Base.Global.Registry_Read(Microsoft.Win32.Registry.CurrentUser, "software\" & ClsB_Base.Global.APPLICATION_NAME, "ConfigFile_" & APPLICATION_PATH), VariantType.String, "")
-            If ClsB_Base.FileIO.IOExist(StrTmp) = True Then APPLICATION_CONFIG = StrTmp
+            If ClsB_Base.IO.IOExist(StrTmp) = True Then APPLICATION_CONFIG = StrTmp
             SetAzienda()
 
             Step_EseguiStep = 4
@@ -180,7 +180,7 @@ Partial Public Class BaseMenuWpf
             Step_EseguiStep = 7
             If VENDOR_GEANETCLONE = True Then
                 MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground))
-                Dim StT1 As Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
+                Dim StT1 As Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
                 LabelNome.Triggers.Clear()
                 LabelNome.Style = StT1
                 LabelUser.Style = StT1
@@ -519,7 +519,7 @@ Partial Public Class BaseMenuWpf
     End Function
 
     Public Sub SetWindowsControls()
-        MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.Border))
+        MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground))
 
         Try
             ' Icon and image errors are ignored, so a bad file does not stop startup.
@@ -542,9 +542,9 @@ Partial Public Class BaseMenuWpf
 
         MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground))
 
-        LabelNome.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
-        LabelAzienda.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
-        LabelUser.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
+        LabelNome.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
+        LabelAzienda.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
+        LabelUser.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
 
         If GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground) <> "BorderBackground" Then
             LabelNome.Triggers.Clear()
@@ -611,7 +611,7 @@ Partial Public Class BaseMenuWpf
             LormeTo.GeaPRM.GNWebService_SERVICE_ReadFileAndSaveToLocal(APPLICATION_CODIDENT)
 
             If ClsB_Base.Global.GetCOMPANY_LOGO <> "" Then
-                If ClsB_Base.FileIO.IOExist(ClsB_Base.FileIO.IO_GetFileName_AppPath(ClsB_Base.Global.GetCOMPANY_LOGO)) = False Then
+                If ClsB_Base.IO.IOExist(ClsB_Base.IO.IO_GetFileName_AppPath(ClsB_Base.Global.GetCOMPANY_LOGO)) = False Then
                     Messaggio(Traduci("File non trovato") & vbCrLf & ClsB_Base.Global.GetCOMPANY_LOGO & vbCrLf & vbCrLf & Traduci("Il file Logo definito nel Profilo (Dati Anagrafici) non è stato trovato") & vbCrLf & Traduci("Copiare il file o rivedere le impostazioni prima di continuare"))
                 End If
             End If

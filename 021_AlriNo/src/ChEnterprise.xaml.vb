@@ -8,7 +8,7 @@ Public Class ChEnterprise
 
     Sub New()
         InitializeComponent()
-        Dim ArrAz() As String = ClsB_Base.FileIO.IOGetFileList(APPLICATION_PATH & "\DATI", "XML")
+        Dim ArrAz() As String = ClsB_Base.IO.IOGetFileList(APPLICATION_PATH & "\DATI", "XML")
         If ArrAz IsNot Nothing Then
             For Each Az As String In ArrAz
                 ListAziende.Items.Add(Az)

@@ -2,7 +2,7 @@ Imports ClsB_Base.Global
 Imports LormeTo
 
 ''' <summary>
-''' Sign-in of a user of the table AN_UTENTE (Permessi): True when name and password match.
+''' Sign-in of a user of the table AN_UTENTE: True when name and password match.
 ''' </summary>
 Public Class ChUser
 
@@ -14,13 +14,8 @@ Public Class ChUser
     End Sub
 
     Private Sub BTNCONFERMA_Click(sender As Object, e As RoutedEventArgs) Handles BTNCONFERMA.Click
-        Dim PM As New Permessi(Conv(txtUtente.Text, VariantType.String, ""))
-        If PM.Exist And PM.PasswordVerify(txtPassword.Password) Then
-            GBLUSER_NAME = Conv(txtUtente.Text, VariantType.String, "")
-            DialogResult = True
-        Else
-            Messaggio(Traduci("Utente o password non validi"))
-        End If
+        ' The program's own sign-in: it checks the password, loads the user's profile and tells the outcome.
+        If Gea.CaricaUtenteWindows(txtUtente.Text, txtPassword.Password) Then DialogResult = True
     End Sub
 
 End Class

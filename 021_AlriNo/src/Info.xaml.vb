@@ -17,14 +17,14 @@ Public Class Info
         Me.DragMove()
     End Sub
     Public Sub SetWindowsControls()
-        Me.MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.SCRAPP))
+        Me.MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground_PopupWindows))
         Me.txtHeader.FontWeight = FontWeights.Bold
 
         If [Global].VENDOR_GEANETCLONE = True Then
-            Me.txtHeader.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.READONLY))
+            Me.txtHeader.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
         End If
 
-        Me.LabelCaricamento.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.READONLY))
+        Me.LabelCaricamento.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
     End Sub
 
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class Info
         ' Hidden, not Collapsed, so its 48 pixel space stays even when main.ico is missing.
         Me.Immagine.Visibility = Visibility.Hidden
         Dim IconPath As String = [Global].APPLICATION_PATH & "\" & "main.ico"
-        If ClsB_Base.FileIO.IOExist(IconPath) Then
+        If ClsB_Base.IO.IOExist(IconPath) Then
             Me.Immagine.Source = GlobalF35.Wpf_SetJpegImage(IconPath)
             Me.Immagine.Visibility = Visibility.Visible
         End If
@@ -92,7 +92,7 @@ Public Class Info
         Me.txtDeveloper.Text = ""
 
 
-        If ClsB_Base.FileIO.IOExist([Global].APPLICATION_ICONA) Then
+        If ClsB_Base.IO.IOExist([Global].APPLICATION_ICONA) Then
             LogoImage.Source = GlobalF35.Wpf_SetJpegImage([Global].APPLICATION_ICONA)
         End If
         Dim APPLICATION_VERSION_RETURN As String = Mid([Global].APPLICATION_VERSION, 1, 3)

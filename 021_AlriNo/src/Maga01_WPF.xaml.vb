@@ -134,7 +134,7 @@ Partial Public Class ArticleEditWindow
         Else
             Dim fileIcona As String = APPLICATION_PATH + "\QuaroBex.png"
             ' The button icon is set only if the file exists; the tooltip is set in either case.
-            If ClsB_Base.FileIO.IOExist(fileIcona) Then
+            If ClsB_Base.IO.IOExist(fileIcona) Then
                 Dim Img_Copy As Image = Wpf_CreaImagine(fileIcona, 32, 32)
                 ClsB_Base.GlobalF35.ShowImageToButton(Img_Copy, BtnCaricaTreeViewDB)
             End If

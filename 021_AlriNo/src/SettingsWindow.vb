@@ -42,7 +42,7 @@ Partial Public Class SettingsWindow
             ' Blank paths are skipped, so a folder that has not been set is never reported as
             ' missing.
             If Conv(d(i), VariantType.String) <> "" Then
-                If ClsB_Base.FileIO.IOPathExist(d(i)) = False Then
+                If ClsB_Base.IO.IOPathExist(d(i)) = False Then
                     Ris += Traduci("Cartella non trovata") & " : " & Conv(d(i), VariantType.String) & vbCrLf
                 End If
             End If

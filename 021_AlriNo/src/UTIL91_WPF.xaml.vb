@@ -9,7 +9,7 @@ Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports LormeTo
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 
 ''' <summary>
 ''' Window that imports eight kinds of data from CSV or XML files, one field per kind. A counter
@@ -142,18 +142,18 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
     If StrSource = "" Then Exit Sub
 
-    If UCase(ClsB_Base.FileIO.IOFileProperty_Extension(StrSource)) = "XLSX" Then
+    If UCase(ClsB_Base.IO.IOFileProperty_Extension(StrSource)) = "XLSX" Then
 
       ' The whole path is uppercased so that Replace finds ".XLSX" whatever case the user typed.
       ' For example "c:\dati\listino.xlsx" becomes "C:\DATI\LISTINO.CSV".
       StrSource = UCase(StrSource)
       StrDest = StrSource.Replace(".XLSX", ".CSV")
-      If (Not ClsB_Base.FileIO.IOExist(StrSource)) Then
+      If (Not ClsB_Base.IO.IOExist(StrSource)) Then
         ' Non esiste il file
         Call ClsB_Base.Global.Messaggio(StrSource & " non trovato", "", True, False, False)
       Else
         ' An existing CSV is never overwritten. The user must move or delete it first.
-        If ClsB_Base.FileIO.IOExist(StrDest) Then
+        If ClsB_Base.IO.IOExist(StrDest) Then
           ' File già esistente
           Call ClsB_Base.Global.Messaggio(StrDest & " già esistente", "", True, False, False)
         Else
@@ -228,7 +228,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
       StrFile = SuperTextFileAnag.TextBase
       ' IOExist also covers an empty field, so a blank field simply skips this section.
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim A As New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
@@ -259,7 +259,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
 
       StrFile = SuperTextFileMaga.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim M As New LormeTo.Maga("", False, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
@@ -284,7 +284,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFilePianoConti.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim C As New LormeTo.Conti("", Nothing, False, Nothing, Nothing)
 
@@ -309,7 +309,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileOrdini.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim O As New LormeTo.OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
 
@@ -335,7 +335,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
 
       StrFile = SuperTextFileDDT.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim D As New LormeTo.DDTClienti(0, False, Nothing, Nothing, Nothing, Nothing)
 
@@ -363,7 +363,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileFatture.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim F As New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
@@ -389,7 +389,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileFattForn.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim F As New LormeTo.FatturaFornitore(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
@@ -415,7 +415,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileMovMag.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
         Dim M As New LormeTo.MovimentoMagazzino(0, False, Nothing, Nothing, Nothing, Nothing)
 

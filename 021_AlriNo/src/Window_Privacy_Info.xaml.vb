@@ -62,7 +62,7 @@ Public Class WndLicense
         End If
 
         ' If the icon file is missing, the logo stays blank.
-        If ClsB_Base.FileIO.IOExist([Global].APPLICATION_ICONA) Then
+        If ClsB_Base.IO.IOExist([Global].APPLICATION_ICONA) Then
 
             LogoImage.Source = GlobalF35.Wpf_SetJpegImage([Global].APPLICATION_ICONA)
 
@@ -71,7 +71,7 @@ Public Class WndLicense
 
     Public Sub SetWindowsControls()
 
-        MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GEA_WindowStyle.Font3D_ListView))
+        MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GEA_WindowStyle.BorderBackground_PopupWindows))
         TextBoxLic.Effect = Nothing
 
     End Sub

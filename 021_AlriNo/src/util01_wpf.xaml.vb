@@ -7,7 +7,7 @@ Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.GlobForm
 Imports ClsB_Base.Form
 Imports ClsB_Base.DBFunct
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports ClsB_Base.ToDoList
 Imports ClsB_BaseUC
 Imports LormeTo
