@@ -25,4 +25,20 @@ Public Class StartTests
         Assert.Equal(ConnectionState.Open, [Global].CN_GlobalConnection.State)
     End Sub
 
+    <Fact>
+    Public Sub SavedSettings_GiveTheConnectionStringBackAtTheNextStart()
+        ' What the settings window (util01) does on OK: the string in APPLICATION_DBCONNSTRING, then SaveConfig.
+        TestDb.NewDatabase()
+        Dim Folder As String = TestDb.NewProgramFolder(True)
+        TestDb.StartProgram(Folder)
+        Dim Nuova As String = TestDb.ConnString.Replace("OPTION=3", "OPTION=18475")
+        [Global].APPLICATION_DBCONNSTRING = Nuova
+        LormeTo.Gea.SaveConfig()
+
+        TestDb.StartProgram(Folder)
+
+        Assert.Equal(Nuova, [Global].APPLICATION_DBCONNSTRING)
+        Assert.Equal(ConnectionState.Open, [Global].CN_GlobalConnection.State)
+    End Sub
+
 End Class
