@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports System.Reflection.MethodInfo
 Imports System.Web.HttpUtility
 Imports System.IO
@@ -392,8 +393,8 @@ Partial Public Class DBClass
                 NumProg = NumProg + 1
 
                 Dim Riga As New ListViewItem("", 0)
-                Riga.ForeColor = Color.Black
-                Riga.BackColor = Color.White
+                Riga.ForeColor = System.Drawing.Color.Black
+                Riga.BackColor = System.Drawing.Color.White
                 Riga.Checked = False
                 Riga.Text = NumProg
 
@@ -405,8 +406,8 @@ Partial Public Class DBClass
             ' to 3, plus row 4 with "*".
             NumProg = NumProg + 1
             Dim RigaVuota As New ListViewItem("", 0)
-            RigaVuota.ForeColor = Color.Black
-            RigaVuota.BackColor = Color.White
+            RigaVuota.ForeColor = System.Drawing.Color.Black
+            RigaVuota.BackColor = System.Drawing.Color.White
             RigaVuota.Checked = False
             RigaVuota.Text = NumProg
             RigaVuota.SubItems.Add("*")

@@ -53,7 +53,7 @@ Partial Public Class DBClass
     ' NOTA ALLA FUNZIONE @ VARH > VARH SE NON E SPECIFICATO oVarH DEVE ESSERE USATA SOLO X GLI INPUT
 
 
-    Protected Sub TrattaCampi(ByVal TIPO As TipoTrattaCampi, ByVal Fields As Collection, ByVal FIELDNAME As String, ByRef FieldObjectPar As Object, ByVal DefaultValue As Object, Optional ByVal MaxLen As Integer = 32000, Optional ByVal DescriptionAndToolTip As String = "", Optional ByVal DGMLinkTable As String = "", Optional ByVal [NOT_USED] As String = "", Optional ByVal bReadOnly As Boolean = False, Optional ByVal bTotalForColumn As Boolean = False, Optional ByVal Format As String = "")
+    Protected Sub TrattaCampi(ByVal TIPO As TipoTrattaCampi, ByVal Fields As Collection, ByVal FIELDNAME As String, ByRef FieldObjectPar As Object, Optional ByVal DefaultValue As Object = Nothing, Optional ByVal MaxLen As Integer = 32000, Optional ByVal DescriptionAndToolTip As String = "", Optional ByVal DGMLinkTable As String = "", Optional ByVal [NOT_USED] As String = "", Optional ByVal bReadOnly As Boolean = False, Optional ByVal bTotalForColumn As Boolean = False, Optional ByVal Format As String = "")
         Try
             Form.DoEvents()
             If DGMLinkTable <> "" Then

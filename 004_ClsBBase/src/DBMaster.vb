@@ -35,6 +35,21 @@ Partial Public Class DBMaster
 
     ' ====================================================================
     Friend bSetControlField As Integer = 0
+    Private Sub SetControlField(ByVal Value As Boolean)
+        bSetControlField = CInt(IIf(Value, 1, 0))
+    End Sub
+
+    ' Codici restituiti dalle scritture (0 = nessun errore)
+    Private Const no_err As Integer = ErrInt.NoErr
+    Private Const no_err_01 As Integer = ErrInt.DbConnectionNotOpen
+    Private Const no_err_02 As Integer = ErrInt.DbConnectionNotOpen
+    Private Const no_err_03 As Integer = ErrInt.DbTableNotOpen
+    Private Const no_err_04 As Integer = ErrInt.DbFieldNotFind
+    Private Const no_err_11 As Integer = ErrInt.DbUpdateFailed
+    Private Const no_err_12 As Integer = ErrInt.DbInsertFailed
+    Private Const no_err_13 As Integer = ErrInt.DbUpdateFailed
+    Private Const no_err_14 As Integer = ErrInt.DbDeleteFailed
+    Private Const Error_DBMasterErrori As Integer = ErrInt.DbCommandFailed
     '==========================================
 
     Public RemoveRow_DGM As DataGridManager

@@ -1169,8 +1169,8 @@ Partial Public Class DataGridManager
         'TABELLA MASTER & DETTAGLIO
         _CaptDetails = UCase(_CaptDetails)
         'CAMPI DETTAGLI INSERITI SULLA MASCHERA
-        For I = 0 To CountCtrlDetail - 1
-            DATSQN = DetailsCtrlCell(I).FieldName 'LEGGE IL NOME DEL CONTROLLO
+        For I = 0 To FieldsDataGridsDetails.Count - 1
+            DATSQN = FieldsDataGridsDetails(I + 1).FieldName 'LEGGE IL NOME DEL CONTROLLO
             S = S & "," & DetailsTable & "." & DATSQN
             SELECTDETAILS_TOTAL = SELECTDETAILS_TOTAL & ",SUM(" & DetailsTable & "." & DATSQN & ")" & vbCrLf
         Next

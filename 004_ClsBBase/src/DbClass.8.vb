@@ -742,5 +742,15 @@ Partial Public Class DBClass
 
     End Sub
 
+    ''' <summary>
+    ''' Prints the document prepared in Printer: asking print or preview, or with APPLICATION_PRINTPREVIEW.
+    ''' </summary>
+    Protected Sub Print_PrintDocument(ByVal Printer As Object, Optional ByVal NOT_USED As String = "", Optional ByVal AskPrintOrPreview As Boolean = False)
+        If AskPrintOrPreview Then
+            Printer.PrintDoc("ASK")
+        Else
+            Printer.PrintDoc(APPLICATION_PRINTPREVIEW)
+        End If
+    End Sub
 
 End Class

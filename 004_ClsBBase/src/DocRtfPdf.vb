@@ -108,7 +108,7 @@ Public Class DocRtfPdf
             Case TypeDoc.Pdf
                 writer = PdfWriter.GetInstance(Documento, OS)
             Case TypeDoc.Rtf
-                writer = iTextSharp.text.rtf.RtfWriter.GetInstance(Documento, OS)
+                writer = iTextSharp.text.rtf.RtfWriter2.GetInstance(Documento, OS)
         End Select
 
     End Sub
@@ -145,8 +145,7 @@ Public Class DocRtfPdf
         If Not System.IO.File.Exists(FileTagXML) Then Exit Sub
         If Not System.IO.File.Exists(FileXML) Then Exit Sub
 
-        Dim mhandler As New iTextSharp.text.xml.ITextmyHandler(Documento, New iTextSharp.text.xml.TagMap(FileTagXML))
-        mhandler.Parse(FileXML)
+        iTextSharp.text.xml.XmlParser.Parse(Documento, FileXML, FileTagXML)
     End Sub
 
     ''' <summary>
@@ -663,7 +662,7 @@ Public Class DocRtfPdf
         Dim wX As Single = ConvertCmToPoints(PosX, Asse.x)
         Dim wY As Single = ConvertCmToPoints(PosY, Asse.y)
 
-        Dim wColor As New iTextSharp.text.Color(Drawing.Color.Black)
+        Dim wColor As New iTextSharp.text.BaseColor(System.Drawing.Color.Black)
         Dim jpeg As iTextSharp.text.Image = Nothing
 
 

@@ -42,11 +42,13 @@ Public Enum ErrInt
     DbUpdateDetailsFailed = 223
     DbDeleteDetailsFailed = 224
     DbUpdatePropertyDetailsFailed = 225
+    SaveDB = DbUpdateFailed
 
     ModifyDBNotAllowed = 261
 
     DbTransactionNotAllowed = 271
     DbTransactionInsertFailed = 272
+    RollBack = DbTransactionInsertFailed
 
     Stream_Generico = 901
     Stream_NoRead = 902
@@ -64,6 +66,7 @@ Public Enum ErrInt
     DataGrid_NoMasterTable = 1103
     DataGrid_NoMasterWhere = 1104
     DataGrid_NoOrderBy = 1105
+    WpfLoadGridError = DataGrid_Generico
 
     Comm_Generic = 1201
     Comm_MailNotSend = 1202

@@ -235,7 +235,7 @@ Public Class Errore
             OutMsgErr = ""
         End Try
     End Function
-    Public Sub ManagedInternalError(PageName As String, Funzione As String, ErroreInt As Integer, Optional MsgErr As String = "", Optional LabelValidate As Object = Nothing, Optional TraceLog As Boolean = False)
+    Public Sub ManagedInternalError(Optional PageName As String = "", Optional Funzione As String = "", Optional ErroreInt As Integer = 0, Optional MsgErr As String = "", Optional LabelValidate As Object = Nothing, Optional TraceLog As Boolean = False)
         Dim msgErrStr As String = ""
         msgErrStr += Traduci("Attenzione !!") & vbCrLf
         ' ErroreInt is converted to ErrInt for the lookup; a code with no entry gets an empty

@@ -347,12 +347,12 @@ Partial Public Module Form
                 Select Case CT.GetType.ToString
                     Case "System.Web.UI.WebControls.TextBox", "System.Web.UI.WebControls.DropDownList", "System.Web.UI.WebControls.ListBox", "System.Web.UI.WebControls.CheckBoxList"
                         If Not Enabled Then
-                            CT.BackColor = Drawing.Color.DimGray
+                            CT.BackColor = System.Drawing.Color.DimGray
                         Else
                             CT.BackColor = GBL_COLOR_TEXTB
                         End If
                     Case "System.Web.UI.WebControls.Label"
-                        CT.forecolor = Drawing.Color.DimGray ' cambio il forecolor del test per infradiciare lo stato Disabled
+                        CT.forecolor = System.Drawing.Color.DimGray ' cambio il forecolor del test per infradiciare lo stato Disabled
                 End Select
             End If
         Catch ex As Exception

@@ -237,7 +237,7 @@ Partial Public Module Form
   '-----------------------------------------------------------------------------------------------------
   'Routine pubblica per verificare l'esistenza del permesso di accedere ad un determinato modulo
   '-----------------------------------------------------------------------------------------------------
-  Public Function IsFormPermit(ByVal FormName As String, ByVal FormMod As String, Optional ByVal VerType As FormPermit_Verify = FormPermit_Verify.AllowEnter) As Boolean
+  Public Function IsFormPermit(ByVal FormName As String, Optional ByVal FormMod As String = "", Optional ByVal VerType As FormPermit_Verify = FormPermit_Verify.AllowEnter) As Boolean
     Dim AllowEnter As Boolean, FP As Collection, I As Integer, J As Integer, F As FormPermit, ON_STAR As Boolean, IdxStar As Integer, SP As String
 
     'Se la form permit non è attiva non verifica i permessi e ritorna true

@@ -351,7 +351,7 @@ Partial Public Module [Global]
                 If IsWebProject() Then
                     Try
                         InvioEMail_Form(SendTo, Subject, Body, "", "")
-                        InvioEMail = ErrInt.Ok
+                        InvioEMail = ErrInt.NoErr
                         Exit Function
                     Catch ex_in_Form_not_OK As Exception
                         GBL_WORKING_MONITOR &= "Function InvioEmail. " & ex.Message & vbCrLf
@@ -401,7 +401,7 @@ Partial Public Module [Global]
         End Try
 
         If ReqMsgConf Then Messaggio("Mail inviata Correttamente", "", True, False, False)
-        InvioEMail = ErrInt.Ok
+        InvioEMail = ErrInt.NoErr
     End Function
 
     Public Function InvioEMail_ConSystemWebMail(ByVal From As String, _
@@ -512,7 +512,7 @@ Partial Public Module [Global]
                 If IsWebProject() Then
                     Try
                         InvioEMail_Form(SendTo, Subject, Body, "", "")
-                        InvioEMail_ConSystemWebMail = ErrInt.Ok
+                        InvioEMail_ConSystemWebMail = ErrInt.NoErr
                         Exit Function
                     Catch ex_in_Form_not_OK As Exception
                         GBL_WORKING_MONITOR &= "Function InvioEmail. " & ex.Message & vbCrLf
@@ -562,7 +562,7 @@ Partial Public Module [Global]
         End Try
 
         If ReqMsgConf Then Messaggio("Mail inviata Correttamente", "", True, False, False)
-        InvioEMail_ConSystemWebMail = ErrInt.Ok
+        InvioEMail_ConSystemWebMail = ErrInt.NoErr
     End Function
 
 

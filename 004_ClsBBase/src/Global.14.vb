@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports System.Net.NetworkInformation
 Imports system.web.HttpContext
 Imports System.Xml.XPath

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports System.Data
 Imports System.Data.SqlClient
 Imports VB = Microsoft.VisualBasic
@@ -856,7 +857,7 @@ Partial Public Module [Global]
             For Each o In collIn
                 Dim itemType As Type = o.GetType()
                 ' GetFields returns public fields only; properties are not written.
-                Dim itemFields() As Reflection.FieldInfo = itemType.GetFields()
+                Dim itemFields() As System.Reflection.FieldInfo = itemType.GetFields()
 
                 'INTEST
                 If FirstTime = True Then

@@ -201,7 +201,7 @@ Public Module [Global]
             ' The text reports ReadErr as the number of variables not loaded; with the example
             ' total of 3 it reads "Non sono state caricate 3 variabili." The method then simply
             ' returns, and it does not reread any setting.
-            ErroreGestito(Nothing, "Configuration Setting", GlobalMSGGestitoType.ONExLINEbox, "Non sono state caricate " & ReadErr & " variabili.", Nothing)
+            ErroreGestito(Nothing, "Configuration Setting", ErrInt.NoConfSetting, "Non sono state caricate " & ReadErr & " variabili.", Nothing)
 
         End If
     End Sub

@@ -5,6 +5,7 @@ Partial Public Module [Global]
 
     Public Enum GlobalLanguage
         Unknown = 0
+        Automatic = Unknown
         Italian = 1
         English = 2
         Franch = 3
@@ -45,6 +46,9 @@ Partial Public Module [Global]
         Insert = 1
         Delete = 2
         Modify = 3
+        MF_Insert = Insert
+        MF_Delete = Delete
+        MF_Modify = Modify
     End Enum
 
     Public Enum WEB_CRLF
@@ -100,7 +104,51 @@ Partial Public Module [Global]
 
     Public Class Global_DatiAnag
         Inherits ServiceReference1.Global_DatiAnag
+        Public Sub SetDefault()
+            RagSoc = "" : RagSoc2 = "" : Indi = "" : Indi2 = "" : CAP = 0 : Zip = "" : Com = "" : Prov = "" : Naz = ""
+            Telefono = "" : Fax = "" : Cell = "" : EMail = "" : Web = ""
+        End Sub
     End Class
+
+    ''' <summary>
+    ''' What the program passes to an add-in module.
+    ''' </summary>
+    Public Class Global_AddInModule_Marshall
+    End Class
+
+    ''' <summary>
+    ''' An add-in module: the program asks it for its menu and starts its forms by name.
+    ''' </summary>
+    Public Interface iBF_AddInModule
+        Function GetMenu_Wpf(ByVal Mashall As Global_AddInModule_Marshall) As Global_AddInModule_Command()
+        Sub SetMenu(ByVal Menu As System.Windows.Forms.MenuItem, ByVal Treeview1 As System.Windows.Forms.TreeView, ByVal Mashall As Global_AddInModule_Marshall)
+        Function SetSearch(ByVal FormName As String, ByVal ExternalWhere As String, ByVal Mashall As Global_AddInModule_Marshall) As String
+        Function StartForm(ByVal FormName As String, ByVal Parameters As String, ByVal Mashall As Global_AddInModule_Marshall) As String
+        Function DoSomething(ByVal ActionName As String, ByVal ActionObject As Object, ByVal Mashall As Global_AddInModule_Marshall) As String
+    End Interface
+
+    ''' <summary>
+    ''' Appends a menu entry; entry 0 stays empty, the list starts at 1.
+    ''' </summary>
+    Public Sub Add_DRATAVIO_Command(ByRef Commands() As Global_AddInModule_Command, ByVal Description As String, ByVal Command As String, ByVal Level As Integer, Optional ByVal NotAllowed As Boolean = False)
+        Dim N As Integer = 1
+        If Not Commands Is Nothing Then N = UBound(Commands) + 1
+        ReDim Preserve Commands(N)
+        Commands(N).Description = Description
+        Commands(N).Command = Command
+        Commands(N).Level = Level
+        Commands(N).NotAllowed = NotAllowed
+    End Sub
+
+    ''' <summary>
+    ''' Marks NotAllowed the entries whose form the user may not enter.
+    ''' </summary>
+    Public Sub VerPermit_DRATAVIO_Command(ByRef Commands() As Global_AddInModule_Command)
+        If Commands Is Nothing Then Exit Sub
+        For i As Integer = 1 To UBound(Commands)
+            If Conv(Commands(i).Command, VariantType.String, "") <> "" AndAlso Not Form.IsFormPermit(Commands(i).Command) Then Commands(i).NotAllowed = True
+        Next
+    End Sub
 
     ''' <summary>
     ''' What DBReader (a query) and XMLXPathReader (an XML file) have in common.
@@ -112,5 +160,36 @@ Partial Public Module [Global]
         Function GetFieldValue(ByVal FieldName As Object) As Object
         Sub Close()
     End Interface
+
+    ''' <summary>
+    ''' Shows a progress text in a label (Content) or a text box / text block (Text); nothing when
+    ''' there is no label.
+    ''' </summary>
+    Public Sub LabelEstr_SetText(ByVal Label As Object, ByVal Text As String, Optional ByVal NOT_USED As Boolean = False)
+        If Label Is Nothing Then Exit Sub
+        If TypeOf Label Is System.Windows.Controls.ContentControl Then
+            Label.Content = Text
+        Else
+            Label.Text = Text
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The control drawn as a PNG image, scaled down so its longer side is at most MaxDimension
+    ''' pixels (0 keeps its size).
+    ''' </summary>
+    Public Function ConvControlToByteArray(ByVal Control As FrameworkElement, Optional ByVal MaxDimension As Long = 0) As Byte()
+        Dim Lato As Double = Math.Max(Math.Max(Control.ActualWidth, Control.ActualHeight), 1)
+        Dim Scala As Double = 1
+        If MaxDimension > 0 AndAlso Lato > MaxDimension Then Scala = MaxDimension / Lato
+        Dim RTB As New RenderTargetBitmap(CInt(Math.Max(1, Control.ActualWidth * Scala)), CInt(Math.Max(1, Control.ActualHeight * Scala)), 96 * Scala, 96 * Scala, PixelFormats.Pbgra32)
+        RTB.Render(Control)
+        Dim Enc As New PngBitmapEncoder
+        Enc.Frames.Add(BitmapFrame.Create(RTB))
+        Using MS As New System.IO.MemoryStream
+            Enc.Save(MS)
+            Return MS.ToArray
+        End Using
+    End Function
 
 End Module

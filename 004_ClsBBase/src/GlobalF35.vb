@@ -1301,16 +1301,16 @@ Public Module GlobalF35
         ' returned, so Wpf_MessageBox_SI_NO answers True without asking anyone.
         If IsWebProject() Then
             Dim dr As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.OK
-            Dim err As String = Messaggio(Msg)
+            Messaggio(Msg)
             Return dr
 
         ElseIf IsWebService() Then
             Dim dr As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.OK
-            Dim err As String = Messaggio(Msg)
+            Messaggio(Msg)
             Return dr
         ElseIf IsJobProject() Then
             Dim dr As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.OK
-            Dim err As String = Messaggio(Msg)
+            Messaggio(Msg)
             Return dr
         Else
             ' A caption built by SetWindow, such as "Clienti (WndClienti)", loses its window-name

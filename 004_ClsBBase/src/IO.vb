@@ -43,7 +43,7 @@ Public Module IO
                     Dim oRet As Object = Nothing
                     ' Fallback to the application's appSettings when the loaded array has no such
                     ' field; a hit is treated as if it came from the array.
-                    oRet = Configuration.ConfigurationManager.AppSettings.Item(FIELDNAME)
+                    oRet = System.Configuration.ConfigurationManager.AppSettings.Item(FIELDNAME)
                     If oRet IsNot Nothing Then
                         Ris.FieldName = UCase(FIELDNAME)
                         Ris.Fieldvalue = oRet
@@ -56,7 +56,7 @@ Public Module IO
                     ' nowhere, FieldObject keeps the caller's value and the result is 0.
                     Select Case FieldObject.GetType.ToString
                         Case "System.Drawing.Color"
-                            FieldObject = Drawing.Color.FromName(Ris.Fieldvalue)
+                            FieldObject = System.Drawing.Color.FromName(Ris.Fieldvalue)
                         Case Else
                             FieldObject = Ris.Fieldvalue
                     End Select
@@ -1001,7 +1001,7 @@ Re_Igs:
 
     Private Function IOGetList(ByVal FolderName As String, ByVal P As ClsB_Base.IOFileProperties, Optional ByVal Pattern As String = "") As String()
         ' Stays Nothing when the folder is missing or nothing matches.
-        IOGetList = Nothing
+        Dim Lista() As String = Nothing
         Try
             If Pattern = "" Then
                 Pattern = "*.*"
@@ -1022,8 +1022,8 @@ Re_Igs:
                         ' Folders whose attributes hold any flag besides Directory, such as hidden
                         ' or read-only ones, are left out.
                         If direct.Attributes = System.IO.FileAttributes.Directory Then ' XP ok
-                            ReDim Preserve IOGetList(cnt)
-                            IOGetList(cnt) = direct.FullName
+                            ReDim Preserve Lista(cnt)
+                            Lista(cnt) = direct.FullName
                             cnt = cnt + 1
                         End If
                     Next
@@ -1032,8 +1032,8 @@ Re_Igs:
                     Dim filesystems() As System.IO.FileSystemInfo = odi.GetFileSystemInfos(Pattern)
                     For Each filesystem In filesystems
                         If filesystem.Attributes <> System.IO.FileAttributes.Directory Then
-                            ReDim Preserve IOGetList(cnt)
-                            IOGetList(cnt) = filesystem.FullName
+                            ReDim Preserve Lista(cnt)
+                            Lista(cnt) = filesystem.FullName
                             cnt = cnt + 1
                         End If
                     Next
@@ -1041,6 +1041,7 @@ Re_Igs:
         Catch ex As Exception
             Dim xxxx As String = ""
         End Try
+        Return Lista
     End Function
     Private Function IOGetListC(ByVal FolderName As String, ByVal P As ClsB_Base.IOFileProperties, Optional ByVal Pattern As String = "") As Collection
         IOGetListC = New Collection

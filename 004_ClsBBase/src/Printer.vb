@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports System.Drawing
 Imports System.Drawing.Printing
 ''' <summary>
@@ -540,7 +541,7 @@ Public Class Printer
                 Me.FontSize = 24
                 'Calc maximum Font Size starting from Font Size until 0.2 decrementing 0.1
                 Do
-                    Me._Font = New Drawing.Font(Me.FontName, Me.FontSize, iFontStyle)
+                    Me._Font = New System.Drawing.Font(Me.FontName, Me.FontSize, iFontStyle)
                     If Me.MarginManager Then
                         If (Me._Font.Size / 1.1 * Me.ChrPerRow) <= CInt(e.MarginBounds.Width) Then
                             Exit Do
@@ -554,7 +555,7 @@ Public Class Printer
                 Loop Until Me.FontSize < 0.2
 
             Else
-                Me._Font = New Drawing.Font(Me.FontName, Me.FontSize, iFontStyle)
+                Me._Font = New System.Drawing.Font(Me.FontName, Me.FontSize, iFontStyle)
             End If
         End If
 
@@ -624,7 +625,7 @@ Public Class Printer
             ' StampaIntestazione.
             If Me.StampaIntestazione Then
                 Dim M_Pen As System.Drawing.Pen
-                M_Pen = New Pen(Drawing.Color.Black, 0.4)
+                M_Pen = New Pen(System.Drawing.Color.Black, 0.4)
                 'Stampo un box
                 e.Graphics.DrawLine(M_Pen, leftMargin, TopMargin, rightMargin, TopMargin)
                 e.Graphics.DrawLine(M_Pen, leftMargin, TopMargin, leftMargin, bottomMargin)
@@ -740,7 +741,7 @@ Public Class Printer
                         End Try
                     ElseIf Left(GPr.Text, Len(Me.PrefissoLine)) = Me.PrefissoLine Then
                         'PREP DOC IN PDF
-                        Dim M_Pen As System.Drawing.Pen = New Drawing.Pen(Drawing.Color.Black, 0.2)
+                        Dim M_Pen As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.Black, 0.2)
                         If GPr.ForeColor IsNot Nothing Then
                             M_Pen.Color = CType(GPr.ForeColor, System.Drawing.Color)
                         End If
@@ -750,7 +751,7 @@ Public Class Printer
                         ' The fill is a run of vertical lines every 0.01 cm (0.1 mm), so a 3 cm
                         ' wide area takes about 301 lines. An X_End below X draws nothing.
                         For I = GPr.X To GPr.X_End Step 0.01
-                            Dim M_Pen As System.Drawing.Pen = New Drawing.Pen(Drawing.Color.Black, 0.1)
+                            Dim M_Pen As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.Black, 0.1)
                             If GPr.BackColor IsNot Nothing Then
                                 M_Pen.Color = CType(GPr.BackColor, System.Drawing.Color)
                             End If
@@ -768,7 +769,7 @@ Public Class Printer
                             If GPr.FontItalic Then
                                 iFontStyle = System.Drawing.FontStyle.Italic
                             End If
-                            Dim l_Font As System.Drawing.Font = New Drawing.Font(GPr.FontName, GPr.FontSize, iFontStyle)
+                            Dim l_Font As System.Drawing.Font = New System.Drawing.Font(GPr.FontName, GPr.FontSize, iFontStyle)
                             e.Graphics.PageUnit = System.Drawing.GraphicsUnit.Millimeter
 
                             Dim M_Brush As System.Drawing.Brush = System.Drawing.Brushes.Black
@@ -818,7 +819,7 @@ Public Class Printer
                 ' below the body, not at the bottom of the page.
                 If i = 1 Then
                     Dim M_Pen As System.Drawing.Pen
-                    M_Pen = New Pen(Drawing.Color.Black, 0.4)
+                    M_Pen = New Pen(System.Drawing.Color.Black, 0.4)
                     'Stampo un box
                     yPosLine = TopMargin + (lineCount * _Font.GetHeight(e.Graphics))
                     e.Graphics.DrawLine(M_Pen, leftMargin, yPosLine, rightMargin, yPosLine)
@@ -888,8 +889,8 @@ Public Class Printer
                     Y = Me.PaperSize_Height - 0.3
                 End If
 
-                Dim M_Font As Drawing.Font
-                M_Font = New Drawing.Font("Arial", 7, FontStyle.Bold)
+                Dim M_Font As System.Drawing.Font
+                M_Font = New System.Drawing.Font("Arial", 7, FontStyle.Bold)
                 Dim txt As String = "Printed by  " & VENDOR_SITE
                 txt = txt.Replace("http://www.", "")
                 e.Graphics.DrawString(txt, M_Font, System.Drawing.Brushes.Black, X, Y, New StringFormat())
@@ -926,10 +927,10 @@ Public Class Printer
         Dim PosDatiY As Single = PY
 
         e.Graphics.PageUnit = System.Drawing.GraphicsUnit.Millimeter
-        Dim M_PenBlack As System.Drawing.Pen = New Drawing.Pen(Drawing.Color.Black, 0)
-        Dim M_PenWhite As System.Drawing.Pen = New Drawing.Pen(Drawing.Color.White, 0)
-        Dim M_BrushBlack As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(Drawing.Color.Black)
-        Dim M_BrushWhite As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(Drawing.Color.White)
+        Dim M_PenBlack As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.Black, 0)
+        Dim M_PenWhite As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.White, 0)
+        Dim M_BrushBlack As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
+        Dim M_BrushWhite As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.White)
 
         Dim m_Bar_En_Num As Boolean = False
 

@@ -134,6 +134,6 @@ Public Class TabellaStampe
         ' The flag is cleared just before it is tested, so this always ends by returning 0.
         ValidateOnError = False
         ValidateError = ""
-        If ValidateOnError = True Then Return +DBErr.OBJECT_ERR_VALIDATE
+        If ValidateOnError = True Then Return +ErrInt.NoValidate
     End Function
 End Class
