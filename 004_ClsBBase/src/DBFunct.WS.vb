@@ -101,4 +101,18 @@ Partial Public Module DBFunct
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Downloads the database file NomeDB from the service into FileDest: 0 when done, 1 when not.
+    ''' </summary>
+    Public Function WS_UTL_DownloadFile(ByVal NomeDB As String, ByVal FileDest As String, Optional ByVal NOT_USED As Boolean = False) As Long
+        Try
+            Dim B As Byte() = GetServizioDatabase().UTL_DownloadFile(GetLoginDataService(), "", NomeDB)
+            If B Is Nothing Then Return 1
+            System.IO.File.WriteAllBytes(FileDest, B)
+            Return 0
+        Catch ex As Exception
+            Return 1
+        End Try
+    End Function
+
 End Module

@@ -463,6 +463,18 @@ Partial Public Module DBFunct
     End Function
 
     ''' <summary>
+    ''' The number 0 as a single-precision column expression of the current engine.
+    ''' </summary>
+    Public Function CastZeroToSingle() As String
+        Select Case Get_oTipoComandiSQL()
+            Case TipoComandiSQL.ComandiAccessDAO2007 : Return "CSng(0)"
+            Case TipoComandiSQL.ComandiMySQL : Return "CAST(0 AS DECIMAL(18,6))"
+            Case TipoComandiSQL.ComandiOracleStringConnection, TipoComandiSQL.ComandiOracleTNSConnection : Return "CAST(0 AS FLOAT)"
+            Case Else : Return "CAST(0 AS REAL)"
+        End Select
+    End Function
+
+    ''' <summary>
     ''' Joins NewTable to the FROM text Prec with a LEFT JOIN on OnClause. Access wants each join
     ''' in brackets.
     ''' </summary>

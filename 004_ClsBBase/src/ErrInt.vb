@@ -5,6 +5,7 @@
 Public Enum ErrInt
     NoErr = 0
     Generic = 1
+    err_Shared = Generic
     NoVerify = 2
     NoValidate = 3
     NoConfSetting = 4

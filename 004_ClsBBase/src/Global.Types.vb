@@ -15,6 +15,8 @@ Partial Public Module [Global]
         Greek = 7
     End Enum
 
+    Public Const GBL_LAN_ITALIAN As GlobalLanguage = GlobalLanguage.Italian
+
     ''' <summary>
     ''' Input copies a variable into its control, Output copies the control back into the variable.
     ''' </summary>

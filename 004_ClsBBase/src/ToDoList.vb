@@ -1,6 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Forms
-Module ToDoList
+Public Module ToDoList
     Public GBL_MSG_TODOLIST As String = "Attività Pianificate"
     Private TDL1 = Nothing '-- Todo List Companny
     Private TDL2 = Nothing '-- Todo List User

@@ -55,10 +55,10 @@ Partial Public Module [Global]
                 s = DBFunct.ConvertSQL(s, sVarType, False)
             ' Members such as DateValue are late-bound on Object, so a control lacking them fails
             ' only at runtime.
-            Case "FennoLioUC.UCWPF_Date"
+            Case "ClsB_BaseUC.UCWPF_Date"
                 Variable = ConvDD_SoloData(CDate(Control.DateValue))
                 s = DBFunct.CSQL(ConvDD_SoloData(CDate(Control.DateValue)), ConvSQL.DATE_CV, False)
-            Case "FennoLioUC_Gruppi.UCWPF_DateTime", "FennoLioUC.UCWPF_Time"
+            Case "ClsB_BaseUC_Gruppi.UCWPF_DateTime", "ClsB_BaseUC.UCWPF_Time"
                 Variable = Conv(Control.DateTimeValue, VariantType.Date, "")
                 s = DBFunct.CSQL(Control.DateTimeValue, ConvSQL.DATE_CV, False)
             Case "System.Windows.Forms.CheckBox"
@@ -67,13 +67,13 @@ Partial Public Module [Global]
             Case "System.Windows.Controls.CheckBox"
                 Variable = ConvertStringToObject(Control.IsChecked, sVarType)
                 s = DBFunct.ConvertSQL(Control.IsChecked, sVarType, False)
-            Case "FennoLioForm.LinkTable", "FennoLioUC.UCWPF_LinkTable"
+            Case "FennoLioForm.LinkTable", "ClsB_BaseUC.UCWPF_LinkTable"
                 Variable = ConvertStringToObject(Control.TxtCod.Text, sVarType)
                 s = DBFunct.ConvertSQL(Control.TxtCod.Text, sVarType, False)
-            Case "FennoLioForm.SuperRadioButton", "FennoLioUC.UCWPF_RadioButton"
+            Case "FennoLioForm.SuperRadioButton", "ClsB_BaseUC.UCWPF_RadioButton"
                 Variable = ConvertStringToObject(Control.SelectedIndex, sVarType)
                 s = DBFunct.ConvertSQL(Control.SelectedIndex, sVarType, False)
-            Case "FennoLioForm.SuperText", "FennoLioUC.UCWPF_SuperText"
+            Case "FennoLioForm.SuperText", "ClsB_BaseUC.UCWPF_SuperText"
                 Variable = ConvertStringToObject(Control.TextBase, sVarType)
                 s = DBFunct.ConvertSQL(Control.TextBase, sVarType, False)
             Case "FennoLioForm.SuperListBox"

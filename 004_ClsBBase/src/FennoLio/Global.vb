@@ -179,18 +179,18 @@ Partial Public Module [Global]
                         If Tooltip <> "" Then CType([Control], System.Windows.Controls.ComboBox).ToolTip = Tooltip
 
                     End With
-                Case "FennoLioUC.UCWPF_Date"
+                Case "ClsB_BaseUC.UCWPF_Date"
                     [Control].DateValue = Conv(v, VariantType.Date, "")
                     If Tooltip <> "" Then [Control].ToolTip = Tooltip
-                Case "FennoLioUC_Gruppi.UCWPF_DateTime", "FennoLioUC.UCWPF_Time"
+                Case "ClsB_BaseUC_Gruppi.UCWPF_DateTime", "ClsB_BaseUC.UCWPF_Time"
                     [Control].DateTimeValue = Conv(v, VariantType.Date, "")
                     If Tooltip <> "" Then [Control].ToolTip = Tooltip
-                Case "FennoLioForm.LinkTable", "FennoLioUC.UCWPF_LinkTable"
+                Case "FennoLioForm.LinkTable", "ClsB_BaseUC.UCWPF_LinkTable"
                     [Control].TxtCod.Text = Conv(v, VariantType.String, "")
                     If MaxLength > 0 Then [Control].TxtCod.MaxLength = MaxLength
                     If Tooltip <> "" Then [Control].ToolTip = Tooltip
 
-                Case "FennoLioForm.SuperRadioButton", "FennoLioUC.UCWPF_RadioButton"
+                Case "FennoLioForm.SuperRadioButton", "ClsB_BaseUC.UCWPF_RadioButton"
                     ' Value is converted to Integer and used as the position of the option to
                     ' select.
                     [Control].SelectedIndex = Conv(v, VariantType.Integer, "")
@@ -220,7 +220,7 @@ Partial Public Module [Global]
                     Catch ex As Exception
 
                     End Try
-                Case "FennoLioForm.SuperText", "FennoLioUC.UCWPF_SuperText"
+                Case "FennoLioForm.SuperText", "ClsB_BaseUC.UCWPF_SuperText"
                     [Control].TextBase = Conv(v, VariantType.String, "")
                     If Tooltip <> "" Then [Control].ToolTip = Tooltip
                 Case "System.Windows.Controls.TextBox"
