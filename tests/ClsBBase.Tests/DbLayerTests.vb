@@ -1,0 +1,141 @@
+''' <summary>
+''' An entity written the way the business classes write theirs: a DBClass over one table.
+''' </summary>
+Public Class ArticoloProva
+    Inherits DBClass
+
+    Private _Cod As String
+    Public Descri As String
+    Public Prezzo As Double
+    Public Attivo As Boolean
+    Public DataIns As Date
+
+    Public Sub New(Optional ByVal iCod As String = "")
+        SetPropertiesDefault()
+        Table = "T_ARTICOLI"
+        _Cod = iCod
+        If _Cod <> "" Then ReadTable()
+    End Sub
+
+    Protected Overrides Sub TrattaListaChiavi(ByVal TIPO As TipoTrattaCampi)
+        TrattaCampi(TIPO, ListPrimaryKeys, "AR_COD", _Cod, , 20, "Codice")
+    End Sub
+
+    Protected Overrides Sub TrattaListaCampi(ByVal TIPO As TipoTrattaCampi)
+        TrattaCampi(TIPO, ListFields, "AR_DESCRI", Descri, "", 60, "Descrizione")
+        TrattaCampi(TIPO, ListFields, "AR_PREZZO", Prezzo, 0, 12, "Prezzo")
+        TrattaCampi(TIPO, ListFields, "AR_ATTIVO", Attivo, False, , "Attivo")
+        TrattaCampi(TIPO, ListFields, "AR_DATAINS", DataIns, #1/1/1900#, 10, "Data")
+    End Sub
+
+    Public Function Salva(ByVal iCod As String) As Integer
+        _Cod = iCod
+        Salva_Start(True, Nothing, Nothing)
+        Return Salva_Stop(DBCLASS_ULTERR)
+    End Function
+End Class
+
+Public Class DbLayerTests
+    Private Const MARIADB As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_clsbbase;USER=erp;PASSWORD=erp;OPTION=3"
+
+    Public Sub New()
+        Using CN As New MySqlConnector.MySqlConnection("Server=127.0.0.1;Port=3306;User ID=erp;Password=erp")
+            CN.Open()
+            Using C = CN.CreateCommand()
+                C.CommandText = "CREATE DATABASE IF NOT EXISTS erp_clsbbase; USE erp_clsbbase; DROP TABLE IF EXISTS T_ARTICOLI; " &
+                    "CREATE TABLE T_ARTICOLI (AR_COD VARCHAR(20) NOT NULL PRIMARY KEY, AR_DESCRI VARCHAR(60), AR_PREZZO DOUBLE, AR_ATTIVO TINYINT(1), AR_DATAINS DATETIME)"
+                C.ExecuteNonQuery()
+            End Using
+        End Using
+        ' As the program's settings do: the connection string, no dialogs while loading, logs under a temp folder.
+        APPLICATION_LOADING = True
+        APPLICATION_DBPATH = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_tests")
+        COMPANY_NAME = "PROVA"
+        APPLICATION_DBCONNSTRING = MARIADB
+        CN_GlobalConnectionString = MARIADB
+        DBFunct.SetTIPODB(MARIADB)
+    End Sub
+
+    <Fact>
+    Public Sub DBClass_SavesAndReadsBackARow()
+        Dim A As New ArticoloProva
+        A.Descri = "Vite dell'8"
+        A.Prezzo = 12.5
+        A.Attivo = True
+        A.DataIns = #3/14/2026 10:30:00 AM#
+        Assert.Equal(0, A.Salva("V8"))
+
+        Dim R As New ArticoloProva("V8")
+        Assert.Equal("Vite dell'8", R.Descri)
+        Assert.Equal(12.5, R.Prezzo)
+        Assert.True(R.Attivo)
+        Assert.Equal(#3/14/2026 10:30:00 AM#, R.DataIns)
+
+        R.Prezzo = 13
+        Assert.Equal(0, R.Salva("V8"))
+        Assert.Equal(13.0, CDbl(DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = " & DBFunct.CSQL("V8", ConvSQL.CHAR_CV), "AR_PREZZO")))
+    End Sub
+
+    <Fact>
+    Public Sub DBMaster_ReadsTheRowsOfAQuery()
+        Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A1', 'uno'), ('A2', 'due')"))
+        Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI ORDER BY AR_COD")
+        Assert.Equal(2, M.MaxRows)
+        Assert.True(M.Read)
+        Assert.Equal("uno", M.GetFieldValue("AR_DESCRI"))
+        M.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteSQL_FailingQuery_ReturnsItsCodeAndLogsIt()
+        Dim Righe As Integer
+        Assert.Equal(CInt(ErrInt.DbSelectFailed), DBFunct.ExecuteSQL("SELECT * FROM T_NESSUNA", Nothing, "Lettura prova", Nothing, True, False, Righe))
+        Assert.Equal(CInt(ErrInt.DbUpdateFailed), DBFunct.ExecuteSQL("UPDATE T_NESSUNA SET X = 1"))
+        Dim LogFile As String = System.IO.Path.Combine(GetPath_Log("PROVA"), "ErrorLog_" & ConvD_AAAAMMGG(Now.Date) & ".txt")
+        Dim Testo As String = File.ReadAllText(LogFile)
+        Assert.Contains("errore n.211", Testo)
+        Assert.Contains("Lettura prova Query failed : SELECT * FROM T_NESSUNA", Testo)
+        Assert.Contains("errore n.213", Testo)
+    End Sub
+
+    <Fact>
+    Public Sub CSQL_WritesLiteralsForEachEngine()
+        Dim D As Date = #12/31/2025 11:05:09 PM#
+        Try
+            DBFunct.SetTIPODB(MARIADB)
+            Assert.Equal("'l''albero \\ c:'", DBFunct.CSQL("l'albero \ c:", ConvSQL.CHAR_CV))
+            Assert.Equal("'%50%'", DBFunct.CSQL("50", ConvSQL.CHAR_CV, True))
+            Assert.Equal("'2025-12-31 23:05:09'", DBFunct.CSQL(D, ConvSQL.DATE_CV))
+            Assert.Equal("1", DBFunct.CSQL(True, ConvSQL.BOOL_CV))
+            Assert.Equal("1234.5", DBFunct.CSQL(1234.5, ConvSQL.DOUBLE_CV))
+            Assert.Equal("7", DBFunct.ConvertSQL(7, "System.Int32"))
+            Assert.Equal("'x'", DBFunct.CSQL("x"))
+
+            DBFunct.SetTIPODB("Provider=Microsoft.Jet.OleDb.4.0;Data Source=C:\DATI\AZIENDA.MDB;")
+            Assert.Equal("'l''albero \ c:'", DBFunct.CSQL("l'albero \ c:", ConvSQL.CHAR_CV))
+            Assert.Equal("#12/31/2025 23:05:09#", DBFunct.CSQL(D, ConvSQL.DATE_CV))
+            Assert.Equal("True", DBFunct.CSQL(1, ConvSQL.BOOL_CV))
+            Assert.Equal("(A LEFT JOIN B ON A.K = B.K)", DBFunct.DBCreaJoin("A", "B", "A.K = B.K"))
+
+            DBFunct.SetTIPODB("Provider=SQLOleDb.1;Data Source=localhost;Initial Catalog=GEA;")
+            Assert.Equal("'20251231 23:05:09'", DBFunct.CSQL(D, ConvSQL.DATE_CV))
+            Assert.Equal("0", DBFunct.CSQL(False, ConvSQL.BOOL_CV))
+            Assert.Equal("NULL", DBFunct.CSQL(DBNull.Value, ConvSQL.DATE_CV))
+        Finally
+            DBFunct.SetTIPODB(MARIADB)
+        End Try
+    End Sub
+End Class
+
+Public Class CrypterTests
+    <Fact>
+    Public Sub Crypter_EncryptsAndDecryptsBack()
+        For Each Modo As CryptMode In {CryptMode.CryptoService, CryptMode.Rijndael, CryptMode.TripleDES}
+            Dim C As New Crypter("chiave segreta", Modo)
+            Dim E As String = C.Encrypt("Password=erp;")
+            Assert.NotEqual("Password=erp;", E)
+            Assert.Equal("Password=erp;", New Crypter("chiave segreta", Modo).Decrypt(E))
+            Assert.NotEqual("Password=erp;", New Crypter("altra chiave", Modo).Decrypt(E))
+        Next
+    End Sub
+End Class
