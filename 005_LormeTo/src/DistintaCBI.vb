@@ -1190,7 +1190,7 @@ Public Class DistintaCBI
             Else
                 ' The web copy goes to a shared folder, named by ABI and date only. Runs on the
                 ' same day for the same ABI target the same path.
-                NomeFile = BRINEBEX_APPL_COMMONFILES_FOLDER + "\CBI_" + Conv(AbiMitt, vbString) + "_" + ConvD_GGMMAA(Now) + ".TXT"
+                NomeFile = GEA_APPL_COMMONFILES_FOLDER + "\CBI_" + Conv(AbiMitt, vbString) + "_" + ConvD_GGMMAA(Now) + ".TXT"
                 Call IOWriteTextFile(NomeFile, c, False, True)
             End If
         Catch ex As Exception

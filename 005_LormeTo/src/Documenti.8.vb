@@ -56,7 +56,7 @@ Partial Public Class Documenti
 
 
           BLOB = Conv(rs_tf.FieldValue("AN_BLOB"), VariantType.String)
-          PlafondArt8C = Conv(Brinebex.GetFromBlob(BLOB, "PlafondArt8C"), VariantType.Double)
+          PlafondArt8C = Conv(Gea.GetFromBlob(BLOB, "PlafondArt8C"), VariantType.Double)
           ' The amount in TF_IMPONLIRE is used, and TF_IMPONVAL only when that is zero.
           ImpFatt = Conv(rs_tf.FieldValue("TF_IMPONLIRE"), VariantType.Double)
           If ImpFatt = 0 Then
@@ -71,7 +71,7 @@ Partial Public Class Documenti
 
             Dim Anagr As Anag
 
-            Anagr = Brinebex.GetAnag(ClienteFat)
+            Anagr = Gea.GetAnag(ClienteFat)
 
             Dim Desc As String = "Fattura del " + Conv(DataIn, VariantType.String) + " di " + _
                                 Conv(Anagr.DatiAnag.RagSoc, VariantType.String) + " (" + _
@@ -85,7 +85,7 @@ Partial Public Class Documenti
               If PlafondAttuale > ImpFatt Then
 
                 Dim CliFat As New FatturaClienti(ID_Fatt, True)
-                CliFat.Iva.Esenz = Brinebex.GetGBL_ESENZ_ART8C
+                CliFat.Iva.Esenz = Gea.GetGBL_ESENZ_ART8C
                 ' A return value of 0 from Salva counts as success.
                 If CliFat.Salva(True) = 0 Then
                   ErrMsg &= Desc & "Applicata Esenzione Art.8/c" & vbCrLf

@@ -10,7 +10,7 @@ Partial Public Class FatturaClienti
     ''' Moves the invoice forward to NuovoStato and writes it to the table. A positive ExecuteSQL
     ''' result is returned as False; zero or below is returned as True.
     ''' </summary>
-    Function CambiaStatoFattura(ByVal NuovoStato As BRINEBEX_StatoFatturaClienti, Optional ByVal NoteStato As String = "") As Boolean
+    Function CambiaStatoFattura(ByVal NuovoStato As GEA_StatoFatturaClienti, Optional ByVal NoteStato As String = "") As Boolean
         Dim StrSql As String
         Dim nTable As Long
 
@@ -56,13 +56,13 @@ Partial Public Class FatturaClienti
     ''' Writes one DatiDDT block. Nothing is written for a zero number or for the services
     ''' delivery-note series.
     ''' </summary>
-    Public Sub CreaFatturaPA_EleRifDDT(ByRef myXmlTextWriter As Xml.XmlTextWriter, ByVal RigaNumEs As BRINEBEX_Numero_Esterno, ByVal RigaNumEs_ElencoNR As ArrayList)
+    Public Sub CreaFatturaPA_EleRifDDT(ByRef myXmlTextWriter As Xml.XmlTextWriter, ByVal RigaNumEs As GEA_Numero_Esterno, ByVal RigaNumEs_ElencoNR As ArrayList)
         Dim NRif As String
         Dim nNR As Integer
         Dim NR As Integer
 
         If RigaNumEs.Numero = 0 Then Exit Sub
-        If RigaNumEs.Serie = Brinebex.GBL_TIPODDT_PRESTAZIONI Then Exit Sub
+        If RigaNumEs.Serie = Gea.GBL_TIPODDT_PRESTAZIONI Then Exit Sub
 
         myXmlTextWriter.WriteStartElement("DatiDDT")
 
@@ -209,7 +209,7 @@ Partial Public Class FatturaClienti
     End Function
 
     Public Function InserisciFattura(ByVal iCodCli As String, ByVal iPagam As String, ByVal iValuta As String, ByVal iDataReg As Date, _
-                                     ByVal iNumDoc As BRINEBEX_Numero_Esterno, _
+                                     ByVal iNumDoc As GEA_Numero_Esterno, _
                                      ByVal iRitAcc As Double, ByVal iPagato As Double, _
                                      ByVal iRighe As ArrayList, ByVal iTotImposXControllo As Double, _
                                      ByVal wFattServizi As Boolean, ByVal wReverseCharge As Boolean, ByVal wIVAxCassa As Boolean, ByVal wTogliDaSpesometro As Boolean, _
@@ -257,7 +257,7 @@ Partial Public Class FatturaClienti
 
             Dim Anagrafica As Anag
 
-            Anagrafica = Brinebex.GetAnag(Me.CliForFat)
+            Anagrafica = Gea.GetAnag(Me.CliForFat)
             With Anagrafica
                 If .Exist Then
                     Me.ContoCorrente = .ContoCorrente
@@ -267,7 +267,7 @@ Partial Public Class FatturaClienti
 
             ' The bank depends on ContoCorrente, so it must follow the customer record lookup
             ' above.
-            Me.BancaAppoggio = Brinebex.CaricaBancaAppoggio(Me.CliForFat, iPagam, Me.ContoCorrente, False)
+            Me.BancaAppoggio = Gea.CaricaBancaAppoggio(Me.CliForFat, iPagam, Me.ContoCorrente, False)
 
             Me.Note = iNote
             Me.AnticipoPagato = iPagato
@@ -318,21 +318,21 @@ Partial Public Class FatturaClienti
 
                     ' The sales price list is updated only when the global flag is on, the article
                     ' code is non-empty and the price is nonzero.
-                    If Brinebex.GetGBL_AGGIORNA_LISTINI_VENDITA_AUTOMATICO Then
+                    If Gea.GetGBL_AGGIORNA_LISTINI_VENDITA_AUTOMATICO Then
                         If Conv(iRiga.Prodotto.Art, VariantType.String) <> "" Then
                             If Conv(iRiga.Prodotto.Pre.Prezzo, VariantType.Double) <> 0 Then
                                 ' The price list entry is keyed by sales type, customer, currency,
                                 ' article and variant.
                                 Dim myListinoKey As New Listino_Chiave
-                                myListinoKey.Tipo = BRINEBEX_TipoListino.Vendite
+                                myListinoKey.Tipo = GEA_TipoListino.Vendite
                                 myListinoKey.CliFor = Conv(iCodCli, VariantType.String)
                                 myListinoKey.Valuta = Conv(iValuta, VariantType.String)
                                 myListinoKey.CodArt = Conv(iRiga.Prodotto.Art, VariantType.String)
                                 myListinoKey.Var = Conv(iRiga.Prodotto.Var, VariantType.String)
-                                Dim myPrezzi As New BRINEBEX_Prezzi
+                                Dim myPrezzi As New GEA_Prezzi
                                 myPrezzi.SetDefault()
                                 myPrezzi = iRiga.Prodotto.Pre
-                                Brinebex.AggiornaListino(myListinoKey, myPrezzi, False)
+                                Gea.AggiornaListino(myListinoKey, myPrezzi, False)
                             End If
                         End If
                     End If
@@ -418,7 +418,7 @@ Partial Public Class FatturaClienti
         Try
 
 
-            PathDest = Brinebex.GetPath_EFATTURE()
+            PathDest = Gea.GetPath_EFATTURE()
             Dim wOraAttuale As Date
 
             wOraAttuale = Now
@@ -521,7 +521,7 @@ Partial Public Class FatturaClienti
 
         IOPathCreate(IOFileProperty_Path(NomeFileXML))
 
-        If Brinebex.GetGBL_EFATT_INVIOSDI_XML_WITHOUT_BOM() = True Then
+        If Gea.GetGBL_EFATT_INVIOSDI_XML_WITHOUT_BOM() = True Then
             ' Both branches write UTF-8; the setting only decides whether a byte-order mark is
             ' written.
             myXmlTextWriter = New Xml.XmlTextWriter(NomeFileXML, UTF8Enc)         'per creare il file SENZA BOM

@@ -21,7 +21,7 @@ Partial Public Class FatturaClienti
         '*****************************************************************
         '* Premium
         '*****************************************************************
-        If Not BrinebexPRM.IsPremiumVersion(False, , "FatturaClienti_Elimina") Then
+        If Not GeaPRM.IsPremiumVersion(False, , "FatturaClienti_Elimina") Then
             '* Cliente non Premium
             ErroreValidazione("Funzioni Premium non Attive" + vbNewLine + vbNewLine + "Attiva Premium Pack (funzioni + servizio di assistenza) a partire da 75 Euro/Anno")
             ' Opens the vendor services page, then fails with the same code used for a document
@@ -96,7 +96,7 @@ Partial Public Class FatturaClienti
 
         ' Due-date totals are refreshed only after a successful deletion.
         If DBCLASS_ULTERR = 0 Then
-            Brinebex.Set_TotaliScadenze(True, W_Numero)
+            Gea.Set_TotaliScadenze(True, W_Numero)
         End If
 
         Return DBCLASS_ULTERR
@@ -124,7 +124,7 @@ Partial Public Class FatturaClienti
     Public Sub CambioTipoDocumento(ByVal CodTipoDoc As String)
         Dim CLS As TipoFatture
 
-        CLS = Brinebex.GetTipoFat(CodTipoDoc)
+        CLS = Gea.GetTipoFat(CodTipoDoc)
 
         TipoDocumento = Conv(CodTipoDoc, VariantType.String, "")
         TipoDocumento_Desc = Conv(CLS.Descri, VariantType.String, "")
@@ -143,7 +143,7 @@ Partial Public Class FatturaClienti
 
         bMovMag = Conv(CLS.MOVMAG, VariantType.Boolean, "")
         ' Credit notes never move stock, whatever the type setting says.
-        If Brinebex.IsNotaDiCredito(TipoDocumento) Then
+        If Gea.IsNotaDiCredito(TipoDocumento) Then
             '* MOVMAG lo considreamo sempre FALSE per le note Credito
             bMovMag = False
         End If
@@ -173,8 +173,8 @@ Partial Public Class FatturaClienti
         Call CambioCliForFat(CodAnag)
         Call CambioCliForDest(CodAnag)
         DatiAnagSped = ClsAnag_Ext.DatiAnag
-        Brinebex.W_ClsAnag = ClsAnag_Ext
-        Brinebex.W_CODAnag = CodAnag
+        Gea.W_ClsAnag = ClsAnag_Ext
+        Gea.W_CODAnag = CodAnag
 
         Call Valorizza()
 
@@ -182,7 +182,7 @@ Partial Public Class FatturaClienti
             TipoDocumento_Desc = "FATTURA"
         End If
         If Pagam_Desc = "" Then
-            Pagam = Brinebex.GetGBL_PAGAM_COMECONVENUTO()
+            Pagam = Gea.GetGBL_PAGAM_COMECONVENUTO()
             Pagam_Desc = "COME CONVENUTO"
         End If
 
@@ -210,7 +210,7 @@ Partial Public Class FatturaClienti
         ' end of the method.
         MemoModuloStampa = sModuloStampa
 
-        If Not Brinebex.VisualizzaPrezziVendita Then
+        If Not Gea.VisualizzaPrezziVendita Then
             [Global].Messaggio("Utente non abilitato a questa operazione")
             Return
         End If
@@ -218,7 +218,7 @@ Partial Public Class FatturaClienti
         ' Receipts save their rows to an XML file in the SCONTRINI archive so they can be printed
         ' again after the receipt has been deleted. They are marked as printed and then return,
         ' skipping the progressive counter, the layout and the archive steps.
-        If TipoDocumento = Brinebex.GetGBL_TIPOFATTURA_SCONTRINO Then
+        If TipoDocumento = Gea.GetGBL_TIPOFATTURA_SCONTRINO Then
             '* FONDAMENTALE PER LA STAMPA DOPO CHE LO SCONTRINO è STATO ELIMINATO
             Dim SQL As String
             Dim CLS As DBMaster
@@ -226,7 +226,7 @@ Partial Public Class FatturaClienti
             SQL = "SELECT * FROM " + Table_Details_Righe
             SQL = SQL + " WHERE DF_NUMERO = " + CSQL(W_Numero, ConvSQL.None)
             CLS = New DBMaster(Nothing, Nothing, SQL)
-            CLS.WriteXML([Global].GetPath_Archivio("SCONTRINI") + "\" + Brinebex.GED_AddPref2FileName() + "SC_" + Conv(W_Numero, VariantType.String) + ".XML")
+            CLS.WriteXML([Global].GetPath_Archivio("SCONTRINI") + "\" + Gea.GED_AddPref2FileName() + "SC_" + Conv(W_Numero, VariantType.String) + ".XML")
             CLS.Close()
             CLS = Nothing
 
@@ -286,7 +286,7 @@ Partial Public Class FatturaClienti
             End If
 
             '------------------------------------------------------
-            Call Brinebex.LeggiScriviTabellaProgressivi("TA_PRGEST", XTD, True, Year(Num_Es.Data), Num_Es.Numero)
+            Call Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", XTD, True, Year(Num_Es.Data), Num_Es.Numero)
 
             Call Salva_ValidaClasse()
             If ValidateError <> "" Then
@@ -314,26 +314,26 @@ Partial Public Class FatturaClienti
                 ' Web builds archive nothing locally. The rendered bytes are uploaded only when a
                 ' buffer exists and a remote folder is configured.
                 If PrintDocument_Buffer IsNot Nothing Then
-                    If Conv(Brinebex.GetBRINEBEX_APPL_FTP_GED_REMOTEFOLDER(), VariantType.String, "") <> "" Then
+                    If Conv(Gea.GetGEA_APPL_FTP_GED_REMOTEFOLDER(), VariantType.String, "") <> "" Then
                         Dim Ftp As FtpCommand
                         Dim GED As GED_Documenti
                         Dim GEDFileName As String
 
-                        Ftp = New FtpCommand(Brinebex.GetBRINEBEX_APPL_FTP_USERNAME(), Brinebex.GetBRINEBEX_APPL_FTP_PASSWORD())
+                        Ftp = New FtpCommand(Gea.GetGEA_APPL_FTP_USERNAME(), Gea.GetGEA_APPL_FTP_PASSWORD())
 
                         GED = New GED_Documenti(GetGEDKey(), Me)
                         GEDFileName = IOPathGetLastNode(GED.GetFileName(), "\")
-                        Ftp.UploadByte(PrintDocument_Buffer, Brinebex.GetBRINEBEX_APPL_FTP_GED_REMOTEFOLDER() + "/" + GEDFileName)
+                        Ftp.UploadByte(PrintDocument_Buffer, Gea.GetGEA_APPL_FTP_GED_REMOTEFOLDER() + "/" + GEDFileName)
                     End If
                 End If
 
             Else
-                If Brinebex.GetGBL_GED() Then
+                If Gea.GetGBL_GED() Then
 
                     ' A configured but missing archive folder only shows a message, so the printed
                     ' copy is neither archived nor uploaded.
-                    If Brinebex.BRINEBEX_APPL_GED_FOLDER <> "" And Not IOPathExist(Brinebex.BRINEBEX_APPL_GED_FOLDER) Then
-                        [Global].Messaggio([Global].Traduci("Cartella non trovata") + " : " + Brinebex.BRINEBEX_APPL_GED_FOLDER)
+                    If Gea.GEA_APPL_GED_FOLDER <> "" And Not IOPathExist(Gea.GEA_APPL_GED_FOLDER) Then
+                        [Global].Messaggio([Global].Traduci("Cartella non trovata") + " : " + Gea.GEA_APPL_GED_FOLDER)
                     Else
                         Dim GED As GED_Documenti
 
@@ -359,9 +359,9 @@ Partial Public Class FatturaClienti
                             ' The PDF for the archive comes from a nested Stampa call. Turning
                             ' GBL_GED off stops that call from re-entering this archive branch,
                             ' and the printer settings saved above are restored after it returns.
-                            Brinebex.GBL_GED = False
+                            Gea.GBL_GED = False
                             Call Stampa(, , )
-                            Brinebex.GBL_GED = True
+                            Gea.GBL_GED = True
 
                             PrinterOffice_FileName = OldPrinterOffice_FileName
                             PrinterOffice = OldPrinterOffice
@@ -374,13 +374,13 @@ Partial Public Class FatturaClienti
                         GED.Note = ""
                         Call GED.Salva()
 
-                        If Conv(Brinebex.GetBRINEBEX_APPL_FTP_GED_REMOTEFOLDER(), VariantType.String, "") <> "" Then
+                        If Conv(Gea.GetGEA_APPL_FTP_GED_REMOTEFOLDER(), VariantType.String, "") <> "" Then
                             Dim Ftp As FtpCommand
                             Dim GEDFileName As String
                             '* PUSH GED FILE REPOSITORY
-                            Ftp = New FtpCommand(Brinebex.GetBRINEBEX_APPL_FTP_USERNAME(), Brinebex.GetBRINEBEX_APPL_FTP_PASSWORD())
+                            Ftp = New FtpCommand(Gea.GetGEA_APPL_FTP_USERNAME(), Gea.GetGEA_APPL_FTP_PASSWORD())
                             GEDFileName = IOPathGetLastNode(GED.GetFileName(), "\")
-                            Ftp.Upload(GED.GetFileName(), Brinebex.GetBRINEBEX_APPL_FTP_GED_REMOTEFOLDER() + "/" + GEDFileName)
+                            Ftp.Upload(GED.GetFileName(), Gea.GetGEA_APPL_FTP_GED_REMOTEFOLDER() + "/" + GEDFileName)
                         End If
                     End If
                 End If
@@ -406,7 +406,7 @@ Partial Public Class FatturaClienti
         I = I & [Global].Conv(TipoDocumento_Desc + " N. " + [Global].Conv(Num_Es.Serie, VariantType.String, "") + [Global].Conv(Num_Es.Numero, VariantType.String, "") + [Global].Conv(Num_Es.Ext, VariantType.String, ""), VariantType.String, "")
         I = I + " del " + [Global].ConvDS(Num_Es.Data)
 
-        T = Brinebex.GetGBL_NOTEEMAIL()
+        T = Gea.GetGBL_NOTEEMAIL()
         ' When no email note is configured, a translated default body signed with the company name
         ' is used.
         If T = "" Then

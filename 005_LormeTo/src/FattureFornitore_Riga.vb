@@ -11,7 +11,7 @@ Public Structure FattureFornitore_Riga
     Public NonStampaPrezzo As Boolean
     Public DataScadenza As Date
     Public NoteNonConf As String
-    Public RifBol As BRINEBEX_RiferimentoDDT
+    Public RifBol As GEA_RiferimentoDDT
     Public RifRicFisc As Single
     Public NumDDT As Long
     Public ProgrDDT As Integer
@@ -19,8 +19,8 @@ Public Structure FattureFornitore_Riga
     Public EscludiDaReverseCharge As Boolean         'utilizzato per gestione bilanciata reverse charge
 
     Public CQ_DATAVERIFICA As Date
-    Public CQ_QtaOK As BRINEBEX_Quantita
-    Public CQ_QtaScartata As BRINEBEX_Quantita
+    Public CQ_QtaOK As GEA_Quantita
+    Public CQ_QtaScartata As GEA_Quantita
     Public CQ_Descri As String
     Public CQ_Note As String
     Public CQ_Controllore As String
@@ -35,7 +35,7 @@ Public Structure FattureFornitore_Riga
         Me.NonStampaPrezzo = False
         ' The due date is today plus GBL_MAXGG_DATASCAD days, date only. A setting of 30 gives a
         ' date 30 days from today.
-        Me.DataScadenza = Now.Date.AddDays(Brinebex.GetGBL_MAXGG_DATASCAD)
+        Me.DataScadenza = Now.Date.AddDays(Gea.GetGBL_MAXGG_DATASCAD)
         Me.NoteNonConf = ""
         Me.RifRicFisc = 0
 

@@ -126,7 +126,7 @@ Partial Public Class OrdineClienti
             UC_ListWiew.AddColumn("Progetto", 50, "Progetto", GetType(String), True, "", Nothing, Nothing, "", True)
             '-----------------------------------------------------------------------------
             ' *** Gestione Taglie e Colori
-            If Brinebex.GetGBL_TAGLIECOLORI = True Then
+            If Gea.GetGBL_TAGLIECOLORI = True Then
                 ' Each call links a text column with sizes and colours to the article code and to
                 ' its numeric quantity column. This happens only when that global option is on.
                 UC_ListWiew.AddQty_TC("CodArt", "Qta", "QtaTC", True)
@@ -194,7 +194,7 @@ Partial Public Class OrdineClienti
                 Dim QtaRes As Single = Conv(DBRd.FieldValue("DO_QTA") - DBRd.FieldValue("DO_QTACONS"), VariantType.Single, "")
                 ' The residual split by size and colour is worked out from the text quantities, in
                 ' step with the numeric residual above.
-                Dim QtaResTC As String = Brinebex.GEAQTA_Sottrae(Conv(DBRd.FieldValue("DO_QTA_TC"), VariantType.String, ""), Conv(DBRd.FieldValue("DO_QTACONS_TC"), VariantType.String, ""))
+                Dim QtaResTC As String = Gea.GEAQTA_Sottrae(Conv(DBRd.FieldValue("DO_QTA_TC"), VariantType.String, ""), Conv(DBRd.FieldValue("DO_QTACONS_TC"), VariantType.String, ""))
                 Dim Stato As String = Conv(DBRd.FieldValue("TO_STATO"), VariantType.String, "")
 
                 Dim DtEvas As Date = Conv(DBRd.FieldValue("DO_DATA_EVASIONE"), VariantType.Date, "")

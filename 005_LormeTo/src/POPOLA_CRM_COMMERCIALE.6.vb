@@ -14,7 +14,7 @@ Imports System.Data.SqlClient
 
 Imports CLX
 Imports LormeTo.GEADB
-Imports LormeTo.BRINEBEXConst
+Imports LormeTo.Gea
 Imports ClsB_Base.Mail
 
 
@@ -141,11 +141,11 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                         varSetNote = ""
 
                         If Mid(UCase(varSettore), 1, 7) = "NEGOZIO" Then
-                            varSetCodice = Mid(Brinebex.BRINEBEX_SETTORE_COMMERCIO, 1, 3)
+                            varSetCodice = Mid(Gea.GEA_SETTORE_COMMERCIO, 1, 3)
                         ElseIf Mid(UCase(varSettore), 1, 7) = "PRODUZI" Then
-                            varSetCodice = Mid(Brinebex.BRINEBEX_SETTORE_METALMECCANICA, 1, 3)
+                            varSetCodice = Mid(Gea.GEA_SETTORE_METALMECCANICA, 1, 3)
                         Else
-                            If Not (Brinebex.VerificaCodSettore3chr(varSettore)) Then
+                            If Not (Gea.VerificaCodSettore3chr(varSettore)) Then
                                 'NON ESISTE
                                 varSetCodice = ""
                                 varSetAltro = varSettore
