@@ -1,0 +1,36 @@
+Imports MySqlConnector
+
+''' <summary>
+''' The test database erp_lormeto on the MariaDB of this machine, made from the part's schema file,
+''' and the program's globals pointed at it.
+''' </summary>
+Module TestDb
+
+    Public Const ConnString As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_lormeto;USER=erp;PASSWORD=erp;OPTION=3"
+
+    Public Sub NewDatabase()
+        Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LormeTo_schema.sql"))
+        Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=erp;Password=erp;AllowUserVariables=true")
+            cn.Open()
+            Using cmd As New MySqlCommand("DROP DATABASE IF EXISTS erp_lormeto; CREATE DATABASE erp_lormeto; USE erp_lormeto; " & Schema, cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        ClsB_Base.Global.APPLICATION_ISWEBSERVICE = True   ' messages go to the working monitor, not to a window
+        ClsB_Base.Global.APPLICATION_DBCONNSTRING = ConnString
+        ClsB_Base.DBFunct.SetTIPODB(ConnString)
+    End Sub
+
+    Public Function Scalar(ByVal Sql As String, ByVal ParamArray Values() As Object) As Object
+        Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=erp_lormeto;User ID=erp;Password=erp")
+            cn.Open()
+            Using cmd As New MySqlCommand(Sql, cn)
+                For i As Integer = 0 To Values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, Values(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+End Module
