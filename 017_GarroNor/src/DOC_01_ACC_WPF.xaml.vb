@@ -9,14 +9,14 @@ Imports ClsB_BaseUC
 ''' <summary>
 ''' Logica di interazione per DOC_01_ACC_WPF.xaml
 ''' </summary>
-Partial Public Class AccessoriesWindow
+Partial Public Class DOC_01_ACC_WPF
 
     Public CodCliFor As String = ""
     Public CodAgente As String = ""
     Public Qta_Padre As Single = 1
     Public Valuta As String = GBL_EURO
 
-    Public ImpoACC As GEA_Articoli_Accessori
+    Public ImpoACC As BRINEBEX_Articoli_Accessori
     Public AccessoryList As New Collection
 
     Public TEXTBOX_Accessori As TextBox = Nothing

@@ -5,9 +5,9 @@ Imports System.Windows.Media.Effects
 Imports System.Windows.Media.Imaging
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports ClsB_Base.FileIO
-Imports GeaModule
-Imports GeaModule.GeaCore
+Imports ClsB_Base.IO
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor
 
 Partial Public Class BaseMenuWpf
@@ -143,7 +143,7 @@ Partial Public Class BaseMenuWpf
             ' The key includes APPLICATION_PATH, so separate installations on one machine keep
             ' separate company choices.
             Dim StrTmp As String = Conv(ClsB_Base.Global.Registry_Read(Microsoft.Win32.Registry.CurrentUser, "software\" & ClsB_Base.Global.APPLICATION_NAME, "ConfigFile_" & APPLICATION_PATH), VariantType.String, "")
-            If ClsB_Base.FileIO.IOExist(StrTmp) = True Then APPLICATION_CONFIG = StrTmp
+            If ClsB_Base.IO.IOExist(StrTmp) = True Then APPLICATION_CONFIG = StrTmp
             SetAzienda()
 
             Step_EseguiStep = 4
@@ -180,7 +180,7 @@ Partial Public Class BaseMenuWpf
             Step_EseguiStep = 7
             If VENDOR_GEANETCLONE = True Then
                 MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground))
-                Dim StT1 As Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
+                Dim StT1 As Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
                 LabelNome.Triggers.Clear()
                 LabelNome.Style = StT1
                 LabelUser.Style = StT1
@@ -519,7 +519,7 @@ Partial Public Class BaseMenuWpf
     End Function
 
     Public Sub SetWindowsControls()
-        MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.Border))
+        MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground))
 
         Try
             ' Icon and image errors are ignored, so a bad file does not stop startup.
@@ -542,9 +542,9 @@ Partial Public Class BaseMenuWpf
 
         MainBorder.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground))
 
-        LabelNome.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
-        LabelAzienda.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
-        LabelUser.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.DropShadowText))
+        LabelNome.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
+        LabelAzienda.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
+        LabelUser.Style = Application.Current.Resources(GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.TextBlock_Titolo))
 
         If GarroNor.ALRINO.GetWindowStyle(GarroNor.ALRINO.GEA_WindowStyle.BorderBackground) <> "BorderBackground" Then
             LabelNome.Triggers.Clear()
@@ -608,20 +608,20 @@ Partial Public Class BaseMenuWpf
             Step_EseguiStep = 5
             LabelAzienda.Text = GetCOMPANY_NAME()
 
-            GeaModule.GeaPRM.GNWebService_SERVICE_ReadFileAndSaveToLocal(APPLICATION_CODIDENT)
+            LormeTo.GeaPRM.GNWebService_SERVICE_ReadFileAndSaveToLocal(APPLICATION_CODIDENT)
 
             If ClsB_Base.Global.GetCOMPANY_LOGO <> "" Then
-                If ClsB_Base.FileIO.IOExist(ClsB_Base.FileIO.IO_GetFileName_AppPath(ClsB_Base.Global.GetCOMPANY_LOGO)) = False Then
+                If ClsB_Base.IO.IOExist(ClsB_Base.IO.IO_GetFileName_AppPath(ClsB_Base.Global.GetCOMPANY_LOGO)) = False Then
                     Messaggio(Traduci("File non trovato") & vbCrLf & ClsB_Base.Global.GetCOMPANY_LOGO & vbCrLf & vbCrLf & Traduci("Il file Logo definito nel Profilo (Dati Anagrafici) non è stato trovato") & vbCrLf & Traduci("Copiare il file o rivedere le impostazioni prima di continuare"))
                 End If
             End If
 
             Step_EseguiStep = 6
-            GeaModule.GeaCore.GBL_TOTALI_AzzeraContatori()
+            LormeTo.Gea.GBL_TOTALI_AzzeraContatori()
             CaricaUtente()
-            If GeaModule.GeaCore.IsNewUserAlriNo() = True Then
+            If LormeTo.Gea.IsNewUserAlriNo() = True Then
                 ' The new-user guide is shown only while fewer than 3 master records exist.
-                If GeaModule.GeaCore.GBL_TOTALI_NUMANAG < 3 Then
+                If LormeTo.Gea.GBL_TOTALI_NUMANAG < 3 Then
                     AiutoNuovoUtente()
                 End If
             End If
@@ -1039,8 +1039,8 @@ Riprova_007:
                     StMsg = "Funzioni Premium non disponibili o in versione monoutenza" & vbCrLf & StMsg & vbCrLf & vbCrLf
                     StMsg = StMsg & "Attiva ora PREMIUM PACK o aggiornalo pagando solo la differenza"
                     Messaggio(StMsg)
-                    GeaModule.GeaPRM.VerifyPREMIUMLicToWebServices(True)
-                    GeaModule.GeaPRM.IsPremiumVersion(False, False, "BaseMenuWpf_VL")
+                    LormeTo.GeaPRM.VerifyPREMIUMLicToWebServices(True)
+                    LormeTo.GeaPRM.IsPremiumVersion(False, False, "BaseMenuWpf_VL")
                     Dim Lates_01 As New CompanySettingsWindow
                     Lates_01.ShowDialog()
                     End
@@ -2124,7 +2124,7 @@ Riprova_007:
             If APPLICATION_COUNTER_USEDTIME > 9999999 Then APPLICATION_COUNTER_USEDTIME = 0
             ' Only this one variable is saved, so the rest of the configuration is not rewritten
             ' on every exit.
-            GeaCore.SaveConfig_SoloUnaVariabile("APPLICATION_COUNTER_USEDTIME", APPLICATION_COUNTER_USEDTIME)
+            Gea.SaveConfig_SoloUnaVariabile("APPLICATION_COUNTER_USEDTIME", APPLICATION_COUNTER_USEDTIME)
         Catch ex As Exception
 
         End Try
@@ -2148,7 +2148,7 @@ Riprova_007:
             ' and only for Access-type databases.
             If ClsB_Base.Global.GetGBLUSER_ADMIN = True Then
 
-                If Now.Date >= GeaCore.GBL_DATA_PROX_BACKUP Then
+                If Now.Date >= Gea.GBL_DATA_PROX_BACKUP Then
 
                     If DBFunct.GetTipo_IsAccessLike = True Then
 

@@ -8,8 +8,8 @@ Imports IxleTro
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaModule
-Imports ClsB_Base.FileIO
+Imports LormeTo
+Imports ClsB_Base.IO
 
 ''' <summary>
 ''' Window that imports eight kinds of data from CSV or XML files, one field per kind. A counter
@@ -142,18 +142,18 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
     If StrSource = "" Then Exit Sub
 
-    If UCase(ClsB_Base.FileIO.IOFileProperty_Extension(StrSource)) = "XLSX" Then
+    If UCase(ClsB_Base.IO.IOFileProperty_Extension(StrSource)) = "XLSX" Then
 
       ' The whole path is uppercased so that Replace finds ".XLSX" whatever case the user typed.
       ' For example "c:\dati\listino.xlsx" becomes "C:\DATI\LISTINO.CSV".
       StrSource = UCase(StrSource)
       StrDest = StrSource.Replace(".XLSX", ".CSV")
-      If (Not ClsB_Base.FileIO.IOExist(StrSource)) Then
+      If (Not ClsB_Base.IO.IOExist(StrSource)) Then
         ' Non esiste il file
         Call ClsB_Base.Global.Messaggio(StrSource & " non trovato", "", True, False, False)
       Else
         ' An existing CSV is never overwritten. The user must move or delete it first.
-        If ClsB_Base.FileIO.IOExist(StrDest) Then
+        If ClsB_Base.IO.IOExist(StrDest) Then
           ' File già esistente
           Call ClsB_Base.Global.Messaggio(StrDest & " già esistente", "", True, False, False)
         Else
@@ -191,7 +191,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
     Dim StrAutorizzazione As String
 
     ' In the trial version, document files only trigger a warning. The import still goes ahead.
-    If GeaModule.GeaPRM.IsTrialVersion(False) Then
+    If LormeTo.GeaPRM.IsTrialVersion(False) Then
       Dim BlnDatiPremium As Boolean = False
       If ClsB_Base.Global.Conv(SuperTextFileOrdini.TextBase, VariantType.String, "") <> "" Then BlnDatiPremium = True
       If ClsB_Base.Global.Conv(SuperTextFileDDT.TextBase, VariantType.String, "") <> "" Then BlnDatiPremium = True
@@ -228,9 +228,9 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
       StrFile = SuperTextFileAnag.TextBase
       ' IOExist also covers an empty field, so a blank field simply skips this section.
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim A As New GeaModule.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+        Dim A As New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
 
         ' The extension is compared in uppercase, so ".csv" and ".CSV" both match.
@@ -241,7 +241,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
           ' XML import of customers, items and accounts needs the premium check. A refusal ends
           ' the whole run, not just this section.
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaAnag") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaAnag") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -259,16 +259,16 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
 
       StrFile = SuperTextFileMaga.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim M As New GeaModule.Maga("", False, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+        Dim M As New LormeTo.Maga("", False, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = M.ImportaDaCSV(StrFile, Me.LabelCounterMaga)
 
         ElseIf UCase(IOFileProperty_Extension(StrFile)) = "XML" Then
 
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaMaga") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaMaga") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -284,16 +284,16 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFilePianoConti.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim C As New GeaModule.Conti("", Nothing, False, Nothing, Nothing)
+        Dim C As New LormeTo.Conti("", Nothing, False, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = C.ImportaDaCSV(StrFile, Me.LabelCounterPianoConti)
 
         ElseIf UCase(IOFileProperty_Extension(StrFile)) = "XML" Then
 
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaPiano") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaPiano") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -309,16 +309,16 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileOrdini.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim O As New GeaModule.OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
+        Dim O As New LormeTo.OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = O.ImportaDaCSV(StrFile, Me.LabelCounterOrdini)
 
         ElseIf UCase(IOFileProperty_Extension(StrFile)) = "XML" Then
 
-          If Not GeaModule.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaOrdini") Then
+          If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "UTIL91.ImportaOrdini") Then
             Me.Cursor = Nothing
             Exit Sub
           End If
@@ -335,9 +335,9 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
 
       StrFile = SuperTextFileDDT.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim D As New GeaModule.DDTClienti(0, False, Nothing, Nothing, Nothing, Nothing)
+        Dim D As New LormeTo.DDTClienti(0, False, Nothing, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = D.ImportaDaCSV(StrFile, Me.LabelCounterDDT)
@@ -363,9 +363,9 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileFatture.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim F As New GeaModule.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        Dim F As New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = F.ImportaDaCSV(StrFile, Me.LabelCounterFatture)
@@ -389,9 +389,9 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileFattForn.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim F As New GeaModule.FatturaFornitore(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        Dim F As New LormeTo.FatturaFornitore(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ImpOk = F.ImportaDaCSV(StrFile, Me.LabelCounterFattForn)
@@ -415,9 +415,9 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
       End If
 
       StrFile = SuperTextFileMovMag.TextBase
-      If ClsB_Base.FileIO.IOExist(StrFile) Then
+      If ClsB_Base.IO.IOExist(StrFile) Then
 
-        Dim M As New GeaModule.MovimentoMagazzino(0, False, Nothing, Nothing, Nothing, Nothing)
+        Dim M As New LormeTo.MovimentoMagazzino(0, False, Nothing, Nothing, Nothing, Nothing)
 
         If UCase(IOFileProperty_Extension(StrFile)) = "CSV" Then
           ' Only the stock movements CSV import passes this extra True argument.

@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports ClsB_Base
 Imports GarroNor
-Imports GeaModule
+Imports LormeTo
 Imports DorroVo
 Imports IxleTro
 Imports System.Windows.Input
@@ -20,32 +20,6 @@ Partial Public Class SettingsWindow
     Private TestScreenshot_Enabled As Boolean = False
 #End Region
 
-    Friend WithEvents MenuPrinc As System.Windows.Controls.Menu
-    Friend WithEvents ComboWindowBackGroundColor As System.Windows.Controls.ComboBox
-    Friend WithEvents ComboWindowForeGroundColor As System.Windows.Controls.ComboBox
-    Friend WithEvents CheckBoxAggiornaListini As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxProvvigioni As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxGED As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxTaglieColori As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxContabilita As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxIVAXCassa As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxLiqIVAperDATADOC As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxVariante As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxLotti As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxImballi As System.Windows.Controls.CheckBox
-    Friend WithEvents TxtIVAOrd As System.Windows.Controls.TextBox
-    Friend WithEvents TxtDecimaliQta As System.Windows.Controls.TextBox
-    Friend WithEvents TxtDecimaliPrezzi As System.Windows.Controls.TextBox
-    Friend WithEvents TxtPERCIVA_SUFATTUREATTIVE As System.Windows.Controls.TextBox
-    Friend WithEvents CheckBox_STAMPADOC_TOTALI_SOLO_SU_ULTIMA_PAGINA As System.Windows.Controls.CheckBox
-    Friend WithEvents TxtMAXGGVALIDITACOSTOCORRENTE As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqIntra As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqExtra As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqIntra_Servizi As System.Windows.Controls.TextBox
-    Friend WithEvents TxtSerieProtAcqExtra_Servizi As System.Windows.Controls.TextBox
-    Friend WithEvents ComboEticMagaDefault As System.Windows.Controls.ComboBox
-    Friend WithEvents ComboEticPacchiDefault As System.Windows.Controls.ComboBox
-    Friend WithEvents TabPresenze As System.Windows.Controls.TabItem
 
     Public Sub New()
         MyBase.New()
@@ -118,7 +92,7 @@ Partial Public Class SettingsWindow
         VisuaBtnRecupero(False)
 
         ' The start version hides the Presenze tab.
-        If GeaCore.IsStartVersion() Then TabPresenze.Visibility = Visibility.Collapsed
+        If Gea.IsStartVersion() Then TabPresenze.Visibility = Visibility.Collapsed
 
         ' This flag is raised only after the controls have been filled in the constructor.
         ModificaImpostazioniConfig = True
@@ -138,7 +112,7 @@ Partial Public Class SettingsWindow
     Public Sub ConsigliPerWebService()
 
         Dim Stringa As String = ""
-        If GeaCore.GBL_GESTIONE_ANTICIPI Then Stringa &= [Global].Traduci("Disattivare la gestione degli anticipi/fidi") & vbCrLf
+        If Gea.GBL_GESTIONE_ANTICIPI Then Stringa &= [Global].Traduci("Disattivare la gestione degli anticipi/fidi") & vbCrLf
         If Stringa <> "" Then
             Stringa = [Global].Traduci("Per migliorare le prestazioni di accesso ai dati si consiglia") & vbCrLf & Stringa
             [Global].Messaggio(Stringa, "", True)
@@ -170,7 +144,7 @@ Partial Public Class SettingsWindow
         Funzioni = True
         ' The Funzioni menu is created only for administrators and never in the start version.
         If Not [Global].GBLUSER_ADMIN Then Funzioni = False
-        If GeaCore.IsStartVersion() Then Funzioni = False
+        If Gea.IsStartVersion() Then Funzioni = False
 
         If Funzioni Then
 
@@ -213,7 +187,7 @@ Partial Public Class SettingsWindow
 
         ' The global is capped at 50 on every confirm, whatever value it held. For example, 80
         ' becomes 50.
-        If GeaCore.GBL_NCHRDESCRBREVE > 50 Then GeaCore.GBL_NCHRDESCRBREVE = 50
+        If Gea.GBL_NCHRDESCRBREVE > 50 Then Gea.GBL_NCHRDESCRBREVE = 50
 
         '------------------------------
         'Per le quantità il controllo è a parte, non può essere su diversi decimali
@@ -320,9 +294,9 @@ Partial Public Class SettingsWindow
             End If
             '-------------------------
             AssociaControlli([Global].GlobalIOMode.SAVING)
-            GeaCore.W_ClsList = Nothing
-            GeaCore.W_PKList = Nothing
-            GeaCore.SaveConfig()
+            Gea.W_ClsList = Nothing
+            Gea.W_PKList = Nothing
+            Gea.SaveConfig()
 
             ' Setting DialogResult closes the window and reports success to the code that opened
             ' it with ShowDialog.
