@@ -440,4 +440,100 @@ Partial Public Module Gea
     End Sub
 #End Region
 
+#Region " Settings, paths and company data "
+    ''' <summary>
+    ''' Moves one setting between its global variable and TA_CONFIG (FIELDNAME/VALORE). While the
+    ''' defaults are being collected (cCONFIGDATA_SettingDefault) the variable's current value is
+    ''' kept as its default; reading takes the value loaded from TA_CONFIG into cCONFIGDATA.
+    ''' </summary>
+    Private Sub SetProjectVarList_OnDB_Element(ByVal TIPO As GlobalIOMode, ByVal Nome As String, ByRef Valore As Object)
+        If TIPO = GlobalIOMode.FromDb Then
+            If cCONFIGDATA_SettingDefault Then
+                If Not cCONFIGDATA_DEFAULTVALUE_ListKey.Contains(Nome) Then
+                    cCONFIGDATA_DEFAULTVALUE.Add(Conv(Valore, VariantType.String, ""), Nome)
+                    cCONFIGDATA_DEFAULTVALUE_ListKey.Add(Nome, Nome)
+                End If
+            ElseIf cCONFIGDATA.Contains(Nome) Then
+                Valore = Conv(cCONFIGDATA(Nome), VarType(Valore), "")
+            End If
+        Else
+            InsertTACONFIG(Nome, Valore)
+        End If
+    End Sub
+
+    ''' <summary>Writes one setting into TA_CONFIG (and into the loaded settings).</summary>
+    Public Sub InsertTACONFIG(ByVal Nome As String, ByVal Valore As Object)
+        Dim Testo As String = Conv(Valore, VariantType.String, "")
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("DELETE FROM TA_CONFIG WHERE FIELDNAME = @p0", CN)
+            TACONFIG_Parametro(CMD, "@p0", Nome)
+            CMD.ExecuteNonQuery()
+            CMD = ApriCommand("INSERT INTO TA_CONFIG (FIELDNAME, VALORE) VALUES (@p0, @p1)", CN)
+            TACONFIG_Parametro(CMD, "@p0", Nome)
+            TACONFIG_Parametro(CMD, "@p1", Testo)
+            CMD.ExecuteNonQuery()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        If Not cCONFIGDATA Is Nothing Then
+            If cCONFIGDATA.Contains(Nome) Then cCONFIGDATA.Remove(Nome)
+            cCONFIGDATA.Add(Testo, Nome)
+        End If
+    End Sub
+
+    Private Sub TACONFIG_Parametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As String)
+        Dim P As Object = CMD.CreateParameter()
+        P.ParameterName = Nome
+        P.Value = Valore
+        CMD.Parameters.Add(P)
+    End Sub
+
+    Public Sub SaveConfig_SoloUnaVariabile(ByVal Nome As String, ByVal Valore As Object)
+        InsertTACONFIG(Nome, Valore)
+    End Sub
+
+    Public Function GetPath_EFATTURE() As String
+        Return GetPath_Archivio("EFATTURE")
+    End Function
+
+    ''' <summary>Prefix of archived file names: the company's VAT number when GBL_GED_PREFPIVA_SUNOMEFILE is on.</summary>
+    Public Function GED_AddPref2FileName() As String
+        If GetGBL_GED_PREFPIVA_SUNOMEFILE() And Conv(COMPANY_PIVA, VariantType.String, "") <> "" Then Return COMPANY_PIVA & "_"
+        Return ""
+    End Function
+
+    ''' <summary>The company's own name and address, as a customer's data.</summary>
+    Public Function GetDatiAnagCompany() As Global_DatiAnag
+        Dim D As New Global_DatiAnag
+        D.SetDefault()
+        D.RagSoc = Mid(COMPANY_NAME, 1, 30)
+        D.RagSoc2 = Mid(COMPANY_NAME, 31, 30)
+        D.Indi = Mid(COMPANY_ADDRESS, 1, 30)
+        D.Indi2 = Mid(COMPANY_ADDRESS, 31, 30)
+        D.Zip = COMPANY_CAP
+        D.Com = COMPANY_CITY
+        D.Prov = COMPANY_PROV
+        D.Naz = COMPANY_NAZ
+        D.Telefono = COMPANY_TEL
+        D.Fax = COMPANY_FAX
+        D.EMail = COMPANY_EMAIL
+        D.Web = COMPANY_SITE
+        Return D
+    End Function
+
+    ''' <summary>
+    ''' Bank of a document: for a customer paying by bank receipt (RB) the customer's bank, which
+    ''' collects it; for a customer paying otherwise our account ContoCorrente; for a supplier the
+    ''' supplier's bank, which we pay into.
+    ''' </summary>
+    Public Function CaricaBancaAppoggio(ByVal CliFor As String, ByVal Pagam As String, ByVal ContoCorrente As String, Optional ByVal IsCliente As Boolean = True) As Global_ContiCorrente
+        Dim A As Anag = GetAnag(CliFor)
+        If IsCliente And GetPagam(Pagam).Modalita <> "RB" And Conv(ContoCorrente, VariantType.String, "") <> "" Then
+            Return GetContoCorrente(ContoCorrente).CC
+        End If
+        Return A.BANCAAPP
+    End Function
+#End Region
+
 End Module
