@@ -482,7 +482,7 @@ Partial Public Module Gea
         End If
     End Sub
 
-    Private Sub TACONFIG_Parametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As String)
+    Private Sub TACONFIG_Parametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
         Dim P As Object = CMD.CreateParameter()
         P.ParameterName = Nome
         P.Value = Valore
@@ -534,6 +534,51 @@ Partial Public Module Gea
         End If
         Return A.BANCAAPP
     End Function
+#End Region
+
+#Region " Payment schedule totals "
+    ''' <summary>
+    ''' Refreshes the schedule totals of an invoice (FA_TOTSCAD for customers, FF_TOTSCAD for
+    ''' suppliers) from its rows in SC_SCADENZIARIO: total, paid, all paid, next unpaid due date.
+    ''' An invoice without rows keeps no totals.
+    ''' </summary>
+    Public Sub Set_TotaliScadenze(ByVal IsCliente As Boolean, ByVal Numero As Long)
+        Dim TabTot As String = If(IsCliente, "FA_TOTSCAD", "FF_TOTSCAD")
+        Dim CampoRif As String = If(IsCliente, "SC_RIFFATT", "SC_RIFFATTFORN")
+        Dim Totale As Double = 0, Pagato As Double = 0, NRighe As Integer = 0, NonPagate As Integer = 0
+        Dim ProxScad As Object = DBNull.Value
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("SELECT SC_IMPORTO, SC_IMPPAGATO, SC_PAGATO, SC_DATASCAD FROM SC_SCADENZIARIO WHERE " & CampoRif & " = @p0", CN)
+            TACONFIG_Parametro(CMD, "@p0", Numero)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                NRighe += 1
+                Totale += Conv(R("SC_IMPORTO"), VariantType.Double, "")
+                Pagato += Conv(R("SC_IMPPAGATO"), VariantType.Double, "")
+                If Not Conv(R("SC_PAGATO"), VariantType.Boolean, "") Then
+                    NonPagate += 1
+                    Dim D As Date = Conv(R("SC_DATASCAD"), VariantType.Date, "")
+                    If ProxScad Is DBNull.Value OrElse D < ProxScad Then ProxScad = D
+                End If
+            End While
+            R.Close()
+            CMD = ApriCommand("DELETE FROM " & TabTot & " WHERE TF_NUMERO = @p0", CN)
+            TACONFIG_Parametro(CMD, "@p0", Numero)
+            CMD.ExecuteNonQuery()
+            If NRighe > 0 Then
+                CMD = ApriCommand("INSERT INTO " & TabTot & " (TF_NUMERO, TF_SCAD_TOTIMPORTO, TF_SCAD_TOTIMPPAGATO, TF_SCAD_PAGATE, TF_SCAD_DATAPROXSCAD) VALUES (@p0, @p1, @p2, @p3, @p4)", CN)
+                TACONFIG_Parametro(CMD, "@p0", Numero)
+                TACONFIG_Parametro(CMD, "@p1", Arrotonda(Totale, 0.01))
+                TACONFIG_Parametro(CMD, "@p2", Arrotonda(Pagato, 0.01))
+                TACONFIG_Parametro(CMD, "@p3", NonPagate = 0)
+                TACONFIG_Parametro(CMD, "@p4", ProxScad)
+                CMD.ExecuteNonQuery()
+            End If
+        Finally
+            ChiudiConnection(CN)
+        End Try
+    End Sub
 #End Region
 
 End Module
