@@ -467,11 +467,11 @@ Partial Public Module Gea
         Dim CN As Object = ApriConnection("")
         Try
             Dim CMD As Object = ApriCommand("DELETE FROM TA_CONFIG WHERE FIELDNAME = @p0", CN)
-            TACONFIG_Parametro(CMD, "@p0", Nome)
+            Gea_AddParametro(CMD, "@p0", Nome)
             CMD.ExecuteNonQuery()
             CMD = ApriCommand("INSERT INTO TA_CONFIG (FIELDNAME, VALORE) VALUES (@p0, @p1)", CN)
-            TACONFIG_Parametro(CMD, "@p0", Nome)
-            TACONFIG_Parametro(CMD, "@p1", Testo)
+            Gea_AddParametro(CMD, "@p0", Nome)
+            Gea_AddParametro(CMD, "@p1", Testo)
             CMD.ExecuteNonQuery()
         Finally
             ChiudiConnection(CN)
@@ -482,7 +482,7 @@ Partial Public Module Gea
         End If
     End Sub
 
-    Private Sub TACONFIG_Parametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
+    Private Sub Gea_AddParametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
         Dim P As Object = CMD.CreateParameter()
         P.ParameterName = Nome
         P.Value = Valore
@@ -550,7 +550,7 @@ Partial Public Module Gea
         Dim CN As Object = ApriConnection("")
         Try
             Dim CMD As Object = ApriCommand("SELECT SC_IMPORTO, SC_IMPPAGATO, SC_PAGATO, SC_DATASCAD FROM SC_SCADENZIARIO WHERE " & CampoRif & " = @p0", CN)
-            TACONFIG_Parametro(CMD, "@p0", Numero)
+            Gea_AddParametro(CMD, "@p0", Numero)
             Dim R As Object = CMD.ExecuteReader()
             While R.Read()
                 NRighe += 1
@@ -564,21 +564,33 @@ Partial Public Module Gea
             End While
             R.Close()
             CMD = ApriCommand("DELETE FROM " & TabTot & " WHERE TF_NUMERO = @p0", CN)
-            TACONFIG_Parametro(CMD, "@p0", Numero)
+            Gea_AddParametro(CMD, "@p0", Numero)
             CMD.ExecuteNonQuery()
             If NRighe > 0 Then
                 CMD = ApriCommand("INSERT INTO " & TabTot & " (TF_NUMERO, TF_SCAD_TOTIMPORTO, TF_SCAD_TOTIMPPAGATO, TF_SCAD_PAGATE, TF_SCAD_DATAPROXSCAD) VALUES (@p0, @p1, @p2, @p3, @p4)", CN)
-                TACONFIG_Parametro(CMD, "@p0", Numero)
-                TACONFIG_Parametro(CMD, "@p1", Arrotonda(Totale, 0.01))
-                TACONFIG_Parametro(CMD, "@p2", Arrotonda(Pagato, 0.01))
-                TACONFIG_Parametro(CMD, "@p3", NonPagate = 0)
-                TACONFIG_Parametro(CMD, "@p4", ProxScad)
+                Gea_AddParametro(CMD, "@p0", Numero)
+                Gea_AddParametro(CMD, "@p1", Arrotonda(Totale, 0.01))
+                Gea_AddParametro(CMD, "@p2", Arrotonda(Pagato, 0.01))
+                Gea_AddParametro(CMD, "@p3", NonPagate = 0)
+                Gea_AddParametro(CMD, "@p4", ProxScad)
                 CMD.ExecuteNonQuery()
             End If
         Finally
             ChiudiConnection(CN)
         End Try
     End Sub
+#End Region
+
+#Region " Blob "
+    ''' <summary>The value kept under NomeCampo in a blob of "Name:value" lines (as DBClass.CopiaInBlob writes them), "" when absent.</summary>
+    Public Function GetFromBlob(ByVal Blob As String, ByVal NomeCampo As String) As String
+        Dim XL As Integer = Len(NomeCampo)
+        For i As Integer = 1 To NRigheCampoMemo(Conv(Blob, VariantType.String, ""))
+            Dim Riga As String = Conv(RigaCampoMemo(Blob, i), VariantType.String, "")
+            If Mid(Riga, 1, XL + 1) = NomeCampo & ":" Then Return Mid(Riga, XL + 2)
+        Next
+        Return ""
+    End Function
 #End Region
 
 End Module
