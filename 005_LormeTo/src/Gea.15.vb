@@ -593,4 +593,56 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Price lists and promotions "
+    ''' <summary>The price list of the key (customer's own list or the common one), read at the date given.</summary>
+    Public Function GetListino(ByVal PK As Listino_Chiave, Optional ByVal DataListino As Date = #1/1/2000#) As Listino
+        W_PKList = PK
+        W_GetListino_DataListino = DataListino
+        Return New Listino(PK, Nothing, DataListino)
+    End Function
+
+    ''' <summary>
+    ''' The price after the promotions running at Data for the article: a promotion row (LS_PROMOZIONE_D)
+    ''' applies when Qta reaches its minimum pieces and its header (LS_PROMOZIONE_T) lists the
+    ''' customer and the price list number, or lists none. Its price and discounts replace PreIn
+    ''' when they give a lower net price; a value discount is taken off the price. Without
+    ''' promotions on (GBL_PROMOZIONI) PreIn is returned as it is.
+    ''' </summary>
+    Public Function GetPromozione(ByVal Data As Date, ByVal CodArt As String, ByVal Qta As Single, ByVal PreIn As GEA_Prezzi, ByVal CliFor As String, ByVal NumLis As Integer, Optional ByVal LabelOut As Object = Nothing) As GEA_Prezzi
+        GetPromozione_NoteOut = ""
+        If Not GetGBL_PROMOZIONI() Then Return PreIn
+        Dim PreOut As GEA_Prezzi = PreIn
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("SELECT D.LS_PREZZO, D.LS_SC1, D.LS_SC2, D.LS_SC3, D.LS_SCVALORE, T.LS_LISTA_NLIS, T.LS_LISTA_CLIENTI, T.LS_NOTE FROM LS_PROMOZIONE_D D INNER JOIN LS_PROMOZIONE_T T ON D.LS_COD = T.LS_COD WHERE D.LS_CODART = @p0 AND D.LS_DATAINIZIO <= @p1 AND D.LS_DATAFINE >= @p1 AND D.LS_NPEZZIMIN <= @p2", CN)
+            Gea_AddParametro(CMD, "@p0", CodArt)
+            Gea_AddParametro(CMD, "@p1", Data.Date)
+            Gea_AddParametro(CMD, "@p2", Qta)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim Liste As String = Conv(R("LS_LISTA_NLIS"), VariantType.String, "")
+                Dim Clienti As String = Conv(R("LS_LISTA_CLIENTI"), VariantType.String, "")
+                If Liste <> "" And InStr(Liste, "<" & NumLis & ">") = 0 Then Continue While
+                If Clienti <> "" And InStr(Clienti, "<" & CliFor & ">") = 0 Then Continue While
+                Dim P As GEA_Prezzi = PreIn
+                If Conv(R("LS_PREZZO"), VariantType.Double, "") <> 0 Then
+                    P.Prezzo = Conv(R("LS_PREZZO"), VariantType.Double, "")
+                    P.Sc1 = Conv(R("LS_SC1"), VariantType.Single, "")
+                    P.Sc2 = Conv(R("LS_SC2"), VariantType.Single, "")
+                    P.Sc3 = Conv(R("LS_SC3"), VariantType.Single, "")
+                End If
+                P.Prezzo = P.Prezzo - Conv(R("LS_SCVALORE"), VariantType.Double, "")
+                If CalcolaImporto(P, 1, 0.0001) < CalcolaImporto(PreOut, 1, 0.0001) Then
+                    PreOut = P
+                    GetPromozione_NoteOut = Conv(R("LS_NOTE"), VariantType.String, "")
+                End If
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        Return PreOut
+    End Function
+#End Region
+
 End Module

@@ -664,8 +664,8 @@ vbCrLf & "PRONTO" & vbCrLf & "IN CONSEGNA" & vbCrLf & "PARZIALMENTE EVASO" & vbC
     ''' These New instances are built during module initialization. A constructor that throws makes
     ''' all of Gea unusable in the same way as ConvSO above.
     ''' </summary>
-    Public GetPromozione_OldPreIn As New GeaPrezz.GEA_Prezzi
-    Public GetPromozione_OldPromozioni_Righe As New GeaPrezz.Promozioni_Righe
+    Public GetPromozione_OldPreIn As New GEA_Prezzi
+    Public GetPromozione_OldPromozioni_Righe As New Promozioni_Righe
     Public GetPromozione_NoteOut As String = ""
     '
     Public GetPagam_List As New Collection
