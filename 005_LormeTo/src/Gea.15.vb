@@ -645,4 +645,92 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " More cached readers, units and text for documents "
+    Public Function GetAnagReadFromList(ByVal Cod As String) As AnagRead
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim A As AnagRead = GetFromList(GetAnagRead_List, K)
+        If A Is Nothing Then
+            A = New AnagRead(Cod)
+            AddToList(GetAnagRead_List, A, K)
+        End If
+        Return A
+    End Function
+
+    Public Function GetTipoVeicolo(ByVal Cod As String) As TipoVeicolo
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim T As TipoVeicolo = GetFromList(GetTipoVeicolo_List, K)
+        If T Is Nothing Then
+            T = New TipoVeicolo(Cod)
+            AddToList(GetTipoVeicolo_List, T, K)
+        End If
+        Return T
+    End Function
+
+    Public Function GetImballoTab(ByVal Cod As String) As ImballoTab
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim I As ImballoTab = GetFromList(GetImballoTab_List, K)
+        If I Is Nothing Then
+            I = New ImballoTab(Cod)
+            AddToList(GetImballoTab_List, I, K)
+        End If
+        Return I
+    End Function
+
+    ''' <summary>Keeps an article's units and coefficient for GetMaga_CoeffConv (Maga refreshes it on save).</summary>
+    Public Sub GetMaga_CoeffConv_AggiornaCollection(ByVal CodArt As String, ByVal UnMis1 As String, ByVal UnMis2 As String, ByVal CoeffConv As Single)
+        Dim K As String = GetKeyForClsList(CodArt)
+        If GetMaga_CoeffConv_List.Contains(K) Then GetMaga_CoeffConv_List.Remove(K)
+        GetMaga_CoeffConv_List.Add(New Object() {Conv(UnMis1, VariantType.String, ""), Conv(UnMis2, VariantType.String, ""), CoeffConv}, K)
+    End Sub
+
+    ''' <summary>
+    ''' Coefficient that turns a quantity of the article in UnMis into its first unit: the
+    ''' article's coefficient when UnMis is its second unit, else 1. The first unit is left in
+    ''' GetMaga_CoeffConv_UnMis1_Out.
+    ''' </summary>
+    Public Function GetMaga_CoeffConv(ByVal CodArt As String, ByVal UnMis As String) As Single
+        Dim K As String = GetKeyForClsList(CodArt)
+        If Not GetMaga_CoeffConv_List.Contains(K) Then
+            Dim M As MagaRead = GetMagaRead(CodArt)
+            GetMaga_CoeffConv_AggiornaCollection(CodArt, M.UnMis1, M.UnMis2, M.CoeffConv)
+        End If
+        Dim U() As Object = GetMaga_CoeffConv_List(K)
+        GetMaga_CoeffConv_UnMis1_Out = U(0)
+        If U(1) <> "" And UCase(U(1)) = UCase(Conv(UnMis, VariantType.String, "")) And U(2) <> 0 Then Return U(2)
+        Return 1
+    End Function
+
+    ''' <summary>Postcode as the tax agency files want it: five digits, "00000" otherwise (foreign addresses).</summary>
+    Public Function SetCapxAE(ByVal Zip As String) As String
+        Dim Cifre As String = ""
+        For Each C As Char In Conv(Zip, VariantType.String, "")
+            If Char.IsDigit(C) Then Cifre &= C
+        Next
+        If Cifre.Length = 5 Then Return Cifre
+        Return "00000"
+    End Function
+
+    ''' <summary>Address or town as the tax agency files want it: upper case, accented letters as letter and apostrophe.</summary>
+    Public Function SetIndiComxAE(ByVal Testo As String) As String
+        Dim S As String = UCase(Trim(Conv(Testo, VariantType.String, "")))
+        Dim Da() As String = {"À", "È", "É", "Ì", "Ò", "Ù"}
+        Dim A() As String = {"A'", "E'", "E'", "I'", "O'", "U'"}
+        For i As Integer = 0 To Da.Length - 1
+            S = S.Replace(Da(i), A(i))
+        Next
+        Return S
+    End Function
+
+    ''' <summary>The company's letterhead below its name, one item a line: address, town, phone/fax, e-mail, site, VAT number.</summary>
+    Public Function GetIndirizzoAziendaPerDocumenti() As String
+        Dim S As String = COMPANY_ADDRESS & vbCrLf
+        S &= COMPANY_CAP & " " & COMPANY_CITY & If(COMPANY_PROV <> "", " (" & COMPANY_PROV & ")", "") & vbCrLf
+        If COMPANY_TEL <> "" Or COMPANY_FAX <> "" Then S &= "Tel. " & COMPANY_TEL & If(COMPANY_FAX <> "", " - Fax " & COMPANY_FAX, "") & vbCrLf
+        If COMPANY_EMAIL <> "" Then S &= COMPANY_EMAIL & vbCrLf
+        If COMPANY_SITE <> "" Then S &= COMPANY_SITE & vbCrLf
+        If COMPANY_PIVA <> "" Then S &= "P.IVA " & COMPANY_PIVA & vbCrLf
+        Return S
+    End Function
+#End Region
+
 End Module
