@@ -733,4 +733,20 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Price list update "
+    ''' <summary>
+    ''' Writes the price and discounts of a document row into the price list of Chiave (the
+    ''' list keeps its history of prices on save). With MostraMessaggio the user is told.
+    ''' </summary>
+    Public Sub AggiornaListino(ByVal Chiave As Listino_Chiave, ByVal Prezzi As GEA_Prezzi, Optional ByVal MostraMessaggio As Boolean = True)
+        If Not GetGBL_AGGIORNA_LISTINI() Then Exit Sub
+        Dim L As New Listino(Chiave)
+        L.Pre.Prezzo = Prezzi.Prezzo
+        L.Pre.Sc1 = Prezzi.Sc1
+        L.Pre.Sc2 = Prezzi.Sc2
+        L.Pre.Sc3 = Prezzi.Sc3
+        If L.Salva(True) = 0 And MostraMessaggio Then Messaggio("Listino aggiornato : " & Chiave.CodArt, "", True, False, False)
+    End Sub
+#End Region
+
 End Module
