@@ -297,9 +297,6 @@ Partial Public Module Gea
     Public Sub SetComboBox_Esenzione(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_ESENZ", "TA_DESCRI", "TA_COD")
     End Sub
-    Public Sub SetComboBox_Famiglia(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_FAMIGLIA", "TA_DESCRI", "TA_COD")
-    End Sub
     Public Sub SetComboBox_GRMERCEOLOGICO(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_GD_DIPARTIMENTO", "TA_DESCRI", "TA_COD")
     End Sub
@@ -311,21 +308,6 @@ Partial Public Module Gea
     End Sub
     Public Sub SetComboBox_Reparto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Competenze(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_COMPET", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Diploma(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_DIPLOMA", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Laurea(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_LAUREA", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_ValLing(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_VALLING", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Ruolo(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_RUOLO", "TA_DESCRI", "TA_COD")
     End Sub
     Public Sub SetComboBox_Pres_Orologi(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_OROLOGIO", "TA_DESCRI", "TA_COD")
@@ -342,32 +324,73 @@ Partial Public Module Gea
     Public Sub SetComboBox_Pagamento(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_PAGAM", "TA_DESCRI", "TA_COD")
     End Sub
-    Public Sub SetComboBox_Porto(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_PORTO", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Resa(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_RESA", "TA_DESCRI", "TA_COD")
-    End Sub
     Public Sub SetComboBox_Progetto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_PROGETTI", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_TipoArt(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_RICAMBIO", "TA_DESCRI", "TA_COD")
     End Sub
     Public Sub SetComboBox_TipoCorrispettivo(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_TIPOCORRISPETTIVI", "TA_DESCRI", "TA_COD")
     End Sub
-    Public Sub SetComboBox_Tipologia(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_TIPOLOGIA", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_UnMis(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_UNMIS", "TA_DESCRI", "TA_COD")
-    End Sub
     Public Sub SetComboBox_Variante(ByVal CB As Object)
         SetComboBox_Table(CB, "MA_VARIANTI", "MA_DESCRI", "MA_COD")
     End Sub
+
+    ''' <summary>Fills CB with an empty entry and then each line of a settings list, the text as value too.</summary>
+    Private Sub SetComboBox_Lista(ByVal CB As Object, ByVal Lista As String)
+        SetComboBox_AddValue(CB, "", "")
+        For i As Integer = 1 To NRigheCampoMemo(Lista)
+            Dim Riga As String = Conv(RigaCampoMemo(Lista, i), VariantType.String, "")
+            If Riga <> "" Then SetComboBox_AddValue(CB, Riga, Riga)
+        Next
+    End Sub
     Public Sub SetComboBox_Zona(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_ZONA", "TA_DESCRI", "TA_COD")
+        SetComboBox_Lista(CB, GetGBL_LISTE_ZONA())
+    End Sub
+    Public Sub SetComboBox_Ruolo(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_RUOLO())
+    End Sub
+    Public Sub SetComboBox_Competenze(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_COMPETENZE())
+    End Sub
+    Public Sub SetComboBox_Diploma(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_DIPLOMA())
+    End Sub
+    Public Sub SetComboBox_Laurea(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_LAUREA())
+    End Sub
+    Public Sub SetComboBox_ValLing(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_VALLING())
+    End Sub
+    Public Sub SetComboBox_TipoArt(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TIPOARTICOLO())
+    End Sub
+    Public Sub SetComboBox_Famiglia(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_FAMIGLIA())
+    End Sub
+    Public Sub SetComboBox_UnMis(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_UNITAMISURA())
+    End Sub
+    Public Sub SetComboBox_Porto(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_PORTO())
+    End Sub
+    Public Sub SetComboBox_Resa(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_RESA())
+    End Sub
+    Public Sub SetComboBox_Tipologia(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TIPOLOGIAANAG() & vbCrLf & GetGBL_LISTE_TIPOLOGIAANAG_AGENTE() & vbCrLf & GetGBL_LISTE_TIPOLOGIAANAG_VETTORE())
+    End Sub
+    Public Sub SetComboBox_StatoOrdine(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_STATOORDINE())
+    End Sub
+    Public Sub SetComboBox_StatoTrasportoMerce(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_STATOTRASPORTOMERCE())
+    End Sub
+    Public Sub SetComboBox_TipoListino(ByVal CB As Object)
+        SetComboBox_AddValue(CB, CInt(GEA_TipoListino.Vendite), "Vendite")
+        SetComboBox_AddValue(CB, CInt(GEA_TipoListino.Acquisti), "Acquisti")
+    End Sub
+    Public Sub SetComboBox_TipoScadenze(ByVal CB As Object)
+        SetComboBox_AddValue(CB, CInt(GEA_TipoScadenze.Attive), "Attive")
+        SetComboBox_AddValue(CB, CInt(GEA_TipoScadenze.Passive), "Passive")
     End Sub
 
     ''' <summary>Invoice types; Tipo ("F" and so on) keeps those whose code starts with it, "" keeps all.</summary>
