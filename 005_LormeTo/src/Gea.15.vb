@@ -297,9 +297,6 @@ Partial Public Module Gea
     Public Sub SetComboBox_Esenzione(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_ESENZ", "TA_DESCRI", "TA_COD")
     End Sub
-    Public Sub SetComboBox_Famiglia(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_FAMIGLIA", "TA_DESCRI", "TA_COD")
-    End Sub
     Public Sub SetComboBox_GRMERCEOLOGICO(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_GD_DIPARTIMENTO", "TA_DESCRI", "TA_COD")
     End Sub
@@ -311,21 +308,6 @@ Partial Public Module Gea
     End Sub
     Public Sub SetComboBox_Reparto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Competenze(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_COMPET", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Diploma(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_DIPLOMA", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Laurea(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_LAUREA", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_ValLing(ByVal CB As Object)
-        SetComboBox_Table(CB, "CV_VALLING", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Ruolo(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_RUOLO", "TA_DESCRI", "TA_COD")
     End Sub
     Public Sub SetComboBox_Pres_Orologi(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_OROLOGIO", "TA_DESCRI", "TA_COD")
@@ -342,32 +324,73 @@ Partial Public Module Gea
     Public Sub SetComboBox_Pagamento(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_PAGAM", "TA_DESCRI", "TA_COD")
     End Sub
-    Public Sub SetComboBox_Porto(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_PORTO", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_Resa(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_RESA", "TA_DESCRI", "TA_COD")
-    End Sub
     Public Sub SetComboBox_Progetto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_PROGETTI", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_TipoArt(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_RICAMBIO", "TA_DESCRI", "TA_COD")
     End Sub
     Public Sub SetComboBox_TipoCorrispettivo(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_TIPOCORRISPETTIVI", "TA_DESCRI", "TA_COD")
     End Sub
-    Public Sub SetComboBox_Tipologia(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_TIPOLOGIA", "TA_DESCRI", "TA_COD")
-    End Sub
-    Public Sub SetComboBox_UnMis(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_UNMIS", "TA_DESCRI", "TA_COD")
-    End Sub
     Public Sub SetComboBox_Variante(ByVal CB As Object)
         SetComboBox_Table(CB, "MA_VARIANTI", "MA_DESCRI", "MA_COD")
     End Sub
+
+    ''' <summary>Fills CB with an empty entry and then each line of a settings list, the text as value too.</summary>
+    Private Sub SetComboBox_Lista(ByVal CB As Object, ByVal Lista As String)
+        SetComboBox_AddValue(CB, "", "")
+        For i As Integer = 1 To NRigheCampoMemo(Lista)
+            Dim Riga As String = Conv(RigaCampoMemo(Lista, i), VariantType.String, "")
+            If Riga <> "" Then SetComboBox_AddValue(CB, Riga, Riga)
+        Next
+    End Sub
     Public Sub SetComboBox_Zona(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_ZONA", "TA_DESCRI", "TA_COD")
+        SetComboBox_Lista(CB, GetGBL_LISTE_ZONA())
+    End Sub
+    Public Sub SetComboBox_Ruolo(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_RUOLO())
+    End Sub
+    Public Sub SetComboBox_Competenze(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_COMPETENZE())
+    End Sub
+    Public Sub SetComboBox_Diploma(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_DIPLOMA())
+    End Sub
+    Public Sub SetComboBox_Laurea(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_LAUREA())
+    End Sub
+    Public Sub SetComboBox_ValLing(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_HRM_VALLING())
+    End Sub
+    Public Sub SetComboBox_TipoArt(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TIPOARTICOLO())
+    End Sub
+    Public Sub SetComboBox_Famiglia(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_FAMIGLIA())
+    End Sub
+    Public Sub SetComboBox_UnMis(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_UNITAMISURA())
+    End Sub
+    Public Sub SetComboBox_Porto(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_PORTO())
+    End Sub
+    Public Sub SetComboBox_Resa(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_RESA())
+    End Sub
+    Public Sub SetComboBox_Tipologia(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TIPOLOGIAANAG() & vbCrLf & GetGBL_LISTE_TIPOLOGIAANAG_AGENTE() & vbCrLf & GetGBL_LISTE_TIPOLOGIAANAG_VETTORE())
+    End Sub
+    Public Sub SetComboBox_StatoOrdine(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_STATOORDINE())
+    End Sub
+    Public Sub SetComboBox_StatoTrasportoMerce(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_STATOTRASPORTOMERCE())
+    End Sub
+    Public Sub SetComboBox_TipoListino(ByVal CB As Object)
+        SetComboBox_AddValue(CB, CInt(GEA_TipoListino.Vendite), "Vendite")
+        SetComboBox_AddValue(CB, CInt(GEA_TipoListino.Acquisti), "Acquisti")
+    End Sub
+    Public Sub SetComboBox_TipoScadenze(ByVal CB As Object)
+        SetComboBox_AddValue(CB, CInt(GEA_TipoScadenze.Attive), "Attive")
+        SetComboBox_AddValue(CB, CInt(GEA_TipoScadenze.Passive), "Passive")
     End Sub
 
     ''' <summary>Invoice types; Tipo ("F" and so on) keeps those whose code starts with it, "" keeps all.</summary>
@@ -437,6 +460,315 @@ Partial Public Module Gea
     ''' <summary>The size ("T") or colour ("C") lists, by code.</summary>
     Public Sub SetComboBox_TaglieColori(ByVal CB As Object, Optional ByVal TipoTC As String = "T")
         SetComboBox_Table(CB, "TA_TAGLIECOLORI", "TA_CODICE", "TA_CODICE", True, False, Nothing, 0, Nothing, "", "WHERE TA_TC = " & CSQL(TipoTC, ConvSQL.Stringa, False))
+    End Sub
+#End Region
+
+#Region " Settings, paths and company data "
+    ''' <summary>
+    ''' Moves one setting between its global variable and TA_CONFIG (FIELDNAME/VALORE). While the
+    ''' defaults are being collected (cCONFIGDATA_SettingDefault) the variable's current value is
+    ''' kept as its default; reading takes the value loaded from TA_CONFIG into cCONFIGDATA.
+    ''' </summary>
+    Private Sub SetProjectVarList_OnDB_Element(ByVal TIPO As GlobalIOMode, ByVal Nome As String, ByRef Valore As Object)
+        If TIPO = GlobalIOMode.FromDb Then
+            If cCONFIGDATA_SettingDefault Then
+                If Not cCONFIGDATA_DEFAULTVALUE_ListKey.Contains(Nome) Then
+                    cCONFIGDATA_DEFAULTVALUE.Add(Conv(Valore, VariantType.String, ""), Nome)
+                    cCONFIGDATA_DEFAULTVALUE_ListKey.Add(Nome, Nome)
+                End If
+            ElseIf cCONFIGDATA.Contains(Nome) Then
+                Valore = Conv(cCONFIGDATA(Nome), VarType(Valore), "")
+            End If
+        Else
+            InsertTACONFIG(Nome, Valore)
+        End If
+    End Sub
+
+    ''' <summary>Writes one setting into TA_CONFIG (and into the loaded settings).</summary>
+    Public Sub InsertTACONFIG(ByVal Nome As String, ByVal Valore As Object)
+        Dim Testo As String = Conv(Valore, VariantType.String, "")
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("DELETE FROM TA_CONFIG WHERE FIELDNAME = @p0", CN)
+            Gea_AddParametro(CMD, "@p0", Nome)
+            CMD.ExecuteNonQuery()
+            CMD = ApriCommand("INSERT INTO TA_CONFIG (FIELDNAME, VALORE) VALUES (@p0, @p1)", CN)
+            Gea_AddParametro(CMD, "@p0", Nome)
+            Gea_AddParametro(CMD, "@p1", Testo)
+            CMD.ExecuteNonQuery()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        If Not cCONFIGDATA Is Nothing Then
+            If cCONFIGDATA.Contains(Nome) Then cCONFIGDATA.Remove(Nome)
+            cCONFIGDATA.Add(Testo, Nome)
+        End If
+    End Sub
+
+    Private Sub Gea_AddParametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
+        Dim P As Object = CMD.CreateParameter()
+        P.ParameterName = Nome
+        P.Value = Valore
+        CMD.Parameters.Add(P)
+    End Sub
+
+    Public Sub SaveConfig_SoloUnaVariabile(ByVal Nome As String, ByVal Valore As Object)
+        InsertTACONFIG(Nome, Valore)
+    End Sub
+
+    Public Function GetPath_EFATTURE() As String
+        Return GetPath_Archivio("EFATTURE")
+    End Function
+
+    ''' <summary>Prefix of archived file names: the company's VAT number when GBL_GED_PREFPIVA_SUNOMEFILE is on.</summary>
+    Public Function GED_AddPref2FileName() As String
+        If GetGBL_GED_PREFPIVA_SUNOMEFILE() And Conv(COMPANY_PIVA, VariantType.String, "") <> "" Then Return COMPANY_PIVA & "_"
+        Return ""
+    End Function
+
+    ''' <summary>The company's own name and address, as a customer's data.</summary>
+    Public Function GetDatiAnagCompany() As Global_DatiAnag
+        Dim D As New Global_DatiAnag
+        D.SetDefault()
+        D.RagSoc = Mid(COMPANY_NAME, 1, 30)
+        D.RagSoc2 = Mid(COMPANY_NAME, 31, 30)
+        D.Indi = Mid(COMPANY_ADDRESS, 1, 30)
+        D.Indi2 = Mid(COMPANY_ADDRESS, 31, 30)
+        D.Zip = COMPANY_CAP
+        D.Com = COMPANY_CITY
+        D.Prov = COMPANY_PROV
+        D.Naz = COMPANY_NAZ
+        D.Telefono = COMPANY_TEL
+        D.Fax = COMPANY_FAX
+        D.EMail = COMPANY_EMAIL
+        D.Web = COMPANY_SITE
+        Return D
+    End Function
+
+    ''' <summary>
+    ''' Bank of a document: for a customer paying by bank receipt (RB) the customer's bank, which
+    ''' collects it; for a customer paying otherwise our account ContoCorrente; for a supplier the
+    ''' supplier's bank, which we pay into.
+    ''' </summary>
+    Public Function CaricaBancaAppoggio(ByVal CliFor As String, ByVal Pagam As String, ByVal ContoCorrente As String, Optional ByVal IsCliente As Boolean = True) As Global_ContiCorrente
+        Dim A As Anag = GetAnag(CliFor)
+        If IsCliente And GetPagam(Pagam).Modalita <> "RB" And Conv(ContoCorrente, VariantType.String, "") <> "" Then
+            Return GetContoCorrente(ContoCorrente).CC
+        End If
+        Return A.BANCAAPP
+    End Function
+#End Region
+
+#Region " Payment schedule totals "
+    ''' <summary>
+    ''' Refreshes the schedule totals of an invoice (FA_TOTSCAD for customers, FF_TOTSCAD for
+    ''' suppliers) from its rows in SC_SCADENZIARIO: total, paid, all paid, next unpaid due date.
+    ''' An invoice without rows keeps no totals.
+    ''' </summary>
+    Public Sub Set_TotaliScadenze(ByVal IsCliente As Boolean, ByVal Numero As Long)
+        Dim TabTot As String = If(IsCliente, "FA_TOTSCAD", "FF_TOTSCAD")
+        Dim CampoRif As String = If(IsCliente, "SC_RIFFATT", "SC_RIFFATTFORN")
+        Dim Totale As Double = 0, Pagato As Double = 0, NRighe As Integer = 0, NonPagate As Integer = 0
+        Dim ProxScad As Object = DBNull.Value
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("SELECT SC_IMPORTO, SC_IMPPAGATO, SC_PAGATO, SC_DATASCAD FROM SC_SCADENZIARIO WHERE " & CampoRif & " = @p0", CN)
+            Gea_AddParametro(CMD, "@p0", Numero)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                NRighe += 1
+                Totale += Conv(R("SC_IMPORTO"), VariantType.Double, "")
+                Pagato += Conv(R("SC_IMPPAGATO"), VariantType.Double, "")
+                If Not Conv(R("SC_PAGATO"), VariantType.Boolean, "") Then
+                    NonPagate += 1
+                    Dim D As Date = Conv(R("SC_DATASCAD"), VariantType.Date, "")
+                    If ProxScad Is DBNull.Value OrElse D < ProxScad Then ProxScad = D
+                End If
+            End While
+            R.Close()
+            CMD = ApriCommand("DELETE FROM " & TabTot & " WHERE TF_NUMERO = @p0", CN)
+            Gea_AddParametro(CMD, "@p0", Numero)
+            CMD.ExecuteNonQuery()
+            If NRighe > 0 Then
+                CMD = ApriCommand("INSERT INTO " & TabTot & " (TF_NUMERO, TF_SCAD_TOTIMPORTO, TF_SCAD_TOTIMPPAGATO, TF_SCAD_PAGATE, TF_SCAD_DATAPROXSCAD) VALUES (@p0, @p1, @p2, @p3, @p4)", CN)
+                Gea_AddParametro(CMD, "@p0", Numero)
+                Gea_AddParametro(CMD, "@p1", Arrotonda(Totale, 0.01))
+                Gea_AddParametro(CMD, "@p2", Arrotonda(Pagato, 0.01))
+                Gea_AddParametro(CMD, "@p3", NonPagate = 0)
+                Gea_AddParametro(CMD, "@p4", ProxScad)
+                CMD.ExecuteNonQuery()
+            End If
+        Finally
+            ChiudiConnection(CN)
+        End Try
+    End Sub
+#End Region
+
+#Region " Blob "
+    ''' <summary>The value kept under NomeCampo in a blob of "Name:value" lines (as DBClass.CopiaInBlob writes them), "" when absent.</summary>
+    Public Function GetFromBlob(ByVal Blob As String, ByVal NomeCampo As String) As String
+        Dim XL As Integer = Len(NomeCampo)
+        For i As Integer = 1 To NRigheCampoMemo(Conv(Blob, VariantType.String, ""))
+            Dim Riga As String = Conv(RigaCampoMemo(Blob, i), VariantType.String, "")
+            If Mid(Riga, 1, XL + 1) = NomeCampo & ":" Then Return Mid(Riga, XL + 2)
+        Next
+        Return ""
+    End Function
+#End Region
+
+#Region " Price lists and promotions "
+    ''' <summary>The price list of the key (customer's own list or the common one), read at the date given.</summary>
+    Public Function GetListino(ByVal PK As Listino_Chiave, Optional ByVal DataListino As Date = #1/1/2000#) As Listino
+        W_PKList = PK
+        W_GetListino_DataListino = DataListino
+        Return New Listino(PK, Nothing, DataListino)
+    End Function
+
+    ''' <summary>
+    ''' The price after the promotions running at Data for the article: a promotion row (LS_PROMOZIONE_D)
+    ''' applies when Qta reaches its minimum pieces and its header (LS_PROMOZIONE_T) lists the
+    ''' customer and the price list number, or lists none. Its price and discounts replace PreIn
+    ''' when they give a lower net price; a value discount is taken off the price. Without
+    ''' promotions on (GBL_PROMOZIONI) PreIn is returned as it is.
+    ''' </summary>
+    Public Function GetPromozione(ByVal Data As Date, ByVal CodArt As String, ByVal Qta As Single, ByVal PreIn As GEA_Prezzi, ByVal CliFor As String, ByVal NumLis As Integer, Optional ByVal LabelOut As Object = Nothing) As GEA_Prezzi
+        GetPromozione_NoteOut = ""
+        If Not GetGBL_PROMOZIONI() Then Return PreIn
+        Dim PreOut As GEA_Prezzi = PreIn
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("SELECT D.LS_PREZZO, D.LS_SC1, D.LS_SC2, D.LS_SC3, D.LS_SCVALORE, T.LS_LISTA_NLIS, T.LS_LISTA_CLIENTI, T.LS_NOTE FROM LS_PROMOZIONE_D D INNER JOIN LS_PROMOZIONE_T T ON D.LS_COD = T.LS_COD WHERE D.LS_CODART = @p0 AND D.LS_DATAINIZIO <= @p1 AND D.LS_DATAFINE >= @p1 AND D.LS_NPEZZIMIN <= @p2", CN)
+            Gea_AddParametro(CMD, "@p0", CodArt)
+            Gea_AddParametro(CMD, "@p1", Data.Date)
+            Gea_AddParametro(CMD, "@p2", Qta)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim Liste As String = Conv(R("LS_LISTA_NLIS"), VariantType.String, "")
+                Dim Clienti As String = Conv(R("LS_LISTA_CLIENTI"), VariantType.String, "")
+                If Liste <> "" And InStr(Liste, "<" & NumLis & ">") = 0 Then Continue While
+                If Clienti <> "" And InStr(Clienti, "<" & CliFor & ">") = 0 Then Continue While
+                Dim P As GEA_Prezzi = PreIn
+                If Conv(R("LS_PREZZO"), VariantType.Double, "") <> 0 Then
+                    P.Prezzo = Conv(R("LS_PREZZO"), VariantType.Double, "")
+                    P.Sc1 = Conv(R("LS_SC1"), VariantType.Single, "")
+                    P.Sc2 = Conv(R("LS_SC2"), VariantType.Single, "")
+                    P.Sc3 = Conv(R("LS_SC3"), VariantType.Single, "")
+                End If
+                P.Prezzo = P.Prezzo - Conv(R("LS_SCVALORE"), VariantType.Double, "")
+                If CalcolaImporto(P, 1, 0.0001) < CalcolaImporto(PreOut, 1, 0.0001) Then
+                    PreOut = P
+                    GetPromozione_NoteOut = Conv(R("LS_NOTE"), VariantType.String, "")
+                End If
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        Return PreOut
+    End Function
+#End Region
+
+#Region " More cached readers, units and text for documents "
+    Public Function GetAnagReadFromList(ByVal Cod As String) As AnagRead
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim A As AnagRead = GetFromList(GetAnagRead_List, K)
+        If A Is Nothing Then
+            A = New AnagRead(Cod)
+            AddToList(GetAnagRead_List, A, K)
+        End If
+        Return A
+    End Function
+
+    Public Function GetTipoVeicolo(ByVal Cod As String) As TipoVeicolo
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim T As TipoVeicolo = GetFromList(GetTipoVeicolo_List, K)
+        If T Is Nothing Then
+            T = New TipoVeicolo(Cod)
+            AddToList(GetTipoVeicolo_List, T, K)
+        End If
+        Return T
+    End Function
+
+    Public Function GetImballoTab(ByVal Cod As String) As ImballoTab
+        Dim K As String = GetKeyForClsList(Cod)
+        Dim I As ImballoTab = GetFromList(GetImballoTab_List, K)
+        If I Is Nothing Then
+            I = New ImballoTab(Cod)
+            AddToList(GetImballoTab_List, I, K)
+        End If
+        Return I
+    End Function
+
+    ''' <summary>Keeps an article's units and coefficient for GetMaga_CoeffConv (Maga refreshes it on save).</summary>
+    Public Sub GetMaga_CoeffConv_AggiornaCollection(ByVal CodArt As String, ByVal UnMis1 As String, ByVal UnMis2 As String, ByVal CoeffConv As Single)
+        Dim K As String = GetKeyForClsList(CodArt)
+        If GetMaga_CoeffConv_List.Contains(K) Then GetMaga_CoeffConv_List.Remove(K)
+        GetMaga_CoeffConv_List.Add(New Object() {Conv(UnMis1, VariantType.String, ""), Conv(UnMis2, VariantType.String, ""), CoeffConv}, K)
+    End Sub
+
+    ''' <summary>
+    ''' Coefficient that turns a quantity of the article in UnMis into its first unit: the
+    ''' article's coefficient when UnMis is its second unit, else 1. The first unit is left in
+    ''' GetMaga_CoeffConv_UnMis1_Out.
+    ''' </summary>
+    Public Function GetMaga_CoeffConv(ByVal CodArt As String, ByVal UnMis As String) As Single
+        Dim K As String = GetKeyForClsList(CodArt)
+        If Not GetMaga_CoeffConv_List.Contains(K) Then
+            Dim M As MagaRead = GetMagaRead(CodArt)
+            GetMaga_CoeffConv_AggiornaCollection(CodArt, M.UnMis1, M.UnMis2, M.CoeffConv)
+        End If
+        Dim U() As Object = GetMaga_CoeffConv_List(K)
+        GetMaga_CoeffConv_UnMis1_Out = U(0)
+        If U(1) <> "" And UCase(U(1)) = UCase(Conv(UnMis, VariantType.String, "")) And U(2) <> 0 Then Return U(2)
+        Return 1
+    End Function
+
+    ''' <summary>Postcode as the tax agency files want it: five digits, "00000" otherwise (foreign addresses).</summary>
+    Public Function SetCapxAE(ByVal Zip As String) As String
+        Dim Cifre As String = ""
+        For Each C As Char In Conv(Zip, VariantType.String, "")
+            If Char.IsDigit(C) Then Cifre &= C
+        Next
+        If Cifre.Length = 5 Then Return Cifre
+        Return "00000"
+    End Function
+
+    ''' <summary>Address or town as the tax agency files want it: upper case, accented letters as letter and apostrophe.</summary>
+    Public Function SetIndiComxAE(ByVal Testo As String) As String
+        Dim S As String = UCase(Trim(Conv(Testo, VariantType.String, "")))
+        Dim Da() As String = {"À", "È", "É", "Ì", "Ò", "Ù"}
+        Dim A() As String = {"A'", "E'", "E'", "I'", "O'", "U'"}
+        For i As Integer = 0 To Da.Length - 1
+            S = S.Replace(Da(i), A(i))
+        Next
+        Return S
+    End Function
+
+    ''' <summary>The company's letterhead below its name, one item a line: address, town, phone/fax, e-mail, site, VAT number.</summary>
+    Public Function GetIndirizzoAziendaPerDocumenti() As String
+        Dim S As String = COMPANY_ADDRESS & vbCrLf
+        S &= COMPANY_CAP & " " & COMPANY_CITY & If(COMPANY_PROV <> "", " (" & COMPANY_PROV & ")", "") & vbCrLf
+        If COMPANY_TEL <> "" Or COMPANY_FAX <> "" Then S &= "Tel. " & COMPANY_TEL & If(COMPANY_FAX <> "", " - Fax " & COMPANY_FAX, "") & vbCrLf
+        If COMPANY_EMAIL <> "" Then S &= COMPANY_EMAIL & vbCrLf
+        If COMPANY_SITE <> "" Then S &= COMPANY_SITE & vbCrLf
+        If COMPANY_PIVA <> "" Then S &= "P.IVA " & COMPANY_PIVA & vbCrLf
+        Return S
+    End Function
+#End Region
+
+#Region " Price list update "
+    ''' <summary>
+    ''' Writes the price and discounts of a document row into the price list of Chiave (the
+    ''' list keeps its history of prices on save). With MostraMessaggio the user is told.
+    ''' </summary>
+    Public Sub AggiornaListino(ByVal Chiave As Listino_Chiave, ByVal Prezzi As GEA_Prezzi, Optional ByVal MostraMessaggio As Boolean = True)
+        If Not GetGBL_AGGIORNA_LISTINI() Then Exit Sub
+        Dim L As New Listino(Chiave)
+        L.Pre.Prezzo = Prezzi.Prezzo
+        L.Pre.Sc1 = Prezzi.Sc1
+        L.Pre.Sc2 = Prezzi.Sc2
+        L.Pre.Sc3 = Prezzi.Sc3
+        If L.Salva(True) = 0 And MostraMessaggio Then Messaggio("Listino aggiornato : " & Chiave.CodArt, "", True, False, False)
     End Sub
 #End Region
 
