@@ -56,8 +56,8 @@ Partial Public Class UCWPF_SuperListView
                 Dim sText As String = Colonne.Header
                 Dim bSottolineato As Boolean = True
                 Dim bGrassetto As Boolean = True
-                Dim cColore As Drawing.Color = ConvBrushToColor(Brushes.LightGray)
-                Dim cFontColore As Drawing.Color = ConvBrushToColor(Brushes.Black)
+                Dim cColore As System.Drawing.Color = ConvBrushToColor(Brushes.LightGray)
+                Dim cFontColore As System.Drawing.Color = ConvBrushToColor(Brushes.Black)
                 ' The header goes in row 1 with the same light gray background and black text as
                 ' the grid header, bold and underlined.
                 Oggetto.Excel_SetCellValue(sText, 1, c, , , cColore, cFontColore, bSottolineato, bGrassetto)
@@ -98,8 +98,8 @@ Partial Public Class UCWPF_SuperListView
                         Testo = Conv(wprow.Item(l), VariantType.String)
                         Dim bSottolineato As Boolean = False
                         Dim bGrassetto As Boolean = False
-                        Dim cColore As New Drawing.Color()
-                        Dim cFontColore As New Drawing.Color()
+                        Dim cColore As New System.Drawing.Color()
+                        Dim cFontColore As New System.Drawing.Color()
                         Dim ComplessTrigger As WPF_ListView_Trigger
                         ComplessTrigger = Cella_GetProperty(i, nCol)
                         ' A null or non-solid brush throws here and leaves both colours empty, so
