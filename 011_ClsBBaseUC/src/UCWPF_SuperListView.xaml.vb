@@ -524,6 +524,17 @@ Partial Public Class UCWPF_SuperListView
         ListView1.SelectedItems.Clear()
     End Sub
 
+    ''' <summary>
+    ''' Colours yellow the rows listed by number, counted from 1 as the validation messages count
+    ''' them (DBClass.Salva_ValidaClasseDettagli_ErroriRiga).
+    ''' </summary>
+    Public Sub Righe_Evidenzia(ByVal NumeriRiga As IList)
+        For Each NRiga As Object In NumeriRiga
+            Dim Riga As Integer = Conv(NRiga, VariantType.Integer, "") - 1
+            If Riga >= 0 Then Call Cella_Colora(Riga, -1, Brushes.Yellow, Nothing)
+        Next
+    End Sub
+
     Private Sub RIGA_Evidenzia(sender As Object, e As System.Windows.RoutedEventArgs)
         Call Cella_Colora(-2, -1, Brushes.Yellow, Nothing)
     End Sub
