@@ -143,7 +143,7 @@ Partial Public Class TableEditWindow
     End Sub
     Public Sub ListView_Row_KeyManagement(ByVal Funct As [Global].GlobalManagementFunction, ByVal Riga As String)
         Select Case Funct
-            Case [Global].GlobalManagementFunction.MF_Insert
+            Case [Global].GlobalManagementFunction.Insert
                 ' The new row is taken to be the last row of the table, and the class defaults are
                 ' applied to it.
                 Dim I As Integer = UC_ListWiew_Table.table.Rows.Count - 1
