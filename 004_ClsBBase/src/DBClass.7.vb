@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports System.Reflection.MethodInfo
 Imports System.Web.HttpUtility
 Imports System.IO

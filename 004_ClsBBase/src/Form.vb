@@ -1,5 +1,4 @@
 Option Explicit On
-Imports System.Windows.Forms
 Imports System.ServiceModel
 Imports ClsB_BaseForm
 Imports System.Web

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports System.Net.NetworkInformation
 Imports system.web.HttpContext
 Imports System.Xml.XPath

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports System.Data
 Imports System.Data.SqlClient
 Imports VB = Microsoft.VisualBasic

@@ -517,14 +517,14 @@ Partial Public Module [Global]
     ''' The control drawn as a PNG image, scaled down so its longer side is at most MaxDimension
     ''' pixels (0 keeps its size).
     ''' </summary>
-    Public Function ConvControlToByteArray(ByVal Control As FrameworkElement, Optional ByVal MaxDimension As Long = 0) As Byte()
+    Public Function ConvControlToByteArray(ByVal Control As System.Windows.FrameworkElement, Optional ByVal MaxDimension As Long = 0) As Byte()
         Dim Lato As Double = Math.Max(Math.Max(Control.ActualWidth, Control.ActualHeight), 1)
         Dim Scala As Double = 1
         If MaxDimension > 0 AndAlso Lato > MaxDimension Then Scala = MaxDimension / Lato
-        Dim RTB As New RenderTargetBitmap(CInt(Math.Max(1, Control.ActualWidth * Scala)), CInt(Math.Max(1, Control.ActualHeight * Scala)), 96 * Scala, 96 * Scala, PixelFormats.Pbgra32)
+        Dim RTB As New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(Math.Max(1, Control.ActualWidth * Scala)), CInt(Math.Max(1, Control.ActualHeight * Scala)), 96 * Scala, 96 * Scala, System.Windows.Media.PixelFormats.Pbgra32)
         RTB.Render(Control)
-        Dim Enc As New PngBitmapEncoder
-        Enc.Frames.Add(BitmapFrame.Create(RTB))
+        Dim Enc As New System.Windows.Media.Imaging.PngBitmapEncoder
+        Enc.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(RTB))
         Using MS As New System.IO.MemoryStream
             Enc.Save(MS)
             Return MS.ToArray

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-Imports System.Drawing
 Imports System.Drawing.Printing
 ''' <summary>
 ''' Queues rows in text mode (fixed-pitch lines with header and footer) or graphic mode (elements
