@@ -104,6 +104,17 @@ Partial Public Module DBFunct
     ''' <summary>
     ''' Downloads the database file NomeDB from the service into FileDest: 0 when done, 1 when not.
     ''' </summary>
+    ''' <summary>Sends a file to the company's public files on the service; 0 when sent.</summary>
+    Public Function WS_UTL_UploadFile_AppDeskTop(ByVal NF As String, ByVal NomeFile As String, ByVal NomeDB As String) As Long
+        Try
+            Dim R As ServiceString = GetServizioDatabase().UTL_UploadFile(GetLoginDataService(), System.IO.File.ReadAllBytes(NF), "public", NomeFile)
+            If Conv(R.ReturnMessage, VariantType.String, "") <> "" Then Return 1
+            Return 0
+        Catch ex As Exception
+            Return 1
+        End Try
+    End Function
+
     Public Function WS_UTL_DownloadFile(ByVal NomeDB As String, ByVal FileDest As String, Optional ByVal NOT_USED As Boolean = False) As Long
         Try
             Dim B As Byte() = GetServizioDatabase().UTL_DownloadFile(GetLoginDataService(), "", NomeDB)

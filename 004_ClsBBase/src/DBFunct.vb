@@ -147,7 +147,8 @@ Partial Public Module DBFunct
     ''' </summary>
     Public Function ApriConnection(Optional ByVal ConnectionString As String = "") As Object
         If ConnectionString = "" Then ConnectionString = FindBasicConnectionString()
-        If UCase(ConnectionString).StartsWith("WS;") Then Return Nothing
+        ' Through the web service the "connection" is the service client: readers then query through it.
+        If UCase(ConnectionString).StartsWith("WS;") Then Return GetServizioDatabase()
         Dim CN As DbConnection = Nothing
         Try
             Select Case TipoDaConnString(ConnectionString)
@@ -199,6 +200,7 @@ Partial Public Module DBFunct
     Public Function IsOpenConnection(ByVal CN As Object) As Boolean
         Try
             If CN Is Nothing Then Return False
+            If TypeOf CN Is ServiceReference1.DbServiceSoapClient Then Return True
             Return CType(CN, DbConnection).State = ConnectionState.Open
         Catch ex As Exception
             Return False

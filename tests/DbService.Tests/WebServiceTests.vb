@@ -66,10 +66,15 @@ Public Class WebServiceTests
     End Sub
 
     <Fact>
-    Public Sub WS_ExecuteSelect_ReturnsTheRowsThroughTheService()
+    Public Sub DBMaster_ReadsTheRowsThroughTheService()
         Assert.True(DBFunct.WS_IsWebService())
-        Dim DS As DataSet = DBFunct.WS_ExecuteSelect("SELECT CL_COD, CL_RAGSOC FROM T_CLIENTI ORDER BY CL_COD")
-        Assert.Equal({"C1=Rossi Srl", "C2=Bianchi Spa"}, DS.Tables(0).Rows.Cast(Of DataRow).Select(Function(R) R("CL_COD") & "=" & R("CL_RAGSOC")).ToArray)
+        Dim R As New DBMaster(, , "SELECT CL_COD, CL_RAGSOC FROM T_CLIENTI ORDER BY CL_COD")
+        Dim Righe As New List(Of String)
+        While R.Read()
+            Righe.Add(R.GetFieldValue("CL_COD") & "=" & R.GetFieldValue("CL_RAGSOC"))
+        End While
+        R.Close()
+        Assert.Equal({"C1=Rossi Srl", "C2=Bianchi Spa"}, Righe.ToArray)
     End Sub
 
     <Fact>
