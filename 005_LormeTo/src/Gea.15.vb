@@ -181,43 +181,39 @@ Partial Public Module Gea
 #End Region
 
 #Region " Quantities and amounts "
+    ' Like GEAQTA_Moltiplica: the total and the size/colour grid (Qta_TC) are worked together; a
+    ' grid that cannot be worked falls back to the total as text.
     Public Function GEAQTA_Somma(ByVal Q1 As GEA_Quantita, ByVal Q2 As GEA_Quantita) As GEA_Quantita
         Dim R As GEA_Quantita = Q1
-        R.Qta = Q1.Qta + Q2.Qta
         If Conv(R.UnMis, VariantType.String, "") = "" Then R.UnMis = Q2.UnMis
+        R.Qta = Q1.Qta + Q2.Qta
+        R.Qta_TC = GEAQTA_Operazione("+", Q1.Qta_TC, Q2.Qta_TC)
+        If R.Qta_TC = "" Then R.Qta_TC = CStr(R.Qta)
         Return R
     End Function
 
-    ''' <summary>Sums two size/colour quantity lists ("q1;q2;..." one value per size or colour).</summary>
     Public Function GEAQTA_Somma(ByVal TC1 As String, ByVal TC2 As String) As String
-        Dim A() As String = Split(Conv(TC1, VariantType.String, ""), ";")
-        Dim B() As String = Split(Conv(TC2, VariantType.String, ""), ";")
-        Dim N As Integer = Math.Max(A.Length, B.Length)
-        Dim R(N - 1) As String
-        For i As Integer = 0 To N - 1
-            Dim V1 As Single = 0, V2 As Single = 0
-            If i < A.Length Then V1 = Conv(A(i), VariantType.Single, "")
-            If i < B.Length Then V2 = Conv(B(i), VariantType.Single, "")
-            R(i) = Conv(V1 + V2, VariantType.String, "")
-        Next
-        Return Join(R, ";")
+        Return GEAQTA_Operazione("+", TC1, TC2)
     End Function
 
     Public Function GEAQTA_Sottrae(ByVal Q1 As GEA_Quantita, ByVal Q2 As GEA_Quantita) As GEA_Quantita
         Dim R As GEA_Quantita = Q1
         R.Qta = Q1.Qta - Q2.Qta
+        R.Qta_TC = GEAQTA_Operazione("-", Q1.Qta_TC, Q2.Qta_TC)
+        If R.Qta_TC = "" Then R.Qta_TC = CStr(R.Qta)
         Return R
     End Function
 
-    Public Function GEAQTA_Sottrae(ByVal Q1 As GEA_Quantita, ByVal Qta As Single) As GEA_Quantita
-        Dim R As GEA_Quantita = Q1
-        R.Qta = Q1.Qta - Qta
-        Return R
+    Public Function GEAQTA_Sottrae(ByVal TC1 As String, ByVal TC2 As String) As String
+        Return GEAQTA_Operazione("-", TC1, TC2)
     End Function
 
     Public Function GEAQTA_SoloValoriPositivi(ByVal Q As GEA_Quantita) As GEA_Quantita
-        If Q.Qta < 0 Then Q.Qta = 0
-        Return Q
+        Dim R As GEA_Quantita = Q
+        If R.Qta < 0 Then R.Qta = 0
+        R.Qta_TC = GEAQTA_Operazione("SOLOPOSITIVI", Q.Qta_TC, "")
+        If R.Qta_TC = "" Then R.Qta_TC = CStr(R.Qta)
+        Return R
     End Function
 
     ''' <summary>Price x quantity less the three discounts in cascade, rounded to ValRound (0 = two decimals).</summary>
