@@ -768,4 +768,56 @@ Partial Public Module Gea
     End Sub
 #End Region
 
+#Region " Sales and purchase statistics "
+    ''' <summary>
+    ''' Sold ("V", customer invoices) or bought ("A", supplier invoices) of an article and/or a
+    ''' customer/supplier over a period: "UA" the last year, "UM" the last month, "UT" all time,
+    ''' anything else DaData..AData. Leaves quantity, amount and average/min/max price in the
+    ''' Statistiche_VendAcq_* fields and returns them as one line of text.
+    ''' </summary>
+    Public Function Statistiche_VendAcq(ByVal VA As String, ByVal Tipo As String, ByVal CodArt As String, Optional ByVal CodCliFor As String = "", Optional ByVal DaData As Date = Nothing, Optional ByVal AData As Date = Nothing) As String
+        Dim TabT As String = If(VA = "V", "FA_TFAT", "FF_TFAT")
+        Dim TabD As String = If(VA = "V", "FA_DFAT", "FF_DFAT")
+        Select Case Tipo
+            Case "UA" : DaData = Today.AddYears(-1) : AData = Today
+                Statistiche_VendAcq_Descri = "Ultimo Anno"
+            Case "UM" : DaData = Today.AddMonths(-1) : AData = Today
+                Statistiche_VendAcq_Descri = "Ultimo Mese"
+            Case "UT" : DaData = New Date(1900, 1, 1) : AData = New Date(2999, 12, 31)
+                Statistiche_VendAcq_Descri = "Totale"
+            Case Else
+                If DaData = Nothing Then DaData = New Date(1900, 1, 1)
+                If AData = Nothing Then AData = New Date(2999, 12, 31)
+                Statistiche_VendAcq_Descri = "Dal " & Format(DaData, "dd/MM/yyyy") & " al " & Format(AData, "dd/MM/yyyy")
+        End Select
+        Dim Sql As String = "SELECT D.DF_QTA, D.DF_PREZZO, D.DF_IMPORTORIGA_INEURO FROM " & TabD & " D INNER JOIN " & TabT & " T ON D.DF_NUMERO = T.TF_NUMERO WHERE T.TF_DATAFAT >= @p0 AND T.TF_DATAFAT <= @p1"
+        If CodArt <> "" Then Sql &= " AND D.DF_ART = @p2"
+        If CodCliFor <> "" Then Sql &= " AND T.TF_CLIFAT = @p3"
+        Statistiche_VendAcq_TotQta = 0 : Statistiche_VendAcq_TotImpo = 0
+        Statistiche_VendAcq_StatPrzMedio = 0 : Statistiche_VendAcq_StatPrzMin = 0 : Statistiche_VendAcq_StatPrzMax = 0
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand(Sql, CN)
+            Gea_AddParametro(CMD, "@p0", DaData.Date)
+            Gea_AddParametro(CMD, "@p1", AData.Date)
+            If CodArt <> "" Then Gea_AddParametro(CMD, "@p2", CodArt)
+            If CodCliFor <> "" Then Gea_AddParametro(CMD, "@p3", CodCliFor)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim Prezzo As Double = Conv(R("DF_PREZZO"), VariantType.Double, "")
+                Statistiche_VendAcq_TotQta += Conv(R("DF_QTA"), VariantType.Single, "")
+                Statistiche_VendAcq_TotImpo += Conv(R("DF_IMPORTORIGA_INEURO"), VariantType.Double, "")
+                If Prezzo > 0 And (Statistiche_VendAcq_StatPrzMin = 0 Or Prezzo < Statistiche_VendAcq_StatPrzMin) Then Statistiche_VendAcq_StatPrzMin = Prezzo
+                If Prezzo > Statistiche_VendAcq_StatPrzMax Then Statistiche_VendAcq_StatPrzMax = Prezzo
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        Statistiche_VendAcq_TotImpo = Arrotonda(Statistiche_VendAcq_TotImpo, 0.01)
+        If Statistiche_VendAcq_TotQta <> 0 Then Statistiche_VendAcq_StatPrzMedio = Arrotonda(Statistiche_VendAcq_TotImpo / Statistiche_VendAcq_TotQta, ArrotondamentoPrezzi())
+        Return If(VA = "V", "Venduto ", "Acquistato ") & Statistiche_VendAcq_Descri & " : Qta " & Conv(Statistiche_VendAcq_TotQta, VariantType.String, "") & " - Importo " & ConvNSFormat(Statistiche_VendAcq_TotImpo, 2, 13, True, True)
+    End Function
+#End Region
+
 End Module
