@@ -820,4 +820,18 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Translations "
+    ''' <summary>
+    ''' Puts the article's description and notes in the customer's language (the MA_DESCRI*/MA_DESAGG*
+    ''' columns of that language, the Italian ones when empty). Italian leaves them as they are.
+    ''' </summary>
+    Public Sub TraduzioneDescrizioneArticoli(ByVal Lingua As GlobalLanguage, ByVal CodArt As String, ByRef Descri As String, ByRef Note As String)
+        If Lingua = GlobalLanguage.Italiano Or Lingua = 0 Or Conv(CodArt, VariantType.String, "") = "" Then Exit Sub
+        Dim M As New MagaRead(CodArt, "*", Lingua)
+        If Not M.Exist Then Exit Sub
+        If Conv(M.Descri, VariantType.String, "") <> "" Then Descri = M.Descri
+        If Conv(M.DesAgg, VariantType.String, "") <> "" Then Note = M.DesAgg
+    End Sub
+#End Region
+
 End Module

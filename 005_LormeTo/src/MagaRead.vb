@@ -85,7 +85,7 @@ Public Class MagaRead
             End Try
 
             Dim CmdStr = "SELECT " & LISTACAMPI & " FROM MA_ANAG WHERE MA_COD = " & CSQL(CodInput)
-            SRs = New DBReader(CmdStr)
+            SRs = New DBReader(Nothing, Nothing, CmdStr)
             ' Exist becomes True only when a row is found, but any later failure jumps to the
             ' outer Catch, leaving the remaining fields at their defaults while Exist stays True.
             If SRs.Read = True Then
