@@ -834,4 +834,58 @@ Partial Public Module Gea
     End Sub
 #End Region
 
+#Region " Purchase causali, costs and customer article codes "
+    ''' <summary>
+    ''' SQL condition on MM_CAUSALE for the purchase causali (loading, not sales), built once from
+    ''' TA_CAUSALE and kept in W_CausaliAcquisto_SQL; "" when there are none.
+    ''' </summary>
+    Public Function GetElencoCausaliAcquisto() As String
+        If W_CausaliAcquisto_SQL <> "" Then Return W_CausaliAcquisto_SQL
+        Dim Codici As New List(Of String)
+        Dim R As New DBReader(Nothing, Nothing, "SELECT TA_COD, TA_CARICO, TA_VENDITA FROM TA_CAUSALE")
+        While R.Read
+            If Conv(R.FieldValue("TA_CARICO"), VariantType.Boolean, "") And Not Conv(R.FieldValue("TA_VENDITA"), VariantType.Boolean, "") Then
+                Codici.Add(CSQL(Conv(R.FieldValue("TA_COD"), VariantType.String, ""), ConvSQL.Stringa, False))
+            End If
+        End While
+        R.Close()
+        If Codici.Count > 0 Then W_CausaliAcquisto_SQL = "MM_CAUSALE IN (" & String.Join(", ", Codici) & ")"
+        Return W_CausaliAcquisto_SQL
+    End Function
+
+    ''' <summary>Net unit cost of the article in the supplier's purchase price list, 0 when it has none.</summary>
+    Public Function GetCostoAcquisto(ByVal CodArt As String, ByVal Forn As String) As Double
+        Dim K As New Listino_Chiave
+        K.Tipo = GEA_TipoListino.Acquisti
+        K.CodArt = CodArt
+        K.CliFor = Forn
+        K.Var = ""
+        K.Valuta = GetGBL_EURO()
+        Dim L As Listino = GetListino(K)
+        Return CalcolaImporto(L.Pre, 1, ArrotondamentoPrezzi())
+    End Function
+
+    ''' <summary>The customer's/supplier's own codes (MA_CODALT) of the articles given, keyed by our code; "" for articles without one.</summary>
+    Public Function GetLista_CodiceCliFor(ByVal CliFor As String, ByVal Articoli As ArrayList) As Collection
+        Dim Ris As New Collection
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("SELECT MA_CODBASE, MA_CODALT FROM MA_CODALT WHERE MA_CLIFOR = @p0", CN)
+            Gea_AddParametro(CMD, "@p0", CliFor)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim Art As String = Conv(R("MA_CODBASE"), VariantType.String, "")
+                If Articoli.Contains(Art) And Not Ris.Contains(Art) Then Ris.Add(Conv(R("MA_CODALT"), VariantType.String, ""), Art)
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        For Each Art As String In Articoli
+            If Not Ris.Contains(Art) Then Ris.Add("", Art)
+        Next
+        Return Ris
+    End Function
+#End Region
+
 End Module
