@@ -888,4 +888,27 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Partial imports "
+    ''' <summary>
+    ''' The row of a document imported in part: the product with the quantity taken (QtaCons), its
+    ''' containers scaled by the same ratio to the row's quantity and its amount recomputed.
+    ''' </summary>
+    Public Function RigaProdotto_CopiaQta_CalcoloQtaContenitoriPerImportParziali(ByVal Prodotto As Documenti_Riga, ByVal QtaCons As GEA_Quantita) As Documenti_Riga
+        Dim R As Documenti_Riga = Prodotto
+        Dim Rapporto As Double = 1
+        If Prodotto.Qta.Qta <> 0 Then Rapporto = QtaCons.Qta / Prodotto.Qta.Qta
+        R.Qta.Qta = QtaCons.Qta
+        R.Qta.Qta_TC = QtaCons.Qta_TC
+        If Conv(QtaCons.UnMis, VariantType.String, "") <> "" Then R.Qta.UnMis = QtaCons.UnMis
+        R.QtaContenitore1 = CInt(Math.Round(Prodotto.QtaContenitore1 * Rapporto))
+        R.QtaContenitore2 = CInt(Math.Round(Prodotto.QtaContenitore2 * Rapporto))
+        R.QtaContenitore3 = CInt(Math.Round(Prodotto.QtaContenitore3 * Rapporto))
+        R.QtaContenitore4 = CInt(Math.Round(Prodotto.QtaContenitore4 * Rapporto))
+        R.QtaContenitore5 = CInt(Math.Round(Prodotto.QtaContenitore5 * Rapporto))
+        R.Importo = CalcolaImporto(R.Pre, R.Qta.Qta, 0)
+        R.Importo_InEuro = Arrotonda(Prodotto.Importo_InEuro * Rapporto, 0.01)
+        Return R
+    End Function
+#End Region
+
 End Module
