@@ -5,6 +5,7 @@
 Public Enum ErrInt
     NoErr = 0
     Generic = 1
+    err_Shared = Generic
     NoVerify = 2
     NoValidate = 3
     NoConfSetting = 4
@@ -42,11 +43,13 @@ Public Enum ErrInt
     DbUpdateDetailsFailed = 223
     DbDeleteDetailsFailed = 224
     DbUpdatePropertyDetailsFailed = 225
+    SaveDB = DbUpdateFailed
 
     ModifyDBNotAllowed = 261
 
     DbTransactionNotAllowed = 271
     DbTransactionInsertFailed = 272
+    RollBack = DbTransactionInsertFailed
 
     Stream_Generico = 901
     Stream_NoRead = 902
@@ -64,6 +67,7 @@ Public Enum ErrInt
     DataGrid_NoMasterTable = 1103
     DataGrid_NoMasterWhere = 1104
     DataGrid_NoOrderBy = 1105
+    WpfLoadGridError = DataGrid_Generico
 
     Comm_Generic = 1201
     Comm_MailNotSend = 1202

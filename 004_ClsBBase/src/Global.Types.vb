@@ -5,6 +5,7 @@ Partial Public Module [Global]
 
     Public Enum GlobalLanguage
         Unknown = 0
+        Automatic = Unknown
         Italian = 1
         English = 2
         Franch = 3
@@ -12,7 +13,70 @@ Partial Public Module [Global]
         Spanish = 5
         Portuguese = 6
         Greek = 7
+        Corrente = Unknown
+        Italiano = Italian
+        Current = Unknown
+        Language_IT = Italian
+        User = Unknown
+        ITA = Italian
+        ENG = English
+        L_Base = Unknown
+        Auto = Unknown
+        NomeFunzione = Unknown
+        Automatic_Translation = Unknown
+        [Default] = Unknown
+        NTROLL = Unknown
+        GBL_LNG_ITALIAN = Italian
+        tedesco = German
+        LBL_company_info_form = Unknown
+        Glb_Lng_Warning = Unknown
+        GCS_Italiano = Italian
+        LinguaCorrente = Unknown
+        GL_ITALIANO = Italian
+        Lng_I = Italian
+        ITL = Italian
+        CurrentLanguage = Unknown
+        ITALIAN_Sigla = Italian
+        [I] = Italian
+        ENG_ITA = Unknown
+        UserLanguage = Unknown
+        LINGUA_DEFAULT = Unknown
+        Inglese = English
+        BASIC = Unknown
+        eItaliano = Italian
+        Undefined = Unknown
+        PrimaLingua = Unknown
+        gslDefault = Unknown
+        l98 = Unknown
+        [IT] = Italian
+        Lng_Italiano = Italian
+        LINGUA_CORRENTE = Unknown
+        EnglishLanguage = English
+        vbItaliano = Italian
+        FormAutoTraduz = Unknown
+        E_GB = English
+        Stampa_Dinamiche = Unknown
+        Nessuna = Unknown
+        Indefinito = Unknown
+        GB = English
+        DE = German
+        FR = Franch
+        ES = Spanish
+        TuttiIComuni = Unknown
+        Lingua_Utente = Unknown
+        MovMag_NonGenerato = Unknown
+        French = Franch
+        Spain = Spanish
+        LingDefault = Unknown
+        Nessuno = Unknown
+        Language98 = Unknown
+        User_DB = Unknown
+        [Database] = Unknown
+        Generale = Unknown
+        LG_ITA = Italian
     End Enum
+
+    Public Const GBL_LAN_ITALIAN As GlobalLanguage = GlobalLanguage.Italian
 
     ''' <summary>
     ''' Input copies a variable into its control, Output copies the control back into the variable.
@@ -20,6 +84,164 @@ Partial Public Module [Global]
     Public Enum GlobalIOMode
         Input = 1
         Output = 2
+        [Write] = Output
+        [Read] = Input
+        [Save] = Output
+        [OUT] = Output
+        [IN] = Input
+        Visualizza = Input
+        Scrivi = Output
+        Display = Input
+        Bind_to_Control = Input
+        ToClass = Output
+        [Load] = Input
+        Aggiorna = Output
+        Modify = Output
+        OV_and_CK_ToControls = Input
+        BindFromControl = Output
+        BindFromVariables = Input
+        [Verify] = Output
+        Bind_to_Object = Output
+        Carica = Input
+        Salva = Output
+        DA_CONTROLLO = Output
+        A_CONTROLLO = Input
+        OM_Save = Output
+        IO_OUT = Output
+        ControlToClass = Output
+        FromVideoToRecord = Output
+        TORead = Input
+        FInput = Input
+        FOutput = Output
+        SetFormControls = Input
+        SaveFormControlsOnClass = Output
+        [Fill] = Input
+        [Assign] = Input
+        IOM_INPUT = Input
+        FromDb = Input
+        ReadClass = Input
+        WriteClass = Output
+        IO_Output = Output
+        IO_Input = Input
+        Leggi = Input
+        [SET] = Input
+        BindToControl = Input
+        BindToClass = Output
+        ClassToForm = Input
+        FormToClass = Output
+        BindId_ToControl = Input
+        BindControl_ToId = Output
+        VideoToMemory = Output
+        DirectionForm_to_DB = Output
+        FromControls = Output
+        ModeDB = Output
+        Lettura2Oggetto = Output
+        READWRITE = Input
+        CtrlToDb = Output
+        AGGIORNA_DA_MASCHERA_A_CLASSE = Output
+        FromControlToClass = Output
+        ToDBase = Output
+        FormToDB = Output
+        ToObject = Output
+        FillClass = Output
+        IO_IN = Input
+        GUI2CLS = Output
+        ControlToObj = Output
+        Bind2Cls = Output
+        SaveToDB_ControlliForm = Output
+        IOControlToClass = Output
+        FromControl = Output
+        FromRecordToVideo = Input
+        [Change] = Output
+        OUT_CONTROL = Output
+        ToWrite = Output
+        UI_2_DB = Output
+        SET_CONTROL = Input
+        UControls = Input
+        BindGet = Output
+        IOM_OUTPUT = Output
+        ToDb = Output
+        [GET] = Output
+        ToForm = Input
+        [Show] = Input
+        MemoryToVideo = Input
+        DirectionDB_to_Form = Input
+        OM_Display = Input
+        ToControls = Input
+        ModeInput = Input
+        Oggetto2Video = Input
+        DbToCtrl = Input
+        LEGGE_CONTROLLI = Output
+        FromClassToControl = Input
+        DBtoForm = Input
+        ToWpf = Input
+        FillControl = Input
+        CLS2GUI = Input
+        ObjToControl = Input
+        Bind2Video = Input
+        LoadFromDB_ControlliForm = Input
+        ToControl = Input
+        [UNBIND] = Output
+        IN_CONTROL = Input
+        DB_2_UI = Input
+        ObjToUC = Input
+        IOMode_WRITE = Output
+        FROM_CONTROL = Output
+        InOut = Input
+        IOLeggiProprieta = Input
+        ReadStructure = Input
+        [BIND] = Input
+        GET_CONTROL = Output
+        Assegna = Input
+        Associa = Input
+        IM_LOAD = Input
+        UCToObj = Output
+        READ_ONLY = Input
+        IOMode_REFRESH = Input
+        IOLeggiForm = Output
+        eSave = Output
+        OP_CHECK = Output
+        TO_INI = Output
+        OBJtoCTRL = Input
+        CTRLtoOBJ = Output
+        PassValueToForm = Input
+        GetValueFromForm = Output
+        Dati_a_Controllo = Input
+        GetValue = Output
+        SetControl = Input
+        ControlsToFormData = Output
+        Reading = Input
+        Writing = Output
+        IOMode_IO = Input
+        IOMode_O = Output
+        BindFieldToControl = Input
+        BindSet = Input
+        [Init] = Input
+        AsKey = Output
+        vtc = Input
+        vtr = Output
+        TO_CONTROL = Input
+        eRead = Input
+        Controllo_a_Dati = Output
+        formDataToControls = Input
+        Modifica = Output
+        WriteStructure = Output
+        LoadFromFile = Input
+        SaveToFile = Output
+        [UI] = Input
+        KeyRead = Input
+        SHOWING = Input
+        SAVING = Output
+        Elimina = Output
+        Mem_to_Form = Input
+        Form_to_Mem = Output
+        LoadControl = Input
+        SaveControl = Output
+        BindControlToField = Output
+        IOFromDB2Control = Input
+        IOFromControl2DB = Output
+        ModeControlToVariant = Output
+        [Edit] = Output
     End Enum
 
     Public Enum GlobalFileType
@@ -39,12 +261,133 @@ Partial Public Module [Global]
         XLSX_or_CSV
         XML_or_P7M
         Folder
+        Importa = 100
+        [All] = None
+        Unknown = None
+        Nessuno = None
+        TXT = Text
+        GBL_XML = XML
+        AMX_EXCEL = Excel
+        File_XX = 101
+        DataBase_SqlServer = 102
+        ExportCSV = CSV
+        TypeCSV = CSV
+        AllFile = None
+        MicrosoftExcelAltroFormato = Excel
+        Testo_XLSColonneSeparatoDaVirgole = 103
+        OrdineClienti = 104
+        Assistenza = 105
+        GBL_FOR_CONTI = 106
+        TypeXLS = Excel
+        GlobalFileTye_XmlFattElettronica = XML
+        FT_ALL = None
+        CommaSeparati = CSV
+        ExportFile = 107
+        TypeLottiAcquisto = 108
+        [Table] = 109
+        Piano_Prod = 110
+        Costante = 111
+        PresenzeCSV = CSV
+        PresenzeTimb = 112
+        curriculum = 113
+        DBfile = Mdb
+        Esterno = 114
+        DBFiles = Mdb
+        Documents = 115
+        ARTI = 116
+        Xls = Excel
+        AllTypes = None
+        PDF_Reader = PDF
+        AMX_XML = XML
+        AMX_HTML = HTML
+        AMX_CSV = CSV
+        CRM_Lavorazioni = 117
+        COMANDI_SQL = 118
+        File_TXT = Text
+        File_HTML = HTML
+        Magazz = 119
+        TipoXML = XML
+        TipoXML_EFatt_clone = XML
+        ePaginaNonDefinito = None
+        eXML = XML
+        IMG = Image
+        ExcelFile = Excel
+        PREINT_MOD_RIGHE = 120
+        Type_Excel = Excel
+        Type_Listain = 121
+        Type_CSV = CSV
+        NonDefinito = None
+        SaveAF7_QR = 122
+        WORD_DOCX = Doc
+        Maga = 123
+        LogoArticolo = Image
+        Immagine = Image
+        [Database] = Mdb
     End Enum
 
     Public Enum GlobalManagementFunction
         Insert = 1
         Delete = 2
         Modify = 3
+        MF_Insert = Insert
+        MF_Delete = Delete
+        MF_Modify = Modify
+        [Add] = Insert
+        [Edit] = Modify
+        Selection_Click_NRiga = 100
+        Modifica = Modify
+        [Update] = Modify
+        [Change] = Modify
+        SELECTION = 101
+        InsertNewRow = 102
+        Management_Select = 103
+        GMF_SELECTION = 104
+        EditCurrentRow = Modify
+        EditRow = Modify
+        [SET] = 105
+        GetDataFromRow = 106
+        [Fill] = 107
+        [Open] = 108
+        KEY_SELECTED = 109
+        KEY_UPDATE = Modify
+        Nuovo = Insert
+        ADDNEW = Insert
+        Management_New = Insert
+        Insert_Blank = 110
+        ToClick = 111
+        ToNew = Insert
+        [None] = 112
+        AggiornaDopoModifica = 113
+        Cancel = 114
+        GMF_INSERT = Insert
+        FVedi = 115
+        FDel = Delete
+        InsertRow = Insert
+        [Nothing] = 116
+        NewSetDefault = 117
+        GetReadToComplete = 118
+        [New] = Insert
+        KEY_LOST_FOCUS_ADD_ROW_FROM_ZERO = 119
+        KEY_ADD = Insert
+        KEY_REFRESH = 120
+        Del = Delete
+        HIDE_INSROWFAST = 121
+        Cancella = Delete
+        Ins_Mod = 122
+        NewWithBlankLine = 123
+        Management_Delete = Delete
+        GMF_DELETE = Delete
+        Elimina = Delete
+        Insert_Data = Insert
+        FAdd = Insert
+        ValidateEQuit = 124
+        Saved = 125
+        DeleteRow = Delete
+        Duplicate = 126
+        GoNext = 127
+        RowNew = Insert
+        RefreshColor = 128
+        ToModify = Modify
     End Enum
 
     Public Enum WEB_CRLF
@@ -100,7 +443,51 @@ Partial Public Module [Global]
 
     Public Class Global_DatiAnag
         Inherits ServiceReference1.Global_DatiAnag
+        Public Sub SetDefault()
+            RagSoc = "" : RagSoc2 = "" : Indi = "" : Indi2 = "" : CAP = 0 : Zip = "" : Com = "" : Prov = "" : Naz = ""
+            Telefono = "" : Fax = "" : Cell = "" : EMail = "" : Web = ""
+        End Sub
     End Class
+
+    ''' <summary>
+    ''' What the program passes to an add-in module.
+    ''' </summary>
+    Public Class Global_AddInModule_Marshall
+    End Class
+
+    ''' <summary>
+    ''' An add-in module: the program asks it for its menu and starts its forms by name.
+    ''' </summary>
+    Public Interface iBF_AddInModule
+        Function GetMenu_Wpf(ByVal Mashall As Global_AddInModule_Marshall) As Global_AddInModule_Command()
+        Sub SetMenu(ByVal Menu As System.Windows.Forms.MenuItem, ByVal Treeview1 As System.Windows.Forms.TreeView, ByVal Mashall As Global_AddInModule_Marshall)
+        Function SetSearch(ByVal FormName As String, ByVal ExternalWhere As String, ByVal Mashall As Global_AddInModule_Marshall) As String
+        Function StartForm(ByVal FormName As String, ByVal Parameters As String, ByVal Mashall As Global_AddInModule_Marshall) As String
+        Function DoSomething(ByVal ActionName As String, ByVal ActionObject As Object, ByVal Mashall As Global_AddInModule_Marshall) As String
+    End Interface
+
+    ''' <summary>
+    ''' Appends a menu entry; entry 0 stays empty, the list starts at 1.
+    ''' </summary>
+    Public Sub Add_DRATAVIO_Command(ByRef Commands() As Global_AddInModule_Command, ByVal Description As String, ByVal Command As String, ByVal Level As Integer, Optional ByVal NotAllowed As Boolean = False)
+        Dim N As Integer = 1
+        If Not Commands Is Nothing Then N = UBound(Commands) + 1
+        ReDim Preserve Commands(N)
+        Commands(N).Description = Description
+        Commands(N).Command = Command
+        Commands(N).Level = Level
+        Commands(N).NotAllowed = NotAllowed
+    End Sub
+
+    ''' <summary>
+    ''' Marks NotAllowed the entries whose form the user may not enter.
+    ''' </summary>
+    Public Sub VerPermit_DRATAVIO_Command(ByRef Commands() As Global_AddInModule_Command)
+        If Commands Is Nothing Then Exit Sub
+        For i As Integer = 1 To UBound(Commands)
+            If Conv(Commands(i).Command, VariantType.String, "") <> "" AndAlso Not Form.IsFormPermit(Commands(i).Command) Then Commands(i).NotAllowed = True
+        Next
+    End Sub
 
     ''' <summary>
     ''' What DBReader (a query) and XMLXPathReader (an XML file) have in common.
@@ -112,5 +499,36 @@ Partial Public Module [Global]
         Function GetFieldValue(ByVal FieldName As Object) As Object
         Sub Close()
     End Interface
+
+    ''' <summary>
+    ''' Shows a progress text in a label (Content) or a text box / text block (Text); nothing when
+    ''' there is no label.
+    ''' </summary>
+    Public Sub LabelEstr_SetText(ByVal Label As Object, ByVal Text As String, Optional ByVal NOT_USED As Boolean = False)
+        If Label Is Nothing Then Exit Sub
+        If TypeOf Label Is System.Windows.Controls.ContentControl Then
+            Label.Content = Text
+        Else
+            Label.Text = Text
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The control drawn as a PNG image, scaled down so its longer side is at most MaxDimension
+    ''' pixels (0 keeps its size).
+    ''' </summary>
+    Public Function ConvControlToByteArray(ByVal Control As System.Windows.FrameworkElement, Optional ByVal MaxDimension As Long = 0) As Byte()
+        Dim Lato As Double = Math.Max(Math.Max(Control.ActualWidth, Control.ActualHeight), 1)
+        Dim Scala As Double = 1
+        If MaxDimension > 0 AndAlso Lato > MaxDimension Then Scala = MaxDimension / Lato
+        Dim RTB As New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(Math.Max(1, Control.ActualWidth * Scala)), CInt(Math.Max(1, Control.ActualHeight * Scala)), 96 * Scala, 96 * Scala, System.Windows.Media.PixelFormats.Pbgra32)
+        RTB.Render(Control)
+        Dim Enc As New System.Windows.Media.Imaging.PngBitmapEncoder
+        Enc.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(RTB))
+        Using MS As New System.IO.MemoryStream
+            Enc.Save(MS)
+            Return MS.ToArray
+        End Using
+    End Function
 
 End Module
