@@ -1,8 +1,8 @@
-Imports SyneZa_Base
-Imports SyneZa_BaseUC
+Imports ClsB_Base
+Imports ClsB_BaseUC
 
 Public Class CausaleMagazzino
-    Inherits SyneZa_Base.DBClass
+    Inherits ClsB_Base.DBClass
     ' Dati associati alla classe
     Private _Codice As String   ' 2
     Public Descri As String   ' 18
@@ -140,7 +140,7 @@ Public Class CausaleMagazzino
         Return Elimina_Stop(DBCLASS_ULTERR)
     End Function
     ' ************************************************************************
-    Public Function Salva(Optional ByVal NoVerify As Boolean = True, Optional ByVal DBM As SyneZa_Base.DBMaster = Nothing, Optional ByVal LabelValidate As Object = Nothing, Optional ByVal CodInput As String = "") As Integer
+    Public Function Salva(Optional ByVal NoVerify As Boolean = True, Optional ByVal DBM As ClsB_Base.DBMaster = Nothing, Optional ByVal LabelValidate As Object = Nothing, Optional ByVal CodInput As String = "") As Integer
         ' An empty CodInput keeps the code already in the object rather than clearing it.
         If CodInput <> "" Then _Codice = CodInput
         Me.Salva_Start(NoVerify, DBM, LabelValidate)

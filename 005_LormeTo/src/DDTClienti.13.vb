@@ -1,5 +1,5 @@
-Imports SyneZa_Base.DorroVo
-Imports SyneZa_Base
+Imports ClsB_Base.DorroVo
+Imports ClsB_Base
 Imports System.Windows.Forms
 
 
@@ -23,7 +23,7 @@ Partial Public Class DDTClienti
             Return Traduci("File non trovato") & " : " & Conv(NomeFileConfig, VariantType.String)
         End If
 
-        Dim ConfAcq As New ConfAcq ' gestione del file di config acquisizione : SyneZa_Base\Acquisizione\ConfAcq
+        Dim ConfAcq As New ConfAcq ' gestione del file di config acquisizione : ClsB_Base\Acquisizione\ConfAcq
         Dim GBLconfAcq() As GBL_ConfAcq = ConfAcq.Carica("BO", Proven, NomeFileConfig)
 
         ' Fields are read from index 1, so an upper bound of 0 means the layout for this source
@@ -33,7 +33,7 @@ Partial Public Class DDTClienti
         If FileLogDDT = "" Then
             ' The default log is named per day and deleted first, so it holds only this run's
             ' failures. A log path passed in by the caller is not deleted.
-            FileLogDDT = GetPath_Log() & "\ImportaDDT_" & SyneZa_Base.ConvD_AAAAMMGG(Now()) & ".txt"
+            FileLogDDT = GetPath_Log() & "\ImportaDDT_" & ClsB_Base.ConvD_AAAAMMGG(Now()) & ".txt"
             IOKill(FileLogDDT)
         End If
 
@@ -86,7 +86,7 @@ Partial Public Class DDTClienti
             Dim LineaTmp As String = ""
             For Each Linea In Linee
                 ' Keeps the UI responsive while a long file is processed.
-                SyneZa_Base.Form.DoEvents()
+                ClsB_Base.Form.DoEvents()
 
                 ' Test
                 NumeroRpc += 1
@@ -189,7 +189,7 @@ Partial Public Class DDTClienti
                                 Qta = ConvSN(GBLconfAcq(i).VALORE)
                                 ' Quantity is rounded to a 0.01 step before it is used for
                                 ' sizes/colours or stored on the row.
-                                Qta = SyneZa_Base.Arrotonda(Qta, 0.01)
+                                Qta = ClsB_Base.Arrotonda(Qta, 0.01)
                                 ' si cerca anche nel dettaglio e potebbe anvere valore ZERO 
                                 If GetGBL_TAGLIECOLORI() Then
                                     ' With sizes/colours enabled, the plain quantity becomes the
@@ -397,8 +397,8 @@ Partial Public Class DDTClienti
 
 
         Catch ex As Exception
-            Dim err As New SyneZa_Base.Errore
-            err.UnExpectedError(SyneZa_Base.ErrInt.ERR_EXPECTED, "l'importazione flusso Documenti di Trasporto è terminato in modo anomalo.")
+            Dim err As New ClsB_Base.Errore
+            err.UnExpectedError(ClsB_Base.ErrInt.ERR_EXPECTED, "l'importazione flusso Documenti di Trasporto è terminato in modo anomalo.")
             ' After a rollback, BolleRegistrate and RigheRegistrate still count the notes and rows
             ' that were undone.
             If SetTransaction Then

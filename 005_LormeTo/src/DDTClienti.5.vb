@@ -1,4 +1,4 @@
-Imports SyneZa_Base
+Imports ClsB_Base
 Imports LormeTo.Documenti
 
 Imports LormeTo.SQLMaster
@@ -159,7 +159,7 @@ Partial Public Class DDTClienti
                     Dim obj_Doc As New GED_Documenti(GetGEDKey(), Me)
                     ' The remote name is the last "\" segment of the archive path, so
                     ' "C:\ged\x.pdf" becomes "x.pdf".
-                    Dim varNomeFile_NoPath As String = SyneZa_Base.IO.IOPathGetLastNode(obj_Doc.GetFileName(), "\")
+                    Dim varNomeFile_NoPath As String = ClsB_Base.IO.IOPathGetLastNode(obj_Doc.GetFileName(), "\")
 
                     obj_ftp.UploadByte(PrintDocument_Buffer, Gea.GetGEA_APPL_FTP_GED_REMOTEFOLDER() & "/" & varNomeFile_NoPath)
                 End If
@@ -170,15 +170,15 @@ Partial Public Class DDTClienti
             If Gea.GetGBL_GED() = True Then
                 ' The message appears only when a folder is configured but missing. An empty
                 ' folder setting still goes on to archiving.
-                If Gea.GEA_APPL_GED_FOLDER <> "" And SyneZa_Base.IO.IOPathExist(Gea.GEA_APPL_GED_FOLDER) = False Then
+                If Gea.GEA_APPL_GED_FOLDER <> "" And ClsB_Base.IO.IOPathExist(Gea.GEA_APPL_GED_FOLDER) = False Then
                     Dim varMsg As String = [Global].Traduci("Cartella non trovata") + " : " + [Global].Conv(Gea.GEA_APPL_GED_FOLDER)
                     [Global].Messaggio(varMsg)
                 Else
                     Dim obj_Doc As New GED_Documenti(GetGEDKey(), Me)
                     ' When the print just made was already a PDF file, that file is copied into
                     ' the archive instead of printing a second time.
-                    If PrinterOffice_PDF = True And SyneZa_Base.IO.IOExist(PrinterOffice_FileName) = True Then
-                        SyneZa_Base.IO.IOFileCopy(PrinterOffice_FileName, obj_Doc.GetFileName(), True)
+                    If PrinterOffice_PDF = True And ClsB_Base.IO.IOExist(PrinterOffice_FileName) = True Then
+                        ClsB_Base.IO.IOFileCopy(PrinterOffice_FileName, obj_Doc.GetFileName(), True)
                     Else
                         'SE STAMPA CORRENTE NON è IN PDF 
                         'STAMPO IN PDF E POI LO APRO E LO RISTAMPO CON LA STAMPANTE SCELTA
@@ -186,7 +186,7 @@ Partial Public Class DDTClienti
                         Dim obj_bkpPrinterOffice = PrinterOffice
                         Dim obj_bkpPrinterOffice_StampaMultipla = PrinterOffice_StampaMultipla
 
-                        Dim obj_stampa As New SyneZa_Base.PrinterDoc(SyneZa_Base.Printer.TypePrint.PDF, False)
+                        Dim obj_stampa As New ClsB_Base.PrinterDoc(ClsB_Base.Printer.TypePrint.PDF, False)
                         obj_stampa.ViewFile = False
                         Me.SetPrinterOffice(obj_stampa, ,
                                             obj_Doc.GetFileName())
@@ -215,7 +215,7 @@ Partial Public Class DDTClienti
                         'come leggere le credenziali FTP 
                         Dim obj_ftp As New FtpCommand(Gea.GetGEA_APPL_FTP_USERNAME(), Gea.GetGEA_APPL_FTP_PASSWORD())
 
-                        Dim varNomeFile_NoPath As String = SyneZa_Base.IO.IOPathGetLastNode(obj_Doc.GetFileName(), "\")
+                        Dim varNomeFile_NoPath As String = ClsB_Base.IO.IOPathGetLastNode(obj_Doc.GetFileName(), "\")
                         obj_ftp.Upload(obj_Doc.GetFileName(), Gea.GetGEA_APPL_FTP_GED_REMOTEFOLDER() & "/" & varNomeFile_NoPath)
                     End If
                 End If

@@ -1,7 +1,7 @@
-Imports SyneZa_Base
+Imports ClsB_Base
 
 Partial Public Class Documenti
-    Inherits SyneZa_Base.DBClass
+    Inherits ClsB_Base.DBClass
 
 #Region "Statistiche 3 Livelli"
     Protected Function Statistiche_3Livelli_CreaFile(NomeFile As String, DaData As Date, AData As Date, GroupBy As String, GroupByPlus As String, cRigheCompattate As Collection) As Boolean
@@ -214,7 +214,7 @@ Partial Public Class Documenti
 
     Sub Statistiche_3Livelli_CreaFile_Stampa(AL As ArrayList, GroupByPlus As String, Optional PDF As Boolean = False)
         '
-        Dim PPR_o = Stampa_DbClassSetPrinter(SyneZa_Base.Printer.TypePrint.Printer, PDF)
+        Dim PPR_o = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Printer, PDF)
         If PPR_o Is Nothing Then Exit Sub
         PPR_o.PDoc.DocumentName = "Statistiche 3 Livelli"
         '
@@ -223,12 +223,12 @@ Partial Public Class Documenti
             Dim i As Integer
             '
             wRiga = Statistiche_3Livelli_CreaFile_CreaRigaStampa(AL(0), GroupByPlus)
-            PPR_o.AddRow(wRiga, SyneZa_Base.Printer.TypeOfRow.Bold)
+            PPR_o.AddRow(wRiga, ClsB_Base.Printer.TypeOfRow.Bold)
 
             ' Semicolons become spaces so the period line prints as plain text.
             wRiga = AL(1)
             wRiga = wRiga.Replace(";", " ")
-            PPR_o.AddRow(wRiga, SyneZa_Base.Printer.TypeOfRow.Bold)
+            PPR_o.AddRow(wRiga, ClsB_Base.Printer.TypeOfRow.Bold)
 
             ' Index 0 is the header and index 1 the period line. Index 2 is the blank separator,
             ' so detail lines start at 3.

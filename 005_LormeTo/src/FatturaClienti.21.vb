@@ -16,74 +16,74 @@ Partial Public Class FatturaClienti
         ImportazioneOrdini_Warning = ""
 
         If CliForFat = "" Then
-            SyneZa_Base.Global.Messaggio("Cliente mancante", "", True, False, False)
+            ClsB_Base.Global.Messaggio("Cliente mancante", "", True, False, False)
             Return W_Numero
         End If
 
-        Dim Anagr As Anag = Gea.GetAnag(SyneZa_Base.Global.Conv(CliForFat, VariantType.String, ""))
+        Dim Anagr As Anag = Gea.GetAnag(ClsB_Base.Global.Conv(CliForFat, VariantType.String, ""))
         If Not Anagr.Exist Then
-            SyneZa_Base.Global.Messaggio("Anagrafica non riconosciuta", "", True, False, False)
+            ClsB_Base.Global.Messaggio("Anagrafica non riconosciuta", "", True, False, False)
             Return W_Numero
         End If
 
         '.................... elenco ordini da importare
         Dim SQL As String = "SELECT * FROM OR_TESTATA "
-        SQL &= " WHERE TO_CLIFAT = " & SyneZa_Base.DBFunct.CSQL(CliForFat, SyneZa_Base.ConvSQL.Stringa, False)
-        SQL &= " AND TO_TIPO = " & SyneZa_Base.DBFunct.CSQL(Gea.GetGBL_TIPOORDINE_ORDINE_PERRICERCA(), SyneZa_Base.ConvSQL.Stringa, False)
-        SQL &= " AND TO_EVASO = " & SyneZa_Base.DBFunct.CSQL(False, SyneZa_Base.ConvSQL.Booleano, False)
+        SQL &= " WHERE TO_CLIFAT = " & ClsB_Base.DBFunct.CSQL(CliForFat, ClsB_Base.ConvSQL.Stringa, False)
+        SQL &= " AND TO_TIPO = " & ClsB_Base.DBFunct.CSQL(Gea.GetGBL_TIPOORDINE_ORDINE_PERRICERCA(), ClsB_Base.ConvSQL.Stringa, False)
+        SQL &= " AND TO_EVASO = " & ClsB_Base.DBFunct.CSQL(False, ClsB_Base.ConvSQL.Booleano, False)
 
         Dim StrIns As String = ""
         Dim Num As Integer = 0
-        Dim Del_Strg As String = SyneZa_Base.Global.Traduci("Inserire l'ID dell'ordine da importare", SyneZa_Base.Global.GlobalLanguage.Italiano, True, True, False)
+        Dim Del_Strg As String = ClsB_Base.Global.Traduci("Inserire l'ID dell'ordine da importare", ClsB_Base.Global.GlobalLanguage.Italiano, True, True, False)
         Dim StrIns_DISP As String = Del_Strg & vbCrLf
         StrIns_DISP &= "T - Tutti" & vbCrLf
-        Dim Dr As SyneZa_Base.DBReader = New SyneZa_Base.DBReader(Nothing, Nothing, SQL, False, Nothing, True)
+        Dim Dr As ClsB_Base.DBReader = New ClsB_Base.DBReader(Nothing, Nothing, SQL, False, Nothing, True)
         While Dr.Read()
-            StrIns &= SyneZa_Base.Global.Conv(Dr.FieldValue("TO_NUMERO"), VariantType.String, "") & " - "
-            StrIns &= "Ord.N." & SyneZa_Base.Global.Conv(Dr.FieldValue("TO_NUMERO_ES"), VariantType.String, "") & " del "
-            StrIns &= SyneZa_Base.Global.Conv(Dr.FieldValue("TO_DATAORD"), VariantType.String, "")
+            StrIns &= ClsB_Base.Global.Conv(Dr.FieldValue("TO_NUMERO"), VariantType.String, "") & " - "
+            StrIns &= "Ord.N." & ClsB_Base.Global.Conv(Dr.FieldValue("TO_NUMERO_ES"), VariantType.String, "") & " del "
+            StrIns &= ClsB_Base.Global.Conv(Dr.FieldValue("TO_DATAORD"), VariantType.String, "")
             StrIns_DISP &= StrIns & vbCrLf
             StrIns = "" : Num += 1
         End While : Dr.Close() : Dr = Nothing
         If Num = 0 Then
-            SyneZa_Base.Global.Messaggio("Nessun documento trovato", "", True, False, False)
+            ClsB_Base.Global.Messaggio("Nessun documento trovato", "", True, False, False)
             Return W_Numero
         End If
 
         StrIns = Del_Strg & vbCrLf
         StrIns &= "Deve essere selezionato il numero sulla sinistra della riga oppure 'T' per evadere tutti gli ordini"
         Dim Ordine As Long = -1
-        Dim sImp As String = SyneZa_Base.GlobalF35.Wpf_InputBox(StrIns_DISP, "Importa Ordini", "T", False)
+        Dim sImp As String = ClsB_Base.GlobalF35.Wpf_InputBox(StrIns_DISP, "Importa Ordini", "T", False)
 
         ' Empty input cancels. A positive number picks one order. Otherwise only "T", in any case,
         ' imports all orders.
         If sImp = "" Then
             Return W_Numero
-        ElseIf SyneZa_Base.Global.Conv(sImp, VariantType.Long, "") > 0 Then
+        ElseIf ClsB_Base.Global.Conv(sImp, VariantType.Long, "") > 0 Then
             ' A number is accepted only if it appears as "number - " at the start of an entry in
             ' the displayed list.
             If InStr(StrIns_DISP, sImp & " - ") = 0 Then
-                SyneZa_Base.Global.Messaggio(StrIns, "", True, False, False)
+                ClsB_Base.Global.Messaggio(StrIns, "", True, False, False)
                 Return W_Numero
             End If
-            Ordine = SyneZa_Base.Global.Conv(sImp, VariantType.Long, "")
+            Ordine = ClsB_Base.Global.Conv(sImp, VariantType.Long, "")
 
         ElseIf UCase(sImp) <> "T" Then
-            SyneZa_Base.Global.Messaggio(StrIns, "", True, False, False)
+            ClsB_Base.Global.Messaggio(StrIns, "", True, False, False)
             Return W_Numero
         End If
 
         If Ordine > 0 Then
             ' The filter is added to the same query, so a chosen order must still belong to this
             ' customer, match the order type and be open.
-            SQL &= " AND TO_NUMERO = " & SyneZa_Base.DBFunct.CSQL(Ordine, SyneZa_Base.ConvSQL.Intero, False)
+            SQL &= " AND TO_NUMERO = " & ClsB_Base.DBFunct.CSQL(Ordine, ClsB_Base.ConvSQL.Intero, False)
         End If
 
         Num = 0
-        Dr = New SyneZa_Base.DBReader(Nothing, Nothing, SQL, False, Nothing, True)
+        Dr = New ClsB_Base.DBReader(Nothing, Nothing, SQL, False, Nothing, True)
         While Dr.Read()
             Num += 1
-            Dim NumOrdineImportato As Long = SyneZa_Base.Global.Conv(Dr.FieldValue("TO_NUMERO"), VariantType.Long, "")
+            Dim NumOrdineImportato As Long = ClsB_Base.Global.Conv(Dr.FieldValue("TO_NUMERO"), VariantType.Long, "")
             ' An error on one order skips the rest of that order. Rows already added to the
             ' invoice stay, and the next order is still read.
             Try
@@ -92,23 +92,23 @@ Partial Public Class FatturaClienti
                 If Ordine_Cliente.Exist Then
                     ' A different payment term only adds a warning, and the order is imported
                     ' anyway.
-                    If SyneZa_Base.Global.Conv(Ordine_Cliente.Pagam, VariantType.String, "") <> SyneZa_Base.Global.Conv(Pagam, VariantType.String, "") Then
-                        ImportazioneOrdini_Warning &= "Ord.n." & SyneZa_Base.Global.Conv(Ordine_Cliente.Num_Es.Numero, VariantType.String, "") & " : Pagamento diverso" & vbCrLf
+                    If ClsB_Base.Global.Conv(Ordine_Cliente.Pagam, VariantType.String, "") <> ClsB_Base.Global.Conv(Pagam, VariantType.String, "") Then
+                        ImportazioneOrdini_Warning &= "Ord.n." & ClsB_Base.Global.Conv(Ordine_Cliente.Num_Es.Numero, VariantType.String, "") & " : Pagamento diverso" & vbCrLf
                     End If
 
                     'Spese Trasporto e Imballo
-                    SpImb += SyneZa_Base.Global.Conv(Ordine_Cliente.SpImb, VariantType.Double, "")
+                    SpImb += ClsB_Base.Global.Conv(Ordine_Cliente.SpImb, VariantType.Double, "")
                     ' Costs from every imported order add up in the document fields. They are
                     ' folded into the lump-sum total below and then reset, so later orders do not
                     ' count them twice.
-                    SpTrasp += SyneZa_Base.Global.Conv(Ordine_Cliente.SpTrasp, VariantType.Double, "")
-                    SpMontaggio += SyneZa_Base.Global.Conv(Ordine_Cliente.SpMontaggio, VariantType.Double, "")
+                    SpTrasp += ClsB_Base.Global.Conv(Ordine_Cliente.SpTrasp, VariantType.Double, "")
+                    SpMontaggio += ClsB_Base.Global.Conv(Ordine_Cliente.SpMontaggio, VariantType.Double, "")
 
                     If Gea.GetGBL_AUTOFFICINE() Then
                         ' Plate and kilometres are taken from the first order that has them.
                         ' Values already set on the invoice are kept.
-                        If SyneZa_Base.Global.Conv(CLERK_TARGA, VariantType.String, "") = "" Then CLERK_TARGA = Ordine_Cliente.CLERK_TARGA
-                        If SyneZa_Base.Global.Conv(CLERK_KM, VariantType.Long, "") = 0 Then CLERK_KM = Ordine_Cliente.CLERK_KM
+                        If ClsB_Base.Global.Conv(CLERK_TARGA, VariantType.String, "") = "" Then CLERK_TARGA = Ordine_Cliente.CLERK_TARGA
+                        If ClsB_Base.Global.Conv(CLERK_KM, VariantType.Long, "") = 0 Then CLERK_KM = Ordine_Cliente.CLERK_KM
                     End If
 
                     '-- RIGA COMMENTO A PREZZO ZERO CHE RIPORTA IL RIFERIMENTO ALL'ORDINE
@@ -131,7 +131,7 @@ Partial Public Class FatturaClienti
                     Riga_Fattura.SetDefault()
                     Dim prima_riga_corpo As Boolean = False
                     Dim OrdineClienti_Righe As Collection = New Collection
-                    SyneZa_Base.Global.ClearCollection(OrdineClienti_Righe)
+                    ClsB_Base.Global.ClearCollection(OrdineClienti_Righe)
 
                     For Each RigaOrdine As OrdiniCliente_Riga In Ordine_Cliente.OrdiniCliente_Righe
                         ' This customer never gets lump-sum rows. Each order row with a remaining
@@ -206,7 +206,7 @@ Partial Public Class FatturaClienti
                                 Spo_New = Gea.CalcolaImporto(RigaOrdine.Prodotto.Pre, RigaOrdine.QtaRim.Qta, 0)
 
                                 'A10 = somma degli importi
-                                Dim A10 As Double = SyneZa_Base.Global.Conv(Spo, VariantType.Double, "") + SyneZa_Base.Global.Conv(Spo_New, VariantType.Double, "")
+                                Dim A10 As Double = ClsB_Base.Global.Conv(Spo, VariantType.Double, "") + ClsB_Base.Global.Conv(Spo_New, VariantType.Double, "")
 
                                 ' A lump-sum row with quantity zero is set to 1 so the division
                                 ' below cannot divide by zero. Spo was already taken with quantity
@@ -214,8 +214,8 @@ Partial Public Class FatturaClienti
                                 If Riga_Fattura.Prodotto.Qta.Qta = 0 Then Riga_Fattura.Prodotto.Qta.Qta = 1
 
                                 'prezzo unitario ricavato dalla quantita` della riga a corpo
-                                A10 = SyneZa_Base.Global.Arrotonda(SyneZa_Base.Global.Conv(A10, VariantType.Double, "") / SyneZa_Base.Global.Conv(Riga_Fattura.Prodotto.Qta.Qta, VariantType.Single, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
-                                Riga_Fattura.Prodotto.Pre.Prezzo = SyneZa_Base.Global.Conv(A10, VariantType.Double, "")
+                                A10 = ClsB_Base.Global.Arrotonda(ClsB_Base.Global.Conv(A10, VariantType.Double, "") / ClsB_Base.Global.Conv(Riga_Fattura.Prodotto.Qta.Qta, VariantType.Single, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                                Riga_Fattura.Prodotto.Pre.Prezzo = ClsB_Base.Global.Conv(A10, VariantType.Double, "")
                                 Riga_Fattura.Prodotto.Iva = Ordine_Cliente.Iva
                                 ' The discounts are reset because the summed amount already
                                 ' carries them; the recomputed Importo must not discount them
@@ -281,8 +281,8 @@ Partial Public Class FatturaClienti
                         Riga_Fattura.Prodotto.Qta.UnMis = ""
                         Riga_Fattura.Prodotto.Qta.Qta = 1
                         Riga_Fattura.Prodotto.Qta.Qta_TC = "1"
-                        Riga_Fattura.Prodotto.Pre.Prezzo = SyneZa_Base.Global.Conv(TotaleAcorpo, VariantType.Double, "")
-                        Riga_Fattura.Prodotto.Importo = SyneZa_Base.Global.Conv(TotaleAcorpo, VariantType.Double, "")
+                        Riga_Fattura.Prodotto.Pre.Prezzo = ClsB_Base.Global.Conv(TotaleAcorpo, VariantType.Double, "")
+                        Riga_Fattura.Prodotto.Importo = ClsB_Base.Global.Conv(TotaleAcorpo, VariantType.Double, "")
                         Riga_Fattura.Prodotto.Importo_InEuro = Gea.ConvertiValutaEuro(Riga_Fattura.Prodotto.Importo, Me.Valuta)
                         Riga_Fattura.NumOrd = NumOrdineImportato
                         Riga_Fattura.Prodotto.Iva = Ordine_Cliente.Iva
@@ -324,13 +324,13 @@ Partial Public Class FatturaClienti
 
 
     Public Function ImportaRigheCasseProf() As Long
-        Dim NumRighe As Integer = SyneZa_Base.Global.NRigheCampoMemo(Gea.GetGBL_CASSAPROF_DESCRI())
+        Dim NumRighe As Integer = ClsB_Base.Global.NRigheCampoMemo(Gea.GetGBL_CASSAPROF_DESCRI())
         For i As Integer = 1 To NumRighe
             ' Each memo line of the setting holds ";" columns: column 1 is the description, column
             ' 2 the percentage and column 4 the row type.
-            Dim Descrizione As String = SyneZa_Base.Global.Conv(SyneZa_Base.Global.CampoMemoRigaColonna(Gea.GetGBL_CASSAPROF_DESCRI(), i, 1, ";"), VariantType.String, "")
-            Dim Percentuale As Single = SyneZa_Base.Global.Conv(SyneZa_Base.Global.CampoMemoRigaColonna(Gea.GetGBL_CASSAPROF_DESCRI(), i, 2, ";"), VariantType.Single, "")
-            Dim TipoRiga As String = SyneZa_Base.Global.Conv(SyneZa_Base.Global.CampoMemoRigaColonna(Gea.GetGBL_CASSAPROF_DESCRI(), i, 4, ";"), VariantType.String, "")
+            Dim Descrizione As String = ClsB_Base.Global.Conv(ClsB_Base.Global.CampoMemoRigaColonna(Gea.GetGBL_CASSAPROF_DESCRI(), i, 1, ";"), VariantType.String, "")
+            Dim Percentuale As Single = ClsB_Base.Global.Conv(ClsB_Base.Global.CampoMemoRigaColonna(Gea.GetGBL_CASSAPROF_DESCRI(), i, 2, ";"), VariantType.Single, "")
+            Dim TipoRiga As String = ClsB_Base.Global.Conv(ClsB_Base.Global.CampoMemoRigaColonna(Gea.GetGBL_CASSAPROF_DESCRI(), i, 4, ";"), VariantType.String, "")
             If TipoRiga = "R" Then TipoRiga = "RIT"
             ' A description containing RITENUT makes the row a withholding whatever column 4 says.
             If InStr(UCase(Descrizione), "RITENUT") > 0 Then TipoRiga = "RIT"
@@ -338,7 +338,7 @@ Partial Public Class FatturaClienti
             ' The amount is the base times the percentage / 100, rounded for the currency. For
             ' example, 1000 at 4 gives 40.
             Dim ImportoRiga As Double = GetTotXCalcoloRitenute()
-            ImportoRiga = SyneZa_Base.Global.Arrotonda(ImportoRiga * SyneZa_Base.Global.Conv(Percentuale, VariantType.Single, "") / 100, sValuta_Arrotondamento, False)
+            ImportoRiga = ClsB_Base.Global.Arrotonda(ImportoRiga * ClsB_Base.Global.Conv(Percentuale, VariantType.Single, "") / 100, sValuta_Arrotondamento, False)
             Try
                 Dim Riga_Fattura As New FattureCliente_Riga
                 Riga_Fattura.SetDefault()
@@ -350,14 +350,14 @@ Partial Public Class FatturaClienti
                 If UCase(TipoRiga) = "RIT" Then
                     ' A withholding row is outside the VAT scope and negative, so it is deducted.
                     ' Matr keeps the whole setting line for later use.
-                    Riga_Fattura.Prodotto.Matr = "RITCP;" & SyneZa_Base.Global.RigaCampoMemo(Gea.GetGBL_CASSAPROF_DESCRI(), i)
+                    Riga_Fattura.Prodotto.Matr = "RITCP;" & ClsB_Base.Global.RigaCampoMemo(Gea.GetGBL_CASSAPROF_DESCRI(), i)
                     Riga_Fattura.Prodotto.Iva.Esenz = Gea.GBL_ESENZ_FUORICAMPO
                     ImportoRiga *= -1
                 End If
                 ' A CON row also stores the base it was worked out from.
-                If UCase(TipoRiga) = "CON" Then Riga_Fattura.Prodotto.Matr = "CONCP;" & SyneZa_Base.Global.RigaCampoMemo(Gea.GetGBL_CASSAPROF_DESCRI(), i) & ";" & SyneZa_Base.Global.Conv(GetTotXCalcoloRitenute(), VariantType.String, "")
-                Riga_Fattura.Prodotto.Pre.Prezzo = SyneZa_Base.Global.Conv(ImportoRiga, VariantType.Double, "")
-                Riga_Fattura.Prodotto.Importo = SyneZa_Base.Global.Conv(ImportoRiga, VariantType.Double, "")
+                If UCase(TipoRiga) = "CON" Then Riga_Fattura.Prodotto.Matr = "CONCP;" & ClsB_Base.Global.RigaCampoMemo(Gea.GetGBL_CASSAPROF_DESCRI(), i) & ";" & ClsB_Base.Global.Conv(GetTotXCalcoloRitenute(), VariantType.String, "")
+                Riga_Fattura.Prodotto.Pre.Prezzo = ClsB_Base.Global.Conv(ImportoRiga, VariantType.Double, "")
+                Riga_Fattura.Prodotto.Importo = ClsB_Base.Global.Conv(ImportoRiga, VariantType.Double, "")
                 Riga_Fattura.Prodotto.Importo_InEuro = Gea.ConvertiValutaEuro(Riga_Fattura.Prodotto.Importo, Me.Valuta)
                 FattureCliente_Righe.Add(Riga_Fattura)
             Catch ex As Exception
@@ -375,7 +375,7 @@ Partial Public Class FatturaClienti
     Public Sub EsplodiDistintaBase(ByVal CodiciDaEsplodere As ArrayList)
         Try
             Dim Righe As New Collection
-            SyneZa_Base.Global.ClearCollection(Righe)
+            ClsB_Base.Global.ClearCollection(Righe)
             For Each R As FattureCliente_Riga In FattureCliente_Righe
                 Dim ListaCod As String
 
@@ -384,7 +384,7 @@ Partial Public Class FatturaClienti
                 ' exploded.
                 If R.Prodotto.Qta.Qta > 0 Then
                     For Each ListaCod In CodiciDaEsplodere
-                        If SyneZa_Base.Global.Conv(ListaCod, VariantType.String, "") = SyneZa_Base.Global.Conv(R.Prodotto.Art, VariantType.String, "") Then
+                        If ClsB_Base.Global.Conv(ListaCod, VariantType.String, "") = ClsB_Base.Global.Conv(R.Prodotto.Art, VariantType.String, "") Then
                             Esplodi = True : Exit For
                         End If
                     Next

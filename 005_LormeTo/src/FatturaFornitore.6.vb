@@ -1,4 +1,4 @@
-Imports SyneZa_Base
+Imports ClsB_Base
 
 Partial Public Class FatturaFornitore
     Inherits Documenti

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
-Imports SyneZa_Base.Global
-Imports SyneZa_Base.Win.Global
-Imports SyneZa_Base
+Imports ClsB_Base.Global
+Imports ClsB_Base.Win.Global
+Imports ClsB_Base
 
 Partial Public Class FatturaFornitore
     Inherits Documenti

@@ -1,4 +1,4 @@
-Imports SyneZa_Base
+Imports ClsB_Base
 Imports System.Linq
 
 Partial Public Class Maga
@@ -85,7 +85,7 @@ Partial Public Class Maga
                 GBL_BARCODE_ALTEZZABARRE = 0.5
         End Select
 
-        PrinterOffice = Stampa_DbClassSetPrinter(SyneZa_Base.Printer.TypePrint.Etichette, PDF, PDF_FileName, PDF_ViewFile)
+        PrinterOffice = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Etichette, PDF, PDF_FileName, PDF_ViewFile)
         If PrinterOffice Is Nothing Then Exit Sub
 
         PrinterOffice.PDoc.DocumentName = "Stampa Etichette"

@@ -4,8 +4,8 @@ Imports System.Collections
 Imports System.String
 Imports System.Data
 Imports System.Math
-Imports SyneZa_Base
-Imports SyneZa_Base.Funzioni
+Imports ClsB_Base
+Imports ClsB_Base.Funzioni
 
 Partial Public Class Scadenzario
   Inherits DBClass
@@ -35,7 +35,7 @@ Partial Public Class Scadenzario
         Message = Message + ContoCorrente + " " + vbCrLf
         Message = Message + Traduci("Verificare i valori contenuti nella stampa prima di generare il file CBI", GlobalLanguage.tedesco) + vbCrLf
 
-        Dim P As Object = Stampa_DbClassSetPrinter(SyneZa_Base.Printer.TypePrint.documento, PDF, PDF_FileName, True, "ASK", Message)
+        Dim P As Object = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.documento, PDF, PDF_FileName, True, "ASK", Message)
         ' No printer means the user cancelled, so nothing is marked, printed or generated.
         If P Is Nothing Then Exit Sub
         P.PDoc.DocumentName = Traduci("Stampa Effetti Presentati", GlobalLanguage.tedesco) + " (" + Modalita + ")  - " + Tesoreria
@@ -257,7 +257,7 @@ Partial Public Class Scadenzario
                         ' Mid is 1-based, so this takes IBAN characters 6 to 10, which for an
                         ' Italian IBAN is the ABI code.
                         Dim NomeFileExp As String = GetPath_Export("") + "\CSV_" + Conv(Modalita, VT) + "_" + Mid(Conv(CC.CC.IBAN, VT), 6, 5) + "_" + ConvD_AAMMGG(Now) + "_" + ConvD_OOMMSS(Now) + ".CSV"
-                        SyneZa_Base.IO.IOWriteTextFile(NomeFileExp, ListaRecordCBI, False)
+                        ClsB_Base.IO.IOWriteTextFile(NomeFileExp, ListaRecordCBI, False)
                     End If
                 End If
             Catch ex As Exception

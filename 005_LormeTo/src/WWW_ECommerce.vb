@@ -8,16 +8,16 @@ Imports System.Web
 Imports System.Collections
 Imports System.Web.UI.WebControls.Style
 Imports System.Web.UI.Control
-Imports SyneZa_BaseUC
+Imports ClsB_BaseUC
 Imports System.Windows.Forms
 
-Imports SyneZa_Base
-Imports SyneZa_Base.Global
-Imports SyneZa_Base.DBClass
-Imports SyneZa_Base.DBFunct
-Imports SyneZa_Base.Printer
-Imports SyneZa_Base.DBWrite
-Imports SyneZa_Base.DBMaster
+Imports ClsB_Base
+Imports ClsB_Base.Global
+Imports ClsB_Base.DBClass
+Imports ClsB_Base.DBFunct
+Imports ClsB_Base.Printer
+Imports ClsB_Base.DBWrite
+Imports ClsB_Base.DBMaster
 
 ''' <summary>
 ''' Web shop order header, stored in WWW_TECOMM, with its lines in WWW_DECOMM. ConfermaOrdine copies
@@ -840,7 +840,7 @@ Public Class WWW_ECommerce
             Case Else
                 Dim CONDIZIONI_GENERALI As String
 
-                If SyneZa_Base.IO.IOExist(SyneZa_Base.IO.IO_GetFileName_AppPath(GetCOMPANY_LOGO())) Then
+                If ClsB_Base.IO.IOExist(ClsB_Base.IO.IO_GetFileName_AppPath(GetCOMPANY_LOGO())) Then
                     CONDIZIONI_GENERALI = "CONST." & GetCOMPANY_LOGO()
                     Call MyBase.SetPrintFieldValue(CONDIZIONI_GENERALI, 1, 1, 0, 0, 0, 1, 0, "Logo", DbClass_Module_Struct_Type.ImageUniqueFieldInPrintSection, True, "Arial",,,,, "Arial", 8,, True)
                     CONDIZIONI_GENERALI = "COLL.ANAG_MITTENTE"
