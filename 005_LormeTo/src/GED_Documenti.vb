@@ -1,5 +1,11 @@
 Imports ClsB_Base
 
+''' <summary>Key of an archived document: its type and file name (GED_TIPODOC, GED_NOMEFILE).</summary>
+Public Structure GED_Documenti_Chiave
+    Dim TipoDoc As String
+    Dim NomeFile As String
+End Structure
+
 Public Class GED_Documenti
     Inherits DBClass
 

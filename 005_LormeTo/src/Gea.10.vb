@@ -12,14 +12,12 @@ Partial Public Module Gea
 
 #Region "Variabili Generali"
 
-    Public GBL_CONTOSPESECOMMISSIONIBANCA As String
 
 #End Region
 
 
 #Region "Variabili Costanti"
 
-    Public CONST_DIVERSI As String
 
 #End Region
 

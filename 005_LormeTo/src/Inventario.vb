@@ -33,7 +33,7 @@ Public Class Inventario
     <CLSCompliant(False)>
     Public Sub New(Optional ByVal CodInput As String = "", _
                    Optional ByVal LoadDetails As Boolean = False, _
-                   Optional ByVal NOTUSED_1 = Nothing, _
+                   Optional ByVal NOTUSED_1 As Object = Nothing, _
                    Optional ByVal iInventario_Righe_LV As UCWPF_SuperListView = Nothing)
         SetPropertiesDefault()
         _Codice = CodInput
@@ -354,7 +354,7 @@ Public Class Inventario
     End Function
     Public Overloads Function Salva(Optional ByVal NoVerify As Boolean = True, _
                                     Optional ByVal DBM As DBMaster = Nothing, _
-                                    Optional ByVal LabelValidate = Nothing, _
+                                    Optional ByVal LabelValidate As Object = Nothing, _
                                     Optional ByVal CodInput As String = "", _
                                     Optional ByVal SaveDetails As Boolean = False) As Integer
 
@@ -377,9 +377,9 @@ Public Class Inventario
     End Function
 
     Public Overloads Function Elimina(Optional ByVal CodInput As String = "", _
-                                      Optional NOT_USED = Nothing, _
+                                      Optional NOT_USED As Object = Nothing, _
                                       Optional ByVal DeleteDetails As Boolean = True, _
-                                      Optional ByVal LabelValidate = Nothing) As Integer
+                                      Optional ByVal LabelValidate As Object = Nothing) As Integer
         Elimina_Start(LabelValidate)
 
         ' The code is set before the delete so that the WHERE clause targets the given count.

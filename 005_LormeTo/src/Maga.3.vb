@@ -473,11 +473,6 @@ Partial Public Class Maga
 
 #Region "Procedure Specifiche"
 
-    Public ReadOnly Property Codice As String
-        Get
-            Codice = _Codice
-        End Get
-    End Property
 
     Public Sub CaricaTreeView_DistintaBase(ByVal Nodi As System.Windows.Forms.TreeNodeCollection, Optional ByVal Livello As Integer = 0, Optional ByVal CodPadri() As String = Nothing)
         Dim D As Maga_DistintaBase

@@ -61,7 +61,7 @@ Public Class NoleggioOptionals
         Return Salva_Stop(DBCLASS_ULTERR)
     End Function
 
-    Protected Overrides Function Salva_ValidaClasse() As ExitCode
+    Protected Overrides Function Salva_ValidaClasse() As Integer
         'Funzione personale di validazione classe
         ValidateOnError = False
         ValidateError = ""

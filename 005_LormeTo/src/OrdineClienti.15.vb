@@ -4,9 +4,6 @@ Partial Public Class OrdineClienti
     Inherits Documenti
 
 
-    Public OrdiniCliente_Righe As Collection
-    Private StampaOrdiniPerTaglie_OldArt As String
-    Private StampaOrdiniPerTaglie_Totali As GEA_Quantita
 
 #If Not BASELIGHT Then
     Public Sub StampaOrdiniPerTaglie(ByVal SELEZWHERE As String, ByVal SoloTipoOrdine As String, ByVal Preview As Boolean, ByVal StampaAncheGiacenze As Boolean, ByVal SoloFornAbit As String)

@@ -651,7 +651,7 @@ Public Class Provvigioni
         sModuloStampa = HoldTipoStampa
     End Sub
 
-    Protected Overrides Sub Print_LoadModuleCollection_DefaultValue(ByVal CM As ClsB_Base.DbClass_Module, Optional ByVal NameOfPrint As String = "Base")
+    Protected Overrides Sub Print_LoadModuleCollection_DefaultValue(ByVal CM As ClsB_Base.DbClass_Module, ByVal NameOfPrint As String)
         ' Selezione in base alla stampa (Facoltativa - se non è presente un differenziazione di stampe)
         Select Case NameOfPrint
             ' The LABEL print gets no default header fields.
@@ -675,7 +675,7 @@ Public Class Provvigioni
         Me.SetPrintFieldValue(Table & ".TF_IMP_PROVV", 15, 26, 19.5, 26.8, 0, 1, 20, "Totale Provvigioni", 0, True, , , True, True, True, , 8, False, True)
         Me.SetPrintFieldValue("COLL.LIBERO_001", 18, 26.3, 16.8, 26.8, 0, 1, 30, "EUR", 0, True, , , False, True, True, , 10, False, True)
     End Sub
-    Protected Overrides Sub Print_LoadModuleCollection_Detail_DefaultValue(ByVal CM As ClsB_Base.DbClass_Module, Optional ByVal NameOfPrint As String = "Base")
+    Protected Overrides Sub Print_LoadModuleCollection_Detail_DefaultValue(ByVal CM As ClsB_Base.DbClass_Module, ByVal NameOfPrint As String)
         Me.SetPrintFieldValue("DETAIL.PREZZOSCONTATO", 0, 0, 0, 0, 0, 1, 9, "Prz.Scon.", 0, True, , , True, True, , , 8, True, False)
 
         Me.SetPrintFieldValue("DETAIL.DF_NOTE_RIFERIMENTO", 1, 0, 0, 0, 0, 2, 50, "Note Riferimento", 0, True, , , True, True, , , 8, True, True)

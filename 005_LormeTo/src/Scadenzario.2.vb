@@ -9,34 +9,13 @@ Imports ClsB_Base.DBFunct
 Partial Public Class Scadenzario
     Inherits ClsB_Base.DBClass
 
-    Private _Chiave As Scadenzario_Chiave
-
-    Public DescrizioneHeaderCodCliFor As String
-
-    Public RifFatt As Long
-    Public RifFattForn As Long
-    Public RifMovCont As Long
-    Public DataEffPag As Date
-    Public Importo As Double
-    Public ImportoPagato As Double
-    Public Abbuono As Double
-    Public IsChiusa As Boolean
-
-    Public Commissioni As Double
-    Public Modalita As String
-    Public ContoCorrente As String
-    Public DescriPagam As String
-    Public BANCAAPP As ClsB_Base.Global.Global_ContiCorrente
-
-    Public SplitPayment As Boolean
 
 
-    Public IVAxCassa As Boolean
-    Public IVAxCassa_Imponibile As Double
-    Public IVAxCassa_Imposta As Double
-    Public IVAxCassa_Note As String
 
-    Public CodiceMAV As String
+
+
+
+
 
     '---------------------------------------------------------------------------------------------------
     '-- PUNTO DI INGRESSO SALVA

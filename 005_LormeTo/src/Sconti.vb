@@ -2,6 +2,15 @@
 ''' Discount and agent commission rules in LS_SCONTI, keyed by list type, customer or supplier code,
 ''' article type, family and category. The constructor reads the row for the given key.
 ''' </summary>
+''' <summary>Key of a discount row (LS_SCONTI): list type, customer/supplier, article type, family, category.</summary>
+Public Structure Sconti_Chiave
+    Dim Tipo As GEA_TipoListino
+    Dim CliFor As String
+    Dim TipoArt As String
+    Dim Famiglia As String
+    Dim Categ As String
+End Structure
+
 Public Class Sconti
     Inherits ClsB_Base.DBClass
 

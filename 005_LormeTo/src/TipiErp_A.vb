@@ -23,6 +23,16 @@ Public Enum GEA_SetLinkTable As Integer
     PianoCEE = 39
 End Enum
 
+''' <summary>How the commissions of a period are grouped.</summary>
+Public Enum ProvvigioniPerIntervallo As Integer
+    Agente
+    Cliente
+    Documento
+    Articolo
+    Famiglia
+    Aliquota
+End Enum
+
 Public Enum GEA_TipoValorizzazione As Integer
     CostoCorrente = 1
     CostoMedio = 2
