@@ -6,32 +6,6 @@ Imports ClsB_Base.Global
 Partial Public Class Anag
     Inherits DBClass
 
-    Private _Codice As String
-    Public Cliente As Boolean
-    Public Fornitore As Boolean
-    Public NonAttivo As Boolean
-    Public Ites As GEA_AnagraficaITES
-    Public DatiAnag As Global_DatiAnag
-    Public CodFiscale As String
-    Public PartitaIva As String
-    Public BANCAAPP As Global_ContiCorrente
-    Public PercIva As Single
-    Public Settore As String
-    Public DimensioniAtt As String
-    Public CodDestinatarioFatturaPA As String
-    Public SPSCADAGO As String 'MESI E GIORNI SPOST.SCAD.
-    Public SPSCADDIC As String 'MESI E GIORNI SPOST.SCAD.
-    Public Pagam As String
-    Public Esenz As String
-    Public Pagam_F As String
-    Public FornDiServizi_F As Boolean 'FORNITORE DI SERVIZI
-    Public EmailOrdCli As String
-    Public EmailOrdFor As String
-    Public EmailFattCli As String
-    Public EmailFattFor As String
-    Public ElencoIndAlt As String
-    Public IndAlts As Collection
-    Public IndAlt_Current As Anag_IndAlt
 
     ''' <summary>
     ''' Joins AN_ANAG to itself five times, once per role (branch, area manager, agent, sub-agent,
@@ -243,7 +217,6 @@ Partial Public Class Anag
     ''' IsValidate clears this flag. The duplicate VAT/tax code checks and the web service check run
     ''' only when it is set.
     ''' </summary>
-    Dim Salva_ValidaClasse_EseguiTuttiControlli As Boolean
 
     ''' <summary>
     ''' Only a result of 3 counts as invalid.

@@ -8,19 +8,11 @@ Partial Public Class Anag
     Inherits DBClass
 
 
-    Public Cognome As String
-    Public Nome As String
-    Public Referente As String
-    Public Cellulare As String
-    Public Skype As String
 
-    Public ContattareIl As Date
-    Public Note As String
 
     ''' <summary>
     ''' When True, HasIVAxCassa returns False whatever the global setting.
     ''' </summary>
-    Public IVAXCASSA_NO As Boolean
 
 
 #Region "Verificare se esiste già l'Anag. con stesso C.Fiscale"
@@ -158,8 +150,6 @@ Partial Public Class Anag
 #End Region
 
 #Region "TrattaDettagliListaCampi"
-    Private Table_Details_IndAlt As String
-    Private Table_Details_Marketing As String
 
     ''' <summary>
     ''' Fills CurrentObject when it is Nothing, choosing the detail class from CurrentTableDatails.
@@ -383,8 +373,6 @@ Partial Public Class Anag
 #End Region
 
 #Region "Marketing"
-    Public Marketings As Collection
-    Public Marketing_Current As Anag_Marketing
 
     ''' <summary>
     ''' Same rules as LoadIndAlt, for the marketing contacts table.

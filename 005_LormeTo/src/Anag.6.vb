@@ -3,7 +3,6 @@ Imports ClsB_Base
 Partial Public Class Anag
     Inherits DBClass
 
-    Public PlafondArt8C As Double
 
     Public Function CalcolaPlafond(Optional ByVal DataIn As Date = #12:00:00 AM#, Optional ByVal DataFin As Date = #12:00:00 AM#) As Double
         Dim dblUlt As Double, dblUti As Double

@@ -1,4 +1,3 @@
-#If Framework <> "" Then
 Imports ClsB_Base
 Imports ClsB_Base.Global
 
@@ -408,4 +407,4 @@ Partial Public Class Anag : Inherits DBClass
 
 
 End Class
-#End If
+
