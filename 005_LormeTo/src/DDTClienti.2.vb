@@ -7,6 +7,10 @@ Imports ClsB_Base.Declare
 Partial Public Class DDTClienti
     Inherits Documenti
 
+    ' Field lengths of the amounts (as the other amount fields, 11) and of the memo fields (32000).
+    Private Const MaxCurLen As Integer = 11
+    Private Const MaxMemosLen As Integer = 32000
+
     Protected Overrides Sub TrattaListaCampi(ByVal TIPO As TipoTrattaCampi)
         ' The year defaults to the current year.
         Call TrattaCampi(TIPO, Me.ListFields, "TB_ANNO_ES", Me.Num_Es.Anno, Now.Year, 32000)

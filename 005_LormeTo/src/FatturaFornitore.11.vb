@@ -106,7 +106,7 @@ Partial Public Class FatturaFornitore
 			SingRiga = ElencoRighe(conta - 1)
 
 			Try
-				blocco = Conv(CampoMemoRigaColonna(SingRiga, 1, 1), VarT_String)
+				blocco = Conv(CampoMemoRigaColonna(SingRiga, 1, 1), VariantType.String)
 
 
 				If UCase(Mid(blocco, 1, 1)) = "T" Then
@@ -124,77 +124,77 @@ Partial Public Class FatturaFornitore
 						End If
 					End If
 
-					DataDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 2), VarT_Date)
-					NumDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 3), VarT_Long)
-					SerieDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 4), VarT_String)
-					ExtDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 5), VarT_String)
-					Cod_Clien = Conv(CampoMemoRigaColonna(SingRiga, 1, 6), VarT_String)
-					Cod_ClienDest = Conv(CampoMemoRigaColonna(SingRiga, 1, 7), VarT_String)
-					RagSoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 8), VarT_String)
-					Indi = Conv(CampoMemoRigaColonna(SingRiga, 1, 9), VarT_String)
-					zip = Conv(CampoMemoRigaColonna(SingRiga, 1, 10), VarT_String)
-					Com = Conv(CampoMemoRigaColonna(SingRiga, 1, 11), VarT_String)
-					Prov = Conv(CampoMemoRigaColonna(SingRiga, 1, 12), VarT_String)
-					PartitaIVA = Conv(CampoMemoRigaColonna(SingRiga, 1, 13), VarT_String)
+					DataDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 2), VariantType.Date)
+					NumDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 3), VariantType.Long)
+					SerieDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 4), VariantType.String)
+					ExtDoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 5), VariantType.String)
+					Cod_Clien = Conv(CampoMemoRigaColonna(SingRiga, 1, 6), VariantType.String)
+					Cod_ClienDest = Conv(CampoMemoRigaColonna(SingRiga, 1, 7), VariantType.String)
+					RagSoc = Conv(CampoMemoRigaColonna(SingRiga, 1, 8), VariantType.String)
+					Indi = Conv(CampoMemoRigaColonna(SingRiga, 1, 9), VariantType.String)
+					zip = Conv(CampoMemoRigaColonna(SingRiga, 1, 10), VariantType.String)
+					Com = Conv(CampoMemoRigaColonna(SingRiga, 1, 11), VariantType.String)
+					Prov = Conv(CampoMemoRigaColonna(SingRiga, 1, 12), VariantType.String)
+					PartitaIVA = Conv(CampoMemoRigaColonna(SingRiga, 1, 13), VariantType.String)
 					If PartitaIVA <> "" Then
 						If Len(PartitaIVA) < 11 Then
-							PartitaIVA = ConvNSConZero(Conv(PartitaIVA, VarT_Long), 11)
+							PartitaIVA = ConvNSConZero(Conv(PartitaIVA, VariantType.Long), 11)
 						End If
 					End If
-					CodFiscale = Conv(CampoMemoRigaColonna(SingRiga, 1, 14), VarT_String)
-					Telefono = Conv(CampoMemoRigaColonna(SingRiga, 1, 15), VarT_String)
-					Fax = Conv(CampoMemoRigaColonna(SingRiga, 1, 16), VarT_String)
-					Email = Conv(CampoMemoRigaColonna(SingRiga, 1, 17), VarT_String)
+					CodFiscale = Conv(CampoMemoRigaColonna(SingRiga, 1, 14), VariantType.String)
+					Telefono = Conv(CampoMemoRigaColonna(SingRiga, 1, 15), VariantType.String)
+					Fax = Conv(CampoMemoRigaColonna(SingRiga, 1, 16), VariantType.String)
+					Email = Conv(CampoMemoRigaColonna(SingRiga, 1, 17), VariantType.String)
 					IsNC = False
 					' Only an exact "S" marks a credit note. At 247 it then replaces any type
 					' taken from the first field.
-					If Conv(CampoMemoRigaColonna(SingRiga, 1, 18), VarT_String) = "S" Then IsNC = True
-					TipoPag = Conv(CampoMemoRigaColonna(SingRiga, 1, 19), VarT_String)
-					Valuta = Conv(CampoMemoRigaColonna(SingRiga, 1, 20), VarT_String)
-					IBAN = Conv(CampoMemoRigaColonna(SingRiga, 1, 21), VarT_String)
-					BancaAppoggio = Conv(CampoMemoRigaColonna(SingRiga, 1, 22), VarT_String)
-					Vs_Rif = Conv(CampoMemoRigaColonna(SingRiga, 1, 23), VarT_String)
-					ScontoAgg = Conv(CampoMemoRigaColonna(SingRiga, 1, 24), VarT_Single)
-					PercIva = Conv(CampoMemoRigaColonna(SingRiga, 1, 25), VarT_Single)
-					CodEsenz = Conv(CampoMemoRigaColonna(SingRiga, 1, 26), VarT_String)
-					DataCons = Conv(CampoMemoRigaColonna(SingRiga, 1, 27), VarT_Date)
-					CodAgente = Conv(CampoMemoRigaColonna(SingRiga, 1, 28), VarT_String)
-					CodSubAgente = Conv(CampoMemoRigaColonna(SingRiga, 1, 29), VarT_String)
-					CodProgetto = Conv(CampoMemoRigaColonna(SingRiga, 1, 30), VarT_String)
-					SpTrasporto = Conv(CampoMemoRigaColonna(SingRiga, 1, 31), VarT_Double)
-					SpImballo = Conv(CampoMemoRigaColonna(SingRiga, 1, 32), VarT_Double)
-					SpMontaggio = Conv(CampoMemoRigaColonna(SingRiga, 1, 33), VarT_Double)
-					SpIncasso = Conv(CampoMemoRigaColonna(SingRiga, 1, 34), VarT_Double)
-					SpBolli = Conv(CampoMemoRigaColonna(SingRiga, 1, 35), VarT_Double)
-					Note = Conv(CampoMemoRigaColonna(SingRiga, 1, 40), VarT_String)
+					If Conv(CampoMemoRigaColonna(SingRiga, 1, 18), VariantType.String) = "S" Then IsNC = True
+					TipoPag = Conv(CampoMemoRigaColonna(SingRiga, 1, 19), VariantType.String)
+					Valuta = Conv(CampoMemoRigaColonna(SingRiga, 1, 20), VariantType.String)
+					IBAN = Conv(CampoMemoRigaColonna(SingRiga, 1, 21), VariantType.String)
+					BancaAppoggio = Conv(CampoMemoRigaColonna(SingRiga, 1, 22), VariantType.String)
+					Vs_Rif = Conv(CampoMemoRigaColonna(SingRiga, 1, 23), VariantType.String)
+					ScontoAgg = Conv(CampoMemoRigaColonna(SingRiga, 1, 24), VariantType.Single)
+					PercIva = Conv(CampoMemoRigaColonna(SingRiga, 1, 25), VariantType.Single)
+					CodEsenz = Conv(CampoMemoRigaColonna(SingRiga, 1, 26), VariantType.String)
+					DataCons = Conv(CampoMemoRigaColonna(SingRiga, 1, 27), VariantType.Date)
+					CodAgente = Conv(CampoMemoRigaColonna(SingRiga, 1, 28), VariantType.String)
+					CodSubAgente = Conv(CampoMemoRigaColonna(SingRiga, 1, 29), VariantType.String)
+					CodProgetto = Conv(CampoMemoRigaColonna(SingRiga, 1, 30), VariantType.String)
+					SpTrasporto = Conv(CampoMemoRigaColonna(SingRiga, 1, 31), VariantType.Double)
+					SpImballo = Conv(CampoMemoRigaColonna(SingRiga, 1, 32), VariantType.Double)
+					SpMontaggio = Conv(CampoMemoRigaColonna(SingRiga, 1, 33), VariantType.Double)
+					SpIncasso = Conv(CampoMemoRigaColonna(SingRiga, 1, 34), VariantType.Double)
+					SpBolli = Conv(CampoMemoRigaColonna(SingRiga, 1, 35), VariantType.Double)
+					Note = Conv(CampoMemoRigaColonna(SingRiga, 1, 40), VariantType.String)
 
 					' Jolly(0) is never used; indices 1-10 come from columns 41-50. Columns 36-39
 					' are not read.
 					For i = 1 To 10
-						Jolly(i) = Conv(CampoMemoRigaColonna(SingRiga, 1, 40 + i), VarT_String)
+						Jolly(i) = Conv(CampoMemoRigaColonna(SingRiga, 1, 40 + i), VariantType.String)
 					Next
 
-					CodNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 51), VarT_String)
-					DataBolloNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 52), VarT_Date)
-					NumBolloNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 53), VarT_String)
-					CapaBolloNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 54), VarT_String)
-					MezzoNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 55), VarT_String)
-					ExtraNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 56), VarT_String)
+					CodNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 51), VariantType.String)
+					DataBolloNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 52), VariantType.Date)
+					NumBolloNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 53), VariantType.String)
+					CapaBolloNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 54), VariantType.String)
+					MezzoNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 55), VariantType.String)
+					ExtraNatura = Conv(CampoMemoRigaColonna(SingRiga, 1, 56), VariantType.String)
 
 					Dim oDestDiv As New ClsB_Base.Global.Global_DatiAnag
 					' The company name is split into two 30-character parts. A 45-character name
 					' gives 30 + 15; anything past 60 characters is dropped.
-					oDestDiv.RagSoc = Conv(Mid(RagSoc, 1, 30), VarT_String)
-					oDestDiv.RagSoc2 = Conv(Mid(RagSoc, 31, 30), VarT_String)
-					oDestDiv.Indi = Conv(Mid(Indi, 1, 30), VarT_String)
-					oDestDiv.Indi2 = Conv(Mid(Indi, 31, 30), VarT_String)
-					oDestDiv.Zip = Conv(zip, VarT_String)
-					oDestDiv.Com = Conv(Com, VarT_String)
-					oDestDiv.Prov = Conv(Prov, VarT_String)
+					oDestDiv.RagSoc = Conv(Mid(RagSoc, 1, 30), VariantType.String)
+					oDestDiv.RagSoc2 = Conv(Mid(RagSoc, 31, 30), VariantType.String)
+					oDestDiv.Indi = Conv(Mid(Indi, 1, 30), VariantType.String)
+					oDestDiv.Indi2 = Conv(Mid(Indi, 31, 30), VariantType.String)
+					oDestDiv.Zip = Conv(zip, VariantType.String)
+					oDestDiv.Com = Conv(Com, VariantType.String)
+					oDestDiv.Prov = Conv(Prov, VariantType.String)
 					oDestDiv.Naz = ""
-					oDestDiv.Telefono = Conv(Telefono, VarT_String)
-					oDestDiv.Fax = Conv(Fax, VarT_String)
-					oDestDiv.EMail = Conv(Email, VarT_String)
+					oDestDiv.Telefono = Conv(Telefono, VariantType.String)
+					oDestDiv.Fax = Conv(Fax, VariantType.String)
+					oDestDiv.EMail = Conv(Email, VariantType.String)
 					oDestDiv.Web = ""
 					oDestDiv.Cell = ""
 
@@ -214,7 +214,7 @@ Partial Public Class FatturaFornitore
 							LabelText &= vbTab & Indi & vbCrLf
 							LabelText &= vbTab & zip & " " & Com & " " & Prov & " " & vbCrLf
 							LabelText &= "Codice Pagamento : " & TipoPag & vbCrLf
-							LabelText &= "Divisa : " & Conv(Valuta, VarT_String) & vbCrLf
+							LabelText &= "Divisa : " & Conv(Valuta, VariantType.String) & vbCrLf
 							LabelText &= vbCrLf
 							LabelText &= Traduci("Si vuole procedere ?") & vbCrLf
 							If Wpf_MessageBox(LabelText, Traduci("Conferma"), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.No Then
@@ -225,15 +225,15 @@ Partial Public Class FatturaFornitore
 
 					Cod_Clien = GetCodiceClienteOrInsertAnag(Cod_Clien, oDestDiv, PartitaIVA, CodFiscale, "", "")
 					' An empty destination code falls back to the supplier code.
-					If Conv(Cod_ClienDest, VarT_String) = "" Then Cod_ClienDest = Cod_Clien
+					If Conv(Cod_ClienDest, VariantType.String) = "" Then Cod_ClienDest = Cod_Clien
 					Dim oRegistraz As New FatturaFornitore
 					If Not TipoDoc = "" Then oRegistraz.TipoDocumento = TipoDoc
-					oRegistraz.Num_Es.Data = Conv(DataDoc, VarT_Date)
+					oRegistraz.Num_Es.Data = Conv(DataDoc, VariantType.Date)
 					' The fiscal year always follows the document date.
 					oRegistraz.Num_Es.Anno = oRegistraz.Num_Es.Data.Year
 					oRegistraz.Num_Es.Numero = NumDoc
-					oRegistraz.Num_Es.Serie = Conv(SerieDoc, VarT_String)
-					oRegistraz.Num_Es.Ext = Conv(ExtDoc, VarT_String)
+					oRegistraz.Num_Es.Serie = Conv(SerieDoc, VariantType.String)
+					oRegistraz.Num_Es.Ext = Conv(ExtDoc, VariantType.String)
 
 					' Registration, competence and VAT settlement dates are today, not the
 					' document date.
@@ -247,46 +247,46 @@ Partial Public Class FatturaFornitore
 
 					' Inserimento Dest_Div ( Folder Indirizzo di spedizione )
 					If Not RagSoc = "" Then
-						oRegistraz.DatiAnagSped.RagSoc = Conv(Mid(RagSoc, 1, 30), VarT_String)
-						oRegistraz.DatiAnagSped.RagSoc2 = Conv(Mid(RagSoc, 31, 30), VarT_String)
+						oRegistraz.DatiAnagSped.RagSoc = Conv(Mid(RagSoc, 1, 30), VariantType.String)
+						oRegistraz.DatiAnagSped.RagSoc2 = Conv(Mid(RagSoc, 31, 30), VariantType.String)
 					End If
 					If Not Indi = "" Then
-						oRegistraz.DatiAnagSped.Indi = Conv(Mid(Indi, 1, 30), VarT_String)
-						oRegistraz.DatiAnagSped.Indi2 = Conv(Mid(Indi, 31, 30), VarT_String)
-						oRegistraz.DatiAnagSped.Zip = Conv(zip, VarT_String)
-						oRegistraz.DatiAnagSped.Com = Conv(Com, VarT_String)
-						oRegistraz.DatiAnagSped.Prov = Conv(Prov, VarT_String)
+						oRegistraz.DatiAnagSped.Indi = Conv(Mid(Indi, 1, 30), VariantType.String)
+						oRegistraz.DatiAnagSped.Indi2 = Conv(Mid(Indi, 31, 30), VariantType.String)
+						oRegistraz.DatiAnagSped.Zip = Conv(zip, VariantType.String)
+						oRegistraz.DatiAnagSped.Com = Conv(Com, VariantType.String)
+						oRegistraz.DatiAnagSped.Prov = Conv(Prov, VariantType.String)
 					End If
 
 					If IsNC Then
 						oRegistraz.TipoDocumento = GetGBL_TIPOFATTURA_NOTACREDITO()
 					End If
 
-					If Not Conv(TipoPag, VarT_String) = "" Then
-						oRegistraz.Pagam = Conv(TipoPag, VarT_String)
+					If Not Conv(TipoPag, VariantType.String) = "" Then
+						oRegistraz.Pagam = Conv(TipoPag, VariantType.String)
 					End If
-					If Not Conv(Valuta, VarT_String) = "" Then
-						oRegistraz.Valuta = Conv(Valuta, VarT_String)
+					If Not Conv(Valuta, VariantType.String) = "" Then
+						oRegistraz.Valuta = Conv(Valuta, VariantType.String)
 					End If
-					If Not Conv(IBAN, VarT_String) = "" Then
-						oRegistraz.BancaAppoggio.IBAN = Conv(IBAN, VarT_String)
+					If Not Conv(IBAN, VariantType.String) = "" Then
+						oRegistraz.BancaAppoggio.IBAN = Conv(IBAN, VariantType.String)
 					End If
-					If Not Conv(BancaAppoggio, VarT_String) = "" Then oRegistraz.BancaAppoggio.Banca = Conv(BancaAppoggio, VarT_String)
+					If Not Conv(BancaAppoggio, VariantType.String) = "" Then oRegistraz.BancaAppoggio.Banca = Conv(BancaAppoggio, VariantType.String)
 					oRegistraz.VsRif = Vs_Rif
 					oRegistraz.ScontoAgg = ScontoAgg
 					oRegistraz.Iva.PercIVA = PercIva
 					oRegistraz.Iva.Esenz = CodEsenz
 					' The delivery date is taken only when it is later than 1 Jan 2020, so an
 					' empty or earlier date leaves the invoice value unchanged.
-					If DataCons > #1/1/2020# Then oRegistraz.DataCons = Conv(DataCons, VarT_Date)
-					If Not Conv(CodAgente, VarT_String) = "" Then
-						oRegistraz.Agente = Conv(CodAgente, VarT_String)
+					If DataCons > #1/1/2020# Then oRegistraz.DataCons = Conv(DataCons, VariantType.Date)
+					If Not Conv(CodAgente, VariantType.String) = "" Then
+						oRegistraz.Agente = Conv(CodAgente, VariantType.String)
 					End If
-					If Not Conv(CodSubAgente, VarT_String) = "" Then
-						oRegistraz.SubAgente = Conv(CodSubAgente, VarT_String)
+					If Not Conv(CodSubAgente, VariantType.String) = "" Then
+						oRegistraz.SubAgente = Conv(CodSubAgente, VariantType.String)
 					End If
-					If Not Conv(CodProgetto, VarT_String) = "" Then
-						oRegistraz.Progetto = Conv(CodProgetto, VarT_String)
+					If Not Conv(CodProgetto, VariantType.String) = "" Then
+						oRegistraz.Progetto = Conv(CodProgetto, VariantType.String)
 					End If
 					oRegistraz.SpTrasp = SpTrasporto
 					oRegistraz.SpImb = SpImballo
@@ -295,8 +295,8 @@ Partial Public Class FatturaFornitore
 					oRegistraz.SpBolli = SpBolli
 					oRegistraz.Note = Note
 					For i = 1 To 10
-						If Not Conv(Jolly(i), VarT_String) = "" Then
-							oRegistraz.Jolly.SetJolly(i, Conv(Jolly(i), VarT_String))
+						If Not Conv(Jolly(i), VariantType.String) = "" Then
+							oRegistraz.Jolly.SetJolly(i, Conv(Jolly(i), VariantType.String))
 						End If
 					Next
 
@@ -312,7 +312,7 @@ Partial Public Class FatturaFornitore
 							Exit Do
 						End If
 						SingRiga = ElencoRighe(conta - 1)
-						blocco = Conv(CampoMemoRigaColonna(SingRiga, 1, 1), VarT_String)
+						blocco = Conv(CampoMemoRigaColonna(SingRiga, 1, 1), VariantType.String)
 
 						If UCase(Mid(blocco, 1, 1)) = "T" Then
 							' Fine di questa testata e passo alla prossima
@@ -323,38 +323,38 @@ Partial Public Class FatturaFornitore
 						If UCase(Mid(blocco, 1, 1)) = "D" Then
 
 							' Gestione della Riga
-							Art_Cod = Conv(CampoMemoRigaColonna(SingRiga, 1, 2), VarT_String)
-							Art_Descr = Conv(CampoMemoRigaColonna(SingRiga, 1, 3), VarT_String)
-							Variante = Conv(CampoMemoRigaColonna(SingRiga, 1, 4), VarT_String)
-							Qta = Conv(CampoMemoRigaColonna(SingRiga, 1, 5), VarT_Single)
-							Prezzo = Conv(CampoMemoRigaColonna(SingRiga, 1, 6), VarT_Double)
-							Sc1 = Conv(CampoMemoRigaColonna(SingRiga, 1, 7), VarT_Single)
-							Sc2 = Conv(CampoMemoRigaColonna(SingRiga, 1, 8), VarT_Single)
-							Sc3 = Conv(CampoMemoRigaColonna(SingRiga, 1, 9), VarT_Single)
-							PercIvaRiga = Conv(CampoMemoRigaColonna(SingRiga, 1, 10), VarT_Single)
+							Art_Cod = Conv(CampoMemoRigaColonna(SingRiga, 1, 2), VariantType.String)
+							Art_Descr = Conv(CampoMemoRigaColonna(SingRiga, 1, 3), VariantType.String)
+							Variante = Conv(CampoMemoRigaColonna(SingRiga, 1, 4), VariantType.String)
+							Qta = Conv(CampoMemoRigaColonna(SingRiga, 1, 5), VariantType.Single)
+							Prezzo = Conv(CampoMemoRigaColonna(SingRiga, 1, 6), VariantType.Double)
+							Sc1 = Conv(CampoMemoRigaColonna(SingRiga, 1, 7), VariantType.Single)
+							Sc2 = Conv(CampoMemoRigaColonna(SingRiga, 1, 8), VariantType.Single)
+							Sc3 = Conv(CampoMemoRigaColonna(SingRiga, 1, 9), VariantType.Single)
+							PercIvaRiga = Conv(CampoMemoRigaColonna(SingRiga, 1, 10), VariantType.Single)
 							' CodEsenz is reused here; the header value was already copied at 263.
 							' An unknown exemption code is cleared instead of stopping the import.
-							CodEsenz = Conv(CampoMemoRigaColonna(SingRiga, 1, 11), VarT_String)
-							If Not Conv(CodEsenz, VarT_String) = "" Then
+							CodEsenz = Conv(CampoMemoRigaColonna(SingRiga, 1, 11), VariantType.String)
+							If Not Conv(CodEsenz, VariantType.String) = "" Then
 								Dim oEsenz As Esenzione = GetEsenz(CodEsenz)
 								If Not oEsenz.Exist Then CodEsenz = ""
 							End If
-							RifB_Data = Conv(CampoMemoRigaColonna(SingRiga, 1, 12), VarT_Date)
-							RifB_Num = Conv(CampoMemoRigaColonna(SingRiga, 1, 13), VarT_Long)
-							RifB_Tip = Conv(CampoMemoRigaColonna(SingRiga, 1, 14), VarT_String)
-							RifB_TipoBolExt = Conv(CampoMemoRigaColonna(SingRiga, 1, 15), VarT_String)
-							Lotto = Conv(CampoMemoRigaColonna(SingRiga, 1, 16), VarT_String)
-							DataScadLotto = Conv(CampoMemoRigaColonna(SingRiga, 1, 17), VarT_Date)
-							ProvvAg = Conv(CampoMemoRigaColonna(SingRiga, 1, 18), VarT_Single)
-							ProvvSub = Conv(CampoMemoRigaColonna(SingRiga, 1, 19), VarT_Single)
+							RifB_Data = Conv(CampoMemoRigaColonna(SingRiga, 1, 12), VariantType.Date)
+							RifB_Num = Conv(CampoMemoRigaColonna(SingRiga, 1, 13), VariantType.Long)
+							RifB_Tip = Conv(CampoMemoRigaColonna(SingRiga, 1, 14), VariantType.String)
+							RifB_TipoBolExt = Conv(CampoMemoRigaColonna(SingRiga, 1, 15), VariantType.String)
+							Lotto = Conv(CampoMemoRigaColonna(SingRiga, 1, 16), VariantType.String)
+							DataScadLotto = Conv(CampoMemoRigaColonna(SingRiga, 1, 17), VariantType.Date)
+							ProvvAg = Conv(CampoMemoRigaColonna(SingRiga, 1, 18), VariantType.Single)
+							ProvvSub = Conv(CampoMemoRigaColonna(SingRiga, 1, 19), VariantType.Single)
 
 							Dim Informaz_ As String
-							Informaz_ = Conv(CampoMemoRigaColonna(SingRiga, 1, 20), VarT_String)
+							Informaz_ = Conv(CampoMemoRigaColonna(SingRiga, 1, 20), VariantType.String)
 
 							' The Jolly array is reused for rows, with columns 21-30 mapping to
 							' indices 1-10. The header values were already copied at 282.
 							For i = 1 To 10
-								Jolly(i) = Conv(CampoMemoRigaColonna(SingRiga, 1, 20 + i), VarT_String)
+								Jolly(i) = Conv(CampoMemoRigaColonna(SingRiga, 1, 20 + i), VariantType.String)
 							Next
 
 							' This is true only when the file starts with a header immediately
@@ -371,8 +371,8 @@ Partial Public Class FatturaFornitore
 									LabelText &= "Variante : " & Variante & vbCrLf
 									LabelText &= "Quantita : " & Qta & " " & vbCrLf
 									LabelText &= "Prezzo : " & Prezzo & vbCrLf
-									LabelText &= "% IVA (0=IVA Ordinaria) : " & Conv(PercIvaRiga, VarT_String) & vbCrLf
-									LabelText &= "Cod.Esenzione : " & Conv(CodEsenz, VarT_String) & vbCrLf
+									LabelText &= "% IVA (0=IVA Ordinaria) : " & Conv(PercIvaRiga, VariantType.String) & vbCrLf
+									LabelText &= "Cod.Esenzione : " & Conv(CodEsenz, VariantType.String) & vbCrLf
 									LabelText &= vbCrLf
 									LabelText &= Traduci("Si vuole procedere ?") & vbCrLf
 									If Wpf_MessageBox(LabelText, Traduci("Conferma"), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.No Then
@@ -393,14 +393,14 @@ Partial Public Class FatturaFornitore
 								oMaga.Salva()
 							End If
 
-							Riga.Prodotto.Qta.Qta = Conv(Qta, VarT_Single)
-							Riga.Prodotto.Qta.Qta_TC = Conv(Qta, VarT_String)
-							Riga.Prodotto.Qta.UnMis = Conv(oMaga.UnMis1, VarT_String)
+							Riga.Prodotto.Qta.Qta = Conv(Qta, VariantType.Single)
+							Riga.Prodotto.Qta.Qta_TC = Conv(Qta, VariantType.String)
+							Riga.Prodotto.Qta.UnMis = Conv(oMaga.UnMis1, VariantType.String)
 
-							Riga.Prodotto.Pre.Prezzo = Conv(Prezzo, VarT_Double)
-							Riga.Prodotto.Pre.Sc1 = Conv(Sc1, VarT_Single)
-							Riga.Prodotto.Pre.Sc2 = Conv(Sc2, VarT_Single)
-							Riga.Prodotto.Pre.Sc3 = Conv(Sc3, VarT_Single)
+							Riga.Prodotto.Pre.Prezzo = Conv(Prezzo, VariantType.Double)
+							Riga.Prodotto.Pre.Sc1 = Conv(Sc1, VariantType.Single)
+							Riga.Prodotto.Pre.Sc2 = Conv(Sc2, VariantType.Single)
+							Riga.Prodotto.Pre.Sc3 = Conv(Sc3, VariantType.Single)
 							Riga.Prodotto.Iva.PercIVA = PercIvaRiga
 							Riga.Prodotto.Iva.Esenz = CodEsenz
 
@@ -409,18 +409,18 @@ Partial Public Class FatturaFornitore
 							' value replaces its slot.
 							Riga.Prodotto.Jolly = oMaga.Jolly
 
-							Riga.RifBol.Data = Conv(RifB_Data, VarT_Date)
+							Riga.RifBol.Data = Conv(RifB_Data, VariantType.Date)
 							Riga.RifBol.Num = RifB_Num
-							Riga.RifBol.Tipo = Conv(RifB_Tip, VarT_String)
-							Riga.RifBol.TipoBolExt = Conv(RifB_TipoBolExt, VarT_String)
+							Riga.RifBol.Tipo = Conv(RifB_Tip, VariantType.String)
+							Riga.RifBol.TipoBolExt = Conv(RifB_TipoBolExt, VariantType.String)
 							Riga.Prodotto.Lotto = Lotto
 							Riga.Prodotto.Pre.ProvvAg = ProvvAg
 							Riga.Prodotto.Pre.ProvvSub = ProvvSub
 							Riga.Prodotto.Note = Informaz_
 
 							For i = 1 To 10
-								If Not Conv(Jolly(i), VarT_String) = "" Then
-									Riga.Prodotto.Jolly.SetJolly(i, Conv(Jolly(i), VarT_String))
+								If Not Conv(Jolly(i), VariantType.String) = "" Then
+									Riga.Prodotto.Jolly.SetJolly(i, Conv(Jolly(i), VariantType.String))
 								End If
 							Next
 

@@ -27,9 +27,9 @@ Partial Public Class Scadenzario
         Dim Dist As New DistintaCBI(Modalita)
         Dim CC As ContoCorrente = GetContoCorrente(ContoCorrente)
         Dim Tesoreria As String = ""
-        Tesoreria = Tesoreria + Conv(CC.CC.Banca, VT) + " "
-        Tesoreria = Tesoreria + Conv(CC.CC.Sportello, VT) + " ("
-        Tesoreria = Tesoreria + Conv(CC.CC.IBAN, VT) + ")"
+        Tesoreria = Tesoreria + Conv(CC.CC.Banca, VariantType.String) + " "
+        Tesoreria = Tesoreria + Conv(CC.CC.Sportello, VariantType.String) + " ("
+        Tesoreria = Tesoreria + Conv(CC.CC.IBAN, VariantType.String) + ")"
         Dim Message As String = ""
         Message = Message + Traduci("Si stanno per presentare tutti gli effetti sul conto", GlobalLanguage.tedesco) + " "
         Message = Message + ContoCorrente + " " + vbCrLf
@@ -60,18 +60,18 @@ Partial Public Class Scadenzario
             Dist.SEPA_IdMittente = GetGBL_SEPA_IdMittente()
             ' The missing SIA/CUC error applies only to BO; RB, RI and MV pass with both codes
             ' empty.
-            If Conv(GetGBL_CUC_CBI(), VT, "") = "" And Conv(GetGBL_CODSIA(), VT, "") = "" Then
+            If Conv(GetGBL_CUC_CBI(), VariantType.String, "") = "" And Conv(GetGBL_CODSIA(), VariantType.String, "") = "" Then
                 If Modalita = "RB" Or Modalita = "RI" Then
                 ElseIf Modalita = "MV" Then
                 Else
                     Errori.Add("Dati Testata : Manca Codice SIA / CUC SEPA")
                 End If
             End If
-            If Conv(CC.CC.IBAN, VT, "") = "" Then
+            If Conv(CC.CC.IBAN, VariantType.String, "") = "" Then
                 Errori.Add("Dati Testata : Manca Codice IBAN Mittente")
             End If
             If Modalita = "RI" Then
-                If Conv(GetGBL_SEPA_IdMittente(), VT, "") = "" Then
+                If Conv(GetGBL_SEPA_IdMittente(), VariantType.String, "") = "" Then
                     Errori.Add("Dati Testata : Manca Codice Identificativo dell'azienda presso SEPA")
                 End If
             End If
@@ -94,10 +94,10 @@ Partial Public Class Scadenzario
                         If ROW("SC_TIPO") = "1" Then Key.Tipo = GEA_TipoScadenze.Passive
                     Catch
                     End Try
-                    Key.CliFor = Conv(ROW("SC_CLIFOR"), VT)
+                    Key.CliFor = Conv(ROW("SC_CLIFOR"), VariantType.String)
                     Key.DataScad = Conv(ROW("SC_DATASCAD"), VD)
                     Try
-                        Key.TipoDoc = Conv(ROW("SC_TIPODOC"), VT)
+                        Key.TipoDoc = Conv(ROW("SC_TIPODOC"), VariantType.String)
                     Catch ex As Exception
                         Key.TipoDoc = ""
                     End Try
@@ -114,14 +114,14 @@ Partial Public Class Scadenzario
                     Scadenza.Salva(True)
                     Dim ANa As Anag = GetAnag(Key.CliFor)
                     Dim PartitaIVA As String = ANa.PartitaIva
-                    If Conv(PartitaIVA, VT) = "" Then PartitaIVA = ANa.CodFiscale
+                    If Conv(PartitaIVA, VariantType.String) = "" Then PartitaIVA = ANa.CodFiscale
                     rig = ""
-                    rig = rig + ConvSSFixedLength(Conv(Key.DataScad, VT), dim_comp(0))
-                    rig = rig + ConvSSFixedLength(Key.TipoDoc + Conv(Key.NumDoc, VT), dim_comp(1))
-                    rig = rig + ConvSSFixedLength(Conv(Key.DataDoc, VT), dim_comp(2))
+                    rig = rig + ConvSSFixedLength(Conv(Key.DataScad, VariantType.String), dim_comp(0))
+                    rig = rig + ConvSSFixedLength(Key.TipoDoc + Conv(Key.NumDoc, VariantType.String), dim_comp(1))
+                    rig = rig + ConvSSFixedLength(Conv(Key.DataDoc, VariantType.String), dim_comp(2))
                     ' The name is cut to 22 characters (35 - 13) so that "-" and the VAT number
                     ' still fit in the 35-character column.
-                    rig = rig + ConvSSFixedLength(ConvSSFixedLength(ANa.DatiAnag.RagSoc, dim_comp(3) - 13) + "-" + Conv(ANa.PartitaIva, VT), dim_comp(3))
+                    rig = rig + ConvSSFixedLength(ConvSSFixedLength(ANa.DatiAnag.RagSoc, dim_comp(3) - 13) + "-" + Conv(ANa.PartitaIva, VariantType.String), dim_comp(3))
                     rig = rig + ConvSSFixedLength(Scadenza.BANCAAPP.Banca, dim_comp(4))
                     rig = rig + " " + ConvSSFixedLength(Scadenza.Valuta, dim_comp(5))
                     P.AddRow(rig)
@@ -129,7 +129,7 @@ Partial Public Class Scadenzario
                     rig = rig + ConvSSFixedLength("", dim_comp(0))
                     rig = rig + ConvSSFixedLength("", dim_comp(1))
                     rig = rig + ConvSSFixedLength("", dim_comp(2))
-                    rig = rig + ConvSSFixedLength(Conv(ANa.DatiAnag.Indi, VT) + " " + Conv(ANa.DatiAnag.Indi2, VT), dim_comp(3))
+                    rig = rig + ConvSSFixedLength(Conv(ANa.DatiAnag.Indi, VariantType.String) + " " + Conv(ANa.DatiAnag.Indi2, VariantType.String), dim_comp(3))
                     rig = rig + ConvSSFixedLength("Iban:" + Scadenza.BANCAAPP.IBAN, dim_comp(4))
                     ' Two decimals with the current culture's group separator, right-aligned to 12
                     ' characters, so 1234.5 prints as "    1,234.50" with a comma separator.
@@ -141,7 +141,7 @@ Partial Public Class Scadenzario
                     rig = rig + ConvSSFixedLength("", dim_comp(0))
                     rig = rig + ConvSSFixedLength("", dim_comp(1))
                     rig = rig + ConvSSFixedLength("", dim_comp(2))
-                    rig = rig + ConvSSFixedLength(Conv(ANa.DatiAnag.Zip, VT) + " " + Conv(ANa.DatiAnag.Com, VT) + " (" + Conv(ANa.DatiAnag.Prov, VT) + ")", dim_comp(3))
+                    rig = rig + ConvSSFixedLength(Conv(ANa.DatiAnag.Zip, VariantType.String) + " " + Conv(ANa.DatiAnag.Com, VariantType.String) + " (" + Conv(ANa.DatiAnag.Prov, VariantType.String) + ")", dim_comp(3))
                     ' Cleared first, so the line below shows only what GetAbiCabCC_FromIBAN sets
                     ' from the IBAN.
                     Scadenza.BANCAAPP.Abi = ""
@@ -163,43 +163,43 @@ Partial Public Class Scadenzario
                     TotDisp = TotDisp + 1
                     ' With TipoDoc "F" and NumDoc 123 this starts as "Rif.Doc.N.F123 del "
                     ' followed by the document date.
-                    Dim CausaleDoc As String = "Rif.Doc.N." + Key.TipoDoc + Conv(Key.NumDoc, VT)
-                    CausaleDoc = CausaleDoc + " del " + Conv(Key.DataDoc, VT)
+                    Dim CausaleDoc As String = "Rif.Doc.N." + Key.TipoDoc + Conv(Key.NumDoc, VariantType.String)
+                    CausaleDoc = CausaleDoc + " del " + Conv(Key.DataDoc, VariantType.String)
                     Dim Fatt As FatturaClienti = New FatturaClienti(Scadenza.RifFatt)
                     If Fatt.FPA_CodiceCIG <> "" Then
-                        CausaleDoc = CausaleDoc + " CIG:" + Conv(Fatt.FPA_CodiceCIG, VT)
+                        CausaleDoc = CausaleDoc + " CIG:" + Conv(Fatt.FPA_CodiceCIG, VariantType.String)
                     End If
                     If Fatt.FPA_CodiceCUP <> "" Then
-                        CausaleDoc = CausaleDoc + " CUP:" + Conv(Fatt.FPA_CodiceCUP, VT)
+                        CausaleDoc = CausaleDoc + " CUP:" + Conv(Fatt.FPA_CodiceCUP, VariantType.String)
                     End If
-                    If Conv(Scadenza.DescriPagam, VT) <> "" Then
-                        CausaleDoc = CausaleDoc + " (" + Conv(Scadenza.DescriPagam, VT) + ")"
+                    If Conv(Scadenza.DescriPagam, VariantType.String) <> "" Then
+                        CausaleDoc = CausaleDoc + " (" + Conv(Scadenza.DescriPagam, VariantType.String) + ")"
                         ' With no document number, the whole reference is replaced by the payment
                         ' description plus the first line of the notes, dropping CIG and CUP.
                         If Conv(Key.NumDoc, VL) = 0 Then
-                            CausaleDoc = Conv(Scadenza.DescriPagam, VT) + " " + RigaCampoMemo(Conv(Scadenza.Note, VT), 1)
+                            CausaleDoc = Conv(Scadenza.DescriPagam, VariantType.String) + " " + RigaCampoMemo(Conv(Scadenza.Note, VariantType.String), 1)
                         End If
                     End If
                     Dim AddAnag As String = ""
-                    AddAnag = Conv(ANa.DatiAnag.Zip, VT) + " "
-                    AddAnag = AddAnag + Conv(ANa.DatiAnag.Com, VT)
-                    If Conv(ANa.DatiAnag.Prov, VT) <> "" Then
-                        AddAnag = AddAnag + " (" + Conv(ANa.DatiAnag.Prov, VT) + ")"
+                    AddAnag = Conv(ANa.DatiAnag.Zip, VariantType.String) + " "
+                    AddAnag = AddAnag + Conv(ANa.DatiAnag.Com, VariantType.String)
+                    If Conv(ANa.DatiAnag.Prov, VariantType.String) <> "" Then
+                        AddAnag = AddAnag + " (" + Conv(ANa.DatiAnag.Prov, VariantType.String) + ")"
                     End If
                     ' MAV payments need no recipient IBAN.
                     If Modalita <> "MV" Then
-                        If Conv(Scadenza.BANCAAPP.IBAN, VT) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Codice IBAN Destinatario")
+                        If Conv(Scadenza.BANCAAPP.IBAN, VariantType.String) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Codice IBAN Destinatario")
                     End If
-                    If Conv(ANa.DatiAnag.RagSoc, VT) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Ragione Sociale Destinatario")
-                    If Conv(ANa.DatiAnag.Indi, VT) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Indirizzo Destinatario")
-                    If Conv(AddAnag, VT) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Comune Destinatario")
-                    If Conv(CausaleDoc, VT) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Causale")
-                    CodiceMAV = Conv(Scadenza.CodiceMAV, VT)
+                    If Conv(ANa.DatiAnag.RagSoc, VariantType.String) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Ragione Sociale Destinatario")
+                    If Conv(ANa.DatiAnag.Indi, VariantType.String) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Indirizzo Destinatario")
+                    If Conv(AddAnag, VariantType.String) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Comune Destinatario")
+                    If Conv(CausaleDoc, VariantType.String) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Causale")
+                    CodiceMAV = Conv(Scadenza.CodiceMAV, VariantType.String)
                     Select Case Modalita
                         Case "RI"
-                            If Conv(ANa.SEPA_IdMandato, VT) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Id Mandato per Incassi su canali SEPA")
+                            If Conv(ANa.SEPA_IdMandato, VariantType.String) = "" Then Errori.Add("Disp." + CStr(num_dis) + " : Manca Id Mandato per Incassi su canali SEPA")
                         Case "MV"
-                            If Conv(CodiceMAV, VT) = "" Then
+                            If Conv(CodiceMAV, VariantType.String) = "" Then
                                 Errori.Add("Disp." + CStr(num_dis) + " : Manca Codice Mav")
                             Else
                                 Dim DistMav As New DistintaCBI("MV")
@@ -222,14 +222,14 @@ Partial Public Class Scadenzario
                         Select Case Modalita
                             Case "RI"
                                 Dim r_str As String = ""
-                                r_str = r_str + Conv(ANa.DatiAnag.RagSoc, VT) + ";"
-                                r_str = r_str + Conv(Scadenza.BANCAAPP.IBAN, VT) + ";"
-                                r_str = r_str + Conv(Scadenza.Importo, VT) + ";"
-                                r_str = r_str + Conv(Key.DataScad, VT) + ";"
-                                r_str = r_str + Conv(ANa.SEPA_IdMandato, VT) + ";"
-                                r_str = r_str + Conv(ANa.SEPA_DataMandato, VT) + ";"
-                                r_str = r_str + Conv("", VT) + ";"
-                                r_str = r_str + Conv(CausaleDoc, VT) + ";"
+                                r_str = r_str + Conv(ANa.DatiAnag.RagSoc, VariantType.String) + ";"
+                                r_str = r_str + Conv(Scadenza.BANCAAPP.IBAN, VariantType.String) + ";"
+                                r_str = r_str + Conv(Scadenza.Importo, VariantType.String) + ";"
+                                r_str = r_str + Conv(Key.DataScad, VariantType.String) + ";"
+                                r_str = r_str + Conv(ANa.SEPA_IdMandato, VariantType.String) + ";"
+                                r_str = r_str + Conv(ANa.SEPA_DataMandato, VariantType.String) + ";"
+                                r_str = r_str + Conv("", VariantType.String) + ";"
+                                r_str = r_str + Conv(CausaleDoc, VariantType.String) + ";"
                                 ListaRecordCBI.Add(r_str)
                             Case "MV"
                         End Select
@@ -256,7 +256,7 @@ Partial Public Class Scadenzario
                     If Not IsWebProject() Then
                         ' Mid is 1-based, so this takes IBAN characters 6 to 10, which for an
                         ' Italian IBAN is the ABI code.
-                        Dim NomeFileExp As String = GetPath_Export("") + "\CSV_" + Conv(Modalita, VT) + "_" + Mid(Conv(CC.CC.IBAN, VT), 6, 5) + "_" + ConvD_AAMMGG(Now) + "_" + ConvD_OOMMSS(Now) + ".CSV"
+                        Dim NomeFileExp As String = GetPath_Export("") + "\CSV_" + Conv(Modalita, VariantType.String) + "_" + Mid(Conv(CC.CC.IBAN, VariantType.String), 6, 5) + "_" + ConvD_AAMMGG(Now) + "_" + ConvD_OOMMSS(Now) + ".CSV"
                         ClsB_Base.IO.IOWriteTextFile(NomeFileExp, ListaRecordCBI, False)
                     End If
                 End If
