@@ -183,7 +183,7 @@ Public Class UCWPF_MenuBarGestione
         End If
 
         ' To-do, help and exit entries are added regardless of permissions and hide flags.
-        menuComandi.Items.Add(Wpf_SetMenuItem(ToDoList.GBL_MSG_TODOLIST, Sub() ToDoList_Visua(), "TODO.png"))
+        menuComandi.Items.Add(Wpf_SetMenuItem(ClsB_Base.ToDoList.GBL_MSG_TODOLIST, Sub() ToDoList_Visua(), "TODO.png"))
         menuComandi.Items.Add(Wpf_SetMenuItem("Guida", AddressOf BtnHelp_Click, "help.png", , AddressOf BtnHelp_Click, MyWnd, "F1"))
         menuComandi.Items.Add(New Separator)
         menuComandi.Items.Add(Wpf_SetMenuItem("Uscita", AddressOf BtnExit_Click, "exit.png", , AddressOf BtnExit_Click, MyWnd, "ESC"))
@@ -277,7 +277,7 @@ Public Class UCWPF_MenuBarGestione
     End Sub
 
     Private Sub ToDoList_Visua()
-        ToDoList.ViewToDoList()
+        ClsB_Base.ToDoList.ViewToDoList()
     End Sub
 
     ''' <summary>
@@ -685,7 +685,7 @@ Public Class UCWPF_MenuBarGestione
             Dim TextMail As String = ""
             TextMail += "Body : " & Print_Special.Body & vbCrLf
 
-            ClsLink.Print_Special_After(TypeOfPrint, Print_Special.Subject, Target, Print_Special.CliFor, TextMail)
+            ClsLink.Print_Special_After(TypeOfPrint, Print_Special.Subject, Target, Print_Special.CliFor, TextMail, "")
         End If
     End Sub
 
