@@ -177,7 +177,7 @@ Partial Public Class TableEditorWindow
 
 
         ' The list is refreshed only when the edit form returns True.
-        If DbClassLnk.WindowGestione_Esegui() Then
+        If DbClassLnk.WindowGestione_Esegui(Nothing) Then
             Fgo(False, True)
         End If
 
