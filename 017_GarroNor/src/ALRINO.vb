@@ -288,9 +288,9 @@ Public Module ALRINO
         Try
 
             Select Case CType(Tipodoc, Integer)
-                Case GEA_TipoDocumento.Prima_Nota_Finanziario
+                Case GEA_TipoDocumento.DocumentoGenerico
 
-                Case GEA_TipoDocumento.Fattura_Differita
+                Case GEA_TipoDocumento.FatturaClienti
                     Dim FullAssembly As String
                     Dim objAssembly As System.Reflection.Assembly
                     Dim ClassName As String

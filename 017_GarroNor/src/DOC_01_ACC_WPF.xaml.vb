@@ -34,7 +34,7 @@ Partial Public Class DOC_01_ACC_WPF
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        Call ALRINO.SetLinkTables(LinkTableArtAcc, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableArtAcc, GEA_SetLinkTable.Magaz, "", "", True, True, False)
         AddHandler LinkTableArtAcc.CodChanged, AddressOf Me.CodDALRIVIKChanged
 
         If TEXTBOX_Accessori IsNot Nothing Then

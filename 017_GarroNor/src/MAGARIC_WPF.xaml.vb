@@ -68,7 +68,7 @@ Partial Public Class MAGARIC_WPF
         Gea.SetComboBox_TipoArt(ComboTipoArt)
         Gea.SetComboBox_Famiglia(ComboFamiglia)
         Gea.SetComboBox_Categoria(ComboCategoria)
-        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Fornitori, "Fornitore Abituale", "", True, True)
+        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore Abituale", "", True, True)
         SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.CmdSQL, , , New LormeTo.Maga)
         ' Registro
         Dim PersonalTable2 As String

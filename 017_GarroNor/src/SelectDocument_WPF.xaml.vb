@@ -18,7 +18,7 @@ Public Class SelectDocument_WPF
     '**************************************************************************************************************
     'Proprieta'
     '**************************************************************************************************************
-    Public TipoDocumento As GEA_TipoDocumento = GEA_TipoDocumento.UNDEFINED
+    Public TipoDocumento As GEA_TipoDocumento = GEA_TipoDocumento.DocumentoGenerico
     ''' <summary>
     ''' The modes read here are "SCO", "LAV", "FATTURA" and "DACOMPENSARE". Any other value takes
     ''' the default branch of each type.
@@ -120,7 +120,7 @@ Public Class SelectDocument_WPF
                     MsgConferma = Traduci("Questo comando rende definitiva la vendita dei prodotti in visione.")
                 End If
 
-            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
+            Case GEA_TipoDocumento.FatturaClienti, GEA_TipoDocumento.FatturaClienti
                 If TipoDocumentoModalita = "DACOMPENSARE" Then
                     Testata = Traduci("Seleziona Fattura")
                     sFunzSelectAll = Traduci("Compensare Tutto")
@@ -487,7 +487,7 @@ Public Class SelectDocument_WPF
                     End If
 
 
-                Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
+                Case GEA_TipoDocumento.FatturaClienti, GEA_TipoDocumento.FatturaClienti
                     If TipoDocumentoModalita = "DACOMPENSARE" Then
                         'aggiorno il valore presente nella colonne scelte da Utente '
                         bValue_TF_FATTURATA = False
@@ -628,7 +628,7 @@ Public Class SelectDocument_WPF
                             End If
                         End If
 
-                    Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
+                    Case GEA_TipoDocumento.FatturaClienti, GEA_TipoDocumento.FatturaClienti
                         If TipoDocumentoModalita = "DACOMPENSARE" Then
                             bValue_TF_FATTURATA = Conv(DRV("TF_FATTURATA"), VariantType.Boolean)
                             If bValue_TF_FATTURATA = True Then
@@ -702,7 +702,7 @@ Public Class SelectDocument_WPF
     Function VerificaOK() As Boolean
 
         Select Case TipoDocumento
-            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
+            Case GEA_TipoDocumento.FatturaClienti, GEA_TipoDocumento.FatturaClienti
                 If TipoDocumentoModalita = "DACOMPENSARE" Then
                     Dim DRV As DataRowView
                     Dim fSaldoTot As Double = 0
@@ -1099,7 +1099,7 @@ Public Class SelectDocument_WPF
 
                 End If
 
-            Case GEA_TipoDocumento.PARCELLA, GEA_TipoDocumento.FatturaClienti
+            Case GEA_TipoDocumento.FatturaClienti, GEA_TipoDocumento.FatturaClienti
                 If TipoDocumentoModalita = "DACOMPENSARE" Then
                     Dim sWhere As String
                     Dim sSelect As String
