@@ -91,15 +91,20 @@ Public Class OfficeTests
     End Sub
 
     <Fact>
-    Public Sub MSOffice_ExcelSheet_WrittenAndReadThroughExcel()
-        Dim F As String = System.IO.Path.Combine(Dir, "foglio.xls")
-        Dim aCells(2, 2) As OFFICE_Excel_Cells
-        aCells(1, 1).Value = "Codice" : aCells(2, 2).Value = "Rossi" : aCells(1, 1).Bold = True
+    Public Sub MSOffice_WordReplaceText_SavesReplacedCopy()
+        Dim F As String = System.IO.Path.Combine(Dir, "modello.doc")
+        System.IO.File.WriteAllText(F, "Gentile [NOME], ordine [NUM]")
+        Dim Coll As New Collection
+        Coll.Add(New OFFICE_WORD_ReplaceText With {.OldString = "[NOME]", .NewString = "Mario Rossi"})
+        Coll.Add(New OFFICE_WORD_ReplaceText With {.OldString = "[NUM]", .NewString = "42"})
+        Dim Out As String = System.IO.Path.Combine(Dir, "out", "lettera.doc")
+
         Dim X As New MSOffice(F)
-        X.Excel_ScriviFoglio(F, "", aCells)
-        Assert.Equal("Codice", X.Excel_GetCellValue(1, 1))
-        Assert.Equal("Rossi", X.Excel_GetCellValue(2, 2))
+        X.Word_ReplaceText(Out, Coll)
         X.Close()
+
+        Assert.Equal("Gentile Mario Rossi, ordine 42", System.IO.File.ReadAllText(Out))
+        Assert.Equal("Gentile [NOME], ordine [NUM]", System.IO.File.ReadAllText(F))
     End Sub
 
 End Class
