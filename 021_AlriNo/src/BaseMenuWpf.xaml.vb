@@ -1167,7 +1167,7 @@ Riprova_007:
                 End If
                 Dim AddInType As Type = DLL_Assembly.GetType(DLL_Type)
                 Dim iBF_AddInModule1 As ClsB_Base.Global.iBF_AddInModule = CType(Activator.CreateInstance(AddInType), ClsB_Base.Global.iBF_AddInModule)
-                iBF_AddInModule1.StartForm(FormName, "")
+                iBF_AddInModule1.StartForm(FormName, "", Nothing)
                 Dim XLog As New Log("Start " & FormName & " in " & NomeAddIn)
             Catch ex As Exception
             End Try
@@ -1798,7 +1798,7 @@ Riprova_007:
             ' Any failure to load, resolve or create the module leaves DRATAVIO_Command as Nothing.
             ' AggiungiMenu then adds no node, so a missing DLL drops that group from the tree
             ' without notice.
-            DRATAVIO_Command = iBF_AddInModule1.GetMenu_Wpf()
+            DRATAVIO_Command = iBF_AddInModule1.GetMenu_Wpf(Nothing)
         Catch ex As Exception
             ' Only the base module reports a load failure, because without it the tree has no
             ' Archivi group.
@@ -1943,7 +1943,7 @@ Riprova_007:
                 End If
                 Dim AddInType As Type = DLL_Assembly.GetType(DLL_Type)
                 Dim iBF_AddInModule1 As iBF_AddInModule = CType(Activator.CreateInstance(AddInType), iBF_AddInModule)
-                iBF_AddInModule1.StartForm(FormCmd, "")
+                iBF_AddInModule1.StartForm(FormCmd, "", Nothing)
                 Dim XLog As New Log("Start " & FormCmd & " in " & NomeAddIn)
             Catch ex As Exception
                 Dim EL As New Errore

@@ -38,7 +38,7 @@ Public Class DRATAVIO_AlriNo
 
     Public Sub SetMenu(Menu As System.Windows.Forms.MenuItem, Treeview1 As System.Windows.Forms.TreeView, Mashall As Global_AddInModule_Marshall) Implements iBF_AddInModule.SetMenu
         Set_DRATAVIO_Command()
-        SetBaseMenu_Menu(Menu, Treeview1, Me.ToString, DRATAVIO_Command, "&Archivi", AddressOf Comando, False)
+        ClsB_Base.Form.SetBaseMenu_Menu(Menu, Treeview1, Me.ToString, DRATAVIO_Command, "&Archivi", AddressOf Comando, False)
     End Sub
 
     Public Function SetSearch(FormName As String, ExternalWhere As String, Mashall As Global_AddInModule_Marshall) As String Implements iBF_AddInModule.SetSearch
