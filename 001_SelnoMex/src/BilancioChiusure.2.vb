@@ -1,6 +1,6 @@
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class BilancioChiusure
     Inherits ClsB_Base.DBClass
@@ -133,12 +133,12 @@ Partial Public Class BilancioChiusure
 
             ' SaltaCausaleDiApertura
             If SALTAAPERTURA Then
-                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(GeaHelpers.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CodiceNumerico)
             End If
 
             ' SaltaCausaleDiChiusura
             If SALTACHIUSURA Then
-                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(GeaHelpers.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CodiceNumerico)
             End If
 
             strSQL = strSQL & " GROUP BY DM_CODPC, PC_DESCR, PC_CODCEE_D, PC_CODCEE_A"
@@ -208,8 +208,8 @@ Partial Public Class BilancioChiusure
                 ' Cached Conti lookups for the 4- and 2-character prefixes. A cache is reused only
                 ' while consecutive rows share the prefix, and the ORDER BY on DM_CODPC keeps
                 ' those rows adjacent in pass 1. Both caches are reset on each pass.
-                Dim cProPre As GeaData.Conti = Nothing
-                Dim cAltro As GeaData.Conti = Nothing
+                Dim cProPre As LormeTo.Conti = Nothing
+                Dim cAltro As LormeTo.Conti = Nothing
 
 
                 If iPass = 2 Then
@@ -288,11 +288,11 @@ Partial Public Class BilancioChiusure
                                 APECH_STR = APECH_STR & " AND (DM_DATACOMP Between " & strDataIN & " And " & strDataFI & ") "
                                 ' SaltaCausaleDiApertura
                                 If SALTAAPERTURA Then
-                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(GeaHelpers.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CodiceNumerico)
                                 End If
                                 ' SaltaCausaleDiChiusura
                                 If SALTACHIUSURA Then
-                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(GeaHelpers.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CodiceNumerico)
                                 End If
 
                                 Dim dbAPECH_STR As New ClsB_Base.DBReader
@@ -340,7 +340,7 @@ Partial Public Class BilancioChiusure
                                     ' AVERE, then adds the helper's value for "D", 70 to DARE
                                     ' only. The amount is put back even when the date test above
                                     ' fails.
-                                    DARE_STORNO_SUBTOT = GeaHelpers.CalcolaImportoMovContxDALRIVIK(IMPSTR, ImportoMovSTR, ClsB_Base.Global.Conv(dbAPECH_STR.FieldValue("DM_DALRIVIK_IMPO"), VariantType.String), DATA_IN, DATA_FI, "", 1)
+                                    DARE_STORNO_SUBTOT = Gea.CalcolaImportoMovContxDALRIVIK(IMPSTR, ImportoMovSTR, ClsB_Base.Global.Conv(dbAPECH_STR.FieldValue("DM_DALRIVIK_IMPO"), VariantType.String), DATA_IN, DATA_FI, "", 1)
 
                                     If IMPSTR = "D" Then
                                         DARE = DARE + DARE_STORNO_SUBTOT
@@ -389,8 +389,8 @@ Partial Public Class BilancioChiusure
                                 ' The account's share is applied before the cost-centre postings
                                 ' are replaced, and each result is rounded to the euro rounding
                                 ' setting.
-                                DARE = ClsB_Base.Global.Arrotonda(DARE * RipartUnici_Conto, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                                AVERE = ClsB_Base.Global.Arrotonda(AVERE * RipartUnici_Conto, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                                DARE = ClsB_Base.Global.Arrotonda(DARE * RipartUnici_Conto, Gea.GBL_ARROTONDAMENTO_EURO)
+                                AVERE = ClsB_Base.Global.Arrotonda(AVERE * RipartUnici_Conto, Gea.GBL_ARROTONDAMENTO_EURO)
 
 
                                 If ContoImpostatoDALRIVIK = True Then
@@ -416,11 +416,11 @@ Partial Public Class BilancioChiusure
 
                                         ' Ripartizione del valore immutato sul totale del bilancio
                                         Dim IMPORTO_X_CODICE As Double
-                                        IMPORTO_X_CODICE = GeaHelpers.CalcolaImportoMovContxDALRIVIK(IMPSTR, ImportoMovSTR, ClsB_Base.Global.Conv(dbAPECH_STR_IDMOV.FieldValue("DM_DALRIVIK_IMPO"), VariantType.String), DATA_IN, DATA_FI, "", 1)
+                                        IMPORTO_X_CODICE = Gea.CalcolaImportoMovContxDALRIVIK(IMPSTR, ImportoMovSTR, ClsB_Base.Global.Conv(dbAPECH_STR_IDMOV.FieldValue("DM_DALRIVIK_IMPO"), VariantType.String), DATA_IN, DATA_FI, "", 1)
 
                                         ' Ripartizione del valore sul DALRIVIK indicato
                                         Dim IMPORTO_X_CODICE_DALRIVIK As Double
-                                        IMPORTO_X_CODICE_DALRIVIK = GeaHelpers.CalcolaImportoMovContxDALRIVIK(IMPSTR, ImportoMovSTR, ClsB_Base.Global.Conv(dbAPECH_STR_IDMOV.FieldValue("DM_DALRIVIK_IMPO"), VariantType.String), DATA_IN, DATA_FI, DALRIVIK, RipartUnici_Conto)
+                                        IMPORTO_X_CODICE_DALRIVIK = Gea.CalcolaImportoMovContxDALRIVIK(IMPSTR, ImportoMovSTR, ClsB_Base.Global.Conv(dbAPECH_STR_IDMOV.FieldValue("DM_DALRIVIK_IMPO"), VariantType.String), DATA_IN, DATA_FI, DALRIVIK, RipartUnici_Conto)
 
                                         If IMPSTR = "D" Then
                                             ' Replaces each posting's generic amount, scaled by
@@ -444,8 +444,8 @@ Partial Public Class BilancioChiusure
                             End If
 
 
-                            DARE = ClsB_Base.Global.Arrotonda(DARE, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                            AVERE = ClsB_Base.Global.Arrotonda(AVERE, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                            DARE = ClsB_Base.Global.Arrotonda(DARE, Gea.GBL_ARROTONDAMENTO_EURO)
+                            AVERE = ClsB_Base.Global.Arrotonda(AVERE, Gea.GBL_ARROTONDAMENTO_EURO)
 
                             ' Solo se almeno uno dei due importi è diverso da 0 si procede
                             If DARE <> 0 Or AVERE <> 0 Then
@@ -534,7 +534,7 @@ Partial Public Class BilancioChiusure
                                         Select Case xCodPianoDeiConti
                                             ' These accounts may stay without a CEE link and raise
                                             ' no message.
-                                            Case GeaHelpers.GBL_CONTOPROFPERD, GeaHelpers.GBL_CONTOBILAPERT, GeaHelpers.GBL_CONTOBILCHIUS
+                                            Case Gea.GBL_CONTOPROFPERD, Gea.GBL_CONTOBILAPERT, Gea.GBL_CONTOBILCHIUS
                                                 ' Conti che possono rimanere senza CEE
                                             Case Else
                                                 ' MsgCEE holds the last mastro reported, so a mastro
@@ -685,9 +685,9 @@ Partial Public Class BilancioChiusure
 
 
             ' Salva data\ora fine generazione Bilancio CEE
-            GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ClsB_Base.Global.Conv(DATA_IN, VariantType.String))
-            GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ClsB_Base.Global.Conv(DATA_FI, VariantType.String))
-            GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ClsB_Base.Global.Conv(Now.Date, VariantType.String))
+            Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ClsB_Base.Global.Conv(DATA_IN, VariantType.String))
+            Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ClsB_Base.Global.Conv(DATA_FI, VariantType.String))
+            Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ClsB_Base.Global.Conv(Now.Date, VariantType.String))
             Call ClsB_Base.Global.ProgressBar_SetValue(ProgressBar, 0, False)
 
             Return 0
@@ -698,9 +698,9 @@ Partial Public Class BilancioChiusure
             Chiusura_REGSALTATE = Chiusura_REGSALTATE + 1
 
             ' Salva data\ora fine generazione Bilancio CEE
-            GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ClsB_Base.Global.Conv("01/01/2000", VariantType.String))
-            GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ClsB_Base.Global.Conv("01/01/2000", VariantType.String))
-            GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ClsB_Base.Global.Conv("01/01/2000", VariantType.String))
+            Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ClsB_Base.Global.Conv("01/01/2000", VariantType.String))
+            Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ClsB_Base.Global.Conv("01/01/2000", VariantType.String))
+            Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ClsB_Base.Global.Conv("01/01/2000", VariantType.String))
 
             Return 213
         End Try

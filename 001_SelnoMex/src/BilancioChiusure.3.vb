@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class BilancioChiusure
     Inherits DBClass
@@ -198,8 +198,8 @@ Partial Public Class BilancioChiusure
                                                             " BI_CODCEE, BI_IMPDARE, BI_IMPAVERE) VALUES ("
                                 sqlBI = sqlBI & CSQL(strChiaveDaLeggerePC, ConvSQL.Text_) & ", "
                                 sqlBI = sqlBI & CSQL(CodiceCEEPrimaRaggruppamento, ConvSQL.Text_) & ", "
-                                sqlBI = sqlBI & CSQL(IMPDARE, ConvSQL.Cu) & ", "
-                                sqlBI = sqlBI & CSQL(IMPAVERE, ConvSQL.Cu) & ") "
+                                sqlBI = sqlBI & CSQL(IMPDARE, ConvSQL.DOUBLE_CV) & ", "
+                                sqlBI = sqlBI & CSQL(IMPAVERE, ConvSQL.DOUBLE_CV) & ") "
                                 ExecuteSQL(sqlBI,
                                               Nothing,
                                               "Fallita Insert Codice Piano dei conti " & CodicePC)
@@ -208,8 +208,8 @@ Partial Public Class BilancioChiusure
                                 IMPAVERE = Conv(rsBi.FieldValue("BI_IMPAVERE"), VariantType.Double) + IMPAVERE
                                 Dim sqlBI As String = ""
                                 sqlBI = "UPDATE MC_BILANCIO SET" & _
-                                                      " BI_IMPDARE = " & CSQL(IMPDARE, ConvSQL.Cu) & "," & _
-                                                      " BI_IMPAVERE = " & CSQL(IMPAVERE, ConvSQL.Cu)
+                                                      " BI_IMPDARE = " & CSQL(IMPDARE, ConvSQL.DOUBLE_CV) & "," & _
+                                                      " BI_IMPAVERE = " & CSQL(IMPAVERE, ConvSQL.DOUBLE_CV)
                                 sqlBI = sqlBI & " WHERE BI_CODPC = " & CSQL(strChiaveDaLeggerePC, ConvSQL.Text_)
                                 ExecuteSQL(sqlBI,
                                               Nothing,
@@ -220,7 +220,7 @@ Partial Public Class BilancioChiusure
                             rsBi = Nothing
 
                         Catch ex As Exception
-                            ErroreImprevisto(ErrInt.Errore_212, "Fallita scrittura del Codice " & CodicePC)
+                            ErroreImprevisto(ErrInt.DbInsertFailed, "Fallita scrittura del Codice " & CodicePC)
                             ' A failed write skips only this account and is counted. The loop goes
                             ' on.
                             Chiusura_REGSALTATE = Chiusura_REGSALTATE + 1
@@ -228,7 +228,7 @@ Partial Public Class BilancioChiusure
 
                     End If
                 Catch ex As Exception
-                    ErroreImprevisto(ErrInt.Errore_212, "Fallito calcolo del Codice " & CodicePC)
+                    ErroreImprevisto(ErrInt.DbInsertFailed, "Fallito calcolo del Codice " & CodicePC)
                     ' Same rule for a failure while computing the amounts.
                     Chiusura_REGSALTATE = Chiusura_REGSALTATE + 1
                 End Try
@@ -272,8 +272,8 @@ Partial Public Class BilancioChiusure
                         sqlBI = sqlBI & CSQL(Anno, ConvSQL.Integer_) & ", "
                         sqlBI = sqlBI & CSQL(rsBi.FieldValue("BI_CODPC"), ConvSQL.Text_) & ", "
                         sqlBI = sqlBI & CSQL(rsBi.FieldValue("BI_CODCEE"), ConvSQL.Text_) & ", "
-                        sqlBI = sqlBI & CSQL(rsBi.FieldValue("BI_IMPDARE"), ConvSQL.Cu) & ", "
-                        sqlBI = sqlBI & CSQL(rsBi.FieldValue("BI_IMPAVERE"), ConvSQL.Cu) & ") "
+                        sqlBI = sqlBI & CSQL(rsBi.FieldValue("BI_IMPDARE"), ConvSQL.DOUBLE_CV) & ", "
+                        sqlBI = sqlBI & CSQL(rsBi.FieldValue("BI_IMPAVERE"), ConvSQL.DOUBLE_CV) & ") "
                         ExecuteSQL(sqlBI,
                                       Nothing,
                                       "Fallita Bilancio CEE del conto " & Conv(rsBi.FieldValue("BI_CODPC"), VariantType.String))
@@ -287,7 +287,7 @@ Partial Public Class BilancioChiusure
         Catch ex As Exception
             ErroreGestito("", _
                           "Estrazione Bilancio CEE", _
-                          ErrInt.Errore_212, _
+                          ErrInt.DbInsertFailed, _
                           "Estrazione Bilancio CEE fallita.")
             Return
         End Try

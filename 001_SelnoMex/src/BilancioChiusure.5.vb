@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class BilancioChiusure
     Inherits DBClass
@@ -43,10 +43,10 @@ Partial Public Class BilancioChiusure
         ' output at all. Without the printer a printer object is still needed, because every row
         ' goes through AddRow.
         If wConPrinter = True Then
-            wStp = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.MODULO_CONTINUO, PDF, "", True, "ASK", "", False)
+            wStp = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, "", True, "ASK", "", False)
             If wStp Is Nothing Then Exit Sub
         Else
-            wStp = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.MODULO_CONTINUO, PDF, "", True, "", "", False)
+            wStp = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, "", True, "", "", False)
         End If
 
         wStp.PDoc.DocumentName = "Stampa Bilancio CEE"
@@ -103,11 +103,11 @@ Partial Public Class BilancioChiusure
             If Me.StaBil_TIPOSTA = "CE" Then
                 ' Strict bounds: the master code row itself is left out, and only codes sorting
                 ' between it and the master code followed by "zzzzz" are read.
-                wSQL = wSQL & " WHERE (PC_CODCEE > " & DBFunct.CSQL(GeaHelpers.GBL_PCCEE_MASTRO_CE, ConvSQL.Stringa, False) & " AND PC_CODCEE < " & DBFunct.CSQL(GeaHelpers.GBL_PCCEE_MASTRO_CE & "zzzzz", ConvSQL.Stringa, False) & ") "
+                wSQL = wSQL & " WHERE (PC_CODCEE > " & DBFunct.CSQL(Gea.GBL_PCCEE_MASTRO_CE, ConvSQL.Stringa, False) & " AND PC_CODCEE < " & DBFunct.CSQL(Gea.GBL_PCCEE_MASTRO_CE & "zzzzz", ConvSQL.Stringa, False) & ") "
             ElseIf Me.StaBil_TIPOSTA = "ATT" Then
-                wSQL = wSQL & " WHERE (PC_CODCEE > " & DBFunct.CSQL(GeaHelpers.GBL_PCCEE_MASTRO_ATTIVO, ConvSQL.Stringa, False) & " AND PC_CODCEE < " & DBFunct.CSQL(GeaHelpers.GBL_PCCEE_MASTRO_ATTIVO & "zzzzz", ConvSQL.Stringa, False) & ") "
+                wSQL = wSQL & " WHERE (PC_CODCEE > " & DBFunct.CSQL(Gea.GBL_PCCEE_MASTRO_ATTIVO, ConvSQL.Stringa, False) & " AND PC_CODCEE < " & DBFunct.CSQL(Gea.GBL_PCCEE_MASTRO_ATTIVO & "zzzzz", ConvSQL.Stringa, False) & ") "
             ElseIf Me.StaBil_TIPOSTA = "PASS" Then
-                wSQL = wSQL & " WHERE (PC_CODCEE > " & DBFunct.CSQL(GeaHelpers.GBL_PCCEE_MASTRO_PASSIVO, ConvSQL.Stringa, False) & " AND PC_CODCEE < " & DBFunct.CSQL(GeaHelpers.GBL_PCCEE_MASTRO_PASSIVO & "zzzzz", ConvSQL.Stringa, False) & ") "
+                wSQL = wSQL & " WHERE (PC_CODCEE > " & DBFunct.CSQL(Gea.GBL_PCCEE_MASTRO_PASSIVO, ConvSQL.Stringa, False) & " AND PC_CODCEE < " & DBFunct.CSQL(Gea.GBL_PCCEE_MASTRO_PASSIVO & "zzzzz", ConvSQL.Stringa, False) & ") "
             End If
 
             ' Sorting by code puts each parent right before its sub-items, which the indentation
@@ -132,9 +132,9 @@ Partial Public Class BilancioChiusure
 
                     ' Assets and liabilities both take "P" (balance sheet). Everything else takes
                     ' "E" (income statement).
-                    If Left(wCodiceVoceBilancio, 1) = GeaHelpers.GBL_PCCEE_MASTRO_PASSIVO Then
+                    If Left(wCodiceVoceBilancio, 1) = Gea.GBL_PCCEE_MASTRO_PASSIVO Then
                         wNoteXBRL = "P" & wNoteXBRL
-                    ElseIf Left(wCodiceVoceBilancio, 1) = GeaHelpers.GBL_PCCEE_MASTRO_ATTIVO Then
+                    ElseIf Left(wCodiceVoceBilancio, 1) = Gea.GBL_PCCEE_MASTRO_ATTIVO Then
                         wNoteXBRL = "P" & wNoteXBRL
                     Else
                         'costo-ricavo
@@ -161,9 +161,9 @@ Partial Public Class BilancioChiusure
                         ' Liabilities and income-statement items are credit minus debit, and
                         ' assets are debit minus credit. With debit 1000 and credit 250, an asset
                         ' gives 750 and a liability gives -750.
-                        If Left(wCodiceVoceBilancio, 1) = GeaHelpers.GBL_PCCEE_MASTRO_PASSIVO Then
+                        If Left(wCodiceVoceBilancio, 1) = Gea.GBL_PCCEE_MASTRO_PASSIVO Then
                             wSaldo = wImpAvere - wImpDare
-                        ElseIf Left(wCodiceVoceBilancio, 1) = GeaHelpers.GBL_PCCEE_MASTRO_ATTIVO Then
+                        ElseIf Left(wCodiceVoceBilancio, 1) = Gea.GBL_PCCEE_MASTRO_ATTIVO Then
                             wSaldo = wImpDare - wImpAvere
                         Else
                             'costoricavo
@@ -439,7 +439,7 @@ Partial Public Class BilancioChiusure
         If wConFile Then
             ' Used when no CSV name was given: the archive folder plus prefix, "Bil_" and the
             ' year.
-            If wNomeFileXBRL = "" Then wNomeFileXBRL = GetPath_Archivio("CONTAB") & "\" & GeaHelpers.GED_AddPref2FileName() & "Bil_" & wAnno & ".xbrl"
+            If wNomeFileXBRL = "" Then wNomeFileXBRL = GetPath_Archivio("CONTAB") & "\" & Gea.GED_AddPref2FileName() & "Bil_" & wAnno & ".xbrl"
 
             Dim p As Boolean = False
             If IsWebProject() Then p = True

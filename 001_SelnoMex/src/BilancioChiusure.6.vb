@@ -79,7 +79,7 @@ Partial Public Class BilancioChiusure
     Private Sub EstraiBilancioCEE_Crea_xbrl(ByVal wDaData As Date, ByVal wAData As Date, Optional ByVal NomeFile As String = "", Optional ByVal CreateFileOnBrowser As Boolean = False)
 
         ' An invalid end date exits before anything is written: no file and no browser response.
-        If Not GeaData.GeaPRM.IsValidDateDoc(CDate(Conv(wAData, VariantType.Date))) Then Exit Sub
+        If Not LormeTo.GeaPRM.IsValidDateDoc(CDate(Conv(wAData, VariantType.Date))) Then Exit Sub
 
 
         ' Both context ids come from the end date. The "/" separators become "-", so the id

@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
-Imports GeaData
+Imports LormeTo
 Imports ClsB_BaseUC
 
 Partial Public Class BilancioChiusure
@@ -33,7 +33,7 @@ Partial Public Class BilancioChiusure
         '-------------------------------------------------------------------------
         'ATTIVAZIONE PRINTER
         '-------------------------------------------------------------------------
-        Dim Printer As Object = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Stampa, PDF, "", True, "ASK", "", False)
+        Dim Printer As Object = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, "", True, "ASK", "", False)
         If Printer Is Nothing Then Exit Sub
         '-------------------------------------------------------------------------
         Printer.PDoc.DocumentName = "Stampa Bilancio"
@@ -136,7 +136,7 @@ Partial Public Class BilancioChiusure
                     Dim PC_COSTO As String = Conv(DBR1.FieldValue("PC_COSTO"), VariantType.Boolean, "")
                     Dim PC_RICAVO As String = Conv(DBR1.FieldValue("PC_RICAVO"), VariantType.Boolean, "")
                     'tipo del conto tradotto in lettera: A, P, C, R, O
-                    Dim ESCON As String = GeaHelpers.PianoConti_GetAPCR(CodPC, SottoMastro, PC_ATTIVITA, PC_PASSIVITA, PC_COSTO, PC_RICAVO)
+                    Dim ESCON As String = Gea.PianoConti_GetAPCR(CodPC, SottoMastro, PC_ATTIVITA, PC_PASSIVITA, PC_COSTO, PC_RICAVO)
                     '------------------------------------------------------------------------
 
                     cont += 1
@@ -148,8 +148,8 @@ Partial Public Class BilancioChiusure
                     ' Always-positive mode is switched off per row for the customer and
                     ' supplier sub-ledgers, so their accounts only enter the section matching
                     ' their own type.
-                    If Conv(SottoMastro, VariantType.String, "") = GeaHelpers.GetGBL_MASTROCLIENTE() Then StaBil_ValoriSemprePositivi = False 'su partitari clienti lascio la contabilità coi segni algebrici
-                    If Conv(SottoMastro, VariantType.String, "") = GeaHelpers.GetGBL_MASTROFORNITORE() Then StaBil_ValoriSemprePositivi = False 'su partitari fornitori lascio la contabilità coi segni algebrici
+                    If Conv(SottoMastro, VariantType.String, "") = Gea.GetGBL_MASTROCLIENTE() Then StaBil_ValoriSemprePositivi = False 'su partitari clienti lascio la contabilità coi segni algebrici
+                    If Conv(SottoMastro, VariantType.String, "") = Gea.GetGBL_MASTROFORNITORE() Then StaBil_ValoriSemprePositivi = False 'su partitari fornitori lascio la contabilità coi segni algebrici
                     '------------------------------------------------------------------------
                     If SottoMastro <> Me.StaBil_OldSottoMastro Then
                         ' The sub-ledger subtotal must be closed before the ledger total, so
@@ -251,12 +251,12 @@ Partial Public Class BilancioChiusure
                                 ' In NOC mode, only the customer and supplier sub-ledgers are
                                 ' reduced to their totals. Other accounts still print in
                                 ' detail.
-                                If SottoMastro = GeaHelpers.GetGBL_MASTROCLIENTE() Then
+                                If SottoMastro = Gea.GetGBL_MASTROCLIENTE() Then
                                     PrintDetRiga = False
                                     Me.StaBil_SM_EsisteMovCont = True
                                     Me.StaBil_M_EsisteMovCont = True
                                 End If
-                                If SottoMastro = GeaHelpers.GetGBL_MASTROFORNITORE() Then
+                                If SottoMastro = Gea.GetGBL_MASTROFORNITORE() Then
                                     PrintDetRiga = False
                                     Me.StaBil_SM_EsisteMovCont = True
                                     Me.StaBil_M_EsisteMovCont = True
@@ -352,7 +352,7 @@ Partial Public Class BilancioChiusure
         '--------------------------------------------------
         'LOG INSERT
         '--------------------------------------------------
-        Dim LogStampa As New Log("Stampa Bilancio", Log.LogType.StampaID, "", #1/1/1900#, "")
+        Dim LogStampa As New Log("Stampa Bilancio", Log.LogType.LTInfo, "", #1/1/1900#, "")
         '--------------------------------------------------
     End Sub
     '
@@ -374,7 +374,7 @@ Partial Public Class BilancioChiusure
             Dim StaBil_TotSottoMastro As String = Conv(ConvNSFormat(Me.StaBil_TotSottoMastro, 2, 0, True, True, False, False), VariantType.String, "")
             ' The description is looked up by the 4-character sub-ledger code kept from the
             ' previous rows.
-            Dim SottoMastro As New GeaData.Conti(Me.StaBil_OldSottoMastro, Nothing, False, Nothing, Nothing)
+            Dim SottoMastro As New LormeTo.Conti(Me.StaBil_OldSottoMastro, Nothing, False, Nothing, Nothing)
             Dim StaBil_DescrSottoMastro As String = Conv(SottoMastro.Descr, VariantType.String, "")
             '
             Stringona += ConvSSFixedLength(Conv(Me.StaBil_OldSottoMastro, VariantType.String, ""), 9, False) + " "
@@ -386,7 +386,7 @@ Partial Public Class BilancioChiusure
             ' only come from ledgers that produced output.
             If Not Me.StaBil_M_EsisteMovCont Then Exit Sub   'STAMPA SOMMA MASTRO
             Dim StaBil_TotMastro As String = Conv(ConvNSFormat(Me.StaBil_TotMastro, 2, 0, True, True, False, False), VariantType.String, "")
-            Dim Mastro As New GeaData.Conti(Me.StaBil_OldMastro, Nothing, False, Nothing, Nothing)
+            Dim Mastro As New LormeTo.Conti(Me.StaBil_OldMastro, Nothing, False, Nothing, Nothing)
             Dim StaBil_DescrMastro As String = Conv(Mastro.Descr, VariantType.String, "")
             '
             Stringona += ConvSSFixedLength(Conv(Me.StaBil_OldMastro, VariantType.String, ""), 9, False) + " "

@@ -2,14 +2,14 @@ Imports System.Windows
 Imports System.Windows.Controls
 
 ''' <summary>
-''' Edits one GeaData.Cespite_Ammortamento entry. The caller must set Riga before the window loads,
+''' Edits one LormeTo.Cespite_Ammortamento entry. The caller must set Riga before the window loads,
 ''' because Loaded reads it at once through AssociaControlli.
 ''' </summary>
 Public Class AmmortamentoWindow
     ' ----------------------------------------------------------------------------------------------
     ' Oggetto da inizializzare
     ' ----------------------------------------------------------------------------------------------
-    Public Riga As GeaData.Cespite_Ammortamento
+    Public Riga As LormeTo.Cespite_Ammortamento
     '
     Private Sub CESP01AM_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
 

@@ -2,14 +2,14 @@ Imports System.Windows
 Imports System.Windows.Controls
 
 ''' <summary>
-''' Edits one GeaData.Cespite_Variazione entry. Riga must be set before the window loads, because
+''' Edits one LormeTo.Cespite_Variazione entry. Riga must be set before the window loads, because
 ''' Loaded binds it straight away.
 ''' </summary>
 Public Class VariazioneWindow
     ' ----------------------------------------------------------------------------------------------
     ' Oggetto da inizializzare
     ' ----------------------------------------------------------------------------------------------
-    Public Riga As GeaData.Cespite_Variazione
+    Public Riga As LormeTo.Cespite_Variazione
     '
     Private Sub CESP01AM_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
 

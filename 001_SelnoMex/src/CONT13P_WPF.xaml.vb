@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Input
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 Imports GarroNor
 
 

@@ -3,7 +3,7 @@ Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaData
+Imports LormeTo
 
 Public Class SchedeStampaWindow
 

@@ -3,7 +3,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Input
-Imports GeaData
+Imports LormeTo
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
@@ -33,7 +33,7 @@ Partial Public Class TrialBalanceWindow
     ''' </summary>
     Private Sub CONT14_WPF_Closed(sender As Object, e As System.EventArgs) Handles Me.Closed
         ProcessNumber = 0
-        GeaHelpers.TemporaryExtractForm_UnLock(Me.Name)
+        Gea.TemporaryExtractForm_UnLock(Me.Name)
     End Sub
 
     Private Sub CONT14_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
@@ -43,10 +43,10 @@ Partial Public Class TrialBalanceWindow
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         ' The lock taken here is released by the Closed handler using the same window name.
-        Call GeaHelpers.TemporaryExtractForm_Lock(Me.Name)
+        Call Gea.TemporaryExtractForm_Lock(Me.Name)
 
 
-        Call GeaHelpers.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        Call Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
         ' Setting the box to checked raises Checked, which enables both filter panels.
         CheckBoxEstrai.IsChecked = True
 
@@ -77,7 +77,7 @@ Partial Public Class TrialBalanceWindow
 
 
         ' The last extraction date is shown for reference only, which is why it is disabled.
-        DateTimeDataUltimaEstr.DateValue = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ""), VariantType.Date, "")
+        DateTimeDataUltimaEstr.DateValue = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ""), VariantType.Date, "")
         DateTimeDataUltimaEstr.IsEnabled = False
 
         Call CreaBarraMenu()
@@ -255,7 +255,7 @@ Partial Public Class TrialBalanceWindow
         Dim annoRIF As Int64 = Me.DateTimeDaDataEstr.DateValue.Year
         ' The default file name uses the year of the start date, for example "Bil_2023.csv" under
         ' the CONTAB archive folder.
-        Dim strFILENAME As String = GetPath_Archivio("CONTAB") & "\" & GeaHelpers.GED_AddPref2FileName() & "Bil_" & annoRIF & ".csv"
+        Dim strFILENAME As String = GetPath_Archivio("CONTAB") & "\" & Gea.GED_AddPref2FileName() & "Bil_" & annoRIF & ".csv"
         Dim strMessaggio As String = ""
         strMessaggio = ""
         strMessaggio = strMessaggio & Traduci("Saranno creati i file in formato CSV e XBRL del bilancio dell'anno ", GlobalLanguage.English, True, True, False) & annoRIF & vbCrLf
@@ -314,8 +314,8 @@ Partial Public Class TrialBalanceWindow
                 ' Each ledger code is padded to a fixed 9-character slot before concatenation.
                 ' With both boxes checked the string is 18 characters, customers first and
                 ' suppliers second.
-                If Me.CheckBoxRaggrClienti.IsChecked = True Then strAnalizzaClientiFornitori = strAnalizzaClientiFornitori & GeaHelpers.GetGBL_MASTROCLIENTE().PadRight(9)
-                If Me.CheckBoxRaggrFornitori.IsChecked = True Then strAnalizzaClientiFornitori = strAnalizzaClientiFornitori & GeaHelpers.GetGBL_MASTROFORNITORE().PadRight(9)
+                If Me.CheckBoxRaggrClienti.IsChecked = True Then strAnalizzaClientiFornitori = strAnalizzaClientiFornitori & Gea.GetGBL_MASTROCLIENTE().PadRight(9)
+                If Me.CheckBoxRaggrFornitori.IsChecked = True Then strAnalizzaClientiFornitori = strAnalizzaClientiFornitori & Gea.GetGBL_MASTROFORNITORE().PadRight(9)
 
                 objTabFunction.EstrazioneBilancio(conto1, conto2, Me.DateTimeDaDataEstr.DateValue, Me.DateTimeADataEstr.DateValue, Form.GetComboBox_Value(ComboDALRIVIK, True), strAnalizzaClientiFornitori, CheckBoxNoMovAp.IsChecked, CheckBoxNoMovCh.IsChecked, CheckBoxNoRipartAnno.IsChecked, CheckBoxMovAnnoPrecXPatrimoniali.IsChecked, CheckBoxRipartisciSuDALRIVIKTuttiConti.IsChecked, UC_MenuBar.ProgressBar1)
 
@@ -324,14 +324,14 @@ Partial Public Class TrialBalanceWindow
             Else
                 ' Declining the recalculation resets the dates to the stored extraction period
                 ' (BI/BF). The grid below then shows data that matches the dates on screen.
-                Me.DateTimeDaDataEstr.DateValue = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ""), VariantType.Date, "")
-                Me.DateTimeADataEstr.DateValue = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ""), VariantType.Date, "")
+                Me.DateTimeDaDataEstr.DateValue = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ""), VariantType.Date, "")
+                Me.DateTimeADataEstr.DateValue = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ""), VariantType.Date, "")
             End If
         Else
             ' Without recalculation the filters are ignored and the stored period replaces
             ' whatever dates were entered.
-            Me.DateTimeDaDataEstr.DateValue = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ""), VariantType.Date, "")
-            Me.DateTimeADataEstr.DateValue = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ""), VariantType.Date, "")
+            Me.DateTimeDaDataEstr.DateValue = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BI", 0, ""), VariantType.Date, "")
+            Me.DateTimeADataEstr.DateValue = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BF", 0, ""), VariantType.Date, "")
         End If
 
         ' The grid is loaded on every path, recalculated or not. It always reads the last stored
@@ -343,7 +343,7 @@ Partial Public Class TrialBalanceWindow
 
         ' BE holds the date of the last extraction. It is reread here because the recalculation
         ' above may have just updated it.
-        DateTimeDataUltimaEstr.DateValue = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ""), VariantType.Date, "")
+        DateTimeDataUltimaEstr.DateValue = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "BE", 0, ""), VariantType.Date, "")
         Dim GiorniDalUltimoCalcolo As Integer = Conv(Date_DiffGiorni(DateTimeDataUltimaEstr.DateValue, Now.Date), VariantType.Integer, "")
         Dim msg As String = ""
         ' Over 300 days asks for a recalculation, 1 to 300 days warns that the data may be stale,

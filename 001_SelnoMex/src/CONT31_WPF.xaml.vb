@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaData
+Imports LormeTo
 
 Public Partial Class GeneralJournalWindow
 
@@ -27,7 +27,7 @@ Public Partial Class GeneralJournalWindow
 
         UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.UC_Stampa, Nothing, "")
 
-        Dim DataDaStampare1 As Date = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GG"), VariantType.Date)
+        Dim DataDaStampare1 As Date = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GG"), VariantType.Date)
 
         Dim DataDaStampare As Date
 
@@ -109,10 +109,10 @@ Public Partial Class GeneralJournalWindow
             ' Progressives are read for the year of the start date; for years up to 2002 the
             ' fields keep their current text.
             If .Year > 2002 Then
-                TxtProgrPag.Text = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GP", Year(Data)), VariantType.String)
-                TxtProgrRiga.Text = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", Year(Data)), VariantType.String)
-                TxtProgrDare.Text = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GD", Year(Data)), VariantType.String)
-                TxtProgrAvere.Text = Conv(GeaHelpers.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GA", Year(Data)), VariantType.String)
+                TxtProgrPag.Text = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GP", Year(Data)), VariantType.String)
+                TxtProgrRiga.Text = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", Year(Data)), VariantType.String)
+                TxtProgrDare.Text = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GD", Year(Data)), VariantType.String)
+                TxtProgrAvere.Text = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GA", Year(Data)), VariantType.String)
             End If
         End With
     End Sub

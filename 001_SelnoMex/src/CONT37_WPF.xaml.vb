@@ -41,7 +41,7 @@ Partial Public Class PageStampWindow
         Dim Clx As New DBClass()
         Dim MyPP1 As Object
         ' preparo la stampa
-        MyPP1 = Clx.Stampa_DbClassSetPrinter(Printer.TypePrint.TipoGrezza, False, "", True, "ASK", "", False)
+        MyPP1 = Clx.Stampa_DbClassSetPrinter(Printer.TypePrint.Text, False, "", True, "ASK", "", False)
         If MyPP1 Is Nothing Then Exit Sub
         MyPP1.PDoc.DocumentName = "Vidimazione Libri Sociali"
         ' Headers and footers are off because each page already prints its own number and year.

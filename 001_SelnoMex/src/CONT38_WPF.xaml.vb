@@ -10,9 +10,9 @@ Imports ClsB_Base.[Global]
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC.UCWPF_MenuBar
 Imports GarroNor
-Imports GeaData
-Imports GeaData.GeaHelpers
-Imports GeaData.GeaPRM
+Imports LormeTo
+Imports LormeTo.Gea
+Imports LormeTo.GeaPRM
 
 Partial Public Class SpesometroWindow
     Inherits Window

@@ -1,11 +1,11 @@
 Imports System.Windows
-Imports ClsB_Base, ClsB_BaseUC, GeaData, GarroNor
+Imports ClsB_Base, ClsB_BaseUC, LormeTo, GarroNor
 
 '------------------------------------------------------------------------------------------------________________________________________________________________________________________________________________________________________________________________
 Partial Public Class RateiRiscontiWindow
     Private KeyCod As String
     Private IsInsert As Boolean
-    Private ClsObj As GeaData.RateiRisconti
+    Private ClsObj As LormeTo.RateiRisconti
     '--------------------------------------------------------------------
     Public Sub New(ByVal iKeyCod As String, ByVal iIsInsert As Boolean)
 
@@ -24,7 +24,7 @@ Partial Public Class RateiRiscontiWindow
         SetWindow(Me, "Gestione Ratei e Risconti", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
         '-------------------------------------
-        UC_MenuBar.SetControl(IsInsert, New GeaData.RateiRisconti(""), False, Nothing, False, False, False, False)
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.RateiRisconti(""), False, Nothing, False, False, False, False)
         ' Save and exit from the menu bar go through the same handlers as the buttons. A
         ' successful menu save therefore also closes the dialog.
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
@@ -38,8 +38,8 @@ Partial Public Class RateiRiscontiWindow
         ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.NonSelezionata, "Cliente/Fornitore", "", True, True, False)
         ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.RateiRisconti, "", "", True, True, False)
         '-------------------------------------
-        GeaHelpers.SetRadioButton_CostoRicavo(SuperRadioButtonCostoRicavo)
-        GeaHelpers.SetRadioButton_PagamentoAntPost(SuperRadioButtonAntPost)
+        Gea.SetRadioButton_CostoRicavo(SuperRadioButtonCostoRicavo)
+        Gea.SetRadioButton_PagamentoAntPost(SuperRadioButtonAntPost)
         '-------------------------------------
         UC_NumDocAcq.SetControl("Doc.Acq.", False, 1000)
         '-------------------------------------
@@ -126,13 +126,13 @@ Partial Public Class RateiRiscontiWindow
         Try
             '--------------------------------------------------------
             If Direction = GlobalIOMode.Fill Then
-                ClsObj = New GeaData.RateiRisconti(KeyCod)
+                ClsObj = New LormeTo.RateiRisconti(KeyCod)
             End If
             '--------------------------------------------------------
             If Direction = GlobalIOMode.Assign Then
                 ' This second instance is only used to check whether a record with the same key
                 ' already exists. The edited values stay in ClsObj.
-                Dim ClsObjTmp As New GeaData.RateiRisconti(KeyCod)
+                Dim ClsObjTmp As New LormeTo.RateiRisconti(KeyCod)
                 '--------------------------------------------------------
                 ' --------------------------------------
                 If ChiediConferma Then
@@ -221,7 +221,7 @@ Partial Public Class RateiRiscontiWindow
         '---------------------------------------
         Call AssociaControlliKey(GlobalIOMode.Assign)
         '---------------------------------------
-        ClsObj = New GeaData.RateiRisconti(KeyCod)
+        ClsObj = New LormeTo.RateiRisconti(KeyCod)
         ' The key is read back from TxtCod first, which only happens in insert mode, and the
         ' record is reloaded before deleting.
         err = ClsObj.Elimina(KeyCod, True, Nothing, True)

@@ -4,7 +4,7 @@ Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaData
+Imports LormeTo
 
 ''' <summary>
 ''' Window that closes a fiscal period: it checks the balance extraction, then posts the closing and

@@ -7,7 +7,7 @@ Public Class CespiteWindow
 
     Private KeyCod As String
     Private IsInsert As Boolean
-    Dim ClsObj As GeaData.Cespite
+    Dim ClsObj As LormeTo.Cespite
 
     ''' <summary>
     ''' Only the key and the mode are stored here. The record is loaded when the window raises
@@ -27,7 +27,7 @@ Public Class CespiteWindow
         GarroNor.GeaForm.VerificaCodiceIdentificazione()
         'IMPOSTAZIONE MENUBAR
 
-        UC_MenuBar.SetControl(IsInsert, New GeaData.Cespite)
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.Cespite)
 
 
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
@@ -49,11 +49,11 @@ Public Class CespiteWindow
 
         CreaBarraMenu()    'Crea la barra menu
 
-        GeaData.GeaHelpers.SetComboBox_CategoriaCespite(ComboCategoria)
+        Gea.SetComboBox_CategoriaCespite(ComboCategoria)
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, GeaData.GEA_SetLinkTable.Fornitore, "Fornitore")
-        GarroNor.ALRINO.SetLinkTables(LinkTableContoCesp, GeaData.GEA_SetLinkTable.ContoCesp, "Conto Cespite")
-        GarroNor.ALRINO.SetLinkTables(LinkTableCespRif, GeaData.GEA_SetLinkTable.CespitoRif, "Cespite Padre")
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Fornitore, "Fornitore")
+        GarroNor.ALRINO.SetLinkTables(LinkTableContoCesp, LormeTo.GEA_SetLinkTable.ContoCesp, "Conto Cespite")
+        GarroNor.ALRINO.SetLinkTables(LinkTableCespRif, LormeTo.GEA_SetLinkTable.CespitoRif, "Cespite Padre")
 
         UC_NumDocAcq.SetControl("Documento")
         UC_NumDocVen.SetControl("Doc./Dism.")
@@ -281,13 +281,13 @@ Public Class CespiteWindow
 
         If Direction = GlobalIOMode.Output Then
             ' Each Output reloads the asset from KeyCod and binds it to both row lists.
-            ClsObj = New GeaData.Cespite(KeyCod, True, , , , UC_ListWiew_Ammortamenti, UC_ListWiew_Variazioni)
+            ClsObj = New LormeTo.Cespite(KeyCod, True, , , , UC_ListWiew_Ammortamenti, UC_ListWiew_Variazioni)
         End If
 
         If Direction = GlobalIOMode.Input Then
             ' This separate load is used only to detect an existing record with the same key
             ' before an insert.
-            Dim ReadSave As New GeaData.Cespite(KeyCod)
+            Dim ReadSave As New LormeTo.Cespite(KeyCod)
 
 
             If ChiediConferma Then
@@ -387,7 +387,7 @@ Public Class CespiteWindow
         AssociaControlliKey(GlobalIOMode.Input)
         ' The asset is reloaded by key without the row lists before deleting. A positive result
         ' shows the error and keeps the window open. Any other result closes it with True.
-        ClsObj = New GeaData.Cespite(KeyCod, , , , , )
+        ClsObj = New LormeTo.Cespite(KeyCod, , , , , )
 
         Dim Ris As Int32 = ClsObj.Elimina(KeyCod)
         If Ris > 0 Then

@@ -2,7 +2,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base
 Imports GarroNor
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class PrintByDalrivikWindow
     Inherits System.Windows.Window
@@ -21,7 +21,7 @@ Partial Public Class PrintByDalrivikWindow
 		GeaForm.VerificaCodiceIdentificazione()
 		VENDOR_SITE_HELP_PAGETOVIEW = "CONT13"
 		UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.StandardWPF)
-		GeaHelpers.SetComboBox_DALRIVIK(ComboDALRIVIK)
+		Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 		DateTimeDaDataReg.DateValue = Conv("01/01/" & Now.Year.ToString, VariantType.Date)
 		DateTimeADataReg.DateValue = Conv("31/12/" & Now.Year.ToString, VariantType.Date)
 		ChkDettagli.IsChecked = True

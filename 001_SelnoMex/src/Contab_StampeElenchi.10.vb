@@ -1,5 +1,5 @@
 Imports ClsB_BaseUC_Gruppi
-Imports GeaData
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 Imports ClsB_Base
@@ -31,7 +31,7 @@ Partial Public Class Contab_StampeElenchi
     DaData = Conv(DaDataReg, VariantType.Date)
     AData = Conv(ADataReg, VariantType.Date)
 
-    PDoc = Stampa_DbClassSetPrinter(Printer.TypePrint.PortraitSmall, False, "", True, "ASK")
+    PDoc = Stampa_DbClassSetPrinter(Printer.TypePrint.Text, False, "", True, "ASK")
     If PDoc Is Nothing Then Return (0)
     PDoc.PDoc.DocumentName = "Stampa Prima Nota DALRIVIK " + Conv(DALRIVIK, VariantType.String) + " dal " + Conv(DaData, VariantType.String) + " al " + Conv(AData, VariantType.String)
 
@@ -51,7 +51,7 @@ Partial Public Class Contab_StampeElenchi
       Testa += ConvSSFixedLength(" Contr.Dare", 11)
       Testa += ConvSSFixedLength(" Cntr.Avere", 11)
 
-      PDoc.AddRow(Testa, Printer.TypeOfRow.TitoloElenco)
+      PDoc.AddRow(Testa, Printer.TypeOfRow.Header)
 
       Dim DBCnt As ClsB_Base.DBReader
       Dim SQLStr As String = ""

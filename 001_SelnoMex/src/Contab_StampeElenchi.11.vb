@@ -32,7 +32,7 @@ Partial Public Class Contab_StampeElenchi
             DaDataCompEffettiva = DaDataCompEffettiva.AddYears(-1)
         End If
         ' If no printer object comes back, nothing is printed and the function exits early.
-        Dim PrinterObj As Object = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.NORMALE, False, "", True, "ASK", "", False)
+        Dim PrinterObj As Object = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, False, "", True, "ASK", "", False)
         If PrinterObj Is Nothing Then
             Return 0
         End If
@@ -52,7 +52,7 @@ Partial Public Class Contab_StampeElenchi
             RigaStampa += ClsB_Base.Global.ConvSSFixedLength("         Dare", 13, False)
             RigaStampa += ClsB_Base.Global.ConvSSFixedLength("        Avere", 13, False)
             RigaStampa += ClsB_Base.Global.ConvSSFixedLength("        Saldo", 13, False)
-            PrinterObj.AddRow(RigaStampa, ClsB_Base.Printer.TypeOfRow.Normal)
+            PrinterObj.AddRow(RigaStampa, ClsB_Base.Printer.TypeOfRow.Body)
 
 
             Dim DaWhere As String = ""
@@ -61,12 +61,12 @@ Partial Public Class Contab_StampeElenchi
             ' Both branches compare account codes as strings against GetGBL_PRIMOMASTROECO(), and
             ' both end at ADataComp. They differ only in their start date.
             DaWhere += "WHERE 0 = 0 AND ("
-            DaWhere += " ( DM_CODPC < " & CSQL(GeaHelpers.GetGBL_PRIMOMASTROECO(), ClsB_Base.ConvSQL.TypeString, False)
+            DaWhere += " ( DM_CODPC < " & CSQL(Gea.GetGBL_PRIMOMASTROECO(), ClsB_Base.ConvSQL.TypeString, False)
             DaWhere += " AND DM_DATACOMP BETWEEN " & CSQL(Conv(DaDataCompEffettiva, VariantType.Date, ""), ClsB_Base.ConvSQL.TypeData, False)
             DaWhere += " AND " & CSQL(Conv(ADataComp, VariantType.Date, ""), ClsB_Base.ConvSQL.TypeData, False)
             DaWhere += " ) "
             DaWhere += " OR "
-            DaWhere += " ( DM_CODPC >= " & CSQL(GeaHelpers.GetGBL_PRIMOMASTROECO(), ClsB_Base.ConvSQL.TypeString, False)
+            DaWhere += " ( DM_CODPC >= " & CSQL(Gea.GetGBL_PRIMOMASTROECO(), ClsB_Base.ConvSQL.TypeString, False)
             DaWhere += " AND DM_DATACOMP BETWEEN " & CSQL(Conv(DataDaConsiderare, VariantType.Date, ""), ClsB_Base.ConvSQL.TypeData, False)
             DaWhere += " AND " & CSQL(Conv(ADataComp, VariantType.Date, ""), ClsB_Base.ConvSQL.TypeData, False)
             DaWhere += " ) "
@@ -97,10 +97,10 @@ Partial Public Class Contab_StampeElenchi
             While RdB.Read
                 ' Keeps the desktop UI responsive during long runs. It is skipped for web
                 ' projects.
-                If ClsB_Base.Global.IsWebProject = False Then Application.DoEvents()
-                Dim TotDare As Double = Arrotonda(Conv(RdB.FieldValue("TOTDARE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                Dim TotAvere As Double = Arrotonda(Conv(RdB.FieldValue("TOTAVERE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                Dim TotSaldo As Double = Arrotonda(TotDare - TotAvere, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                If ClsB_Base.Global.IsWebProject = False Then ClsB_Base.Form.DoEvents()
+                Dim TotDare As Double = Arrotonda(Conv(RdB.FieldValue("TOTDARE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                Dim TotAvere As Double = Arrotonda(Conv(RdB.FieldValue("TOTAVERE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                Dim TotSaldo As Double = Arrotonda(TotDare - TotAvere, Gea.GBL_ARROTONDAMENTO_EURO, False)
                 Dim StampaMastro As Boolean = True
                 ' The test uses the rounded balance. A suppressed account also loses its detail
                 ' lines.
@@ -144,7 +144,7 @@ Partial Public Class Contab_StampeElenchi
                                 ' This is the same string comparison against
                                 ' GetGBL_PRIMOMASTROECO() used in the summary query. Other
                                 ' accounts get no previous-year row.
-                                If MastroDestro < GeaHelpers.GetGBL_PRIMOMASTROECO() Then
+                                If MastroDestro < Gea.GetGBL_PRIMOMASTROECO() Then
                                     SQL1 = "SELECT DM_CODPC, SUM(DM_IMPDARE) AS IMPDARE, SUM(DM_IMPAVERE) AS IMPAVERE FROM MC_DMOV WHERE 0 = 0"
                                     Dim DaDataDB As String = CSQL(DaDataCompEffettiva, ClsB_Base.ConvSQL.TypeData, False)
                                     ' The range stops the day before DataDaConsiderare, so it does
@@ -160,9 +160,9 @@ Partial Public Class Contab_StampeElenchi
                                     ' stays at zero.
                                     If RdB1.Read Then
                                         Dim MovSaldoPeriodoAP As String = "Periodo " + Conv(DaDataCompEffettiva, VariantType.String, "") + " - " + Conv(DataDaConsiderare.AddDays(-1), VariantType.String, "")
-                                        Dim ImpDarePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPDARE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                                        Dim ImpAverePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPAVERE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                                        CMastroDestro += Arrotonda(ImpDarePrec - ImpAverePrec, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                                        Dim ImpDarePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPDARE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                                        Dim ImpAverePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPAVERE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                                        CMastroDestro += Arrotonda(ImpDarePrec - ImpAverePrec, Gea.GBL_ARROTONDAMENTO_EURO, False)
                                         RigaStampa = ""
                                         ' The 53 blanks cover the date and protocol columns
                                         ' (5+11+11+15+11). The 40-wide label spans Descrizione and
@@ -198,9 +198,9 @@ Partial Public Class Contab_StampeElenchi
 
                                 If RdB1.Read Then
                                     Dim MovSaldoPeriodoAP As String = "Periodo " + Conv(DataDaConsiderare, VariantType.String, "") + " - " + Conv(DaDataComp.AddDays(-1), VariantType.String, "")
-                                    Dim ImpDarePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPDARE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                                    Dim ImpAverePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPAVERE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                                    CMastroDestro += Arrotonda(ImpDarePrec - ImpAverePrec, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                                    Dim ImpDarePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPDARE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                                    Dim ImpAverePrec As Double = Arrotonda(Conv(RdB1.FieldValue("IMPAVERE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                                    CMastroDestro += Arrotonda(ImpDarePrec - ImpAverePrec, Gea.GBL_ARROTONDAMENTO_EURO, False)
                                     RigaStampa = ""
                                     RigaStampa += ClsB_Base.Global.ConvSSFixedLength("", 53, False)
                                     RigaStampa += ClsB_Base.Global.ConvSSFixedLength(MovSaldoPeriodoAP, 40, False)
@@ -233,11 +233,11 @@ Partial Public Class Contab_StampeElenchi
                             RdB1 = New ClsB_Base.DBReader(Nothing, Nothing, SQL1, False, Nothing, True)
 
                             While RdB1.Read
-                                Dim ImpDare As Double = Arrotonda(Conv(RdB1.FieldValue("DM_IMPDARE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                                Dim ImpAvere As Double = Arrotonda(Conv(RdB1.FieldValue("DM_IMPAVERE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                                Dim ImpDare As Double = Arrotonda(Conv(RdB1.FieldValue("DM_IMPDARE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                                Dim ImpAvere As Double = Arrotonda(Conv(RdB1.FieldValue("DM_IMPAVERE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
                                 ' Each row adds Dare minus Avere. For example, an opening of
                                 ' 100.00 followed by Dare 50.00 and Avere 20.00 gives 130.00.
-                                CMastroDestro += Arrotonda(ImpDare - ImpAvere, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                                CMastroDestro += Arrotonda(ImpDare - ImpAvere, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
 
                                 Dim NumProtocollo As String = ""

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Windows.Forms
 
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 Imports ClsB_BaseUC
 
 Partial Public Class Contab_StampeElenchi
@@ -12,7 +12,7 @@ Partial Public Class Contab_StampeElenchi
         Dim ActPrinter As Object
 
         ' With no printer selected, nothing is printed. The function returns 0 in every case.
-        ActPrinter = MyBase.Stampa_DbClassSetPrinter(Printer.TypePrint.DOCUMENT_STANDARD, False, "", True, "ASK", "", False)
+        ActPrinter = MyBase.Stampa_DbClassSetPrinter(Printer.TypePrint.Text, False, "", True, "ASK", "", False)
         If Not ActPrinter Is Nothing Then
             ActPrinter.PDoc.DocumentName = [Global].Traduci("Stampa Partitario", [Global].GlobalLanguage.GL_ITALIANO, True, True, False) & " - " & [Global].Traduci("Periodo", [Global].GlobalLanguage.GL_ITALIANO, True, True, False) & " : " & [Global].Conv(DaDataComp, VariantType.String, "") & " - " & [Global].Conv(ADataComp, VariantType.String, "")
 
@@ -42,8 +42,8 @@ Partial Public Class Contab_StampeElenchi
                 ' If either bound is given, the code range is used and bClienti and bFornitori are
                 ' ignored.
                 If bCodiceDa <> "" Or bCodiceA <> "" Then
-                    bCondQuery2 += " AND DM_CODPC BETWEEN " & DBFunct.CSQL([Global].Conv(bCodiceDa, VariantType.String, ""), ConvSQL.AND_NO_MARCHE, False)
-                    bCondQuery2 += " AND " & DBFunct.CSQL([Global].Conv(bCodiceA, VariantType.String, ""), ConvSQL.AND_NO_MARCHE, False)
+                    bCondQuery2 += " AND DM_CODPC BETWEEN " & DBFunct.CSQL([Global].Conv(bCodiceDa, VariantType.String, ""), ConvSQL.CHAR_CV, False)
+                    bCondQuery2 += " AND " & DBFunct.CSQL([Global].Conv(bCodiceA, VariantType.String, ""), ConvSQL.CHAR_CV, False)
                 Else
                     ' Starting from a false term lets each group be ORed on. With neither flag
                     ' set, no row matches.
@@ -53,15 +53,15 @@ Partial Public Class Contab_StampeElenchi
                         ' Only the first two characters of the master code are used. With prefix
                         ' "12", the range "12" to "12zzzzzzz" takes every code starting with "12"
                         ' whose following characters sort below "z".
-                        bCodGruppo = Mid([Global].Conv(GeaHelpers.GetGBL_MASTROCLIENTE(), VariantType.String, ""), 1, 2)
-                        bCondQuery2 += " OR (DM_CODPC BETWEEN " & DBFunct.CSQL(bCodGruppo, ConvSQL.AND_NO_MARCHE, False)
-                        bCondQuery2 += " AND " & DBFunct.CSQL(bCodGruppo & "zzzzzzz", ConvSQL.AND_NO_MARCHE, False) & ") "
+                        bCodGruppo = Mid([Global].Conv(Gea.GetGBL_MASTROCLIENTE(), VariantType.String, ""), 1, 2)
+                        bCondQuery2 += " OR (DM_CODPC BETWEEN " & DBFunct.CSQL(bCodGruppo, ConvSQL.CHAR_CV, False)
+                        bCondQuery2 += " AND " & DBFunct.CSQL(bCodGruppo & "zzzzzzz", ConvSQL.CHAR_CV, False) & ") "
                     End If
                     If bFornitori Then
                         Dim bCodiceGruppoForn As String
-                        bCodiceGruppoForn = Mid([Global].Conv(GeaHelpers.GetGBL_MASTROFORNITORE(), VariantType.String, ""), 1, 2)
-                        bCondQuery2 += " OR (DM_CODPC BETWEEN " & DBFunct.CSQL(bCodiceGruppoForn, ConvSQL.AND_NO_MARCHE, False)
-                        bCondQuery2 += " AND " & DBFunct.CSQL(bCodiceGruppoForn & "zzzzzzz", ConvSQL.AND_NO_MARCHE, False) & ") "
+                        bCodiceGruppoForn = Mid([Global].Conv(Gea.GetGBL_MASTROFORNITORE(), VariantType.String, ""), 1, 2)
+                        bCondQuery2 += " OR (DM_CODPC BETWEEN " & DBFunct.CSQL(bCodiceGruppoForn, ConvSQL.CHAR_CV, False)
+                        bCondQuery2 += " AND " & DBFunct.CSQL(bCodiceGruppoForn & "zzzzzzz", ConvSQL.CHAR_CV, False) & ") "
                     End If
                     bCondQuery2 += " )"
                 End If
@@ -152,16 +152,16 @@ Partial Public Class Contab_StampeElenchi
                     Dim bValoreDare As Double, bValoreAvere As Double
                     ' Amounts are rounded before summing, so the equality test on debit and credit
                     ' totals compares rounded sums.
-                    bValoreDare = [Global].Arrotonda([Global].Conv(RsDetSpese.FieldValue("DM_IMPDARE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                    bValoreAvere = [Global].Arrotonda([Global].Conv(RsDetSpese.FieldValue("DM_IMPAVERE"), VariantType.Double, ""), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                    bValoreDare = [Global].Arrotonda([Global].Conv(RsDetSpese.FieldValue("DM_IMPDARE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+                    bValoreAvere = [Global].Arrotonda([Global].Conv(RsDetSpese.FieldValue("DM_IMPAVERE"), VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
                     bSaldoDare += bValoreDare
                     bSaldoAvere += bValoreAvere
 
                     Dim bSaldo As Double
 
 
-                    bSaldo = [Global].Arrotonda(bSaldoDare - bSaldoAvere, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                    If Mid(bCodPC, 1, 4) = GeaHelpers.GetGBL_MASTROFORNITORE() Then bSaldo = [Global].Arrotonda(bSaldoAvere - bSaldoDare, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                    bSaldo = [Global].Arrotonda(bSaldoDare - bSaldoAvere, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                    If Mid(bCodPC, 1, 4) = Gea.GetGBL_MASTROFORNITORE() Then bSaldo = [Global].Arrotonda(bSaldoAvere - bSaldoDare, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
                     Dim bNumDoc As String
                     bNumDoc = ""
@@ -175,7 +175,7 @@ Partial Public Class Contab_StampeElenchi
                         bNumPartitaDoc.Serie = [Global].Conv(RsDetSpese.FieldValue("DM_TIPODOC_PARTITA"), VariantType.String, "")
                         bNumPartitaDoc.Numero = [Global].Conv(RsDetSpese.FieldValue("DM_NUMDOC_PARTITA"), VariantType.Long, "")
                         bNumPartitaDoc.Ext = [Global].Conv(RsDetSpese.FieldValue("DM_TIPOEXT_PARTITA"), VariantType.Long, "")
-                        bNumDoc = GeaHelpers.ConvertiNumDoc2Partita(bNumPartitaDoc)
+                        bNumDoc = Gea.ConvertiNumDoc2Partita(bNumPartitaDoc)
                     Else
                         If [Global].Conv(RsDetSpese.FieldValue("DM_NUMDOC"), VariantType.Long, "") > 0 Then
                             Dim bNumPartitaDoc As GEA_Numero_Esterno
@@ -183,7 +183,7 @@ Partial Public Class Contab_StampeElenchi
                             bNumPartitaDoc.Serie = [Global].Conv(RsDetSpese.FieldValue("DM_TIPODOC"), VariantType.String, "")
                             bNumPartitaDoc.Numero = [Global].Conv(RsDetSpese.FieldValue("DM_NUMDOC"), VariantType.Long, "")
                             bNumPartitaDoc.Ext = [Global].Conv(RsDetSpese.FieldValue("DM_TIPOEXT"), VariantType.Long, "")
-                            bNumDoc = GeaHelpers.ConvertiNumDoc2Partita(bNumPartitaDoc)
+                            bNumDoc = Gea.ConvertiNumDoc2Partita(bNumPartitaDoc)
                         End If
                     End If
 
@@ -263,7 +263,7 @@ Partial Public Class Contab_StampeElenchi
 
         ' The label depends on the first four characters matching the full supplier master code.
         ' Any other account, including one from an explicit range, is labelled as a customer.
-        If Left(CodPC, 4) = GeaHelpers.GetGBL_MASTROFORNITORE() Then
+        If Left(CodPC, 4) = Gea.GetGBL_MASTROFORNITORE() Then
             StsSql += "Fornitore : "
         Else
             StsSql += "Cliente : "

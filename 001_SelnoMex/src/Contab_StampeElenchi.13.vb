@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 
 Partial Public Class Contab_StampeElenchi
@@ -14,7 +14,7 @@ Partial Public Class Contab_StampeElenchi
         MsgApri &= "Questa stampa può essere utilizzata solo per uso interno." & vbCrLf
 
         Dim objPrinter As Object
-        objPrinter = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.OnLineRW, False, "", True, "ASK", MsgApri, False)
+        objPrinter = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Graphic, False, "", True, "ASK", MsgApri, False)
         If objPrinter Is Nothing Then Exit Sub
 
         objPrinter.PDoc.DocumentName = "Stampa Certificato Ritenute Acconto"
@@ -46,10 +46,10 @@ Partial Public Class Contab_StampeElenchi
                     RITObj = Conv(DTR.FieldValue("TF_RITACC"), VariantType.Double, "")
                     ' Credit notes withhold with the opposite sign, so they reduce the supplier's
                     ' total.
-                    If GeaHelpers.IsNotaDiCredito(Conv(DTR.FieldValue("TF_TIPO"), VariantType.String, "")) Then
+                    If Gea.IsNotaDiCredito(Conv(DTR.FieldValue("TF_TIPO"), VariantType.String, "")) Then
                         RITObj *= -1
                     End If
-                    If GeaHelpers.IsAutoFatturaFromTipo(Conv(DTR.FieldValue("TF_TIPO"), VariantType.String, "")) Then
+                    If Gea.IsAutoFatturaFromTipo(Conv(DTR.FieldValue("TF_TIPO"), VariantType.String, "")) Then
                         RITObj *= 0
                     End If
                     If RITObj <> 0 Then
@@ -103,7 +103,7 @@ Partial Public Class Contab_StampeElenchi
             Printer.AddText("Certificazione dei compensi assoggettati a ritenuta d’acconto", 1.5, 1, 0, 0, "Arial", 0, False, False, Nothing, Nothing)
             Printer.AddText("(art.25 D.P.R.29 settembre 1973, n.600)", 1.5, 1.4, 0, 0, "Arial", 0, False, False, Nothing, Nothing)
 
-            Dim A As Anag = GeaHelpers.GetAnag(CodForn)
+            Dim A As Anag = Gea.GetAnag(CodForn)
 
             Dim sIndir As String : sIndir = A.DatiAnag.IndirizzoPerBuste()
 
@@ -194,7 +194,7 @@ Partial Public Class Contab_StampeElenchi
             Dim SResto As String = String.Format("{0:n2}", TotRit)
 
             PosTop += 0.5
-            Printer.AddText("Si specifica che la ritenuta d’acconto di " + GeaHelpers.GetGBL_EURO() + " " & SResto & " è stata versata ", 1.5, PosTop, 0, 0, "Arial", 0, False, False, Nothing, Nothing)
+            Printer.AddText("Si specifica che la ritenuta d’acconto di " + Gea.GetGBL_EURO() + " " & SResto & " è stata versata ", 1.5, PosTop, 0, 0, "Arial", 0, False, False, Nothing, Nothing)
             PosTop += 0.4
             Printer.AddText("nei termini di legge. ", 1.5, PosTop, 0, 0, "Arial", 0, False, False, Nothing, Nothing)
             PosTop += 0.6

@@ -11,8 +11,8 @@ Imports ClsB_Base
 Imports ClsB_Base.Azien
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 #End Region
 
@@ -367,7 +367,7 @@ Partial Public Class Contab_StampeElenchi
 #Region "SE TOTALE IVA NON PRESENTE UNQUATE NON AGGIUNGE VOCE A TABELLA"
                         If Not ListView1 Is Nothing Then
                             Dim Riga As System.Data.DataRow
-                            Dim AnaR As GeaData.AnagRead = GetAnagRead(sCodCliFor)
+                            Dim AnaR As LormeTo.AnagRead = GetAnagRead(sCodCliFor)
 
                             Riga = ListView1.table.NewRow()
 

@@ -4,7 +4,7 @@ Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports ClsB_Base.Global
 Imports ClsB_Base.GlobalF35
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Contab_StampeElenchi
 	Inherits DBClass
@@ -59,7 +59,7 @@ Partial Public Class Contab_StampeElenchi
 			DRow("W_NUMERO_ES") = Conv(DRow("TF_TIPO_ES"), VariantType.String, "") + Conv(DRow("TF_NUMERO_ES"), VariantType.String, "")
 			' Credit notes get their withholdings negated only after the due date is worked
 			' out. The sign makes no difference to the zero test above.
-			If GeaHelpers.IsNotaDiCredito(DRow("TF_TIPO")) Then
+			If Gea.IsNotaDiCredito(DRow("TF_TIPO")) Then
 				DRow("W_RITACC") = Conv(Conv(DRow("W_RITACC"), VariantType.Double, "") * (-1), VariantType.Double, "")
 				DRow("W_RITENASARCO") = Conv(Conv(DRow("W_RITENASARCO"), VariantType.Double, "") * (-1), VariantType.Double, "")
 			End If
@@ -78,7 +78,7 @@ Partial Public Class Contab_StampeElenchi
 		Dim wLarg As Integer = 110
 		' A width of zero hides the professional-fund column when no fund description is
 		' configured.
-		If Conv(GeaHelpers.GetGBL_CASSAPROF_DESCRI(), VariantType.String, "") = "" Then wLarg = 0
+		If Conv(Gea.GetGBL_CASSAPROF_DESCRI(), VariantType.String, "") = "" Then wLarg = 0
 		UC_ListWiew.AddColumn("W_RITENASARCO", wLarg, "Rit.Cassa Prof.", GetType(Double), True, "", Nothing, Nothing, "{0:n2}", True)
 		UC_ListWiew.AddColumn("TOTFAT", 110, "Totale Fattura", GetType(Double), True, "", Nothing, Nothing, "{0:n2}", True)
 		UC_ListWiew.AddColumn("TF_IMPONVAL", 110, "Imponibile", GetType(Double), True, "", Nothing, Nothing, "{0:n2}", True)

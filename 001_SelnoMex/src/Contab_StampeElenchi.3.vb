@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_Base.Log.LogType
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Contab_StampeElenchi
     Inherits ClsB_Base.DBClass
@@ -16,7 +16,7 @@ Partial Public Class Contab_StampeElenchi
         Dim PrintReport_Obj As Object = Nothing
         ' Built without asking, so rows can be added and totals computed even when nothing is
         ' printed.
-        PrintReport_Obj = Stampa_DbClassSetPrinter(Printer.TypePrint.PrintPreview, PDF, "", True, "", "", False)
+        PrintReport_Obj = Stampa_DbClassSetPrinter(Printer.TypePrint.Text, PDF, "", True, "", "", False)
 
         Dim dataOPComp As Date
 
@@ -26,7 +26,7 @@ Partial Public Class Contab_StampeElenchi
             Message = ""
             Message &= Traduci("Stampa incassi da fatture con IVA per Cassa compresi nel periodo", GlobalLanguage.Italiano, True, True, False) & vbCrLf
             Message &= Traduci("Pur non trattandosi di stampa fiscale si consiglia di conservarla unitamente alla stampa dei Registri IVA", GlobalLanguage.Italiano, True, True, False) & vbCrLf
-            PrintReport_Obj = Stampa_DbClassSetPrinter(Printer.TypePrint.PrintPreview, PDF, "", True, "ASK", Message, False)
+            PrintReport_Obj = Stampa_DbClassSetPrinter(Printer.TypePrint.Text, PDF, "", True, "ASK", Message, False)
             ' If printing is cancelled, the method ends here with both totals at zero.
             If PrintReport_Obj Is Nothing Then Exit Sub
             PrintReport_Obj.PDoc.DocumentName = "Stampa Incassi Fatture con Iva Per Cassa"
@@ -52,13 +52,13 @@ Partial Public Class Contab_StampeElenchi
         SQL &= " (SC_DATAEFFPAG Between " & CSQL(DaData, ConvSQL.Date, False) & " And  " & CSQL(AData, ConvSQL.Date, False) & ") "
         ' Strict comparison, while the Between of the second group includes dataOPComp.
         SQL &= " AND TF_DATAFAT_ES > " & CSQL(dataOPComp, ConvSQL.Date, False) & " "
-        SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Fatturazione, ConvSQL.Enum, False)
+        SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.INTEGER_CV, False)
         SQL &= " AND SC_IVAXCASSA = " & CSQL(True, ConvSQL.Boolean, False)
         SQL &= " AND SC_IVAINSOSPENSIONE = " & CSQL(False, ConvSQL.Boolean, False)
         SQL &= " AND (SC_IMPPAGATO <> 0) "
         SQL &= " ) OR ( "
         SQL &= " (TF_DATAFAT_ES Between " & CSQL(dataOPComp, ConvSQL.Date, False) & " And  " & CSQL(dataOldComp, ConvSQL.Date, False) & ") "
-        SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Fatturazione, ConvSQL.Enum, False)
+        SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.INTEGER_CV, False)
         SQL &= " AND SC_IVAXCASSA = " & CSQL(True, ConvSQL.Boolean, False)
         SQL &= " AND SC_IVAINSOSPENSIONE = " & CSQL(False, ConvSQL.Boolean, False)
         ' Unpaid rows reach the loop with ImportoPagato zero, so they are split on the instalment
@@ -111,9 +111,9 @@ Partial Public Class Contab_StampeElenchi
                     'Dichiarazione IVA
                     'La Scadenza NON e' di fatturazione, e' un pagamento/incasso durante l'anno, calcola Lo sbilanciamento
                     ScadenzaANOPRECED = True
-                    ImposScad = Arrotonda(Imposta_Sosp, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                    ImponScad = Arrotonda(ImportoPagato - ImposScad, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False) ' Perche limpon registrato e un diff e NON lo riscrivo nel dbase e nemmeno sulle scadenze
-                    If Impon_Sosp > 0 Then ImponScad = Arrotonda(Impon_Sosp, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                    ImposScad = Arrotonda(Imposta_Sosp, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                    ImponScad = Arrotonda(ImportoPagato - ImposScad, Gea.GBL_ARROTONDAMENTO_EURO, False) ' Perche limpon registrato e un diff e NON lo riscrivo nel dbase e nemmeno sulle scadenze
+                    If Impon_Sosp > 0 Then ImponScad = Arrotonda(Impon_Sosp, Gea.GBL_ARROTONDAMENTO_EURO, False)
                 End If
             Catch ex As Exception
             End Try
@@ -123,11 +123,11 @@ Partial Public Class Contab_StampeElenchi
                 ' The split runs only for a foreign currency or a partial collection, measured
                 ' against the invoice total less withholdings; a full euro collection keeps the
                 ' invoice's own taxable and VAT.
-                If ValutaScad <> GeaHelpers.GetGBL_EURO() Or ImportoPagato < ImponScad + ImposScad - SC_RITACC - SC_RITENA Then
-                    If ValutaScad <> GeaHelpers.GetGBL_EURO() Then
-                        ImportoPagato = GeaHelpers.ConvertiValutaEuro(ImportoPagato, ValutaScad)
-                        ImponScad = GeaHelpers.ConvertiValutaEuro(ImponScad, ValutaScad)
-                        ImposScad = GeaHelpers.ConvertiValutaEuro(ImposScad, ValutaScad)
+                If ValutaScad <> Gea.GetGBL_EURO() Or ImportoPagato < ImponScad + ImposScad - SC_RITACC - SC_RITENA Then
+                    If ValutaScad <> Gea.GetGBL_EURO() Then
+                        ImportoPagato = Gea.ConvertiValutaEuro(ImportoPagato, ValutaScad)
+                        ImponScad = Gea.ConvertiValutaEuro(ImponScad, ValutaScad)
+                        ImposScad = Gea.ConvertiValutaEuro(ImposScad, ValutaScad)
                     End If
                     Dim Perc As Single
                     Perc = CSng(ImposScad / ImponScad)
@@ -135,12 +135,12 @@ Partial Public Class Contab_StampeElenchi
                         ' Proportional split of the amount collected by the invoice's VAT ratio:
                         ' invoice 1000 taxable and 220 VAT with 610 collected gives Perc 0.22, VAT
                         ' 610 / 1.22 * 0.22 = 110 and taxable 500.
-                        SostImposteFatt = Arrotonda(ImportoPagato / (1 + Perc) * Perc, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                        SostImponFatt = Arrotonda(CDbl(Conv(ImportoPagato - SostImposteFatt, VariantType.Double, "")), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                        SostImposteFatt = Arrotonda(ImportoPagato / (1 + Perc) * Perc, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                        SostImponFatt = Arrotonda(CDbl(Conv(ImportoPagato - SostImposteFatt, VariantType.Double, "")), Gea.GBL_ARROTONDAMENTO_EURO, False)
                     Else
                         ' Nothing collected, so the split uses the full instalment amount.
-                        SostImposteFatt = Arrotonda(ImportoScad / (1 + Perc) * Perc, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                        SostImponFatt = Arrotonda(CDbl(Conv(ImportoScad - SostImposteFatt, VariantType.Double, "")), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                        SostImposteFatt = Arrotonda(ImportoScad / (1 + Perc) * Perc, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                        SostImponFatt = Arrotonda(CDbl(Conv(ImportoScad - SostImposteFatt, VariantType.Double, "")), Gea.GBL_ARROTONDAMENTO_EURO, False)
                     End If
                 End If
             End If
@@ -219,7 +219,7 @@ Partial Public Class Contab_StampeElenchi
                 ' Covers documents dated before the earlier limit used by the first query, with
                 ' nothing collected.
                 SQL &= " WHERE SC_DATADOC < " & CSQL(DaData.AddYears(-1), ConvSQL.Date, False) & " "
-                SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Fatturazione, ConvSQL.Enum, False)
+                SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.INTEGER_CV, False)
                 SQL &= " AND (SC_IVAXCASSA = " & CSQL(True, ConvSQL.Boolean, False) & ") "
                 SQL &= " AND SC_IVAINSOSPENSIONE = " & CSQL(False, ConvSQL.Boolean, False)
                 SQL &= " AND (SC_IMPPAGATO = 0) "
@@ -277,7 +277,7 @@ Partial Public Class Contab_StampeElenchi
             Dim ErrMessage As String = ""
         End Try
         ' A log entry is built on every call, even when nothing was printed.
-        Dim LogStampa As New Log("Stampa Incassi Fatture con IVA Per Cassa", StampaPag, "", #1/1/1900#, "")
+        Dim LogStampa As New Log("Stampa Incassi Fatture con IVA Per Cassa", Log.LogType.LTInfo, "", #1/1/1900#, "")
     End Sub
 
 

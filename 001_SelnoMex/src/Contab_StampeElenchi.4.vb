@@ -1,8 +1,8 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 
 Partial Public Class Contab_StampeElenchi
@@ -29,12 +29,12 @@ Partial Public Class Contab_StampeElenchi
 
         ' A printer object is needed even when nothing is printed, because rows are always added
         ' to it.
-        Dim Sp As Object = Stampa_DbClassSetPrinter(Printer.TypePrint.Printer_Automatic, , , True, "")
+        Dim Sp As Object = Stampa_DbClassSetPrinter(Printer.TypePrint.Text, , , True, "")
         If AncheStampa Then
             Dim Nota As String = ""
             Nota &= Traduci("Stampa incassi da fatture con IVA in sospensione compresi nel periodo", GlobalLanguage.Stampa_Dinamiche) & vbCrLf
             Nota &= Traduci("Pur non trattandosi di stampa fiscale si consiglia di conservarla unitamente alla stampa dei Registri IVA", GlobalLanguage.Stampa_Dinamiche) & vbCrLf
-            Sp = Stampa_DbClassSetPrinter(Printer.TypePrint.Printer_Automatic, PDF, , True, "ASK", Nota)
+            Sp = Stampa_DbClassSetPrinter(Printer.TypePrint.Text, PDF, , True, "ASK", Nota)
             If Sp Is Nothing Then Exit Sub
             Sp.PDoc.DocumentName = "Stampa Incassi Fatture con Iva in Sospensione"
         End If
@@ -212,7 +212,7 @@ Partial Public Class Contab_StampeElenchi
         End Try
 
         ' The log entry is created even when AncheStampa is False.
-        Dim LOG As New Log("Stampa Incassi Fatture con IVA in Sospensione", Log.LogType.Stampa)
+        Dim LOG As New Log("Stampa Incassi Fatture con IVA in Sospensione", Log.LogType.LTInfo)
 
     End Sub
 

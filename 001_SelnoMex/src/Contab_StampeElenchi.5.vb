@@ -1,8 +1,8 @@
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_Base.DBFunct
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Class Contab_StampeElenchi : Inherits DBClass
 
@@ -16,13 +16,13 @@ Partial Public Class Contab_StampeElenchi : Inherits DBClass
         CalcoloIVASOSP_Imposta = 0
         ' A landscape printer object is built even when not printing, so rows can still be added;
         ' when printing, it is replaced by the one from the asking dialog.
-        Dim AbsPrintData As Object = Me.Stampa_DbClassSetPrinter(Printer.TypePrint.LandScape, PDF, , True)
+        Dim AbsPrintData As Object = Me.Stampa_DbClassSetPrinter(Printer.TypePrint.Text, PDF, , True)
 
         If AncheStampa Then
             Dim Msg1 As String = ""
             Msg1 = Msg1 & Traduci("Stampa pagamenti di fatture con IVA per Cassa compresi nel periodo", GlobalLanguage.ENG) & vbCrLf
             Msg1 = Msg1 & Traduci("Pur non trattandosi di stampa fiscale si consiglia di conservarla unitamente alla stampa dei Registri IVA", GlobalLanguage.ENG) & vbCrLf
-            AbsPrintData = Me.Stampa_DbClassSetPrinter(Printer.TypePrint.LandScape, PDF, , True, "ASK", Msg1)
+            AbsPrintData = Me.Stampa_DbClassSetPrinter(Printer.TypePrint.Text, PDF, , True, "ASK", Msg1)
             If AbsPrintData Is Nothing Then Return
             AbsPrintData.PDoc.DocumentName = "Stampa Pagamenti Fatture con Iva Per Cassa"
         End If
@@ -201,7 +201,7 @@ Partial Public Class Contab_StampeElenchi : Inherits DBClass
             Dim Tmp As String = ""
         End Try
 
-        Dim LOG As New ClsB_Base.Log("Stampa Pagamenti Fatture con IVA Per Cassa", ClsB_Base.Log.LogType.Stampa_CHIUSURA, , #1/1/1900#)
+        Dim LOG As New ClsB_Base.Log("Stampa Pagamenti Fatture con IVA Per Cassa", ClsB_Base.Log.LogType.LTInfo, , #1/1/1900#)
 
     End Sub
 

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Contab_StampeElenchi
     Inherits DBClass
@@ -22,7 +22,7 @@ Partial Public Class Contab_StampeElenchi
         '
         ' Nuova Stampa
         '
-        Dim q As Object = Me.Stampa_DbClassSetPrinter(Printer.TypePrint.Landscape, PDF, , True, , Subject)
+        Dim q As Object = Me.Stampa_DbClassSetPrinter(Printer.TypePrint.Text, PDF, , True, , Subject)
         ' Nothing means no print document was obtained. The method then returns before
         ' printing anything and before writing the log entry.
         If q Is Nothing Then Exit Sub
@@ -96,7 +96,7 @@ Partial Public Class Contab_StampeElenchi
                 Dim ImportoPagato As Double = Conv(r1.FieldValue("SC_IMPPAGATO"), VariantType.Double)
                 Dim IMPONIBILE As Double = Conv(r1.FieldValue("SC_IVAXCASSA_IMPONIBILE"), VariantType.Double)
                 Dim IMPOSTA As Double = Conv(r1.FieldValue("SC_IVAXCASSA_IMPOSTA"), VariantType.Double)
-                Dim PercIVA As Single = GeaHelpers.GetGBL_IVAORD()
+                Dim PercIVA As Single = Gea.GetGBL_IVAORD()
                 ' The rate is derived only when both stored amounts are positive. It replaces
                 ' the ordinary rate only if it exceeds that rate minus 2. With an ordinary
                 ' rate of 22, a derived 21 is kept (21 > 20), while a derived 10 leaves 22.
@@ -137,7 +137,7 @@ Partial Public Class Contab_StampeElenchi
                         If IMPONIBILE = 0 And Conv(Importo, VariantType.Double) = Conv(CType(FattCli, Documenti).GetTotFat(), VariantType.Double) Then
                             IMPONIBILE = Conv(CType(FattCli, Documenti).GetTotImpon(), VariantType.Double)
                             IMPOSTA = Conv(CType(FattCli, Documenti).GetTotImpos(), VariantType.Double)
-                            PercIVA = GeaHelpers.GetGBL_IVAORD()
+                            PercIVA = Gea.GetGBL_IVAORD()
                             If Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single) <> 0 Then
                                 PercIVA = Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single)
                             End If
@@ -167,7 +167,7 @@ Partial Public Class Contab_StampeElenchi
                         If IMPONIBILE = 0 And Conv(Importo, VariantType.Double) = Conv(CType(FattCli, Documenti).GetTotFat(), VariantType.Double) Then
                             IMPONIBILE = Conv(CType(FattCli, Documenti).GetTotImpon(), VariantType.Double)
                             IMPOSTA = Conv(CType(FattCli, Documenti).GetTotImpos(), VariantType.Double)
-                            PercIVA = GeaHelpers.GetGBL_IVAORD()
+                            PercIVA = Gea.GetGBL_IVAORD()
                             If Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single) <> 0 Then
                                 PercIVA = Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single)
                             End If
@@ -358,7 +358,7 @@ Partial Public Class Contab_StampeElenchi
                 If Mid(CStr(Key), 1, 1) = "E" Then
                     ' If the exemption code is not found, the raw key is printed, "E"
                     ' included.
-                    Dim ES As Esenzione = GeaHelpers.GetEsenz(Mid(CStr(Key), 2))
+                    Dim ES As Esenzione = Gea.GetEsenz(Mid(CStr(Key), 2))
                     If ES.Exist Then
                         lineKey = Mid(CStr(Key), 2) & " " & ES.Descrizione
                     End If
@@ -399,7 +399,7 @@ Partial Public Class Contab_StampeElenchi
             Dim strErrore As String = ""
         End Try
         '
-        Dim LogStampa As New Log(Title, LogType.Information_da_visualizzare_senza_pulsanti, "", #1899-12-30#)
+        Dim LogStampa As New Log(Title, Log.LogType.LTInfo, "", #1899-12-30#)
     End Sub
 
 

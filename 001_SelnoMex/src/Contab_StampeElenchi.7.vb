@@ -101,7 +101,7 @@ Partial Public Class Contab_StampeElenchi
         ' Instanziazione dell'oggetto ptint e provider di stampa
         Dim ptint As Object
 
-        ptint = MyBase.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Generica_LANDSCAPE, PDF, "", True, "ASK", IntestTxt, False)
+        ptint = MyBase.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, "", True, "ASK", IntestTxt, False)
         ' With no printer the method ends before the totals are computed. CalcoloIVASplitPayment_*
         ' then keep their previous values.
         If ptint Is Nothing Then
@@ -147,7 +147,7 @@ Partial Public Class Contab_StampeElenchi
         ' Filtro per condizione di IVA in sospensione
         Query = Query & " AND TF_IVAINSOSPENSIONE = " & ClsB_Base.DBFunct.CSQL(True, ClsB_Base.ConvSQL.Bool, False)
         ' Proforma invoices are left out of the summary.
-        Query = Query & " AND TF_TIPO <> " & ClsB_Base.DBFunct.CSQL(GeaHelpers.GetGBL_TIPOFATTURA_FATTURAPROFORMA(), ClsB_Base.ConvSQL.NUM, False)
+        Query = Query & " AND TF_TIPO <> " & ClsB_Base.DBFunct.CSQL(Gea.GetGBL_TIPOFATTURA_FATTURAPROFORMA(), ClsB_Base.ConvSQL.NUM, False)
         Query = Query & " ORDER BY TF_DATAFAT_ES "
 
         Dim TotImpon As Double = 0
@@ -176,8 +176,8 @@ Partial Public Class Contab_StampeElenchi
             ' TF_NUMERO is used as the id to load the invoice. If it is not found, the row shows
             ' the missing id and no invoice totals.
             Dim Documento_ID_Num As Long = ClsB_Base.Global.Conv(Rec.FieldValue("TF_NUMERO"), VariantType.Double, "")
-            Dim FC As GeaData.FatturaClienti = New GeaData.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
-            FC = New GeaData.FatturaClienti(Documento_ID_Num, True, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+            Dim FC As LormeTo.FatturaClienti = New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+            FC = New LormeTo.FatturaClienti(Documento_ID_Num, True, Nothing, Nothing, False, Nothing, Nothing, Nothing)
             If FC.Exist = True Then
                 Documento_Num = ClsB_Base.Global.Conv(FC.Num_Es.Serie, VariantType.String, "") + ClsB_Base.Global.Conv(FC.Num_Es.Numero, VariantType.String, "") + ClsB_Base.Global.Conv(FC.Num_Es.Ext, VariantType.String, "")
                 Documento_Data = ClsB_Base.Global.Conv(FC.Num_Es.Data, VariantType.Date, "")
@@ -200,8 +200,8 @@ Partial Public Class Contab_StampeElenchi
             ' Carica dettagli di IVA inseriti nel documento
             Dim wVal As String = ""
             FC.Valorizza(False)
-            Dim DocDetIVA As GeaData.Documenti_Valorizza_IVA
-            Dim DocDetESE As GeaData.Documenti_Valorizza_Esenz
+            Dim DocDetIVA As LormeTo.Documenti_Valorizza_IVA
+            Dim DocDetESE As LormeTo.Documenti_Valorizza_Esenz
             For i As Integer = 1 To 99
 
                 ' Fix degli utlimi righe vuote
@@ -213,12 +213,12 @@ Partial Public Class Contab_StampeElenchi
                 End If
 
                 ' Esamina IVA
-                Dim wIva As Single = GeaHelpers.GetGBL_IVAORD()
+                Dim wIva As Single = Gea.GetGBL_IVAORD()
                 ' A zero rate on a detail falls back to the ordinary VAT rate.
                 If DocDetIVA.PercIVA <> 0 Then
                     wIva = DocDetIVA.PercIVA
                 End If
-                If GeaHelpers.IsNotaDiCredito(FC.TipoDocumento) = True Then
+                If Gea.IsNotaDiCredito(FC.TipoDocumento) = True Then
                     ' Credit notes are negated so they reduce the totals. For example, a credit
                     ' note with taxable 100 and tax 22 adds -100 and -22.
                     DocDetIVA.Impon = DocDetIVA.Impon * -1
@@ -246,7 +246,7 @@ Partial Public Class Contab_StampeElenchi
                 End If
 
                 ' Esamina ESE
-                If GeaHelpers.IsNotaDiCredito(FC.TipoDocumento) = True Then
+                If Gea.IsNotaDiCredito(FC.TipoDocumento) = True Then
                     DocDetESE.Impon = DocDetESE.Impon * -1
                 End If
                 Dim DatiEsenz As String = ""
@@ -259,7 +259,7 @@ Partial Public Class Contab_StampeElenchi
                 wVal = wVal & DatiEsenz & vbCrLf
 
                 ' Scalo Eventuali esenz. non conatbilizzabili
-                Dim Esenzione As GeaData.Esenzione = GeaHelpers.GetEsenz(DocDetESE.Esenz)
+                Dim Esenzione As LormeTo.Esenzione = Gea.GetEsenz(DocDetESE.Esenz)
                 If Esenzione.EscludiDaIVP = True Then
                     ' This runs after the credit-note sign flip, so an excluded exemption on a
                     ' credit note lowers TotEsentiIva.
@@ -359,7 +359,7 @@ Partial Public Class Contab_StampeElenchi
             Dim dbg As String = ""
         End Try
 
-        Attivita = New ClsB_Base.Log(Titolo, ClsB_Base.Log.LogType.ArcDati, "", #1/1/1900#, "")
+        Attivita = New ClsB_Base.Log(Titolo, ClsB_Base.Log.LogType.LTInfo, "", #1/1/1900#, "")
     End Sub
 
     ''' <summary>

@@ -13,7 +13,7 @@ Partial Public Class Contab_StampeElenchi
             SQL = ""
             SQL += "SELECT DM_FA_PERCIVA AS PERCIVA, SUM(DM_FA_IMPON) AS IMPON, SUM(DM_FA_IVA) AS IVA "
             SQL += " FROM MC_DMOV "
-            SQL += " WHERE (DM_CAUSALE = " & CSQL(GeaData.GeaHelpers.GetGBL_CAUSCONT_VSFATT(), ClsB_Base.ConvSQL.Stringa, False) & " ) "
+            SQL += " WHERE (DM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_VSFATT(), ClsB_Base.ConvSQL.Stringa, False) & " ) "
             SQL += " AND DM_DATACOMP BETWEEN " & CSQL(Conv(DataIn, VariantType.Date, ""), ClsB_Base.ConvSQL.Data, False) & " AND " & CSQL(Conv(DataFin, VariantType.Date, ""), ClsB_Base.ConvSQL.Data, False)
             ' Rows with a zero rate are dropped, so they count neither in the total nor in any
             ' share.

@@ -1,5 +1,5 @@
 Imports ClsB_Base, ClsB_Base.DBFunct, ClsB_Base.Global
-Imports GeaData.GeaHelpers
+Imports LormeTo.Gea
 
 Partial Public Class Contab_StampeElenchi
     Inherits ClsB_Base.DBClass
@@ -50,7 +50,7 @@ Partial Public Class Contab_StampeElenchi
         StaLib_Prova = StampaProva
 
         ' Nothing here ends the run at once, so no counters or flags are written.
-        Dim Prt As Object = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.LinePrinter, PDF, "", True, "ASK", "", False)
+        Dim Prt As Object = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, "", True, "ASK", "", False)
 
         If Prt Is Nothing Then Exit Function
 

@@ -1,6 +1,6 @@
 Imports ClsB_Base
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Class Contab_StampeElenchi
     Inherits ClsB_Base.DBClass
@@ -36,12 +36,12 @@ Partial Public Class Contab_StampeElenchi
     Public Sub StampaRegIva_DifferenzeLIQIVA_FattAttive(ByVal AncheStampa As Boolean, ByVal DaData As Date, ByVal AData As Date, Optional ByVal NOTUSED_Preview As Boolean = True, Optional ByVal PDF As Boolean = False)
         CalcoloIVASOSP_Impon = 0
         CalcoloIVASOSP_Imposta = 0
-        If (GeaHelpers.GetGBL_GESTIONE_IVAXCASSA) Then
+        If (Gea.GetGBL_GESTIONE_IVAXCASSA) Then
             '--------------------------------------
             'x Cassa
             Me.IncassoFattIVAxCassa_Stampa(AncheStampa, DaData, AData, True, False)
             '--------------------------------------
-        ElseIf (GeaHelpers.GetGBL_LIQIVAxDATADOC) Then
+        ElseIf (Gea.GetGBL_LIQIVAxDATADOC) Then
             '--------------------------------------
             'x Data Documento
             Me.DifferenzeLIQIVA_xDataDoc_Stampa(AncheStampa, DaData, AData, "A")
@@ -59,12 +59,12 @@ Partial Public Class Contab_StampeElenchi
     Public Sub StampaRegIva_DifferenzeLIQIVA_FattPassive(ByVal AncheStampa As Boolean, ByVal DaData As Date, ByVal AData As Date, Optional ByVal NOTUSED_Preview As Boolean = True, Optional ByVal PDF As Boolean = False)
         CalcoloIVASOSP_Impon = 0
         CalcoloIVASOSP_Imposta = 0
-        If (GeaHelpers.GetGBL_GESTIONE_IVAXCASSA) Then
+        If (Gea.GetGBL_GESTIONE_IVAXCASSA) Then
             '--------------------------------------
             'x Cassa
             Me.PagamFattIVAxCassa_Stampa(AncheStampa, DaData, AData, True, False)
             '--------------------------------------
-        ElseIf (GeaHelpers.GetGBL_LIQIVAxDATADOC) Then
+        ElseIf (Gea.GetGBL_LIQIVAxDATADOC) Then
             '--------------------------------------
             'x Data Documento
             Me.DifferenzeLIQIVA_xDataDoc_Stampa(AncheStampa, DaData, AData, "P")
@@ -84,12 +84,12 @@ Partial Public Class Contab_StampeElenchi
     Private Sub DifferenzeLIQIVA_xDataDoc_Stampa(ByVal AncheStampa As Boolean, ByVal DaData As Date, ByVal AData As Date, Optional ByVal TipoAP As String = "A", Optional ByVal PDF As Boolean = False, Optional ByVal SOLOCAUSALE As String = "")
         ' P is created before the print check so the calculation-only path still has a target for
         ' AddRow.
-        Dim P As Object = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Report, PDF)
+        Dim P As Object = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF)
         If AncheStampa Then
             Dim Msg As String = ""
-            Msg = Msg & Traduci("Stampa Fatture Passive con periodo diverso su Date Documento/Registrazione") & ClsB_Base.Global.vbCrLf
-            Msg = Msg & Traduci("Pur non trattandosi di stampa fiscale si consiglia di conservarla unitamente alla stampa dei Registri IVA") & ClsB_Base.Global.vbCrLf
-            P = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Report, PDF, , , "ASK", Msg)
+            Msg = Msg & Traduci("Stampa Fatture Passive con periodo diverso su Date Documento/Registrazione") & vbCrLf
+            Msg = Msg & Traduci("Pur non trattandosi di stampa fiscale si consiglia di conservarla unitamente alla stampa dei Registri IVA") & vbCrLf
+            P = Me.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, , , "ASK", Msg)
             ' If the user cancels, nothing is computed and the totals keep the zero set by the
             ' entry methods.
             If (P Is Nothing) Then Exit Sub
@@ -111,7 +111,7 @@ Partial Public Class Contab_StampeElenchi
             W = "TM_DATADOC"
             ' The user's effective registration date can stand in for the document date as the
             ' comparison column.
-            If (GeaHelpers.GetGBL_LIQIVAxDATADOC_DATAUTENTE) Then
+            If (Gea.GetGBL_LIQIVAxDATADOC_DATAUTENTE) Then
                 W = "TM_DATAEFFREG"
             End If
             Dim FROM As String = "MC_TMOV"
@@ -135,9 +135,9 @@ Partial Public Class Contab_StampeElenchi
             End If
             If (TipoAP = "A") Then
                 ' The sales range also includes the supplier self-invoice causal.
-                Q = Q & " AND ((TM_CAUSALE >= " & CSQL(GeaHelpers.GetGBL_PRIMACAUSCONTFATTCLI, ConvSQL.Stringa) & " AND TM_CAUSALE <= " & CSQL(GeaHelpers.GetGBL_ULTIMACAUSCONTFATTCLI, ConvSQL.Stringa) & ") or TM_CAUSALE = " & CSQL(GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR, ConvSQL.Stringa) & ")"
+                Q = Q & " AND ((TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTCLI, ConvSQL.Stringa) & " AND TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTCLI, ConvSQL.Stringa) & ") or TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR, ConvSQL.Stringa) & ")"
             Else
-                Q = Q & " AND (TM_CAUSALE >= " & CSQL(GeaHelpers.GetGBL_PRIMACAUSCONTFATTFOR, ConvSQL.Stringa) & " AND TM_CAUSALE <= " & CSQL(GeaHelpers.GetGBL_ULTIMACAUSCONTFATTFOR, ConvSQL.Stringa) & ")"
+                Q = Q & " AND (TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTFOR, ConvSQL.Stringa) & " AND TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTFOR, ConvSQL.Stringa) & ")"
                 ' SOLOCAUSALE narrows only the purchase query. The nested self-invoice call uses
                 ' it.
                 If (SOLOCAUSALE <> "") Then
@@ -182,7 +182,7 @@ Partial Public Class Contab_StampeElenchi
                 ' When no converted amounts are stored, a euro invoice reuses its currency
                 ' amounts. A foreign one takes the movement total as taxable amount with zero VAT.
                 If (TF_IMPONLIRE = 0 And TF_IMPOSLIRE = 0) Then
-                    If (TF_VALUTA = GeaHelpers.GetGBL_EURO) Then
+                    If (TF_VALUTA = Gea.GetGBL_EURO) Then
                         TF_IMPONLIRE = TF_IMPONVAL
                         TF_IMPOSLIRE = TF_IMPOSVAL
                     Else
@@ -201,7 +201,7 @@ Partial Public Class Contab_StampeElenchi
                 End If
 
                 'se richiamato da F.Passive o se gli importi sono diversi ricalcolo IVA
-                If (TipoAP = "P" Or arrotonda((TF_IMPONVAL + TF_IMPOSVAL), GeaHelpers.GBL_ARROTONDAMENTO_EURO) <> arrotonda(TM_FA_IMPVAL, GeaHelpers.GBL_ARROTONDAMENTO_EURO)) Then
+                If (TipoAP = "P" Or arrotonda((TF_IMPONVAL + TF_IMPOSVAL), Gea.GBL_ARROTONDAMENTO_EURO) <> arrotonda(TM_FA_IMPVAL, Gea.GBL_ARROTONDAMENTO_EURO)) Then
 
                     ' Purchases always, and sales whose totals disagree with the movement, are
                     ' rebuilt from the accounting movement. The "*" before the company name marks
@@ -210,7 +210,7 @@ Partial Public Class Contab_StampeElenchi
                     TF_NUMERO_ES = Conv(drD1.FieldValue("TM_TIPODOC"), VariantType.String) + Conv(drD1.FieldValue("TM_NUMDOC"), VariantType.String) + Conv(drD1.FieldValue("TM_EXTDOC"), VariantType.String)
                     TF_DATAFAT_ES = Conv(drD1.FieldValue("TM_DATADOC"), VariantType.Date)
                     TF_CLIFAT = Conv(drD1.FieldValue("TM_FA_CLIFOR"), VariantType.String)
-                    Dim An As AnagRead = GeaHelpers.GetAnagRead(TF_CLIFAT)
+                    Dim An As AnagRead = Gea.GetAnagRead(TF_CLIFAT)
                     TF_RAGSOC = "*" + Conv(An.DatiAnag.RagSoc, VariantType.String)
                     TF_VALUTA = Conv(drD1.FieldValue("TM_FA_VALUTA"), VariantType.String)
 
@@ -232,14 +232,14 @@ Partial Public Class Contab_StampeElenchi
                             TF_IMPOSLIRE += Conv(oDr1.FieldValue("IVA"), VariantType.Double)
                             Dim PercIndedVal As Single = Conv(oDr1.FieldValue("PERCINDED"), VariantType.Double)
                             If (PercIndedVal > 0) Then
-                                Dim ScorporoVal As Double = arrotonda(((Conv(oDr1.FieldValue("IVA"), VariantType.Double) * PercIndedVal) / 100), GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                                TF_IMPOSLIRE = arrotonda(TF_IMPOSLIRE - ScorporoVal, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                                Dim ScorporoVal As Double = arrotonda(((Conv(oDr1.FieldValue("IVA"), VariantType.Double) * PercIndedVal) / 100), Gea.GBL_ARROTONDAMENTO_EURO)
+                                TF_IMPOSLIRE = arrotonda(TF_IMPOSLIRE - ScorporoVal, Gea.GBL_ARROTONDAMENTO_EURO)
                             End If
                         Loop
                         oDr1.Close()
                         oDr1 = Nothing
 
-                        If (TF_VALUTA = GeaHelpers.GetGBL_EURO) Then
+                        If (TF_VALUTA = Gea.GetGBL_EURO) Then
                             TF_IMPONVAL = TF_IMPONLIRE
                             TF_IMPOSVAL = TF_IMPOSLIRE
                         Else
@@ -289,7 +289,7 @@ Partial Public Class Contab_StampeElenchi
                     S = S & ConvNSFormat(TF_IMPONLIRE, 2, 15) & " "
                     S = S & ConvNSFormat(TF_IMPOSLIRE, 2, 15) & " "
                     Dim CAUSALE As String = Conv(drD1.FieldValue("TM_CAUSALE"), VariantType.String)
-                    If CAUSALE = GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR Then
+                    If CAUSALE = Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR Then
                         S = S & "AF"
                     End If
                     P.AddRow(S)
@@ -314,7 +314,7 @@ Partial Public Class Contab_StampeElenchi
             ' For sales, the self-invoice causal is run again as a purchase without printing. That
             ' call overwrites CalcoloIVASOSP_*, so its VAT must be read immediately, before the
             ' assignment below. Only its VAT joins the total, not its taxable amount.
-            Me.DifferenzeLIQIVA_xDataDoc_Stampa(False, DaData, AData, "P", False, GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR)
+            Me.DifferenzeLIQIVA_xDataDoc_Stampa(False, DaData, AData, "P", False, Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR)
             Dim IMPOSLIRE As Double = CalcoloIVASOSP_Imposta
             If (IMPOSLIRE <> 0) Then
                 P.AddRow("")
@@ -358,7 +358,7 @@ Partial Public Class Contab_StampeElenchi
             Dim RR As String = ""
         End Try
 
-        Dim LOCAL_Log As New ClsB_Base.Log("Stampa Incassi Fatture con IVA Per Cassa", ClsB_Base.Log.LogType.AggArch, "", #1/1/1900#)
+        Dim LOCAL_Log As New ClsB_Base.Log("Stampa Incassi Fatture con IVA Per Cassa", ClsB_Base.Log.LogType.LTInfo, "", #1/1/1900#)
 
     End Sub
 

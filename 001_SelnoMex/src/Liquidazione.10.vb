@@ -1,4 +1,4 @@
-Imports GeaData.GeaHelpers
+Imports LormeTo.Gea
 
 Partial Public Class Liquidazione
     Inherits ClsB_Base.DBClass

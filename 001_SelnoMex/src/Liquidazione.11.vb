@@ -52,42 +52,42 @@ Partial Public Class Liquidazione
 
 
         'LIQUIDAZIONE IVA
-        TOTIVAACQ = ClsB_Base.Global.Arrotonda(TOTIVAACQ, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        TOTIVAVEN = ClsB_Base.Global.Arrotonda(TOTIVAVEN, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        IVACORR = ClsB_Base.Global.Arrotonda(IVACORR, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        IVADASOSP = ClsB_Base.Global.Arrotonda(IVADASOSP, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PerPrec_IVAADeb = ClsB_Base.Global.Arrotonda(PerPrec_IVAADeb, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PerPrec_IVAACred = ClsB_Base.Global.Arrotonda(PerPrec_IVAACred, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PerPrec_Acconto = ClsB_Base.Global.Arrotonda(PerPrec_Acconto, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        TOTIVAACQ = ClsB_Base.Global.Arrotonda(TOTIVAACQ, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        TOTIVAVEN = ClsB_Base.Global.Arrotonda(TOTIVAVEN, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        IVACORR = ClsB_Base.Global.Arrotonda(IVACORR, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        IVADASOSP = ClsB_Base.Global.Arrotonda(IVADASOSP, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PerPrec_IVAADeb = ClsB_Base.Global.Arrotonda(PerPrec_IVAADeb, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PerPrec_IVAACred = ClsB_Base.Global.Arrotonda(PerPrec_IVAACred, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PerPrec_Acconto = ClsB_Base.Global.Arrotonda(PerPrec_Acconto, Gea.GBL_ARROTONDAMENTO_EURO, False)
         ' Exposes the rounded advance, which is the amount actually deducted below.
         ACCONTO = PerPrec_Acconto
 
-        DaSosp_Impon = ClsB_Base.Global.Arrotonda(DaSosp_Impon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        DaSosp_IVA = ClsB_Base.Global.Arrotonda(DaSosp_IVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        DaSosp_Impon = ClsB_Base.Global.Arrotonda(DaSosp_Impon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        DaSosp_IVA = ClsB_Base.Global.Arrotonda(DaSosp_IVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-        PerCassa_Impon = ClsB_Base.Global.Arrotonda(PerCassa_Impon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PerCassa_IVA = ClsB_Base.Global.Arrotonda(PerCassa_IVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PerCassa_VsFattImpon = ClsB_Base.Global.Arrotonda(PerCassa_VsFattImpon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PerCassa_VsFattIVA = ClsB_Base.Global.Arrotonda(PerCassa_VsFattIVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        PerCassa_Impon = ClsB_Base.Global.Arrotonda(PerCassa_Impon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PerCassa_IVA = ClsB_Base.Global.Arrotonda(PerCassa_IVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PerCassa_VsFattImpon = ClsB_Base.Global.Arrotonda(PerCassa_VsFattImpon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PerCassa_VsFattIVA = ClsB_Base.Global.Arrotonda(PerCassa_VsFattIVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
         ' IVADASOSP is recomputed here from the parameters, so the value rounded above does not
         ' reach the total. For example, 50 suspended + 30 cash-basis sales - 20 cash-basis
         ' purchases = 60.
         IVADASOSP = DaSosp_IVA + PerCassa_IVA - PerCassa_VsFattIVA
-        IVADASOSP = ClsB_Base.Global.Arrotonda(IVADASOSP, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        IVADASOSP = ClsB_Base.Global.Arrotonda(IVADASOSP, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-        PERCASSA_IMPONVEN = ClsB_Base.Global.Arrotonda(PerCassa_Impon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PERCASSA_IVAVEN = ClsB_Base.Global.Arrotonda(PerCassa_IVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PERCASSA_IMPONACQ = ClsB_Base.Global.Arrotonda(PerCassa_VsFattImpon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PERCASSA_IVAACQ = ClsB_Base.Global.Arrotonda(PerCassa_VsFattIVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        PERCASSA_IMPONVEN = ClsB_Base.Global.Arrotonda(PerCassa_Impon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PERCASSA_IVAVEN = ClsB_Base.Global.Arrotonda(PerCassa_IVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PERCASSA_IMPONACQ = ClsB_Base.Global.Arrotonda(PerCassa_VsFattImpon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PERCASSA_IVAACQ = ClsB_Base.Global.Arrotonda(PerCassa_VsFattIVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-        PERCASSA_IMPONDASOSP = ClsB_Base.Global.Arrotonda(DaSosp_Impon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        PERCASSA_IVADASOSP = ClsB_Base.Global.Arrotonda(DaSosp_IVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        PERCASSA_IMPONDASOSP = ClsB_Base.Global.Arrotonda(DaSosp_Impon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        PERCASSA_IVADASOSP = ClsB_Base.Global.Arrotonda(DaSosp_IVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-        SPLITPAYMENT_IMPON = ClsB_Base.Global.Arrotonda(TTLiq_SplitPayment_Impon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-        SPLITPAYMENT_IVA = ClsB_Base.Global.Arrotonda(TTLiq_SplitPayment_IVA, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        SPLITPAYMENT_IMPON = ClsB_Base.Global.Arrotonda(TTLiq_SplitPayment_Impon, Gea.GBL_ARROTONDAMENTO_EURO, False)
+        SPLITPAYMENT_IVA = ClsB_Base.Global.Arrotonda(TTLiq_SplitPayment_IVA, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-        LiqPlafond = ClsB_Base.Global.Arrotonda(LiqPlafond, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        LiqPlafond = ClsB_Base.Global.Arrotonda(LiqPlafond, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
         ' Net VAT for the period: sales VAT plus retail VAT, minus purchase VAT, plus the prior
         ' period's debit net of its credit, plus the suspended and cash-basis balance, minus the
@@ -99,7 +99,7 @@ Partial Public Class Liquidazione
         ' so 310 at 1% gives 3.10 and a total of 313.10. A zero or negative balance gets no
         ' interest.
         If IVADALIQ > 0 Then
-            IMPOSTATRIM = ClsB_Base.Global.Arrotonda(IVADALIQ * (AliqImpostaTrim / 100), GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+            IMPOSTATRIM = ClsB_Base.Global.Arrotonda(IVADALIQ * (AliqImpostaTrim / 100), Gea.GBL_ARROTONDAMENTO_EURO, False)
         Else
             IMPOSTATRIM = 0
         End If
@@ -118,7 +118,7 @@ Partial Public Class Liquidazione
 
         IVAADEBITO = 0 'se mettiamo un IF, passandolo sopra, la busta può mettere lo zero qui.
 
-        IVAVERSATA = ClsB_Base.Global.Arrotonda(ImporTmp, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        IVAVERSATA = ClsB_Base.Global.Arrotonda(ImporTmp, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
         ARROTIVA = 0
 
@@ -137,7 +137,7 @@ Partial Public Class Liquidazione
                 For Each Liq_Riga In Liquidazione_Righe
 
                     Try
-                        If Conv(Liq_Riga.ESENZ, VariantType.String, "") = Conv(GeaData.GeaHelpers.GetGBL_ESENZ_ART8C(), VariantType.String, "") Then
+                        If Conv(Liq_Riga.ESENZ, VariantType.String, "") = Conv(Gea.GetGBL_ESENZ_ART8C(), VariantType.String, "") Then
                             Imp_Utilizzato = Liq_Riga.TOTIMPONACQ
                         End If
                     Catch ex As Exception
@@ -223,12 +223,12 @@ Partial Public Class Liquidazione
         Dim StrLiq4 As String = " - Diff. su Liq.IVA : IVA Fatt.Passive"
         ' Cash-basis VAT takes precedence over the document-date setting. If neither is active,
         ' the default labels stay.
-        If GeaData.GeaHelpers.GetGBL_GESTIONE_IVAXCASSA() Then
+        If Gea.GetGBL_GESTIONE_IVAXCASSA() Then
             StrLiq1 = " - Impon. da fatture Attive Per Cassa"
             StrLiq2 = " - IVA da fatture Attive Per Cassa"
             StrLiq3 = " - Impon. da fatture Passive Per Cassa"
             StrLiq4 = " - IVA da fatture Passive Per Cassa"
-        ElseIf GeaData.GeaHelpers.GetGBL_LIQIVAxDATADOC() Then
+        ElseIf Gea.GetGBL_LIQIVAxDATADOC() Then
             StrLiq1 = " - Diff.Liq.IVA per Data Doc. : Impon.F.Att."
             StrLiq2 = " - Diff.Liq.IVA per Data Doc. : IVA Fatt.Attive"
             StrLiq3 = " - Diff.Liq.IVA per Data Doc. : Impon.F.Pass."

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 Imports System.Web
 
 Partial Public Class Liquidazione
@@ -33,13 +33,13 @@ Partial Public Class Liquidazione
                     CurrentTableDatails = Table_Details_Righe
                     ' The parent date is used only as a filter field; on save it is supplied by
                     ' ListFieldsFather.
-                    If TIPO = TipoTrattaCampi.TTC_Where Then TrattaDettagliCampi(TIPO, ListFields_Details, "LI_DATALIQ")
-                    TrattaDettagliCampi(TIPO, ListFields_Details, "LI_PERCIVA", .PERCIVA, GeaData.GeaHelpers.GetGBL_IVAORD(), 5, "%IVA", , , , , , "{0:n2}")
+                    If TIPO = TipoTrattaCampi.LoadListFields Then TrattaDettagliCampi(TIPO, ListFields_Details, "LI_DATALIQ", Nothing, Nothing)
+                    TrattaDettagliCampi(TIPO, ListFields_Details, "LI_PERCIVA", .PERCIVA, Gea.GetGBL_IVAORD(), 5, "%IVA", , , , , , "{0:n2}")
                     TrattaDettagliCampi(TIPO, ListFields_Details, "LI_PERCINDED", .PERCINDED, 0, 5, "% IVA Indetraibile", , , , , , "{0:n2}")
                     TrattaDettagliCampi(TIPO, ListFields_Details, "LI_ESENZ", .ESENZ, "", 3, "Cod.Esenzione")
                     ' The date range comes from the settlement's DaData/AData, not from the row.
                     ' Every row stores the same range, and the range is not part of the filter.
-                    If TIPO <> TipoTrattaCampi.TTC_Where Then
+                    If TIPO <> TipoTrattaCampi.LoadListFields Then
                         TrattaDettagliCampi(TIPO, ListFields_Details, "LI_DADATA", DaData, Date.Now, 10, "Da Data", , , , True)
                         TrattaDettagliCampi(TIPO, ListFields_Details, "LI_ADATA", AData, Date.Now, 10, "A Data", , , , True)
                     End If
@@ -145,10 +145,10 @@ Partial Public Class Liquidazione
             End Select
         Catch ex As Exception
             ' An exception here is reported as non-fatal and does not change the returned code.
-            ErroreImprevisto(ErrInt.ERRORE_NON_FATALE, "Metodi dettagli tabella " & Tabella & " non eseguiti.")
+            ErroreImprevisto(ErrInt.Generic, "Metodi dettagli tabella " & Tabella & " non eseguiti.")
         End Try
-        If ValidateOnError Then Return ErrInt.ERRORE_PARAMETRIERRATI 'se fa ValidateData() ed è in errore esco
-        Return ErrInt.NO_ERRORI
+        If ValidateOnError Then Return ErrInt.NoValidate 'se fa ValidateData() ed è in errore esco
+        Return ErrInt.NoErr
     End Function
 
 
@@ -157,9 +157,9 @@ Partial Public Class Liquidazione
         ' In a web project the value is also copied into the session, so the current session sees
         ' it without rereading the configuration.
         If ClsB_Base.Global.IsWebProject() Then
-            HttpContext.Current.Session("GBL_CONTAB_ULTDATA_REGIVA") = GeaData.GeaHelpers.GBL_CONTAB_ULTDATA_REGIVA
+            HttpContext.Current.Session("GBL_CONTAB_ULTDATA_REGIVA") = Gea.GBL_CONTAB_ULTDATA_REGIVA
         End If
-        GeaData.GeaHelpers.InsertTACONFIG(SQL, GeaData.GeaHelpers.GBL_CONTAB_ULTDATA_REGIVA)
+        Gea.InsertTACONFIG(SQL, Gea.GBL_CONTAB_ULTDATA_REGIVA)
     End Sub
 
 
@@ -244,7 +244,7 @@ Partial Public Class Liquidazione
                 .NumProt.Serie = ""
                 .NumProt.Numero = 0
                 .NumProt.Data = #1/1/2000#
-                .Causale = GeaData.GeaHelpers.GetGBL_CAUSCONT_PAGAMENTO
+                .Causale = Gea.GetGBL_CAUSCONT_PAGAMENTO
                 ClearCollection(.MovimentiContabilita_Righe)
                 Dim ObjRigaContab As MovimentiContabilita_Riga
                 Dim WSCONTO As String = GetGBL_CONTOCASSA()
@@ -257,11 +257,11 @@ Partial Public Class Liquidazione
                 ObjRigaContab.CodPC = WSCONTO
                 ' The two payment rows name each other's account as counterpart and carry the same
                 ' amount, so the entry balances.
-                ObjRigaContab.Controp = GeaData.GeaHelpers.GetGBL_CONTOIVAERARIO
+                ObjRigaContab.Controp = Gea.GetGBL_CONTOIVAERARIO
                 ObjRigaContab.ImpAvere = Me.PAGAM_IVALIQ
                 .MovimentiContabilita_Righe.Add(ObjRigaContab)
                 ObjRigaContab.SetDefault()
-                ObjRigaContab.CodPC = GeaData.GeaHelpers.GetGBL_CONTOIVAERARIO
+                ObjRigaContab.CodPC = Gea.GetGBL_CONTOIVAERARIO
                 ObjRigaContab.Controp = WSCONTO
                 ObjRigaContab.ImpDare = Me.PAGAM_IVALIQ
                 .MovimentiContabilita_Righe.Add(ObjRigaContab)
@@ -276,7 +276,7 @@ Partial Public Class Liquidazione
         SQL = SQL & " WHERE LT_DATALIQ = " & CSQL(Me._DataLiq, ConvSQL.CS_Data)
         ' Returns 0 when storing the references fails. By then the entries above have already been
         ' saved.
-        If ExecuteSQL(SQL) <> ErrInt.NO_ERRORI Then
+        If ExecuteSQL(SQL) <> ErrInt.NoErr Then
             Return 0
         Else
             Return RifMovCont

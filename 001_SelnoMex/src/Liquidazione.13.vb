@@ -2,7 +2,7 @@ Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
 Imports ClsB_Base.IO
-Imports GeaData
+Imports LormeTo
 Imports GarroNor
 Imports System.Xml
 Imports System.Xml.Schema
@@ -238,7 +238,7 @@ Partial Public Class Liquidazione
                         Do While CursoreDett.Read()
                             Dim Esenz As String = Conv(CursoreDett.FieldValue("LI_ESENZ"), vbString, "")
                             If Conv(Esenz, vbString, "") <> "" Then
-                                Dim MyEsenz As Esenzione = GeaHelpers.GetEsenz(Esenz)
+                                Dim MyEsenz As Esenzione = Gea.GetEsenz(Esenz)
                                 If MyEsenz.EscludiDaIVP Then
 
                                     ImpVendite = ImpVendite - Conv(CursoreDett.FieldValue("LI_TOTIMPONVEN"), vbDouble, "")
@@ -276,7 +276,7 @@ Partial Public Class Liquidazione
                         ' On a mismatch only the stored suspended VAT is added to sales VAT and
                         ' taxable totals stay as they are. On a match both sales and purchase
                         ' taxable and VAT are adjusted.
-                        If Arrotonda(IvaSospDifferenze, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False) <> Arrotonda(CalcoloIvaSOSP, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False) Then
+                        If Arrotonda(IvaSospDifferenze, Gea.GBL_ARROTONDAMENTO_EURO, False) <> Arrotonda(CalcoloIvaSOSP, Gea.GBL_ARROTONDAMENTO_EURO, False) Then
                             Dim Str As String = "Data Liquidazione : " + Conv(AData, vbString, "") + vbCrLf
                             Str &= "Attenzione ! I totali delle differenze dovuti alla liquidazione IVA x cassa/data documento non corrispondono" & vbCrLf
                             Str &= "Verificare/Modificare i dati riepilogativi prima di inviare il flusso" & vbCrLf
@@ -335,19 +335,19 @@ Partial Public Class Liquidazione
 
                             ' Single keeps about seven significant digits, so the 0.05 tolerance
                             ' is applied to values already cut to that precision.
-                            Dim DaVersare As Single = Arrotonda(IvaVendite + Interessi + IVADebitoPeriodoPrec + IvaAcconto, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                            Dim Disponibile As Single = Arrotonda(IvaAcquisti + Acconto + IVACreditoPeriodoPrec, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                            Dim Differenza As Single = Arrotonda(DaVersare - Disponibile, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                            Dim DaVersare As Single = Arrotonda(IvaVendite + Interessi + IVADebitoPeriodoPrec + IvaAcconto, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                            Dim Disponibile As Single = Arrotonda(IvaAcquisti + Acconto + IVACreditoPeriodoPrec, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                            Dim Differenza As Single = Arrotonda(DaVersare - Disponibile, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-                            Differenza = Arrotonda(Differenza - IVAVersata, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False) 'tolgo i versamenti del periodo
+                            Differenza = Arrotonda(Differenza - IVAVersata, Gea.GBL_ARROTONDAMENTO_EURO, False) 'tolgo i versamenti del periodo
 
                             ' The 0.05 band absorbs rounding; a result inside it leaves both
                             ' opening balances at zero.
                             If Differenza > 0.05 Then
-                                IVACreditoPeriodoPrec = Arrotonda(Differenza, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                                IVACreditoPeriodoPrec = Arrotonda(Differenza, Gea.GBL_ARROTONDAMENTO_EURO, False)
                             End If
                             If Differenza < -0.05 Then
-                                IVADebitoPeriodoPrec = Arrotonda(Differenza * (-1), GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                                IVADebitoPeriodoPrec = Arrotonda(Differenza * (-1), Gea.GBL_ARROTONDAMENTO_EURO, False)
                             End If
                         End If
                     End If
@@ -357,11 +357,11 @@ Partial Public Class Liquidazione
                         ' zero: sales VAT + interest + prior debt - purchase VAT - advance - prior
                         ' credit - paid + this period's credit. For example 1000 + 0 + 0 - 700 - 0
                         ' - 100 - 200 + 0 = 0, so nothing is logged.
-                        Dim DaVersare As Single = Arrotonda(IvaVendite + Interessi + IVADebitoPeriodoPrec, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                        Dim Disponibile As Single = Arrotonda(IvaAcquisti + Acconto + IVACreditoPeriodoPrec, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
-                        Dim Differenza As Single = Arrotonda(DaVersare - Disponibile, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                        Dim DaVersare As Single = Arrotonda(IvaVendite + Interessi + IVADebitoPeriodoPrec, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                        Dim Disponibile As Single = Arrotonda(IvaAcquisti + Acconto + IVACreditoPeriodoPrec, Gea.GBL_ARROTONDAMENTO_EURO, False)
+                        Dim Differenza As Single = Arrotonda(DaVersare - Disponibile, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
-                        Differenza = Arrotonda(Differenza - IVAVersata, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False) 'tolgo i versamenti del periodo
+                        Differenza = Arrotonda(Differenza - IVAVersata, Gea.GBL_ARROTONDAMENTO_EURO, False) 'tolgo i versamenti del periodo
 
                         Dim IVACreditoQuestoPeriodo As Double = Conv(Cursore_Liq.FieldValue("LT_IVAACREDITO"), vbDouble, "")
                         ' A negative payment with no stored credit is treated as a credit of the
@@ -369,7 +369,7 @@ Partial Public Class Liquidazione
                         If IVACreditoQuestoPeriodo = 0 And IVAVersata < 0 Then
                             IVACreditoQuestoPeriodo = IVAVersata * (-1)
                         End If
-                        Differenza = Arrotonda(Differenza + IVACreditoQuestoPeriodo, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+                        Differenza = Arrotonda(Differenza + IVACreditoQuestoPeriodo, Gea.GBL_ARROTONDAMENTO_EURO, False)
 
                         If Differenza < 0 Then Differenza = Differenza * (-1)
 

@@ -58,7 +58,7 @@ Partial Public Class Liquidazione
             TrattaCampi(TIPO, ListFields, "LT_IVADASOSP", .IVADASOSP, 0, 9, "Diff.IVA x Cassa/DataDoc.",,,,, "")
 
             'Dati in blob
-            If TIPO = TipoTrattaCampi.CopiaData Then
+            If TIPO = TipoTrattaCampi.CopyToDB Then
                 'Pulisco il BLOB
                 .Blob = ""
                 .CopiaInBlob("PERCASSA_IMPONVEN", .PERCASSA_IMPONVEN)
@@ -73,7 +73,7 @@ Partial Public Class Liquidazione
             ' This call has to sit between the two blocks: on copy it takes the freshly built
             ' blob, and on read it fills Blob before the values are unpacked.
             TrattaCampi(TIPO, ListFields, "LT_BLOB", .Blob, "", 32000, "Varie",,,,, "")
-            If TIPO = TipoTrattaCampi.Lettura Then
+            If TIPO = TipoTrattaCampi.CopyFromDB Then
                 ' Keys must match those used with CopiaInBlob exactly. A key that is not found
                 ' goes through Conv to Double.
                 .PERCASSA_IMPONVEN = Conv(CopiaDaBlob("PERCASSA_IMPONVEN"), VariantType.Double, "")

@@ -2,8 +2,8 @@ Imports ClsB_Base
 Imports ClsB_Base.MathFunctions
 Imports ClsB_Base.Printer
 Imports ClsB_Base.UC_Component
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 Imports System.Windows.Forms
 Imports ClsB_BaseUC
 
@@ -231,7 +231,7 @@ Partial Public Class Liquidazione
     End If
 
     wMsg = "Questa operazione esegue il calcolo dell'IVA e la stampa dei registri IVA" & vbCrLf
-    PrinterRegistri = Stampa_DbClassSetPrinter(TypePrint.Stampante, False, "", True, "ASK", wMsg, False)
+    PrinterRegistri = Stampa_DbClassSetPrinter(TypePrint.Text, False, "", True, "ASK", wMsg, False)
     ' A cancelled printer choice returns 0, the same as success, with nothing saved.
     If PrinterRegistri Is Nothing Then
       Return 0

@@ -1,5 +1,5 @@
 Imports ClsB_Base.Global
-Imports GeaData.GeaHelpers
+Imports LormeTo.Gea
 
 
 Partial Public Class Liquidazione

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Liquidazione
     Inherits DBClass
@@ -66,7 +66,7 @@ Partial Public Class Liquidazione
             DataDa_Originaria = Me.Sta_DaData
             DataA_Originaria = Me.Sta_AData
             If Me.TipoRegistro = TipoRegistroIVA.Vendite Then
-                If GeaHelpers.GBL_GESTIONE_IVAXAUTOTRASPORTATORI Then
+                If Gea.GBL_GESTIONE_IVAXAUTOTRASPORTATORI Then
                     W_STRWHERE = W_STRWHERE & " AND (TM_FA_NON_POSTICIPARE_SUREGIVA = " & CSQL(True, ConvSQL.Booleano, False) & ") "
                     W_STRWHERE = W_STRWHERE & ") "
                     ' Rows flagged not to be postponed are taken from the current period. Other
@@ -88,21 +88,21 @@ Partial Public Class Liquidazione
                 ' Sales also pull in the self-invoice causale, so those rows can be collected into
                 ' the self-invoice sections below.
                 W_STRWHERE = W_STRWHERE & "(" & _
-                                          "(TM_CAUSALE >= " & CSQL(GeaHelpers.GetGBL_PRIMACAUSCONTFATTCLI, ConvSQL.Numero, False) & " AND " & _
-                                          "TM_CAUSALE <= " & CSQL(GeaHelpers.GetGBL_ULTIMACAUSCONTFATTCLI, ConvSQL.Numero, False) & ") or " & _
-                                          "TM_CAUSALE = " & CSQL(GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR, ConvSQL.Numero, False) & ")"
+                                          "(TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTCLI, ConvSQL.Numero, False) & " AND " & _
+                                          "TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTCLI, ConvSQL.Numero, False) & ") or " & _
+                                          "TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR, ConvSQL.Numero, False) & ")"
             End If
             If Me.TipoRegistro = TipoRegistroIVA.Acquisti Then
                 W_STRWHERE = W_STRWHERE & "(" & _
-                                          "TM_CAUSALE >= " & CSQL(GeaHelpers.GetGBL_PRIMACAUSCONTFATTFOR, ConvSQL.Numero, False) & " AND " & _
-                                          "TM_CAUSALE <= " & CSQL(GeaHelpers.GetGBL_ULTIMACAUSCONTFATTFOR, ConvSQL.Numero, False) & ")"
+                                          "TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTFOR, ConvSQL.Numero, False) & " AND " & _
+                                          "TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTFOR, ConvSQL.Numero, False) & ")"
                 ' Each register type fills its own 30-point band of the progress bar: sales 0-30,
                 ' purchases 30-60, receipts 60-90.
                 Perc_iniz = 30
             End If
             If Me.TipoRegistro = TipoRegistroIVA.Corrispettivi Then
                 W_STRWHERE = W_STRWHERE & "(" & _
-                                          "TM_CAUSALE = " & CSQL(GeaHelpers.GetGBL_CAUSCONT_CORRISPETTIVI, ConvSQL.Numero, False) & ")"
+                                          "TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_CORRISPETTIVI, ConvSQL.Numero, False) & ")"
                 Perc_iniz = 60
             End If
 
@@ -143,11 +143,11 @@ Partial Public Class Liquidazione
                 If Me.TipoRegistro = TipoRegistroIVA.Vendite Then
 
                     'LIQUIDAZIONE IVA
-                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") >= Conv(GeaHelpers.GetGBL_PRIMACAUSCONTFATTCLI, VariantType.String, "") And Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") <= Conv(GeaHelpers.GetGBL_ULTIMACAUSCONTFATTCLI, VariantType.String, "") Then
+                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") >= Conv(Gea.GetGBL_PRIMACAUSCONTFATTCLI, VariantType.String, "") And Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") <= Conv(Gea.GetGBL_ULTIMACAUSCONTFATTCLI, VariantType.String, "") Then
                         W_LIQIVA = True
                         ' The receipts causale is kept out of the sales register even when it
                         ' falls inside the invoice range.
-                        If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = GeaHelpers.GetGBL_CAUSCONT_CORRISPETTIVI Then W_LIQIVA = False
+                        If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = Gea.GetGBL_CAUSCONT_CORRISPETTIVI Then W_LIQIVA = False
                         ' A new series closes the previous one with its totals, then resets the
                         ' counters and prints a new header. On the first qualifying row SEZIONALE
                         ' is still empty, so StampaRegistro_Totali also runs before any detail.
@@ -178,20 +178,20 @@ Partial Public Class Liquidazione
                     End If
                     ' Self-invoice rows are not printed as detail here. Their TM_NUMERO is stored
                     ' by series and printed in the sections after the loop.
-                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR Then
+                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR Then
                         Select Case CStr(Conv(RS_TEMP.FieldValue("TM_TIPOPROT"), VariantType.String, ""))
-                            Case GeaHelpers.GBL_SERIEPROTACQINTRA_BENI
+                            Case Gea.GBL_SERIEPROTACQINTRA_BENI
                                 ' The array grows by one, and the new number is written at the new
                                 ' upper bound.
                                 ReDim Preserve TABAUTOFATTURA_BI(UBound(TABAUTOFATTURA_BI) + 1)
                                 TABAUTOFATTURA_BI(UBound(TABAUTOFATTURA_BI)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
-                            Case GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI
+                            Case Gea.GBL_SERIEPROTACQINTRA_SERVIZI
                                 ReDim Preserve TABAUTOFATTURA_SI(UBound(TABAUTOFATTURA_SI) + 1)
                                 TABAUTOFATTURA_SI(UBound(TABAUTOFATTURA_SI)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
-                            Case GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI
+                            Case Gea.GBL_SERIEPROTACQEXTRA_SERVIZI
                                 ReDim Preserve TABAUTOFATTURA_SE(UBound(TABAUTOFATTURA_SE) + 1)
                                 TABAUTOFATTURA_SE(UBound(TABAUTOFATTURA_SE)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
-                            Case GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE
+                            Case Gea.GBL_SERIEPROT_REVERSE_CHARGE
                                 ReDim Preserve TABAUTOFATTURA_RC(UBound(TABAUTOFATTURA_RC) + 1)
                                 TABAUTOFATTURA_RC(UBound(TABAUTOFATTURA_RC)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
                             ' Any series not listed above goes into the group printed with the key
@@ -206,12 +206,12 @@ Partial Public Class Liquidazione
                 If Me.TipoRegistro = TipoRegistroIVA.Acquisti Then
 
                     'LIQUIDAZIONE IVA
-                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") >= GeaHelpers.GetGBL_PRIMACAUSCONTFATTFOR And Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") <= GeaHelpers.GetGBL_ULTIMACAUSCONTFATTFOR Then
+                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") >= Gea.GetGBL_PRIMACAUSCONTFATTFOR And Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") <= Gea.GetGBL_ULTIMACAUSCONTFATTFOR Then
                         W_LIQIVA = True
                         ' The self-invoice causale is left out of the purchase detail. On this
                         ' register it is only collected below when it lies inside the purchase
                         ' range, because the query selects no other causale.
-                        If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR Then W_LIQIVA = False
+                        If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR Then W_LIQIVA = False
                         If W_LIQIVA And Conv(RS_TEMP.FieldValue("TM_TIPOPROT"), VariantType.String, "") <> Conv(SEZIONALE, VariantType.String, "") Then
                             StampaRegistro_Totali()
                             SEZIONALE = Conv(RS_TEMP.FieldValue("TM_TIPOPROT"), VariantType.String, "")
@@ -236,18 +236,18 @@ Partial Public Class Liquidazione
                             End If
                         End If
                     End If
-                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = GeaHelpers.GetGBL_CAUSCONT_AUTOFATTURAFOR Then
+                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR Then
                         Select Case CStr(Conv(RS_TEMP.FieldValue("TM_TIPOPROT"), VariantType.String, ""))
-                            Case GeaHelpers.GBL_SERIEPROTACQINTRA_BENI
+                            Case Gea.GBL_SERIEPROTACQINTRA_BENI
                                 ReDim Preserve TABAUTOFATTURA_BI(UBound(TABAUTOFATTURA_BI) + 1)
                                 TABAUTOFATTURA_BI(UBound(TABAUTOFATTURA_BI)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
-                            Case GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI
+                            Case Gea.GBL_SERIEPROTACQINTRA_SERVIZI
                                 ReDim Preserve TABAUTOFATTURA_SI(UBound(TABAUTOFATTURA_SI) + 1)
                                 TABAUTOFATTURA_SI(UBound(TABAUTOFATTURA_SI)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
-                            Case GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI
+                            Case Gea.GBL_SERIEPROTACQEXTRA_SERVIZI
                                 ReDim Preserve TABAUTOFATTURA_SE(UBound(TABAUTOFATTURA_SE) + 1)
                                 TABAUTOFATTURA_SE(UBound(TABAUTOFATTURA_SE)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
-                            Case GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE
+                            Case Gea.GBL_SERIEPROT_REVERSE_CHARGE
                                 ReDim Preserve TABAUTOFATTURA_RC(UBound(TABAUTOFATTURA_RC) + 1)
                                 TABAUTOFATTURA_RC(UBound(TABAUTOFATTURA_RC)) = Conv(RS_TEMP.FieldValue("TM_NUMERO"), VariantType.Long, "")
                             Case Else
@@ -259,7 +259,7 @@ Partial Public Class Liquidazione
 
                 If Me.TipoRegistro = TipoRegistroIVA.Corrispettivi Then
                     'LIQUIDAZIONE IVA
-                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = GeaHelpers.GetGBL_CAUSCONT_CORRISPETTIVI Then
+                    If Conv(RS_TEMP.FieldValue("TM_CAUSALE"), VariantType.String, "") = Gea.GetGBL_CAUSCONT_CORRISPETTIVI Then
                         W_LIQIVA = True
                         If W_LIQIVA And Conv(RS_TEMP.FieldValue("TM_TIPOPROT"), VariantType.String, "") <> Conv(SEZIONALE, VariantType.String, "") Then
                             StampaRegistro_Totali()
@@ -303,10 +303,10 @@ Partial Public Class Liquidazione
 
             ' The self-invoice sections always print in this fixed order, with the catch-all group
             ' last.
-            StampaRegistro_AutoFattura(GeaHelpers.GBL_SERIEPROTACQINTRA_BENI)
-            StampaRegistro_AutoFattura(GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI)
-            StampaRegistro_AutoFattura(GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI)
-            StampaRegistro_AutoFattura(GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE)
+            StampaRegistro_AutoFattura(Gea.GBL_SERIEPROTACQINTRA_BENI)
+            StampaRegistro_AutoFattura(Gea.GBL_SERIEPROTACQINTRA_SERVIZI)
+            StampaRegistro_AutoFattura(Gea.GBL_SERIEPROTACQEXTRA_SERVIZI)
+            StampaRegistro_AutoFattura(Gea.GBL_SERIEPROT_REVERSE_CHARGE)
             StampaRegistro_AutoFattura("ALTRE")
 
             StampaRegistro_Riepilogo()

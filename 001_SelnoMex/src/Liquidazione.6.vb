@@ -53,13 +53,13 @@ Partial Public Class Liquidazione
             VRIGA1 = "REGISTRO DELLE VENDITE DAL " & Conv(Sta_DaData, VariantType.String) & " AL " & Conv(Sta_AData, VariantType.String)
             Select Case CStr(Conv(SEZIONALE, VariantType.String))
                 Case ""
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROTACQINTRA_BENI
+                Case "AF" & Gea.GBL_SERIEPROTACQINTRA_BENI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI BENI INTRACOMUNITARI"
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI
+                Case "AF" & Gea.GBL_SERIEPROTACQINTRA_SERVIZI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI SERVIZI INTRACOMUNITARI"
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI
+                Case "AF" & Gea.GBL_SERIEPROTACQEXTRA_SERVIZI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI SERVIZI EXTRACOMUNITARI"
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE
+                Case "AF" & Gea.GBL_SERIEPROT_REVERSE_CHARGE
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI REVERSE CHARGE"
                 Case "AFALTRE"
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI DIVERSI _______________"
@@ -94,15 +94,15 @@ Partial Public Class Liquidazione
             VRIGA1 = "REGISTRO DEGLI ACQUISTI DAL " & Conv(Sta_DaData, VariantType.String) & " AL " & Conv(Sta_AData, VariantType.String)
             Select Case CStr(Conv(SEZIONALE, VariantType.String))
                 Case ""
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROTACQINTRA_BENI
+                Case "AF" & Gea.GBL_SERIEPROTACQINTRA_BENI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI BENI INTRACOMUNITARI"
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI
+                Case "AF" & Gea.GBL_SERIEPROTACQINTRA_SERVIZI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI SERVIZI INTRACOMUNITARI"
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI
+                Case "AF" & Gea.GBL_SERIEPROTACQEXTRA_SERVIZI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI SERVIZI EXTRACOMUNITARI"
-                Case "AF" & GeaData.GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE
+                Case "AF" & Gea.GBL_SERIEPROT_REVERSE_CHARGE
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI REVERSE CHARGE"
-                Case GeaData.GeaHelpers.GBL_SERIEPROTACQEXTRA_BENI
+                Case Gea.GBL_SERIEPROTACQEXTRA_BENI
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI BENI EXTRACOMUNITARI"
                 Case "AFALTRE"
                     VRIGA1 = VRIGA1 & " SEZIONALE ACQUISTI DIVERSI _______________"

@@ -1,6 +1,6 @@
 Imports ClsB_Base.ModPrinter
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Liquidazione
     Inherits DBClass      ' classe padre
@@ -46,16 +46,16 @@ Partial Public Class Liquidazione
         Dim cnt As Integer
         Dim ConfrontoSerieProt As String = Conv(SerieProt, VariantType.String, "")
         Select Case ConfrontoSerieProt
-            Case GeaHelpers.GBL_SERIEPROTACQINTRA_BENI
+            Case Gea.GBL_SERIEPROTACQINTRA_BENI
                 ' Element 0 of each self-invoice array is never used, so an upper bound of 0 means
                 ' the series has no documents; leaving here prints no header and no empty
                 ' register.
                 If UBound(TABAUTOFATTURA_BI) = 0 Then Exit Sub
-            Case GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI
+            Case Gea.GBL_SERIEPROTACQINTRA_SERVIZI
                 If UBound(TABAUTOFATTURA_SI) = 0 Then Exit Sub
-            Case GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI
+            Case Gea.GBL_SERIEPROTACQEXTRA_SERVIZI
                 If UBound(TABAUTOFATTURA_SE) = 0 Then Exit Sub
-            Case GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE
+            Case Gea.GBL_SERIEPROT_REVERSE_CHARGE
                 If UBound(TABAUTOFATTURA_RC) = 0 Then Exit Sub
             Case Else
                 If UBound(TABAUTOFATTURA_ALTRE) = 0 Then Exit Sub
@@ -71,7 +71,7 @@ Partial Public Class Liquidazione
 
         'Stampo dettaglio scalando l'array degli autofatture
         Select Case CStr(Conv(SerieProt, VariantType.String, ""))
-            Case GeaHelpers.GBL_SERIEPROTACQINTRA_BENI
+            Case Gea.GBL_SERIEPROTACQINTRA_BENI
                 For cnt = 1 To UBound(TABAUTOFATTURA_BI)
                     StampaDettaglio((TABAUTOFATTURA_BI(cnt)))
                 Next
@@ -79,19 +79,19 @@ Partial Public Class Liquidazione
                 ' the Case Else series prints but keeps no separate total.
                 TOT_IMPON_AF_BI = TOTIMPON
                 TOT_IMPOSTA_AF_BI = TOTIMPOSTA
-            Case GeaHelpers.GBL_SERIEPROTACQINTRA_SERVIZI
+            Case Gea.GBL_SERIEPROTACQINTRA_SERVIZI
                 For cnt = 1 To UBound(TABAUTOFATTURA_SI)
                     StampaDettaglio((TABAUTOFATTURA_SI(cnt)))
                 Next
                 TOT_IMPON_AF_SI = TOTIMPON
                 TOT_IMPOSTA_AF_SI = TOTIMPOSTA
-            Case GeaHelpers.GBL_SERIEPROTACQEXTRA_SERVIZI
+            Case Gea.GBL_SERIEPROTACQEXTRA_SERVIZI
                 For cnt = 1 To UBound(TABAUTOFATTURA_SE)
                     StampaDettaglio((TABAUTOFATTURA_SE(cnt)))
                 Next
                 TOT_IMPON_AF_SE = TOTIMPON
                 TOT_IMPOSTA_AF_SE = TOTIMPOSTA
-            Case GeaHelpers.GBL_SERIEPROT_REVERSE_CHARGE
+            Case Gea.GBL_SERIEPROT_REVERSE_CHARGE
                 For cnt = 1 To UBound(TABAUTOFATTURA_RC)
                     StampaDettaglio((TABAUTOFATTURA_RC(cnt)))
                 Next
@@ -257,7 +257,7 @@ Partial Public Class Liquidazione
                 ' own row, e.g. 1000.00/220.00 cash-basis with 600.00/132.00 split payment gives
                 ' 400.00/88.00 "IVA Per Cassa" and 600.00/132.00 "Split Payment". Any other rate
                 ' stays wholly cash-basis.
-                If (Conv(Obj_Liquidazione.TABPERCIVA, VariantType.Single, "") = GeaHelpers.GetGBL_IVAORD()) And (W_IVA_SOLO_IVASOSP <> 0) Then
+                If (Conv(Obj_Liquidazione.TABPERCIVA, VariantType.Single, "") = Gea.GetGBL_IVAORD()) And (W_IVA_SOLO_IVASOSP <> 0) Then
                     W_IMPON = Arrotonda(W_IMPON - W_IMPON_SOLO_IVASOSP)
                     W_IVA = Arrotonda(W_IVA - W_IVA_SOLO_IVASOSP)
 

@@ -1,7 +1,7 @@
 Imports ClsB_Base.Global
 
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Liquidazione
 
@@ -180,7 +180,7 @@ Partial Public Class Liquidazione
                 ' Unknown codes keep their VAT.
                 Dim togliEsenz As Boolean = False
                 If Conv(lRiga.ESENZ, VariantType.String, "") <> "" Then
-                    esen = GeaHelpers.GetEsenz(Conv(lRiga.ESENZ, VariantType.String, ""))
+                    esen = Gea.GetEsenz(Conv(lRiga.ESENZ, VariantType.String, ""))
                     If esen.Exist Then
                         If Conv(esen.PercIVA, VariantType.Single, "") = 0 Then
                             togliEsenz = True
@@ -199,10 +199,10 @@ Partial Public Class Liquidazione
 
                 ' Each row is rounded before the totals are summed. With a step of 0.01, two rows
                 ' of 1.004 give 2.00, not 2.01.
-                lRiga.TOTIMPONVEN = Arrotonda(lRiga.TOTIMPONVEN, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IMPONVENINTRA = Arrotonda(lRiga.IMPONVENINTRA, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.TOTIVAVEN = Arrotonda(lRiga.TOTIVAVEN, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IVAVENINTRA = Arrotonda(lRiga.IVAVENINTRA, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                lRiga.TOTIMPONVEN = Arrotonda(lRiga.TOTIMPONVEN, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IMPONVENINTRA = Arrotonda(lRiga.IMPONVENINTRA, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.TOTIVAVEN = Arrotonda(lRiga.TOTIVAVEN, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IVAVENINTRA = Arrotonda(lRiga.IVAVENINTRA, Gea.GBL_ARROTONDAMENTO_EURO)
 
             End If
 
@@ -213,7 +213,7 @@ Partial Public Class Liquidazione
                 Dim togliEsenz As Boolean = False
                 Dim esen As Esenzione
                 If Conv(lRiga.ESENZ, VariantType.String, "") <> "" Then
-                    esen = GeaHelpers.GetEsenz(Conv(lRiga.ESENZ, VariantType.String, ""))
+                    esen = Gea.GetEsenz(Conv(lRiga.ESENZ, VariantType.String, ""))
                     If esen.Exist Then
                         If Conv(esen.PercIVA, VariantType.Single, "") = 0 Then
                             togliEsenz = True
@@ -236,15 +236,15 @@ Partial Public Class Liquidazione
                     lRiga.ACCONTO = totLiq.TABIMPOINDED
                 End If
 
-                lRiga.TOTIMPONACQ = Arrotonda(lRiga.TOTIMPONACQ, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IMPONACQINTRA = Arrotonda(lRiga.IMPONACQINTRA, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IMPONACQEXTRA = Arrotonda(lRiga.IMPONACQEXTRA, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IMPONACQ_REVERSECHARGE = Arrotonda(lRiga.IMPONACQ_REVERSECHARGE, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.TOTIVAACQ = Arrotonda(lRiga.TOTIVAACQ, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IVAACQINTRA = Arrotonda(lRiga.IVAACQINTRA, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.ExtraCommunityPurchaseVat = Arrotonda(lRiga.ExtraCommunityPurchaseVat, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IVAACQ_REVERSECHARGE = Arrotonda(lRiga.IVAACQ_REVERSECHARGE, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.ACCONTO = Arrotonda(lRiga.ACCONTO, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                lRiga.TOTIMPONACQ = Arrotonda(lRiga.TOTIMPONACQ, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IMPONACQINTRA = Arrotonda(lRiga.IMPONACQINTRA, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IMPONACQEXTRA = Arrotonda(lRiga.IMPONACQEXTRA, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IMPONACQ_REVERSECHARGE = Arrotonda(lRiga.IMPONACQ_REVERSECHARGE, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.TOTIVAACQ = Arrotonda(lRiga.TOTIVAACQ, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IVAACQINTRA = Arrotonda(lRiga.IVAACQINTRA, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.ExtraCommunityPurchaseVat = Arrotonda(lRiga.ExtraCommunityPurchaseVat, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IVAACQ_REVERSECHARGE = Arrotonda(lRiga.IVAACQ_REVERSECHARGE, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.ACCONTO = Arrotonda(lRiga.ACCONTO, Gea.GBL_ARROTONDAMENTO_EURO)
 
             End If
 
@@ -261,8 +261,8 @@ Partial Public Class Liquidazione
                 End If
 
 
-                lRiga.IMPONCORR = Arrotonda(lRiga.IMPONCORR, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                lRiga.IVACORR = Arrotonda(lRiga.IVACORR, GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IMPONCORR = Arrotonda(lRiga.IMPONCORR, Gea.GBL_ARROTONDAMENTO_EURO)
+                lRiga.IVACORR = Arrotonda(lRiga.IVACORR, Gea.GBL_ARROTONDAMENTO_EURO)
 
             End If
             newColl.Add(lRiga)

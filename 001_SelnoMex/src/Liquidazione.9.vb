@@ -1,5 +1,5 @@
 Imports ClsB_Base.Global
-Imports GeaData.GeaHelpers
+Imports LormeTo.Gea
 Imports ClsB_Base.DBFunct
 Imports ClsB_Base.DBClass
 Imports System.Windows.Forms
@@ -15,7 +15,7 @@ Partial Public Class Liquidazione
             PMessaggio &= PTitoloStampa & vbCrLf
             PMessaggio &= "ATTENZIONE !! I valori riportati sono stati generati in precedenza e potrebbe essere necessario ripetere la Stampa dei Registri IVA (o modificare i totali da essa calcolati)"
 
-            PrinterRegistri = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.TypeLandscape, PDF, "", True, "ASK", PMessaggio, False)
+            PrinterRegistri = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Text, PDF, "", True, "ASK", PMessaggio, False)
             ' Returns 0 when no printer is set up, the same value as a completed print.
             If PrinterRegistri Is Nothing Then Return (0)
 
@@ -166,7 +166,7 @@ Partial Public Class Liquidazione
                     If Not (PLiq_Riga.ESENZ = "ZZ" And PLiq_Riga.PERCINDED = 99 And PLiq_Riga.PERCIVA = 99) Then
 
                         If Conv(PLiq_Riga.ESENZ, VariantType.String) <> "" Then
-                            Dim E As GeaData.Esenzione = GetEsenz(PLiq_Riga.ESENZ)
+                            Dim E As LormeTo.Esenzione = GetEsenz(PLiq_Riga.ESENZ)
                             ' An exemption flagged EscludiDaIVP shows "(FC)" in place of the rate.
                             If E.EscludiDaIVP Then PercIva = "(FC)"
                         End If

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class Liquidazione
     Inherits ClsB_Base.DBClass
@@ -139,7 +139,7 @@ Partial Public Class Liquidazione
 
         ' Grid columns and ordering are set only when this global flag is on. Otherwise the
         ' management window fields keep their defaults.
-        If GeaHelpers.GBL_TABE00_GESTWND Then
+        If Gea.GBL_TABE00_GESTWND Then
             ' Riferimento Window Gestione
             WindowGestione_DLL = "SelnoMex.dll"
             WindowGestione_Nome = "TABE08LIQ_WPF"

@@ -1,4 +1,4 @@
-Imports GeaData.GeaHelpers
+Imports LormeTo.Gea
 Imports ClsB_Base.Global
 
 Partial Public Class Liquidazione
@@ -12,8 +12,8 @@ Partial Public Class Liquidazione
     ''' </summary>
     Private Sub StampaDettaglio(ByVal NumMovimento As Long)
 
-        Dim MovCont As GeaData.MovimentoContabilita
-        Dim MovRighe_RigaLetta As GeaData.MovimentiContabilita_Riga
+        Dim MovCont As LormeTo.MovimentoContabilita
+        Dim MovRighe_RigaLetta As LormeTo.MovimentiContabilita_Riga
         Dim PrimaRigaStampata As Boolean
         Dim SbilImpon As Double
         Dim SbilIVA As Double
@@ -29,7 +29,7 @@ Partial Public Class Liquidazione
         End If
 
         '---------------------
-        MovCont = New GeaData.MovimentoContabilita(NumMovimento, True)
+        MovCont = New LormeTo.MovimentoContabilita(NumMovimento, True)
         '---------------------
 
         PrimaRigaStampata = True
@@ -130,17 +130,17 @@ Partial Public Class Liquidazione
                     CodITES = ""
                     CodIntraCEE = ""
                     If CodFornitore <> "" Then
-                        Dim F As GeaData.Anag
+                        Dim F As LormeTo.Anag
                         F = GetAnag(CodFornitore)
                         RagSocFornitore = Conv(F.DatiAnag.RagSoc, VariantType.Empty)
 
                         If Conv(RagSocFornitore, VariantType.String) = "" Then RagSocFornitore = "Cod. " & CodFornitore & ": " & "ANAGR. NON TROVATA"
 
-                        If F.Ites = GeaData.GEA_AnagraficaITES.ANAG_ITES_B Then
+                        If F.Ites = LormeTo.GEA_AnagraficaITES.ANAG_ITES_B Then
                             CodITES = "**"
                         End If
 
-                        If F.Ites = GeaData.GEA_AnagraficaITES.ANAG_ITES_C Then
+                        If F.Ites = LormeTo.GEA_AnagraficaITES.ANAG_ITES_C Then
                             CodIntraCEE = "**"
                             ClienteCestaStanziale = True
                         End If
@@ -253,7 +253,7 @@ Partial Public Class Liquidazione
                                         ' rate, non-deductible percentage and grouping, are taken
                                         ' off this row.
                                         NumeroFatturaSQL = "SELECT TF_NUMERO FROM FF_TFAT " & _
-                                                           "WHERE TF_RIFMOVCONT = " & ClsB_Base.DBFunct.CSQL(NumMovContFT_NC, ClsB_Base.ConvSQL.NO)
+                                                           "WHERE TF_RIFMOVCONT = " & ClsB_Base.DBFunct.CSQL(NumMovContFT_NC, ClsB_Base.ConvSQL.LONG_CV)
 
                                         Dim CFrFatt As ClsB_Base.DBReader
                                         CFrFatt = New ClsB_Base.DBReader(Nothing, Nothing, NumeroFatturaSQL)
@@ -261,13 +261,13 @@ Partial Public Class Liquidazione
                                             Dim NumeroFatt As Long = 0
                                             NumeroFatt = Conv(CFrFatt.FieldValue("TF_NUMERO"), VariantType.Long)
 
-                                            Dim FattForn As GeaData.FatturaFornitore
+                                            Dim FattForn As LormeTo.FatturaFornitore
 
-                                            FattForn = New GeaData.FatturaFornitore(NumeroFatt, True)
+                                            FattForn = New LormeTo.FatturaFornitore(NumeroFatt, True)
                                             Dim ImponExcludeFromReverseCharge As Double = 0
                                             Dim IVAExcludeFromReverseCharge As Double = 0
 
-                                            Dim RifIVA As New GeaData.VatRow
+                                            Dim RifIVA As New LormeTo.VatRow
                                             RifIVA.PercIVA = MovRighe_RigaLetta.Fa_PercIVA
                                             RifIVA.PercINDED = MovRighe_RigaLetta.Fa_PercInded
                                             RifIVA.Esenz = MovRighe_RigaLetta.Fa_RaggrIVA

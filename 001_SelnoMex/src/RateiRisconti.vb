@@ -187,7 +187,7 @@ Public Class RateiRisconti
                 Dim RR As New RateiRisconti(Cod)
                 lvi.SubItems.Add(String.Format(GetGBL_FORMAT_DOUBLE_S(), RR.ImportoAnno(DataChiusura)))
             Next
-            Dim l As New Log("Caricata ListView Ratei/Risconti. Oggetto " & Me.GetType.ToString, Log.LogType.INFO, "", #1/1/1900#, "")
+            Dim l As New Log("Caricata ListView Ratei/Risconti. Oggetto " & Me.GetType.ToString, Log.LogType.LTInfo, "", #1/1/1900#, "")
         Catch ex As Exception
         End Try
     End Sub

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -149,7 +149,7 @@ Public Class IvaCassaWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
         '-- Riempio i combo
-        GeaHelpers.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
 
         '-- Recupero i dati
         If Not TEXTBOX_IVAxCASSA Is Nothing Then

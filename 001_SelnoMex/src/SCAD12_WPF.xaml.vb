@@ -4,12 +4,12 @@ Imports System.Windows.Input
 Imports System.Windows.Media
 Imports ClsB_Base
 Imports ClsB_Base.Constants
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 Imports ClsB_Base.IO
 Imports System.Net.Mail
 Imports System.ComponentModel
-Imports GeaData.Gea_Constants
+Imports LormeTo.Gea
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports ClsB_Base.Enums.BaseEnums
@@ -37,7 +37,7 @@ Public Class PaymentDeadlinesWindow
                                 }
 
     Public Function QS_SCAD() As String
-        Dim a_TK_SC As New GeaData.Scadenzario()
+        Dim a_TK_SC As New LormeTo.Scadenzario()
         Return a_TK_SC.Get_QS_SCADUTA
     End Function
 
@@ -105,12 +105,12 @@ Public Class PaymentDeadlinesWindow
         '
         ' Riempimento combo
         '
-        GeaData.GeaHelpers.SetComboBox_TipoScadenze(ComboTipo)
-        GeaData.GeaHelpers.SetComboBox_Modalita(ComboModalita)
+        Gea.SetComboBox_TipoScadenze(ComboTipo)
+        Gea.SetComboBox_Modalita(ComboModalita)
         ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.CliFor, "Debitore/Creditore", "", True, True, False)
-        GeaData.GeaHelpers.SetComboBox_CliFor(ComboAgente, GeaData.GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE())
-        GeaData.GeaHelpers.SetComboBox_ContoCorrente(ComboContoCorrente)
-        GeaData.GeaHelpers.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE())
+        Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Gea.SetComboBox_Progetto(ComboProgetto)
 
         '
         ' Valori iniziali
@@ -151,7 +151,7 @@ Public Class PaymentDeadlinesWindow
         Label_Totali.Text = ""
         UC_ListWiew.Visibility = Windows.Visibility.Collapsed
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.FunctionSQL, "", GlobalFileType.AllFile, New GeaData.Scadenzario())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.FunctionSQL, "", GlobalFileType.AllFile, New LormeTo.Scadenzario())
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", Global.ClsB_Base.GlobalLanguage.Language_IT)
@@ -201,7 +201,7 @@ Public Class PaymentDeadlinesWindow
 
 
     Public Sub StampaPerClienti()
-        Dim a_SC As New GeaData.Scadenzario()
+        Dim a_SC As New LormeTo.Scadenzario()
         a_SC.StampaPerCliente(ComponiSELEZ(), True)
     End Sub
 
@@ -216,9 +216,9 @@ Public Class PaymentDeadlinesWindow
         Try
 
             If ComboTipo.Text = "PASSIVE" Then
-                a_Chiave_Scad.Tipo = GeaData.GEA_TipoScadenze.Passive
+                a_Chiave_Scad.Tipo = LormeTo.GEA_TipoScadenze.Passive
             Else
-                a_Chiave_Scad.Tipo = GeaData.GEA_TipoScadenze.Attive
+                a_Chiave_Scad.Tipo = LormeTo.GEA_TipoScadenze.Attive
             End If
             a_Chiave_Scad.CliFor = Conv(DRV("SC_CLIFOR"), VariantType.String)
             a_Chiave_Scad.DataScad = Conv(DRV("SC_DATASCAD"), VariantType.Date)
@@ -248,7 +248,7 @@ Public Class PaymentDeadlinesWindow
         Chiave_Scad = Chiave_Scad.GetKeyDefaultValue()
 
         If ComboTipo.Text = "PASSIVE" Then
-            Chiave_Scad.Tipo = GeaData.GEA_TipoScadenze.Passive
+            Chiave_Scad.Tipo = LormeTo.GEA_TipoScadenze.Passive
         End If
         GestioneRecord(Chiave_Scad, True)
 
@@ -342,11 +342,11 @@ Public Class PaymentDeadlinesWindow
 
 
         If ComboTipo.Text = "PASSIVE" Then
-            a_SELECT = a_SELECT & " AND SC_TIPO = " & ClsB_Base.CSQL(GeaData.GEA_TipoScadenze.Passive, ConvSQL.TypeInteger, False)
-            ListKey.Tipo = GeaData.GEA_TipoScadenze.Passive
+            a_SELECT = a_SELECT & " AND SC_TIPO = " & ClsB_Base.CSQL(LormeTo.GEA_TipoScadenze.Passive, ConvSQL.TypeInteger, False)
+            ListKey.Tipo = LormeTo.GEA_TipoScadenze.Passive
         Else
-            a_SELECT = a_SELECT & " AND SC_TIPO = " & ClsB_Base.CSQL(GeaData.GEA_TipoScadenze.Attive, ConvSQL.TypeInteger, False)
-            ListKey.Tipo = GeaData.GEA_TipoScadenze.Attive
+            a_SELECT = a_SELECT & " AND SC_TIPO = " & ClsB_Base.CSQL(LormeTo.GEA_TipoScadenze.Attive, ConvSQL.TypeInteger, False)
+            ListKey.Tipo = LormeTo.GEA_TipoScadenze.Attive
         End If
 
         Dim a_Var As String
@@ -452,7 +452,7 @@ Public Class PaymentDeadlinesWindow
     Public Sub FGo(Optional ByVal LoadCollectionManager As Boolean = True, Optional ByVal ReloadDataSetOnly As Boolean = False)
 
         Dim a_Sql As String
-        Dim a_Mast As New GeaData.Scadenzario()
+        Dim a_Mast As New LormeTo.Scadenzario()
 
         a_Sql = ComponiSELEZ()
 
@@ -592,7 +592,7 @@ Public Class PaymentDeadlinesWindow
                     Dim Chiave_Scad As Scadenzario_Chiave
                     Chiave_Scad = GetPKScad(DRV)
 
-                    Dim Scad As New GeaData.Scadenzario(Chiave_Scad)
+                    Dim Scad As New LormeTo.Scadenzario(Chiave_Scad)
 
                     Dim DataScad As String
 
@@ -603,7 +603,7 @@ Public Class PaymentDeadlinesWindow
                     Dim BA_cab As String = ClsB_Base.Conv(Scad.BANCAAPP.Cab, VariantType.String)
 
                     Dim Cliente As String = ClsB_Base.Conv(Chiave_Scad.CliFor, VariantType.String)
-                    Dim Anag As New GeaData.AnagRead(Cliente)
+                    Dim Anag As New LormeTo.AnagRead(Cliente)
                     Dim Importo As Double = ClsB_Base.Conv(Scad.Importo, VariantType.Double)
 
                     Dim Riga As String = ""
@@ -636,7 +636,7 @@ Public Class PaymentDeadlinesWindow
 
         Catch ex As Exception
             Dim ErrGen As New Errore()
-            ErrGen.UnExpectedError(Global.ClsB_Base.ErrInt.ERR_APS_GENERIC, Traduci("Operazione fallita", Global.ClsB_Base.GlobalLanguage.Language_IT), ex)
+            ErrGen.UnExpectedError(Global.ClsB_Base.ErrInt.Generic, Traduci("Operazione fallita", Global.ClsB_Base.GlobalLanguage.Language_IT), ex)
             IOWriteTextFile(FileOut, Rows)
         End Try
 
@@ -698,7 +698,7 @@ Public Class PaymentDeadlinesWindow
 
                 Me.Cursor = Cursors.Wait
 
-                Dim a_scad As New GeaData.Scadenzario()
+                Dim a_scad As New LormeTo.Scadenzario()
 
                 a_scad.ImportaDaCSV_ChiudiScadAttive(a_FileCSV,
                                                      UC_MenuBar.LabelEstr,
@@ -778,7 +778,7 @@ Public Class PaymentDeadlinesWindow
             Dim CC_MovimentoMult As String = ""
             Dim CC_Banca As String = ""
             ' Di default il CC di contabilità scelto
-            Dim GBL_MASTRO_CC_DA_STAMPARE_MOV_CONTAB As String = GeaData.GeaHelpers.GBL_CONTOCASSA
+            Dim GBL_MASTRO_CC_DA_STAMPARE_MOV_CONTAB As String = Gea.GBL_CONTOCASSA
 
             If MovimentoMultiplo = True Then
                 CC_MovimentoMult = ClsB_Base.GlobForm.LoadSearchForm("TA_CONTOCORRENTE",
@@ -825,7 +825,7 @@ Public Class PaymentDeadlinesWindow
                 Dim NuovoMovContRIGA As New MovimentiContabilita_Riga
 
                 If MovimentoMultiplo = True Then
-                    NumeroNuovoMovimento = GeaData.GeaHelpers.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True)
+                    NumeroNuovoMovimento = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True)
                     NuovoMovCont = New MovimentoContabilita(NumeroNuovoMovimento)
                     ' Causale PAGAMENTI
                     '11	M	PAGAMENTI 	          S	S	MP		SC
@@ -919,7 +919,7 @@ Public Class PaymentDeadlinesWindow
                                         DescrPag = "Rif.Doc." & Conv(PK.NumDoc, VariantType.String) & "-" & Conv(PK.DataDoc, VariantType.String)
                                     End If
 
-                                    Dim Scad As New GeaData.Scadenzario(PK)
+                                    Dim Scad As New LormeTo.Scadenzario(PK)
 
                                     Scad.DescriPagam = DescrPag
                                     Scad.ImportoPagato = ImportoPagato
@@ -960,7 +960,7 @@ Public Class PaymentDeadlinesWindow
                                         CodPC = NewCliFor.ContoCliente
                                     End If
                                     If Me.ComboTipo.Text <> "PASSIVE" Then
-                                        If GetGBL_OPZIONEEFFETTI() = GeaData.Gea_Constants.ParamPath_OpzioneEffetti.EFFETTIDAPRESENTARE Then
+                                        If GetGBL_OPZIONEEFFETTI() = LormeTo.Gea_Constants.ParamPath_OpzioneEffetti.EFFETTIDAPRESENTARE Then
                                             If NewModalita = "RB" Or NewModalita = "TR" Or Modalita_RBATT = "RI" Then
                                                 CodPC = GBL_CONTOEFFETTIDAPRES
                                             End If
@@ -1177,7 +1177,7 @@ Public Class PaymentDeadlinesWindow
             From.Close()
             From = Nothing
 
-            Dim a_scad As New GeaData.Scadenzario()
+            Dim a_scad As New LormeTo.Scadenzario()
             a_scad.Effetti_AssegnaCC(DT, CC_Origine, BollImportoMaxRisp, a_ModalitaSel)
 
             ' Ricarica il data set
@@ -1199,9 +1199,9 @@ Public Class PaymentDeadlinesWindow
         a_ModalitaSel = Mid(a_ModalitaSel, 1, 2)
 
         Dim CC_Origine As String = ClsB_Base.Form.GetComboBox_Value(ComboContoCorrente)
-        Dim CC_Tipo As GeaData.GEA_TipoScadenze = GeaData.GEA_TipoScadenze.Attive
+        Dim CC_Tipo As LormeTo.GEA_TipoScadenze = LormeTo.GEA_TipoScadenze.Attive
         If ComboTipo.Text = "PASSIVE" Then
-            CC_Tipo = GeaData.GEA_TipoScadenze.Passive
+            CC_Tipo = LormeTo.GEA_TipoScadenze.Passive
         End If
 
         ' Richiesta data
@@ -1241,7 +1241,7 @@ Public Class PaymentDeadlinesWindow
 
             Me.Cursor = Cursors.Wait
 
-            Dim a_scad As New GeaData.Scadenzario()
+            Dim a_scad As New LormeTo.Scadenzario()
             Dim a_msg2 = a_scad.Effetti_Pagamento(DT, CC_Tipo, a_ModalitaSel, CC_Origine, DataPagam)
             Me.Cursor = Nothing
 
@@ -1278,7 +1278,7 @@ Public Class PaymentDeadlinesWindow
             From = Nothing
 
             Me.Cursor = Cursors.Wait
-            Dim a_scad As New GeaData.Scadenzario()
+            Dim a_scad As New LormeTo.Scadenzario()
             a_scad.Effetti_StampaEffetti(DT, a_ModalitaSel, CC_Origine)
             Me.Cursor = Nothing
 

@@ -127,7 +127,7 @@ Module Spesometro2017
                Dim wOKNOTACREDITO As Boolean = False
 
                Select Case CurTipo_Value
-                  Case GeaData.GeaHelpers.GetGBL_TIPOFATTURA_NOTACREDITO()
+                  Case Gea.GetGBL_TIPOFATTURA_NOTACREDITO()
                      wOKNOTACREDITO = True
                End Select
                RowCounter += 1
@@ -144,7 +144,7 @@ Module Spesometro2017
 
                Dim OKx As Boolean = True
 
-               Dim c As GeaData.TipoFatture = GeaData.GeaHelpers.GetTipoFat(ClsB_Base.Global.Conv(r.FieldValue("TF_TIPO"), VariantType.String))
+               Dim c As LormeTo.TipoFatture = Gea.GetTipoFat(ClsB_Base.Global.Conv(r.FieldValue("TF_TIPO"), VariantType.String))
                ' From 2019 onward, the starting value comes from the document type's own
                ' INCLUDIINSPESOMETRO flag. Before 2019 every invoice starts as included.
                If Year(DaDataReg) >= 2019 Then OKx = c.INCLUDIINSPESOMETRO
@@ -181,11 +181,11 @@ Module Spesometro2017
                                                               "E")
 
                   End If
-                  Dim DatiAnag2 As GeaData.AnagRead = New GeaData.AnagRead(w_TFAT_CLICF, "*")
+                  Dim DatiAnag2 As LormeTo.AnagRead = New LormeTo.AnagRead(w_TFAT_CLICF, "*")
 
                   Spesometro_2017_DatiAnag_CliFor(myXmlTextWriter, "EC", DatiAnag2, w_ITES)
 
-                  Dim fatture1 As New GeaData.FatturaClienti(pNumDocum)
+                  Dim fatture1 As New LormeTo.FatturaClienti(pNumDocum)
                   fatture1.Valorizza(False)
 
 
@@ -219,7 +219,7 @@ Module Spesometro2017
                   Dim OkDTE2 As Boolean = True
                   Dim altriDati As Boolean = False
 
-                  For Each CurDocValoriva1 As GeaData.Documenti_Valorizza_IVA In fatture1.GetColl_Valorizza_IVA
+                  For Each CurDocValoriva1 As LormeTo.Documenti_Valorizza_IVA In fatture1.GetColl_Valorizza_IVA
                      ' VAT rows where both the taxable amount and the tax are zero are not
                      ' reported.
                      If CurDocValoriva1.Impon <> 0 Or CurDocValoriva1.Impos <> 0 Then
@@ -230,12 +230,12 @@ Module Spesometro2017
                      End If
                   Next
 
-                  For Each CurDocValorEsen1 As GeaData.Documenti_Valorizza_Esenz In fatture1.GetColl_Valorizza_Esenz
+                  For Each CurDocValorEsen1 As LormeTo.Documenti_Valorizza_Esenz In fatture1.GetColl_Valorizza_Esenz
                      altriDati = True
                      Dim OkDTE3 As Boolean = True
 
-                     Dim TEsenz As GeaData.Esenzione
-                     TEsenz = New GeaData.Esenzione(CurDocValorEsen1.Esenz)
+                     Dim TEsenz As LormeTo.Esenzione
+                     TEsenz = New LormeTo.Esenzione(CurDocValorEsen1.Esenz)
 
                      Spesometro_2017_ScriviDatiRiepilogo(myXmlTextWriter, CurDocValorEsen1.Impon, 0, 0, ClsB_Base.Global.Conv(TEsenz.FPA_Natura, VariantType.String))
                   Next
@@ -342,7 +342,7 @@ Module Spesometro2017
 
 
                Select Case w_TIPO1
-                  Case GeaData.GeaHelpers.GetGBL_TIPOFATTURA_NOTACREDITO()
+                  Case Gea.GetGBL_TIPOFATTURA_NOTACREDITO()
                      wOKNOTACREDITO1 = True
                End Select
 
@@ -357,7 +357,7 @@ Module Spesometro2017
                End Try
 
                Dim OK1 As Boolean = True
-               Dim c As GeaData.TipoFatture = GeaData.GeaHelpers.GetTipoFat(ClsB_Base.Global.Conv(r.FieldValue("TF_TIPO"), VariantType.String))
+               Dim c As LormeTo.TipoFatture = Gea.GetTipoFat(ClsB_Base.Global.Conv(r.FieldValue("TF_TIPO"), VariantType.String))
                If Year(DaDataReg) >= 2019 Then OK1 = c.INCLUDIINSPESOMETRO
                If ClsB_Base.Global.Conv(wEscludiDaSpesometro1, VariantType.Boolean) = True Then OK1 = CBool(False)
                If wOKTFATTURACONT_Da_GBL_PAR1 = False And wOKNOTACREDITO1 = False Then OK1 = CBool(False)
@@ -388,7 +388,7 @@ Module Spesometro2017
                                                         "R")
                   End If
 
-                  Dim DatiAnag2 As GeaData.AnagRead = GeaData.GeaHelpers.GetAnagRead(w_TFAT_CLICF1)
+                  Dim DatiAnag2 As LormeTo.AnagRead = Gea.GetAnagRead(w_TFAT_CLICF1)
                   Spesometro_2017_DatiAnag_CliFor(myXmlTextWriter, "RP", DatiAnag2, w_ITES1)
 
                   Dim pEscludiDaRevCharge As Boolean = False
@@ -402,7 +402,7 @@ Module Spesometro2017
                   If RevCharge Or wReversServizi Then pEscludiDaRevCharge = True
 
 
-                  Dim fatture3 As New GeaData.FatturaFornitore(pNumDocum1, pEscludiDaRevCharge)
+                  Dim fatture3 As New LormeTo.FatturaFornitore(pNumDocum1, pEscludiDaRevCharge)
                   fatture3.Valorizza(False)
 
                   SP2017_TotImpon_DTR += ClsB_Base.Global.Conv(fatture3.GetTotImponEuro(), VariantType.Double)
@@ -443,13 +443,13 @@ Module Spesometro2017
                   Dim Ok2 As Boolean = True
                   Dim SolaEsenzione As Boolean = False
 
-                  For Each CurDocValoriva3 As GeaData.Documenti_Valorizza_IVA In fatture3.GetColl_Valorizza_IVA
+                  For Each CurDocValoriva3 As LormeTo.Documenti_Valorizza_IVA In fatture3.GetColl_Valorizza_IVA
                      Dim pImpon As Double = CurDocValoriva3.Impon
                      Dim pImpostaIva As Double = CurDocValoriva3.Impos
                      Dim pImposINDED As Double = 0
                      Dim pImponINDED As Double = 0
-                     Dim pIvaERRATO As GeaData.VatRow
-                     pIvaERRATO = New GeaData.VatRow()
+                     Dim pIvaERRATO As LormeTo.VatRow
+                     pIvaERRATO = New LormeTo.VatRow()
 
                      With pIvaERRATO
                         .PercIVA = CurDocValoriva3.PercIVA
@@ -472,8 +472,8 @@ Module Spesometro2017
                         pImpostaIva = fatture3.EscludiDaReverseCharge_GetValue(pIvaERRATO, "IVA")
 
                         If pImpon <> 0 Or pImpostaIva <> 0 Then
-                           pImponINDED = ClsB_Base.Global.Arrotonda(pImponINDED - pImpon, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO)
-                           pImposINDED = ClsB_Base.Global.Arrotonda(pImposINDED - pImpostaIva, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                           pImponINDED = ClsB_Base.Global.Arrotonda(pImponINDED - pImpon, Gea.GBL_ARROTONDAMENTO_EURO)
+                           pImposINDED = ClsB_Base.Global.Arrotonda(pImposINDED - pImpostaIva, Gea.GBL_ARROTONDAMENTO_EURO)
                         End If
 
                      End If
@@ -496,11 +496,11 @@ Module Spesometro2017
 
                   Next
 
-                  For Each CurDocValorEsen3 As GeaData.Documenti_Valorizza_Esenz In fatture3.GetColl_Valorizza_Esenz
+                  For Each CurDocValorEsen3 As LormeTo.Documenti_Valorizza_Esenz In fatture3.GetColl_Valorizza_Esenz
                      SolaEsenzione = True
 
-                     Dim TEsenz As GeaData.Esenzione
-                     TEsenz = New GeaData.Esenzione(CurDocValorEsen3.Esenz)
+                     Dim TEsenz As LormeTo.Esenzione
+                     TEsenz = New LormeTo.Esenzione(CurDocValorEsen3.Esenz)
 
                      Spesometro_2017_ScriviDatiRiepilogo(myXmlTextWriter, CurDocValorEsen3.Impon, 0, 0, ClsB_Base.Global.Conv(TEsenz.FPA_Natura, VariantType.String))
                   Next
@@ -510,8 +510,8 @@ Module Spesometro2017
                   ' the body always contains at least one DatiRiepilogo.
                   If SolaEsenzione = False Then ' AGGIUNGO VALORI FITTIZI PER VISUALIZZARE IL DR IN OUTPUT
                      Dim OKOK As Boolean = False
-                     Dim fatture3a As New GeaData.FatturaFornitore(pNumDocum1, True)
-                     For Each MyFattRiga As GeaData.FattureFornitore_Riga In fatture3a.FattureFornitore_Righe
+                     Dim fatture3a As New LormeTo.FatturaFornitore(pNumDocum1, True)
+                     For Each MyFattRiga As LormeTo.FattureFornitore_Riga In fatture3a.FattureFornitore_Righe
                         OKOK = True
                         Dim pImpon2 As Double = MyFattRiga.Prodotto.Importo
                         Dim wiva3 As Double = MyFattRiga.Prodotto.Iva.PercIVA
@@ -519,9 +519,9 @@ Module Spesometro2017
                         ' GetGBL_IVAORD. Its tax is recomputed as amount times rate / 100,
                         ' rounded. Example: 150 at 22 gives 33.
                         If MyFattRiga.Prodotto.Iva.PercIVA = 0 Then
-                           wiva3 = GeaData.GeaHelpers.GetGBL_IVAORD
+                           wiva3 = Gea.GetGBL_IVAORD
                         End If
-                        Dim wimpos1 As Double = ClsB_Base.Global.Arrotonda(pImpon2 * wiva3 / 100, GeaData.GeaHelpers.GBL_ARROTONDAMENTO_EURO)
+                        Dim wimpos1 As Double = ClsB_Base.Global.Arrotonda(pImpon2 * wiva3 / 100, Gea.GBL_ARROTONDAMENTO_EURO)
 
                         Dim Ok4 As Boolean = True
                         Spesometro_2017_ScriviDatiRiepilogo(myXmlTextWriter, pImpon2, wiva3, wimpos1, "")
@@ -824,7 +824,7 @@ Module Spesometro2017
    ''' </summary>
    Public Sub Spesometro_2017_DatiAnag_CliFor(ByRef myXmlTextWriter As System.Xml.XmlTextWriter,
                                               ByVal w_EmesseRicetute_PrestatoreCommittente As String,
-                                              ByVal ClsAnag As GeaData.AnagRead,
+                                              ByVal ClsAnag As LormeTo.AnagRead,
                                               ByVal wITES As String)
 
       Dim Ok1 As Boolean = True
@@ -846,7 +846,7 @@ Module Spesometro2017
             End If
          End If
       Else
-         Dim nazioni As New GeaData.Nazioni(ClsB_Base.Global.Conv(ClsAnag.DatiAnag.Naz, VariantType.String, ""))
+         Dim nazioni As New LormeTo.Nazioni(ClsB_Base.Global.Conv(ClsAnag.DatiAnag.Naz, VariantType.String, ""))
          wNAZIONE = ClsB_Base.Global.Conv(nazioni.Sigla_Int2, VariantType.String, "")
          ' When the country record has no two-letter code, the first two characters of the VAT
          ' number are used.
@@ -950,7 +950,7 @@ Module Spesometro2017
       Dim D1 As String = ClsAnag.DatiAnag.Indi & ClsAnag.DatiAnag.Indi2
       myXmlTextWriter.WriteElementString("Indirizzo", D1)
 
-      Dim CAP As String = GeaData.GeaHelpers.SetCapxAE(ClsAnag.DatiAnag.Zip)
+      Dim CAP As String = Gea.SetCapxAE(ClsAnag.DatiAnag.Zip)
       myXmlTextWriter.WriteElementString("CAP", CAP)
 
 

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 Partial Public Class VatSettlementWindow
 
@@ -73,7 +73,7 @@ Partial Public Class VatSettlementWindow
 
         '*** COMBO BOX ***
         'DATA CONTO CORRENTE
-        Call GeaHelpers.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Call Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
 
         'NASCONDI PANNELLO 
         PanelAmministratore.Visibility = Windows.Visibility.Collapsed
@@ -89,10 +89,10 @@ Partial Public Class VatSettlementWindow
 
 
         'LABEL  IVA DA SOSP./CASSA
-        If GeaHelpers.GetGBL_GESTIONE_IVAXCASSA = True Then
+        If Gea.GetGBL_GESTIONE_IVAXCASSA = True Then
             ' When both options are set, the cash-basis label is used because it is tested first.
             LabelIVADASOSP.Text = "Diff.Liq.IVA x Cassa"
-        ElseIf GeaHelpers.GetGBL_LIQIVAxDATADOC = True Then
+        ElseIf Gea.GetGBL_LIQIVAxDATADOC = True Then
             LabelIVADASOSP.Text = "Diff.Liq.IVA x Dt.Doc."
         End If
 

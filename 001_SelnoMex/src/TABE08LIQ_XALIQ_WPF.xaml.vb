@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 
 ''' <summary>
 ''' Interaction logic for TABE08LIQ_XALIQ_WPF.xaml
@@ -32,7 +32,7 @@ Partial Public Class VatLiquidationWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
 
-        GeaHelpers.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
 
         ' The panel is only hidden, so its two amounts are still read into and loaded from each
         ' row.
@@ -194,7 +194,7 @@ Partial Public Class VatLiquidationWindow
             STRING1 = STRING1 & "Esenz.:" & [Global].ConvSSFixedLength([Global].Conv(ElemArray.ESENZ, VariantType.String, ""), 2, False)
 
             STRING1 = STRING1 & " "
-            Dim Esenzione As GeaData.Esenzione = GeaHelpers.GetEsenz([Global].Conv(ElemArray.ESENZ, VariantType.String, ""))
+            Dim Esenzione As LormeTo.Esenzione = Gea.GetEsenz([Global].Conv(ElemArray.ESENZ, VariantType.String, ""))
 
             STRING1 = STRING1 + [Global].Conv(Esenzione.Descrizione, VariantType.String, "")
 

@@ -33,11 +33,11 @@ Public Class FixedAssetWindow
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        GeaData.GeaHelpers.SetComboBox_CategoriaCespite(Me.ComboCategoria)
+        Gea.SetComboBox_CategoriaCespite(Me.ComboCategoria)
 
         Me.RBEvasiTutti.IsChecked = True
 
-        Me.SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.E_COMANDOSQL, "", Nothing, New GeaData.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing))
+        Me.SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.E_COMANDOSQL, "", Nothing, New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing))
 
         Call CreaBarraMenu()
 
@@ -161,7 +161,7 @@ Public Class FixedAssetWindow
     ''' Carica grid con dati richiesti
     ''' </summary>
     Public Sub FGo(Optional ByVal LoadCollectionManager As Boolean = True, Optional ReloadDataSetOnly As Boolean = False)
-        Dim Tbl As New GeaData.Cespite
+        Dim Tbl As New LormeTo.Cespite
 
         Dim SELEZ As String = ComponiSELEZ()
 
@@ -194,7 +194,7 @@ RiprovaDa1:
             GoTo RiprovaDa1
 
         End If
-        Dim CC As New GeaData.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
+        Dim CC As New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
         CC.StampaSimulataInfrannuale(Dt, Nothing, False)
 
 
@@ -224,7 +224,7 @@ RiprovaDa1:
 
         Dim SELEZ As String = ComponiSELEZ()
 
-        Dim CC As New GeaData.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
+        Dim CC As New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
         Call CC.StampaRegistro(SELEZ, Conv(Valore, VariantType.Integer, ""), False)
 
         Me.Cursor = Nothing
@@ -281,7 +281,7 @@ RiprovaDa1:
             If Result = System.Windows.Forms.DialogResult.Yes Then
                 Me.Cursor = Cursors.Wait
 
-                Dim CC As New GeaData.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
+                Dim CC As New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
                 Call CC.EseguiAmmortamentoAnnuale(Dt, Anticipo, UC_MenuBar.LabelEstr)
 
                 Me.Cursor = Nothing
@@ -325,7 +325,7 @@ RiprovaDa1:
 
                 Me.Cursor = Cursors.Wait
 
-                Dim CC As New GeaData.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
+                Dim CC As New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing)
                 Call CC.CreaScrittureDiAmmortamento(Conv(Dt, VariantType.Date, ""), Nothing)
 
                 Me.Cursor = Nothing

@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports GeaData
+Imports LormeTo
 Imports GarroNor
 Imports System.Windows
 Imports System.Windows.Controls
@@ -52,10 +52,10 @@ Partial Public Class VatRegistersWindow
 
         ' If both options are on, cash-basis VAT wins. If neither is on, the labels stay empty and
         ' the fields keep their zeros.
-        If GeaHelpers.GetGBL_GESTIONE_IVAXCASSA Then
+        If Gea.GetGBL_GESTIONE_IVAXCASSA Then
             LabelDiffLiqIVA1.Text = "INCASSATO da Fatt.con IVA PER CASSA"
             LabelDiffLiqIVA2.Text = "PAGATO su Fatt.con IVA PER CASSA"
-        ElseIf GeaHelpers.GetGBL_LIQIVAxDATADOC Then
+        ElseIf Gea.GetGBL_LIQIVAxDATADOC Then
             LabelDiffLiqIVA1.Text = "Diff. su Liq.IVA per Data Doc."
             LabelDiffLiqIVA2.Text = LabelDiffLiqIVA1.Text
         Else
@@ -121,12 +121,12 @@ Partial Public Class VatRegistersWindow
 
             PanelDiffIVASosp.ToolTip = Traduci("Imponibile e IVA incassati nel periodo derivati da fatture con IVA in Sospensione" & vbCrLf &
                                          WrkContab_StampeElenchi_ToolTip, GlobalLanguage.Current, True, True, False)
-            If GeaHelpers.GetGBL_GESTIONE_IVAXCASSA Then
+            If Gea.GetGBL_GESTIONE_IVAXCASSA Then
                 PanelDiffLiqIVA1.ToolTip = Traduci("Imponibile e IVA del periodo derivati da fatture con IVA per cassa", GlobalLanguage.Current, True, True, False) & vbCrLf &
                                             Traduci("Il calcolo viene eseguito in base a quanto indicato nelle scadenze pagate/incassate", GlobalLanguage.Current, True, True, False) & vbCrLf &
                                             WrkContab_StampeElenchi_ToolTip
                 PanelDiffLiqIVA2.ToolTip = PanelDiffLiqIVA1.ToolTip
-            ElseIf GeaHelpers.GetGBL_LIQIVAxDATADOC Then
+            ElseIf Gea.GetGBL_LIQIVAxDATADOC Then
                 PanelDiffLiqIVA1.ToolTip = Traduci("Differenze Imponibile/IVA per Liquidazione IVA", GlobalLanguage.Current, True, True, False) & vbCrLf &
                                             Traduci("verranno escluse (valore negativo) le fatture registrate nel periodo ma con data documento precedente", GlobalLanguage.Current, True, True, False) & vbCrLf &
                                             Traduci("ed incluse (valore positivo) le fatture con data documento compresa nel periodo ma registrate successivamente", GlobalLanguage.Current, True, True, False) & vbCrLf &
@@ -326,7 +326,7 @@ Partial Public Class VatRegistersWindow
             ' computing.
             VerificareIvaSosp = True
             CalcolaIncassiIvaSosp()
-            If GeaHelpers.GetGBL_GESTIONE_IVAXCASSA Or GeaHelpers.GetGBL_LIQIVAxDATADOC Then
+            If Gea.GetGBL_GESTIONE_IVAXCASSA Or Gea.GetGBL_LIQIVAxDATADOC Then
                 CalcolaDifferenzeLiqIva_Attive()
                 CalcolaDifferenzeLiqIva_Passive()
             End If
@@ -342,7 +342,7 @@ Partial Public Class VatRegistersWindow
         ' Years before 2000 are treated as unset dates and ignored.
         If Data.Year < 2000 Then Exit Sub
         CalcolaIncassiIvaSosp()
-        If GeaHelpers.GetGBL_GESTIONE_IVAXCASSA Or GeaHelpers.GetGBL_LIQIVAxDATADOC Then
+        If Gea.GetGBL_GESTIONE_IVAXCASSA Or Gea.GetGBL_LIQIVAxDATADOC Then
             CalcolaDifferenzeLiqIva_Attive()
             CalcolaDifferenzeLiqIva_Passive()
         End If

@@ -6,8 +6,8 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 ''' <summary>
 ''' Interaction logic for cont42_wpf.xaml

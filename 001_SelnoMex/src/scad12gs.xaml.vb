@@ -8,17 +8,17 @@ Imports ClsB_Base.Form
 Imports ClsB_Base
 Imports ClsB_Base.GlobalF35
 Imports ClsB_BaseUC
-Imports GeaData
-Imports GeaData.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor
 
 Public Class ScadenzaWindow
 
-    Private KeyScad As GeaData.Scadenzario_Chiave
+    Private KeyScad As LormeTo.Scadenzario_Chiave
     Private IsInsert As Boolean
-    Private ClsScad As GeaData.Scadenzario
+    Private ClsScad As LormeTo.Scadenzario
 
-    Public Sub New(ByVal iKeyScad As GeaData.Scadenzario_Chiave, ByVal iIsInsert As Boolean)
+    Public Sub New(ByVal iKeyScad As LormeTo.Scadenzario_Chiave, ByVal iIsInsert As Boolean)
 
         ' This call is required by the designer.
         InitializeComponent()
@@ -30,7 +30,7 @@ Public Class ScadenzaWindow
 
         GeaForm.VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(IsInsert, New GeaData.Scadenzario, , Nothing, , True)
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.Scadenzario, , Nothing, , True)
         AddHandler Me.UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler Me.UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler Me.UC_MenuBar.FDelete, AddressOf Me.EliminaRecord
@@ -53,10 +53,10 @@ Public Class ScadenzaWindow
         ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.CliFor)
         AddHandler LinkTableCliFor.CodChanged, AddressOf CodCliforChanged
 
-        GeaHelpers.SetComboBox_Divisa(ComboDivisa)
-        GeaHelpers.SetComboBox_Modalita(ComboModalita)
-        GeaHelpers.SetComboBox_Progetto(ComboProgetto)
-        GeaHelpers.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Gea.SetComboBox_Divisa(ComboDivisa)
+        Gea.SetComboBox_Modalita(ComboModalita)
+        Gea.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
 
         ' ABI, CAB and C/C stay locked until the user asks for them from the menu, after the
         ' message in GestioneABICABCC.
@@ -96,10 +96,10 @@ Public Class ScadenzaWindow
 
 
     Public Sub CodCliforChanged(Cod As String, DR As DataRow)
-        Dim objAnag As GeaData.Anag
+        Dim objAnag As LormeTo.Anag
         ' Bank details are overwritten only when the selected customer or supplier exists.
         ' Otherwise the current values stay.
-        objAnag = GeaHelpers.GetAnag(Cod)
+        objAnag = Gea.GetAnag(Cod)
         If objAnag.Exist Then
             TextBanca.Text = objAnag.BANCAAPP.Banca
             TextABI.Text = objAnag.BANCAAPP.Abi
@@ -179,7 +179,7 @@ Public Class ScadenzaWindow
                 Exit Sub
             End If
 
-            Dim objScad As New GeaData.Scadenzario(KeyScad)
+            Dim objScad As New LormeTo.Scadenzario(KeyScad)
 
             ' A return value of 0 closes the window with DialogResult True. Any other value keeps
             ' the window open and shows the refusal message.
@@ -223,7 +223,7 @@ Public Class ScadenzaWindow
             ' The paid amount is entered after the bank account is chosen, and it defaults to 0.
             dblImporto = Conv(ClsB_Base.GlobalF35.Wpf_InputBox("Inserire l'importo pagato", , Conv(0, VariantType.String)), VariantType.Double)
 
-            Dim objScad As New GeaData.Scadenzario(KeyScad)
+            Dim objScad As New LormeTo.Scadenzario(KeyScad)
 
             Dim IDMovCont As Long
 
@@ -265,7 +265,7 @@ Public Class ScadenzaWindow
             End If
 
 
-            Dim objScad As New GeaData.Scadenzario(KeyScad)
+            Dim objScad As New LormeTo.Scadenzario(KeyScad)
 
             Dim Ris As Long
 
@@ -336,10 +336,10 @@ Public Class ScadenzaWindow
 
         If KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then
 
-            objFatt = New GeaData.FatturaFornitore(CLng(NuovoCodFatt))
+            objFatt = New LormeTo.FatturaFornitore(CLng(NuovoCodFatt))
 
         Else
-            objFatt = New GeaData.FatturaClienti(CLng(NuovoCodFatt))
+            objFatt = New LormeTo.FatturaClienti(CLng(NuovoCodFatt))
 
         End If
 
@@ -362,7 +362,7 @@ Public Class ScadenzaWindow
         ' When saving, the key controls are read back only in insert mode. When editing, the key
         ' passed to the constructor is kept, so any changes made in PanelKey are not written back.
         If Direction = ClsB_Base.Global.GlobalIOMode.SetFormControls Or IsInsert = True Then
-            Dim objScad As New GeaData.Scadenzario(KeyScad)
+            Dim objScad As New LormeTo.Scadenzario(KeyScad)
 
             objScad.SetDefaultListaChiavi()
 
@@ -380,7 +380,7 @@ Public Class ScadenzaWindow
         ' A new Scadenzario is built from KeyScad on every call, so when saving, KeyScad must
         ' already hold the key values from the form. That is why btnOk_Click and EliminaRecord
         ' call AssociaControlliKey first.
-        ClsScad = New GeaData.Scadenzario(KeyScad)
+        ClsScad = New LormeTo.Scadenzario(KeyScad)
 
         If Direction = ClsB_Base.Global.GlobalIOMode.SaveFormControlsOnClass Then
             Dim Msg As String
@@ -453,10 +453,10 @@ Public Class ScadenzaWindow
                 IDFattura = CLng(Conv(TextRifFatt.Text, VariantType.Long))
                 Paga = ""
                 If KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then
-                    Fattura = New GeaData.FatturaFornitore(IDFattura)
+                    Fattura = New LormeTo.FatturaFornitore(IDFattura)
                     Paga = Fattura.PagamConv
                 Else
-                    Fattura = New GeaData.FatturaClienti(IDFattura)
+                    Fattura = New LormeTo.FatturaClienti(IDFattura)
                     Paga = Fattura.PagamConv
                 End If
                 Dim theToolTip As String
@@ -542,7 +542,7 @@ Public Class ScadenzaWindow
         ' constructor.
         AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.SaveFormControlsOnClass)
 
-        ClsScad = New GeaData.Scadenzario(KeyScad)
+        ClsScad = New LormeTo.Scadenzario(KeyScad)
 
         Dim Err As Integer
 
@@ -678,9 +678,9 @@ Public Class ScadenzaWindow
         IDCC = Form.GetComboBox_Value(Me.ComboContoCorrente)
 
 
-        Dim objCC As GeaData.ContoCorrente
+        Dim objCC As LormeTo.ContoCorrente
         Dim ContoCorrenteIBAN As String
-        objCC = GeaHelpers.GetContoCorrente(IDCC)
+        objCC = Gea.GetContoCorrente(IDCC)
 
         ContoCorrenteIBAN = objCC.CC.IBAN
 
@@ -700,7 +700,7 @@ Public Class ScadenzaWindow
             Exit Sub
         End If
 
-        Dim objDCBI As New GeaData.DistintaCBI("MV")
+        Dim objDCBI As New LormeTo.DistintaCBI("MV")
         Dim Ris As String
 
         ' With a zero amount nothing is generated and no message is shown.

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaData
+Imports LormeTo
 Imports GarroNor.ALRINO
 Imports GarroNor.GeaForm
 Imports ClsB_BaseUC

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ClsB_Base
 Imports GarroNor
-Imports GeaData
+Imports LormeTo
 
 Public Class TotalsByDalrivikWindow
     Inherits System.Windows.Window
@@ -16,7 +16,7 @@ Public Class TotalsByDalrivikWindow
     ''' </summary>
     Private Sub CONT12DALRIVIK_WPF_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
         ProcessNumber = 0
-        GeaHelpers.TemporaryExtractForm_UnLock(Me.Name)
+        Gea.TemporaryExtractForm_UnLock(Me.Name)
     End Sub
 
     Private Sub CONT12DALRIVIK_WPF_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
@@ -25,7 +25,7 @@ Public Class TotalsByDalrivikWindow
 		VENDOR_SITE_HELP_PAGETOVIEW = "CONT12"
 		UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.NoFilter_View)
 		AddHandler UC_MenuBar.FGo, AddressOf FGo
-		GeaHelpers.TemporaryExtractForm_Lock(Me.Name)
+		Gea.TemporaryExtractForm_Lock(Me.Name)
 		' The default range is the whole current year, built as day/month/year strings.
 		Dim Year As String = Now.Year.ToString
 		DateTimeDaDataEstr.DateValue = Conv("01/01/" & Year, VariantType.Date)
