@@ -514,6 +514,21 @@ Partial Public Module [Global]
     End Sub
 
     ''' <summary>
+    ''' Moves a progress bar (WPF or WinForms) to Value, shown or hidden; nothing when there is no bar.
+    ''' </summary>
+    Public Sub ProgressBar_SetValue(ByVal ProgressBar As Object, ByVal Value As Double, Optional ByVal Visibile As Boolean = True)
+        If ProgressBar Is Nothing Then Exit Sub
+        Value = Math.Max(ProgressBar.Minimum, Math.Min(ProgressBar.Maximum, Value))
+        If TypeOf ProgressBar Is System.Windows.UIElement Then
+            ProgressBar.Value = Value
+            ProgressBar.Visibility = If(Visibile, System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed)
+        Else
+            ProgressBar.Value = CInt(Value)
+            ProgressBar.Visible = Visibile
+        End If
+    End Sub
+
+    ''' <summary>
     ''' The control drawn as a PNG image, scaled down so its longer side is at most MaxDimension
     ''' pixels (0 keeps its size).
     ''' </summary>
