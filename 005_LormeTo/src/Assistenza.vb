@@ -4,16 +4,6 @@ Public Class Assistenza
 
     Inherits DBClass
 
-    Public Structure Assistenza_Chiave
-
-        Public CliFor As String
-        Public DataFatturazione As Date
-        Public CodArt As String
-        Public Descri As String
-        Public Var As String
-
-    End Structure
-
     Private _Chiave As Assistenza_Chiave
     Private DescCodArt As String
 

@@ -911,4 +911,9 @@ Partial Public Module Gea
     End Function
 #End Region
 
+    ''' <summary>Multiplies a size/colour quantity grid by a number, as GEAQTA_Moltiplica does for the grid of a quantity.</summary>
+    Public Function GEAQTA_Moltiplica(ByVal QT_TC As String, ByVal QtaMolt As Single) As String
+        Return GEAQTA_Operazione("*", QT_TC, Conv(QtaMolt, VariantType.String, ""))
+    End Function
+
 End Module

@@ -12,7 +12,7 @@ Partial Public Module Gea
     ''' when Scrivi is True. Anno is used only by year-prefixed series, and a
     ''' ProgressivoDaVerificare above zero asks whether that number can be taken.
     ''' </summary>
-    Public Function LeggiScriviTabellaProgressivi(ByVal Tabella As String, ByVal Codice As String, ByVal Scrivi As Boolean, Optional ByVal Anno As Long = 0, Optional ByVal ProgressivoDaVerificare As Long = 0) As String
+    Public Function LeggiScriviTabellaProgressivi(ByVal Tabella As String, ByVal Codice As String, Optional ByVal Scrivi As Boolean = True, Optional ByVal Anno As Long = 0, Optional ByVal ProgressivoDaVerificare As Long = 0) As String
         Dim mDescri As String = ""
         Dim mOnlyPrimaryKey As Boolean = False
         Dim mBased As Integer = 10
