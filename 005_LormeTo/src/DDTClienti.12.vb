@@ -189,7 +189,7 @@ Partial Public Class DDTClienti
                 End If
 
                 ' Under the shipping rule, a change of delivery customer starts a new invoice.
-                If E1_TB_RAGGRBOLLE = GEA_TipoRaggruppamentoDDT.RaggruppaPerSpedizione Then
+                If E1_TB_RAGGRBOLLE = GEA_TipoRaggruppamentoDDT.UnaFatturaPerCliDest Then
                     Dim ClieSped_Nuovo As String = ClsB_Base.Global.Conv(E1_TB_CLISPED, VariantType.String, "UCASE")
                     Dim ClieSped_Precedente As String = ClsB_Base.Global.Conv(ClieSped_Scorrimento, VariantType.String, "UCASE")
                     If ClieSped_Nuovo <> ClieSped_Precedente Then
@@ -198,7 +198,7 @@ Partial Public Class DDTClienti
                 End If
 
                 ' Under the project rule, a change of project also starts a new invoice.
-                If E1_TB_RAGGRBOLLE = GEA_TipoRaggruppamentoDDT.RaggruppaPerProgetto And ClsB_Base.Global.Conv(E1_TB_PROGETTO, VariantType.String, "UCASE") <> ClsB_Base.Global.Conv(ProgettoCommessa_Scorrimento, VariantType.String, "UCASE") Then
+                If E1_TB_RAGGRBOLLE = GEA_TipoRaggruppamentoDDT.UnaFatturaPerProgetto And ClsB_Base.Global.Conv(E1_TB_PROGETTO, VariantType.String, "UCASE") <> ClsB_Base.Global.Conv(ProgettoCommessa_Scorrimento, VariantType.String, "UCASE") Then
                     RicalcolaLeggendoRiga = True
                 End If
 

@@ -41,7 +41,7 @@ Partial Public Class FatturaClienti
         End If
 
         ' Relies on the enum order: this state and every later one block saving.
-        If OldStatoFattura >= GEA_StatoFatturaClienti.GeneratoXMLinviatoSDI Then Call ErroreValidazione("Documento già inviato a SDI", "")
+        If OldStatoFattura >= GEA_StatoFatturaClienti.InviataSDI Then Call ErroreValidazione("Documento già inviato a SDI", "")
 
         ' Only one withholding block can be sent, so having both withholding types at once is
         ' rejected.

@@ -127,7 +127,7 @@ Partial Public Class Maga
           Dim lclma As New Maga(_CodComp, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
           _QTA = CDbl(Conv(mydb.FieldValue("MA_QTA"), VariantType.Double, ""))
 
-          _CostoUnitario = lclma.GetValore(GEA_TipoValorizzazione.VAL_Standard, Gea.GetGBL_DATACH_MAGAZ().Date.AddDays(1), #12/31/2100#, "", "", 1.0F, 0, Gea.ArrotondamentoPrezzi(), Nothing, False, False)
+          _CostoUnitario = lclma.GetValore(GEA_TipoValorizzazione.CostoCorrente, Gea.GetGBL_DATACH_MAGAZ().Date.AddDays(1), #12/31/2100#, "", "", 1.0F, 0, Gea.ArrotondamentoPrezzi(), Nothing, False, False)
           ' Value is unit cost times quantity, rounded with the price rounding setting. For
           ' example, 2.5 × 3 = 7.5 before rounding.
           _Valore = Arrotonda(_CostoUnitario * _QTA, Gea.ArrotondamentoPrezzi(), False)
@@ -284,7 +284,7 @@ Partial Public Class Maga
           Dim lclma As New Maga(_CodComp, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
           _QTA = CDbl(Conv(mydb.FieldValue("MA_QTA"), VariantType.Double, ""))
 
-          _CostoUnitario = lclma.GetValore(GEA_TipoValorizzazione.VAL_Standard, Gea.GetGBL_DATACH_MAGAZ().Date.AddDays(1), #12/31/2100#, "", "", 1.0F, 0, Gea.ArrotondamentoPrezzi(), Nothing, False, False)
+          _CostoUnitario = lclma.GetValore(GEA_TipoValorizzazione.CostoCorrente, Gea.GetGBL_DATACH_MAGAZ().Date.AddDays(1), #12/31/2100#, "", "", 1.0F, 0, Gea.ArrotondamentoPrezzi(), Nothing, False, False)
           _Valore = Arrotonda(_CostoUnitario * _QTA, Gea.ArrotondamentoPrezzi(), False)
 
           If Not ListView1 Is Nothing Then

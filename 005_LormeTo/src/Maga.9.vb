@@ -34,16 +34,16 @@ Partial Public Class Maga
       Select Case TipoValorizzazione
         Case 1
           ' The valuation window starts the day after GBL_DATACH_MAGAZ and runs to 2100.
-          rValo = mArti.GetValore(GEA_TipoValorizzazione.Ultimo, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
+          rValo = mArti.GetValore(GEA_TipoValorizzazione.CostoCorrente, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
           ValoNew = rValo
         Case 2
-          Dim rValo2 As Double = mArti.GetValore(GEA_TipoValorizzazione.Medio, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
+          Dim rValo2 As Double = mArti.GetValore(GEA_TipoValorizzazione.CostoMedio, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
           ValoNew = rValo2
         Case 3
-          Dim rValo3 As Double = mArti.GetValore(GEA_TipoValorizzazione.Max, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
+          Dim rValo3 As Double = mArti.GetValore(GEA_TipoValorizzazione.LIFO, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
           ValoNew = rValo3
         Case 4
-          Dim rValo4 As Double = mArti.GetValore(GEA_TipoValorizzazione.Min, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
+          Dim rValo4 As Double = mArti.GetValore(GEA_TipoValorizzazione.FIFO, Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, , , , , Gea.ArrotondamentoPrezzi)
           ValoNew = rValo4
       End Select
       ' A zero value, including any TipoValorizzazione outside 1 to 4, leaves the stored cost

@@ -95,14 +95,14 @@ Partial Public Class Scadenzario
                     Catch
                     End Try
                     Key.CliFor = Conv(ROW("SC_CLIFOR"), VariantType.String)
-                    Key.DataScad = Conv(ROW("SC_DATASCAD"), VD)
+                    Key.DataScad = Conv(ROW("SC_DATASCAD"), VariantType.Date)
                     Try
                         Key.TipoDoc = Conv(ROW("SC_TIPODOC"), VariantType.String)
                     Catch ex As Exception
                         Key.TipoDoc = ""
                     End Try
-                    Key.NumDoc = Conv(ROW("SC_NUMDOC"), VL)
-                    Key.DataDoc = Conv(ROW("SC_DATADOC"), VD)
+                    Key.NumDoc = Conv(ROW("SC_NUMDOC"), VariantType.Long)
+                    Key.DataDoc = Conv(ROW("SC_DATADOC"), VariantType.Date)
                 Catch ex As Exception
                 End Try
                 Scadenza = New Scadenzario(Key)
@@ -176,7 +176,7 @@ Partial Public Class Scadenzario
                         CausaleDoc = CausaleDoc + " (" + Conv(Scadenza.DescriPagam, VariantType.String) + ")"
                         ' With no document number, the whole reference is replaced by the payment
                         ' description plus the first line of the notes, dropping CIG and CUP.
-                        If Conv(Key.NumDoc, VL) = 0 Then
+                        If Conv(Key.NumDoc, VariantType.Long) = 0 Then
                             CausaleDoc = Conv(Scadenza.DescriPagam, VariantType.String) + " " + RigaCampoMemo(Conv(Scadenza.Note, VariantType.String), 1)
                         End If
                     End If

@@ -9,6 +9,13 @@ Public Structure Sconti_Chiave
     Dim TipoArt As String
     Dim Famiglia As String
     Dim Categ As String
+
+    Function GetKeyDefaultValue() As Sconti_Chiave
+        Dim K As Sconti_Chiave
+        K.Tipo = GEA_TipoListino.Vendite
+        K.CliFor = "" : K.TipoArt = "" : K.Famiglia = "" : K.Categ = ""
+        Return K
+    End Function
 End Structure
 
 Public Class Sconti

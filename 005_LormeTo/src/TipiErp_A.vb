@@ -24,6 +24,13 @@ Public Enum GEA_SetLinkTable As Integer
 End Enum
 
 ''' <summary>How the commissions of a period are grouped.</summary>
+''' <summary>What an invoice row's reference (DF_RIFRICFISC) points at: 0 a delivery note, 1 another invoice/receipt.</summary>
+Public Enum VenditaCorrispettivo As Integer
+    Documento = 0
+    Fatture = 1
+End Enum
+
+''' <summary>How the commissions of a period are grouped.</summary>
 Public Enum ProvvigioniPerIntervallo As Integer
     Agente
     Cliente
