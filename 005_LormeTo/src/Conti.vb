@@ -284,7 +284,7 @@ Public Class Conti
 
         If ValueType = "" Then
             If CurrentObject Is Nothing Then
-                Select Case CurrentTableDatails()
+                Select Case CurrentTableDatails
                     Case Table_Details_RipXCDC
                         CurrentObject = New Conti_RipXCDC()
                     Case Else
@@ -332,7 +332,7 @@ Public Class Conti
         ValidateError = ""
 
         CurrentTableDatails = Tabella
-        Select Case CurrentTableDatails()
+        Select Case CurrentTableDatails
             Case Table_Details_RipXCDC
                 Dim Curr As Conti_RipXCDC = CType(CurrentObject, Conti_RipXCDC)
                 ' Collection indexes start at 1, so a row index of 0 means no row is picked from

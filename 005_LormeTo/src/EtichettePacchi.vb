@@ -306,7 +306,7 @@ Public Class EtichettePacchi
         End If
         ' This is printed in the Supplier Code box and encoded in its barcode, but only when it is
         ' not empty.
-        Dim CodPressoCli As String = AnagCli.NsCodPressoCliente()
+        Dim CodPressoCli As String = AnagCli.NsCodPressoCliente
         '
         Dim NumRiga As Integer = 0
         Dim RigaDoc As Etichette_RigaDoc
@@ -517,7 +517,7 @@ Public Class EtichettePacchi
         If Conv(CodCli_DatiAnag.RagSoc, VariantType.String) = "" Then
             CodCli_DatiAnag = AnagCli.DatiAnag
         End If
-        Dim CodPressoCli As String = AnagCli.NsCodPressoCliente()
+        Dim CodPressoCli As String = AnagCli.NsCodPressoCliente
         '
         Dim NumRiga As Integer = 0
         Dim RigaDoc As Etichette_RigaDoc

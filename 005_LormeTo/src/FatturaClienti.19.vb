@@ -280,7 +280,7 @@ Partial Public Class FatturaClienti
 
         Dim Msg As String = "Registrati i Corrispettivi dal " & DataIn & " al " & DataOut & ". (Num.Prot. " & NumProtIni & "-" & NumProtFin & ")"
 
-        Dim MyLog As New Log(Msg, Log.LogType.Corrispettivi, "", #1/1/1900#, "")
+        Dim MyLog As New ClsB_Base.Log(Msg, ClsB_Base.Log.LogType.Corrispettivi, "", #1/1/1900#, "")
 
 
         Messaggio(Msg, "", True, False, False)

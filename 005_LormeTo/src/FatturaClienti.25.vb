@@ -489,7 +489,7 @@ Partial Public Class FatturaClienti
 
             '**********************************************************************
             '**   Effettua la Compressione della Cartella in Directory       ***
-            DorroVo.Zip.ZipDirectory(wNomeFileXML, wPathFolderDaComprimere, False, "", False)
+            Global.DorroVo.Zip.ZipDirectory(wNomeFileXML, wPathFolderDaComprimere, False, "", False)
             '*** X.2 FINE FASE -- Compressione della cartella          ***
             '**********************************************************************
 
@@ -510,7 +510,7 @@ Partial Public Class FatturaClienti
     End Function
 
     Sub CreaFatturaElettronica_CreaZipXSDIFTP_CreaXML(ByVal NomeFileXML As String, ByVal wNumFile As Integer, ByVal wDataCreazione As Date, Optional ByVal CreateFileOnBrowser As Boolean = False)
-        Dim MyStream As New IO.MemoryStream
+        Dim MyStream As New System.IO.MemoryStream
         Dim myXmlTextWriter As System.Xml.XmlTextWriter = Nothing
         Dim UTF8Enc As New System.Text.UTF8Encoding(False)
 
