@@ -916,4 +916,48 @@ Partial Public Module Gea
         Return GEAQTA_Operazione("*", QT_TC, Conv(QtaMolt, VariantType.String, ""))
     End Function
 
+#Region " VAT of a document "
+    ''' <summary>
+    ''' Taxable amount, VAT and total of a document's rows (each row holds a Prodotto with its
+    ''' amount and VAT) plus the expenses ImportoSpese, taxed at PercIvaSpese under EsenzSpese (the
+    ''' counterpart's own code - customer's or supplier's as IsDocCliente says - when empty). VAT is
+    ''' computed and rounded on each rate's taxable sum; free-of-charge rows add no taxable amount.
+    ''' Returns a memo: taxable, VAT, total, then one line per rate "code|rate|taxable|VAT".
+    ''' </summary>
+    Public Function CalcolaIva(ByVal IsDocCliente As Boolean, ByVal CliFor As String, ByVal ImportoSpese As Double, ByVal Righe As Collection, ByVal Modo As String, Optional ByVal EsenzSpese As String = "", Optional ByVal A As Anag = Nothing, Optional ByVal NOTUSED As Boolean = True, Optional ByVal PercIvaSpese As Single = 0) As String
+        Dim Imponibili As New Dictionary(Of String, Double)
+        Dim Aliquote As New Dictionary(Of String, Single)
+        Dim Aggiungi = Sub(Esenz As String, Perc As Single, Importo As Double)
+                           Dim K As String = Conv(Esenz, VariantType.String, "") & "|" & Conv(Perc, VariantType.String, "")
+                           If Not Imponibili.ContainsKey(K) Then Imponibili(K) = 0 : Aliquote(K) = Perc
+                           Imponibili(K) += Importo
+                       End Sub
+        If Not Righe Is Nothing Then
+            For Each R As Object In Righe
+                Dim P As Documenti_Riga = R.Prodotto
+                If P.Iva.Omaggio Then Continue For
+                Aggiungi(P.Iva.Esenz, P.Iva.PercIVA, P.Importo)
+            Next
+        End If
+        If ImportoSpese <> 0 Then
+            If EsenzSpese = "" And CliFor <> "" Then
+                If A Is Nothing Then A = GetAnag(CliFor)
+                EsenzSpese = If(IsDocCliente, A.Esenz, A.Esenz_F)
+            End If
+            Aggiungi(EsenzSpese, PercIvaSpese, ImportoSpese)
+        End If
+        Dim TotImpon As Double = 0, TotImpos As Double = 0, Dettaglio As String = ""
+        For Each K As String In Imponibili.Keys
+            Dim Impon As Double = Arrotonda(Imponibili(K), 0.01)
+            Dim Impos As Double = Arrotonda(Impon * Aliquote(K) / 100, 0.01)
+            TotImpon += Impon
+            TotImpos += Impos
+            Dettaglio &= K & "|" & Conv(Impon, VariantType.String, "") & "|" & Conv(Impos, VariantType.String, "") & vbCrLf
+        Next
+        TotImpon = Arrotonda(TotImpon, 0.01)
+        TotImpos = Arrotonda(TotImpos, 0.01)
+        Return Conv(TotImpon, VariantType.String, "") & vbCrLf & Conv(TotImpos, VariantType.String, "") & vbCrLf & Conv(Arrotonda(TotImpon + TotImpos, 0.01), VariantType.String, "") & vbCrLf & Dettaglio
+    End Function
+#End Region
+
 End Module
