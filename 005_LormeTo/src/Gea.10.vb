@@ -224,7 +224,7 @@ Partial Public Module Gea
     '********************************************************************************
     'Set di una Qta (Gestiance anche Taglie/colori)
     '********************************************************************************
-    Public Function GEAQTA_SetQta(ByVal QT1 As GEA_Quantita, ByVal Value As Single, Optional ByVal Value_TC As String = "") As GEA_Quantita
+    Public Function GEAQTA_SetQta(ByVal QT1 As GEA_Quantita, Optional ByVal Value As Single = 0, Optional ByVal Value_TC As String = "") As GEA_Quantita
         ' The plain total Value normally wins. Value_TC is kept only if it sums to the same total.
         Dim ris As GEA_Quantita = QT1
 

@@ -217,7 +217,7 @@ Partial Public Module Gea
     End Function
 
     ''' <summary>Price x quantity less the three discounts in cascade, rounded to ValRound (0 = two decimals).</summary>
-    Public Function CalcolaImporto(ByVal Pre As GEA_Prezzi, ByVal Qta As Single, Optional ByVal ValRound As Single = 0) As Double
+    Public Function CalcolaImporto(ByVal Pre As GEA_Prezzi, Optional ByVal Qta As Single = 1, Optional ByVal ValRound As Single = 0) As Double
         Dim Imp As Double = Pre.Prezzo * Qta
         Imp = Imp * (1 - Pre.Sc1 / 100) * (1 - Pre.Sc2 / 100) * (1 - Pre.Sc3 / 100)
         Return Arrotonda(Imp, ValRound)
@@ -248,6 +248,11 @@ Partial Public Module Gea
         Dim Costo As Double = PrezzoAcquisto * (1 + PercCaloPeso / 100)
         If PrezzoVendita = 0 Then Return 0
         Return Arrotonda((PrezzoVendita - Costo) / PrezzoVendita * 100, 0.01)
+    End Function
+
+    ''' <summary>The same margin between two prices with discounts, taken net (price less discounts).</summary>
+    Public Function CalcolaMargine(ByVal PrezzoAcquisto As GEA_Prezzi, ByVal PrezzoVendita As GEA_Prezzi, Optional ByVal PercCaloPeso As Single = 0) As Double
+        Return CalcolaMargine(CalcolaImporto(PrezzoAcquisto, 1, 0.0001), CalcolaImporto(PrezzoVendita, 1, 0.0001), PercCaloPeso)
     End Function
 
     ''' <summary>Sale price with the margin Margine (% of the sale price) over the purchase price grown by the weight loss %, VAT added when PercIva is given.</summary>

@@ -497,12 +497,12 @@ vbCrLf & "PRONTO" & vbCrLf & "IN CONSEGNA" & vbCrLf & "PARZIALMENTE EVASO" & vbC
     ''' throws, that access fails with TypeInitializationException, and every later access to Gea
     ''' fails the same way.
     ''' </summary>
-    Public GBL_ORAINIZTD As Integer = ConvSO("06.00") ' DA Tabella Servizi - Ora Iniziale da Proporre per gli interventi
+    Public GBL_ORAINIZTD As Date = ConvSO("06.00") ' DA Tabella Servizi - Ora Iniziale da Proporre per gli interventi
     ''' <summary>
     ''' Evaluated at the same moment and with the same risk as GBL_ORAINIZTD. Both values are stored
     ''' in whatever form ConvSO returns, not as the "hh.mm" text.
     ''' </summary>
-    Public GBL_ORAFINETD As Integer = ConvSO("22.00") ' DA Tabella Servizi - Ora Finale da Proporre per gli interventi
+    Public GBL_ORAFINETD As Date = ConvSO("22.00") ' DA Tabella Servizi - Ora Finale da Proporre per gli interventi
 
     Public GBL_ASS_FERIE As String = "FE"
     Public GBL_ASS_PERMESSI As String = "PE"
