@@ -288,7 +288,7 @@ Public Class Conti
                     Case Table_Details_RipXCDC
                         CurrentObject = New Conti_RipXCDC()
                     Case Else
-                        [Global].ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails()) & ")")
+                        [Global].ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails) & ")")
                 End Select
             End If
 

@@ -382,7 +382,7 @@ Partial Public Class OrdineClienti
     ''' Recomputes fulfilment, status and tax totals from the lines. With EseguiUPDATE the results
     ''' are written to the order row.
     ''' </summary>
-    Private Sub ValorizzaESalvaTotali(ByVal EseguiUPDATE As Boolean)
+    Private Sub ValorizzaESalvaTotali(Optional ByVal EseguiUPDATE As Boolean = False)
         TotOrd = 0
         TotOrd_Impon = 0
         TotOrd_IVA = 0
