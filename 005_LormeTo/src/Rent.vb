@@ -287,8 +287,8 @@ Public Class Rent
         ListView1.FullRowSelect = True
         ListView1.GridLines = True
 
-        Dim fontList1 As Font
-        fontList1 = New Font(ListView1.Font, FontStyle.Bold)
+        Dim fontList1 As System.Drawing.Font
+        fontList1 = New System.Drawing.Font(ListView1.Font, System.Drawing.FontStyle.Bold)
         ListView1.Font = fontList1
 
         Try
@@ -346,8 +346,8 @@ Public Class Rent
 
                 w_IndexRiga = w_IndexRiga + 1
                 Dim w_list As New ListViewItem(Conv(w_MainKeyField1, VariantType.String), 0)
-                w_list.ForeColor = Color.Black
-                w_list.BackColor = Color.LightBlue
+                w_list.ForeColor = System.Drawing.Color.Black
+                w_list.BackColor = System.Drawing.Color.LightBlue
                 ' Without this, the per-cell colours set on each subitem would be replaced by the
                 ' row style.
                 w_list.UseItemStyleForSubItems = False
@@ -417,17 +417,17 @@ Public Class Rent
                 rd2 = Nothing
 
                 For I = 1 To w_IndexCol
-                    Dim w_colBackO As Color = Color.White
+                    Dim w_colBackO As System.Drawing.Color = System.Drawing.Color.White
 
-                    Dim w_colFoO As Color = Color.Black
+                    Dim w_colFoO As System.Drawing.Color = System.Drawing.Color.Black
                     Select Case wArray1(I)
                         Case "P"
-                            w_colBackO = Color.Yellow
+                            w_colBackO = System.Drawing.Color.Yellow
                         Case "C"
-                            w_colBackO = Color.Red
+                            w_colBackO = System.Drawing.Color.Red
                         Case "D"
-                            w_colBackO = Color.Purple
-                            w_colFoO = Color.White
+                            w_colBackO = System.Drawing.Color.Purple
+                            w_colFoO = System.Drawing.Color.White
                     End Select
                     w_list.SubItems.Add(Conv(wArray2(I), VariantType.String), w_colFoO, w_colBackO, w_list.Font)
                 Next
@@ -728,8 +728,8 @@ Public Class Rent
         ListViewOptional.FullRowSelect = True
         ListViewOptional.GridLines = True
 
-        Dim fontList1 As Font
-        fontList1 = New Font(ListViewOptional.Font, FontStyle.Bold)
+        Dim fontList1 As System.Drawing.Font
+        fontList1 = New System.Drawing.Font(ListViewOptional.Font, System.Drawing.FontStyle.Bold)
         ListViewOptional.Font = fontList1
 
         Try
