@@ -965,4 +965,32 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Accounts "
+    ''' <summary>
+    ''' Kind of a ledger account as Conti.APCR gives it, from its flags: "A" asset, "P" liability,
+    ''' "C" cost, "R" revenue, "O" memorandum account; customer and supplier sub-masters are "A"/"P".
+    ''' </summary>
+    Public Function PianoConti_GetAPCR(ByVal CodPC As String, ByVal SottoMastro As String, ByVal Attivita As Boolean, ByVal Passivita As Boolean, ByVal Costo As Boolean, ByVal Ricavo As Boolean) As String
+        Dim R As String
+        If CodPC < GetGBL_PRIMOMASTROECO() Then
+            If SottoMastro = GetGBL_MASTROCLIENTE() Then Return "A"
+            If SottoMastro = GetGBL_MASTROFORNITORE() Then Return "P"
+            R = "A"
+            If Passivita Then R = "P"
+            If Attivita Then R = "A"
+        Else
+            R = "C"
+            If Ricavo Then R = "R"
+            If Costo Then R = "C"
+        End If
+        If Left(CodPC, 2) = GetGBL_MASTRO_CONTIORDINE() Then R = "O"
+        Return R
+    End Function
+
+    ''' <summary>The document number of an account item (partita), written as for the documents.</summary>
+    Public Function ConvertiNumDoc2Partita(ByVal NumDoc As GEA_Numero_Esterno) As String
+        Return ConvertiNumDocToDesc(NumDoc)
+    End Function
+#End Region
+
 End Module
