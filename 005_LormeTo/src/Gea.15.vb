@@ -993,4 +993,17 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Extraction windows in use "
+    ''' <summary>Windows that are filling their temporary extraction data, by name (taken on load, given back on close).</summary>
+    Public TemporaryExtractForm_Locked As New List(Of String)
+
+    Public Sub TemporaryExtractForm_Lock(ByVal NomeForm As String)
+        If Not TemporaryExtractForm_Locked.Contains(NomeForm) Then TemporaryExtractForm_Locked.Add(NomeForm)
+    End Sub
+
+    Public Sub TemporaryExtractForm_UnLock(ByVal NomeForm As String)
+        TemporaryExtractForm_Locked.Remove(NomeForm)
+    End Sub
+#End Region
+
 End Module
