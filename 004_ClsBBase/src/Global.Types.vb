@@ -441,6 +441,48 @@ Partial Public Module [Global]
         Dim DurataEventoInGiorni As Integer
     End Structure
 
+    ''' <summary>
+    ''' A bank account: bank, branch, IBAN and its Italian parts (ABI, CAB, account number), BIC.
+    ''' </summary>
+    Public Structure Global_ContiCorrente
+        Dim Banca As String
+        Dim Sportello As String
+        Dim IBAN As String
+        Dim BIC As String
+        Dim Abi As String
+        Dim Cab As String
+        Dim NumCC As String
+
+        ''' <summary>The Italian IBAN built from ABI, CAB and account: check digits, CIN, ABI, CAB, account.</summary>
+        Public Sub GetIban_FromAbiCabCC()
+            If Conv(Abi, VariantType.String, "") = "" Or Conv(Cab, VariantType.String, "") = "" Or Conv(NumCC, VariantType.String, "") = "" Then Exit Sub
+            Dim BBAN As String = Right("00000" & Abi, 5) & Right("00000" & Cab, 5) & Right("000000000000" & UCase(NumCC), 12)
+            BBAN = ControllaMyCod_GetCIN(BBAN) & BBAN
+            ' Check digits: the BBAN followed by IT00, letters as 10..35, modulo 97.
+            Dim Resto As Integer = 0
+            For Each C As Char In BBAN & "IT00"
+                Dim V As Integer = If(Char.IsDigit(C), AscW(C) - 48, AscW(C) - 55)
+                Resto = (Resto * If(V > 9, 100, 10) + V) Mod 97
+            Next
+            IBAN = "IT" & Right("0" & CStr(98 - Resto), 2) & BBAN
+        End Sub
+
+        ''' <summary>ABI, CAB and account read back from an Italian IBAN of 27 characters.</summary>
+        Public Sub GetAbiCabCC_FromIBAN()
+            If Len(IBAN) <> 27 Then Exit Sub
+            Abi = Mid(IBAN, 6, 5)
+            Cab = Mid(IBAN, 11, 5)
+            NumCC = Mid(IBAN, 16, 12)
+        End Sub
+    End Structure
+
+    ''' <summary>How anagraphics and articles are searched: by code, by description or both.</summary>
+    Public Enum GlobalTipologiaRicercaCodeDesc
+        Codice = 0
+        Descrizione = 1
+        CodiceDescrizione = 2
+    End Enum
+
     Public Class Global_DatiAnag
         Inherits ServiceReference1.Global_DatiAnag
         Public Sub SetDefault()
