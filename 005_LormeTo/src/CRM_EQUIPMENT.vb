@@ -171,7 +171,7 @@ Public Class CRM_Equipment
         End If
     End Function
 
-    Public Function Elimina(ByVal Key As CRM_Equipment_Chiave) As Integer
+    Public Overloads Function Elimina(ByVal Key As CRM_Equipment_Chiave) As Integer
         _Chiave = Key
         Return Elimina()
     End Function

@@ -276,7 +276,7 @@ Partial Public Class DDTClienti
                              Or (RaggrBolle = GEA_TipoRaggruppamentoDDT.UnaFatturaPerProgetto And [Global].Conv(DBFID.Progetto, VariantType.String) <> [Global].Conv(OprogettoPrec, VariantType.String)) _
                              Then
 
-                        FCL = New FatturaClienti(DB:=DBB)
+                        FCL = New FatturaClienti(NOTUSED_1:=DBB)
 
                         With FCL
 
@@ -346,7 +346,7 @@ Partial Public Class DDTClienti
 
                     If FCL Is Nothing Then
                         If Onumero > 0 Then
-                            FCL = New FatturaClienti(Onumero, True, DB:=DBB)
+                            FCL = New FatturaClienti(Onumero, True, NOTUSED_1:=DBB)
                         End If
                     End If
 

@@ -76,8 +76,8 @@ Prosegui:
         ' simply get no StandardItemIdentification.
         Try
             Dim DbJoin As String
-            DbJoin = DBFunct.DBCreaJoin(T1:="BO_DETTAGLIO", T2:="BO_TESTATA", ON1:="BO_DETTAGLIO.DB_NUMERO = BO_TESTATA.TB_NUMERO")
-            DbJoin = DBFunct.DBCreaJoin(DbJoin, T2:="MA_ANAG", ON1:="BO_DETTAGLIO.DB_ART = MA_ANAG.MA_COD")
+            DbJoin = DBFunct.DBCreaJoin(Prec:="BO_DETTAGLIO", NewTable:="BO_TESTATA", OnClause:="BO_DETTAGLIO.DB_NUMERO = BO_TESTATA.TB_NUMERO")
+            DbJoin = DBFunct.DBCreaJoin(DbJoin, NewTable:="MA_ANAG", OnClause:="BO_DETTAGLIO.DB_ART = MA_ANAG.MA_COD")
 
             Dim SQLString As String
             SQLString = "SELECT BO_DETTAGLIO.DB_ART, MA_ANAG.MA_BLOB"
@@ -86,7 +86,7 @@ Prosegui:
 
             Dim DBC As DBReader
             DBC = New DBReader()
-            DBC.Open(SQLString:=SQLString)
+            DBC.Open(QueryString:=SQLString)
 
             While DBC.Read()
 
@@ -818,7 +818,7 @@ Prosegui:
                     If Fat_Riga.NumOrd = KKK Then
 
                     Else
-                        MMS = New OrdineClienti(NumOrd:=Fat_Riga.NumOrd)
+                        MMS = New OrdineClienti(Numero:=Fat_Riga.NumOrd)
                     End If
 
                     If MMS.Exist = True Then

@@ -1006,4 +1006,107 @@ Partial Public Module Gea
     End Sub
 #End Region
 
+#Region " Corrispettivi e bollettini "
+
+    ''' <summary>
+    ''' Registers the takings of one day: one revenue row and one VAT row per rate (or exemption)
+    ''' of Aliquote (GEA_ALIQUOTA), all against the cash account, which is debited with the total.
+    ''' Returns the number of the new accounting movement, 0 on failure.
+    ''' </summary>
+    Public Function Corrispettivi_Inser(ByVal DataReg As Date, ByVal Aliquote As Collection, ByVal NumProt As Long, ByVal Ricevute As String, ByVal Serie As String) As Long
+        Dim ris As Long = 0
+        Try
+            Dim Cassa As String = GetGBL_CONTOCASSA()
+            Dim Tot As Double = 0
+            ris = LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True)
+            Dim Mov As New MovimentoContabilita(ris)
+            Dim MovRiga As New MovimentiContabilita_Riga
+
+            Mov.Causale = GetGBL_CAUSCONT_CORRISPETTIVI()
+            Mov.DataComp = DataReg
+            Mov.DataReg = DataReg
+            Mov.NumDoc.Data = DataReg
+            Mov.NumProt.Numero = CInt(NumProt)
+            Mov.NumProt.Serie = Serie
+            Mov.NumProt.Data = DataReg
+            Mov.Descri = Trim("Corrispettivi " & Ricevute)
+            ClearCollection(Mov.MovimentiContabilita_Righe)
+
+            For Each A As GEA_ALIQUOTA In Aliquote
+                MovRiga.SetDefault()
+                MovRiga.CodPC = A.Controp
+                MovRiga.Controp = Cassa
+                MovRiga.ImpAvere = A.Impon
+                Mov.MovimentiContabilita_Righe.Add(MovRiga)
+
+                MovRiga.SetDefault()
+                MovRiga.CodPC = GetGBL_CONTOIVAVEND()
+                MovRiga.Controp = Cassa
+                MovRiga.ImpAvere = A.Impos
+                MovRiga.Fa_PercIVA = A.IVA.PercIVA
+                MovRiga.Fa_PercInded = A.IVA.PercINDED
+                MovRiga.Fa_Esenz = A.IVA.Esenz
+                MovRiga.Fa_Esenz_Desc = A.IVA.Esenz_Desc
+                MovRiga.Fa_Impon = A.Impon
+                MovRiga.Fa_IVA = A.Impos
+                Mov.MovimentiContabilita_Righe.Add(MovRiga)
+                Tot += A.Impon + A.Impos
+            Next
+
+            MovRiga.SetDefault()
+            MovRiga.CodPC = Cassa
+            MovRiga.Controp = CONST_DIVERSI
+            MovRiga.ImpDare = Tot
+            Mov.MovimentiContabilita_Righe.Add(MovRiga)
+
+            If Mov.Salva(True, Nothing, Nothing, ris, True) > 0 Then ris = 0
+        Catch ex As Exception
+            Dim ClsE As New Errore
+            ClsE.ManagedInternalError("", "Corrispettivi_Inser", 1, "Fallita registrazione corrispettivi")
+            ris = 0
+        End Try
+        Return ris
+    End Function
+
+    ''' <summary>
+    ''' Adds to PR (a Printer) a MAV payment slip: creditor (the company), debtor, amount, due date,
+    ''' reason and notice code. NuovaPagina starts it on a new page.
+    ''' </summary>
+    Public Sub StampaBollettinoMAV(ByVal PR As Object, ByVal Importo As Double, ByVal DataScad As Date, ByVal Causale As String, ByVal CodiceAvviso As String, ByVal Debitore As Global_DatiAnag, Optional ByVal CodiceCreditore As String = "", Optional ByVal BancaCreditore As String = "", Optional ByVal Note As String = "", Optional ByVal NuovaPagina As Boolean = False)
+        If NuovaPagina Then PR.AddAfterPage(False)
+        Dim Az As Global_DatiAnag = GetDatiAnagCompany()
+        PR.AddRect(1, 18, 20, 27.5)
+        PR.AddText("MAV - PAGAMENTO MEDIANTE AVVISO", 1.5, 18.5, 0, 0, "Arial", 12, True)
+        PR.AddText("Creditore: " & Az.RagSoc & " " & CodiceCreditore, 1.5, 19.5, 0, 0, "Arial", 9)
+        If BancaCreditore <> "" Then PR.AddText("Banca: " & BancaCreditore, 1.5, 20, 0, 0, "Arial", 9)
+        PR.AddText("Debitore: " & Debitore.RagSoc, 1.5, 21, 0, 0, "Arial", 9, True)
+        PR.AddText(Trim(Debitore.Indi & " " & Debitore.Zip & " " & Debitore.Com & " " & Debitore.Prov), 1.5, 21.5, 0, 0, "Arial", 9)
+        PR.AddText("Importo Euro: " & Format(Importo, "#,##0.00"), 1.5, 22.5, 0, 0, "Arial", 11, True)
+        PR.AddText("Scadenza: " & Format(DataScad, "dd/MM/yyyy"), 11, 22.5, 0, 0, "Arial", 11, True)
+        PR.AddText("Causale: " & Causale, 1.5, 23.5, 0, 0, "Arial", 9)
+        PR.AddText("Codice avviso MAV: " & CodiceAvviso, 1.5, 24.5, 0, 0, "Courier New", 11, True)
+        If Note <> "" Then PR.AddText(Note, 1.5, 25.5, 0, 0, "Arial", 8)
+    End Sub
+
+    ''' <summary>
+    ''' Adds to PR (a Printer) a postal payment slip to the postal account NumeroCC (holder
+    ''' IntestatoA, the company name when empty), paid by Esecutore. NuovaPagina starts it on a new
+    ''' page.
+    ''' </summary>
+    Public Sub StampaBollettinoPostale(ByVal PR As Object, ByVal Importo As Double, ByVal Causale As String, ByVal Esecutore As Global_DatiAnag, ByVal DataScad As Date, Optional ByVal NumeroCC As String = "", Optional ByVal IntestatoA As String = "", Optional ByVal NuovaPagina As Boolean = False)
+        If NuovaPagina Then PR.AddAfterPage(False)
+        If IntestatoA = "" Then IntestatoA = GetDatiAnagCompany().RagSoc
+        PR.AddRect(1, 18, 20, 27.5)
+        PR.AddText("BOLLETTINO POSTALE - CONTI CORRENTI POSTALI", 1.5, 18.5, 0, 0, "Arial", 12, True)
+        PR.AddText("sul C/C n. " & NumeroCC, 1.5, 19.5, 0, 0, "Arial", 10, True)
+        PR.AddText("di Euro " & Format(Importo, "#,##0.00"), 11, 19.5, 0, 0, "Arial", 10, True)
+        PR.AddText("intestato a: " & IntestatoA, 1.5, 20.5, 0, 0, "Arial", 9)
+        PR.AddText("causale: " & Causale, 1.5, 21.5, 0, 0, "Arial", 9)
+        PR.AddText("scadenza: " & Format(DataScad, "dd/MM/yyyy"), 11, 21.5, 0, 0, "Arial", 9)
+        PR.AddText("eseguito da: " & Esecutore.RagSoc, 1.5, 22.5, 0, 0, "Arial", 9, True)
+        PR.AddText(Trim(Esecutore.Indi & " " & Esecutore.Zip & " " & Esecutore.Com & " " & Esecutore.Prov), 1.5, 23, 0, 0, "Arial", 9)
+    End Sub
+
+#End Region
+
 End Module

@@ -27,7 +27,7 @@ Partial Public Class Maga
         '3) conto/codice articolo
         '4) QRCODE
         '***************************************************************************************************
-        Dim ArrayQRCodeByte() As Byte
+        Dim ArrayQRCodeByte As String
 
         ' The field keeps the currency used by the last label printed. A non-empty iDIVISA
         ' overrides the default.

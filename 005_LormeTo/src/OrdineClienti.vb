@@ -294,9 +294,9 @@ Partial Public Class OrdineClienti
         IgnoreLinkTableDetails = False
         Dim SQLTMP As String = "Select " & RefreshListView_Righe_DatiTestata() & Table_Details_Righe & ".*, " & CreaStringaQtaRim() & ", " & CreaStringaImporto() & " " & ComponiFromJoinOrdiniCliente_Righe(True) & " " & WhereOption
         Dim DBMasterTMP As New DBMaster(Nothing, Nothing, "")
-        CType(DBMasterTMP, DBReader).Open("", CType(DBMasterTMP.DB, OleDb.OleDbConnection), SQLTMP, False, Nothing)
+        CType(DBMasterTMP, DBReader).Open("", Nothing, SQLTMP, False, Nothing)
         ' Carica list view
-        CurrentWPF_ListView.SetControl(const_UCWPF_SuperListView_Tutte_le_Righe, DBMasterTMP.DS)
+        CurrentWPF_ListView.SetControl(DBMasterTMP.DS)
 
         ' Close
         DBMasterTMP.Close()

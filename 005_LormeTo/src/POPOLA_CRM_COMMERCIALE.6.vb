@@ -192,7 +192,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
 
             ' Called once per file with whatever fields were found. A field missing from the file
             ' is passed as an empty string.
-            TELVALOR_InsertRec(varRagSoc, varCitta, varCap, varInd, varProv, varPresso, varTel, varFax, varPIva, varCodFis, varEmail, varCellulare, varNote, varWeb, varTipoContatto, varSetCodice, varSetAltro, varSetNote, varNomeReferente, varOrigineContatto, myDate, "", "", False)
+            ELAZI_InsertRec(varRagSoc, varCitta, varCap, varInd, varProv, varPresso, varTel, varFax, varPIva, varCodFis, varEmail, varCellulare, varNote, varWeb, varTipoContatto, varSetCodice, varSetAltro, varSetNote, varNomeReferente, varOrigineContatto, myDate, "", "", False)
 
         Catch ex As Exception
             Messaggio("Errore su" & varRagSoc, "", True, False, False)
@@ -219,7 +219,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
         Dim ArrPivaDoppie As New ArrayList
         ArrPivaDoppie.Clear()
 
-        Dim ConnBrinebex As Object = ApriConnection(TELVALOR_CS)
+        Dim ConnBrinebex As Object = ApriConnection(ELAZI_CS)
 
         Try
             Dim objDBRead As New DBReader(Nothing, Nothing, "", False, Nothing, True)

@@ -345,7 +345,7 @@ Public Class Rent
                 Dim w_MainKeyField1 As String = w_RENTOBJ & " - " & w_DESCRIZIONE
 
                 w_IndexRiga = w_IndexRiga + 1
-                Dim w_list As New ListViewItem(Conv(w_MainKeyField1, VariantType.String), 0)
+                Dim w_list As New ListViewItem(CStr(Conv(w_MainKeyField1, VariantType.String)), 0)
                 w_list.ForeColor = System.Drawing.Color.Black
                 w_list.BackColor = System.Drawing.Color.LightBlue
                 ' Without this, the per-cell colours set on each subitem would be replaced by the
@@ -756,7 +756,7 @@ Public Class Rent
                 Dim w_Optional As String = Conv(rd.FieldValue("OPTIONAL"), VariantType.String)
                 Dim w_DESCRIZIONE As String = Conv(rd.FieldValue("DESCRIZIONE"), VariantType.String)
 
-                Dim w_list As New ListViewItem(Conv(w_Optional, VariantType.String), 0)
+                Dim w_list As New ListViewItem(CStr(Conv(w_Optional, VariantType.String)), 0)
                 w_list.Checked = False
 
                 For I = 1 To NRigheCampoMemo(Optionals)
