@@ -76,8 +76,8 @@ Prosegui:
         ' simply get no StandardItemIdentification.
         Try
             Dim DbJoin As String
-            DbJoin = DBFunct.DBCreaJoin(Prec:="BO_DETTAGLIO", NewTable:="BO_TESTATA", OnClause:="BO_DETTAGLIO.DB_NUMERO = BO_TESTATA.TB_NUMERO")
-            DbJoin = DBFunct.DBCreaJoin(DbJoin, NewTable:="MA_ANAG", OnClause:="BO_DETTAGLIO.DB_ART = MA_ANAG.MA_COD")
+            DbJoin = DBFunct.DBCreaJoin(T1:="BO_DETTAGLIO", T2:="BO_TESTATA", ON1:="BO_DETTAGLIO.DB_NUMERO = BO_TESTATA.TB_NUMERO")
+            DbJoin = DBFunct.DBCreaJoin(DbJoin, T2:="MA_ANAG", ON1:="BO_DETTAGLIO.DB_ART = MA_ANAG.MA_COD")
 
             Dim SQLString As String
             SQLString = "SELECT BO_DETTAGLIO.DB_ART, MA_ANAG.MA_BLOB"

@@ -442,7 +442,7 @@ Partial Public Class FatturaClienti
 
                 'ToSql---------------------------------------------------------------
                 Sql = "SELECT * FROM " & Table
-                Sql = Sql & " WHERE TF_NUMERO_ES = " & CSQL(Num_Es.Numero, ConvSQL.LONG_CV, False)
+                Sql = Sql & " WHERE TF_NUMERO_ES = " & CSQL(Num_Es.Numero, ConvSQL.Bis, False)
                 ' The range literals are day/month/year text, from 01/01 to 31/12 of Anno, so only
                 ' invoices dated in that year match.
                 Sql = Sql & " AND ( TF_DATAFAT_ES BETWEEN " & CSQL(Conv("01/01/" & Num_Es.Anno, VariantType.Date, ""), ConvSQL.SiData, False)

@@ -131,25 +131,25 @@ Partial Public Module Gea
                             Select Case CInt(Conv(RColumn("DATA_TYPE"), VariantType.Integer, ""))
                                 Case 2       ' Short
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "SMALLINT"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "SHORT"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "SMALLINT (6)"
                                         Case Else
                                             TIPO_CAMPO = "SHORT"
                                     End Select
                                 Case 3       ' Integer
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "INTEGER"
                                             ' Any Integer column whose name contains CONTATORE, in
                                             ' any case, becomes the engine's counter-style type.
                                             ' The test is on a substring, so any name containing
                                             ' that word is affected.
                                             If InStr(UCase(NOME_CAMPO), "CONTATORE") > 0 Then TIPO_CAMPO = "TIMESTAMP"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "INT(11)"
                                             ' On MySQL an Integer counter column becomes an
                                             ' unsigned INT(10).
@@ -160,37 +160,37 @@ Partial Public Module Gea
                                     End Select
                                 Case 4       ' Single
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "REAL"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "SINGLE"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "FLOAT"
                                         Case Else
                                             TIPO_CAMPO = "SINGLE"
                                     End Select
                                 Case 5, 131  ' Double
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "FLOAT"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "DOUBLE"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "FLOAT"
                                         Case Else
                                             TIPO_CAMPO = "DOUBLE"
                                     End Select
                                 Case 7, 135  ' Date
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "DATETIME"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "DATETIME"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "DATETIME"
-                                        Case TipoComandiSQL.ComandiAccessDAO2007
+                                        Case TipoComandiSQL.Access
                                             TIPO_CAMPO = "DATE"
-                                        Case TipoComandiSQL.ComandiOracleStringConnection
+                                        Case TipoComandiSQL.OleDB
                                             TIPO_CAMPO = "DATE"
                                         Case Else
                                             TIPO_CAMPO = "DATETIME"
@@ -200,24 +200,24 @@ Partial Public Module Gea
                                     ' engine.
                                     NULLABLE_CAMPO = "NULL"
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "BIT"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "BIT"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "ENUM('True','False')"
-                                        Case TipoComandiSQL.ComandiOracleStringConnection
+                                        Case TipoComandiSQL.OleDB
                                             TIPO_CAMPO = "NUMBER"
                                         Case Else
                                             TIPO_CAMPO = "BOOLEAN"
                                     End Select
                                 Case 17      ' Byte
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "TINYINT"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "SHORT"
-                                        Case TipoComandiSQL.ComandiMySQL
+                                        Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "SMALLINT (6)"
                                         Case Else
                                             TIPO_CAMPO = "SHORT"
@@ -226,9 +226,9 @@ Partial Public Module Gea
                                     TIPO_CAMPO = "IMAGE"
                                 Case 129, 130   ' String      129 = string variabile   130 = string fisso
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "NVARCHAR (" & LUNGHEZZA_CAMPO & ")"
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             TIPO_CAMPO = "TEXT (" & LUNGHEZZA_CAMPO & ")"
                                         Case Else
                                             TIPO_CAMPO = "VARCHAR (" & LUNGHEZZA_CAMPO & ")"
@@ -238,15 +238,15 @@ Partial Public Module Gea
                                     ' held as text and compared numerically.
                                     If LUNGHEZZA_CAMPO = 0 Or LUNGHEZZA_CAMPO > 70000 Then
                                         Select Case Get_oTipoComandiSQL()
-                                            Case TipoComandiSQL.ComandiSQLServer
+                                            Case TipoComandiSQL.SqlDeveloper
                                                 TIPO_CAMPO = "TEXT"
-                                            Case TipoComandiSQL.ComandiSQLServer
+                                            Case TipoComandiSQL.SqlServer
                                                 TIPO_CAMPO = "MEMO"
-                                            Case TipoComandiSQL.ComandiMySQL
+                                            Case TipoComandiSQL.MySQL
                                                 TIPO_CAMPO = "TEXT"
-                                            Case TipoComandiSQL.ComandiAccessDAO2007
+                                            Case TipoComandiSQL.Access
                                                 TIPO_CAMPO = "MEMO"
-                                            Case TipoComandiSQL.ComandiOracleStringConnection
+                                            Case TipoComandiSQL.OleDB
                                                 TIPO_CAMPO = "VARCHAR"
                                             Case Else
                                                 TIPO_CAMPO = "TEXT"
@@ -254,7 +254,7 @@ Partial Public Module Gea
                                     End If
                                     ' On SqlServer, string columns are always created nullable.
                                     Select Case Get_oTipoComandiSQL()
-                                        Case TipoComandiSQL.ComandiSQLServer
+                                        Case TipoComandiSQL.SqlServer
                                             NULLABLE_CAMPO = "NULL"
                                     End Select
                                 Case Else
@@ -270,7 +270,7 @@ Partial Public Module Gea
                                 SqlCreateTable = SqlCreateTable & " (" & NOME_CAMPO & " " & TIPO_CAMPO & " " & NULLABLE_CAMPO & ")"
                                 ' Only statements that succeed are added to the log. For an
                                 ' existing table this CREATE fails and is not logged.
-                                If ExecuteSQL(SqlCreateTable, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NoErr Then
+                                If ExecuteSQL(SqlCreateTable, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NO_ERR Then
                                     Dim Ubd As Integer = UBound(LOG) + 1
                                     ReDim Preserve LOG(Ubd)
                                     LOG(Ubd) = SqlCreateTable
@@ -278,7 +278,7 @@ Partial Public Module Gea
                             End If
                             Dim SqlAddColum As String = "ALTER TABLE " & NOME_TABELLA
                             SqlAddColum = SqlAddColum & " ADD [" & NOME_CAMPO & "] " & TIPO_CAMPO & " " & NULLABLE_CAMPO
-                            If ExecuteSQL(SqlAddColum, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NoErr Then
+                            If ExecuteSQL(SqlAddColum, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NO_ERR Then
                                 Dim Ubd As Integer = UBound(LOG) + 1
                                 ReDim Preserve LOG(Ubd)
                                 LOG(Ubd) = SqlAddColum
@@ -314,7 +314,7 @@ Partial Public Module Gea
                                 If RIndex("ORDINAL_POSITION") = 1 Then
                                     If SqlIndice <> "" Then
                                         SqlIndice = SqlIndice & ") " & RTableINDEX
-                                        If ExecuteSQL(SqlIndice, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NoErr Then
+                                        If ExecuteSQL(SqlIndice, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NO_ERR Then
                                             Dim Ubd As Integer = UBound(LOG) + 1
                                             ReDim Preserve LOG(Ubd)
                                             LOG(Ubd) = SqlIndice
@@ -327,13 +327,13 @@ Partial Public Module Gea
                                     ' WITH PRIMARY appended at flush.
                                     If RIndex("PRIMARY_KEY") Then
                                         Select Case Get_oTipoComandiSQL()
-                                            Case TipoComandiSQL.ComandiSQLServer
+                                            Case TipoComandiSQL.SqlDeveloper
                                                 SqlIndice = "ALTER TABLE " + NOME_TABELLA + " ADD CONSTRAINT PK_" + NOME_TABELLA + "_" + RIndex("INDEX_NAME") + " PRIMARY KEY CLUSTERED  (" + NOME_CAMPO
                                             ' This is a range over the TipoComandiSQL values from
-                                            ' ComandiMySQL to ComandiSQLite, so reordering that enum
+                                            ' MySQL to SqlServerCE, so reordering that enum
                                             ' changes which engines get a unique index instead of
                                             ' a primary key.
-                                            Case TipoComandiSQL.ComandiMySQL To TipoComandiSQL.ComandiSQLite
+                                            Case TipoComandiSQL.MySQL To TipoComandiSQL.SqlServerCE
                                                 SqlIndice = "CREATE UNIQUE INDEX " + RIndex("INDEX_NAME") + " on " + NOME_TABELLA + " (" + NOME_CAMPO
                                             Case Else
                                                 ' For the remaining engines the index is built as
@@ -359,7 +359,7 @@ Partial Public Module Gea
                         ' flush it, so it is closed here.
                         If SqlIndice <> "" Then
                             SqlIndice = SqlIndice & ") " & RTableINDEX
-                            If ExecuteSQL(SqlIndice, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NoErr Then
+                            If ExecuteSQL(SqlIndice, Nothing, "", cn, False, False, 0, -1, False, Nothing, "", False, False) = ErrInt.NO_ERR Then
                                 Dim Ubd As Integer = UBound(LOG) + 1
                                 ReDim Preserve LOG(Ubd)
                                 LOG(Ubd) = SqlIndice

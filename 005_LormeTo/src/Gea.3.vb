@@ -136,7 +136,7 @@ Partial Module Gea
                 ' This selects only the price lists whose VAT-inclusive flag is set. The True
                 ' value goes through DBFunct.CSQL rather than being written into the SQL text.
                 Dim DbReader As New ClsB_Base.DBReader(Nothing, Nothing, "select TA_LISTINO from TA_LISTINI_IVATI " &
-                                                           " WHERE TA_LISTINOIVATO = " & ClsB_Base.DBFunct.CSQL(True, ConvSQL.BOOL_CV, False), False, Nothing, True)
+                                                           " WHERE TA_LISTINOIVATO = " & ClsB_Base.DBFunct.CSQL(True, ConvSQL.Create, False), False, Nothing, True)
                 Do While DbReader.Read
                     ' Each code is converted to an integer before it is appended, so the list
                     ' holds plain numbers whatever the column returns.

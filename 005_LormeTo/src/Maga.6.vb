@@ -164,8 +164,8 @@ Partial Public Class Maga
                 Str9 = Str9 & " FROM MM_MOV "
                 Str9 = Str9 & " WHERE MM_MOV.MM_CODART = " & DBFunct.CSQL(Codice, ConvSQL.StringType, False)
                 If Variante <> "" Then Str9 = Str9 & "AND MM_MOV.MM_VAR = " & DBFunct.CSQL(Variante, ConvSQL.StringType, False)
-                Str9 = Str9 & " AND (MM_DATAMOV BETWEEN " & DBFunct.CSQL(Conv(DataIn, VariantType.Date), ConvSQL.DATE_CV, False)
-                Str9 = Str9 & " AND " & DBFunct.CSQL(Conv(DataFin, VariantType.Date), ConvSQL.DATE_CV, False) & ") "
+                Str9 = Str9 & " AND (MM_DATAMOV BETWEEN " & DBFunct.CSQL(Conv(DataIn, VariantType.Date), ConvSQL.DataType, False)
+                Str9 = Str9 & " AND " & DBFunct.CSQL(Conv(DataFin, VariantType.Date), ConvSQL.DataType, False) & ") "
                 If ElencoCausaliAcquisto <> "" Then Str9 = Str9 & " AND " & ElencoCausaliAcquisto
                 Str9 = Str9 & " AND MM_COSTO > 0 "
 
@@ -197,8 +197,8 @@ Partial Public Class Maga
                 Str9 = Str9 & " FROM MM_MOV "
                 Str9 = Str9 & " WHERE MM_MOV.MM_CODART = " & DBFunct.CSQL(Codice, ConvSQL.StringType, False)
                 If Variante <> "" Then Str9 = Str9 & "AND MM_MOV.MM_VAR = " & DBFunct.CSQL(Variante, ConvSQL.StringType, False)
-                Str9 = Str9 & " AND (MM_DATAMOV BETWEEN " & DBFunct.CSQL(Conv(DataIn, VariantType.Date), ConvSQL.DATE_CV, False)
-                Str9 = Str9 & " AND " & DBFunct.CSQL(Conv(DataFin, VariantType.Date), ConvSQL.DATE_CV, False) & ") "
+                Str9 = Str9 & " AND (MM_DATAMOV BETWEEN " & DBFunct.CSQL(Conv(DataIn, VariantType.Date), ConvSQL.DataType, False)
+                Str9 = Str9 & " AND " & DBFunct.CSQL(Conv(DataFin, VariantType.Date), ConvSQL.DataType, False) & ") "
                 If ElencoCausaliAcquisto <> "" Then Str9 = Str9 & " AND " & ElencoCausaliAcquisto
 
                 Str9 = Str9 & " AND MM_COSTO > 0 "
@@ -349,7 +349,7 @@ Partial Public Class Maga
         EleCampoObj.FieldObject = Codice
         CollFields.Add(EleCampoObj)
         EleCampoObj.FieldName = "MA_PROGR"
-        EleCampoObj.FieldObject = "*PROGR*"
+        EleCampoObj.FieldObject = ClsB_Base.Global.GBL_StringGetCodeFromTable
         CollFields.Add(EleCampoObj)
 
         Return Me.WriteRecordsDetails(DistintaBases, DistintaBase_Current, CollFields, EleTabellaSQL, EleWhereSQL)
@@ -408,7 +408,7 @@ Partial Public Class Maga
         EleCampoObj.FieldObject = Codice
         CollFields.Add(EleCampoObj)
         EleCampoObj.FieldName = "MA_PROGR"
-        EleCampoObj.FieldObject = "*PROGR*"
+        EleCampoObj.FieldObject = ClsB_Base.Global.GBL_StringGetCodeFromTable
         CollFields.Add(EleCampoObj)
 
         Return Me.WriteRecordsDetails(CicliLavoraziones, CicliLavorazione_Current, CollFields, EleTabellaSQL, EleWhereSQL)

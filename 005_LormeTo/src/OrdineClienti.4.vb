@@ -48,7 +48,7 @@ Partial Public Class OrdineClienti
     End Property
 
     Function Report_DatiOrdine() As String
-        Dim TestoCRLF As String = TrovaCRLF(WEB_CRLF.HTML_BR)
+        Dim TestoCRLF As String = TrovaCRLF(WEB_CRLF.Brs)
         Dim lStr As String = ""
         lStr = lStr + "Numero ......... : " + Conv(Num_Es.Numero, VariantType.String, "") + " " + Conv(Num_Es.Serie, VariantType.String, "") + TestoCRLF
         lStr = lStr + "Data ........... : " + Conv(Num_Es.Data, VariantType.String, "") + TestoCRLF

@@ -41,13 +41,13 @@ Partial Public Class OrdineClienti
 
         Dim strSQLEle As String = ""
         strSQLEle = strSQLEle & "SELECT " & EleCampi & " " & ComponiFromJoinOrdiniCliente_Righe() &
-            " WHERE DO_NUMERO = " & DBFunct.CSQL(W_Numero, ConvSQL.LONG_CV) & " ORDER BY DO_PROGR"
+            " WHERE DO_NUMERO = " & DBFunct.CSQL(W_Numero, ConvSQL.Should) & " ORDER BY DO_PROGR"
         MyBase.ReadTableDetails(strSQLEle, OrdiniCliente_Righe, OrdiniCliente_Riga_Current, Table_Details_Righe)
     End Sub
     Private Function WhereOrdiniCliente_Righe() As String
         ' A non-empty WhereClause replaces the number filter entirely for both delete and save.
         If WhereClause = "" Then
-            Return "WHERE DO_NUMERO = " & DBFunct.CSQL(Numero, ConvSQL.LONG_CV)
+            Return "WHERE DO_NUMERO = " & DBFunct.CSQL(Numero, ConvSQL.Should)
         Else
             Return WhereClause
         End If

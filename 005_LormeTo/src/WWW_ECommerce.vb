@@ -357,7 +357,7 @@ Public Class WWW_ECommerce
     ''' VAT. For example, a unit amount of 12.50 with quantity 3 adds 37.50.
     ''' </summary>
     Function Report_DatiOrdine() As String
-        Dim vCapCRLF As String = TrovaCRLF(WEB_CRLF.WIN_CRLF)
+        Dim vCapCRLF As String = TrovaCRLF(WEB_CRLF.Cap)
 
         Dim ResultS As String = ""
         ResultS = ResultS & "Numero ......... : " & Conv(Numero, VariantType.String) & vCapCRLF
@@ -473,7 +473,7 @@ Public Class WWW_ECommerce
         Dim SQL As String
         SQL = ""
         SQL = SQL & "SELECT " & EleCampi & " " & ComponiFromJoinWWW_ECommerce_Righe(True) & " WHERE " _
-                & "TO_NUMERO" & " = " & CSQL(W_Numero, ConvSQL.LONG_CV) _
+                & "TO_NUMERO" & " = " & CSQL(W_Numero, ConvSQL.GBL_PADL_MAX) _
                 & " " & "ORDER BY DO_PROGR"
 
         Call MyBase.ReadTableDetails(SQL, WWW_ECommerce_Righe, WWW_ECommerce_Riga_Current, Table_Details_Righe)
@@ -484,7 +484,7 @@ Public Class WWW_ECommerce
     ''' </summary>
     Private Function WhereWWW_ECommerce_Righe() As String
         If Me.WhereClause = "" Then
-            Return "WHERE " & "DO_NUMERO" & " = " & CSQL(Numero, ConvSQL.LONG_CV)
+            Return "WHERE " & "DO_NUMERO" & " = " & CSQL(Numero, ConvSQL.GBL_PADL_MAX)
         Else
             Return WhereClause
         End If
