@@ -154,4 +154,9 @@ Public Enum ConvSQL
         YesBoolean = BOOL_CV
         ConvSqlTypeText = CHAR_CV
         DateSerial = DATE_CV
+        DataType = DATE_CV
+        Create = BOOL_CV
+        Bis = LONG_CV
+        Should = LONG_CV
+        GBL_PADL_MAX = LONG_CV
 End Enum

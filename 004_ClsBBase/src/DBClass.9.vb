@@ -42,6 +42,104 @@ Partial Public Class DBClass
         LoadGridWpf_AddDataColumn = 21
         LoadGridWpf_AddDataRow = 22
         LoadGridWpf_AddColumn = 23
+
+        'nomi usati dalle classi derivate per gli stessi trattamenti
+        CREAZIONE = SetDefault
+        Create = SetDefault
+        AddNew = SetDefault
+        DefValues = SetDefault
+        SETPROPERTIES = SetDefault
+        'scrittura su DB (il Blob si compone prima del campo BLOB)
+        Salva = CopyToDB
+        Scrittura = CopyToDB
+        Update = CopyToDB
+        Copy = CopyToDB
+        WriteData = CopyToDB
+        WRITE_RECORDSDETAIL = CopyToDB
+        ScritturaRecordDocumento = CopyToDB
+        SaveVariazioni = CopyToDB
+        SIMULAZIONE = CopyToDB
+        SCARICADATI = CopyToDB
+        RiempiLista = CopyToDB
+        InserisciBlob = CopyToDB
+        InizializzaInBlob = CopyToDB
+        COPIA_IN_BLOB = CopyToDB
+        Scrive_Campi_nel_Blob = CopyToDB
+        PassaggioGridAlDB = CopyToDB
+        LinkTableBlob_Riconvert_save = CopyToDB
+        'lettura da DB (il Blob si scompone dopo il campo BLOB)
+        Legge = CopyFromDB
+        ReadData = CopyFromDB
+        LetturaRecordDocumento = CopyFromDB
+        Car_Campi = CopyFromDB
+        CaricaForm = CopyFromDB
+        CARICADATI = CopyFromDB
+        RECORDSET = CopyFromDB
+        LoadFields = CopyFromDB
+        Convert = CopyFromDB
+        LeggiBlob = CopyFromDB
+        LeggiDaBlob = CopyFromDB
+        COPIA_DA_BLOB = CopyFromDB
+        SOLOLetturaDaBlob = CopyFromDB
+        Legge_Campi_dal_Blob = CopyFromDB
+        PassaggioDBAGrid = CopyFromDB
+        LinkTableRead = CopyFromDB
+        Costruzione = CopyFromDB
+        SOLOLetturaCampiNonDB = CopyFromDB
+        MakeObject = CopyFromDB
+        Clone = CopyFromDB
+        Dup = CopyFromDB
+        DupPK = CopyFromDB
+        Lettura = CopyFromDataRow
+        'valori di riga per la stampa (PrintCollectionValue_Detail)
+        Stampa = PrintCapture
+        Text = PrintCapture
+        PRINT_DETAIL = PrintCapture
+        CampiDettDocCli = PrintCapture
+        PrintCollectionValue_Detail = PrintCapture
+        'riga di ListView (LoadGrid_ListViewItem) dall'oggetto di dettaglio
+        LoadListViewItem = LoadListViewRows_FromObject
+        CaricaGrigliaRow = LoadListViewRows_FromObject
+        LoadGrid_ListViewItem = LoadListViewRows_FromObject
+        TrattaDati_da_DB_al_ListView = LoadListViewRows_FromObject
+        'colonne della ListView WPF dopo SetControl(DataSet)
+        Tutti = LoadGridWpf
+        SelectAll = LoadGridWpf
+        SetControls = LoadGridWpf
+        SetDataTable = LoadGridWpf
+        CurrentWPF = LoadGridWpf
+        CurrentWPF_ListView_SelectedItem = LoadGridWpf
+        SetControl_ListView_Row = LoadGridWpf
+        CvsSuGridView = LoadGridWpf
+        Delete_DETAILS = LoadGridWpf
+        TrattaDati_DataSet_SqlServer = LoadGridWpf
+        WPF_LISTVIEW_FIXEDCOLUMN = LoadGridWpf
+        LoadWPFListView = LoadGridWpf
+        LoadWPFListView_Fixed = LoadGridWpf
+        SoloLettura = LoadGridWpf
+        SoloLetturaCongelato = LoadGridWpf
+        ID = LoadGridWpf
+        ChiaveForzata = LoadGridWpf
+        PrimaPagina = LoadGridWpf
+        Impostazioni = LoadGridWpf
+        TrovaAutoincremento = LoadGridWpf
+        LinkTableDetails = LoadGridWpf
+        Automatic = LoadGridWpf
+        ESPORTA_DATI = LoadGridWpf
+        IMPORTA_DATI = LoadGridWpf
+        POST_COPIA_DA_BLOB = LoadGridWpf
+        Copia_TC_A_NTC = LoadGridWpf
+
+        'trattamenti propri delle classi derivate, che le chiamano da sé
+        CodiceAuto = 24
+        LoadListView = 25
+        APRI_LISTA = 26
+        LinkTableMaster = 27
+        Aggiorna_PrimaryKeys = 28
+        PrimaryKey = 29
+        CREATE_RECORDSDETAIL = 30
+        TrovaAutoincrementNonSalvati = 31
+        LeggiCampiPK = 32
     End Enum
 
     Public Enum SQLCommandType As Integer

@@ -22,6 +22,13 @@ Partial Public Module DBFunct
         ComandiOracleTNSConnection = 5
         ComandiPostgreSQL = 6
         ComandiSQLite = 7
+        SqlServerCE = 8
+        'nomi usati dai chiamanti
+        SqlDeveloper = ComandiSQLServer
+        SqlServer = ComandiSQLServer
+        MySQL = ComandiMySQL
+        Access = ComandiAccessDAO2007
+        OleDB = ComandiAccessDAO2007
     End Enum
 
     ''' <summary>

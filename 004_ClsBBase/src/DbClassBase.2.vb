@@ -22,7 +22,7 @@ Partial Public Class DBClass
     '***************************************************************
     '***************************************************************
 
-    Protected Sub TrattaDettagliCampi(ByVal TIPO As TipoTrattaCampi, ByVal Fields As Collection, ByVal FIELDNAME As String, ByRef FieldObject As Object, ByVal DefaultValue As Object, Optional ByVal MaxLen As Integer = 32000, Optional DescriptionAndToolTip As String = "", Optional ByVal DGMLinkTable As String = "", Optional ByVal NOT_USED As String = "", Optional bReadOnly As Boolean = False, Optional bWriteOnly As Boolean = False, Optional ByVal bTotalForColumn As Boolean = False, Optional ByVal Format As String = "")
+    Protected Sub TrattaDettagliCampi(ByVal TIPO As TipoTrattaCampi, ByVal Fields As Collection, ByVal FIELDNAME As String, ByRef FieldObject As Object, Optional ByVal DefaultValue As Object = Nothing, Optional ByVal MaxLen As Integer = 32000, Optional DescriptionAndToolTip As String = "", Optional ByVal DGMLinkTable As String = "", Optional ByVal NOT_USED As String = "", Optional bReadOnly As Boolean = False, Optional bWriteOnly As Boolean = False, Optional ByVal bTotalForColumn As Boolean = False, Optional ByVal Format As String = "")
         Try
 
 

@@ -5,6 +5,10 @@ Public Enum DbClass_Module_Struct_Type
     Text = 0
     Image = 1
     Barcode = 2
+    'nomi usati dai chiamanti
+    PrintFieldText = Text
+    PrintFieldImage = Image
+    ImageUniqueFieldInPrintSection = Image
 End Enum
 
 ''' <summary>

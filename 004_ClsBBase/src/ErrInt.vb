@@ -6,6 +6,17 @@ Public Enum ErrInt
     NoErr = 0
     Generic = 1
     err_Shared = Generic
+    'nomi usati dai chiamanti
+    NO_ERR = NoErr
+    Err = Generic
+    Errore = Generic
+    WARNING = Generic
+    NotSpecifiedError = Generic
+    UnExpectedError = Generic
+    ERR_EXPECTED = Generic
+    ERR_SOFTWARE_ERROR = Generic
+    ERR_DDTGIARICHIESTO_FATTURATO = Generic
+    DbObjectNotAvailable = Generic
     NoVerify = 2
     NoValidate = 3
     NoConfSetting = 4

@@ -10,6 +10,30 @@ Public Class Log
         LTMessage
         LTInfo
         LTDebug
+        'nomi usati dai chiamanti
+        ERR = LTError
+        Errore = LTError
+        UserEvent = LTUser
+        Info = LTInfo
+        Generale = LTInfo
+        GeneraleGea = LTInfo
+        Generico = LTInfo
+        NonDefinito = LTInfo
+        Primary = LTInfo
+        Report = LTInfo
+        Stampa = LTInfo
+        Usage = LTInfo
+        System_Event = LTInfo
+        SYSTEM = LTInfo
+        Tutto = LTInfo
+        Corrispettivi = LTInfo
+        CCRLine = LTInfo
+        MODIFICA_IN_ANAGRAFICA = LTInfo
+        DEBUG_OPERAZIONI_INTERNE = LTDebug
+        TRACE = LTDebug
+        Verbose_only = LTDebug
+        LProgrammazione = LTDebug
+        Tempi = LTDebug
     End Enum
     Public FileLog As String
     Public LT As LogType

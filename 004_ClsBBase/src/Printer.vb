@@ -11,12 +11,44 @@ Public Class Printer
         Header = 1
         Body = 0
         Footer = 2
+        'nomi usati dai chiamanti
+        HeadTable = Header
+        TitleColumn = Header
+        TestataTabella = Header
+        Titolo = Header
+        Intestazione1 = Header
+        Detail = Body
+        Database = Body
+        Bold = Body
+        BoldLine = Body
+        GroupLine = Body
     End Enum
     Private _PDoc As PrintDocument
     Protected TypeOfPrint As Integer '1=Carriage 2=Graph
     Public Enum TypePrint
         Text = 1
         Graphic = 2
+        'nomi usati dai chiamanti
+        TPStampa = Text
+        BODYPrint = Text
+        documento = Text
+        Table = Text
+        PrintReport = Text
+        Protrait = Text
+        PaginaIntera = Text
+        Allineata = Text
+        Printer = Text
+        Report = Text
+        A4_Landscape = Text
+        Normale = Text
+        DefaultPrinter = Text
+        ExcelDoc = Text
+        Etichette = Graphic
+        Label = Graphic
+        Laser = Graphic
+        Office = Graphic
+        PDF = Graphic
+        Bottom = Graphic
     End Enum
     Private _Font As Font
 
