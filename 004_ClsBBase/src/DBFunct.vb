@@ -360,9 +360,18 @@ Partial Public Module DBFunct
 
     ''' <summary>
     ''' Value of Field in the first row of "SELECT Field FROM Table Where", Nothing when no row.
+    ''' With several fields ("A, B") the first row itself comes back as a DataRow.
     ''' </summary>
-    Public Function LeggiTabella(ByVal Table As String, ByVal Where As String, ByVal Field As String, Optional ByVal CN As Object = Nothing) As Object
-        Dim DR As New DBReader(Nothing, CN, "SELECT " & Field & " FROM " & Table & " " & Where)
+    Public Function LeggiTabella(ByVal Table As String, ByVal Where As String, ByVal Field As String, Optional ByVal CMD As Object = Nothing, Optional ByVal CN As Object = Nothing) As Object
+        Dim SQL As String = "SELECT " & Field & " FROM " & Table & " " & Where
+        If InStr(Field, ",") > 0 Then
+            Dim DM As New DBMaster(CMD, CN, SQL)
+            Dim Row As DataRow = Nothing
+            If DM.MaxRows > 0 Then Row = DM.DataRow
+            DM.Close()
+            Return Row
+        End If
+        Dim DR As New DBReader(CMD, CN, SQL)
         Dim V As Object = Nothing
         If DR.Read Then V = DR.FieldValue(DB_NomeCampo_SenzaTable(Field))
         DR.Close()
@@ -464,6 +473,19 @@ Partial Public Module DBFunct
     End Function
 
     ''' <summary>
+    ''' The truth of a comparison as a value for a boolean column: Access and PostgreSQL take the
+    ''' comparison itself, the other engines its 1/0 through CASE.
+    ''' </summary>
+    Public Function CastUguaglianzaBoolean(ByVal Espressione As String) As String
+        Select Case Get_oTipoComandiSQL()
+            Case TipoComandiSQL.ComandiAccessDAO2007, TipoComandiSQL.ComandiPostgreSQL
+                Return Espressione
+            Case Else
+                Return "CASE WHEN " & Espressione & " THEN " & ConvertSQLBoolean(True) & " ELSE " & ConvertSQLBoolean(False) & " END"
+        End Select
+    End Function
+
+    ''' <summary>
     ''' A memo column as an expression that LIKE and comparisons accept on the current engine.
     ''' </summary>
     Public Function CastNomeCampoMemo(ByVal FieldName As String) As String
@@ -484,12 +506,12 @@ Partial Public Module DBFunct
     End Function
 
     ''' <summary>
-    ''' Joins NewTable to the FROM text Prec with a LEFT JOIN on OnClause. Access wants each join
+    ''' Joins table T2 to the FROM text T1 with a LEFT JOIN on ON1. Access wants each join
     ''' in brackets.
     ''' </summary>
-    Public Function DBCreaJoin(ByVal Prec As String, ByVal NewTable As String, ByVal OnClause As String) As String
-        If GetTipo_IsAccessLike() Then Return "(" & Prec & " LEFT JOIN " & NewTable & " ON " & OnClause & ")"
-        Return Prec & " LEFT JOIN " & NewTable & " ON " & OnClause
+    Public Function DBCreaJoin(ByVal T1 As String, ByVal T2 As String, ByVal ON1 As String) As String
+        If GetTipo_IsAccessLike() Then Return "(" & T1 & " LEFT JOIN " & T2 & " ON " & ON1 & ")"
+        Return T1 & " LEFT JOIN " & T2 & " ON " & ON1
     End Function
 #End Region
 

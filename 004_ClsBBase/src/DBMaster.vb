@@ -113,6 +113,15 @@ Partial Public Class DBMaster
         End Set
     End Property
 
+    ''' <summary>
+    ''' The connection the data was read through (as CN).
+    ''' </summary>
+    Public ReadOnly Property DB As Object
+        Get
+            Return CN
+        End Get
+    End Property
+
     Public Property DataRow As DataRow
         Get
             Return DS.Tables(IT).Rows(IR)

@@ -115,7 +115,7 @@ Partial Public Class DBClass
 
 
     Public Sub LoadWPFListView_Details(ByVal Wpf_ListView As Object, ByVal CollList As Collection, ByVal StruttDetails As Object,
-                                       ByVal ViewOnly() As String, ByVal ReloadDataSetOnly As Boolean, Optional ByVal ModifierKeysListView As String = "",
+                                       ByVal ViewOnly() As String, Optional ByVal ReloadDataSetOnly As Boolean = False, Optional ByVal ModifierKeysListView As String = "",
                                        Optional ByVal OrdinaColonnePerViewOnly As Boolean = False)
 
 

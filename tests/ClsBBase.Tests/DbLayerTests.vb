@@ -73,6 +73,10 @@ Public Class DbLayerTests
 
         R.Prezzo = 13
         Assert.Equal(0, R.Salva("V8"))
+        Assert.Equal(0, DBFunct.ExecuteSQL("UPDATE T_ARTICOLI SET AR_ATTIVO = " & DBFunct.CastUguaglianzaBoolean("(AR_PREZZO = 12)")))
+        Assert.False(New ArticoloProva("V8").Attivo)
+        Dim Riga As DataRow = DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = 'V8'", "AR_DESCRI, AR_PREZZO")
+        Assert.Equal("Vite dell'8", Riga("AR_DESCRI"))
         Assert.Equal(13.0, CDbl(DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = " & DBFunct.CSQL("V8", ConvSQL.CHAR_CV), "AR_PREZZO")))
     End Sub
 
@@ -116,11 +120,13 @@ Public Class DbLayerTests
             Assert.Equal("#12/31/2025 23:05:09#", DBFunct.CSQL(D, ConvSQL.DATE_CV))
             Assert.Equal("True", DBFunct.CSQL(1, ConvSQL.BOOL_CV))
             Assert.Equal("(A LEFT JOIN B ON A.K = B.K)", DBFunct.DBCreaJoin("A", "B", "A.K = B.K"))
+            Assert.Equal("(X = Y)", DBFunct.CastUguaglianzaBoolean("(X = Y)"))
 
             DBFunct.SetTIPODB("Provider=SQLOleDb.1;Data Source=localhost;Initial Catalog=GEA;")
             Assert.Equal("'20251231 23:05:09'", DBFunct.CSQL(D, ConvSQL.DATE_CV))
             Assert.Equal("0", DBFunct.CSQL(False, ConvSQL.BOOL_CV))
             Assert.Equal("NULL", DBFunct.CSQL(DBNull.Value, ConvSQL.DATE_CV))
+            Assert.Equal("CASE WHEN (X = Y) THEN 1 ELSE 0 END", DBFunct.CastUguaglianzaBoolean("(X = Y)"))
         Finally
             DBFunct.SetTIPODB(MARIADB)
         End Try
