@@ -325,19 +325,12 @@ Partial Public Class DBClass
     Protected Overridable Sub Print_LoadModuleCollection_Detail_DefaultValue(ByVal CM As DbClass_Module, ByVal NameOfPrint As String)
     End Sub
 
-    Protected Sub Print_LoadModuleCollection_DefaultValue_DBClass(ByVal CM As DbClass_Module, ByVal NameOfPrint As String, Optional ByVal Pagina As Integer = 1, Optional ByVal PY As Single = 1)
+    ''' <summary>
+    ''' Fields every print but labels carries: date, company and page, placed where they have no
+    ''' position yet.
+    ''' </summary>
+    Protected Sub Print_LoadModuleCollection_Common(ByVal CM As DbClass_Module)
         Dim PrintField As DbClass_Module_Struct
-
-
-        Dim PrinfFieldFound As Boolean = True
-        ' When saved settings exist, no field is auto-placed; only the header defaults below
-        ' can still be filled in.
-        If CM.FoundSettings Then
-            PrinfFieldFound = False
-        End If
-
-        'intestazione
-        If Mid(NameOfPrint, 1, 5) <> "LABEL" Then
             PrintField = Print_FindInsertModuleCollection("VAR.DATE")
             If PrintField.POSX_IN > 0 Or PrintField.POSY_IN > 0 Or PrintField.POSX_END > 0 Or PrintField.POSY_END > 0 Then
             Else
@@ -358,6 +351,28 @@ Partial Public Class DBClass
                 SetPrintFieldValue("VAR.PAGE", 18.5, 26.5, 19.5, 27.5, 0, 1, 3, "Pag.", DbClass_Module_Struct_Type.Text, True, "Arial", 10, False)
             End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Detail fields every print carries: none by default, as Print_LoadModuleCollection_Detail_DefaultValue.
+    ''' </summary>
+    Protected Sub Print_LoadModuleCollection_Detail_Common(ByVal CM As DbClass_Module)
+    End Sub
+
+    Protected Sub Print_LoadModuleCollection_DefaultValue_DBClass(ByVal CM As DbClass_Module, ByVal NameOfPrint As String, Optional ByVal Pagina As Integer = 1, Optional ByVal PY As Single = 1)
+        Dim PrintField As DbClass_Module_Struct
+
+
+        Dim PrinfFieldFound As Boolean = True
+        ' When saved settings exist, no field is auto-placed; only the header defaults below
+        ' can still be filled in.
+        If CM.FoundSettings Then
+            PrinfFieldFound = False
+        End If
+
+        'intestazione
+        If Mid(NameOfPrint, 1, 5) <> "LABEL" Then
+            Print_LoadModuleCollection_Common(CM)
         End If
         Dim Ix As Integer
         Dim POSX_IN_1 As Single

@@ -142,6 +142,16 @@ Partial Public Class DBClass
         LeggiCampiPK = 32
     End Enum
 
+    'Esiti delle funzioni di salvataggio (Salva_SettaProprietaClasse, Salva_ValidaClasse): > 0 ferma il salvataggio
+    Public Enum RitornoFunzioni As Integer
+        ERRORE_CAMPI_CHIAVE_MANCANTI = ErrInt.NoVerify
+        ERRORE_CONTROLLO_DATI = ErrInt.NoValidate
+    End Enum
+
+    Public Enum SalvaValidateResult As Integer
+        [ERROR] = ErrInt.NoValidate
+    End Enum
+
     Public Enum SQLCommandType As Integer
         TypeSelect = 1
         TypeInsert = 2

@@ -204,6 +204,17 @@ Partial Public Module DBFunct
         Return S
     End Function
 
+    ''' <summary>
+    ''' The connection string for an OleDbConnection (PerOleDb True: a provider is put in front of a
+    ''' SQL Server or ODBC string that has none), else as ApriConnection takes it.
+    ''' </summary>
+    Public Function ConvConnString(ByVal ConnectionString As String, ByVal PerOleDb As Boolean) As String
+        Dim U As String = UCase(Conv(ConnectionString, VariantType.String, ""))
+        If Not PerOleDb Or U.Contains("PROVIDER=") Or U.StartsWith("WS;") Then Return ConnectionString
+        If U.Contains("DRIVER=") Then Return "Provider=MSDASQL;" & ConnectionString
+        Return "Provider=SQLOLEDB;" & ConnectionString
+    End Function
+
     Public Function IsOpenConnection(ByVal CN As Object) As Boolean
         Try
             If CN Is Nothing Then Return False

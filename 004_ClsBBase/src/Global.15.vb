@@ -544,6 +544,28 @@ Partial Public Module [Global]
         Return str
     End Function
 
+    ''' <summary>
+    ''' Bytes as hexadecimal text, two digits each ({1, 171} gives "01AB"); ConvStringToByteArray_Hex reads it back.
+    ''' </summary>
+    Public Function ConvByteArrayToString_Hex(ByVal btText() As Byte) As String
+        If btText Is Nothing Then Return ""
+        Return BitConverter.ToString(btText).Replace("-", "")
+    End Function
+    Public Function ConvStringToByteArray_Hex(ByVal str As String) As Byte()
+        Dim bytes(Len(str) \ 2 - 1) As Byte
+        For I As Integer = 0 To bytes.Length - 1
+            bytes(I) = Convert.ToByte(str.Substring(I * 2, 2), 16)
+        Next
+        Return bytes
+    End Function
+
+    ''' <summary>
+    ''' The content of a file as Base64 text (as for attachments inside XML).
+    ''' </summary>
+    Public Function ConvertFileToBase64(ByVal FileName As String) As String
+        Return Convert.ToBase64String(System.IO.File.ReadAllBytes(FileName))
+    End Function
+
     Public Function ConvStringToByteArray_Encoding(ByVal str As String) As Byte()
         Dim bytes() As Byte
         Try

@@ -439,6 +439,22 @@ Partial Public Module [Global]
         Dim GiornataIntera As Boolean
         Dim DurataEventoInMinuti As Integer
         Dim DurataEventoInGiorni As Integer
+
+        ''' <summary>An event from its start: lasting Minuti minutes, or with none the whole day(s) (DTEND the day after the last).</summary>
+        Public Sub SetDefault(ByVal Data As Date, ByVal Minuti As Integer, ByVal Giorni As Integer, ByVal Titolo As String, ByVal Descrizione As String, ByVal Luogo As String)
+            DateStart = Data
+            DurataEventoInMinuti = Minuti
+            DurataEventoInGiorni = Giorni
+            TitoloEvento = Titolo
+            DescrizioneEvento = Descrizione
+            LuogoEvento = Luogo
+            GiornataIntera = (Minuti <= 0)
+            If GiornataIntera Then
+                DateEnd = Data.Date.AddDays(Math.Max(Giorni, 1))
+            Else
+                DateEnd = Data.AddMinutes(Minuti)
+            End If
+        End Sub
     End Structure
 
     ''' <summary>
@@ -489,6 +505,16 @@ Partial Public Module [Global]
             RagSoc = "" : RagSoc2 = "" : Indi = "" : Indi2 = "" : CAP = 0 : Zip = "" : Com = "" : Prov = "" : Naz = ""
             Telefono = "" : Fax = "" : Cell = "" : EMail = "" : Web = ""
         End Sub
+
+        ''' <summary>The address for an envelope, five lines: names, street lines, "CAP Town (Prov)".</summary>
+        Public Function IndirizzoPerBuste() As String
+            Dim CapTxt As String = Conv(Zip, VariantType.String, "")
+            If CapTxt = "" And Conv(CAP, VariantType.Long, "") > 0 Then CapTxt = CLng(CAP).ToString("00000")
+            Dim Citta As String = Trim(CapTxt & " " & Conv(Com, VariantType.String, ""))
+            If Conv(Prov, VariantType.String, "") <> "" Then Citta &= " (" & Prov & ")"
+            Return Conv(RagSoc, VariantType.String, "") & vbCrLf & Conv(RagSoc2, VariantType.String, "") & vbCrLf &
+                   Conv(Indi, VariantType.String, "") & vbCrLf & Conv(Indi2, VariantType.String, "") & vbCrLf & Citta
+        End Function
     End Class
 
     ''' <summary>
