@@ -665,7 +665,7 @@ Partial Public Module [Global]
     '
     '*** GESTIONE ERRORE GESTITO DA TABELLA
     '
-    Public Sub ErroreGestito(ByVal NomePagina As String, ByVal Funzione As String, ByVal Errore As Integer, Optional ByVal MsgErr As String = "", Optional ByVal LabelValidate As Object = Nothing)
+    Public Sub ErroreGestito(ByVal NomePagina As String, ByVal Funzione As String, Optional ByVal Errore As Integer = 0, Optional ByVal MsgErr As String = "", Optional ByVal LabelValidate As Object = Nothing)
         ' A new Errore is created for each call, so no state is kept between errors.
         Dim ERR As New Errore
         ERR.ManagedInternalError(NomePagina, Funzione, Errore, MsgErr, LabelValidate, False)

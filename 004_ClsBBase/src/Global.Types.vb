@@ -395,7 +395,13 @@ Partial Public Module [Global]
         WIN_CRLF = 1
         HTML_BR = 2
         HTML_Encode = 3
+        'nomi usati dai chiamanti
+        Brs = HTML_BR
+        Cap = Unknown
     End Enum
+
+    ''' <summary>Value of a detail key field that WriteRecordsDetails replaces with the row's progressive.</summary>
+    Public Const GBL_StringGetCodeFromTable As String = "*PROGR*"
 
     ''' <summary>
     ''' One named parameter of a stored procedure; an empty ParName is skipped.
