@@ -127,7 +127,7 @@ Partial Public Class TableEditWindow
                     End If
                     If Width = 0 Then Width = 120
                     Title = Me.ListFields(I).Description
-                    UC_ListWiew_Table.AddColumn(FieldName, Width, Title)
+                    UC_ListWiew_Table.AddColumn(FieldName, Width, Title, Nothing)
                 Next
             End If
         End If
