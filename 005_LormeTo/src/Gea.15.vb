@@ -181,43 +181,39 @@ Partial Public Module Gea
 #End Region
 
 #Region " Quantities and amounts "
+    ' Like GEAQTA_Moltiplica: the total and the size/colour grid (Qta_TC) are worked together; a
+    ' grid that cannot be worked falls back to the total as text.
     Public Function GEAQTA_Somma(ByVal Q1 As GEA_Quantita, ByVal Q2 As GEA_Quantita) As GEA_Quantita
         Dim R As GEA_Quantita = Q1
-        R.Qta = Q1.Qta + Q2.Qta
         If Conv(R.UnMis, VariantType.String, "") = "" Then R.UnMis = Q2.UnMis
+        R.Qta = Q1.Qta + Q2.Qta
+        R.Qta_TC = GEAQTA_Operazione("+", Q1.Qta_TC, Q2.Qta_TC)
+        If R.Qta_TC = "" Then R.Qta_TC = CStr(R.Qta)
         Return R
     End Function
 
-    ''' <summary>Sums two size/colour quantity lists ("q1;q2;..." one value per size or colour).</summary>
     Public Function GEAQTA_Somma(ByVal TC1 As String, ByVal TC2 As String) As String
-        Dim A() As String = Split(Conv(TC1, VariantType.String, ""), ";")
-        Dim B() As String = Split(Conv(TC2, VariantType.String, ""), ";")
-        Dim N As Integer = Math.Max(A.Length, B.Length)
-        Dim R(N - 1) As String
-        For i As Integer = 0 To N - 1
-            Dim V1 As Single = 0, V2 As Single = 0
-            If i < A.Length Then V1 = Conv(A(i), VariantType.Single, "")
-            If i < B.Length Then V2 = Conv(B(i), VariantType.Single, "")
-            R(i) = Conv(V1 + V2, VariantType.String, "")
-        Next
-        Return Join(R, ";")
+        Return GEAQTA_Operazione("+", TC1, TC2)
     End Function
 
     Public Function GEAQTA_Sottrae(ByVal Q1 As GEA_Quantita, ByVal Q2 As GEA_Quantita) As GEA_Quantita
         Dim R As GEA_Quantita = Q1
         R.Qta = Q1.Qta - Q2.Qta
+        R.Qta_TC = GEAQTA_Operazione("-", Q1.Qta_TC, Q2.Qta_TC)
+        If R.Qta_TC = "" Then R.Qta_TC = CStr(R.Qta)
         Return R
     End Function
 
-    Public Function GEAQTA_Sottrae(ByVal Q1 As GEA_Quantita, ByVal Qta As Single) As GEA_Quantita
-        Dim R As GEA_Quantita = Q1
-        R.Qta = Q1.Qta - Qta
-        Return R
+    Public Function GEAQTA_Sottrae(ByVal TC1 As String, ByVal TC2 As String) As String
+        Return GEAQTA_Operazione("-", TC1, TC2)
     End Function
 
     Public Function GEAQTA_SoloValoriPositivi(ByVal Q As GEA_Quantita) As GEA_Quantita
-        If Q.Qta < 0 Then Q.Qta = 0
-        Return Q
+        Dim R As GEA_Quantita = Q
+        If R.Qta < 0 Then R.Qta = 0
+        R.Qta_TC = GEAQTA_Operazione("SOLOPOSITIVI", Q.Qta_TC, "")
+        If R.Qta_TC = "" Then R.Qta_TC = CStr(R.Qta)
+        Return R
     End Function
 
     ''' <summary>Price x quantity less the three discounts in cascade, rounded to ValRound (0 = two decimals).</summary>
@@ -770,6 +766,149 @@ Partial Public Module Gea
         L.Pre.Sc3 = Prezzi.Sc3
         If L.Salva(True) = 0 And MostraMessaggio Then Messaggio("Listino aggiornato : " & Chiave.CodArt, "", True, False, False)
     End Sub
+#End Region
+
+#Region " Sales and purchase statistics "
+    ''' <summary>
+    ''' Sold ("V", customer invoices) or bought ("A", supplier invoices) of an article and/or a
+    ''' customer/supplier over a period: "UA" the last year, "UM" the last month, "UT" all time,
+    ''' anything else DaData..AData. Leaves quantity, amount and average/min/max price in the
+    ''' Statistiche_VendAcq_* fields and returns them as one line of text.
+    ''' </summary>
+    Public Function Statistiche_VendAcq(ByVal VA As String, ByVal Tipo As String, ByVal CodArt As String, Optional ByVal CodCliFor As String = "", Optional ByVal DaData As Date = Nothing, Optional ByVal AData As Date = Nothing) As String
+        Dim TabT As String = If(VA = "V", "FA_TFAT", "FF_TFAT")
+        Dim TabD As String = If(VA = "V", "FA_DFAT", "FF_DFAT")
+        Select Case Tipo
+            Case "UA" : DaData = Today.AddYears(-1) : AData = Today
+                Statistiche_VendAcq_Descri = "Ultimo Anno"
+            Case "UM" : DaData = Today.AddMonths(-1) : AData = Today
+                Statistiche_VendAcq_Descri = "Ultimo Mese"
+            Case "UT" : DaData = New Date(1900, 1, 1) : AData = New Date(2999, 12, 31)
+                Statistiche_VendAcq_Descri = "Totale"
+            Case Else
+                If DaData = Nothing Then DaData = New Date(1900, 1, 1)
+                If AData = Nothing Then AData = New Date(2999, 12, 31)
+                Statistiche_VendAcq_Descri = "Dal " & Format(DaData, "dd/MM/yyyy") & " al " & Format(AData, "dd/MM/yyyy")
+        End Select
+        Dim Sql As String = "SELECT D.DF_QTA, D.DF_PREZZO, D.DF_IMPORTORIGA_INEURO FROM " & TabD & " D INNER JOIN " & TabT & " T ON D.DF_NUMERO = T.TF_NUMERO WHERE T.TF_DATAFAT >= @p0 AND T.TF_DATAFAT <= @p1"
+        If CodArt <> "" Then Sql &= " AND D.DF_ART = @p2"
+        If CodCliFor <> "" Then Sql &= " AND T.TF_CLIFAT = @p3"
+        Statistiche_VendAcq_TotQta = 0 : Statistiche_VendAcq_TotImpo = 0
+        Statistiche_VendAcq_StatPrzMedio = 0 : Statistiche_VendAcq_StatPrzMin = 0 : Statistiche_VendAcq_StatPrzMax = 0
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand(Sql, CN)
+            Gea_AddParametro(CMD, "@p0", DaData.Date)
+            Gea_AddParametro(CMD, "@p1", AData.Date)
+            If CodArt <> "" Then Gea_AddParametro(CMD, "@p2", CodArt)
+            If CodCliFor <> "" Then Gea_AddParametro(CMD, "@p3", CodCliFor)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim Prezzo As Double = Conv(R("DF_PREZZO"), VariantType.Double, "")
+                Statistiche_VendAcq_TotQta += Conv(R("DF_QTA"), VariantType.Single, "")
+                Statistiche_VendAcq_TotImpo += Conv(R("DF_IMPORTORIGA_INEURO"), VariantType.Double, "")
+                If Prezzo > 0 And (Statistiche_VendAcq_StatPrzMin = 0 Or Prezzo < Statistiche_VendAcq_StatPrzMin) Then Statistiche_VendAcq_StatPrzMin = Prezzo
+                If Prezzo > Statistiche_VendAcq_StatPrzMax Then Statistiche_VendAcq_StatPrzMax = Prezzo
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        Statistiche_VendAcq_TotImpo = Arrotonda(Statistiche_VendAcq_TotImpo, 0.01)
+        If Statistiche_VendAcq_TotQta <> 0 Then Statistiche_VendAcq_StatPrzMedio = Arrotonda(Statistiche_VendAcq_TotImpo / Statistiche_VendAcq_TotQta, ArrotondamentoPrezzi())
+        Return If(VA = "V", "Venduto ", "Acquistato ") & Statistiche_VendAcq_Descri & " : Qta " & Conv(Statistiche_VendAcq_TotQta, VariantType.String, "") & " - Importo " & ConvNSFormat(Statistiche_VendAcq_TotImpo, 2, 13, True, True)
+    End Function
+#End Region
+
+#Region " Translations "
+    ''' <summary>
+    ''' Puts the article's description and notes in the customer's language (the MA_DESCRI*/MA_DESAGG*
+    ''' columns of that language, the Italian ones when empty). Italian leaves them as they are.
+    ''' </summary>
+    Public Sub TraduzioneDescrizioneArticoli(ByVal Lingua As GlobalLanguage, ByVal CodArt As String, ByRef Descri As String, ByRef Note As String)
+        If Lingua = GlobalLanguage.Italiano Or Lingua = 0 Or Conv(CodArt, VariantType.String, "") = "" Then Exit Sub
+        Dim M As New MagaRead(CodArt, "*", Lingua)
+        If Not M.Exist Then Exit Sub
+        If Conv(M.Descri, VariantType.String, "") <> "" Then Descri = M.Descri
+        If Conv(M.DesAgg, VariantType.String, "") <> "" Then Note = M.DesAgg
+    End Sub
+#End Region
+
+#Region " Purchase causali, costs and customer article codes "
+    ''' <summary>
+    ''' SQL condition on MM_CAUSALE for the purchase causali (loading, not sales), built once from
+    ''' TA_CAUSALE and kept in W_CausaliAcquisto_SQL; "" when there are none.
+    ''' </summary>
+    Public Function GetElencoCausaliAcquisto() As String
+        If W_CausaliAcquisto_SQL <> "" Then Return W_CausaliAcquisto_SQL
+        Dim Codici As New List(Of String)
+        Dim R As New DBReader(Nothing, Nothing, "SELECT TA_COD, TA_CARICO, TA_VENDITA FROM TA_CAUSALE")
+        While R.Read
+            If Conv(R.FieldValue("TA_CARICO"), VariantType.Boolean, "") And Not Conv(R.FieldValue("TA_VENDITA"), VariantType.Boolean, "") Then
+                Codici.Add(CSQL(Conv(R.FieldValue("TA_COD"), VariantType.String, ""), ConvSQL.Stringa, False))
+            End If
+        End While
+        R.Close()
+        If Codici.Count > 0 Then W_CausaliAcquisto_SQL = "MM_CAUSALE IN (" & String.Join(", ", Codici) & ")"
+        Return W_CausaliAcquisto_SQL
+    End Function
+
+    ''' <summary>Net unit cost of the article in the supplier's purchase price list, 0 when it has none.</summary>
+    Public Function GetCostoAcquisto(ByVal CodArt As String, ByVal Forn As String) As Double
+        Dim K As New Listino_Chiave
+        K.Tipo = GEA_TipoListino.Acquisti
+        K.CodArt = CodArt
+        K.CliFor = Forn
+        K.Var = ""
+        K.Valuta = GetGBL_EURO()
+        Dim L As Listino = GetListino(K)
+        Return CalcolaImporto(L.Pre, 1, ArrotondamentoPrezzi())
+    End Function
+
+    ''' <summary>The customer's/supplier's own codes (MA_CODALT) of the articles given, keyed by our code; "" for articles without one.</summary>
+    Public Function GetLista_CodiceCliFor(ByVal CliFor As String, ByVal Articoli As ArrayList) As Collection
+        Dim Ris As New Collection
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim CMD As Object = ApriCommand("SELECT MA_CODBASE, MA_CODALT FROM MA_CODALT WHERE MA_CLIFOR = @p0", CN)
+            Gea_AddParametro(CMD, "@p0", CliFor)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim Art As String = Conv(R("MA_CODBASE"), VariantType.String, "")
+                If Articoli.Contains(Art) And Not Ris.Contains(Art) Then Ris.Add(Conv(R("MA_CODALT"), VariantType.String, ""), Art)
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        For Each Art As String In Articoli
+            If Not Ris.Contains(Art) Then Ris.Add("", Art)
+        Next
+        Return Ris
+    End Function
+#End Region
+
+#Region " Partial imports "
+    ''' <summary>
+    ''' The row of a document imported in part: the product with the quantity taken (QtaCons), its
+    ''' containers scaled by the same ratio to the row's quantity and its amount recomputed.
+    ''' </summary>
+    Public Function RigaProdotto_CopiaQta_CalcoloQtaContenitoriPerImportParziali(ByVal Prodotto As Documenti_Riga, ByVal QtaCons As GEA_Quantita) As Documenti_Riga
+        Dim R As Documenti_Riga = Prodotto
+        Dim Rapporto As Double = 1
+        If Prodotto.Qta.Qta <> 0 Then Rapporto = QtaCons.Qta / Prodotto.Qta.Qta
+        R.Qta.Qta = QtaCons.Qta
+        R.Qta.Qta_TC = QtaCons.Qta_TC
+        If Conv(QtaCons.UnMis, VariantType.String, "") <> "" Then R.Qta.UnMis = QtaCons.UnMis
+        R.QtaContenitore1 = CInt(Math.Round(Prodotto.QtaContenitore1 * Rapporto))
+        R.QtaContenitore2 = CInt(Math.Round(Prodotto.QtaContenitore2 * Rapporto))
+        R.QtaContenitore3 = CInt(Math.Round(Prodotto.QtaContenitore3 * Rapporto))
+        R.QtaContenitore4 = CInt(Math.Round(Prodotto.QtaContenitore4 * Rapporto))
+        R.QtaContenitore5 = CInt(Math.Round(Prodotto.QtaContenitore5 * Rapporto))
+        R.Importo = CalcolaImporto(R.Pre, R.Qta.Qta, 0)
+        R.Importo_InEuro = Arrotonda(Prodotto.Importo_InEuro * Rapporto, 0.01)
+        Return R
+    End Function
 #End Region
 
 End Module
