@@ -67,7 +67,7 @@ Partial Public Class ANAGRIC_WPF
         txtHeader.Text = Me.Title
 
 
-        BrinebexForm.VerificaCodiceIdentificazione(False)
+        GeaForm.VerificaCodiceIdentificazione(False)
 
         '*** DEFINIZIONI TOOLBAR
 

@@ -4,7 +4,7 @@ Imports ClsB_Base
 Imports LormeTo
 Imports ClsB_BaseUC
 
-Public Class NumberDocControl
+Public Class NumDocPanel
     Inherits UserControl
     Sub New()
 
