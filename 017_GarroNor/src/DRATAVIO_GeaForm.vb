@@ -63,10 +63,6 @@ Public Class DRATAVIO_GeaForm : Implements iBF_AddInModule
             Case "TABE08E_WPF"
                 Dim F As New TableListWindow
                 F.ShowDialog()
-            Case "TABE08T_WPF", "TABE08C_WPF"
-                ' "*NEW*" opens a blank size (T) or colour (C) list
-                Dim F As New SizeColorEditWindow(Mid(UCase(FormName), 7, 1), IIf(Parameters = "*NEW*", "", Parameters), Parameters = "*NEW*" Or Parameters = "")
-                If F.ShowDialog = True Then Return "SAVED"
             Case Else
                 Messaggio(Traduci("Comando non trovato nella classe") & " : " & Me.GetType.Name, "", True, False, False)
         End Select
