@@ -304,7 +304,7 @@ Public Module ALRINO
                         ObjType = objAssembly.GetType(ClassName)
                         Dim AddInModule As ClsB_Base.Global.iBF_AddInModule
                         AddInModule = Activator.CreateInstance(ObjType)
-                        ret = AddInModule.SetSearch("FATT11")
+                        ret = AddInModule.SetSearch("FATT11", "", Nothing)
                         If ret <> "" Then
                             TB.Text = ret
                         End If
