@@ -790,6 +790,16 @@ Public Module ALRINO
             Messaggio(msg)
         End If
     End Sub
+    ''' <summary>
+    ''' Ends the program, closing the WPF application when there is one.
+    ''' </summary>
+    Public Sub End_AlriNo()
+        If System.Windows.Application.Current IsNot Nothing Then
+            System.Windows.Application.Current.Shutdown()
+        Else
+            Environment.Exit(0)
+        End If
+    End Sub
     Public Sub Tools_EseguiMDBConvert(Optional ByVal ConnStr As String = "")
         Dim msgErr As String
         Dim FileNameIn As String
