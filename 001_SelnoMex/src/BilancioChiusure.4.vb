@@ -50,8 +50,8 @@ Partial Public Class BilancioChiusure
             Dim sql As String = "SELECT * FROM MC_BILANCIO LEFT JOIN PC_PIANOCONTI ON MC_BILANCIO.BI_CODPC = PC_PIANOCONTI.PC_COD"
 
 
-            Dim SQLCODPC_IN As String = ClsB_Base.DBFunct.CSQL(CODPC_IN, ConvSQL.FieldSep, False)
-            Dim SQLCODPC_FI As String = ClsB_Base.DBFunct.CSQL(CODPC_FI, ConvSQL.FieldSep, False)
+            Dim SQLCODPC_IN As String = ClsB_Base.DBFunct.CSQL(CODPC_IN, ConvSQL.CHAR_CV, False)
+            Dim SQLCODPC_FI As String = ClsB_Base.DBFunct.CSQL(CODPC_FI, ConvSQL.CHAR_CV, False)
 
 
             ' BETWEEN includes both bounds, and the codes compare as text.
@@ -278,7 +278,7 @@ Partial Public Class BilancioChiusure
         End Try
         ' Logged after normal completion and after caught exceptions, but not after the early Exit
         ' Sub.
-        Dim LogEstrazione As Log = New Log("Caricata ListView Bilancio.", Log.LogType.Info, "", New Date(599266080000000000L), "")
+        Dim LogEstrazione As Log = New Log("Caricata ListView Bilancio.", Log.LogType.LTInfo, "", New Date(599266080000000000L), "")
 
     End Sub
 

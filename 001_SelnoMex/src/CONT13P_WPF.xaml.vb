@@ -33,7 +33,7 @@ Public Class PartitarioPrintWindow
         '
         VENDOR_SITE_HELP_PAGETOVIEW = "CONT13"
         '
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.NOT_SAVE_EXIT_PRINT_SHOW_HELP, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
         '
         ALRINO.SetLinkTables(LinkTableDaCodPC, GEA_SetLinkTable.ContoPN, "Da Conto", "", True, True, False)
         ' Both bounds use the same ContoPN lookup, so the range start and end are codes from the

@@ -24,7 +24,7 @@ Public Class SchedeStampaWindow
         VerificaCodiceIdentificazione()
 
         ' COMBO BOX MENU
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.GeaCons, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
 
 
         ALRINO.SetLinkTables(LinkTableDaCodPC, GEA_SetLinkTable.MastrinoContabile, "Da Conto")

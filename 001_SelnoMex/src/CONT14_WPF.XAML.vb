@@ -39,7 +39,7 @@ Partial Public Class TrialBalanceWindow
     Private Sub CONT14_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GlobalF35.SetWindow(Me, "Bilancio di verifica", True, True)
         Call GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.TypeMenuNothing, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         ' The lock taken here is released by the Closed handler using the same window name.

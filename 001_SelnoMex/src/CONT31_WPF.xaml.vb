@@ -25,7 +25,7 @@ Public Partial Class GeneralJournalWindow
 
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.UC_Stampa, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
 
         Dim DataDaStampare1 As Date = Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GG"), VariantType.Date)
 

@@ -19,7 +19,7 @@ Public Class VatSummaryWindow
         Call GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
         ClsB_Base.Global.VENDOR_SITE_HELP_PAGETOVIEW = "CONT32"
 
-        Call UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Menu_Funzioni, Nothing, "")
+        Call UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
 
         '------------------ Inizializza
         Dim Dal As Date = CDate(ClsB_Base.Global.Conv("01/01/" & Now.Year, VariantType.Date, ""))

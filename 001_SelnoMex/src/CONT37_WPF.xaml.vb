@@ -20,7 +20,7 @@ Partial Public Class PageStampWindow
     Private Sub CONT37_WPF_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
         ClsB_Base.GlobalF35.SetWindow(Me, "Vidimazione Libri Sociali", True, True)
         VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(TypeOfMenuBar.Go, Nothing, "")
+        UC_MenuBar.SetControl(TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         TextBoxAnno.Text = Year(Now)
         If GetGBL_MSG_TOOLTIP_SHOW() Then PanelSel.ToolTip = Traduci("Definire il testo, l'esercizio e il numero delle pagine da stampare", GlobalLanguage.Italiano, True, True, False)

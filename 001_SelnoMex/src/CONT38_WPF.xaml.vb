@@ -53,7 +53,7 @@ Partial Public Class SpesometroWindow
 
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.OnlyClose, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         ComboBoxTipoEstr.Items.Clear()
@@ -107,8 +107,8 @@ Partial Public Class SpesometroWindow
 
         LabelNote.Text = Text
 
-        SuperTextFileAnag.SetControl(UCWPF_SuperText.TypeOfText.FileName, "Elenco Fatture", GlobalFileType.Text, Nothing)
-        SuperTextFileXLS.SetControl(UCWPF_SuperText.TypeOfText.FileName, "Foglio di Verifica Dati", GlobalFileType.Text, Nothing)
+        SuperTextFileAnag.SetControl(UCWPF_SuperText.TypeOfText.File, "Elenco Fatture", GlobalFileType.Text, Nothing)
+        SuperTextFileXLS.SetControl(UCWPF_SuperText.TypeOfText.File, "Foglio di Verifica Dati", GlobalFileType.Text, Nothing)
 
         SuperTextFileAnag.TextBase = GetPath_Archivio("CONTAB") & "\SpesoMtr.TXT"
         SuperTextFileXLS.TextBase = GetPath_Archivio("CONTAB") & "\ElencoSpesometro.XLS"

@@ -42,10 +42,10 @@ Public Class ClosingWindow
         CreaBarraMenu()
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
-            PanelBilancio.ToolTip = Traduci("Il periodo del bilancio solitamente coincide con l'anno solare", GBLLNG) & vbNewLine &
-                Traduci("La data di fine periodo deve coincidere con la data in cui saranno eseguite le scritture di chiusura", GBLLNG)
-            Dim s As String = Traduci("La data di chiusura deve essere l'ultimo giorno dell'esercizio, quella di apertura il primo dell'esercizio successivo", GBLLNG) & vbNewLine &
-                Traduci("Verranno creati movimenti con specifiche causali di apertura/chiusura in queste date", GBLLNG)
+            PanelBilancio.ToolTip = Traduci("Il periodo del bilancio solitamente coincide con l'anno solare", GlobalLanguage.Corrente) & vbNewLine &
+                Traduci("La data di fine periodo deve coincidere con la data in cui saranno eseguite le scritture di chiusura", GlobalLanguage.Corrente)
+            Dim s As String = Traduci("La data di chiusura deve essere l'ultimo giorno dell'esercizio, quella di apertura il primo dell'esercizio successivo", GlobalLanguage.Corrente) & vbNewLine &
+                Traduci("Verranno creati movimenti con specifiche causali di apertura/chiusura in queste date", GlobalLanguage.Corrente)
             DateTimeDataCh.ToolTip = s
             DateTimeDataAp.ToolTip = s
         End If
@@ -72,7 +72,7 @@ Public Class ClosingWindow
 
         ' Equal start and end dates are accepted as a one-day period.
         If DateTimeDaDataEstr.DateValue.Date > DateTimeADataEstr.DateValue.Date Then
-            Messaggio(Traduci("Operazione non consentita", GBLLNG) & " : Periodo Contabile non valido")
+            Messaggio(Traduci("Operazione non consentita", GlobalLanguage.Corrente) & " : Periodo Contabile non valido")
             Exit Sub
         End If
 
@@ -92,17 +92,17 @@ Public Class ClosingWindow
         sMsg = ""
 
         sMsg &= ""
-        sMsg &= Traduci("Questa operazione esegue le chiusura nel periodo indicato", GBLLNG) & " (" & Conv(DateTimeDaDataEstr.DateValue.Date, VariantType.String) & "-" & Conv(DateTimeADataEstr.DateValue.Date, VariantType.String) & ") " & vbNewLine
+        sMsg &= Traduci("Questa operazione esegue le chiusura nel periodo indicato", GlobalLanguage.Corrente) & " (" & Conv(DateTimeDaDataEstr.DateValue.Date, VariantType.String) & "-" & Conv(DateTimeADataEstr.DateValue.Date, VariantType.String) & ") " & vbNewLine
 
         sMsg &= vbNewLine
-        sMsg &= Traduci("Attenzione !!", GBLLNG) & vbNewLine
-        sMsg &= Traduci("Procedere solo DOPO avere effettuato una COPIA DEI DATI", GBLLNG) & vbNewLine
-        sMsg &= Traduci("La chiusura di un esercizio deve essere eseguita solo dopo avere registrato le scritture di assestamento", GBLLNG) & vbNewLine
-        sMsg &= Traduci("Nessun altro operatore deve lavorare durante questa operazione", GBLLNG) & vbNewLine
-        sMsg &= Traduci("L'operazione potrebbe durare alcuni minuti", GBLLNG) & vbNewLine
+        sMsg &= Traduci("Attenzione !!", GlobalLanguage.Corrente) & vbNewLine
+        sMsg &= Traduci("Procedere solo DOPO avere effettuato una COPIA DEI DATI", GlobalLanguage.Corrente) & vbNewLine
+        sMsg &= Traduci("La chiusura di un esercizio deve essere eseguita solo dopo avere registrato le scritture di assestamento", GlobalLanguage.Corrente) & vbNewLine
+        sMsg &= Traduci("Nessun altro operatore deve lavorare durante questa operazione", GlobalLanguage.Corrente) & vbNewLine
+        sMsg &= Traduci("L'operazione potrebbe durare alcuni minuti", GlobalLanguage.Corrente) & vbNewLine
 
         sMsg &= vbNewLine
-        sMsg &= Traduci("Si vuole procedere ?", GBLLNG) & vbNewLine
+        sMsg &= Traduci("Si vuole procedere ?", GlobalLanguage.Corrente) & vbNewLine
 
         If Wpf_MessageBox(sMsg, Title, Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question) = Windows.Forms.DialogResult.Yes Then
             Me.Cursor = Cursors.Wait
@@ -127,7 +127,7 @@ Public Class ClosingWindow
             Exit Sub
         End If
 
-        LabelEstr_SetText(UC_MenuBar.LabelEstr, Traduci("Elaborazione in corso", GBLLNG) & " : Calcolo Saldi Chiusura")
+        LabelEstr_SetText(UC_MenuBar.LabelEstr, Traduci("Elaborazione in corso", GlobalLanguage.Corrente) & " : Calcolo Saldi Chiusura")
         Dim Bil As New BilancioChiusure
         ' Balance extraction runs over the whole account range, from "" to "zzzzzzzzz", for the
         ' chosen period.
@@ -144,7 +144,7 @@ Public Class ClosingWindow
             Exit Sub
         End If
 
-        LabelEstr_SetText(UC_MenuBar.LabelEstr, Traduci("Elaborazione in corso", GBLLNG) & " : Registrazione Scritture")
+        LabelEstr_SetText(UC_MenuBar.LabelEstr, Traduci("Elaborazione in corso", GlobalLanguage.Corrente) & " : Registrazione Scritture")
 
         ' The success message appears only when the posting returns 0.
         If MC.ChiusuraContabilePeriodo(DateTimeDaDataEstr.DateValue, DateTimeADataEstr.DateValue, DateTimeDataAp.DateValue, DateTimeDataCh.DateValue, UC_MenuBar.ProgressBar1) = 0 Then
@@ -164,15 +164,15 @@ Public Class ClosingWindow
         End If
 
         Dim sMsg As String = ""
-        sMsg = Traduci("Sarà annullata la chiusura al", GBLLNG) & " " & Conv(DateTimeDataCh.DateValue.Date, VariantType.String) & vbNewLine
-        sMsg &= Traduci("Elimina tutti i movimenti di chiusura a questa data e di apertura al giorno successivo", GBLLNG) & vbNewLine
+        sMsg = Traduci("Sarà annullata la chiusura al", GlobalLanguage.Corrente) & " " & Conv(DateTimeDataCh.DateValue.Date, VariantType.String) & vbNewLine
+        sMsg &= Traduci("Elimina tutti i movimenti di chiusura a questa data e di apertura al giorno successivo", GlobalLanguage.Corrente) & vbNewLine
 
         sMsg &= vbNewLine
-        sMsg &= Traduci("Attenzione !!", GBLLNG) & vbNewLine
-        sMsg &= Traduci("Nessun altro operatore deve lavorare durante questa operazione", GBLLNG) & vbNewLine
+        sMsg &= Traduci("Attenzione !!", GlobalLanguage.Corrente) & vbNewLine
+        sMsg &= Traduci("Nessun altro operatore deve lavorare durante questa operazione", GlobalLanguage.Corrente) & vbNewLine
 
         sMsg &= vbNewLine
-        sMsg &= Traduci("Si vuole procedere ?", GBLLNG) & vbNewLine
+        sMsg &= Traduci("Si vuole procedere ?", GlobalLanguage.Corrente) & vbNewLine
 
         If Wpf_MessageBox(sMsg, Title, Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question) = Windows.Forms.DialogResult.Yes Then
             Cursor = Cursors.Wait

@@ -23,7 +23,7 @@ Public Class TotalsByDalrivikWindow
 		GlobalF35.SetWindow(Me, "Totali Movimenti Prima Nota per DALRIVIK", True, True)
 		GeaForm.VerificaCodiceIdentificazione()
 		VENDOR_SITE_HELP_PAGETOVIEW = "CONT12"
-		UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.NoFilter_View)
+		UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard)
 		AddHandler UC_MenuBar.FGo, AddressOf FGo
 		Gea.TemporaryExtractForm_Lock(Me.Name)
 		' The default range is the whole current year, built as day/month/year strings.

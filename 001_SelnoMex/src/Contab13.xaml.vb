@@ -20,7 +20,7 @@ Partial Public Class PrintByDalrivikWindow
 		GlobalF35.SetWindow(Me, "Stampa Movimenti Prima Nota per DALRIVIK", True, True)
 		GeaForm.VerificaCodiceIdentificazione()
 		VENDOR_SITE_HELP_PAGETOVIEW = "CONT13"
-		UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.StandardWPF)
+		UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard_Print)
 		Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 		DateTimeDaDataReg.DateValue = Conv("01/01/" & Now.Year.ToString, VariantType.Date)
 		DateTimeADataReg.DateValue = Conv("31/12/" & Now.Year.ToString, VariantType.Date)

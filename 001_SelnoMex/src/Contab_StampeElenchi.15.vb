@@ -114,7 +114,7 @@ Public Partial Class CorrispettiviWindow
 		SetWindow(Me, "Elenco e Registrazione Corrispettivi", True, True)
 		GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
-		Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.pStd, Nothing, "")
+		Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 		AddHandler Me.UC_MenuBar.FGo, AddressOf FGo
 
 		' The window opens on the current calendar month, from the 1st to its last day.

@@ -171,10 +171,10 @@ Partial Public Class Liquidazione
 
         ' Nonzero references are kept, so a repeated call reuses the same entry numbers instead of
         ' drawing new ones.
-        If RifMovCont = 0 Then RifMovCont = LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
+        If RifMovCont = 0 Then RifMovCont = LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True)
         ' The second number is drawn even when no payment entry is posted later. It is still
         ' written to LT_PAGAM_RIFMOVCONT2.
-        If RifMovCont2 = 0 Then RifMovCont2 = LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
+        If RifMovCont2 = 0 Then RifMovCont2 = LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True)
 
         Dim ObjMovCont As New MovimentoContabilita(RifMovCont, True)
         With ObjMovCont

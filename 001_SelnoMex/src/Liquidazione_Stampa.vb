@@ -136,11 +136,11 @@ Partial Public Class Liquidazione
 
                         If Conv(RagSocFornitore, VariantType.String) = "" Then RagSocFornitore = "Cod. " & CodFornitore & ": " & "ANAGR. NON TROVATA"
 
-                        If F.Ites = LormeTo.GEA_AnagraficaITES.ANAG_ITES_B Then
+                        If F.Ites = LormeTo.GEA_AnagraficaITES.ExtraCom Then
                             CodITES = "**"
                         End If
 
-                        If F.Ites = LormeTo.GEA_AnagraficaITES.ANAG_ITES_C Then
+                        If F.Ites = LormeTo.GEA_AnagraficaITES.IntraCom Then
                             CodIntraCEE = "**"
                             ClienteCestaStanziale = True
                         End If

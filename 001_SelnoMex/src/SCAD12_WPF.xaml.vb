@@ -93,7 +93,7 @@ Public Class PaymentDeadlinesWindow
         '
         ' Inizializzazione barra dei menu
         '
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.SuperList, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord

@@ -40,7 +40,7 @@ Public Class SelnoMex : Implements iBF_AddInModule
     End Function
     Public Sub SetMenu(ByVal Menu As System.Windows.Forms.MenuItem, ByVal Treeview1 As System.Windows.Forms.TreeView, ByVal Mashall As Global_AddInModule_Marshall) Implements iBF_AddInModule.SetMenu
         Call Set_DRATAVIO_Command()
-        Call SetBaseMenu_Menu(Menu, Treeview1, Me.ToString, DRATAVIO_Command, "&Contabilità", AddressOf Comando, False)
+        Call ClsB_Base.Form.SetBaseMenu_Menu(Menu, Treeview1, Me.ToString, DRATAVIO_Command, "&Contabilità", AddressOf Comando, False)
     End Sub
     Public Function SetSearch(ByVal FormName As String, ByVal ExternalWhere As String, ByVal Mashall As Global_AddInModule_Marshall) As String Implements iBF_AddInModule.SetSearch
         Return ("")

@@ -110,7 +110,7 @@ Partial Public Class VatSettlementWindow
         End If
 
         'PERMESSI UTENTE ***
-        If ClsB_Base.Form.IsFormPermit(Me.Name, "", FormPermit_Verify.CreateOrDelete) = False Then
+        If ClsB_Base.Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) = False Then
             ' Without create or delete permission the OK button is hidden.
             btnOk.Visibility = Windows.Visibility.Collapsed
         End If

@@ -26,7 +26,7 @@ Public Class FixedAssetWindow
         ClsB_Base.GlobalF35.SetWindow(Me, "Gestione Cespiti", True, True)
 
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.E_GESTIONE, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
 
         AddHandler UC_MenuBar.FGo, Sub() FGo()
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -37,7 +37,7 @@ Public Class FixedAssetWindow
 
         Me.RBEvasiTutti.IsChecked = True
 
-        Me.SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.E_COMANDOSQL, "", Nothing, New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing))
+        Me.SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", Nothing, New LormeTo.Cespite("", False, False, Nothing, Nothing, Nothing, Nothing))
 
         Call CreaBarraMenu()
 

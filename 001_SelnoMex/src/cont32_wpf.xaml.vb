@@ -31,7 +31,7 @@ Partial Public Class VatRegistersWindow
         GlobalF35.SetWindow(Me, "Stampa Registri IVA", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Menu_Handling, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
         AddHandler DateTimeDataLiq.DateChanged, AddressOf DataLiq_DateChanged
         AddHandler DateTimeDaData.DateChanged, AddressOf DaData_DateChanged
         AddHandler UC_MenuBar.FGo, AddressOf FGo
@@ -232,7 +232,7 @@ Partial Public Class VatRegistersWindow
         Dim WrkDati As String = ""
         ' Each ventilation row becomes "rate<TAB>percentage<CRLF>". This is the same layout
         ' BTNTOTAL_CalcolaVentilazione parses. An empty list gives an empty string.
-        For Each watRow As Data.DataRow In UC_ListWiewVentilazione.table.Rows
+        For Each watRow As System.Data.DataRow In UC_ListWiewVentilazione.table.Rows
             Dim wIVA As Single = Conv(watRow.Item("IVA"), VariantType.Single, "")
             Dim wPERC As Single = Conv(watRow.Item("PERC"), VariantType.Single, "")
             WrkDati &= wIVA & vbTab

@@ -35,7 +35,7 @@ Public Class AccrualsDeferralsWindow
         ' CONTROLLO IDENTIFICATIVO IVA E FISCALE
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Elenco, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
