@@ -127,18 +127,18 @@ Partial Public Class BilancioChiusure
             ' codice Conto
             Dim strCODICEIN As String
             Dim strCODICEFI As String
-            strCODICEIN = CSQL(CODPC_IN, ClsB_Base.ConvSQL.CodiceNumerico)
-            strCODICEFI = CSQL(CODPC_FI, ClsB_Base.ConvSQL.CodiceNumerico)
+            strCODICEIN = CSQL(CODPC_IN, ClsB_Base.ConvSQL.CHAR_CV)
+            strCODICEFI = CSQL(CODPC_FI, ClsB_Base.ConvSQL.CHAR_CV)
             strSQL = strSQL & " AND (DM_CODPC Between " & strCODICEIN & " And " & strCODICEFI & ") "
 
             ' SaltaCausaleDiApertura
             If SALTAAPERTURA Then
-                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CHAR_CV)
             End If
 
             ' SaltaCausaleDiChiusura
             If SALTACHIUSURA Then
-                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                strSQL = strSQL & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CHAR_CV)
             End If
 
             strSQL = strSQL & " GROUP BY DM_CODPC, PC_DESCR, PC_CODCEE_D, PC_CODCEE_A"
@@ -168,7 +168,7 @@ Partial Public Class BilancioChiusure
             Dim strSQL_DALRIVIK As String
             ' There is no date filter here, so an account qualifies with a cost-centre posting in
             ' any period. GROUP BY keeps the keys unique, which Collection.Add requires.
-            strSQL_DALRIVIK = "SELECT DM_CODPC FROM MC_DMOV WHERE DM_DALRIVIK_IMPO <> " & ClsB_Base.DBFunct.CSQL("", ClsB_Base.ConvSQL.CodiceNumerico)
+            strSQL_DALRIVIK = "SELECT DM_CODPC FROM MC_DMOV WHERE DM_DALRIVIK_IMPO <> " & ClsB_Base.DBFunct.CSQL("", ClsB_Base.ConvSQL.CHAR_CV)
             strSQL_DALRIVIK = strSQL_DALRIVIK & " GROUP BY DM_CODPC"
             Try
                 Dim CntItem_DALRIVIK As Integer
@@ -282,17 +282,17 @@ Partial Public Class BilancioChiusure
 
                             If ContoImpostatoDALRIVIK = True Then
                                 APECH_STR = "SELECT DM_IMPDARE, DM_IMPAVERE, DM_DATACOMP, DM_DALRIVIK_IMPO FROM MC_DMOV"
-                                APECH_STR = APECH_STR & " WHERE DM_CODPC = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CodiceNumerico)
-                                APECH_STR = APECH_STR & " AND DM_DALRIVIK_IMPO <> " & ClsB_Base.DBFunct.CSQL("", ClsB_Base.ConvSQL.CodiceNumerico)
-                                APECH_STR = APECH_STR & " AND (DM_CODPC = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CodiceNumerico) & ") "
+                                APECH_STR = APECH_STR & " WHERE DM_CODPC = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CHAR_CV)
+                                APECH_STR = APECH_STR & " AND DM_DALRIVIK_IMPO <> " & ClsB_Base.DBFunct.CSQL("", ClsB_Base.ConvSQL.CHAR_CV)
+                                APECH_STR = APECH_STR & " AND (DM_CODPC = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CHAR_CV) & ") "
                                 APECH_STR = APECH_STR & " AND (DM_DATACOMP Between " & strDataIN & " And " & strDataFI & ") "
                                 ' SaltaCausaleDiApertura
                                 If SALTAAPERTURA Then
-                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CHAR_CV)
                                 End If
                                 ' SaltaCausaleDiChiusura
                                 If SALTACHIUSURA Then
-                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CodiceNumerico)
+                                    APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_CHIUSURA(), ClsB_Base.ConvSQL.CHAR_CV)
                                 End If
 
                                 Dim dbAPECH_STR As New ClsB_Base.DBReader
@@ -365,7 +365,7 @@ Partial Public Class BilancioChiusure
                                 RipartUnici_Conto = RipartUnici
 
                                 Dim strSQL_PERC As String
-                                strSQL_PERC = "SELECT * FROM PC_CONTIXCDC WHERE PC_COD = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CodiceNumerico)
+                                strSQL_PERC = "SELECT * FROM PC_CONTIXCDC WHERE PC_COD = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CHAR_CV)
                                 Dim dbDALRIVIK As New ClsB_Base.DBReader(Nothing, Nothing, strSQL_PERC)
                                 If dbDALRIVIK.Read Then
                                     ' il Conto è associato ad almeno UN Centro di Costo
@@ -373,7 +373,7 @@ Partial Public Class BilancioChiusure
 
 
                                     ' verifico se il Conto è associato al DALRIVIK passato
-                                    strSQL_PERC = "SELECT * FROM PC_CONTIXCDC WHERE PC_COD = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CodiceNumerico) & " AND PC_CDL = " & ClsB_Base.DBFunct.CSQL(DALRIVIK, ClsB_Base.ConvSQL.CodiceNumerico)
+                                    strSQL_PERC = "SELECT * FROM PC_CONTIXCDC WHERE PC_COD = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CHAR_CV) & " AND PC_CDL = " & ClsB_Base.DBFunct.CSQL(DALRIVIK, ClsB_Base.ConvSQL.CHAR_CV)
                                     dbDALRIVIK = New ClsB_Base.DBReader(Nothing, Nothing, strSQL_PERC)
                                     If dbDALRIVIK.Read Then
                                         ' The account's own share for DALRIVIK: PC_PERC 40 gives 0.4.
@@ -585,15 +585,15 @@ Partial Public Class BilancioChiusure
 
                                 Dim strSQL_UPD As String
                                 Try
-                                    strSQL_UPD = "SELECT * FROM MC_BILANCIO WHERE BI_CODPC = " & ClsB_Base.DBFunct.CSQL(CntConto, ClsB_Base.ConvSQL.CodiceNumerico)
+                                    strSQL_UPD = "SELECT * FROM MC_BILANCIO WHERE BI_CODPC = " & ClsB_Base.DBFunct.CSQL(CntConto, ClsB_Base.ConvSQL.CHAR_CV)
                                     Dim dbUPDBI As New ClsB_Base.DBReader(Nothing, Nothing, strSQL_UPD)
                                     ' Insert or accumulate. A grouped row keeps the BI_CODCEE of
                                     ' the first account written to it, because the update changes
                                     ' only the amounts.
                                     If dbUPDBI.Read = False Then
                                         strSQL_UPD = "INSERT INTO MC_BILANCIO (BI_CODPC,  BI_CODCEE, BI_IMPDARE, BI_IMPAVERE) VALUES ("
-                                        strSQL_UPD = strSQL_UPD & ClsB_Base.DBFunct.CSQL(CntConto, ClsB_Base.ConvSQL.CodiceNumerico) & ", "
-                                        strSQL_UPD = strSQL_UPD & ClsB_Base.DBFunct.CSQL(DestinazioneConto, ClsB_Base.ConvSQL.CodiceNumerico) & ", "
+                                        strSQL_UPD = strSQL_UPD & ClsB_Base.DBFunct.CSQL(CntConto, ClsB_Base.ConvSQL.CHAR_CV) & ", "
+                                        strSQL_UPD = strSQL_UPD & ClsB_Base.DBFunct.CSQL(DestinazioneConto, ClsB_Base.ConvSQL.CHAR_CV) & ", "
                                         strSQL_UPD = strSQL_UPD & ClsB_Base.DBFunct.CSQL(DARE, ClsB_Base.ConvSQL.Numero) & ", "
                                         strSQL_UPD = strSQL_UPD & ClsB_Base.DBFunct.CSQL(AVERE, ClsB_Base.ConvSQL.Numero) & ") "
                                         ClsB_Base.DBFunct.ExecuteSQL(strSQL_UPD, Nothing, "Fallita Insert Codice Piano dei conti " & CodPianoDeiConti)
@@ -603,7 +603,7 @@ Partial Public Class BilancioChiusure
                                         AVERE = ClsB_Base.Global.Conv(dbUPDBI.FieldValue("BI_IMPAVERE"), VariantType.Double) + AVERE
                                         strSQL_UPD = ""
                                         strSQL_UPD = "UPDATE MC_BILANCIO SET BI_IMPDARE = " & ClsB_Base.DBFunct.CSQL(DARE, ClsB_Base.ConvSQL.Numero) & ", BI_IMPAVERE = " & ClsB_Base.DBFunct.CSQL(AVERE, ClsB_Base.ConvSQL.Numero)
-                                        strSQL_UPD = strSQL_UPD & " WHERE BI_CODPC = " & ClsB_Base.DBFunct.CSQL(CntConto, ClsB_Base.ConvSQL.CodiceNumerico)
+                                        strSQL_UPD = strSQL_UPD & " WHERE BI_CODPC = " & ClsB_Base.DBFunct.CSQL(CntConto, ClsB_Base.ConvSQL.CHAR_CV)
 
                                         ClsB_Base.DBFunct.ExecuteSQL(strSQL_UPD, Nothing, "Fallita Update Codice Piano dei conti " & CodPianoDeiConti & ". Verificare se esistono i campi BI_CODPC_MMCC e BI_CODPC_MM sulla tabella MC_BILANCIO.")
 
