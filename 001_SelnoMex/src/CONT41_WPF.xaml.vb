@@ -58,7 +58,7 @@ Partial Public Class RateiRiscontiWindow
             PanelKey.IsEnabled = False
         End If
         '-------------------------------------
-        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Modifica) = False Then
+        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) = False Then
             btnOk.Visibility = Windows.Visibility.Hidden
         End If
         '-------------------------------------

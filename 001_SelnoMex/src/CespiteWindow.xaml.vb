@@ -76,7 +76,7 @@ Public Class CespiteWindow
         ' When editing an existing record, the key cannot be changed.
         If IsInsert = False Then PanelKey.IsEnabled = False
         ' Without modify permission the OK button is hidden.
-        If Not ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.Modifica) Then
+        If Not ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.Scrittura) Then
             btnOk.Visibility = Visibility.Hidden 'S7
         End If
     End Sub

@@ -69,7 +69,7 @@ Public Class RigaMovimentoWindow
 
     Private Sub CONT02DT_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         ' Fills the controls from Riga. This throws if Riga was never assigned.
-        AssociaControlli(GlobalIOMode.In)
+        AssociaControlli(GlobalIOMode.Input)
         Wait(0.1)
     End Sub
 
@@ -157,7 +157,7 @@ Public Class RigaMovimentoWindow
         ' Any exception here is ignored, so the OK path still closes and Riga keeps its previous
         ' descriptions.
         Try
-            If Direction = GlobalIOMode.Out Then
+            If Direction = GlobalIOMode.Output Then
                 Riga.CodPC_Desc = LinkTableCodPC.TxtDesc.Text
                 Riga.Fa_Esenz_Desc = ComboEsenz.SelectedValue
             End If
@@ -189,7 +189,7 @@ Public Class RigaMovimentoWindow
         ' receives the rounded amounts. It must stay ahead of that call.
         TextImpDare.Text = Conv(Arrotonda(Conv(TextImpDare.Text, VariantType.Double), GBL_ARROTONDAMENTO_EURO), VariantType.String)
         TextImpAvere.Text = Conv(Arrotonda(Conv(TextImpAvere.Text, VariantType.Double), GBL_ARROTONDAMENTO_EURO), VariantType.String)
-        AssociaControlli(GlobalIOMode.Out)
+        AssociaControlli(GlobalIOMode.Output)
         Me.DialogResult = True
     End Sub
 

@@ -9,7 +9,6 @@ Imports LormeTo.Gea
 Imports ClsB_Base.IO
 Imports System.Net.Mail
 Imports System.ComponentModel
-Imports LormeTo.Gea
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports ClsB_Base.Enums.BaseEnums
@@ -151,7 +150,7 @@ Public Class PaymentDeadlinesWindow
         Label_Totali.Text = ""
         UC_ListWiew.Visibility = Windows.Visibility.Collapsed
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.FunctionSQL, "", GlobalFileType.AllFile, New LormeTo.Scadenzario())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.AllFile, New LormeTo.Scadenzario())
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", Global.ClsB_Base.GlobalLanguage.Language_IT)
@@ -960,7 +959,7 @@ Public Class PaymentDeadlinesWindow
                                         CodPC = NewCliFor.ContoCliente
                                     End If
                                     If Me.ComboTipo.Text <> "PASSIVE" Then
-                                        If GetGBL_OPZIONEEFFETTI() = LormeTo.Gea_Constants.ParamPath_OpzioneEffetti.EFFETTIDAPRESENTARE Then
+                                        If GetGBL_OPZIONEEFFETTI() = 1 Then
                                             If NewModalita = "RB" Or NewModalita = "TR" Or Modalita_RBATT = "RI" Then
                                                 CodPC = GBL_CONTOEFFETTIDAPRES
                                             End If

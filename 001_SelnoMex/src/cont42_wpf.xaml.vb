@@ -50,7 +50,7 @@ Public Class AccrualsDeferralsWindow
             DateTimeDataChiusura.DateValue = Conv("31/12/" & Year(Now), VariantType.Date, "")
         End If
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Select, "", GlobalFileType.None, New RateiRisconti(""))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.None, New RateiRisconti(""))
 
         CreaBarraMenu()
 

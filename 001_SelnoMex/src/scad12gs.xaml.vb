@@ -76,7 +76,7 @@ Public Class ScadenzaWindow
         End If
 
         ' Without write permission the popup OK button is hidden.
-        If IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.W) = False Then
+        If IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.Scrittura) = False Then
             UC_MenuBarPopup.BtnOK.Visibility = Windows.Visibility.Collapsed
         End If
 
@@ -138,7 +138,7 @@ Public Class ScadenzaWindow
         ' A new deadline gets no Funzioni menu. Its actions only work on a stored key.
         If IsInsert = True Then Exit Sub
 
-        If ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.W) Then '12754
+        If ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.Scrittura) Then '12754
             Dim MI As MenuItem
             MI = ClsB_Base.GlobalF35.Wpf_SetMenuItem("Funzioni", Nothing)
             MI.Items.Add(ClsB_Base.GlobalF35.Wpf_SetMenuItem("Cambio Data Scadenza", New RoutedEventHandler(Sub() CambiaDataScadenza())))
