@@ -35,10 +35,10 @@ Public Class PartitarioPrintWindow
         '
         UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
         '
-        ALRINO.SetLinkTables(LinkTableDaCodPC, GEA_SetLinkTable.ContoPN, "Da Conto", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableDaCodPC, GEA_SetLinkTable.Contropartita, "Da Conto", "", True, True, False)
         ' Both bounds use the same ContoPN lookup, so the range start and end are codes from the
         ' same account table.
-        ALRINO.SetLinkTables(LinkTableACodPC, GEA_SetLinkTable.ContoPN, "A Conto", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableACodPC, GEA_SetLinkTable.Contropartita, "A Conto", "", True, True, False)
         '
         DateTimeDaDataComp.DateValue = CDate(Conv("01/01/" & Now.Year.ToString, VariantType.Date, ""))
         ' The default period is the whole current year, built as day-first text, e.g. 01/01 to

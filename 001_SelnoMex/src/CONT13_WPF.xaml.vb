@@ -27,8 +27,8 @@ Public Class SchedeStampaWindow
         UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
 
 
-        ALRINO.SetLinkTables(LinkTableDaCodPC, GEA_SetLinkTable.MastrinoContabile, "Da Conto")
-        ALRINO.SetLinkTables(LinkTableACodPC, GEA_SetLinkTable.MastrinoContabile, "A Conto")
+        ALRINO.SetLinkTables(LinkTableDaCodPC, GEA_SetLinkTable.Contropartita, "Da Conto")
+        ALRINO.SetLinkTables(LinkTableACodPC, GEA_SetLinkTable.Contropartita, "A Conto")
 
         ' Day-first strings give a default period covering the whole current calendar year.
         DateTimeDaDataComp.DateValue = Conv("01/01/" & Now.Year.ToString, VariantType.Date)

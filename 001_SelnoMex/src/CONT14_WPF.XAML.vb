@@ -60,8 +60,8 @@ Partial Public Class TrialBalanceWindow
         Me.DateTimeDaDataEstr.DateValue = Conv("01/01/" & AnnoSerialePartenza, VariantType.Date, "")
         Me.DateTimeADataEstr.DateValue = Conv("31/12/" & AnnoSerialePartenza, VariantType.Date, "")
 
-        Call ALRINO.SetLinkTables(LinkTableDaConto, GEA_SetLinkTable.Conto, "Da conto", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableAConto, GEA_SetLinkTable.Conto, "A conto", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableDaConto, GEA_SetLinkTable.Contropartita, "Da conto", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableAConto, GEA_SetLinkTable.Contropartita, "A conto", "", True, True, False)
 
         ' The order of these items fixes the SelectedIndex values that StampaBilancio maps to "S",
         ' "NOC", "A" and "CEE".

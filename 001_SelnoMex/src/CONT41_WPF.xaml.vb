@@ -35,8 +35,8 @@ Partial Public Class RateiRiscontiWindow
         '-------------------------------------
         CreaBarraMenu()
         '-------------------------------------
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.NonSelezionata, "Cliente/Fornitore", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.RateiRisconti, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
         '-------------------------------------
         Gea.SetRadioButton_CostoRicavo(SuperRadioButtonCostoRicavo)
         Gea.SetRadioButton_PagamentoAntPost(SuperRadioButtonAntPost)

@@ -51,9 +51,9 @@ Public Class CespiteWindow
 
         Gea.SetComboBox_CategoriaCespite(ComboCategoria)
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Fornitore, "Fornitore")
-        GarroNor.ALRINO.SetLinkTables(LinkTableContoCesp, LormeTo.GEA_SetLinkTable.ContoCesp, "Conto Cespite")
-        GarroNor.ALRINO.SetLinkTables(LinkTableCespRif, LormeTo.GEA_SetLinkTable.CespitoRif, "Cespite Padre")
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Anag, "Fornitore")
+        GarroNor.ALRINO.SetLinkTables(LinkTableContoCesp, LormeTo.GEA_SetLinkTable.Contropartita, "Conto Cespite")
+        GarroNor.ALRINO.SetLinkTables(LinkTableCespRif, LormeTo.GEA_SetLinkTable.Cespiti, "Cespite Padre")
 
         UC_NumDocAcq.SetControl("Documento")
         UC_NumDocVen.SetControl("Doc./Dism.")

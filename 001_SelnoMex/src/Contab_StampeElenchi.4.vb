@@ -54,7 +54,7 @@ Partial Public Class Contab_StampeElenchi
 
         Sql &= " WHERE SC_DATAEFFPAG Between " & CSQL(DaData, ConvSQL.Data) & " And  " & CSQL(AData, ConvSQL.Data) & " "
         ' Leggo Solo Fatture Non Acquisti e IVA in Sospensione
-        Sql &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Fat_Clienti, ConvSQL.Intero)
+        Sql &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.Intero)
         Sql &= " AND SC_IVAINSOSPENSIONE = " & CSQL(True, ConvSQL.Booleano)
         ' Considero Solo Importo Pagato e Non Addebiti/Accrediti ecc..
         Sql &= " AND (SC_IMPPAGATO <> 0) "

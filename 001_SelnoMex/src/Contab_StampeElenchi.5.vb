@@ -47,14 +47,14 @@ Partial Public Class Contab_StampeElenchi : Inherits DBClass
         SQLSel = SQLSel & " WHERE ( "
         SQLSel = SQLSel & " (SC_DATAEFFPAG Between " & CSQL(DaData, ConvSQL.Data) & " And  " & CSQL(AData, ConvSQL.Data) & ") "
         SQLSel = SQLSel & " AND TF_DATAFAT_ES > " & CSQL(DaDataEs, ConvSQL.Data) & " "
-        SQLSel = SQLSel & " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.FornitoreFATT_NC, ConvSQL.Numero)
+        SQLSel = SQLSel & " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Passive, ConvSQL.Numero)
         SQLSel = SQLSel & " AND (SC_IVAXCASSA = " & CSQL(True, ConvSQL.Booleano) & ") "
         SQLSel = SQLSel & " AND (SC_IMPPAGATO <> 0) "
         ' The second branch picks up invoices dated in the same range one year earlier that were
         ' unpaid or paid after AData; they print with no payment date.
         SQLSel = SQLSel & " ) OR ( "
         SQLSel = SQLSel & " (TF_DATAFAT_ES Between " & CSQL(DaDataEs, ConvSQL.Data) & " And  " & CSQL(AdataEs, ConvSQL.Data) & ") "
-        SQLSel = SQLSel & " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.FornitoreFATT_NC, ConvSQL.Numero)
+        SQLSel = SQLSel & " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Passive, ConvSQL.Numero)
         SQLSel = SQLSel & " AND (SC_IVAXCASSA = " & CSQL(True, ConvSQL.Booleano) & ") "
         SQLSel = SQLSel & " AND (SC_IMPPAGATO = 0 OR SC_DATAEFFPAG > " & CSQL(AData, ConvSQL.Data) & ") "
         SQLSel = SQLSel & " ) "

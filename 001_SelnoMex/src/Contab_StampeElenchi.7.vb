@@ -147,7 +147,7 @@ Partial Public Class Contab_StampeElenchi
         ' Filtro per condizione di IVA in sospensione
         Query = Query & " AND TF_IVAINSOSPENSIONE = " & ClsB_Base.DBFunct.CSQL(True, ClsB_Base.ConvSQL.Bool, False)
         ' Proforma invoices are left out of the summary.
-        Query = Query & " AND TF_TIPO <> " & ClsB_Base.DBFunct.CSQL(Gea.GetGBL_TIPOFATTURA_FATTURAPROFORMA(), ClsB_Base.ConvSQL.NUM, False)
+        Query = Query & " AND TF_TIPO <> " & ClsB_Base.DBFunct.CSQL(Gea.GetGBL_TIPOFATTURA_FATTURAPROFORMA(), ClsB_Base.ConvSQL.CHAR_CV, False)
         Query = Query & " ORDER BY TF_DATAFAT_ES "
 
         Dim TotImpon As Double = 0

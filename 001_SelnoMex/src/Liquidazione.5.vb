@@ -88,21 +88,21 @@ Partial Public Class Liquidazione
                 ' Sales also pull in the self-invoice causale, so those rows can be collected into
                 ' the self-invoice sections below.
                 W_STRWHERE = W_STRWHERE & "(" & _
-                                          "(TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTCLI, ConvSQL.Numero, False) & " AND " & _
-                                          "TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTCLI, ConvSQL.Numero, False) & ") or " & _
-                                          "TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR, ConvSQL.Numero, False) & ")"
+                                          "(TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTCLI, ConvSQL.CHAR_CV, False) & " AND " & _
+                                          "TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTCLI, ConvSQL.CHAR_CV, False) & ") or " & _
+                                          "TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_AUTOFATTURAFOR, ConvSQL.CHAR_CV, False) & ")"
             End If
             If Me.TipoRegistro = TipoRegistroIVA.Acquisti Then
                 W_STRWHERE = W_STRWHERE & "(" & _
-                                          "TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTFOR, ConvSQL.Numero, False) & " AND " & _
-                                          "TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTFOR, ConvSQL.Numero, False) & ")"
+                                          "TM_CAUSALE >= " & CSQL(Gea.GetGBL_PRIMACAUSCONTFATTFOR, ConvSQL.CHAR_CV, False) & " AND " & _
+                                          "TM_CAUSALE <= " & CSQL(Gea.GetGBL_ULTIMACAUSCONTFATTFOR, ConvSQL.CHAR_CV, False) & ")"
                 ' Each register type fills its own 30-point band of the progress bar: sales 0-30,
                 ' purchases 30-60, receipts 60-90.
                 Perc_iniz = 30
             End If
             If Me.TipoRegistro = TipoRegistroIVA.Corrispettivi Then
                 W_STRWHERE = W_STRWHERE & "(" & _
-                                          "TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_CORRISPETTIVI, ConvSQL.Numero, False) & ")"
+                                          "TM_CAUSALE = " & CSQL(Gea.GetGBL_CAUSCONT_CORRISPETTIVI, ConvSQL.CHAR_CV, False) & ")"
                 Perc_iniz = 60
             End If
 

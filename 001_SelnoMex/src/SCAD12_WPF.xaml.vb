@@ -106,7 +106,7 @@ Public Class PaymentDeadlinesWindow
         '
         Gea.SetComboBox_TipoScadenze(ComboTipo)
         Gea.SetComboBox_Modalita(ComboModalita)
-        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.CliFor, "Debitore/Creditore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Debitore/Creditore", "", True, True, False)
         Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE())
         Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
         Gea.SetComboBox_Progetto(ComboProgetto)

@@ -42,7 +42,7 @@ Public Class AccrualsDeferralsWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
 
         ' SELECTION
-        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.PianoDeiContiPerMovCont, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
 
         RBCR_Tutti.IsChecked = True
         DateTimeDataChiusura.DateValue = Conv("31/12/" & (Year(Now) - 1), VariantType.Date, "")

@@ -42,7 +42,7 @@ Public Class ScadenzaWindow
         LabelTipo.Text = "ATTIVA"
         ' LabelTipo must be set before CreaBarraMenu runs, because the Stampa Bollettino item is
         ' added only when the label reads ATTIVA.
-        If KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then LabelTipo.Text = "PASSIVA"
+        If KeyScad.Tipo = GEA_TipoScadenze.Passive Then LabelTipo.Text = "PASSIVA"
 
         CreaBarraMenu()
 
@@ -50,7 +50,7 @@ Public Class ScadenzaWindow
 
         TextRifMovCont.IsEnabled = False '25767
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.CliFor)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag)
         AddHandler LinkTableCliFor.CodChanged, AddressOf CodCliforChanged
 
         Gea.SetComboBox_Divisa(ComboDivisa)
@@ -334,7 +334,7 @@ Public Class ScadenzaWindow
 
         Dim objFatt As Object
 
-        If KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then
+        If KeyScad.Tipo = GEA_TipoScadenze.Passive Then
 
             objFatt = New LormeTo.FatturaFornitore(CLng(NuovoCodFatt))
 
@@ -432,7 +432,7 @@ Public Class ScadenzaWindow
 
         ' Payable deadlines link to supplier invoices through RifFattForn, and receivables link
         ' through RifFatt. CambiaRifFatt and GestFatt make the same split.
-        If Me.KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then
+        If Me.KeyScad.Tipo = GEA_TipoScadenze.Passive Then
             BindControl(Direction, ClsScad.RifFattForn, Me.TextRifFatt, , , "")
         Else
             BindControl(Direction, ClsScad.RifFatt, Me.TextRifFatt, , , "")
@@ -452,7 +452,7 @@ Public Class ScadenzaWindow
 
                 IDFattura = CLng(Conv(TextRifFatt.Text, VariantType.Long))
                 Paga = ""
-                If KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then
+                If KeyScad.Tipo = GEA_TipoScadenze.Passive Then
                     Fattura = New LormeTo.FatturaFornitore(IDFattura)
                     Paga = Fattura.PagamConv
                 Else
@@ -622,7 +622,7 @@ Public Class ScadenzaWindow
 
     Public Sub GestFatt()
 
-        If KeyScad.Tipo = GEA_TipoScadenze.PASSIVA Then
+        If KeyScad.Tipo = GEA_TipoScadenze.Passive Then
             ALRINO.FormGestioneFatturaFornitore(Conv(Me.TextRifFatt.Text, VariantType.Long))
         Else
             ALRINO.FormGestioneFattureCliente(Conv(Me.TextRifFatt.Text, VariantType.Long))

@@ -31,7 +31,7 @@ Partial Public Class WithholdingTaxWindow
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
-        Call SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Fornitore, "Fornitore", "", True, True, False)
+        Call SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
 
         ' By default the range is the current calendar year.
         DateTimeDaDataScad.DateValue = CDate(Conv("01/01/" + Now.Year.ToString, VariantType.Date))
