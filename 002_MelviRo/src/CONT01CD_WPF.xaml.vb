@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports System.Windows
 Imports ClsB_Base.Global
-Imports AmountCalculator
+Imports LormeTo.Gea
 
 Public Class CONT01CD_WPF
 
@@ -17,7 +17,7 @@ Public Class CONT01CD_WPF
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
         ' Fill the combo first so the row's cost centre can be written into it.
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 
         AssociaControlli(GlobalIOMode.Write)
 

@@ -5,7 +5,7 @@ Imports ClsB_Base.[Global]
 Imports ClsB_Base.GlobalF35
 
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports GarroNor.GeaForm

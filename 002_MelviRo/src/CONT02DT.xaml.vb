@@ -45,8 +45,8 @@ Partial Public Class JournalLineWindow
         ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.CONTOPAGARE_RICEVERE, "", "", True, True, False)
         AddHandler LinkTableCodPC.CodChanged, AddressOf CodPCChanged
 
-        AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
-        AmountCalculator.SetComboBox_Esenzione(ComboRaggrIVA)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Esenzione(ComboRaggrIVA)
 
         PanelIva.Visibility = Visibility.Hidden
         PanelRipartizioneDALRIVIK.Visibility = Visibility.Visible
@@ -71,23 +71,23 @@ Partial Public Class JournalLineWindow
         ' Hidden, not Collapsed, keeps the space of the panels, so the window height does not
         ' shrink when they are hidden.
         PanelIva.Visibility = Visibility.Hidden
-        If Cod = AmountCalculator.GBL_CONTOIVAVEND Or Cod = AmountCalculator.GBL_CONTOIVAACQ Then
+        If Cod = Gea.GBL_CONTOIVAVEND Or Cod = Gea.GBL_CONTOIVAACQ Then
             ' Causale is compared as a string, so the bounds order codes as text, not as numbers.
             ' For example, "100" sorts before "20".
-            If Causale >= AmountCalculator.GBL_PRIMACAUSCONTFATTCLI And Causale <= AmountCalculator.GBL_ULTIMACAUSCONTFATTCLI Then
+            If Causale >= Gea.GBL_PRIMACAUSCONTFATTCLI And Causale <= Gea.GBL_ULTIMACAUSCONTFATTCLI Then
                 PanelIva.Visibility = Visibility.Visible
             End If
-            If Causale >= AmountCalculator.GBL_PRIMACAUSCONTFATTFOR And Causale <= AmountCalculator.GBL_ULTIMACAUSCONTFATTFOR Then
+            If Causale >= Gea.GBL_PRIMACAUSCONTFATTFOR And Causale <= Gea.GBL_ULTIMACAUSCONTFATTFOR Then
                 PanelIva.Visibility = Visibility.Visible
             End If
         End If
 
         ' This is a prefix match on the master code, so the open-item panel follows the code
         ' currently in the link table, not the Cod argument. Only the VAT panel depends on Cod.
-        If Mid(LinkTableCodPC.TxtCod.Text, 1, Len(AmountCalculator.GBL_MASTROCLIENTE)) = AmountCalculator.GBL_MASTROCLIENTE Then
+        If Mid(LinkTableCodPC.TxtCod.Text, 1, Len(Gea.GBL_MASTROCLIENTE)) = Gea.GBL_MASTROCLIENTE Then
             PanelPartita.Visibility = Visibility.Visible
         Else
-            If Mid(LinkTableCodPC.TxtCod.Text, 1, Len(AmountCalculator.GetGBL_MASTROFORNITORE())) = AmountCalculator.GetGBL_MASTROFORNITORE() Then
+            If Mid(LinkTableCodPC.TxtCod.Text, 1, Len(Gea.GetGBL_MASTROFORNITORE())) = Gea.GetGBL_MASTROFORNITORE() Then
                 PanelPartita.Visibility = Visibility.Visible
             Else
                 PanelPartita.Visibility = Visibility.Hidden
@@ -121,12 +121,12 @@ Partial Public Class JournalLineWindow
         ' Supplier-invoice reasons offer asset purchase and cost deferral. Customer-invoice
         ' reasons offer asset sale and revenue deferral. The cost-centre split is always
         ' available.
-        If Causale >= AmountCalculator.GBL_PRIMACAUSCONTFATTFOR And Causale <= AmountCalculator.GBL_ULTIMACAUSCONTFATTFOR Then
+        If Causale >= Gea.GBL_PRIMACAUSCONTFATTFOR And Causale <= Gea.GBL_ULTIMACAUSCONTFATTFOR Then
             MenuFunz.Items.Add(GlobalF35.Wpf_SetMenuItem("Registra Acquisto Cespite", AddressOf Cespite_Acquisto, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             MenuFunz.Items.Add(GlobalF35.Wpf_SetMenuItem("Registra Risconto del Costo", AddressOf Risconto_Costo, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
         End If
 
-        If Causale >= AmountCalculator.GBL_PRIMACAUSCONTFATTCLI And Causale <= AmountCalculator.GBL_ULTIMACAUSCONTFATTCLI Then
+        If Causale >= Gea.GBL_PRIMACAUSCONTFATTCLI And Causale <= Gea.GBL_ULTIMACAUSCONTFATTCLI Then
             MenuFunz.Items.Add(GlobalF35.Wpf_SetMenuItem("Registra Vendita Cespite", AddressOf Cespite_Vendita, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             MenuFunz.Items.Add(GlobalF35.Wpf_SetMenuItem("Registra Risconto del Ricavo", AddressOf Risconto_Ricavo, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
         End If
@@ -191,8 +191,8 @@ Partial Public Class JournalLineWindow
 
             ' Both amounts are rounded and written back to the text boxes before the eSave
             ' binding, so Riga receives the rounded values.
-            TextImpDare.Text = Conv(Arrotonda(Conv(TextImpDare.Text, VariantType.Double, ""), AmountCalculator.GBL_ARROTONDAMENTO_EURO, False), VariantType.String, "")
-            TextImpAvere.Text = Conv(Arrotonda(Conv(TextImpAvere.Text, VariantType.Double, ""), AmountCalculator.GBL_ARROTONDAMENTO_EURO, False), VariantType.String, "")
+            TextImpDare.Text = Conv(Arrotonda(Conv(TextImpDare.Text, VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False), VariantType.String, "")
+            TextImpAvere.Text = Conv(Arrotonda(Conv(TextImpAvere.Text, VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False), VariantType.String, "")
             AssociaControlli(GlobalIOMode.eSave)
             Me.DialogResult = True
         End If
@@ -282,7 +282,7 @@ Partial Public Class JournalLineWindow
         CodPC = Conv(LinkTableCodPC.TxtCod.Text, VariantType.String, "")
         ' Account codes are compared as text. Anything sorting below the first economic master is
         ' a balance-sheet account and is refused.
-        If CodPC < AmountCalculator.GBL_PRIMOMASTROECO Then
+        If CodPC < Gea.GBL_PRIMOMASTROECO Then
             ClsB_Base.Global.Messaggio("Non è possibile inserire un cespite assegnato ad un conto patrimoniale", "", True, False, False)
             Exit Sub
         End If
@@ -370,7 +370,7 @@ Partial Public Class JournalLineWindow
         Dim StatoOut As String
 
         CodPC = Conv(LinkTableCodPC.TxtCod.Text, VariantType.String, "")
-        If CodPC < AmountCalculator.GBL_PRIMOMASTROECO Then
+        If CodPC < Gea.GBL_PRIMOMASTROECO Then
             ClsB_Base.Global.Messaggio("Non è possibile inserire un cespite assegnato ad un conto patrimoniale", "", True, False, False)
             Exit Sub
         End If

@@ -20,12 +20,12 @@ Class SupplierInvoiceWindow
 
         ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.PianoContDare)
         ' Preselects the default purchase ledger account.
-        LinkTableCodPC.TxtCod.Text = AmountCalculator.GetGBL_CONTRACQ
+        LinkTableCodPC.TxtCod.Text = Gea.GetGBL_CONTRACQ
 
         DateTimeDataDoc.DateValue = [Global].Conv(Now.Date, VariantType.Date)
 
-        AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
-        AmountCalculator.SetComboBox_Pagamento(ComboPagam)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Pagamento(ComboPagam)
 
         ' Starts each dialog with no VAT lines.
         [Global].ClearCollection(EleIVA)
@@ -53,7 +53,7 @@ Class SupplierInvoiceWindow
         End If
 
         Dim CodFornit As String = [Global].Conv(LinkTableForn.TxtCod.Text, VariantType.String)
-        Dim oAnag As Anag = AmountCalculator.GetAnag(CodFornit)
+        Dim oAnag As Anag = Gea.GetAnag(CodFornit)
         Dim DescrPag As String = Form.GetComboBox_Value(ComboPagam, True)
         Dim ValID As String = oAnag.VALUTA_F
         Dim DataDoc As Date = [Global].Conv(DateTimeDataDoc.DateValue, VariantType.Date)
@@ -115,7 +115,7 @@ Class SupplierInvoiceWindow
 
         ' A return of 0 means the invoice was posted, and only then is the accounting movement
         ' number read.
-        If FattForn.InserisciFattura(CodFornit, DescrPag, ValID, DataDoc, NumDoc, 0, 0, ColAliq, TotImpos, False, False, AmountCalculator.GetGBL_GESTIONE_IVAXCASSA) = 0 Then
+        If FattForn.InserisciFattura(CodFornit, DescrPag, ValID, DataDoc, NumDoc, 0, 0, ColAliq, TotImpos, False, False, Gea.GetGBL_GESTIONE_IVAXCASSA) = 0 Then
 
             NumMovCont = FattForn.RifMovCont
 
@@ -123,7 +123,7 @@ Class SupplierInvoiceWindow
             Try
                 ' Due dates are appended only for payment terms other than the already-paid one.
                 ' Any error here is swallowed, and the invoice stays posted.
-                If DescrPag <> AmountCalculator.GetGBL_PAGAM_PAGATO Then
+                If DescrPag <> Gea.GetGBL_PAGAM_PAGATO Then
 
                     Dim DescriScad As String = "-Scad."
                     For Each oMy As Object In FattForn.CollScadenze
@@ -176,7 +176,7 @@ Class SupplierInvoiceWindow
             Dim _perciva As Single = [Global].Conv(TxtIva.Text, VariantType.Single)
             Dim _TOTIvc As Double = [Global].Conv(TxtImpos.Text, VariantType.Double)
 
-            Dim _decimalieuro As Single = AmountCalculator.GBL_ARROTONDAMENTO_EURO
+            Dim _decimalieuro As Single = Gea.GBL_ARROTONDAMENTO_EURO
 
             ' The taxable amount is only recomputed when a gross total is entered. Otherwise the
             ' Imponibile typed by the user is kept and only the tax is derived from it.
@@ -194,7 +194,7 @@ Class SupplierInvoiceWindow
             ' 10.00 at 22% gives 2.2 + 0.0049 = 2.2049 before rounding. Setting
             ' GBL_IVAVEND_ARROTONDAMENTO_MATEMATICO drops the bias to 0.
             Dim deltaarrotindivampi As Single = 0.0049
-            If AmountCalculator.GBL_IVAVEND_ARROTONDAMENTO_MATEMATICO = True Then
+            If Gea.GBL_IVAVEND_ARROTONDAMENTO_MATEMATICO = True Then
                 deltaarrotindivampi = 0
             End If
 
@@ -272,7 +272,7 @@ Class SupplierInvoiceWindow
         ' every stored line carries either a rate or an exemption.
         If _perciva = 0 And oAliq.IVA.Esenz = "" Then
             If _TOTIvc = 0 Then
-                oAliq.IVA.Esenz = AmountCalculator.GetGBL_ESENZ_OMAGGI
+                oAliq.IVA.Esenz = Gea.GetGBL_ESENZ_OMAGGI
             Else
                 'Devo calcolare l'IVA se non c'è ?
                 _perciva = [Global].Arrotonda(_TOTIvc / _TOTimp, 1)
@@ -290,7 +290,7 @@ Class SupplierInvoiceWindow
     Private Sub ComboEsenz_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboEsenz.SelectionChanged
 
         Dim CodCli As String = Form.GetComboBox_Value(ComboEsenz, True)
-        Dim Escenz As Esenzione = AmountCalculator.GetEsenz(CodCli)
+        Dim Escenz As Esenzione = Gea.GetEsenz(CodCli)
         If Escenz.Exist = True Then
             TxtIva.Text = [Global].Conv(Escenz.PercIVA, VariantType.String)
         End If
@@ -303,7 +303,7 @@ Class SupplierInvoiceWindow
     Public Sub AnagChanged(ByVal Cod As String, ByVal DR As System.Data.DataRow)
 
         Dim CodFornit As String = [Global].Conv(Cod, VariantType.String)
-        Dim oAnag As Anag = AmountCalculator.GetAnag(Cod)
+        Dim oAnag As Anag = Gea.GetAnag(Cod)
         Form.SetComboBox_Value(ComboPagam, oAnag.Pagam_F)
         Form.SetComboBox_Value(ComboEsenz, oAnag.Esenz_F)
 

@@ -25,7 +25,7 @@ Public Class DalrivikDistributionWindow
 
 		LabelCodPC.Text = CodPC & " " & oConti.Descr & " - Importo : " & ConvNSFormat(ImpoMax, 2, 10, True, True, False, False)
 
-		LormeTo.AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK)
+		LormeTo.Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 		CaricaListBox()
 
 		DateTimeDaDataComp.DateValue = DataComp
@@ -66,7 +66,7 @@ Public Class DalrivikDistributionWindow
 			ValueOut += vbCrLf
 			' Rounding on every step keeps floating-point drift out of the comparison with
 			' ImpoMax.
-			xTot = ClsB_Base.Global.Arrotonda(xTot + Conv(ImpoDALRIVIK.Impo, VariantType.Double, ""), LormeTo.AmountCalculator.GBL_ARROTONDAMENTO_EURO, False)
+			xTot = ClsB_Base.Global.Arrotonda(xTot + Conv(ImpoDALRIVIK.Impo, VariantType.Double, ""), LormeTo.Gea.GBL_ARROTONDAMENTO_EURO, False)
 		Next
 
 		If xTot = 0 Then
@@ -81,7 +81,7 @@ Public Class DalrivikDistributionWindow
 		Else
 			' The total is only checked when the posting amount is positive. On a mismatch the
 			' dialog stays open and nothing is returned.
-			If ClsB_Base.Global.Arrotonda(xTot, LormeTo.AmountCalculator.GBL_ARROTONDAMENTO_EURO, False) <> ClsB_Base.Global.Arrotonda(ImpoMax, LormeTo.AmountCalculator.GBL_ARROTONDAMENTO_EURO, False) And ImpoMax > 0 Then
+			If ClsB_Base.Global.Arrotonda(xTot, LormeTo.Gea.GBL_ARROTONDAMENTO_EURO, False) <> ClsB_Base.Global.Arrotonda(ImpoMax, LormeTo.Gea.GBL_ARROTONDAMENTO_EURO, False) And ImpoMax > 0 Then
 				ValueOut = ""
 				ClsB_Base.GlobalF35.Wpf_MessageBox("Il totale degli importi che si vogliono ripartire è diverso da quello della scrittura", "", System.Windows.Forms.MessageBoxButtons.OK, MessageBoxImage.None, MessageBoxResult.None, False, False)
 				Exit Sub
@@ -151,7 +151,7 @@ Public Class DalrivikDistributionWindow
 		ListBoxDALRIVIK.Items.Clear()
 		Dim cDesrcri As String
 		For Each ImpoDALRIVIK In DalrivikCollection
-			Dim oDALRIVIK As LormeTo.DALRIVIK = LormeTo.AmountCalculator.GetDALRIVIK(Conv(ImpoDALRIVIK.DalrivikCode, VariantType.String, ""))
+			Dim oDALRIVIK As LormeTo.DALRIVIK = LormeTo.Gea.GetDALRIVIK(Conv(ImpoDALRIVIK.DalrivikCode, VariantType.String, ""))
 			cDesrcri = Conv(oDALRIVIK.Descri, VariantType.String, "")
 
 
@@ -212,7 +212,7 @@ Public Class DalrivikDistributionWindow
 
 			Dim nImportoCompetenza As Double
 
-			nImportoCompetenza = LormeTo.AmountCalculator.CalcolaImportoCompetenza(Conv(ImpoMax, VariantType.Double, ""), Conv(DateTimeDaDataComp.DateValue, VariantType.Date, ""), Conv(DateTimeADataComp.DateValue, VariantType.Date, ""), Conv(dEndData.Year, VariantType.Long, ""))
+			nImportoCompetenza = LormeTo.Gea.CalcolaImportoCompetenza(Conv(ImpoMax, VariantType.Double, ""), Conv(DateTimeDaDataComp.DateValue, VariantType.Date, ""), Conv(DateTimeADataComp.DateValue, VariantType.Date, ""), Conv(dEndData.Year, VariantType.Long, ""))
 
 			If nAnno = DateTimeADataComp.DateValue.Year Then
 				' The last year takes whatever remains of ImpoMax rather than its computed share,

@@ -9,7 +9,7 @@ Imports ClsB_BaseUC
 Imports ClsB_Base.DBFunct
 Imports ClsB_Base.Form
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports GarroNor
 Imports System.Windows
 Imports System.Windows.Controls
@@ -85,13 +85,13 @@ Class AccountingEntryWindow
     AddHandler UC_ListWiew.Row_KeyManagement, AddressOf ListView_Row_KeyManagement
     CreaBarraMenu()
 
-    Call AmountCalculator.SetComboBox_CausaleCont(ComboCausale)
+    Call Gea.SetComboBox_CausaleCont(ComboCausale)
     AddHandler DateTimeDataMov.DateChanged, AddressOf DataChanged
 
     UC_NumDoc.SetControl("Documento", False, 1000)
     UC_NumProt.SetControl("Protocollo", False, 0)
     Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Clienti, "Cliente/Fornitore")
-    Call AmountCalculator.SetComboBox_Divisa(ComboDivisa)
+    Call Gea.SetComboBox_Divisa(ComboDivisa)
 
     PanelAmministratore.Visibility = Windows.Visibility.Hidden
     ' Non-administrators never see this panel; administrators see it read-only.
@@ -101,8 +101,8 @@ Class AccountingEntryWindow
 
     End If
 
-    If AmountCalculator.GBL_GESTIONE_IVAXAUTOTRASPORTATORI = False Then CheckFa_NON_POSTICIPARE_SUREGIVA.Visibility = Windows.Visibility.Hidden
-    If AmountCalculator.GetGBL_LIQIVAxDATADOC_DATAUTENTE() = False Then PanelDataLiqIVA.Visibility = Windows.Visibility.Hidden
+    If Gea.GBL_GESTIONE_IVAXAUTOTRASPORTATORI = False Then CheckFa_NON_POSTICIPARE_SUREGIVA.Visibility = Windows.Visibility.Hidden
+    If Gea.GetGBL_LIQIVAxDATADOC_DATAUTENTE() = False Then PanelDataLiqIVA.Visibility = Windows.Visibility.Hidden
 
     PanelInsert.Visibility = Windows.Visibility.Hidden
     PanelInsert.Visibility = Windows.Visibility.Visible
@@ -672,7 +672,7 @@ Class AccountingEntryWindow
       ' Works from the label text written by ValorizzaDareAvere, so it reflects the totals of the
       ' last refresh. The result is always entered as positive: Dare 150 and Avere 100 give 50, so
       ' do Dare 100 and Avere 150.
-      Residuo = [Global].Arrotonda([Global].Conv(LabelTotDare.Text, VariantType.Double) - [Global].Conv(LabelTotAvere.Text, VariantType.Double), AmountCalculator.GBL_ARROTONDAMENTO_EURO)
+      Residuo = [Global].Arrotonda([Global].Conv(LabelTotDare.Text, VariantType.Double) - [Global].Conv(LabelTotAvere.Text, VariantType.Double), Gea.GBL_ARROTONDAMENTO_EURO)
       If Residuo > 0 Then
         Text_RowImporto.Text = [Global].Conv(Residuo, VariantType.String)
       Else

@@ -48,7 +48,7 @@ Partial Public Class JournalEntriesWindow
         ComboBoxTipoEstr.Items.Add(ClsB_Base.Global.Traduci("Bilancio", GlobalLanguage.BASIC))
         ComboBoxTipoEstr.SelectedIndex = 0
 
-        Call AmountCalculator.SetComboBox_CausaleCont(ComboCausale)
+        Call Gea.SetComboBox_CausaleCont(ComboCausale)
         Call AlriNo.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.PIANO_DEI_CONTI, , , True)
 
         PanelDettaglio.Visibility = Visibility.Hidden
@@ -182,7 +182,7 @@ Partial Public Class JournalEntriesWindow
 
     Public Sub InsIncPag(ByVal IB As String)
 
-        If AmountCalculator.IsStartVersion Then
+        If Gea.IsStartVersion Then
             Call InsIncPag_GNSTART(IB)
             Exit Sub
         End If
@@ -236,7 +236,7 @@ Partial Public Class JournalEntriesWindow
             Exit Sub
         End If
 
-        Anag = AmountCalculator.GetAnag(TotNumDoc)
+        Anag = Gea.GetAnag(TotNumDoc)
 
         Contocoge = ""
         If Pagamento = True Then
@@ -246,28 +246,28 @@ Partial Public Class JournalEntriesWindow
         End If
 
         CodicePc = ""
-        CodicePcSuperconto = AmountCalculator.GBL_CONTOCASSA
+        CodicePcSuperconto = Gea.GBL_CONTOCASSA
 
         CodicePc = GlobForm.LoadSearchForm("TA_CONTOCORRENTE", "TA_COD", "TA_BANCA", "", "", "Conto Corrente (Annulla=CASSA)", "", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         If CodicePc <> "" Then
-            CodicePcSuperconto = AmountCalculator.GBL_MASTROBANCHE & CodicePc
+            CodicePcSuperconto = Gea.GBL_MASTROBANCHE & CodicePc
         End If
 
         NUMMOVCONT = 0
         M = Nothing
         R = Nothing
 
-        NUMMOVCONT = AmountCalculator.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
+        NUMMOVCONT = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
 
         M = New MovimentoContabilita(NUMMOVCONT, True)
 
-        M.Causale = AmountCalculator.GetGBL_CAUSCONT_INCASSO
+        M.Causale = Gea.GetGBL_CAUSCONT_INCASSO
 
         If Pagamento = True Then
-            M.Causale = AmountCalculator.GetGBL_CAUSCONT_PAGAMENTO
+            M.Causale = Gea.GetGBL_CAUSCONT_PAGAMENTO
         Else
-            M.Causale = AmountCalculator.GetGBL_CAUSCONT_INCASSO
+            M.Causale = Gea.GetGBL_CAUSCONT_INCASSO
         End If
 
         M.DataComp = Now.Date

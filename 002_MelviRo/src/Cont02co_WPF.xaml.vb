@@ -47,11 +47,11 @@ Partial Public Class CorrispettiviWindow
         TxtSerie.IsEnabled = False
 
         SetLinkTables(LinkTableCodPC, GEA_ST2_CODPCONTO, "", "", True, True, False)
-        LinkTableCodPC.TxtCod.Text = AmountCalculator.GetGBL_CONTOCORRISPETTIVI
+        LinkTableCodPC.TxtCod.Text = Gea.GetGBL_CONTOCORRISPETTIVI
         DateTimeDataReg.DateValue = Conv(Now.Date, VariantType.Date)
 
-        AmountCalculator.SetComboBox_TipoCorrispettivo(ComboTipoCorr)
-        AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_TipoCorrispettivo(ComboTipoCorr)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
         ClearCollection(VatEntries)
         '------------------------------------
 
@@ -81,9 +81,9 @@ Partial Public Class CorrispettiviWindow
             TabProgrGest = TxtTabProgrGest.Text
             ' The sequence number is keyed by the table code and the year of the registration
             ' date.
-            NumProgrGest = Conv(AmountCalculator.LeggiScriviTabellaProgressivi("TA_PRGEST", TabProgrGest, True, Year(Conv(DateTimeDataReg.DateValue, VariantType.Date))), VariantType.Long)
+            NumProgrGest = Conv(Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", TabProgrGest, True, Year(Conv(DateTimeDataReg.DateValue, VariantType.Date))), VariantType.Long)
 
-            NumMovCont = AmountCalculator.Corrispettivi_Inser(Conv(DateTimeDataReg.DateValue, VariantType.Date), _
+            NumMovCont = Gea.Corrispettivi_Inser(Conv(DateTimeDataReg.DateValue, VariantType.Date), _
                                                  VatEntries, _
                                                  NumProgrGest, _
                                                  "", _
@@ -122,7 +122,7 @@ Partial Public Class CorrispettiviWindow
             Perciva = Conv(TxtIva.Text, VariantType.Single)
             Impos = Conv(TxtImpos.Text, VariantType.Double)
             '---=== Imponibile  ===----
-            arrot = AmountCalculator.GBL_ARROTONDAMENTO_EURO
+            arrot = Gea.GBL_ARROTONDAMENTO_EURO
             ' With a zero or negative total the net amount typed by hand is kept, and the tax is
             ' still worked out from it.
             If Totale > 0 Then
@@ -133,7 +133,7 @@ Partial Public Class CorrispettiviWindow
             End If
             '---=== Imposta  ===----
             Dim arr_iva_eu As Single = 0.0049!
-            If AmountCalculator.GBL_IVAVEND_ARROTONDAMENTO_MATEMATICO = True Then
+            If Gea.GBL_IVAVEND_ARROTONDAMENTO_MATEMATICO = True Then
                 arr_iva_eu = 0
             End If
             ' 0.0049 is added before rounding unless GBL_IVAVEND_ARROTONDAMENTO_MATEMATICO is
@@ -209,7 +209,7 @@ Partial Public Class CorrispettiviWindow
         ' A 0% line with no exemption and no tax is tagged with the gift exemption code.
         If Perciva = 0 And Aliq.IVA.Esenz = "" Then
             If Impos = 0 Then
-                Aliq.IVA.Esenz = AmountCalculator.GetGBL_ESENZ_OMAGGI
+                Aliq.IVA.Esenz = Gea.GetGBL_ESENZ_OMAGGI
             Else
                 Perciva = Arrotonda(Impos / Impon, 1)
             End If
@@ -225,7 +225,7 @@ Partial Public Class CorrispettiviWindow
         TxtTabProgrGest.Text = "ZC"
         TxtSerie.Text = ""
 
-        LinkTableCodPC.TxtCod.Text = AmountCalculator.GetGBL_CONTOCORRISPETTIVI
+        LinkTableCodPC.TxtCod.Text = Gea.GetGBL_CONTOCORRISPETTIVI
 
         wrk = ""
         BindControl(Global.ClsB_Base.GlobalIOMode.Read_Only, wrk, ComboTipoCorr, 20)
@@ -254,7 +254,7 @@ Partial Public Class CorrispettiviWindow
 
     Private Sub ComboEsenz_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboEsenz.SelectionChanged
         Dim key = Form.GetComboBox_Value(ComboEsenz, True)
-        Dim e1 = AmountCalculator.GetEsenz(key)
+        Dim e1 = Gea.GetEsenz(key)
         If e1.Exist Then
             ' Copying the exemption's rate fires TxtIva_TextChanged, so the amounts are
             ' recalculated.

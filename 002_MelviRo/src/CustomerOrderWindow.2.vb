@@ -70,7 +70,7 @@ Partial Public Class CustomerOrderWindow
 
     Public Sub CreaDDT(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Types flagged PASSIVI are rejected before any confirmation or save.
-        Dim ClsTipo As TipoOrdine = AmountCalculator.GetTipoOrd(GetComboBox_Value(Me.ComboTipoOrdine, True))
+        Dim ClsTipo As TipoOrdine = Gea.GetTipoOrd(GetComboBox_Value(Me.ComboTipoOrdine, True))
         ''Il tipo documento nn può essere passivo
         If ClsTipo.PASSIVI Then
             Messaggio("Funzione non disponibile per questo tipo di documento", "", True, False, False)
@@ -107,7 +107,7 @@ Partial Public Class CustomerOrderWindow
     Public Sub CreaFattura(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         ' Types flagged PASSIVI are rejected before any confirmation or save.
-        Dim ClsTipo As TipoOrdine = AmountCalculator.GetTipoOrd(GetComboBox_Value(Me.ComboTipoOrdine, True))
+        Dim ClsTipo As TipoOrdine = Gea.GetTipoOrd(GetComboBox_Value(Me.ComboTipoOrdine, True))
         ''Il tipo documento nn può essere passivo
         If ClsTipo.PASSIVI Then
             Messaggio("Funzione non disponibile per questo tipo di documento", "", True, False, False)
@@ -284,14 +284,14 @@ Partial Public Class CustomerOrderWindow
             ClsRighe.Prodotto = ClsRigaOrd.Prodotto
             ' Amount is price times ordered quantity. Omaggio is cleared on the next line, so free
             ' rows still count in the total shown.
-            ClsRighe.Prodotto.Importo = AmountCalculator.CalcolaImporto(ClsRigaOrd.Prodotto.Pre, ClsRigaOrd.Prodotto.Qta.Qta, 0)
+            ClsRighe.Prodotto.Importo = Gea.CalcolaImporto(ClsRigaOrd.Prodotto.Pre, ClsRigaOrd.Prodotto.Qta.Qta, 0)
             ClsRighe.Prodotto.Iva.Omaggio = False
             ColRighe.Add(ClsRighe)
 
         Next
 
 
-        Dim tmp As String = AmountCalculator.CalcolaIva(True, CodCli, TotDaPagare, ColRighe, "",
+        Dim tmp As String = Gea.CalcolaIva(True, CodCli, TotDaPagare, ColRighe, "",
             GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Esenz, True), Nothing, True,
             Conv(UC_Documenti_DatiFatt1.TxtPercIVA.Text, VariantType.Single, ""))
 
@@ -441,7 +441,7 @@ Partial Public Class CustomerOrderWindow
     Public Sub EvArtGetGiacenzaValore(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If EvArt_Valorizza() = False Then Exit Sub
 
-        AmountCalculator.CalcolaGiacenzaValore(wMA_CodArt, wMA_Qta, True)
+        Gea.CalcolaGiacenzaValore(wMA_CodArt, wMA_Qta, True)
     End Sub
 
     Public Sub EvArtInsDistintaBase(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -33,10 +33,10 @@ Partial Public Class CustomerOrderWindow
                 If Funct = [Global].GlobalManagementFunction.Insert Then RIGHE_STARTINSERT = True
                 Select Case Funct
                     Case [Global].GlobalManagementFunction.Modify
-                        If AmountCalculator.IsNewUserAlriNo() Then
+                        If Gea.IsNewUserAlriNo() Then
                             ' The tip about the controls above the grid appears only while
                             ' GBL_TOTALI_NUMORD is below 1 and the order has no rows yet.
-                            If AmountCalculator.GBL_TOTALI_NUMORD < 1 Then
+                            If Gea.GBL_TOTALI_NUMORD < 1 Then
                                 If Me.ClsObj.OrdiniCliente_Righe.Count = 0 Then
                                     Me.PanelInsRighe.Background = Brushes.Yellow
                                     ' The short wait and DoEvents give the window a chance to
@@ -168,7 +168,7 @@ Partial Public Class CustomerOrderWindow
                 MenuTitle.Items.Add(MenuRighe)
             End If
 
-            If AmountCalculator.GetGBL_LOTTI() = True Then
+            If Gea.GetGBL_LOTTI() = True Then
                 Dim MenuLotti As MenuItem = Nothing
                 MenuLotti = Wpf_SetMenuItem("Lotti", Nothing, "edit.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None)
                 MenuLotti.Items.Add(Wpf_SetMenuItem("Inserisci Lotto Manuale", AddressOf EvInserisciLotti, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
@@ -185,13 +185,13 @@ Partial Public Class CustomerOrderWindow
             MenuArt = Wpf_SetMenuItem("Articolo", Nothing, "Assembly.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None)
             MenuArt.Items.Add(Wpf_SetMenuItem("Mostra Giacenza e Valore Corrente", AddressOf EvArtGetGiacenzaValore, "MineLia.png", "", AddressOf EvArtGetGiacenzaValore, Me, "Ctrl-G", ModifierKeys.None, Key.None))
             If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Rights_Limited) Then
-                If AmountCalculator.GetGBL_DISTINTABASE() Then
+                If Gea.GetGBL_DISTINTABASE() Then
                     MenuArt.Items.Add(Wpf_SetMenuItem("Esplodi Componenti Distinta base di livello 1", Sub() EvArtEsplodiDistintaBase(), "QuaroBex.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
                     MenuArt.Items.Add(Wpf_SetMenuItem("Inserisci Distinta Base", AddressOf EvArtInsDistintaBase, "QuaroBex.png", "", AddressOf EvArtInsDistintaBase, Me, "Shift-F7", ModifierKeys.None, Key.None))
                 End If
                 ' This is the same bill-of-materials check as above, so the work-cycle entry
                 ' appears exactly when the other two do.
-                If AmountCalculator.GetGBL_DISTINTABASE() Then MenuArt.Items.Add(Wpf_SetMenuItem("Inserisci Ciclo Lavorazione", AddressOf EvArtInsCicloLavorazione, "QuaroBex.png", "", AddressOf EvArtInsCicloLavorazione, Me, "Shift-F8", ModifierKeys.None, Key.None))
+                If Gea.GetGBL_DISTINTABASE() Then MenuArt.Items.Add(Wpf_SetMenuItem("Inserisci Ciclo Lavorazione", AddressOf EvArtInsCicloLavorazione, "QuaroBex.png", "", AddressOf EvArtInsCicloLavorazione, Me, "Shift-F8", ModifierKeys.None, Key.None))
 
             End If
             MenuTitle.Items.Add(MenuArt)
@@ -204,8 +204,8 @@ Partial Public Class CustomerOrderWindow
         ' VB And and Or evaluate both sides, so both price-visibility checks always run. Customer
         ' orders follow sales-price visibility, and supplier orders follow purchase-price
         ' visibility.
-        If (IsCliente = True And AmountCalculator.VisualizzaPrezziVendita()) Or _
-            (IsCliente = False And AmountCalculator.VisualizzaPrezziAcquisto()) Then
+        If (IsCliente = True And Gea.VisualizzaPrezziVendita()) Or _
+            (IsCliente = False And Gea.VisualizzaPrezziAcquisto()) Then
             MenuVerLst.Items.Add(Wpf_SetMenuItem("Prezzi di Listino (tutte le righe ordine)", AddressOf EvArtGetListiniArt, "Imoney.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
 
         End If
@@ -223,14 +223,14 @@ Partial Public Class CustomerOrderWindow
             MenuSpe = Wpf_SetMenuItem("Speciali", Nothing, "IService.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None)
             MenuSpe.Items.Add(Wpf_SetMenuItem("Elenco Merce Consegnata (DDT)", AddressOf MostraMerceConsegnataDDT, "ISolution.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             MenuSpe.Items.Add(Wpf_SetMenuItem("Elenco Merce Consegnata (Fatture)", AddressOf MostraMerceConsegnataFatture, "ISolution.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
-            If AmountCalculator.GetGBL_DISTINTABASE() = True Or AmountCalculator.GetGBL_VARIANTI() Then
+            If Gea.GetGBL_DISTINTABASE() = True Or Gea.GetGBL_VARIANTI() Then
                 ' The production plan entry needs bill of materials or variants, and only applies
                 ' to customer orders.
                 If IsCliente Then MenuSpe.Items.Add(Wpf_SetMenuItem("Mostra Stato Avanzamento Piano Produzione", AddressOf MostraPianoProduzione, "QuaroBex.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             End If
             MenuSpe.Items.Add(Wpf_SetMenuItem("Calcola Totale Documento", AddressOf EvTotaleOrdine, "LW_TOTAL.gif", "", AddressOf EvTotaleOrdine, Me, "Ctrl-Z", ModifierKeys.None, Key.None))
 
-            If AmountCalculator.GBL_TAGLIECOLORI And AmountCalculator.GBL_TAGLIECOLORI_COD1044 Then
+            If Gea.GBL_TAGLIECOLORI And Gea.GBL_TAGLIECOLORI_COD1044 Then
                 MenuSpe.Items.Add(Wpf_SetMenuItem("Converti Codici Padre in Codici Figli Composti (10+4+4)", Sub() ConvertiTC_Cod1044(), "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
 
             End If
@@ -267,14 +267,14 @@ Partial Public Class CustomerOrderWindow
         MenuStampe.Items.Add(MenuFirme)
 
         Dim MenuSchedeProduzione As MenuItem = Wpf_SetMenuItem("Schede di Produzione", Nothing, "QuaroBex.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None)
-        If AmountCalculator.GetGBL_VARIANTI() Then
+        If Gea.GetGBL_VARIANTI() Then
             MenuSchedeProduzione.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio e Lavorazione", AddressOf EvStaTutteLeSchedaLavorazioneAssemblaggio, "SchedaLavoro.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             MenuSchedeProduzione.Items.Add(Wpf_SetMenuItem("Schede Lavorazione", AddressOf EvStaTutteLeSchedaLavorazione, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
 
         End If
         ' Assembly cards can appear together with the variant-based cards when both modules are
         ' on.
-        If AmountCalculator.GetGBL_DISTINTABASE() Then
+        If Gea.GetGBL_DISTINTABASE() Then
             MenuSchedeProduzione.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio", AddressOf EvStaTutteLeSchedaAssemblaggio, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
         End If
 

@@ -147,7 +147,7 @@ Partial Public Class CustomerOrderWindow
 
                 ' The global purchase or sale reason is set first. TA_CAUSALE overrides it only
                 ' when it is not empty.
-                SetComboBox_Value(Me.ComboCausale, AmountCalculator.GBL_CAUSALI_ACQUISTO)
+                SetComboBox_Value(Me.ComboCausale, Gea.GBL_CAUSALI_ACQUISTO)
 
                 Me.UC_Documenti_CliFor1.LinkTableCliForFatt.LabelDesc.Text = Traduci("Mittente Fattura")
                 Me.UC_Documenti_CliFor1.LinkTableCliForDest.LabelDesc.Text = Traduci("Mittente Merce")
@@ -155,7 +155,7 @@ Partial Public Class CustomerOrderWindow
             Else
                 Me.IsCliente = True
 
-                SetComboBox_Value(Me.ComboCausale, AmountCalculator.GBL_CAUSALI_VENDITA)
+                SetComboBox_Value(Me.ComboCausale, Gea.GBL_CAUSALI_VENDITA)
 
                 Me.UC_Documenti_CliFor1.LinkTableCliForFatt.LabelDesc.Text = Traduci("Destinatario Fattura")
                 Me.UC_Documenti_CliFor1.LinkTableCliForDest.LabelDesc.Text = Traduci("Destinatario Merce")
@@ -217,17 +217,17 @@ Partial Public Class CustomerOrderWindow
         ' Payment changes are ignored while PagamChanged_Enabled is False.
         If Me.PagamChanged_Enabled = True Then
 
-            obj = AmountCalculator.GetAnag(Me.UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text)
+            obj = Gea.GetAnag(Me.UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text)
 
             contoCorrent = obj.ContoCorrente
             ' Suppliers use the supplier-side account, ContoCorrente_F.
             If Me.IsCliente = False Then contoCorrent = obj.ContoCorrente_F
 
-            ObjBancaAp = AmountCalculator.CaricaBancaAppoggio(Me.UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, GetComboBox_Value(Me.UC_Documenti_DatiFatt1.Combo_Pagam), contoCorrent, Me.IsCliente)
+            ObjBancaAp = Gea.CaricaBancaAppoggio(Me.UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, GetComboBox_Value(Me.UC_Documenti_DatiFatt1.Combo_Pagam), contoCorrent, Me.IsCliente)
             Me.UC_Documenti_DatiFatt1.TxtBancaAppoggio.Text = Conv(ObjBancaAp.Banca, VariantType.String)
 
 
-            ObjPagam = AmountCalculator.GetPagam(GetComboBox_Value(Me.UC_Documenti_DatiFatt1.Combo_Pagam))
+            ObjPagam = Gea.GetPagam(GetComboBox_Value(Me.UC_Documenti_DatiFatt1.Combo_Pagam))
             ' The cash discount and collection fee are written only when the payment gives a
             ' positive value. A zero leaves the current fields as they are.
             If ObjPagam.ScontoCassa > 0 Then
@@ -249,7 +249,7 @@ Partial Public Class CustomerOrderWindow
 
         ' Codes shorter than the minimum are ignored. With GBL_MINCAR_ANAG = 4, "AB1" does
         ' nothing. A minimum of 0 turns the check off.
-        If AmountCalculator.GBL_MINCAR_ANAG > 0 And NewCod.Length < AmountCalculator.GBL_MINCAR_ANAG Then Exit Sub
+        If Gea.GBL_MINCAR_ANAG > 0 And NewCod.Length < Gea.GBL_MINCAR_ANAG Then Exit Sub
 
         ClsObj.CambioCliForFat(NewCod, True)
 
@@ -516,7 +516,7 @@ Partial Public Class CustomerOrderWindow
                 ' The customer and currency are set before the price lookup below, so the list
                 ' price is read for this customer in euro.
                 ClsObj.CliForFat = Conv(CodEmCliFor, VariantType.String)
-                ClsObj.Valuta = AmountCalculator.GetGBL_EURO()
+                ClsObj.Valuta = Gea.GetGBL_EURO()
 
                 Dim ObjPrezzi As GEA_Prezzi
                 ObjPrezzi = ClsObj.LeggiListinoCompleto(Conv(ArtDesc, VariantType.String), "", Conv(Qta, VariantType.Single), Nothing)
@@ -542,7 +542,7 @@ Partial Public Class CustomerOrderWindow
         Dim Ris As Integer
 
         ' This command is blocked when size and colour handling is on.
-        If AmountCalculator.GetGBL_TAGLIECOLORI() = True Then
+        If Gea.GetGBL_TAGLIECOLORI() = True Then
             Messaggio(Traduci("Operazione non consentita") & vbCrLf & "su taglie e Colori")
             Exit Sub
         End If

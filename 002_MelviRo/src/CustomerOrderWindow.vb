@@ -30,14 +30,14 @@ Partial Public Class CustomerOrderWindow
             If Me.KeyID = 0 Then
                 If AttiviPassivi = "P" Then
                     'Ordine Fornitore
-                    ClsObj.TipoDocumento = AmountCalculator.GetGBL_TIPOORDINE_ORDFOR
-                    ClsObj.Causale = AmountCalculator.GetGBL_CAUSALI_ACQUISTO
+                    ClsObj.TipoDocumento = Gea.GetGBL_TIPOORDINE_ORDFOR
+                    ClsObj.Causale = Gea.GetGBL_CAUSALI_ACQUISTO
                 End If
             End If
 
             If Me.KeyID = 0 Then
-                If AmountCalculator.Profili_GestisciSoloClienteDiRiferimento <> "" Then
-                    Dim cf As String = AmountCalculator.Profili_GestisciSoloClienteDiRiferimento
+                If Gea.Profili_GestisciSoloClienteDiRiferimento <> "" Then
+                    Dim cf As String = Gea.Profili_GestisciSoloClienteDiRiferimento
                     Me.ClsObj.CliForFat = cf
                     ' Each code is assigned first and then passed to its change method, for both
                     ' the invoicing and the destination party.
@@ -46,12 +46,12 @@ Partial Public Class CustomerOrderWindow
                     Me.ClsObj.CambioCliForDest(cf)
                 End If
 
-                If AmountCalculator.Profili_ProgettoDiRiferimento <> "" Then
+                If Gea.Profili_ProgettoDiRiferimento <> "" Then
                     ' InStr returns 0 when there is no ";". Only a single project code is applied
                     ' and the combo locked; a list such as "A;B" leaves the project empty and
                     ' editable.
-                    If InStr(AmountCalculator.Profili_ProgettoDiRiferimento, ";") = 0 Then
-                        ClsObj.Progetto = AmountCalculator.Profili_ProgettoDiRiferimento
+                    If InStr(Gea.Profili_ProgettoDiRiferimento, ";") = 0 Then
+                        ClsObj.Progetto = Gea.Profili_ProgettoDiRiferimento
                         UC_Documenti_DatiFatt1.Combo_Progetto.IsEnabled = False
                     End If
                 End If
@@ -70,9 +70,9 @@ Partial Public Class CustomerOrderWindow
             If ChiediConferma = True Then
                 Dim Msg As String = ""
                 ' Bitwise And of the two flags; any nonzero result turns the check on.
-                If (AmountCalculator.GBL_TAGLIECOLORI And AmountCalculator.GBL_TAGLIECOLORI_COD1044) Then
+                If (Gea.GBL_TAGLIECOLORI And Gea.GBL_TAGLIECOLORI_COD1044) Then
                     'Cod. Padre Art. Taglia-colore
-                    If ClsObj.TipoDocumento = AmountCalculator.GBL_TIPOORDINE_ORDINE Then
+                    If ClsObj.TipoDocumento = Gea.GBL_TIPOORDINE_ORDINE Then
                         ' The warning only goes in front of the question and does not block the
                         ' save. It is added only for documents of type ORDINE when
                         ' ConvertiTC_Cod1044(True) returns True.
@@ -205,7 +205,7 @@ Partial Public Class CustomerOrderWindow
             ' setting asks to always rewrite document rows.
             Dim Prima_DBStatus = ClsObj.LoadListView_RowManagement_Accesso_Avvenuto
             If AssociaControlli_Read_NRighe <> ClsObj.OrdiniCliente_Righe.Count() Then Prima_DBStatus = True
-            If AmountCalculator.GBL_DB_RISCRIVISEMPRERIGHEDOC = True Then Prima_DBStatus = True
+            If Gea.GBL_DB_RISCRIVISEMPRERIGHEDOC = True Then Prima_DBStatus = True
             ' A result above 0 is treated as a failed save. The code box text is passed as a
             ' String, with "" as the fallback.
             Dim Ris As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , [Global].Conv(TxtCod.Text, VariantType.String, ""), Prima_DBStatus)

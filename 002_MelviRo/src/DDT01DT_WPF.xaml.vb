@@ -45,16 +45,16 @@ Partial Public Class DdtRowWindow
         Me.LinkTableCodArt.TxtDesc.Background = Brushes.White
         Me.LinkTableCodArt.TxtDesc.MaxLength = 50
 
-        AmountCalculator.SetComboBox_Esenzione(Me.ComboEsenz)
+        Gea.SetComboBox_Esenzione(Me.ComboEsenz)
 
         ALRINO.SetLinkTables(Me.LinkTableContr, GEA_SetLinkTable.ContrVen, "", "", True, True, False)
 
-        AmountCalculator.SetComboBox_Variante(Me.ComboVariante)
+        Gea.SetComboBox_Variante(Me.ComboVariante)
         If Not GBL_VARIANTI Then
             Me.PanelVariante.Visibility = Visibility.Collapsed
         End If
         If Not GBL_CONTABILITA Then Me.LinkTableContr.Visibility = Visibility.Collapsed
-        If Not AmountCalculator.VisualizzaPrezziVendita() Then
+        If Not Gea.VisualizzaPrezziVendita() Then
             Me.UC_Prezzo.Visibility = Visibility.Collapsed
             Me.BtnGoList.Visibility = Visibility.Collapsed
         End If
@@ -214,7 +214,7 @@ Partial Public Class DdtRowWindow
             Dim Prez As GEA_Prezzi = Me.UC_Prezzo.Prezzo
             ' The stored amount is price times quantity, rounded to GBL_ARROTONDAMENTO_EURO. It is
             ' computed only when saving, after price and quantity are read back.
-            Dim Imp As Double = AmountCalculator.CalcolaImporto(Prez, Conv(Me.UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+            Dim Imp As Double = Gea.CalcolaImporto(Prez, Conv(Me.UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
             Imp = Global.ClsB_Base.Global.Arrotonda(Imp, GBL_ARROTONDAMENTO_EURO, False)
             Me.Riga.Prodotto.Importo = Conv(Imp, VariantType.Double, "")
         End If
@@ -310,7 +310,7 @@ Partial Public Class DdtRowWindow
         End If
 
         If Lingua <> 0 Then
-            AmountCalculator.TraduzioneDescrizioneArticoli(Lingua, Cod, Me.LinkTableCodArt.TxtDesc.Text, Me.TxtNote.Text)
+            Gea.TraduzioneDescrizioneArticoli(Lingua, Cod, Me.LinkTableCodArt.TxtDesc.Text, Me.TxtNote.Text)
         End If
 
         Me.TxtANJolly1.Text = MaRead.Jolly.J1
@@ -336,7 +336,7 @@ Partial Public Class DdtRowWindow
         ' Inactive items are marked by prefixing the notes, so the mark survives the earlier notes
         ' replacement.
         If MaRead.NonAttivo Then
-            Me.TxtNote.Text = Global.LormeTo.AmountCalculator.CONST_NONATTIVO & " " & Me.TxtNote.Text
+            Me.TxtNote.Text = Global.LormeTo.Gea.CONST_NONATTIVO & " " & Me.TxtNote.Text
         End If
 
 
@@ -446,7 +446,7 @@ Partial Public Class DdtRowWindow
         Global.ClsB_Base.Global.BindControl(GlobalIOMode.BindFromVariables, PREZZI.ProvvAg, Me.TxtPercProvvAg, 0, "", "")
         Global.ClsB_Base.Global.BindControl(GlobalIOMode.BindFromVariables, PREZZI.ProvvSub, Me.TxtPercProvvSub, 0, "", "")
 
-        AmountCalculator.AggiornaListino(Chiave, PREZZI, True)
+        Gea.AggiornaListino(Chiave, PREZZI, True)
 
     End Sub
 
@@ -495,7 +495,7 @@ Partial Public Class DdtRowWindow
     Public Sub QtaDocChanged(ByVal V As Double, ByVal V_TC As String)
         ' If a quantity change arrives while saving, the price list is not re-read, so the price
         ' being saved is not replaced by a tiered list price.
-        If AmountCalculator.GetGBL_LISTINI_SCAGLIONI() And Not bSaving Then
+        If Gea.GetGBL_LISTINI_SCAGLIONI() And Not bSaving Then
             Me.LeggiListino()
         End If
         Me.CalcolaCONAI()
@@ -508,7 +508,7 @@ Partial Public Class DdtRowWindow
 
     Public Sub CalcolaCONAI()
         Try
-            If Not AmountCalculator.GBL_IMBALLI Then Exit Sub
+            If Not Gea.GBL_IMBALLI Then Exit Sub
             Dim DocR As New Documenti_Riga
             DocR.Art = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
             DocR.Qta.Qta = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
@@ -541,7 +541,7 @@ Partial Public Class DdtRowWindow
     Public Sub TotaleRiga()
 
         Dim PREZZO As GEA_Prezzi = UC_Prezzo.Prezzo
-        Dim TOT As Double = AmountCalculator.CalcolaImporto(PREZZO, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+        Dim TOT As Double = Gea.CalcolaImporto(PREZZO, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
         ' The footer shows the unrounded amount formatted to two decimals. It can differ from the
         ' rounded amount saved on the row.
         LabelTotale.Content = "Totale riga : " & String.Format("{0:n2}", Conv(TOT, VariantType.Double, ""))
@@ -585,7 +585,7 @@ Partial Public Class DdtRowWindow
 
             Dim PrimaMatr As String = GlobalF35.Wpf_InputBox("Inserire il primo numero di matricola", "Matricola", "", False)
 
-            Dim StrMatr As String = AmountCalculator.Matricole_GeneraStringaMatricole(Qta, PrimaMatr, "")
+            Dim StrMatr As String = Gea.Matricole_GeneraStringaMatricole(Qta, PrimaMatr, "")
 
             ' Generated serials replace the box content. Serials picked from the search are
             ' appended instead.
@@ -604,7 +604,7 @@ Partial Public Class DdtRowWindow
         Dim Qta As Single = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
         Dim TC As String = Conv(Me.UC_Qta.TxtQta_TC.Text, VariantType.String, "")
         Dim GeaQta As New GEA_Quantita
-        GeaQta = AmountCalculator.GEAQTA_SetQta(GeaQta, Qta, TC)
+        GeaQta = Gea.GEAQTA_SetQta(GeaQta, Qta, TC)
 
         Dim CodCli As String = ""
         ' Lots are limited to the customer only for the processing reason code. Otherwise the
@@ -680,7 +680,7 @@ Partial Public Class DdtRowWindow
             End If
             ' Removes VAT from a VAT-inclusive price: with 22% VAT, 122 / 122 * 100 = 100, then
             ' rounded to the configured euro rounding.
-            Prez.Prezzo = Global.ClsB_Base.Global.Arrotonda(((Prez.Prezzo / (100 + Aliq)) * 100), AmountCalculator.GBL_ARROTONDAMENTO_EURO, False)
+            Prez.Prezzo = Global.ClsB_Base.Global.Arrotonda(((Prez.Prezzo / (100 + Aliq)) * 100), Gea.GBL_ARROTONDAMENTO_EURO, False)
             Me.UC_Prezzo.Prezzo = Prez
         End If
 
@@ -688,7 +688,7 @@ Partial Public Class DdtRowWindow
 
     Private Sub ComboEsenz_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ComboEsenz.SelectionChanged
         Dim Esenz As String = Form.GetComboBox_Value(Me.ComboEsenz, True)
-        Dim Esen As Esenzione = AmountCalculator.GetEsenz(Esenz)
+        Dim Esen As Esenzione = Gea.GetEsenz(Esenz)
         If Esen.Exist Then
             ' An exemption changes the VAT rate only when it carries a positive rate. Zero-rate
             ' exemptions keep the current value.
@@ -699,13 +699,13 @@ Partial Public Class DdtRowWindow
     End Sub
 
     Private Sub BtnGoList_Click(sender As Object, e As RoutedEventArgs) Handles BtnGoList.Click
-        Dim Chiave As Listino_Chiave = AmountCalculator.Listino_GetPK(True, Conv(Me.CodCliFor, VariantType.String, ""), Conv(Me.Valuta, VariantType.String, ""), Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, ""), Form.GetComboBox_Value(Me.ComboVariante, True))
+        Dim Chiave As Listino_Chiave = Gea.Listino_GetPK(True, Conv(Me.CodCliFor, VariantType.String, ""), Conv(Me.Valuta, VariantType.String, ""), Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, ""), Form.GetComboBox_Value(Me.ComboVariante, True))
         ALRINO.FormGestioneListino(Chiave)
     End Sub
 
     Private Sub BtnCnvCalcolaQtaDaConf_Click(sender As Object, e As RoutedEventArgs)
         Dim Cod As String = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
-        Dim QtaGea As GEA_Quantita = AmountCalculator.CalcolaQtaFromPezziConf(Cod, Conv(TextCont1.Text, VariantType.Single, ""))
+        Dim QtaGea As GEA_Quantita = Gea.CalcolaQtaFromPezziConf(Cod, Conv(TextCont1.Text, VariantType.Single, ""))
         ' A zero result means no conversion was found, and the current quantity is kept.
         If QtaGea.Qta <> 0 Then
             Me.UC_Qta.TxtQta.Text = Conv(QtaGea.Qta, VariantType.String, "")

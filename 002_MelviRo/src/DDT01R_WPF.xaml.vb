@@ -244,7 +244,7 @@ Public Class DocumentLineEntryWindow
             If mRiga.Pre.Sc2 <> 0 Then LabelPrezzo.Text = LabelPrezzo.Text + ", " + Conv(mRiga.Pre.Sc2, VariantType.String, "") + " % "
             If mRiga.Pre.Sc3 <> 0 Then LabelPrezzo.Text = LabelPrezzo.Text + ", " + Conv(mRiga.Pre.Sc3, VariantType.String, "") + " % "
 
-            mRiga.Importo = AmountCalculator.CalcolaImporto(mRiga.Pre, mRiga.Qta.Qta, 0.01)
+            mRiga.Importo = Gea.CalcolaImporto(mRiga.Pre, mRiga.Qta.Qta, 0.01)
             ImpoTot += mRiga.Importo
 
             LabelTotale.Text = "Totale : " + Conv(ImpoTot, VariantType.String, "")

@@ -39,13 +39,13 @@ Public Class ServiceInvoiceWindow
         ' This matches the length 35 used when binding Descri.
         LinkTableCodArt.TxtDesc.MaxLength = 35
 
-        LormeTo.AmountCalculator.SetComboBox_Variante(ComboVariante)
-        If LormeTo.AmountCalculator.GBL_VARIANTI = False Then
+        LormeTo.Gea.SetComboBox_Variante(ComboVariante)
+        If LormeTo.Gea.GBL_VARIANTI = False Then
             ' Hidden, not Collapsed, so the wrap layout keeps the same spacing.
             PanelVariante.Visibility = Visibility.Hidden
         End If
-        LormeTo.AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
-        If LormeTo.AmountCalculator.GBL_PROVVIGIONI = False Then
+        LormeTo.Gea.SetComboBox_Esenzione(ComboEsenz)
+        If LormeTo.Gea.GBL_PROVVIGIONI = False Then
             PanelProvvigioni.Visibility = Visibility.Hidden
         End If
 
@@ -229,7 +229,7 @@ Public Class ServiceInvoiceWindow
 
             ' crea fattura con il prodotto di servizio assistenza
             Dim OFat As New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
-            OFat.TipoDocumento = LormeTo.AmountCalculator.GBL_TIPOFATTURA_FATTURA
+            OFat.TipoDocumento = LormeTo.Gea.GBL_TIPOFATTURA_FATTURA
             OFat.Num_Es.Data = Cls.GetChiave.DataFatturazione
             OFat.DataReg = Cls.GetChiave.DataFatturazione
             OFat.DataComp = Cls.GetChiave.DataFatturazione
@@ -241,7 +241,7 @@ Public Class ServiceInvoiceWindow
             ' Under this company-name check the invoice becomes a pro-forma dated today, and its
             ' lines are built here instead of by CreaRigaFatturazione.
             If UCase(Mid(ClsB_Base.Global.GetCOMPANY_NAME, 1, 15)) = "VERDI GIANLUIGI" Then
-                OFat.TipoDocumento = LormeTo.AmountCalculator.GBL_TIPOFATTURA_FATTURAPROFORMA
+                OFat.TipoDocumento = LormeTo.Gea.GBL_TIPOFATTURA_FATTURAPROFORMA
                 OFat.Num_Es.Data = Now.Date
                 OFat.DataReg = Now.Date
                 OFat.DataComp = Now.Date

@@ -36,7 +36,7 @@ Partial Public Class MaintenanceFeesWindow
         SetPanelAggAssistenza()
         ListKey = ListKey.GetKeyDefaultValue
         SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Assistenza, New Assistenza)
-        If AmountCalculator.GBL_VARIANTI Then
+        If Gea.GBL_VARIANTI Then
             ReDim Preserve SoloCampi(UBound(SoloCampi) + 1)
             SoloCampi(UBound(SoloCampi)) = "AS_VAR"
         End If
@@ -269,7 +269,7 @@ Partial Public Class MaintenanceFeesWindow
                             MESS &= Riga & Chr(13) & Chr(10)
                         Next
 
-                        Dim IS_SEND As Integer = AmountCalculator.InvioEMail_e_LogComunicazione(COMPANY_EMAIL, Conv(MailTo, VariantType.String), SUBJ, MESS, "", "", "", "", False, False, False)
+                        Dim IS_SEND As Integer = Gea.InvioEMail_e_LogComunicazione(COMPANY_EMAIL, Conv(MailTo, VariantType.String), SUBJ, MESS, "", "", "", "", False, False, False)
                         If IS_SEND = 0 Then
                         Else
                             ReDim Preserve ARR(UBound(ARR) + 1)
@@ -329,7 +329,7 @@ Partial Public Class MaintenanceFeesWindow
             RVAL.Var = ""
             RVAL.Var = Conv(DRV.Item("AS_VAR"), VariantType.String)
         Catch ex As Exception
-            If AmountCalculator.GetGBL_VARIANTI Then
+            If Gea.GetGBL_VARIANTI Then
                 GetPK_COlOK = False
             End If
         End Try
@@ -433,7 +433,7 @@ Partial Public Class MaintenanceFeesWindow
             TxtSc3.Text = "0"
             TxtProvvAg.Text = "0"
             TxtProvvSub.Text = "0"
-            If AmountCalculator.GBL_PROVVIGIONI = False Then
+            If Gea.GBL_PROVVIGIONI = False Then
                 BtnAggProvv.Visibility = Visibility.Collapsed
             End If
         Else

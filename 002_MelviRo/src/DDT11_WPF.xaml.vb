@@ -86,15 +86,15 @@ Partial Public Class DdtListWindow
         ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Nessuno, "Cliente / Magazzino di Destinazione")
         LinkTableCliFor.TxtDesc.Background = Brushes.White
 
-        AmountCalculator.SetComboBox_CausaleMagaz(ComboCausale)
+        Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
         ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Nessuno, "Magazzino di Provenienza")
 
-        AmountCalculator.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_Progetto(ComboProgetto)
 
-        AmountCalculator.SetComboBox_Pagamento(ComboPagam)
+        Gea.SetComboBox_Pagamento(ComboPagam)
 
-        AmountCalculator.SetComboBox_CliFor(ComboAgente, AmountCalculator.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE)
+        Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE)
 
         ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.SoloClifor)
         LinkTableArticolo.TxtDesc.Background = Brushes.White
@@ -104,7 +104,7 @@ Partial Public Class DdtListWindow
         DateTimeDaDataDoc.DateValue = CDate([Global].Conv(Now.AddMonths(-3), VariantType.Date))
         DateTimeADataDoc.DateValue = CDate([Global].Conv(Now, VariantType.Date))
 
-        AmountCalculator.SetComboBox_Dipendente(ComboDipendente)
+        Gea.SetComboBox_Dipendente(ComboDipendente)
 
         SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.TestoSQL, , , New DDTClienti)
 
@@ -145,8 +145,8 @@ Partial Public Class DdtListWindow
 
     End Sub
     Private Sub DDT11_WPF_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        If AmountCalculator.IsNewUserAlriNo = True Then
-            If AmountCalculator.GBL_TOTALI_NUMDDT < 1 Then
+        If Gea.IsNewUserAlriNo = True Then
+            If Gea.GBL_TOTALI_NUMDDT < 1 Then
                 ' The new-user hint appears at most once per window, and only while the user has
                 ' no DDT yet.
                 If bVisualizzatoAiutoNuovoUtente = True Then Exit Sub
@@ -242,9 +242,9 @@ Partial Public Class DdtListWindow
         If TIPO_FORM = "I" Then
             ' "I" lists only service-type documents (interventions); every other form type
             ' excludes them.
-            S = S & " AND TB_TIPO_ES = " & DBFunct.CSQL(AmountCalculator.GBL_TIPODDT_PRESTAZIONI)
+            S = S & " AND TB_TIPO_ES = " & DBFunct.CSQL(Gea.GBL_TIPODDT_PRESTAZIONI)
         Else
-            S = S & " AND TB_TIPO_ES <> " & DBFunct.CSQL(AmountCalculator.GBL_TIPODDT_PRESTAZIONI)
+            S = S & " AND TB_TIPO_ES <> " & DBFunct.CSQL(Gea.GBL_TIPODDT_PRESTAZIONI)
         End If
 
         'Sezionale
@@ -501,7 +501,7 @@ Partial Public Class DdtListWindow
     End Sub
     Sub E_DDT(ByVal sender As Object, ByVal e As System.EventArgs)
         'Chiave Utilizzata
-        If PremiumChecks.IsPremiumVersion(False, , "DDT01.EFattura") = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, , "DDT01.EFattura") = False Then Exit Sub
         '----------------------------------------------------------------------------------
 
         Call StampaTuttiDoc(True)
@@ -539,7 +539,7 @@ Partial Public Class DdtListWindow
 
         'DestFolder
         Dim DestFolder As String = ""
-        DestFolder = AmountCalculator.GetPath_EFATTURE()
+        DestFolder = Gea.GetPath_EFATTURE()
         '---------------------------------------------------------------------------------------------------------------
         Dim Doc_Errore As String = ""
 

@@ -42,13 +42,13 @@ Partial Public Class DdtDocumentWindow
             ClsObjFattureRiga = Nothing
             ClsObjFattureRiga.SetDefault()
             ClsObjFattureRiga.Prodotto = ClsObj1.Prodotto
-            ClsObjFattureRiga.Prodotto.Importo = AmountCalculator.CalcolaImporto(ClsObj1.Prodotto.Pre, ClsObj1.Prodotto.Qta.Qta, 0)
+            ClsObjFattureRiga.Prodotto.Importo = Gea.CalcolaImporto(ClsObj1.Prodotto.Pre, ClsObj1.Prodotto.Qta.Qta, 0)
             ' Every row is counted as a normal sale in this total, never as a free item.
             ClsObjFattureRiga.Prodotto.Iva.Omaggio = False
             Coll.Add(ClsObjFattureRiga)
         Next
 
-        Dim Risp As String = AmountCalculator.CalcolaIva(True, Client, TotSpese, Coll, "", GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Esenz, True), Nothing,
+        Dim Risp As String = Gea.CalcolaIva(True, Client, TotSpese, Coll, "", GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Esenz, True), Nothing,
                                         True, Conv(UC_Documenti_DatiFatt1.TxtPercIVA.Text, VariantType.Single))
         Wpf_MessageBox(Risp)
     End Sub
@@ -112,7 +112,7 @@ Partial Public Class DdtDocumentWindow
 
     Public Sub EvArtGetGiacenzaValore(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If EvArt_Valorizza() Then
-            AmountCalculator.CalcolaGiacenzaValore(wMA_CodArt, wMA_Qta, True)
+            Gea.CalcolaGiacenzaValore(wMA_CodArt, wMA_Qta, True)
         End If
     End Sub
     Public Sub EvArtInsDistintaBase(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -301,7 +301,7 @@ Partial Public Class DdtDocumentWindow
         ' Three checks must all pass before an SSCC is generated: the company prefix is set, the
         ' document has been printed, and no SSCC exists yet. This stops a second code being issued
         ' for the same note.
-        If AmountCalculator.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
+        If Gea.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
             'ERRORE
             Messaggio("Perfisso Azienda x Cod. GS1 SSCC non valorizzato")
             Exit Sub
@@ -406,9 +406,9 @@ Partial Public Class DdtDocumentWindow
         Dim DtTmp As Date = Now.Date
         ' Expiry is today plus the configured maximum days. With 30, a row added today expires 30
         ' days from today.
-        ClsObjDDTRiga.DataScadenza = DtTmp.AddDays(AmountCalculator.GetGBL_MAXGG_DATASCAD())
+        ClsObjDDTRiga.DataScadenza = DtTmp.AddDays(Gea.GetGBL_MAXGG_DATASCAD())
 
-        Dim MA As MagaRead = AmountCalculator.GetMagaRead(ClsObjDDTRiga.Prodotto.Art)
+        Dim MA As MagaRead = Gea.GetMagaRead(ClsObjDDTRiga.Prodotto.Art)
         ' Rate, exemption, account and notes come from the item master only when the article
         ' exists. Otherwise the row keeps the SetDefault values.
         If MA.Exist Then
@@ -422,10 +422,10 @@ Partial Public Class DdtDocumentWindow
             End If
 
             Dim Lingua As GlobalLanguage = Conv(UC_Documenti_DatiFatt1.SuperRadioButton_Lingua.SelectedIndex, VariantType.Integer)
-            If Lingua <> GlobalLanguage.Italiano Then AmountCalculator.TraduzioneDescrizioneArticoli(Lingua, ClsObjDDTRiga.Prodotto.Art, ClsObjDDTRiga.Prodotto.DescrArt, ClsObjDDTRiga.Prodotto.Note)
+            If Lingua <> GlobalLanguage.Italiano Then Gea.TraduzioneDescrizioneArticoli(Lingua, ClsObjDDTRiga.Prodotto.Art, ClsObjDDTRiga.Prodotto.DescrArt, ClsObjDDTRiga.Prodotto.Note)
 
             'VERIFICA SE NONATTIVO
-            If MA.NonAttivo Then ClsObjDDTRiga.Prodotto.Note = AmountCalculator.CONST_NONATTIVO & " " & ClsObjDDTRiga.Prodotto.Note
+            If MA.NonAttivo Then ClsObjDDTRiga.Prodotto.Note = Gea.CONST_NONATTIVO & " " & ClsObjDDTRiga.Prodotto.Note
 
             ClsObjDDTRiga.Prodotto.NoMovMag = MA.NoMovMag
         End If
@@ -456,7 +456,7 @@ Partial Public Class DdtDocumentWindow
         CodArtChanged(LinkTableCodArt.TxtCod.Text, Nothing)
 
         SettaControlQta("")
-        UC_Qta.Quantita = AmountCalculator.GEAQTA_SetQta(UC_Qta.Quantita, AmountCalculator.GBL_DEFAULTQTA, AmountCalculator.GBL_DEFAULTQTA)
+        UC_Qta.Quantita = Gea.GEAQTA_SetQta(UC_Qta.Quantita, Gea.GBL_DEFAULTQTA, Gea.GBL_DEFAULTQTA)
 
         UC_Prezzo.TxtPrezzo.Text = "0"
 
@@ -476,9 +476,9 @@ Partial Public Class DdtDocumentWindow
     Public Sub CodArtChanged(Cod As String, DR As System.Data.DataRow)
         ' Lookup waits until the code reaches GBL_MINCAR_MAGA characters, and a value of 0 turns
         ' the check off. With a minimum of 3, "AB" is skipped.
-        If AmountCalculator.GBL_MINCAR_MAGA > 0 And Cod.Length < AmountCalculator.GBL_MINCAR_MAGA Then Exit Sub
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then Exit Sub
 
-        Dim MA As MagaRead = AmountCalculator.GetMagaRead(Cod)
+        Dim MA As MagaRead = Gea.GetMagaRead(Cod)
         If Not MA.Exist Then Exit Sub
 
         ' The quantity is only ever raised to the minimum billable, never lowered. With a minimum

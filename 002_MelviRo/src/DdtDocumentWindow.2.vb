@@ -124,11 +124,11 @@ Partial Public Class DdtDocumentWindow
     Public Sub CodCliForFattChanged(ByVal Cod As String)
         ' Lookups are skipped while the code is shorter than GBL_MINCAR_ANAG. A value of 0 turns
         ' the check off. Cod must not be Nothing, because And evaluates both sides.
-        If LormeTo.AmountCalculator.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.AmountCalculator.GBL_MINCAR_ANAG Then Exit Sub
-        Dim ReadAnag As LormeTo.AnagRead = LormeTo.AmountCalculator.GetAnagRead(Cod)
+        If LormeTo.Gea.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.Gea.GBL_MINCAR_ANAG Then Exit Sub
+        Dim ReadAnag As LormeTo.AnagRead = LormeTo.Gea.GetAnagRead(Cod)
         If ReadAnag.Exist = False Then Exit Sub
 
-        Dim RAnag As LormeTo.Anag = LormeTo.AmountCalculator.GetAnag(Cod)
+        Dim RAnag As LormeTo.Anag = LormeTo.Gea.GetAnag(Cod)
         If RAnag.EOF = False Then
             Me.UC_Documenti_DatiSped1.TxtPercConai.Text = ClsB_Base.Global.Conv(RAnag.PercConai, VariantType.String, "")
         End If
@@ -149,10 +149,10 @@ Partial Public Class DdtDocumentWindow
             ' Type "I" takes its series from GBL_TIPODDT_PRESTAZIONI and keeps its module list as
             ' it is.
             If Me.TIPO_FORM = "I" Then
-                Me.UC_NumDoc.TxtSerie.Text = LormeTo.AmountCalculator.GBL_TIPODDT_PRESTAZIONI
+                Me.UC_NumDoc.TxtSerie.Text = LormeTo.Gea.GBL_TIPODDT_PRESTAZIONI
             Else
 
-                Dim RCausale As LormeTo.CausaleMagazzino = LormeTo.AmountCalculator.GetCausaleMagazzino(CCausale)
+                Dim RCausale As LormeTo.CausaleMagazzino = LormeTo.Gea.GetCausaleMagazzino(CCausale)
                 If RCausale.Exist = True Then
                     Me.UC_NumDoc.TxtSerie.Text = ClsB_Base.Global.Conv(RCausale.SERIE, VariantType.String, "")
                 End If
@@ -183,13 +183,13 @@ Partial Public Class DdtDocumentWindow
     Public Sub DatiFatt_PagamChanged()
         ' Runs only while PagamChanged_Enabled is set.
         If PagamChanged_Enabled Then
-            Dim RAnag As LormeTo.Anag = LormeTo.AmountCalculator.GetAnag(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text)
+            Dim RAnag As LormeTo.Anag = LormeTo.Gea.GetAnag(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text)
 
             Dim cc As String = RAnag.ContoCorrente
-            Dim CCApp As ClsB_Base.Global.Global_ContiCorrente = LormeTo.AmountCalculator.CaricaBancaAppoggio(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, ClsB_Base.Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Pagam, True), cc, True)
+            Dim CCApp As ClsB_Base.Global.Global_ContiCorrente = LormeTo.Gea.CaricaBancaAppoggio(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, ClsB_Base.Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Pagam, True), cc, True)
             UC_Documenti_DatiFatt1.TxtBancaAppoggio.Text = ClsB_Base.Global.Conv(CCApp.Banca, VariantType.String, "")
 
-            Dim RPag As LormeTo.Pagamento = LormeTo.AmountCalculator.GetPagam(ClsB_Base.Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Pagam, True))
+            Dim RPag As LormeTo.Pagamento = LormeTo.Gea.GetPagam(ClsB_Base.Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Pagam, True))
             ' The cash discount and collection charges are overwritten only when the payment terms
             ' give a positive value. A value of 0 leaves what was already typed.
             If RPag.ScontoCassa > 0 Then
@@ -205,7 +205,7 @@ Partial Public Class DdtDocumentWindow
 
     Public Sub DatiFatt_CodCliforFatChanged(NewCod As String)
 
-        If LormeTo.AmountCalculator.GBL_MINCAR_ANAG > 0 And NewCod.Length < LormeTo.AmountCalculator.GBL_MINCAR_ANAG Then Exit Sub
+        If LormeTo.Gea.GBL_MINCAR_ANAG > 0 And NewCod.Length < LormeTo.Gea.GBL_MINCAR_ANAG Then Exit Sub
 
         ClsObj.CambioCliForFat(NewCod, True)
 
@@ -241,7 +241,7 @@ Partial Public Class DdtDocumentWindow
             ClsB_Base.Global.ClearCollection(List)
             ' Rows are grouped by article and variant, so each article is checked once against its
             ' total quantity.
-            If LormeTo.AmountCalculator.GetGBL_SOTTOSCORTA() = True Then
+            If LormeTo.Gea.GetGBL_SOTTOSCORTA() = True Then
                 Dim RDDTRig As LormeTo.DDTCliente_Riga
                 For Each RDDTRig In ClsObj.DDTCliente_Righe
                     Dim Art As String = ClsB_Base.Global.Conv(RDDTRig.Prodotto.Art, VariantType.String, "")
@@ -252,7 +252,7 @@ Partial Public Class DdtDocumentWindow
                         ' depend on these widths.
                         Dim CodUnMis As String = ClsB_Base.Global.ConvSSFixedLength(RDDTRig.Prodotto.Art, 18, False) & ClsB_Base.Global.ConvSSFixedLength(RDDTRig.Prodotto.Var, 4, False)
                         Dim RQta As New LormeTo.GEA_Quantita
-                        RQta = LormeTo.AmountCalculator.GEAQTA_SetQta(RQta, 0, "")
+                        RQta = LormeTo.Gea.GEAQTA_SetQta(RQta, 0, "")
                         RQta.UnMis = CodUnMis
                         ' Collection.Item throws when the key is missing, so the first row of an
                         ' article starts from a zero quantity. The item is removed and added again
@@ -266,7 +266,7 @@ Partial Public Class DdtDocumentWindow
                         ' The row's own quantity gets the same key before it is added to the
                         ' total. This writes into the row's product.
                         RDDTRig.Prodotto.Qta.UnMis = CodUnMis
-                        RQta = LormeTo.AmountCalculator.GEAQTA_Somma(RQta, RDDTRig.Prodotto.Qta)
+                        RQta = LormeTo.Gea.GEAQTA_Somma(RQta, RDDTRig.Prodotto.Qta)
                         List.Add(RQta, CodUnMis)
                     End If
 

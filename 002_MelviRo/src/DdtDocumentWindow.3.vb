@@ -44,7 +44,7 @@ Partial Public Class DdtDocumentWindow
     Public Sub QtaDocChanged(V As Double, V_TC As String)
         ' The quantity can pick a different tier, so the price is read again only when tiered
         ' price lists are on.
-        If AmountCalculator.GetGBL_LISTINI_SCAGLIONI() = True Then
+        If Gea.GetGBL_LISTINI_SCAGLIONI() = True Then
             LeggiListino()
         End If
     End Sub
@@ -55,8 +55,8 @@ Partial Public Class DdtDocumentWindow
     Public Sub ScontiChanged(Optional ByVal ScontoTot As Single = 9999)
         ' Commissions are recomputed only when commissions and commission tiers are both enabled;
         ' otherwise the discounts do not change the commission fields.
-        If AmountCalculator.GetGBL_PROVVIGIONI() = True Then
-            If AmountCalculator.GBL_PROVVIGIONI_SCAGLIONI = True Then
+        If Gea.GetGBL_PROVVIGIONI() = True Then
+            If Gea.GBL_PROVVIGIONI_SCAGLIONI = True Then
                 If ScontoTot > 100 Then
                     Dim S1 As Single = Conv(UC_Prezzo.TxtSc1.Text, VariantType.Single, "")
                     ' Each discount applies only to what the earlier ones left. For 10, 20 and 5:
@@ -105,7 +105,7 @@ Partial Public Class DdtDocumentWindow
         BindControl(GlobalIOMode.Write, obj.ProvvAg, TxtPercProvvAg, 0, "", "")
         BindControl(GlobalIOMode.Write, obj.ProvvSub, TxtPercProvvSub, 0, "", "")
 
-        AmountCalculator.AggiornaListino(objChiave, obj, True)
+        Gea.AggiornaListino(objChiave, obj, True)
     End Sub
 
     Public Sub MagazChanged(Cod As String, DR As DataRow)

@@ -44,7 +44,7 @@ Partial Public Class DdtDocumentWindow
         UC_NumDoc.SetControl("Documento", True, 1000)
 
         'carica combo Causale
-        AmountCalculator.SetComboBox_CausaleMagaz(ComboCausale)
+        Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
         'imposta Controllo Cli/For
         UC_Documenti_CliFor1.SetControl(True, True, "D")
@@ -65,7 +65,7 @@ Partial Public Class DdtDocumentWindow
         UC_Documenti_Jolly1.SetControl(Me.UC_Documenti_CliFor1)
 
         'carica combo Dipendente
-        AmountCalculator.SetComboBox_Dipendente(Me.ComboDipendente)
+        Gea.SetComboBox_Dipendente(Me.ComboDipendente)
         ' Changing the transport or intervention start date also overwrites the document date.
         AddHandler Me.DateTimePicker_OraInizTrasp.DateChanged, AddressOf DataOraInizTrasp_DateChanged
         ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.Magazzino, "Mag. Provenienza Merce", "", True, True, False)
@@ -88,7 +88,7 @@ Partial Public Class DdtDocumentWindow
             PanelAmministratore.Visibility = Visibility.Visible
         End If
 
-        If AmountCalculator.VisualizzaPrezziVendita() = False Then
+        If Gea.VisualizzaPrezziVendita() = False Then
             Me.UC_Prezzo.Visibility = Visibility.Hidden
         End If
         BtnExpCalendar.Visibility = System.Windows.Visibility.Hidden
@@ -127,7 +127,7 @@ Partial Public Class DdtDocumentWindow
             SettaControlQta("")
             ' The quick-entry quantity starts at the global default quantity. Price, discounts and
             ' commissions start at zero and the lot is empty.
-            Me.UC_Qta.Quantita = AmountCalculator.GEAQTA_SetQta(Me.UC_Qta.Quantita, AmountCalculator.GBL_DEFAULTQTA, CStr(AmountCalculator.GBL_DEFAULTQTA))
+            Me.UC_Qta.Quantita = Gea.GEAQTA_SetQta(Me.UC_Qta.Quantita, Gea.GBL_DEFAULTQTA, CStr(Gea.GBL_DEFAULTQTA))
 
             Me.UC_Prezzo.TxtPrezzo.Text = "0"
             Me.UC_Prezzo.TxtSc1.Text = "0"
@@ -173,10 +173,10 @@ Partial Public Class DdtDocumentWindow
     '******************************************************************************
     Private Sub DDT01_WPF_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         '******************************************************************************
-        If AmountCalculator.IsNewUserAlriNo() = True Then
+        If Gea.IsNewUserAlriNo() = True Then
             ' Activated fires every time the window gets focus. The flag limits the help page to
             ' one showing per window instance, and only while the user has no DDT yet.
-            If AmountCalculator.GBL_TOTALI_NUMDDT < 1 Then
+            If Gea.GBL_TOTALI_NUMDDT < 1 Then
                 'è ancora il primo utilizzo dell'utente?
                 If bVisualizzatoAiutoNuovoUtente = True Then
                     Exit Sub
@@ -243,8 +243,8 @@ Partial Public Class DdtDocumentWindow
                 End If
 
                 If Funct = GlobalManagementFunction.ADDNEW Then
-                    If AmountCalculator.IsNewUserAlriNo() = True Then
-                        If AmountCalculator.GBL_TOTALI_NUMDDT < 1 Then
+                    If Gea.IsNewUserAlriNo() = True Then
+                        If Gea.GBL_TOTALI_NUMDDT < 1 Then
                             If ClsObj.DDTCliente_Righe.Count = 0 Then
                                 ' The first-use hint appears only for a new user who has no DDT
                                 ' yet and whose document has no rows. The wait and DoEvents let

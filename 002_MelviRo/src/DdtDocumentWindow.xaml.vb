@@ -38,9 +38,9 @@ Partial Public Class DdtDocumentWindow
 
             mnu.Items.Add(Wpf_SetMenuItem("Movimento di Prima Nota di Anticipo", AddressOf CreaMovcAnticipo, "IMoney.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             ' Assembly, bill-of-materials and production-sheet items follow the feature flags read
-            ' from AmountCalculator when the menu is built. Changing a flag afterwards does not
+            ' from Gea when the menu is built. Changing a flag afterwards does not
             ' update the menu.
-            If AmountCalculator.GetGBL_DISTINTABASE() Then
+            If Gea.GetGBL_DISTINTABASE() Then
                 mnu.Items.Add(Wpf_SetMenuItem("Movimento di Assemblaggio Primo Livello (presso Magazzino)", AddressOf Assemblaggio, "Assembly.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             End If
             mnu.Items.Add(Wpf_SetMenuItem("Imballo Logistico per Trasporto Merce", AddressOf GestImballi, "iSolution.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
@@ -50,7 +50,7 @@ Partial Public Class DdtDocumentWindow
 
             ' Lotti is a separate top-level submenu of Funzioni and is added after Genera, so it
             ' appears right after it.
-            If AmountCalculator.GetGBL_LOTTI() Then
+            If Gea.GetGBL_LOTTI() Then
                 Dim mnuLotti As MenuItem
                 mnuLotti = Wpf_SetMenuItem("Lotti", Nothing, "edit.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None)
                 mnuLotti.Items.Add(Wpf_SetMenuItem("Inserisci Lotto Manuale", AddressOf EvInserisciLotti, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
@@ -68,11 +68,11 @@ Partial Public Class DdtDocumentWindow
         ' Anyone can view stock and value. Only users with write permission get the
         ' bill-of-materials and work-cycle inserts.
         If IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) Then
-            If AmountCalculator.GetGBL_DISTINTABASE() Then
+            If Gea.GetGBL_DISTINTABASE() Then
                 mnuArt.Items.Add(Wpf_SetMenuItem("Esplodi Componenti Distinta base di livello 1", AddressOf EvArtEsplodiDistintaBase, "QuaroBex.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
                 mnuArt.Items.Add(Wpf_SetMenuItem("Inserisci Distinta Base", AddressOf EvArtInsDistintaBase, "QuaroBex.png", "", AddressOf EvArtInsDistintaBase, Me, "Shift-F7", ModifierKeys.None, Key.None))
             End If
-            If AmountCalculator.GetGBL_DISTINTABASE() Then
+            If Gea.GetGBL_DISTINTABASE() Then
                 mnuArt.Items.Add(Wpf_SetMenuItem("Inserisci Ciclo Lavorazione", AddressOf EvArtInsCicloLavorazione, "QuaroBex.png", "", AddressOf EvArtInsCicloLavorazione, Me, "Shift-F8", ModifierKeys.None, Key.None))
             End If
         End If
@@ -97,7 +97,7 @@ Partial Public Class DdtDocumentWindow
         mnuSpec.Items.Add(Wpf_SetMenuItem("Calcola Totale Documento", AddressOf EvTotaleOrdine, "LW_TOTAL.gif", "", AddressOf EvTotaleOrdine, Me, "Ctrl-Z", ModifierKeys.None, Key.None))
         mnuSpec.Items.Add(Wpf_SetMenuItem("Mostra Sede Consegna", AddressOf MostraMappa, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
 
-        If AmountCalculator.GetGBL_SOTTOSCORTA() Then
+        If Gea.GetGBL_SOTTOSCORTA() Then
             mnuSpec.Items.Add(Wpf_SetMenuItem("Verifica Sottoscorta", AddressOf VerificaSottoScorta, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
         End If
 
@@ -164,11 +164,11 @@ Partial Public Class DdtDocumentWindow
         mnuREPSchedeProd = Wpf_SetMenuItem("Schede di Produzione", Nothing, "QuaroBex.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None)
         ' Schede di Produzione is never empty: the technical-sheet item below is added regardless
         ' of the flags.
-        If AmountCalculator.GetGBL_VARIANTI() Then
+        If Gea.GetGBL_VARIANTI() Then
             mnuREPSchedeProd.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio e Lavorazione", AddressOf EvStaTutteLeSchedaLavorazioneAssemblaggio, "SchedaLavoro.png", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
             mnuREPSchedeProd.Items.Add(Wpf_SetMenuItem("Schede Lavorazione", AddressOf EvStaTutteLeSchedaLavorazione, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
         End If
-        If AmountCalculator.GetGBL_DISTINTABASE() Then
+        If Gea.GetGBL_DISTINTABASE() Then
             mnuREPSchedeProd.Items.Add(Wpf_SetMenuItem("Schede Assemblaggio", AddressOf EvStaTutteLeSchedaAssemblaggio, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))
         End If
         mnuREPSchedeProd.Items.Add(Wpf_SetMenuItem("Schede Tecniche su stampante predefinita", AddressOf SchedeTecniche_Stampa, "", "", Nothing, Nothing, "", ModifierKeys.None, Key.None))

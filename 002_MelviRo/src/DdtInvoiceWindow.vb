@@ -32,11 +32,11 @@ Public Class DdtInvoiceWindow
 
         ' The menu bar's FGo event and the BtnConfirm_Genera button both run RunInvoicing.
         AddHandler UC_MenuBar.FGo, AddressOf RunInvoicing  'Add event handler 
-        Call AmountCalculator.SetComboBox_CausaleMagaz(ComboCausale)
+        Call Gea.SetComboBox_CausaleMagaz(ComboCausale)
         ' The invoice type set here is the default that ComboCausale_SelectionChanged falls back
         ' to.
-        Call AmountCalculator.SetComboBox_Tipofattura(ComboTipoFattura, "F")
-        Call SetComboBox_Value(ComboTipoFattura, AmountCalculator.GetGBL_TIPOFATTURA_FATTURA)
+        Call Gea.SetComboBox_Tipofattura(ComboTipoFattura, "F")
+        Call SetComboBox_Value(ComboTipoFattura, Gea.GetGBL_TIPOFATTURA_FATTURA)
         Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Solo Cliente", "", True, True, False)
 
         CheckBoxDDT.IsChecked = True
@@ -85,7 +85,7 @@ Public Class DdtInvoiceWindow
 
         PanelGenera.Visibility = Visibility.Visible
 
-        If Not PremiumChecks.IsPremiumVersion(False, True, "DDT21") Then Exit Sub
+        If Not GeaPRM.IsPremiumVersion(False, True, "DDT21") Then Exit Sub
 
         Dim xMsg As String
         xMsg = Traduci("Questa funzione modificherà una grossa quantità di dati") & vbNewLine
@@ -110,8 +110,8 @@ Public Class DdtInvoiceWindow
             Exit Sub
         End If
 
-        If Not PremiumChecks.IsValidDateDoc(DateTimeDataFattura.DateValue) Then Exit Sub
-        If Not PremiumChecks.IsValidDateDoc(DateTimeADataDDT.DateValue) Then Exit Sub
+        If Not GeaPRM.IsValidDateDoc(DateTimeDataFattura.DateValue) Then Exit Sub
+        If Not GeaPRM.IsValidDateDoc(DateTimeADataDDT.DateValue) Then Exit Sub
 
         Dim xStr As String = ""
         xStr = xStr & Traduci("Si sta per eseguire la fatturazione di tutti i documenti fino al") & " "
@@ -182,7 +182,7 @@ Public Class DdtInvoiceWindow
         ' The default invoice type is restored first, so a type chosen for a previous causale does
         ' not carry over. It is replaced only when the causale exists and defines a non-empty
         ' TIPOFATTURA_GENERATA.
-        ClsB_Base.Form.SetComboBox_Value(ComboTipoFattura, AmountCalculator.GetGBL_TIPOFATTURA_FATTURA)
+        ClsB_Base.Form.SetComboBox_Value(ComboTipoFattura, Gea.GetGBL_TIPOFATTURA_FATTURA)
         Dim xFormCausMagaz As New CausaleMagazzino(xCausale)
         If xFormCausMagaz.Exist Then
             If Conv(xFormCausMagaz.TIPOFATTURA_GENERATA, VariantType.String, "") <> "" Then

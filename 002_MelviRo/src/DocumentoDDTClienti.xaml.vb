@@ -26,19 +26,19 @@ Partial Public Class DdtDocumentWindow
                 ' This applies only to a new document (KeyID 0). The profile's fixed customer
                 ' becomes both the billing and the shipping customer, and it is set before the
                 ' bindings below fill the controls from ClsObj.
-                If LormeTo.AmountCalculator.Profili_GestisciSoloClienteDiRiferimento <> "" Then
-                    Dim CodCliente As String = LormeTo.AmountCalculator.Profili_GestisciSoloClienteDiRiferimento
+                If LormeTo.Gea.Profili_GestisciSoloClienteDiRiferimento <> "" Then
+                    Dim CodCliente As String = LormeTo.Gea.Profili_GestisciSoloClienteDiRiferimento
                     ClsObj.CliForFat = CodCliente
                     ClsObj.CambioCliForFat(CodCliente)
                     ClsObj.CliForDest = CodCliente
                     ClsObj.CambioCliForDest(CodCliente)
                 End If
                 '   .. gestisco progetto di riferimento
-                If LormeTo.AmountCalculator.Profili_ProgettoDiRiferimento <> "" Then
+                If LormeTo.Gea.Profili_ProgettoDiRiferimento <> "" Then
                     ' A single project is forced and its combo is locked. A value containing ';'
                     ' forces nothing and leaves the choice open.
-                    If InStr(LormeTo.AmountCalculator.Profili_ProgettoDiRiferimento, ";") = 0 Then
-                        ClsObj.Progetto = LormeTo.AmountCalculator.Profili_ProgettoDiRiferimento
+                    If InStr(LormeTo.Gea.Profili_ProgettoDiRiferimento, ";") = 0 Then
+                        ClsObj.Progetto = LormeTo.Gea.Profili_ProgettoDiRiferimento
                         UC_Documenti_DatiFatt1.Combo_Progetto.IsEnabled = False
                     End If
                 End If
@@ -219,7 +219,7 @@ Partial Public Class DdtDocumentWindow
             '   .. nuovo documento
             If IsInsert Then
                 '   .. mantengo la serie predefinita 
-                Dim CausaleMagazzino As LormeTo.CausaleMagazzino = LormeTo.AmountCalculator.GetCausaleMagazzino(ClsB_Base.Form.GetComboBox_Value(ComboCausale))
+                Dim CausaleMagazzino As LormeTo.CausaleMagazzino = LormeTo.Gea.GetCausaleMagazzino(ClsB_Base.Form.GetComboBox_Value(ComboCausale))
                 ' For a new document, the series loaded above is replaced by the SERIE of the
                 ' selected causale. A missing causale leaves the loaded series as it is, and a
                 ' null SERIE becomes "".
@@ -244,12 +244,12 @@ Partial Public Class DdtDocumentWindow
             ' In the "I" form this overrides the causale-based series above and locks the field.
             ' The default causale is set afterwards, so the series is not derived from it here.
             If TIPO_FORM = "I" Then
-                UC_NumDoc.TxtSerie.Text = LormeTo.AmountCalculator.GBL_TIPODDT_PRESTAZIONI
+                UC_NumDoc.TxtSerie.Text = LormeTo.Gea.GBL_TIPODDT_PRESTAZIONI
                 UC_NumDoc.TxtSerie.IsEnabled = False
                 '   .. nuovo documento
                 If IsInsert Then
                     '   .. imposto la causale predefinita 
-                    ClsB_Base.Form.SetComboBox_Value(ComboCausale, LormeTo.AmountCalculator.GBL_CAUSALI_PRESTAZIONI)
+                    ClsB_Base.Form.SetComboBox_Value(ComboCausale, LormeTo.Gea.GBL_CAUSALI_PRESTAZIONI)
                 End If
             End If
         End If
@@ -272,7 +272,7 @@ Partial Public Class DdtDocumentWindow
             If Me.AssociaControlli_Read_NRighe <> ClsObj.DDTCliente_Righe.Count Then
                 LoadListView_RowManagement_Accesso_Avvenuto = True
             End If
-            If LormeTo.AmountCalculator.GBL_DB_RISCRIVISEMPRERIGHEDOC Then
+            If LormeTo.Gea.GBL_DB_RISCRIVISEMPRERIGHEDOC Then
                 LoadListView_RowManagement_Accesso_Avvenuto = True
             End If
             ' A positive RC means validation or save errors. An empty TxtCod is passed as "".

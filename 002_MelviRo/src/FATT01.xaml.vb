@@ -3,7 +3,7 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 Imports ClsB_Base.DB_EXEC
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports LormeTo.ALRINO
 Imports GarroNor.GeaForm
 Imports GarroNor.ALRINO
@@ -128,11 +128,11 @@ Partial Public Class InvoiceWindow
 
         UC_NumDoc.SetControl("Documento", True, 1000)
         UC_NumPartita.SetControl("Partita", False, 1000)
-        AmountCalculator.SetComboBox_Tipofattura(ComboTipoFattura, "F")
+        Gea.SetComboBox_Tipofattura(ComboTipoFattura, "F")
 
-        LormeTo.AmountCalculator.SetRadioButton_StatoFatturaClienti(SuperRadioButtonStato)
+        LormeTo.Gea.SetRadioButton_StatoFatturaClienti(SuperRadioButtonStato)
 
-        AmountCalculator.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
 
         UC_Documenti_CliFor1.SetControl(True, True, "F")
         AddHandler UC_Documenti_CliFor1.CodCliForFattChanged, AddressOf CodCliForFattChanged
@@ -164,12 +164,12 @@ Partial Public Class InvoiceWindow
         End If
 
         ' Sale prices are hidden when the user may not see them.
-        If Not AmountCalculator.VisualizzaPrezziVendita() Then
+        If Not Gea.VisualizzaPrezziVendita() Then
             UC_Prezzo.Visibility = Windows.Visibility.Hidden
         End If
 
         ' The VAT settlement date panel is shown only when the matching global setting is on.
-        If Not AmountCalculator.GetGBL_LIQIVAxDATADOC_DATAUTENTE() Then
+        If Not Gea.GetGBL_LIQIVAxDATADOC_DATAUTENTE() Then
             PanelDataLiqIVA.Visibility = Windows.Visibility.Hidden
         End If
         CheckBoxNotUpdatable.Foreground = Brushes.Navy
@@ -208,7 +208,7 @@ Partial Public Class InvoiceWindow
 
             SettaControlQta("")
             ' The quantity starts at the global default quantity.
-            UC_Qta.Quantita = AmountCalculator.GEAQTA_SetQta(UC_Qta.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
+            UC_Qta.Quantita = Gea.GEAQTA_SetQta(UC_Qta.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
 
             UC_Prezzo.TxtPrezzo.Text = "0" '< prezzo
             UC_Prezzo.TxtSc1.Text = "0"

@@ -19,8 +19,8 @@ Public Class InvoiceRowEditor
     Public CodPagam As String = ""
     Public DataDoc As Date = Now
     Public PercCONAI As Single = 0.0
-    Public Magaz As String = AmountCalculator.GBL_MAGAZ
-    Public Causale As String = AmountCalculator.GBL_CAUSALI_VENDITA
+    Public Magaz As String = Gea.GBL_MAGAZ
+    Public Causale As String = Gea.GBL_CAUSALI_VENDITA
     Public CodSedeOp As String = ""
     Public Lingua As ClsB_Base.Global.GlobalLanguage = Global.ClsB_Base.Global.GlobalLanguage.Italiano
 
@@ -61,30 +61,30 @@ Public Class InvoiceRowEditor
         ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "Codice/Descrizione Articolo")
         LinkTableCodArt.TxtDesc.Background = Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
-        AmountCalculator.SetComboBox_Dipendente(ComboDipendente)
-        AmountCalculator.SetComboBox_Variante(ComboVariante)
+        Gea.SetComboBox_Dipendente(ComboDipendente)
+        Gea.SetComboBox_Variante(ComboVariante)
 
         '----------------------------------
         '   setta gestioni speciali
         '----------------------------------
-        If Not AmountCalculator.GBL_VARIANTI Then
+        If Not Gea.GBL_VARIANTI Then
             PanelVariante.Visibility = Windows.Visibility.Collapsed
         End If
-        If Not AmountCalculator.GBL_CONTABILITA Then
+        If Not Gea.GBL_CONTABILITA Then
             LinkTableContr.Visibility = Windows.Visibility.Collapsed
         End If
 
-        If Not AmountCalculator.VisualizzaPrezziVendita() Then
+        If Not Gea.VisualizzaPrezziVendita() Then
             UC_Prezzo.Visibility = Windows.Visibility.Collapsed
             BtnGoList.Visibility = Windows.Visibility.Collapsed
         End If
-        If Not AmountCalculator.GBL_PROVVIGIONI Then
+        If Not Gea.GBL_PROVVIGIONI Then
             PanelProvvigioni.Visibility = Windows.Visibility.Collapsed
         End If
-        If Not AmountCalculator.GBL_LOTTI Then
+        If Not Gea.GBL_LOTTI Then
             PanelLotto.Visibility = Windows.Visibility.Collapsed
         End If
-        If Not AmountCalculator.GBL_IMBALLI Then
+        If Not Gea.GBL_IMBALLI Then
             PanelCONAI.Visibility = Windows.Visibility.Collapsed
         End If
 
@@ -94,9 +94,9 @@ Public Class InvoiceRowEditor
         BtnScorporo.Visibility = Windows.Visibility.Collapsed
         CheckIVA_Add1Cent.Visibility = Windows.Visibility.Collapsed
 
-        Dim anagCli As Anag = AmountCalculator.GetAnag(CodCliFor)
-        If AmountCalculator.IsListinoIvato(anagCli.LISTINO) Then bShowScorporo = True
-        If AmountCalculator.GBL_AUTOFFICINE Then bShowScorporo = True
+        Dim anagCli As Anag = Gea.GetAnag(CodCliFor)
+        If Gea.IsListinoIvato(anagCli.LISTINO) Then bShowScorporo = True
+        If Gea.GBL_AUTOFFICINE Then bShowScorporo = True
 
         ' Only the first 15 characters of the company name are compared, ignoring case.
         If UCase(Mid(GetCOMPANY_NAME(), 1, 15)) = "BIANCHI ALBERTO" Then
@@ -111,7 +111,7 @@ Public Class InvoiceRowEditor
         '-----------------------------------------------------------------------
         '   LinkTable Comboboxes
         '----------------------------------------------------------------------
-        AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
         ALRINO.SetLinkTables(LinkTableContr, GEA_SetLinkTable.Contropartite_Vendita)
 
         '-----------------------------------------------------
@@ -126,16 +126,16 @@ Public Class InvoiceRowEditor
         '---------------------------------------
         '   Traduzione Colonne Anagrafica jolly
         '----------------------------------------
-        If AmountCalculator.GBL_MAJOLLY1 <> "" Then LabelANJolly1.Text = AmountCalculator.GBL_MAJOLLY1
-        If AmountCalculator.GBL_MAJOLLY2 <> "" Then LabelANJolly2.Text = AmountCalculator.GBL_MAJOLLY2
-        If AmountCalculator.GBL_MAJOLLY3 <> "" Then LabelANJolly3.Text = AmountCalculator.GBL_MAJOLLY3
-        If AmountCalculator.GBL_MAJOLLY4 <> "" Then LabelANJolly4.Text = AmountCalculator.GBL_MAJOLLY4
-        If AmountCalculator.GBL_MAJOLLY5 <> "" Then LabelANJolly5.Text = AmountCalculator.GBL_MAJOLLY5
-        If AmountCalculator.GBL_MAJOLLY6 <> "" Then LabelANJolly6.Text = AmountCalculator.GBL_MAJOLLY6
-        If AmountCalculator.GBL_MAJOLLY7 <> "" Then LabelANJolly7.Text = AmountCalculator.GBL_MAJOLLY7
-        If AmountCalculator.GBL_MAJOLLY8 <> "" Then LabelANJolly8.Text = AmountCalculator.GBL_MAJOLLY8
-        If AmountCalculator.GBL_MAJOLLY9 <> "" Then LabelANJolly9.Text = AmountCalculator.GBL_MAJOLLY9
-        If AmountCalculator.GBL_MAJOLLY10 <> "" Then LabelANJolly10.Text = AmountCalculator.GBL_MAJOLLY10
+        If Gea.GBL_MAJOLLY1 <> "" Then LabelANJolly1.Text = Gea.GBL_MAJOLLY1
+        If Gea.GBL_MAJOLLY2 <> "" Then LabelANJolly2.Text = Gea.GBL_MAJOLLY2
+        If Gea.GBL_MAJOLLY3 <> "" Then LabelANJolly3.Text = Gea.GBL_MAJOLLY3
+        If Gea.GBL_MAJOLLY4 <> "" Then LabelANJolly4.Text = Gea.GBL_MAJOLLY4
+        If Gea.GBL_MAJOLLY5 <> "" Then LabelANJolly5.Text = Gea.GBL_MAJOLLY5
+        If Gea.GBL_MAJOLLY6 <> "" Then LabelANJolly6.Text = Gea.GBL_MAJOLLY6
+        If Gea.GBL_MAJOLLY7 <> "" Then LabelANJolly7.Text = Gea.GBL_MAJOLLY7
+        If Gea.GBL_MAJOLLY8 <> "" Then LabelANJolly8.Text = Gea.GBL_MAJOLLY8
+        If Gea.GBL_MAJOLLY9 <> "" Then LabelANJolly9.Text = Gea.GBL_MAJOLLY9
+        If Gea.GBL_MAJOLLY10 <> "" Then LabelANJolly10.Text = Gea.GBL_MAJOLLY10
 
 
 
@@ -153,13 +153,13 @@ Public Class InvoiceRowEditor
         '----------------------------------------------------
         '   carica gestione contenitori
         '-----------------------------------------------------
-        If AmountCalculator.GetGBL_USA_CONTENITORI Then
+        If Gea.GetGBL_USA_CONTENITORI Then
 
-            LabelCont1.Text = AmountCalculator.GetGBL_CONTENITORE(1, CodCliFor)
-            LabelCont2.Text = AmountCalculator.GetGBL_CONTENITORE(2, CodCliFor)
-            LabelCont3.Text = AmountCalculator.GetGBL_CONTENITORE(3, CodCliFor)
-            LabelCont4.Text = AmountCalculator.GetGBL_CONTENITORE(4, CodCliFor)
-            LabelCont5.Text = AmountCalculator.GetGBL_CONTENITORE(5, CodCliFor)
+            LabelCont1.Text = Gea.GetGBL_CONTENITORE(1, CodCliFor)
+            LabelCont2.Text = Gea.GetGBL_CONTENITORE(2, CodCliFor)
+            LabelCont3.Text = Gea.GetGBL_CONTENITORE(3, CodCliFor)
+            LabelCont4.Text = Gea.GetGBL_CONTENITORE(4, CodCliFor)
+            LabelCont5.Text = Gea.GetGBL_CONTENITORE(5, CodCliFor)
 
             ' The "Calcola Qta" button converts from the first container's count, so it is hidden
             ' together with that box.
@@ -228,7 +228,7 @@ Public Class InvoiceRowEditor
     ''' nothing happens.
     ''' </summary>
     Public Sub ScriviArticolo()
-        Dim ma As MagaRead = AmountCalculator.GetMagaRead(Riga.Prodotto.Art)
+        Dim ma As MagaRead = Gea.GetMagaRead(Riga.Prodotto.Art)
         If Not ma.Exist Then
             '---------------------------------------
             '   Se non esiste propone di inserirlo
@@ -289,8 +289,8 @@ Public Class InvoiceRowEditor
         ' The total label in TotaleRiga shows the unrounded figure, formatted to two decimals.
         If Verso = GlobalIOMode.Bind_to_Object Then
             Dim pre As GEA_Prezzi = UC_Prezzo.Prezzo
-            Dim imp As Double = AmountCalculator.CalcolaImporto(pre, Conv(UC_Qta.Quantita.Qta, VariantType.Double))
-            imp = Arrotonda(imp, AmountCalculator.GBL_ARROTONDAMENTO_EURO)
+            Dim imp As Double = Gea.CalcolaImporto(pre, Conv(UC_Qta.Quantita.Qta, VariantType.Double))
+            imp = Arrotonda(imp, Gea.GBL_ARROTONDAMENTO_EURO)
             Riga.Prodotto.Importo = Conv(imp, VariantType.Double)
 
         End If
@@ -380,11 +380,11 @@ Public Class InvoiceRowEditor
     Public Sub CodArtChanged(ByVal Cod As String, ByVal DR As DataRow)
         ' Codes shorter than the configured minimum are ignored, so partial codes typed in the box
         ' trigger no lookup. A limit of 0 disables the check.
-        If AmountCalculator.GBL_MINCAR_MAGA > 0 And Cod.Length < AmountCalculator.GBL_MINCAR_MAGA Then
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then
             Exit Sub
         End If
 
-        Dim MA As MagaRead = AmountCalculator.GetMagaRead(Cod)
+        Dim MA As MagaRead = Gea.GetMagaRead(Cod)
         ' An unknown code changes nothing, so the values already in the row stay.
         If Not MA.Exist Then Exit Sub
 
@@ -415,7 +415,7 @@ Public Class InvoiceRowEditor
         ' otherwise the current notes stay.
         If MA.DesAggInDoc Then TxtNote.Text = MA.DesAgg
         If Lingua <> GlobalLanguage.Italiano Then
-            AmountCalculator.TraduzioneDescrizioneArticoli(Lingua, Cod, LinkTableCodArt.TxtDesc.Text, TxtNote.Text)
+            Gea.TraduzioneDescrizioneArticoli(Lingua, Cod, LinkTableCodArt.TxtDesc.Text, TxtNote.Text)
         End If
 
         '-------------------------
@@ -446,7 +446,7 @@ Public Class InvoiceRowEditor
         If MA.NonAttivo Then
             ' The inactive marker is added in front of whatever the notes hold at this point, each
             ' time such an article is chosen.
-            TxtNote.Text = AmountCalculator.CONST_NONATTIVO & " " & TxtNote.Text
+            TxtNote.Text = Gea.CONST_NONATTIVO & " " & TxtNote.Text
         End If
 
 
@@ -468,7 +468,7 @@ Public Class InvoiceRowEditor
 
     Private Sub ComboEsenz_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboEsenz.SelectionChanged
         Dim cod As String = GetComboBox_Value(ComboEsenz, True)
-        Dim es As Esenzione = AmountCalculator.GetEsenz(cod)
+        Dim es As Esenzione = Gea.GetEsenz(cod)
         If es.Exist Then
             ' Only a positive exemption rate replaces the VAT percentage. A zero rate leaves the
             ' current value.
@@ -576,7 +576,7 @@ Public Class InvoiceRowEditor
         BindControl(GlobalIOMode.Bind_to_Object, pre.ProvvSub, TxtPercProvvSub)
 
 
-        AmountCalculator.AggiornaListino(pk, pre)
+        Gea.AggiornaListino(pk, pre)
     End Sub
 
     Public Sub PrezzoChanged(ByVal V As Double)
@@ -591,8 +591,8 @@ Public Class InvoiceRowEditor
     Public Sub ScontiChanged(ByVal ScontoTot As Single)
         ' Commission tiers are recomputed only when commissions and commission tiers are both
         ' enabled. The line total is refreshed either way.
-        If AmountCalculator.GetGBL_PROVVIGIONI Then
-            If AmountCalculator.GetGBL_PROVVIGIONI_SCAGLIONI Then
+        If Gea.GetGBL_PROVVIGIONI Then
+            If Gea.GetGBL_PROVVIGIONI_SCAGLIONI Then
                 ' A total above 100 is a signal, not a real discount: the total is rebuilt as a
                 ' cascade of the three discount boxes. Example: 10, 10, 10 gives 10, then 10 +
                 ' 90/100*10 = 19, then 19 + 81/100*10 = 27.1.
@@ -638,7 +638,7 @@ Public Class InvoiceRowEditor
     Public Sub QtaDocChanged(ByVal V As Double, ByVal V_TC As String)
         ' The price list is re-read on quantity changes only when price lists have quantity tiers,
         ' because only then can the price depend on the quantity.
-        If AmountCalculator.GetGBL_LISTINI_SCAGLIONI And Not bSaving Then
+        If Gea.GetGBL_LISTINI_SCAGLIONI And Not bSaving Then
             LeggiListino()
         End If
         CalcolaCONAI()
@@ -653,7 +653,7 @@ Public Class InvoiceRowEditor
         Try
             ' The CONAI fields are recomputed from code, quantity and PercCONAI on every article
             ' or quantity change, replacing any value typed by hand.
-            If AmountCalculator.GBL_IMBALLI Then
+            If Gea.GBL_IMBALLI Then
 
                 Dim rigaConai As New Documenti_Riga()
                 rigaConai.Art = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
@@ -680,7 +680,7 @@ Public Class InvoiceRowEditor
         '-----------------------------
         '   Gestione Sottoscorta
         '-----------------------------
-        If Not AmountCalculator.GetGBL_SOTTOSCORTA() Then Exit Sub
+        If Not Gea.GetGBL_SOTTOSCORTA() Then Exit Sub
 
         Dim CodArt As String = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
         Dim CodVar As String = Form.GetComboBox_Value(ComboVariante, True)
@@ -702,7 +702,7 @@ Public Class InvoiceRowEditor
     ''' </summary>
     Public Sub TotaleRiga()
         Dim pre As GEA_Prezzi = UC_Prezzo.Prezzo
-        Dim imp As Double = AmountCalculator.CalcolaImporto(pre, Conv(UC_Qta.Quantita.Qta, VariantType.Double))
+        Dim imp As Double = Gea.CalcolaImporto(pre, Conv(UC_Qta.Quantita.Qta, VariantType.Double))
 
         LabelTotale.Content = "Totale riga : " & String.Format("{0:n2}", Conv(imp, VariantType.Double))
     End Sub
@@ -769,16 +769,16 @@ Public Class InvoiceRowEditor
             ' The VAT rate falls back from the box, to the article's rate, to the global ordinary
             ' rate.
             If PercIva = 0 Then
-                Dim ma As MagaRead = AmountCalculator.GetMagaRead(Cod)
+                Dim ma As MagaRead = Gea.GetMagaRead(Cod)
                 PercIva = ma.IVA
-                If PercIva = 0 Then PercIva = AmountCalculator.GetGBL_IVAORD()
+                If PercIva = 0 Then PercIva = Gea.GetGBL_IVAORD()
             End If
 
             ' The gross price becomes net: 122 with 22% gives 122 / 122 * 100 = 100, rounded to
             ' the price decimals.
-            Pre.Prezzo = Arrotonda((Pre.Prezzo / (100 + PercIva)) * 100, AmountCalculator.ArrotondamentoPrezzi)
+            Pre.Prezzo = Arrotonda((Pre.Prezzo / (100 + PercIva)) * 100, Gea.ArrotondamentoPrezzi)
 
-            Dim Dec As Integer = AmountCalculator.ArrotondamentoPrezzi()
+            Dim Dec As Integer = Gea.ArrotondamentoPrezzi()
 
             UC_Prezzo.Prezzo = Pre
         End If
@@ -820,7 +820,7 @@ Public Class InvoiceRowEditor
 
             Dim PrimoNumero As String = Wpf_InputBox("Inserire il primo numero di matricola")
 
-            Dim Matricole As String = AmountCalculator.Matricole_GeneraStringaMatricole(Qta, PrimoNumero)
+            Dim Matricole As String = Gea.Matricole_GeneraStringaMatricole(Qta, PrimoNumero)
 
             ' Unlike the search, generation replaces the whole serial number text.
             TextMatricole.Text = Matricole
@@ -836,7 +836,7 @@ Public Class InvoiceRowEditor
         Dim Qta_TC As String = Conv(UC_Qta.TxtQta_TC.Text, VariantType.String)
 
         Dim MyQta As New GEA_Quantita
-        MyQta = AmountCalculator.GEAQTA_SetQta(MyQta, Qta, Qta_TC)
+        MyQta = Gea.GEAQTA_SetQta(MyQta, Qta, Qta_TC)
 
         Dim Lotto As String = ALRINO.GestioneColonneLotti_Ricerca(CodArt, CodVar, MyQta)
         If Conv(Lotto, VariantType.String) <> "" Then
@@ -901,13 +901,13 @@ Public Class InvoiceRowEditor
 
 #Region "Gestione Contenitori Jolly Convert ecc..."
     Private Sub BtnGoList_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles BtnGoList.Click
-        Dim PK As Listino_Chiave = AmountCalculator.Listino_GetPK(True, Conv(CodCliFor, VariantType.String), Conv(Valuta, VariantType.String), Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), Form.GetComboBox_Value(ComboVariante, True))
+        Dim PK As Listino_Chiave = Gea.Listino_GetPK(True, Conv(CodCliFor, VariantType.String), Conv(Valuta, VariantType.String), Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), Form.GetComboBox_Value(ComboVariante, True))
         ALRINO.FormGestioneListino(PK)
     End Sub
 
     Private Sub BtnCnvCalcolaQtaDaConf_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim Cod As String = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
-        Dim Qta As GEA_Quantita = AmountCalculator.CalcolaQtaFromPezziConf(Cod, Conv(Me.TextCont1.Text, VariantType.Single))
+        Dim Qta As GEA_Quantita = Gea.CalcolaQtaFromPezziConf(Cod, Conv(Me.TextCont1.Text, VariantType.Single))
         ' A zero result means no conversion is available, and the quantity is left as it is.
         If Qta.Qta = 0 Then Exit Sub
 

@@ -150,7 +150,7 @@ Partial Public Class InvoiceWindow
         ' Read after any numbering above, so the reload below finds the numbered invoice.
         NumFattura = ClsObj.Numero
 
-        FileXmlDaCreare = AmountCalculator.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(True), VariantType.String, "")
+        FileXmlDaCreare = Gea.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(True), VariantType.String, "")
 
         Testo = ""
         Testo += [Global].Traduci("Sarà creato il file", [Global].GlobalLanguage.ENGLISH, True, True, False) + vbCrLf
@@ -187,7 +187,7 @@ Partial Public Class InvoiceWindow
     Public Sub CreaFatturaPA_VerificaDatiMancanti()
         If ClsObj.IsAutoFattura = False Then
             Dim RsAnag As LormeTo.AnagRead
-            RsAnag = LormeTo.AmountCalculator.GetAnagRead(ClsObj.CliForFat)
+            RsAnag = LormeTo.Gea.GetAnagRead(ClsObj.CliForFat)
             ' The check runs only for customers with a VAT number and a tax code shorter than 16
             ' characters. It warns when the recipient code is 0000000 and no invoice e-mail is
             ' set. Self-invoices are skipped.
@@ -205,7 +205,7 @@ Partial Public Class InvoiceWindow
 
 
         ' With no recipient address configured, the setup guidance is shown and nothing is sent.
-        If AmountCalculator.GetGBL_EFATT_INVIOSDI_PEC = "" Then
+        If Gea.GetGBL_EFATT_INVIOSDI_PEC = "" Then
             Testo = [Global].Traduci("Inserire nelle impostazioni l'indirizzo email del destinatario", [Global].GlobalLanguage.ENGLISH, True, True, False) + vbCrLf
             Testo += vbCrLf
 
@@ -217,19 +217,19 @@ Partial Public Class InvoiceWindow
 
             Call [Global].Messaggio(Testo, "", True, False, False)
         Else
-            If ControllaEmail(AmountCalculator.GetGBL_EFATT_INVIOSDI_PEC) = False Then
-                Call Messaggio(Traduci("Indirizzo EMail non corretto (non deve contenere spazi)", [Global].GlobalLanguage.ENGLISH, True, True, False) + vbCrLf + AmountCalculator.GetGBL_EFATT_INVIOSDI_PEC, "", True, False, False)
+            If ControllaEmail(Gea.GetGBL_EFATT_INVIOSDI_PEC) = False Then
+                Call Messaggio(Traduci("Indirizzo EMail non corretto (non deve contenere spazi)", [Global].GlobalLanguage.ENGLISH, True, True, False) + vbCrLf + Gea.GetGBL_EFATT_INVIOSDI_PEC, "", True, False, False)
             Else
 
                 ' This address is only warned about and the send still goes ahead, since it is
                 ' valid for a single first send.
-                If AmountCalculator.GetGBL_EFATT_INVIOSDI_PEC = "sdi01@pec.fatturapa.it" Then
-                    Call Messaggio(AmountCalculator.GetGBL_EFATT_INVIOSDI_PEC + " può essere utilizzato una sola volta pena lo scarto dell'invio" + vbCrLf + "Verificare sulla propria casella di posta elettronica se è stato comunicato un indirizzo alternativo", "", True, False, False)
+                If Gea.GetGBL_EFATT_INVIOSDI_PEC = "sdi01@pec.fatturapa.it" Then
+                    Call Messaggio(Gea.GetGBL_EFATT_INVIOSDI_PEC + " può essere utilizzato una sola volta pena lo scarto dell'invio" + vbCrLf + "Verificare sulla propria casella di posta elettronica se è stato comunicato un indirizzo alternativo", "", True, False, False)
                 End If
 
                 ' The file name is built the same way in all three send and check paths, so they
                 ' all look for the same XML.
-                FileXmlDaInviare = AmountCalculator.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, "")
+                FileXmlDaInviare = Gea.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, "")
                 If IO.IOExist(FileXmlDaInviare) = True Then
                     ' The XML is opened first so the user can inspect it before confirming the
                     ' send.
@@ -251,7 +251,7 @@ Partial Public Class InvoiceWindow
                     Testo += [Global].Traduci("Si vuole procedere ?", [Global].GlobalLanguage.ENGLISH, True, True, False) + vbCrLf
                     Risultato = GlobalF35.Wpf_MessageBox(Testo, Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.None, False, False)
                     If Risultato = Windows.Forms.DialogResult.Yes Then
-                        Call InvioEMail(GetCOMPANY_EMAIL_USERNAME, AmountCalculator.GetGBL_EFATT_INVIOSDI_PEC, "Invio file " + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, ""), "Fatturazione Elettronica", "", "", "", FileXmlDaInviare, False, False, False, False, "", False, System.Net.Mail.MailPriority.Normal, 0, False, False, Nothing, "")
+                        Call InvioEMail(GetCOMPANY_EMAIL_USERNAME, Gea.GetGBL_EFATT_INVIOSDI_PEC, "Invio file " + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, ""), "Fatturazione Elettronica", "", "", "", FileXmlDaInviare, False, False, False, False, "", False, System.Net.Mail.MailPriority.Normal, 0, False, False, Nothing, "")
 
                         ' INVIATA records only that the mail was handed over. As the prompt says,
                         ' acceptance or rejection arrives later by reply in the mailbox.
@@ -270,11 +270,11 @@ Partial Public Class InvoiceWindow
         Dim Ritorno As String
 
 
-        FileXmlDaInviare = AmountCalculator.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, "")
+        FileXmlDaInviare = Gea.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, "")
         If IO.IOExist(FileXmlDaInviare) = True Then
 
 
-            Ritorno = ClsB_Base.Reflection.EFatturaToSDI_InviaFileXML(FileXmlDaInviare, LormeTo.AmountCalculator.GetGBL_EFATT_INVIOSDI_INTERMEDIARIO_CODICE, LormeTo.AmountCalculator.GetGBL_EFATT_INVIOSDI_USER, LormeTo.AmountCalculator.GetGBL_EFATT_INVIOSDI_PWD)
+            Ritorno = ClsB_Base.Reflection.EFatturaToSDI_InviaFileXML(FileXmlDaInviare, LormeTo.Gea.GetGBL_EFATT_INVIOSDI_INTERMEDIARIO_CODICE, LormeTo.Gea.GetGBL_EFATT_INVIOSDI_USER, LormeTo.Gea.GetGBL_EFATT_INVIOSDI_PWD)
 
 
             ' Only the exact reply OK counts as success. Any other string is treated as an error
@@ -303,10 +303,10 @@ Partial Public Class InvoiceWindow
         Dim Ritorno As String
 
 
-        FileXmlDaInviare = AmountCalculator.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, "")
+        FileXmlDaInviare = Gea.GetPath_EFATTURE + "\" + Conv(ClsObj.GetNomeFileFatturaPA(False), VariantType.String, "")
         If IO.IOExist(FileXmlDaInviare) = True Then
 
-            Ritorno = ClsB_Base.Reflection.EFatturaToSDI_VerificaEsito(FileXmlDaInviare, LormeTo.AmountCalculator.GetGBL_EFATT_INVIOSDI_INTERMEDIARIO_CODICE, LormeTo.AmountCalculator.GetGBL_EFATT_INVIOSDI_USER, LormeTo.AmountCalculator.GetGBL_EFATT_INVIOSDI_PWD)
+            Ritorno = ClsB_Base.Reflection.EFatturaToSDI_VerificaEsito(FileXmlDaInviare, LormeTo.Gea.GetGBL_EFATT_INVIOSDI_INTERMEDIARIO_CODICE, LormeTo.Gea.GetGBL_EFATT_INVIOSDI_USER, LormeTo.Gea.GetGBL_EFATT_INVIOSDI_PWD)
             ' SCA marks the invoice rejected. OK marks it accepted. OK_MC marks it accepted with
             ' the note MC, which the message explains as not delivered to the recipient. Any other
             ' reply is shown as error text and leaves the state unchanged.

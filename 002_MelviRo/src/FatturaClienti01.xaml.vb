@@ -33,7 +33,7 @@ Partial Public Class InvoiceWindow
         Riga.Prodotto.Lotto = Conv(TxtLottoInsRighe.Text, VariantType.String, "")
 
         Dim R As MagaRead = Nothing
-        R = AmountCalculator.GetMagaRead(Riga.Prodotto.Art)
+        R = Gea.GetMagaRead(Riga.Prodotto.Art)
         ' VAT, exemption, counter-account and notes come from the article record only when the
         ' code exists there; otherwise VAT stays zero until the default below.
         If R.Exist Then
@@ -48,10 +48,10 @@ Partial Public Class InvoiceWindow
             If L <> ClsB_Base.Global.GlobalLanguage.ITA Then
                 ' Translation runs before the inactive prefix and the promo text are added, so
                 ' neither of them is passed in for translation.
-                AmountCalculator.TraduzioneDescrizioneArticoli(L, Riga.Prodotto.Art, Riga.Prodotto.DescrArt, Riga.Prodotto.Note)
+                Gea.TraduzioneDescrizioneArticoli(L, Riga.Prodotto.Art, Riga.Prodotto.DescrArt, Riga.Prodotto.Note)
             End If
 
-            If R.NonAttivo Then Riga.Prodotto.Note = AmountCalculator.CONST_NONATTIVO & " " & Riga.Prodotto.Note
+            If R.NonAttivo Then Riga.Prodotto.Note = Gea.CONST_NONATTIVO & " " & Riga.Prodotto.Note
 
             Riga.Prodotto.NoMovMag = R.NoMovMag
 
@@ -92,7 +92,7 @@ Partial Public Class InvoiceWindow
         CodArtChanged(LinkTableCodArt.TxtCod.Text, Nothing)
 
         SettaControlQta("")
-        UC_Qta.Quantita = AmountCalculator.GEAQTA_SetQta(UC_Qta.Quantita, AmountCalculator.GBL_DEFAULTQTA, AmountCalculator.GBL_DEFAULTQTA)
+        UC_Qta.Quantita = Gea.GEAQTA_SetQta(UC_Qta.Quantita, Gea.GBL_DEFAULTQTA, Gea.GBL_DEFAULTQTA)
         UC_Prezzo.TxtPrezzo.Text = "0"
         UC_Prezzo.TxtSc1.Text = "0"
         UC_Prezzo.TxtSc2.Text = "0"
@@ -108,12 +108,12 @@ Partial Public Class InvoiceWindow
     Public Sub CodArtChanged(ByVal Cod As String, ByVal DR As System.Data.DataRow)
         ' The lookup is skipped until the code reaches the minimum length; a minimum of 0 turns
         ' the check off.
-        If AmountCalculator.GBL_MINCAR_MAGA > 0 And Cod.Length < AmountCalculator.GBL_MINCAR_MAGA Then
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then
             Exit Sub
         End If
 
         Dim M As MagaRead
-        M = AmountCalculator.GetMagaRead(Cod)
+        M = Gea.GetMagaRead(Cod)
         If M.Exist Then
             ' The quantity is only raised to the article's minimum billable quantity, never
             ' lowered.
@@ -161,14 +161,14 @@ Partial Public Class InvoiceWindow
 
     Public Sub QtaDocChanged(ByVal V As Double, ByVal V_TC As String)
         ' The price is re-read on a quantity change only when price lists are tiered.
-        If AmountCalculator.GetGBL_LISTINI_SCAGLIONI Then
+        If Gea.GetGBL_LISTINI_SCAGLIONI Then
             LeggiListino()
         End If
     End Sub
 
     Public Sub ScontiChanged(ByVal ScontoTot As Single)
-        If AmountCalculator.GetGBL_PROVVIGIONI() Then
-            If AmountCalculator.GBL_PROVVIGIONI_SCAGLIONI Then
+        If Gea.GetGBL_PROVVIGIONI() Then
+            If Gea.GBL_PROVVIGIONI_SCAGLIONI Then
                 Dim Sc1 As Single
                 Dim Sc2 As Single
                 Dim Sc3 As Single
@@ -226,7 +226,7 @@ Partial Public Class InvoiceWindow
         BindControl(ClsB_Base.Global.GlobalIOMode.InOut, Prezzo.ProvvAg, TxtPercProvvAg, 0, "", "")
         BindControl(ClsB_Base.Global.GlobalIOMode.InOut, Prezzo.ProvvSub, TxtPercProvvSub, 0, "", "")
 
-        AmountCalculator.AggiornaListino(Chiave, Prezzo, True)
+        Gea.AggiornaListino(Chiave, Prezzo, True)
 
     End Sub
 
@@ -243,7 +243,7 @@ Partial Public Class InvoiceWindow
         ' withholding percentage is set.
         PanelRitAcc.IsEnabled = True
         If CheckBoxFattServizi.IsChecked = True Then
-            If AmountCalculator.GetGBL_RITACC_PERC <> 0 Then
+            If Gea.GetGBL_RITACC_PERC <> 0 Then
                 PanelRitAcc.IsEnabled = False
             End If
         End If

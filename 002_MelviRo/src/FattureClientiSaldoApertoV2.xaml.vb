@@ -1,5 +1,5 @@
 Imports ClsB_Base.Global
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports System.Windows.Markup
 
 Partial Public Class InvoiceWindow
@@ -23,8 +23,8 @@ Partial Public Class InvoiceWindow
             ' Profile defaults apply only to a new invoice (KeyID 0). Existing invoices keep their
             ' stored customer and project.
             If KeyID = 0 Then
-                If LormeTo.AmountCalculator.Profili_GestisciSoloClienteDiRiferimento <> "" Then
-                    Dim Cod_Cliente_Default As String = LormeTo.AmountCalculator.Profili_GestisciSoloClienteDiRiferimento
+                If LormeTo.Gea.Profili_GestisciSoloClienteDiRiferimento <> "" Then
+                    Dim Cod_Cliente_Default As String = LormeTo.Gea.Profili_GestisciSoloClienteDiRiferimento
                     ClsObj.CliForFat = Cod_Cliente_Default
                     ' The field and its change routine are both set, first for the invoice
                     ' customer and then for the destination. Setting only the field would skip
@@ -33,11 +33,11 @@ Partial Public Class InvoiceWindow
                     ClsObj.CliForDest = Cod_Cliente_Default
                     ClsObj.CambioCliForDest(Cod_Cliente_Default)
                 End If
-                If LormeTo.AmountCalculator.Profili_ProgettoDiRiferimento <> "" Then
+                If LormeTo.Gea.Profili_ProgettoDiRiferimento <> "" Then
                     ' The project is forced and locked only when the profile holds a single code.
                     ' A ';'-separated list leaves the combo editable.
-                    If InStr(LormeTo.AmountCalculator.Profili_ProgettoDiRiferimento, ";") = 0 Then
-                        ClsObj.Progetto = LormeTo.AmountCalculator.Profili_ProgettoDiRiferimento
+                    If InStr(LormeTo.Gea.Profili_ProgettoDiRiferimento, ";") = 0 Then
+                        ClsObj.Progetto = LormeTo.Gea.Profili_ProgettoDiRiferimento
                         UC_Documenti_DatiFatt1.Combo_Progetto.IsEnabled = False
                     End If
                 End If

@@ -13,8 +13,8 @@ Partial Public Class InvoiceWindow
 
     Public Sub ImportaOrdiniCompleti()
         ' Both the licence check and the document-date check must pass before any message or save.
-        If PremiumChecks.IsPremiumVersion(False, True, "FATT01.ImportaOrdiniCompleti") = False Then Exit Sub
-        If PremiumChecks.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "FATT01.ImportaOrdiniCompleti") = False Then Exit Sub
+        If GeaPRM.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
 
         Dim Msg As String
         Msg = ""
@@ -50,11 +50,11 @@ Partial Public Class InvoiceWindow
     End Sub
 
     Public Sub ImportaCassaProf()
-        If PremiumChecks.IsPremiumVersion(False, True, "FATT01.ImportaCassaProf") = False Then Exit Sub
-        If PremiumChecks.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "FATT01.ImportaCassaProf") = False Then Exit Sub
+        If GeaPRM.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
         ' An empty fund description means the professional fund is not set in the settings, and no
         ' rows are added.
-        If AmountCalculator.GetGBL_CASSAPROF_DESCRI() = "" Then
+        If Gea.GetGBL_CASSAPROF_DESCRI() = "" Then
             Messaggio("Inserire la Cassa nelle Impostazioni", "", True, False, False)
             Exit Sub
         End If
@@ -95,11 +95,11 @@ Partial Public Class InvoiceWindow
         End If
 
         Dim Divisa As String = Conv(ClsB_Base.Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Divisa, True), VariantType.String, "")
-        If Divisa <> AmountCalculator.GetGBL_EURO() Then
-            Dim h As Valuta = AmountCalculator.GetValuta(Divisa)
+        If Divisa <> Gea.GetGBL_EURO() Then
+            Dim h As Valuta = Gea.GetValuta(Divisa)
             ' The amount is converted into the base currency by dividing by the rate and rounding
             ' to GBL_ARROTONDAMENTO_EURO. For example, 110 with Cambio 1.10 gives 100.
-            Importo = Arrotonda(Importo / h.Cambio, AmountCalculator.GBL_ARROTONDAMENTO_EURO, False)
+            Importo = Arrotonda(Importo / h.Cambio, Gea.GBL_ARROTONDAMENTO_EURO, False)
         End If
 
         Dim Msg As String = ""
@@ -114,7 +114,7 @@ Partial Public Class InvoiceWindow
                 ' Series and number are joined with no separator. For example, series "A" and
                 ' number 12 give "A12".
                 Dim Causale As String = "Anticipo su Fattura n." + Conv(ClsObj.Num_Es.Serie, VariantType.String, "") + Conv(ClsObj.Num_Es.Numero, VariantType.String, "") + " del " + Conv(ClsObj.Num_Es.Data, VariantType.String, "")
-                Dim NewID As Long = AmountCalculator.Contabilita_CreaMovC_Pagamento(ClsObj.CliForFat,
+                Dim NewID As Long = Gea.Contabilita_CreaMovC_Pagamento(ClsObj.CliForFat,
                                                                        ClsObj.Num_Es.Data,
                                                                        Importo,
                                                                        Causale,
@@ -194,7 +194,7 @@ Partial Public Class InvoiceWindow
 
     Private Sub GestImballi()
         ' A prefix of "0" is treated as not configured, and no package code is generated.
-        If AmountCalculator.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
+        If Gea.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
             Messaggio("Perfisso Azienda x Cod. GS1 SSCC non valorizzato", "", True, False, False)
             Exit Sub
         End If
@@ -263,7 +263,7 @@ Partial Public Class InvoiceWindow
     End Function
     Public Sub EvArtGetGiacenzaValore(sender As Object, e As System.EventArgs)
         If EvArt_Valorizza() = False Then Exit Sub
-        AmountCalculator.CalcolaGiacenzaValore(_articleCode, _articleQuantity, True)
+        Gea.CalcolaGiacenzaValore(_articleCode, _articleQuantity, True)
     End Sub
     Public Sub EvArtInsDistintaBase(sender As Object, e As System.EventArgs)
         If EvArt_Valorizza() = False Then Exit Sub

@@ -8,7 +8,7 @@ Imports ClsB_Base.Log
 Imports ClsB_Base.CFG
 
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports LormeTo.CFG
 
 Imports ClsB_BaseUC
@@ -63,7 +63,7 @@ Partial Public Class InvoiceWindow
 
 
                 'LOTTI
-                If LormeTo.AmountCalculator.GetGBL_LOTTI Then
+                If LormeTo.Gea.GetGBL_LOTTI Then
                     Dim MenuLotti As System.Windows.Controls.MenuItem
                     MenuLotti = Wpf_SetMenuItem("Lotti", Nothing, "edit.png")
                     MenuLotti.Items.Add(Wpf_SetMenuItem("Inserisci Lotto Manuale", AddressOf EvInserisciLotti))
@@ -81,14 +81,14 @@ Partial Public Class InvoiceWindow
 
             MENUGestioneArticolo.Items.Add(Wpf_SetMenuItem("Mostra Giacenza e Valore Corrente", AddressOf EvArtGetGiacenzaValore, "MineLia.png", "", AddressOf EvArtGetGiacenzaValore, Me, "Ctrl-G"))
             If IsFormPermit(Name) Then
-                If LormeTo.AmountCalculator.GetGBL_DISTINTABASE Then
+                If LormeTo.Gea.GetGBL_DISTINTABASE Then
                     MENUGestioneArticolo.Items.Add(Wpf_SetMenuItem("Esplodi Componenti Distinta base di livello 1", Sub(a0 As Object, a1 As System.Windows.RoutedEventArgs) EvArtEsplodiDistintaBase, "QuaroBex.png"))
                     MENUGestioneArticolo.Items.Add(Wpf_SetMenuItem("Inserisci Distinta Base", AddressOf EvArtInsDistintaBase, "QuaroBex.png", "", AddressOf EvArtInsDistintaBase, Me, "Shift-F7"))
 
                 End If
                 ' Work-cycle insertion uses the same bill-of-materials check as the block above,
                 ' so it is hidden whenever the module is off, even with permission.
-                If LormeTo.AmountCalculator.GetGBL_DISTINTABASE Then
+                If LormeTo.Gea.GetGBL_DISTINTABASE Then
                     MENUGestioneArticolo.Items.Add(Wpf_SetMenuItem("Inserisci Ciclo Lavorazione", AddressOf EvArtInsCicloLavorazione, "QuaroBex.png", "", AddressOf EvArtInsCicloLavorazione, Me, "Shift-F8"))
 
                 End If
@@ -177,7 +177,7 @@ Partial Public Class InvoiceWindow
             menuAltreStampe.Items.Add(Wpf_SetMenuItem("Stampa di Prova/Ristampa (non crea Movimenti Scad./Mag./Cont.)", Sub(a0 As Object, a1 As System.Windows.RoutedEventArgs) StampaDiProva, "Office.png"))
             menuAltreStampe.Items.Add(Wpf_SetMenuItem("Stampa Lista di Prelievo Articoli per Ubicazione", AddressOf StampaListaPrelievo, "Acquista.png"))
             ' The CONAI summary print depends on the packaging module being enabled.
-            If LormeTo.AmountCalculator.GetGBL_IMBALLI Then
+            If LormeTo.Gea.GetGBL_IMBALLI Then
                 menuAltreStampe.Items.Add(Wpf_SetMenuItem("Stampa Riepilogo Contrib.CONAI", Sub(a0 As Object, a1 As System.Windows.RoutedEventArgs) StampaConai))
             End If
             .Items.Add(menuAltreStampe)

@@ -113,7 +113,7 @@ Partial Public Class InvoiceWindow
                         ClsObj.CliForFat = Conv(s, VariantType.String, "")
                         ' The currency is forced to euro for the whole document, whatever it was
                         ' before.
-                        ClsObj.Valuta = AmountCalculator.GetGBL_EURO
+                        ClsObj.Valuta = Gea.GetGBL_EURO
 
                         ' The price list is looked up by article and by quantity in kg.
                         Dim Lis As GEA_Prezzi = ClsObj.LeggiListinoCompleto(Conv(Art, VariantType.String, ""), "", Conv(QtaKG, VariantType.Single, ""), Nothing)
@@ -271,8 +271,8 @@ Partial Public Class InvoiceWindow
         ImportaDDT(True, True)
     End Sub
     Sub ImportaDDT(SoloRiferimento As Boolean, RiferECompattazione As Boolean)
-        If PremiumChecks.IsPremiumVersion(False, True, "FATT01.ImportaDDT") = False Then Exit Sub
-        If PremiumChecks.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "FATT01.ImportaDDT") = False Then Exit Sub
+        If GeaPRM.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
 
         If UC_Documenti_CliFor1.LinkTableCliForDest.TxtCod.Text = "" Then
             Messaggio("Indicare il Cliente se si vuole utilizzare questa funzione", "", True, False, False)
@@ -381,8 +381,8 @@ Partial Public Class InvoiceWindow
 
     Sub ImportaFattureDaCompensare()
 
-        If PremiumChecks.IsPremiumVersion(False, True, "FATT01.ImportaFattDaComp") = False Then Exit Sub
-        If PremiumChecks.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "FATT01.ImportaFattDaComp") = False Then Exit Sub
+        If GeaPRM.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
 
         If UC_Documenti_CliFor1.LinkTableCliForDest.TxtCod.Text = "" Then
             Messaggio("Inserire il cliente/fornitore", "", True, False, False)
@@ -390,7 +390,7 @@ Partial Public Class InvoiceWindow
         End If
 
         Dim CodDiv As String = Conv(Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Divisa, True), VariantType.String, "")
-        If CodDiv <> AmountCalculator.GetGBL_EURO Then
+        If CodDiv <> Gea.GetGBL_EURO Then
             Messaggio("Funzione non disponibile : il documento deve essere in EURO", "", True, False, False)
             Exit Sub
         End If
@@ -445,12 +445,12 @@ Partial Public Class InvoiceWindow
 
                     If FatturaF.Exist = True Then
 
-                        s2 &= AmountCalculator.ConvertiNumDocToDesc(FatturaF.Num_Es) & "-" & Conv(FatturaF.AnticipoPagato, VariantType.String, "") & " " & Conv(FatturaF.Valuta, VariantType.String, "") & vbCrLf
+                        s2 &= Gea.ConvertiNumDocToDesc(FatturaF.Num_Es) & "-" & Conv(FatturaF.AnticipoPagato, VariantType.String, "") & " " & Conv(FatturaF.Valuta, VariantType.String, "") & vbCrLf
                         ' For example, offsets of 100 and 50 give an advance of 150 on this
                         ' invoice, and the note lists both lines and ends with "Totale : 150".
                         TotComp += Conv(FatturaF.AnticipoPagato, VariantType.Double, "")
 
-                        FatturaF.PagamConv = "Compensata con Fatt.N." & AmountCalculator.ConvertiNumDocToDesc(FatturaCle.Num_Es)
+                        FatturaF.PagamConv = "Compensata con Fatt.N." & Gea.ConvertiNumDocToDesc(FatturaCle.Num_Es)
 
                         ' Each supplier invoice is saved with a note naming this invoice before
                         ' this invoice is saved.
@@ -494,8 +494,8 @@ Partial Public Class InvoiceWindow
 
     Sub fImportaOrdini(Optional Preventivi As Boolean = False)
 
-        If PremiumChecks.IsPremiumVersion(False, True, "FATT01.fImportaOrdini") = False Then Exit Sub
-        If PremiumChecks.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, True, "FATT01.fImportaOrdini") = False Then Exit Sub
+        If GeaPRM.IsValidDateDoc(Conv(ClsObj.Num_Es.Data, VariantType.Date, "")) = False Then Exit Sub
 
         Dim Kid As Long = ClsObj.Numero
         If FSave(False) = False Then Exit Sub

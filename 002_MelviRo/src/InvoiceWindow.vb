@@ -2,7 +2,7 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 Imports ClsB_Base
 
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports LormeTo
 Imports GarroNor
 
@@ -142,7 +142,7 @@ Partial Public Class InvoiceWindow
 
         ' While the threshold is positive, codes shorter than it are ignored so partial typing
         ' doesn't load defaults. A threshold of 0 disables the check.
-        If (LormeTo.AmountCalculator.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.AmountCalculator.GBL_MINCAR_ANAG) Then
+        If (LormeTo.Gea.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.Gea.GBL_MINCAR_ANAG) Then
             Exit Sub
         End If
 
@@ -161,7 +161,7 @@ Partial Public Class InvoiceWindow
             If WCF.NOTEFATTURAESTERO <> "" Then
                 TxtNote.Text = WCF.NOTEFATTURAESTERO
             Else
-                TxtNote.Text = LormeTo.AmountCalculator.GBL_NOTEFATTURE
+                TxtNote.Text = LormeTo.Gea.GBL_NOTEFATTURE
             End If
 
             UC_Documenti_DatiSped1.TxtPercConai.Text = Conv(WCF.PercConai, VariantType.String, "")
@@ -389,7 +389,7 @@ Partial Public Class InvoiceWindow
     End Sub
 
     Public Sub DatiFatt_CodCliforFatChanged(ByVal NewCod As String)
-        If (LormeTo.AmountCalculator.GBL_MINCAR_ANAG > 0 And NewCod.Length < LormeTo.AmountCalculator.GBL_MINCAR_ANAG) Then
+        If (LormeTo.Gea.GBL_MINCAR_ANAG > 0 And NewCod.Length < LormeTo.Gea.GBL_MINCAR_ANAG) Then
             Exit Sub
         End If
 

@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports ClsB_Base
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports GarroNor
 Imports GarroNor.ALRINO
 
@@ -43,11 +43,11 @@ Public Class MAGA02DT_WPF
 
         ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.CodArt_Descr, "Codice/Descrizione Articolo", "", True, True, False)
 
-        AmountCalculator.SetComboBox_Variante(ComboVariante)
+        Gea.SetComboBox_Variante(ComboVariante)
         If GBL_VARIANTI = False Then
             PanelVariante.Visibility = Visibility.Hidden
         End If
-        If AmountCalculator.VisualizzaPrezziAcquisto = False Then
+        If Gea.VisualizzaPrezziAcquisto = False Then
             PanelCosto.Visibility = Visibility.Hidden
         End If
 
@@ -60,14 +60,14 @@ Public Class MAGA02DT_WPF
 
         ' Runs after the read, so a quantity the causale does not allow is forced to 0 even when
         ' the loaded line had a value. The write on save then stores that 0.
-        Dim CM As CausaleMagazzino = AmountCalculator.GetCausaleMagazzino(Causale)
+        Dim CM As CausaleMagazzino = Gea.GetCausaleMagazzino(Causale)
         If CM.Carico = False Then
             UC_QtaCar.Visibility = Visibility.Hidden
-            UC_QtaCar.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaCar.Quantita, 0, "0")
+            UC_QtaCar.Quantita = Gea.GEAQTA_SetQta(UC_QtaCar.Quantita, 0, "0")
         End If
         If CM.Scarico = False Then
             UC_QtaScar.Visibility = Visibility.Hidden
-            UC_QtaScar.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaScar.Quantita, 0, "0")
+            UC_QtaScar.Quantita = Gea.GEAQTA_SetQta(UC_QtaScar.Quantita, 0, "0")
         End If
 
     End Sub
@@ -264,7 +264,7 @@ Public Class MAGA02DT_WPF
 
 
         Dim Qta As New GEA_Quantita
-        Qta = AmountCalculator.GEAQTA_SetQta(Qta, Q, TC)
+        Qta = Gea.GEAQTA_SetQta(Qta, Q, TC)
 
         ' The warehouse filter is passed only for the lavorazione causale; otherwise it stays
         ' empty.

@@ -15,7 +15,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports ClsB_Base.WPForm
 
 Public Class StockMovementWindow
@@ -202,7 +202,7 @@ Public Class StockMovementWindow
         ' For a sales causale, a delivery note linked to this movement is looked for first, then a
         ' customer invoice. For a purchase causale, only a supplier invoice is looked for. Only
         ' the first match is opened.
-        If Form.GetComboBox_Value(ComboCausale) = AmountCalculator.GBL_CAUSALI_VENDITA Then
+        If Form.GetComboBox_Value(ComboCausale) = Gea.GBL_CAUSALI_VENDITA Then
             Dim Reader As New DBReader
             Reader.Open("", Nothing, "SELECT * FROM BO_TESTATA WHERE TB_RIFMOVMAG = " & CSQL(KeyID))
             If Reader.Read Then
@@ -222,7 +222,7 @@ Public Class StockMovementWindow
             End If
             Reader.Close()
             Reader = Nothing
-        ElseIf Form.GetComboBox_Value(ComboCausale) = AmountCalculator.GBL_CAUSALI_ACQUISTO Then
+        ElseIf Form.GetComboBox_Value(ComboCausale) = Gea.GBL_CAUSALI_ACQUISTO Then
             Dim ReaderF As New DBReader
             ReaderF.Open("", Nothing, "SELECT * FROM FF_TFAT WHERE TF_RIFMOVMAG = " & CSQL(KeyID))
             If ReaderF.Read Then
@@ -438,7 +438,7 @@ Public Class StockMovementWindow
         Me.CaricaControlli()
     End Sub
     Public Sub Assemblaggio(sender As Object, e As EventArgs)
-        If PremiumChecks.IsPremiumVersion(False, , "MAGA02.Assemblaggio") = False Then Exit Sub
+        If GeaPRM.IsPremiumVersion(False, , "MAGA02.Assemblaggio") = False Then Exit Sub
         Messaggio("Sarà creato un nuovo movimento di assemblaggio di tutti gli articoli con distinta base e quantità in carico presenti nelle righe")
         ' assegna una chiave all'ordine che ancora non ce l'ha 
         Dim KeyCorrente As Long
@@ -499,7 +499,7 @@ Public Class StockMovementWindow
             Riga.Var = Conv(ComboVariante.Text, VariantType.String)
             Riga.QtaCar = UC_QtaCar.Quantita
             Riga.QtaScar = UC_QtaScar.Quantita
-            Read = AmountCalculator.GetMagaRead(Riga.Art)
+            Read = Gea.GetMagaRead(Riga.Art)
             If Read.Exist Then
                 ' Inactive articles are still added, but their note starts with CONST_NONATTIVO.
                 If Read.NonAttivo Then
@@ -530,7 +530,7 @@ Public Class StockMovementWindow
             Exit Sub
         End If
         Dim R As MagaRead
-        R = AmountCalculator.GetMagaRead(Cod)
+        R = Gea.GetMagaRead(Cod)
         If R.Exist = False Then
             Exit Sub
         End If
@@ -550,27 +550,27 @@ Public Class StockMovementWindow
         Me.UC_QtaCar.Visibility = Visibility.Visible
         ' Both quantities are set to 0 and shown first, so if the causale lookup fails (for
         ' example, nothing is selected) both fields stay visible at 0.
-        Me.UC_QtaCar.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaCar.Quantita, 0, "0")
+        Me.UC_QtaCar.Quantita = Gea.GEAQTA_SetQta(UC_QtaCar.Quantita, 0, "0")
         Me.UC_QtaScar.Visibility = Visibility.Visible
-        Me.UC_QtaScar.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaScar.Quantita, 0, "0")
+        Me.UC_QtaScar.Quantita = Gea.GEAQTA_SetQta(UC_QtaScar.Quantita, 0, "0")
         Try
             Dim Causale As String
             Causale = Conv(ComboCausale.SelectedValue.value, VariantType.String)
             Dim CausaleMag As CausaleMagazzino
-            CausaleMag = AmountCalculator.GetCausaleMagazzino(Causale)
+            CausaleMag = Gea.GetCausaleMagazzino(Causale)
             If CausaleMag.Carico = False Then
                 Me.UC_QtaCar.Visibility = Visibility.Hidden
             Else
                 Me.UC_QtaCar.Visibility = Visibility.Visible
                 ' A causale that loads stock gets GBL_DEFAULTQTA as its starting quantity;
                 ' unloading is handled the same way below.
-                Me.UC_QtaCar.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaCar.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
+                Me.UC_QtaCar.Quantita = Gea.GEAQTA_SetQta(UC_QtaCar.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
             End If
             If CausaleMag.Scarico = False Then
                 Me.UC_QtaScar.Visibility = Visibility.Hidden
             Else
                 Me.UC_QtaScar.Visibility = Visibility.Visible
-                Me.UC_QtaScar.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaScar.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
+                Me.UC_QtaScar.Quantita = Gea.GEAQTA_SetQta(UC_QtaScar.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
             End If
 
 

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports GarroNor.ALRINO
 Imports ClsB_Base
 Imports ClsB_Base.Global
@@ -68,16 +68,16 @@ Partial Public Class OrderListWindow
     Me.ComboBoxTipoEstr.Items.Add([Global].Traduci("Tempi Lavoro", [Global].GlobalLanguage.Italiano, True, True, False))
     Me.ComboBoxTipoEstr.SelectedIndex = 0
 
-    AmountCalculator.SetComboBox_TipoOrdine ( Me . ComboTipoOrdine , AttiviPassivi )
-    AmountCalculator.SetComboBox_CausaleMagaz ( Me . ComboCausale )
-    AmountCalculator.SetComboBox_StatoOrdine ( Me . ComboStato )
+    Gea.SetComboBox_TipoOrdine ( Me . ComboTipoOrdine , AttiviPassivi )
+    Gea.SetComboBox_CausaleMagaz ( Me . ComboCausale )
+    Gea.SetComboBox_StatoOrdine ( Me . ComboStato )
 
     ALRINO . SetLinkTables ( Me.LinkTableCliFor, GEA_SetLinkTable.Anagrafica, "Cliente/Fornitore", "" , True , True, False )
     LinkTableCliFor.TxtDesc.Background = Brushes.White
 
-    AmountCalculator.SetComboBox_Progetto ( Me.ComboProgetto )
-    AmountCalculator.SetComboBox_Pagamento ( Me.ComboPagam )
-    AmountCalculator.SetComboBox_CliFor ( Me.ComboAgente , GetGBL_LISTE_TIPOLOGIAANAG_AGENTE ( ) , 0 )
+    Gea.SetComboBox_Progetto ( Me.ComboProgetto )
+    Gea.SetComboBox_Pagamento ( Me.ComboPagam )
+    Gea.SetComboBox_CliFor ( Me.ComboAgente , GetGBL_LISTE_TIPOLOGIAANAG_AGENTE ( ) , 0 )
 
     ALRINO . SetLinkTables ( Me.LinkTableArticolo, GEA_SetLinkTable.Articolo_CodA, "Articolo / Da Codice Articolo" , "" , True, True, False )
     LinkTableArticolo.TxtDesc.Background = Brushes.White
@@ -472,7 +472,7 @@ Partial Public Class OrderListWindow
       UC_ListWiew . AddColumn ( "QTARIM" , 60 , [Global].Traduci("Da Consegnare", [Global].GlobalLanguage.Italiano, True, True, False) , GetType ( Single ) , True , "" , Nothing , Nothing , "" , True )
       UC_ListWiew . AddColumn ( "DO_QTALAN" , 60 , [Global].Traduci("In Produzione", [Global].GlobalLanguage.Italiano, True, True, False) , GetType ( Single ) , True , "" , Nothing , Nothing , "" , True )
       UC_ListWiew . AddColumn ( "DO_QTAPRO" , 60 , [Global].Traduci("Pronta", [Global].GlobalLanguage.Italiano, True, True, False) , GetType ( Single ) , True , "" , Nothing , Nothing , "" , True )
-      If AmountCalculator.VisualizzaPrezziVendita ( ) Then
+      If Gea.VisualizzaPrezziVendita ( ) Then
         If InStr ( UCase ( [Global] . COMPANY_NAME ) , "VALMORA" ) > 0 Then
           UC_ListWiew . AddColumn ( "PRZRES" , 90 , [Global].Traduci("Prezzo Residuo", [Global].GlobalLanguage.Italiano, True, True, False) , GetType ( Double ) , True , "" , Nothing , Nothing , [Global].GetGBL_FORMAT_DOUBLE_S ( ) , True )
         End If
@@ -572,7 +572,7 @@ Partial Public Class OrderListWindow
   Sub VisuaTutto ( ByVal sender As Object , ByVal e As EventArgs )
     AttiviPassivi = ""
     Me.Title = GetWindowTitle ( )
-    AmountCalculator.SetComboBox_TipoOrdine ( Me . ComboTipoOrdine , AttiviPassivi )
+    Gea.SetComboBox_TipoOrdine ( Me . ComboTipoOrdine , AttiviPassivi )
     FGo ( )
   End Sub
 
@@ -777,7 +777,7 @@ Partial Public Class OrderListWindow
   End Sub
 
   Sub ImpOrdiniNSO ( ByVal sender As Object , ByVal e As EventArgs )
-    If PremiumChecks.IsPremiumVersion ( False , True , "Ordi11.ImpOrdiniNSO" ) = False Then Exit Sub
+    If GeaPRM.IsPremiumVersion ( False , True , "Ordi11.ImpOrdiniNSO" ) = False Then Exit Sub
     ALRINO.Importa_OrdiniNSO_DaXML ( AttiviPassivi, Me.UC_MenuBar.LabelEstr )
     FGo ( False , True )
   End Sub

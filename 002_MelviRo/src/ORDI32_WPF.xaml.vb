@@ -4,7 +4,7 @@ Imports ClsB_Base
 Imports LormeTo
 Imports ClsB_BaseUC.UCWPF_MenuBar
 Imports ClsB_BaseUC
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports GarroNor
 Imports System.Windows.Controls
 
@@ -182,7 +182,7 @@ Partial Public Class OrderStatusWindow
 
         Dim objOrdine As New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
         If (Me.AttiviPassivi = "P") Then
-            objOrdine.TipoDocumento = AmountCalculator.GetGBL_TIPOORDINE_ORDFOR
+            objOrdine.TipoDocumento = Gea.GetGBL_TIPOORDINE_ORDFOR
         End If
         objOrdine.UCWPF_SLV_StatoAvanzamentoOrdini(ComponiSELEZ, Me.UC_ListWiew, Nothing, Me.LinkTableCodArt.TxtCod.Text, Me.LinkTableCliFor.TxtCod.Text, Me)
 

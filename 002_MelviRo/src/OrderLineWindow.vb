@@ -62,13 +62,13 @@ Public Class OrderLineWindow
         LinkTableCodArt.TxtDesc.Background = Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
 
-        AmountCalculator.SetComboBox_Variante(ComboVariante)
-        If AmountCalculator.GBL_VARIANTI = False Then
+        Gea.SetComboBox_Variante(ComboVariante)
+        If Gea.GBL_VARIANTI = False Then
             PanelVariante.Visibility = Windows.Visibility.Hidden
         End If
 
 
-        If AmountCalculator.GBL_CONTABILITA = False Then
+        If Gea.GBL_CONTABILITA = False Then
             LinkTableContr.Visibility = Windows.Visibility.Hidden
         End If
 
@@ -76,14 +76,14 @@ Public Class OrderLineWindow
         'Nella classe AnagRead c'è il metodo che restituisce il listino
         'Qui cerco se almeno uno dei listini per prezzi vendita o acquisto è codificato 
         'ossia è >=0, altrimenti non carico il campo prezzo 
-        If (IsCliente = True And AmountCalculator.VisualizzaPrezziVendita() = True) Or
-            (IsCliente = False And AmountCalculator.VisualizzaPrezziAcquisto() = True) Then
+        If (IsCliente = True And Gea.VisualizzaPrezziVendita() = True) Or
+            (IsCliente = False And Gea.VisualizzaPrezziAcquisto() = True) Then
         Else
             UC_Prezzo.Visibility = Windows.Visibility.Hidden
             BtnGoList.Visibility = Windows.Visibility.Hidden
         End If
 
-        If AmountCalculator.GBL_PROVVIGIONI = False Then
+        If Gea.GBL_PROVVIGIONI = False Then
             PanelProvvigioni.Visibility = Windows.Visibility.Hidden
         Else
             ' Commissions apply only to customer orders, and only when commissions are enabled.
@@ -97,7 +97,7 @@ Public Class OrderLineWindow
         End If
 
 
-        If AmountCalculator.GBL_LOTTI = False Then
+        If Gea.GBL_LOTTI = False Then
             PanelLotto.Visibility = Windows.Visibility.Hidden
         End If
 
@@ -111,32 +111,32 @@ Public Class OrderLineWindow
         ' VAT, or when GBL_AUTOFFICINE is set.
         BtnScorporo.Visibility = Windows.Visibility.Hidden
         Dim AN As New AnagRead(CodCliFor, "AN_LISTINO")
-        If AmountCalculator.IsListinoIvato(AN.LISTINO) = True Then
+        If Gea.IsListinoIvato(AN.LISTINO) = True Then
             BtnScorporo.Visibility = Windows.Visibility.Visible
         End If
 
 
-        If AmountCalculator.GBL_AUTOFFICINE = True Then
+        If Gea.GBL_AUTOFFICINE = True Then
             BtnScorporo.Visibility = Windows.Visibility.Visible
         End If
 
 
-        AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
 
 
         ALRINO.SetLinkTables(LinkTableContr, 10, "", "", True, True, False)
 
 
-        If AmountCalculator.GBL_MAJOLLY1 <> "" Then LabelANJolly1.Text = AmountCalculator.GBL_MAJOLLY1
-        If AmountCalculator.GBL_MAJOLLY2 <> "" Then LabelANJolly2.Text = AmountCalculator.GBL_MAJOLLY2
-        If AmountCalculator.GBL_MAJOLLY3 <> "" Then LabelANJolly3.Text = AmountCalculator.GBL_MAJOLLY3
-        If AmountCalculator.GBL_MAJOLLY4 <> "" Then LabelANJolly4.Text = AmountCalculator.GBL_MAJOLLY4
-        If AmountCalculator.GBL_MAJOLLY5 <> "" Then LabelANJolly5.Text = AmountCalculator.GBL_MAJOLLY5
-        If AmountCalculator.GBL_MAJOLLY6 <> "" Then LabelANJolly6.Text = AmountCalculator.GBL_MAJOLLY6
-        If AmountCalculator.GBL_MAJOLLY7 <> "" Then LabelANJolly7.Text = AmountCalculator.GBL_MAJOLLY7
-        If AmountCalculator.GBL_MAJOLLY8 <> "" Then LabelANJolly8.Text = AmountCalculator.GBL_MAJOLLY8
-        If AmountCalculator.GBL_MAJOLLY9 <> "" Then LabelANJolly9.Text = AmountCalculator.GBL_MAJOLLY9
-        If AmountCalculator.GBL_MAJOLLY10 <> "" Then LabelANJolly10.Text = AmountCalculator.GBL_MAJOLLY10
+        If Gea.GBL_MAJOLLY1 <> "" Then LabelANJolly1.Text = Gea.GBL_MAJOLLY1
+        If Gea.GBL_MAJOLLY2 <> "" Then LabelANJolly2.Text = Gea.GBL_MAJOLLY2
+        If Gea.GBL_MAJOLLY3 <> "" Then LabelANJolly3.Text = Gea.GBL_MAJOLLY3
+        If Gea.GBL_MAJOLLY4 <> "" Then LabelANJolly4.Text = Gea.GBL_MAJOLLY4
+        If Gea.GBL_MAJOLLY5 <> "" Then LabelANJolly5.Text = Gea.GBL_MAJOLLY5
+        If Gea.GBL_MAJOLLY6 <> "" Then LabelANJolly6.Text = Gea.GBL_MAJOLLY6
+        If Gea.GBL_MAJOLLY7 <> "" Then LabelANJolly7.Text = Gea.GBL_MAJOLLY7
+        If Gea.GBL_MAJOLLY8 <> "" Then LabelANJolly8.Text = Gea.GBL_MAJOLLY8
+        If Gea.GBL_MAJOLLY9 <> "" Then LabelANJolly9.Text = Gea.GBL_MAJOLLY9
+        If Gea.GBL_MAJOLLY10 <> "" Then LabelANJolly10.Text = Gea.GBL_MAJOLLY10
 
 
         ' Fills the controls from Riga before the change handlers below are attached, so loading
@@ -148,12 +148,12 @@ Public Class OrderLineWindow
         ' Price changes from this point on count as user edits.
         PrezzoModificato_EventEnabled = True
 
-        If AmountCalculator.GetGBL_USA_CONTENITORI() = True Then
-            LabelCont1.Text = AmountCalculator.GetGBL_CONTENITORE(1, CodCliFor)
-            LabelCont2.Text = AmountCalculator.GetGBL_CONTENITORE(2, CodCliFor)
-            LabelCont3.Text = AmountCalculator.GetGBL_CONTENITORE(3, CodCliFor)
-            LabelCont4.Text = AmountCalculator.GetGBL_CONTENITORE(4, CodCliFor)
-            LabelCont5.Text = AmountCalculator.GetGBL_CONTENITORE(5, CodCliFor)
+        If Gea.GetGBL_USA_CONTENITORI() = True Then
+            LabelCont1.Text = Gea.GetGBL_CONTENITORE(1, CodCliFor)
+            LabelCont2.Text = Gea.GetGBL_CONTENITORE(2, CodCliFor)
+            LabelCont3.Text = Gea.GetGBL_CONTENITORE(3, CodCliFor)
+            LabelCont4.Text = Gea.GetGBL_CONTENITORE(4, CodCliFor)
+            LabelCont5.Text = Gea.GetGBL_CONTENITORE(5, CodCliFor)
 
             ' A container with no label has its box hidden. The conversion button belongs to
             ' container 1, so it is hidden with it.
@@ -232,7 +232,7 @@ Public Class OrderLineWindow
     ''' suppliers. If the article exists, only the price list may change.
     ''' </summary>
     Public Sub ScriviArticolo()
-        Dim MR As MagaRead = AmountCalculator.GetMagaRead(Riga.Prodotto.Art)
+        Dim MR As MagaRead = Gea.GetMagaRead(Riga.Prodotto.Art)
 
         'se l'articolo non esiste a magazzino lo chiedo e lo inserisco 
         If MR.Exist = False Then
@@ -318,8 +318,8 @@ Public Class OrderLineWindow
             Dim Importo As Double
             ' The stored amount is rounded with GBL_ARROTONDAMENTO_EURO. The total label from
             ' TotaleRiga shows the unrounded amount formatted to two decimals.
-            Importo = AmountCalculator.CalcolaImporto(P, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
-            Importo = ClsB_Base.Arrotonda(Importo, AmountCalculator.GBL_ARROTONDAMENTO_EURO, False)
+            Importo = Gea.CalcolaImporto(P, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+            Importo = ClsB_Base.Arrotonda(Importo, Gea.GBL_ARROTONDAMENTO_EURO, False)
             Riga.Prodotto.Importo = Conv(Importo, VariantType.Double, "")
         End If
 
@@ -385,7 +385,7 @@ Public Class OrderLineWindow
             ' For the company names checked above, when the profile limits work to a reference
             ' customer, article description, unit, quantities other than the ordered one, and VAT
             ' are locked.
-            If AmountCalculator.Profili_GestisciSoloClienteDiRiferimento() <> "" Then
+            If Gea.Profili_GestisciSoloClienteDiRiferimento() <> "" Then
                 LinkTableCodArt.TxtDesc.IsEnabled = False
                 UC_Qta.ComboUnMis.IsEnabled = False
                 UC_QtaCons.TxtQta.IsEnabled = False
@@ -405,7 +405,7 @@ Public Class OrderLineWindow
     ''' replaces the text in the code box.
     ''' </summary>
     Public Sub CodArtChanged_NotFound(ByVal Cod As String, ByVal DR As System.Data.DataRow)
-        If AmountCalculator.GBL_ASSOCIA_CODICI_CLIFOR = True Then
+        If Gea.GBL_ASSOCIA_CODICI_CLIFOR = True Then
             Dim bAggiornaArticolo As Boolean = True
             Dim MA As New Maga("", False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
             Dim S As String = MA.GetCodiceCliFor(CodCliFor, Cod)
@@ -419,10 +419,10 @@ Public Class OrderLineWindow
     Public Sub CodArtChanged(ByVal Cod As String, ByVal DR As System.Data.DataRow)
         ' Codes shorter than GBL_MINCAR_MAGA are ignored, so partial typing does not trigger a
         ' lookup. A value of 0 turns the check off.
-        If AmountCalculator.GBL_MINCAR_MAGA > 0 And Cod.Length < AmountCalculator.GBL_MINCAR_MAGA Then Exit Sub
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then Exit Sub
 
         'leggo dal magazzino e pulisco il campo descrizione art
-        Dim MA As MagaRead = AmountCalculator.GetMagaRead(Cod)
+        Dim MA As MagaRead = Gea.GetMagaRead(Cod)
         If MA.Exist = False Then Exit Sub
 
         If IsCliente = True Then
@@ -449,7 +449,7 @@ Public Class OrderLineWindow
         If MA.DesAggInDoc Then TxtNote.Text = MA.DesAgg
 
         If Lingua <> GlobalLanguage.Indefinito Then
-            AmountCalculator.TraduzioneDescrizioneArticoli(Lingua, Cod, LinkTableCodArt.TxtDesc.Text, TxtNote.Text)
+            Gea.TraduzioneDescrizioneArticoli(Lingua, Cod, LinkTableCodArt.TxtDesc.Text, TxtNote.Text)
         End If
 
 
@@ -509,7 +509,7 @@ Public Class OrderLineWindow
         ' The inactive marker is added after the notes are filled and translated, so it stays at
         ' the front of the final text.
         If MA.NonAttivo = True Then
-            TxtNote.Text = AmountCalculator.CONST_NONATTIVO & " " & TxtNote.Text
+            TxtNote.Text = Gea.CONST_NONATTIVO & " " & TxtNote.Text
         End If
 
         ' Runs last, so the price lookup uses the quantity already raised to the minimum.
@@ -574,9 +574,9 @@ Public Class OrderLineWindow
 
         Dim LS As New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
         If IsCliente = True Then
-            LS.TipoDocumento = AmountCalculator.GetGBL_TIPOORDINE_ORDINE()
+            LS.TipoDocumento = Gea.GetGBL_TIPOORDINE_ORDINE()
         Else
-            LS.TipoDocumento = AmountCalculator.GetGBL_TIPOORDINE_ORDFOR()
+            LS.TipoDocumento = Gea.GetGBL_TIPOORDINE_ORDFOR()
         End If
         LS.CliForFat = Conv(CodCliFor, VariantType.String, "")
         LS.Valuta = Conv(Valuta, VariantType.String, "")
@@ -630,7 +630,7 @@ Public Class OrderLineWindow
 
         BindControl(GlobalIOMode.Scrivi, P.ProvvAg, TxtPercProvvAg, 0, "", "")
         BindControl(GlobalIOMode.Scrivi, P.ProvvSub, TxtPercProvvSub, 0, "", "")
-        AmountCalculator.AggiornaListino(PK, P, True)
+        Gea.AggiornaListino(PK, P, True)
 
     End Sub
 
@@ -649,8 +649,8 @@ Public Class OrderLineWindow
     ''' </summary>
     Public Sub ScontiChanged(ByVal ScontoTot As Single)
 
-        If AmountCalculator.GetGBL_PROVVIGIONI() = True Then
-            If AmountCalculator.GBL_PROVVIGIONI_SCAGLIONI = True Then
+        If Gea.GetGBL_PROVVIGIONI() = True Then
+            If Gea.GBL_PROVVIGIONI_SCAGLIONI = True Then
 
                 If ScontoTot > 100 Then
                     Dim PercSconto1 As Single
@@ -684,7 +684,7 @@ Public Class OrderLineWindow
 
         ' Tiered price lists depend on quantity, so each quantity change reloads the price, except
         ' while OK is saving.
-        If AmountCalculator.GetGBL_LISTINI_SCAGLIONI() And bSaving = False Then LeggiListino()
+        If Gea.GetGBL_LISTINI_SCAGLIONI() And bSaving = False Then LeggiListino()
         CalcolaQtaRimanente()
         TotaleRiga()
 
@@ -729,14 +729,14 @@ Public Class OrderLineWindow
         UC_QtaCons.SetUnMis(UC_Qta.Quantita.UnMis)
 
         'verifica se le qta sono coerenti per poter effettuare la differenza
-        Q = AmountCalculator.GEAQTA_Sottrae(UC_Qta.Quantita, UC_QtaCons.Quantita)
+        Q = Gea.GEAQTA_Sottrae(UC_Qta.Quantita, UC_QtaCons.Quantita)
         ' Red means some quantity is still to deliver. Green shows zero, also when deliveries
         ' exceed the order.
         If Q.Qta > 0 Then
             UC_QtaRim.Quantita = Q
             UC_QtaRim.TxtQta.Foreground = Brushes.Red
         Else
-            UC_QtaRim.Quantita = AmountCalculator.GEAQTA_SetQta(UC_QtaRim.Quantita, 0, "")
+            UC_QtaRim.Quantita = Gea.GEAQTA_SetQta(UC_QtaRim.Quantita, 0, "")
             UC_QtaRim.TxtQta.Foreground = Brushes.Green
         End If
 
@@ -768,7 +768,7 @@ Public Class OrderLineWindow
 
         Dim P As GEA_Prezzi = UC_Prezzo.Prezzo
         Dim Importo As Double
-        Importo = AmountCalculator.CalcolaImporto(P, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+        Importo = Gea.CalcolaImporto(P, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
 
         LabelTotale.Content = "Totale riga : " & String.Format("{0:n2}", Conv(Importo, VariantType.Double, ""))
 
@@ -786,12 +786,12 @@ Public Class OrderLineWindow
             If IVA = 0 Then
                 Dim MA As New Maga(CodArt, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 IVA = MA.IVA
-                If IVA = 0 Then IVA = AmountCalculator.GetGBL_IVAORD()
+                If IVA = 0 Then IVA = Gea.GetGBL_IVAORD()
             End If
             ' Takes VAT out of a VAT-inclusive price. With 22% VAT, 122 becomes 122 / 122 * 100 =
             ' 100. If the line has no VAT rate, the article's rate is used, then the default order
             ' rate.
-            Prezzo.Prezzo = Arrotonda((Prezzo.Prezzo / (100 + IVA) * 100), AmountCalculator.GBL_ARROTONDAMENTO_EURO, False)
+            Prezzo.Prezzo = Arrotonda((Prezzo.Prezzo / (100 + IVA) * 100), Gea.GBL_ARROTONDAMENTO_EURO, False)
             UC_Prezzo.Prezzo = Prezzo
 
         End If
@@ -805,7 +805,7 @@ Public Class OrderLineWindow
         Dim CodVar As String = Form.GetComboBox_Value(ComboVariante, True)
         Dim QtaRich As GEA_Quantita = Nothing
         ' A requested quantity of 0 is passed to the lot search.
-        QtaRich = AmountCalculator.GEAQTA_SetQta(QtaRich, 0, "0")
+        QtaRich = Gea.GEAQTA_SetQta(QtaRich, 0, "0")
         Dim Lotto As String = ALRINO.GestioneColonneLotti_Ricerca(CodArt, CodVar, QtaRich, "")
         If Conv(Lotto, VariantType.String, "") <> "" Then TextLotto1.Text = Lotto
 
@@ -858,7 +858,7 @@ Public Class OrderLineWindow
 
 
     Private Sub BtnGoList_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles BtnGoList.Click
-        Dim PK As Listino_Chiave = AmountCalculator.Listino_GetPK(IsCliente, Conv(CodCliFor, VariantType.String, ""), Conv(Valuta, VariantType.String, ""), Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), Form.GetComboBox_Value(ComboVariante, True))
+        Dim PK As Listino_Chiave = Gea.Listino_GetPK(IsCliente, Conv(CodCliFor, VariantType.String, ""), Conv(Valuta, VariantType.String, ""), Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), Form.GetComboBox_Value(ComboVariante, True))
         ALRINO.FormGestioneListino(PK)
     End Sub
 
@@ -875,7 +875,7 @@ Public Class OrderLineWindow
 
     Private Sub BtnCnvCalcolaQtaDaConf_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim CodArt As String = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")
-        Dim RETURN_GEA_Q As GEA_Quantita = AmountCalculator.CalcolaQtaFromPezziConf(CodArt, Conv(TextCont1.Text, VariantType.Single, ""))
+        Dim RETURN_GEA_Q As GEA_Quantita = Gea.CalcolaQtaFromPezziConf(CodArt, Conv(TextCont1.Text, VariantType.Single, ""))
         ' A zero result from the container conversion leaves the quantity unchanged.
         If RETURN_GEA_Q.Qta <> 0 Then
             UC_Qta.TxtQta.Text = Conv(RETURN_GEA_Q.Qta, VariantType.String, "")

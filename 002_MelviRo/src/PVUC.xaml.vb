@@ -113,7 +113,7 @@ Partial Public Class DdtDocumentWindow
                             ' read, so the price is looked up for that customer in euro and for
                             ' this quantity.
                             ClsObj.CliForFat = ClsB_Base.Global.Conv(CodCli, VariantType.String, "")
-                            ClsObj.Valuta = LormeTo.AmountCalculator.GetGBL_EURO()
+                            ClsObj.Valuta = LormeTo.Gea.GetGBL_EURO()
                             Dim Listino As LormeTo.GEA_Prezzi = ClsObj.LeggiListinoCompleto(ClsB_Base.Global.Conv(CodArt, VariantType.String, ""), "", ClsB_Base.Global.Conv(Qta, VariantType.Single))
                             ClsObj.DDTCliente_Riga_Current.Prodotto.Pre = Listino
                             If Lotto <> "" Then
@@ -228,7 +228,7 @@ Partial Public Class DdtDocumentWindow
         Call fImportaOrdini(False)
     End Sub
     Public Sub fImportaOrdini(Optional ByVal Preventivi As Boolean = False)
-        If Not LormeTo.PremiumChecks.IsPremiumVersion(False, True, "DDT01.ImportaOrdini") Then Exit Sub
+        If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "DDT01.ImportaOrdini") Then Exit Sub
         If UC_Documenti_CliFor1.LinkTableCliForDest.TxtCod.Text = "" Then
             ClsB_Base.GlobalF35.Wpf_MessageBox("Indicare il Cliente intesatario dell'ordine nel campo Destinazione Fattura.")
             Exit Sub
@@ -262,7 +262,7 @@ Partial Public Class DdtDocumentWindow
         End If
     End Sub
     Public Sub ImportaOrdiniCompleti()
-        If Not LormeTo.PremiumChecks.IsPremiumVersion(False, True, "DDT01.ImportaOrdiniCompleti") Then Exit Sub
+        If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, "DDT01.ImportaOrdiniCompleti") Then Exit Sub
         Dim T As String = ""
         T &= ClsB_Base.Global.Traduci("Attenzione !!") & " " & ClsB_Base.Global.Traduci("Questa funzione è pensata per creare prevalentemente una riga per ogni ordine importato") & vbCrLf
         T &= vbCrLf
@@ -309,7 +309,7 @@ Partial Public Class DdtDocumentWindow
             ClsB_Base.Global.ClearCollection(scelta)
             ' The collection holds only this document, so at most one invoice is created from it.
             scelta.Add(KeyRef)
-            ClsObj.GeneraFattureDaDDT_Veloce_CreaNewFatt(scelta, LormeTo.AmountCalculator.GetGBL_TIPOFATTURA_FATTURA(), ClsObj.Num_Es.Data)
+            ClsObj.GeneraFattureDaDDT_Veloce_CreaNewFatt(scelta, LormeTo.Gea.GetGBL_TIPOFATTURA_FATTURA(), ClsObj.Num_Es.Data)
             Dim KeyNewFatt As Long = ClsObj.GeneraFattureDaDDT_Veloce_CreaNewFatt_UltimoNumero
             ' A last number of 0 means no invoice was generated, so no invoice window opens.
             If KeyNewFatt > 0 Then 'ho creato una fattura
@@ -324,7 +324,7 @@ Partial Public Class DdtDocumentWindow
     Public Sub ImportaDDTVisione(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The comparison ignores letter case. Only a document with the on-approval reason can use
         ' this command.
-        If UCase(ClsB_Base.Form.GetComboBox_Value(ComboCausale)) <> UCase(LormeTo.AmountCalculator.GetGBL_CAUSALI_VISIONE()) Then
+        If UCase(ClsB_Base.Form.GetComboBox_Value(ComboCausale)) <> UCase(LormeTo.Gea.GetGBL_CAUSALI_VISIONE()) Then
             ClsB_Base.GlobalF35.Wpf_MessageBox("Questo non è un DDT di conto visione")
             Exit Sub
         End If
@@ -371,9 +371,9 @@ Partial Public Class DdtDocumentWindow
             Dim Divisa As String = ClsB_Base.Global.Conv(ClsB_Base.Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Divisa), VariantType.String)
             ' Amounts in other currencies are converted to euro by dividing by the exchange rate
             ' and rounding. For example, 110 at a rate of 1.1 gives 100.
-            If Divisa <> LormeTo.AmountCalculator.GetGBL_EURO() Then
-                Dim ClsVal As LormeTo.Valuta = LormeTo.AmountCalculator.GetValuta(Divisa)
-                Importo = ClsB_Base.Global.Arrotonda(Importo / ClsVal.Cambio, LormeTo.AmountCalculator.GBL_ARROTONDAMENTO_EURO)
+            If Divisa <> LormeTo.Gea.GetGBL_EURO() Then
+                Dim ClsVal As LormeTo.Valuta = LormeTo.Gea.GetValuta(Divisa)
+                Importo = ClsB_Base.Global.Arrotonda(Importo / ClsVal.Cambio, LormeTo.Gea.GBL_ARROTONDAMENTO_EURO)
             End If
             Dim T As String = ""
             T &= ClsB_Base.Global.Traduci("Sarà creato un movimento contabile di anticipo") & vbCrLf
@@ -385,7 +385,7 @@ Partial Public Class DdtDocumentWindow
                     ' The series and number are joined with no separator. For example, series "A"
                     ' and number 12 read "A12".
                     Dim Descrizione As String = "Anticipo su DDT n." & ClsB_Base.Global.Conv(ClsObj.Num_Es.Serie, VariantType.String, "") & ClsB_Base.Global.Conv(ClsObj.Num_Es.Numero, VariantType.String, "") & " del " & ClsB_Base.Global.Conv(ClsObj.Num_Es.Data, VariantType.String, "")
-                    Dim KeyMovc As Long = LormeTo.AmountCalculator.Contabilita_CreaMovC_Pagamento(ClsObj.CliForFat, ClsObj.Num_Es.Data, Importo, Descrizione, ClsObj.ContoCorrente, Nothing)
+                    Dim KeyMovc As Long = LormeTo.Gea.Contabilita_CreaMovC_Pagamento(ClsObj.CliForFat, ClsObj.Num_Es.Data, Importo, Descrizione, ClsObj.ContoCorrente, Nothing)
                     If KeyMovc = 0 Then
                         ClsB_Base.Global.Messaggio("Il movimento non è stato generato")
                     Else

@@ -51,7 +51,7 @@ Public Class BookingStatusWindow
         AddHandler UC_ListWiew.Selection_Click_Cella, AddressOf LV_Selection_Cella
 
         '.............................................................................................impostiamo le combobox
-        AmountCalculator.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_Categoria(ComboCategoria)
 
         '...........................................................................................impostiamo le date base
         DateTimeDaData.DateValue = DateSerial(Year(Now), Month(Now), 1)

@@ -16,7 +16,7 @@ Public Class RentManagementWindow
     End Sub
 
     Private Sub RENT02_WPF_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
-        SetWindow(Me, "Gestione " + AmountCalculator.GBL_RENTOBJ)
+        SetWindow(Me, "Gestione " + Gea.GBL_RENTOBJ)
 
         VerificaCodiceIdentificazione()
 
@@ -30,7 +30,7 @@ Public Class RentManagementWindow
         AddHandler UC_ListWiew_Prezzi.Selection_Click_NRiga, AddressOf LV_Selection_Click_NPrezzi
         AddHandler UC_ListWiew_Prezzi.Row_KeyManagement, AddressOf ListView_Prezzi_KeyManagement
 
-        AmountCalculator.SetComboBox_Categoria(ComboCategoria, "")
+        Gea.SetComboBox_Categoria(ComboCategoria, "")
 
         'CARICO I CONTROLLI CON I DATI SIA NEL CASO DI INSERIMENTO SIA DI MODIFICA
         AssociaControlliKey([Global].GlobalIOMode.Output)

@@ -36,7 +36,7 @@ Partial Public Class InvoiceDetailWindow
 			TxtPercIvaInded.Visibility = Visibility.Hidden
 		End If
 
-		LormeTo.AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
+		LormeTo.Gea.SetComboBox_Esenzione(ComboEsenz)
 	End Sub
 
 	''' <summary>

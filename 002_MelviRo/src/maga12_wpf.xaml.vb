@@ -6,7 +6,7 @@ Imports ClsB_Base
 Imports ClsB_Base.DBFunct
 Imports ClsB_Base.Global
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports IxleTro
 Imports GarroNor
 Imports ClsB_BaseUC
@@ -43,25 +43,25 @@ Partial Public Class StockMovementsWindow
         ComboBoxTipoEstr.Items.Add(Traduci("Articolo con Giacenza"))
         ComboBoxTipoEstr.SelectedIndex = 0
 
-        AmountCalculator.SetComboBox_CausaleMagaz(ComboCausale)
+        Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
         ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino")
         ' When the user profile restricts the visible warehouse, the code is forced and the field
         ' is locked.
-        If AmountCalculator.Profili_VisualizzaSoloMagaz() <> "" Then
-            LinkTableMagaz.TxtCod.Text = AmountCalculator.Profili_VisualizzaSoloMagaz()
+        If Gea.Profili_VisualizzaSoloMagaz() <> "" Then
+            LinkTableMagaz.TxtCod.Text = Gea.Profili_VisualizzaSoloMagaz()
             LinkTableMagaz.IsEnabled = False
         End If
         If InStr(UCase([Global].COMPANY_NAME), "OVALE") > 0 Then LinkTableMagaz.TxtCod.Text = GetGBL_MAGAZ()
         ALRINO.SetLinkTables(LinkTableMagazProvDest, GEA_SetLinkTable.Magazzino, "Provenienza/Destinazione")
         ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo)
 
-        AmountCalculator.SetComboBox_Variante(ComboVariante)
-        If Not AmountCalculator.GBL_VARIANTI Then PanelVariante.Visibility = Visibility.Collapsed
+        Gea.SetComboBox_Variante(ComboVariante)
+        If Not Gea.GBL_VARIANTI Then PanelVariante.Visibility = Visibility.Collapsed
 
         ' The default range runs from the day after GBL_DATACH_MAGAZ to 31 December of the current
         ' year.
-        DateTimeDaDataDoc.DateValue = LormeTo.AmountCalculator.GBL_DATACH_MAGAZ.AddDays(1)
+        DateTimeDaDataDoc.DateValue = LormeTo.Gea.GBL_DATACH_MAGAZ.AddDays(1)
         ' The date string is written day/month/year.
         DateTimeADataDoc.DateValue = CDate(Conv("31/12/" & Now.Year.ToString, VariantType.Date))
 

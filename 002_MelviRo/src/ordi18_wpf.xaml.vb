@@ -63,13 +63,13 @@ Partial Public Class OrdersListWindow
             .Items.Clear()
             ' The empty first entry means "no document type filter".
             .Items.Add("") ' per il vuoto
-            .Items.Add(AmountCalculator.GetGBL_TIPOORDINE_ORDINE)
-            .Items.Add(AmountCalculator.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI)
+            .Items.Add(Gea.GetGBL_TIPOORDINE_ORDINE)
+            .Items.Add(Gea.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI)
             .SelectedIndex = 0
         End With
 
         Call ALRINO.SetLinkTables(Me.LinkTableCliFor, LormeTo.GEA_SetLinkTable.TBCliFor, "Cliente")
-        Call AmountCalculator.SetComboBox_StatoOrdine(Me.ComboStato)
+        Call Gea.SetComboBox_StatoOrdine(Me.ComboStato)
         Call ALRINO.SetLinkTables(Me.LinkTableArticolo, LormeTo.GEA_SetLinkTable.TBArtModello)
         ' Shown only when 'Righe' is selected.
         LinkTableArticolo.Visibility = Visibility.Hidden

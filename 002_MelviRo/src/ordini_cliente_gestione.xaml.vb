@@ -10,8 +10,8 @@ Partial Public Class CustomerOrderWindow
 
     Public Sub ScontiChanged(ByVal ScontoTot As Single)
 
-        If AmountCalculator.GetGBL_PROVVIGIONI = True Then
-            If AmountCalculator.GBL_PROVVIGIONI_SCAGLIONI Then
+        If Gea.GetGBL_PROVVIGIONI = True Then
+            If Gea.GBL_PROVVIGIONI_SCAGLIONI Then
                 ' When the passed total is over 100 it is rebuilt from the three discount
                 ' boxes, each applied to what the previous ones left: 10, 20 and 10 give 10 +
                 ' 18 + 7.2 = 35.2.
@@ -69,7 +69,7 @@ Partial Public Class CustomerOrderWindow
         BindControl(GlobalIOMode.OUT, Listino, UC_Prezzo.Prezzo, 0, "UC", "")
         BindControl(GlobalIOMode.OUT, Listino.ProvvAg, TxtPercProvvAg, 0, "", "")
         BindControl(GlobalIOMode.OUT, Listino.ProvvSub, TxtPercProvvSub, 0, "", "")
-        AmountCalculator.AggiornaListino(Chiave, Listino, True)
+        Gea.AggiornaListino(Chiave, Listino, True)
 
 
     End Sub
@@ -90,7 +90,7 @@ Partial Public Class CustomerOrderWindow
                     ' first container count cleared. Other rows keep their full quantity.
                     ' Every row is listed, including ones fully delivered.
                     If .QtaCons.Qta > 0 Then
-                        .Prodotto.Qta = AmountCalculator.GEAQTA_Sottrae(.Prodotto.Qta, .QtaCons)
+                        .Prodotto.Qta = Gea.GEAQTA_Sottrae(.Prodotto.Qta, .QtaCons)
                         .Prodotto.QtaContenitore1 = 0
                     End If
                     ArtColl.Add(.Prodotto)
