@@ -58,54 +58,6 @@ Partial Public Class DdtDocumentWindow
 
     Private wPrezzoLetto As Double = 0
 
-    Friend WithEvents DDT01_WPF As DdtDocumentWindow
-    Friend WithEvents MainBorder As System.Windows.Controls.Border
-    Friend WithEvents UC_MenuBar As ClsB_BaseUC.UCWPF_MenuBarGestione
-    Friend WithEvents PanelKey As System.Windows.Controls.WrapPanel
-    Friend WithEvents UC_NumDoc As NumDocPanel
-    Friend WithEvents LinkTable_Magaz As ClsB_BaseUC.UCWPF_LinkTable
-    Friend WithEvents PanelSegueFattura As System.Windows.Controls.StackPanel
-    Friend WithEvents PanelAmministratore As System.Windows.Controls.StackPanel
-    Friend WithEvents TxtRifMovMag As System.Windows.Controls.TextBox
-    Friend WithEvents TxtOperatore As System.Windows.Controls.TextBox
-    Friend WithEvents DateTimeDataUltMod As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents BtnGoMovMag As System.Windows.Controls.Button
-    Friend WithEvents TabControl1 As System.Windows.Controls.TabControl
-    Friend WithEvents GridRighe As System.Windows.Controls.Grid
-    Friend WithEvents PanelInsRighe As System.Windows.Controls.WrapPanel
-    Friend WithEvents LinkTableCodArt As ClsB_BaseUC.UCWPF_LinkTable
-    Friend WithEvents UC_Qta As GarroNor.UCWPF_Quantita
-    Friend WithEvents UC_Prezzo As GarroNor.UCWPF_Prezzo
-    Friend WithEvents TxtPercProvvAg As System.Windows.Controls.TextBox
-    Friend WithEvents TxtPercProvvSub As System.Windows.Controls.TextBox
-    Friend WithEvents TxtLottoInsRighe As System.Windows.Controls.TextBox
-    Friend WithEvents BtnInsertRow As System.Windows.Controls.Button
-    Friend WithEvents TabSpedizione As System.Windows.Controls.TabItem
-    Friend WithEvents LabelDipendente As System.Windows.Controls.TextBlock
-    Friend WithEvents ComboDipendente As System.Windows.Controls.ComboBox
-    Friend WithEvents LabelVsRif As System.Windows.Controls.TextBlock
-    Friend WithEvents TxtVsRif As System.Windows.Controls.TextBox
-    Friend WithEvents LabelDataOraTrasp As System.Windows.Controls.TextBlock
-    Friend WithEvents DateTimePicker_OraInizTrasp As ClsB_BaseUC_Gruppi.UCWPF_DateTime
-    Friend WithEvents TextDurata As System.Windows.Controls.TextBox
-    Friend WithEvents BtnExpCalendar As System.Windows.Controls.Button
-    Friend WithEvents PanelDatiSped As System.Windows.Controls.StackPanel
-    Friend WithEvents TextTrasp_Committente As System.Windows.Controls.TextBox
-    Friend WithEvents TextTrasp_Caricatore As System.Windows.Controls.TextBox
-    Friend WithEvents TextTrasp_ProprietarioMerce As System.Windows.Controls.TextBox
-    Friend WithEvents TextTrasp_Conducente As System.Windows.Controls.TextBox
-    Friend WithEvents TextTrasp_Compilatore As System.Windows.Controls.TextBox
-    Friend WithEvents TextTrasp_LuogoData_Compilazione As System.Windows.Controls.TextBox
-    Friend WithEvents UC_Documenti_Jolly1 As GarroNor.UCWPF_Documenti_Jolly
-    Friend WithEvents LabelNote As System.Windows.Controls.TextBlock
-    Friend WithEvents TxtNote As System.Windows.Controls.TextBox
-    Friend WithEvents TxtNoteDoc As System.Windows.Controls.TextBox
-    Friend WithEvents CheckBoxStNoteTesta As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxStNoteCoda As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxNonStampareNoteRighe As System.Windows.Controls.CheckBox
-    Friend WithEvents LabelModuloStampa As System.Windows.Controls.TextBlock
-    Friend WithEvents ComboModuloStampa As System.Windows.Controls.ComboBox
-    Friend WithEvents UC_MenuBarPopup As ClsB_BaseUC.UCWPF_MenuBarPopup
 
     ''' <summary>
     ''' InitializeComponent runs before KeyID and IsInsert are assigned, so any handler fired while

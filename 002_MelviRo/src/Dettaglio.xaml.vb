@@ -4,14 +4,12 @@ Imports ClsB_Base.Attributi.Attributi
 Imports ClsB_Base.Collection_T
 Imports ClsB_BaseUC.UCBase_tabellaWPF
 Imports LormeTo.base.Partite.INDIRIZZI_DI_CONSEGNA
-Imports GarroNor.NumDocPanel
+Imports GarroNor.NumberDocControl
 Imports System.Windows.Markup
 
 Partial Public Class CustomerOrderWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents TxtCod As System.Windows.Controls.TextBlock
-    Friend WithEvents UC_NumDoc As GarroNor.NumDocPanel
 
     Private KeyID As Long
     Private IsInsert As Boolean

@@ -8,7 +8,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents BtnGoMovCont As Global.System.Windows.Controls.Button
 
     '''<summary>
     '''BtnGoMovMag control.
@@ -17,7 +16,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents BtnGoMovMag As Global.System.Windows.Controls.Button
 
     '''<summary>
     '''TabControl1 control.
@@ -26,7 +24,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TabControl1 As Global.System.Windows.Controls.TabControl
 
     '''<summary>
     '''GridRighe control.
@@ -35,7 +32,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents GridRighe As Global.System.Windows.Controls.Grid
 
     '''<summary>
     '''TxtVsRif control.
@@ -44,7 +40,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TxtVsRif As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''PanelRitAcc control.
@@ -53,7 +48,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents PanelRitAcc As Global.System.Windows.Controls.StackPanel
 
     '''<summary>
     '''PanelRitCassaProf control.
@@ -62,7 +56,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents PanelRitCassaProf As Global.System.Windows.Controls.StackPanel
 
     '''<summary>
     '''CheckBoxFattServizi control.
@@ -71,7 +64,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxFattServizi As Global.System.Windows.Controls.CheckBox
 
     '''<summary>
     '''PanelFattServizio control.
@@ -80,7 +72,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents PanelFattServizio As Global.System.Windows.Controls.StackPanel
 
     '''<summary>
     '''CheckBoxFattNoleggio control.
@@ -89,7 +80,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxFattNoleggio As Global.System.Windows.Controls.CheckBox
 
     '''<summary>
     '''CheckBoxFattTurismo control.
@@ -98,7 +88,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxFattTurismo As Global.System.Windows.Controls.CheckBox
 
     '''<summary>
     '''TextPA_ORDACQ_NUM control.
@@ -107,7 +96,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_ORDACQ_NUM As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''TextPA_ORDACQ_DATA control.
@@ -116,7 +104,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_ORDACQ_DATA As Global.ClsB_BaseUC.UCWPF_Date
 
     '''<summary>
     '''TextPA_NUMITEM control.
@@ -125,7 +112,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_NUMITEM As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''TextPA_COD_COMMESSA_CONVENZIONE control.
@@ -134,7 +120,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_COD_COMMESSA_CONVENZIONE As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''TextPA_CUP control.
@@ -143,7 +128,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_CUP As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''TextPA_CIG control.
@@ -152,7 +136,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_CIG As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''TextPA_Contratto control.
@@ -161,7 +144,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextPA_Contratto As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''TextFattureCollegate_Numero control.
@@ -170,7 +152,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TextFattureCollegate_Numero As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''DateTimeDataFattureCollegate_Data control.
@@ -179,7 +160,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents DateTimeDataFattureCollegate_Data As Global.ClsB_BaseUC.UCWPF_Date
 
     '''<summary>
     '''CheckBoxSpesometroAggiungi control.
@@ -188,7 +168,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxSpesometroAggiungi As Global.System.Windows.Controls.CheckBox
 
     '''<summary>
     '''CheckBoxSpesometroTogli control.
@@ -197,7 +176,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxSpesometroTogli As Global.System.Windows.Controls.CheckBox
 
     '''<summary>
     '''DateTimeDataComp control.
@@ -206,7 +184,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents DateTimeDataComp As Global.ClsB_BaseUC.UCWPF_Date
 
     '''<summary>
     '''DateTimeDataLiqIVA control.
@@ -215,7 +192,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents DateTimeDataLiqIVA As Global.ClsB_BaseUC.UCWPF_Date
 
     '''<summary>
     '''BtnInsCodiceMAV control.
@@ -224,7 +200,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents BtnInsCodiceMAV As Global.System.Windows.Controls.Button
 
     '''<summary>
     '''TxtSpBolli control.
@@ -233,7 +208,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TxtSpBolli As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''DateTimePicker_OraInizTrasp control.
@@ -242,7 +216,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents DateTimePicker_OraInizTrasp As Global.ClsB_BaseUC_Gruppi.UCWPF_DateTime
 
     '''<summary>
     '''TabAltriDati control.
@@ -251,7 +224,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TabAltriDati As Global.System.Windows.Controls.TabItem
 
     '''<summary>
     '''TxtNoteDoc control.
@@ -260,7 +232,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents TxtNoteDoc As Global.System.Windows.Controls.TextBox
 
     '''<summary>
     '''CheckBoxStNoteTesta control.
@@ -269,7 +240,6 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxStNoteTesta As Global.System.Windows.Controls.CheckBox
 
     '''<summary>
     '''CheckBoxStNoteCoda control.
@@ -278,6 +248,5 @@ Partial Public Class InvoiceWindow
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Friend WithEvents CheckBoxStNoteCoda As Global.System.Windows.Controls.CheckBox
 
 End Class

@@ -33,46 +33,6 @@ Partial Public Class InvoiceWindow
     Dim wPrezzoLetto As Double = 0.0 '--- serve a verificare le condizioni praticate ai clienti
     '----------------------------------------------------------
 
-    Friend WithEvents UC_MenuBar As ClsB_BaseUC.UCWPF_MenuBarGestione
-    Friend WithEvents PanelKey As System.Windows.Controls.WrapPanel
-    Friend WithEvents TxtCod As System.Windows.Controls.TextBlock
-    Friend WithEvents PanelAutoff As System.Windows.Controls.StackPanel
-    Friend WithEvents ComboTipoFattura As System.Windows.Controls.ComboBox
-    Friend WithEvents UC_NumDoc As GarroNor.NumDocPanel
-    Friend WithEvents DateTimeDataReg As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents CheckBoxNotUpdatable As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxStampata As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxFatturata As System.Windows.Controls.CheckBox
-    Friend WithEvents UC_Documenti_CliFor1 As GarroNor.UCWPF_Documenti_CliFor
-    Friend WithEvents SuperRadioButtonStato As ClsB_BaseUC.UCWPF_RadioButton
-    Friend WithEvents PanelAmministratore As System.Windows.Controls.WrapPanel
-    Friend WithEvents TxtOperatore As System.Windows.Controls.TextBox
-    Friend WithEvents TxtRifMovCont As System.Windows.Controls.TextBox
-    Friend WithEvents TxtRifMovMag As System.Windows.Controls.TextBox
-    Friend WithEvents DateTimeDataUltMod As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents UC_ListWiewRighe As ClsB_BaseUC.UCWPF_SuperListView
-    Friend WithEvents PanelInsRighe As System.Windows.Controls.WrapPanel
-    Friend WithEvents LinkTableCodArt As ClsB_BaseUC.UCWPF_LinkTable
-    Friend WithEvents UC_Qta As GarroNor.UCWPF_Quantita
-    Friend WithEvents UC_Prezzo As GarroNor.UCWPF_Prezzo
-    Friend WithEvents TxtPercProvvAg As System.Windows.Controls.TextBox
-    Friend WithEvents TxtPercProvvSub As System.Windows.Controls.TextBox
-    Friend WithEvents TxtLottoInsRighe As System.Windows.Controls.TextBox
-    Friend WithEvents BtnInsertRow As System.Windows.Controls.Button
-    Friend WithEvents BTNRicDatiPA As System.Windows.Controls.Button
-    Friend WithEvents PanelDataLiqIVA As System.Windows.Controls.StackPanel
-    Friend WithEvents UC_NumPartita As GarroNor.NumDocPanel
-    Friend WithEvents UC_Documenti_DatiFatt1 As GarroNor.UCWPF_Documenti_DatiFatt
-    Friend WithEvents ComboContoCorrente As System.Windows.Controls.ComboBox
-    Friend WithEvents PanelCodiceMAV As System.Windows.Controls.StackPanel
-    Friend WithEvents LinkTable_Magaz As ClsB_BaseUC.UCWPF_LinkTable
-    Friend WithEvents UC_Documenti_DatiSped1 As GarroNor.UCWPF_Documenti_DatiSped
-    Friend WithEvents UC_Documenti_Jolly1 As GarroNor.UCWPF_Documenti_Jolly
-    Friend WithEvents SuperTextNomeFileAllegato1_XmlEFatt As ClsB_BaseUC.UCWPF_SuperText
-    Friend WithEvents UC_MenuBarPopup As ClsB_BaseUC.UCWPF_MenuBarPopup
-    Friend WithEvents LabelTotImpon As System.Windows.Controls.TextBlock
-    Friend WithEvents LabelTotImpos As System.Windows.Controls.TextBlock
-    Friend WithEvents LabelTotFat As System.Windows.Controls.TextBlock
 
     '---------------------------------------------------------------------------------------------
     '---------------------------------------------------------------------------------------------

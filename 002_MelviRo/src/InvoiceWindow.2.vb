@@ -9,7 +9,6 @@ Imports GarroNor
 Partial Public Class InvoiceWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents TxtTarga As System.Windows.Controls.TextBox
 
     Public Sub ImportaOrdiniCompleti()
         ' Both the licence check and the document-date check must pass before any message or save.

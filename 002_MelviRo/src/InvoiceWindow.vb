@@ -15,16 +15,6 @@ Imports System.Windows.Input
 Partial Public Class InvoiceWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents LabelTipoFattura As System.Windows.Controls.TextBlock
-    Friend WithEvents TxtRitAcc As System.Windows.Controls.TextBox
-    Friend WithEvents TxtRitCassaProf As System.Windows.Controls.TextBox
-    Friend WithEvents CheckBoxIVAxCassa As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxSplitPayment As System.Windows.Controls.CheckBox
-    Friend WithEvents DateTimeDataLiqProvv As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents TxtCodiciMAV As System.Windows.Controls.TextBox
-    Friend WithEvents PanelDatiSped As System.Windows.Controls.WrapPanel
-    Friend WithEvents TxtNote As System.Windows.Controls.TextBox
-    Friend WithEvents ComboModuloStampa As System.Windows.Controls.ComboBox
 
 
     Public Function GetPDFName() As String

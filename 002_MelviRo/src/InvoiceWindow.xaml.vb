@@ -16,11 +16,4 @@ Partial Public Class InvoiceWindow
     ''' object to one of these fields moves those handlers to that object, and assigning Nothing
     ''' detaches them.
     ''' </summary>
-    Friend WithEvents FATT01_WPF As InvoiceWindow
-    Friend WithEvents MainBorder As Border
-    Friend WithEvents BtnGoTarga As Button
-    Friend WithEvents TxtKM As TextBox
-    Friend WithEvents CheckBoxNonStampareNoteRighe As CheckBox
-    Friend WithEvents LabelModuloStampa As TextBlock
-    Friend WithEvents PanelTotali As WrapPanel
 End Class

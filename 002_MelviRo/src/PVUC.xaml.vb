@@ -13,15 +13,6 @@ Partial Public Class DdtDocumentWindow
     Dim KeyID As Long
     Dim ClsObj As LormeTo.DDTClienti
 
-    Friend WithEvents TxtCod As System.Windows.Controls.TextBlock
-    Friend WithEvents ComboCausale As System.Windows.Controls.ComboBox
-    Friend WithEvents UC_Documenti_CliFor1 As GarroNor.UCWPF_Documenti_CliFor
-    Friend WithEvents CheckBoxStampata As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxDaFatturare As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxFatturata As System.Windows.Controls.CheckBox
-    Friend WithEvents UC_ListWiewRighe As ClsB_BaseUC.UCWPF_SuperListView
-    Friend WithEvents UC_Documenti_DatiFatt1 As GarroNor.UCWPF_Documenti_DatiFatt
-    Friend WithEvents UC_Documenti_DatiSped1 As GarroNor.UCWPF_Documenti_DatiSped
 
     ''' <summary>
     ''' Imports lines from a customer spreadsheet in .xlsx format. The customer in the invoice field
