@@ -236,13 +236,13 @@ Partial Public Class JournalLineWindow
             For i = 1 To NRigheCampoMemo(StrDesc)
                 Try
                     FIMPOxDALRIVIK.ImpoDALRIVIK.DataComp = Conv(CampoMemoRigaColonna(StrDesc, i, 1, ";"), VariantType.String, "")
-                    FIMPOxDALRIVIK.ImpoDALRIVIK.DALRIVIK = Conv(CampoMemoRigaColonna(StrDesc, i, 2, ";"), VariantType.String, "")
+                    FIMPOxDALRIVIK.ImpoDALRIVIK.DalrivikCode = Conv(CampoMemoRigaColonna(StrDesc, i, 2, ";"), VariantType.String, "")
                     FIMPOxDALRIVIK.ImpoDALRIVIK.Impo = Conv(CampoMemoRigaColonna(StrDesc, i, 3, ";"), VariantType.Double, "")
                     If FIMPOxDALRIVIK.ImpoDALRIVIK.Impo > 0 Then
                         ' The key is the competence date as yyyymmdd plus the cost centre. Any
                         ' memo line that fails to parse or to add, such as a repeated key, is
                         ' skipped by the inner Catch, and the remaining lines still load.
-                        FIMPOxDALRIVIK.DalrivikCollection.Add(FIMPOxDALRIVIK.ImpoDALRIVIK, ConvD_AAAAMMGG(FIMPOxDALRIVIK.ImpoDALRIVIK.DataComp, False) + Conv(FIMPOxDALRIVIK.ImpoDALRIVIK.DALRIVIK, VariantType.String, ""))
+                        FIMPOxDALRIVIK.DalrivikCollection.Add(FIMPOxDALRIVIK.ImpoDALRIVIK, ConvD_AAAAMMGG(FIMPOxDALRIVIK.ImpoDALRIVIK.DataComp, False) + Conv(FIMPOxDALRIVIK.ImpoDALRIVIK.DalrivikCode, VariantType.String, ""))
                     End If
                 Catch ex As Exception
                 End Try
