@@ -217,7 +217,7 @@ Partial Public Module Gea
     End Function
 
     ''' <summary>Price x quantity less the three discounts in cascade, rounded to ValRound (0 = two decimals).</summary>
-    Public Function CalcolaImporto(ByVal Pre As GEA_Prezzi, ByVal Qta As Single, Optional ByVal ValRound As Single = 0) As Double
+    Public Function CalcolaImporto(ByVal Pre As GEA_Prezzi, Optional ByVal Qta As Single = 1, Optional ByVal ValRound As Single = 0) As Double
         Dim Imp As Double = Pre.Prezzo * Qta
         Imp = Imp * (1 - Pre.Sc1 / 100) * (1 - Pre.Sc2 / 100) * (1 - Pre.Sc3 / 100)
         Return Arrotonda(Imp, ValRound)
@@ -248,6 +248,11 @@ Partial Public Module Gea
         Dim Costo As Double = PrezzoAcquisto * (1 + PercCaloPeso / 100)
         If PrezzoVendita = 0 Then Return 0
         Return Arrotonda((PrezzoVendita - Costo) / PrezzoVendita * 100, 0.01)
+    End Function
+
+    ''' <summary>The same margin between two prices with discounts, taken net (price less discounts).</summary>
+    Public Function CalcolaMargine(ByVal PrezzoAcquisto As GEA_Prezzi, ByVal PrezzoVendita As GEA_Prezzi, Optional ByVal PercCaloPeso As Single = 0) As Double
+        Return CalcolaMargine(CalcolaImporto(PrezzoAcquisto, 1, 0.0001), CalcolaImporto(PrezzoVendita, 1, 0.0001), PercCaloPeso)
     End Function
 
     ''' <summary>Sale price with the margin Margine (% of the sale price) over the purchase price grown by the weight loss %, VAT added when PercIva is given.</summary>
@@ -909,6 +914,96 @@ Partial Public Module Gea
         R.Importo_InEuro = Arrotonda(Prodotto.Importo_InEuro * Rapporto, 0.01)
         Return R
     End Function
+#End Region
+
+    ''' <summary>Multiplies a size/colour quantity grid by a number, as GEAQTA_Moltiplica does for the grid of a quantity.</summary>
+    Public Function GEAQTA_Moltiplica(ByVal QT_TC As String, ByVal QtaMolt As Single) As String
+        Return GEAQTA_Operazione("*", QT_TC, Conv(QtaMolt, VariantType.String, ""))
+    End Function
+
+#Region " VAT of a document "
+    ''' <summary>
+    ''' Taxable amount, VAT and total of a document's rows (each row holds a Prodotto with its
+    ''' amount and VAT) plus the expenses ImportoSpese, taxed at PercIvaSpese under EsenzSpese (the
+    ''' counterpart's own code - customer's or supplier's as IsDocCliente says - when empty). VAT is
+    ''' computed and rounded on each rate's taxable sum; free-of-charge rows add no taxable amount.
+    ''' Returns a memo: taxable, VAT, total, then one line per rate "code|rate|taxable|VAT".
+    ''' </summary>
+    Public Function CalcolaIva(ByVal IsDocCliente As Boolean, ByVal CliFor As String, ByVal ImportoSpese As Double, ByVal Righe As Collection, ByVal Modo As String, Optional ByVal EsenzSpese As String = "", Optional ByVal A As Anag = Nothing, Optional ByVal NOTUSED As Boolean = True, Optional ByVal PercIvaSpese As Single = 0) As String
+        Dim Imponibili As New Dictionary(Of String, Double)
+        Dim Aliquote As New Dictionary(Of String, Single)
+        Dim Aggiungi = Sub(Esenz As String, Perc As Single, Importo As Double)
+                           Dim K As String = Conv(Esenz, VariantType.String, "") & "|" & Conv(Perc, VariantType.String, "")
+                           If Not Imponibili.ContainsKey(K) Then Imponibili(K) = 0 : Aliquote(K) = Perc
+                           Imponibili(K) += Importo
+                       End Sub
+        If Not Righe Is Nothing Then
+            For Each R As Object In Righe
+                Dim P As Documenti_Riga = R.Prodotto
+                If P.Iva.Omaggio Then Continue For
+                Aggiungi(P.Iva.Esenz, P.Iva.PercIVA, P.Importo)
+            Next
+        End If
+        If ImportoSpese <> 0 Then
+            If EsenzSpese = "" And CliFor <> "" Then
+                If A Is Nothing Then A = GetAnag(CliFor)
+                EsenzSpese = If(IsDocCliente, A.Esenz, A.Esenz_F)
+            End If
+            Aggiungi(EsenzSpese, PercIvaSpese, ImportoSpese)
+        End If
+        Dim TotImpon As Double = 0, TotImpos As Double = 0, Dettaglio As String = ""
+        For Each K As String In Imponibili.Keys
+            Dim Impon As Double = Arrotonda(Imponibili(K), 0.01)
+            Dim Impos As Double = Arrotonda(Impon * Aliquote(K) / 100, 0.01)
+            TotImpon += Impon
+            TotImpos += Impos
+            Dettaglio &= K & "|" & Conv(Impon, VariantType.String, "") & "|" & Conv(Impos, VariantType.String, "") & vbCrLf
+        Next
+        TotImpon = Arrotonda(TotImpon, 0.01)
+        TotImpos = Arrotonda(TotImpos, 0.01)
+        Return Conv(TotImpon, VariantType.String, "") & vbCrLf & Conv(TotImpos, VariantType.String, "") & vbCrLf & Conv(Arrotonda(TotImpon + TotImpos, 0.01), VariantType.String, "") & vbCrLf & Dettaglio
+    End Function
+#End Region
+
+#Region " Accounts "
+    ''' <summary>
+    ''' Kind of a ledger account as Conti.APCR gives it, from its flags: "A" asset, "P" liability,
+    ''' "C" cost, "R" revenue, "O" memorandum account; customer and supplier sub-masters are "A"/"P".
+    ''' </summary>
+    Public Function PianoConti_GetAPCR(ByVal CodPC As String, ByVal SottoMastro As String, ByVal Attivita As Boolean, ByVal Passivita As Boolean, ByVal Costo As Boolean, ByVal Ricavo As Boolean) As String
+        Dim R As String
+        If CodPC < GetGBL_PRIMOMASTROECO() Then
+            If SottoMastro = GetGBL_MASTROCLIENTE() Then Return "A"
+            If SottoMastro = GetGBL_MASTROFORNITORE() Then Return "P"
+            R = "A"
+            If Passivita Then R = "P"
+            If Attivita Then R = "A"
+        Else
+            R = "C"
+            If Ricavo Then R = "R"
+            If Costo Then R = "C"
+        End If
+        If Left(CodPC, 2) = GetGBL_MASTRO_CONTIORDINE() Then R = "O"
+        Return R
+    End Function
+
+    ''' <summary>The document number of an account item (partita), written as for the documents.</summary>
+    Public Function ConvertiNumDoc2Partita(ByVal NumDoc As GEA_Numero_Esterno) As String
+        Return ConvertiNumDocToDesc(NumDoc)
+    End Function
+#End Region
+
+#Region " Extraction windows in use "
+    ''' <summary>Windows that are filling their temporary extraction data, by name (taken on load, given back on close).</summary>
+    Public TemporaryExtractForm_Locked As New List(Of String)
+
+    Public Sub TemporaryExtractForm_Lock(ByVal NomeForm As String)
+        If Not TemporaryExtractForm_Locked.Contains(NomeForm) Then TemporaryExtractForm_Locked.Add(NomeForm)
+    End Sub
+
+    Public Sub TemporaryExtractForm_UnLock(ByVal NomeForm As String)
+        TemporaryExtractForm_Locked.Remove(NomeForm)
+    End Sub
 #End Region
 
 End Module
