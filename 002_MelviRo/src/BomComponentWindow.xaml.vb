@@ -25,11 +25,11 @@ Public Class BomComponentWindow
         '------------------------------
         txtHeader.Text = "Componenti usati per n." + Conv(QtaPezzi, VariantType.String, "") + " " + Conv(DescArt, VariantType.String, "") + " [" + Conv(CodArt, VariantType.String, "") + "]"
         '------------------------------
-        ALRINO.SetLinkTables(LinkTable1, GEA_SetLinkTable.Articolo_NEW_SEL, "Componente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTable2, GEA_SetLinkTable.Articolo_NEW_SEL, "Componente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTable3, GEA_SetLinkTable.Articolo_NEW_SEL, "Componente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTable4, GEA_SetLinkTable.Articolo_NEW_SEL, "Componente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTable5, GEA_SetLinkTable.Articolo_NEW_SEL, "Componente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable1, GEA_SetLinkTable.Magaz, "Componente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable2, GEA_SetLinkTable.Magaz, "Componente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable3, GEA_SetLinkTable.Magaz, "Componente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable4, GEA_SetLinkTable.Magaz, "Componente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable5, GEA_SetLinkTable.Magaz, "Componente", "", True, True, False)
         LinkTable1.TxtCod.Text = CodComp1
         LinkTable2.TxtCod.Text = CodComp2
         LinkTable3.TxtCod.Text = CodComp3

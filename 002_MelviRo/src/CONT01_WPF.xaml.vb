@@ -47,8 +47,8 @@ Public Class AccountEditWindow
         SetComboBox_TipologiaConto(ComboTipologia)
         SetComboBox_Esenzione(ComboEsenz)
         'Crea le link tables
-        SetLinkTables(LinkTableCEE_D, GEA_SetLinkTable.ContiCEE, "Conto CEE Dare")
-        SetLinkTables(LinkTableCEE_A, GEA_SetLinkTable.ContiCEE, "Conto CEE Avere")
+        SetLinkTables(LinkTableCEE_D, GEA_SetLinkTable.PianoCEE, "Conto CEE Dare")
+        SetLinkTables(LinkTableCEE_A, GEA_SetLinkTable.PianoCEE, "Conto CEE Avere")
 
         If [Global].GetGBL_MSG_TOOLTIP_SHOW Then
             UC_ListWiew.ToolTip = "La ripartizione per Centro di Costo permette di estrarre un bilancio personalizzato per DALRIVIK" & vbCrLf & _

@@ -42,7 +42,7 @@ Partial Public Class JournalLineWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         CreaBarraMenu()
 
-        ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.CONTOPAGARE_RICEVERE, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
         AddHandler LinkTableCodPC.CodChanged, AddressOf CodPCChanged
 
         Gea.SetComboBox_Esenzione(ComboEsenz)

@@ -18,7 +18,7 @@ Class SupplierInvoiceWindow
 
         AddHandler LinkTableForn.CodChanged, AddressOf AnagChanged
 
-        ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.PianoContDare)
+        ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.Contropartita)
         ' Preselects the default purchase ledger account.
         LinkTableCodPC.TxtCod.Text = Gea.GetGBL_CONTRACQ
 

@@ -90,7 +90,7 @@ Class AccountingEntryWindow
 
     UC_NumDoc.SetControl("Documento", False, 1000)
     UC_NumProt.SetControl("Protocollo", False, 0)
-    Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Clienti, "Cliente/Fornitore")
+    Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore")
     Call Gea.SetComboBox_Divisa(ComboDivisa)
 
     PanelAmministratore.Visibility = Windows.Visibility.Hidden
@@ -108,8 +108,8 @@ Class AccountingEntryWindow
     PanelInsert.Visibility = Windows.Visibility.Visible
     PanelInsert.Background = Brushes.DarkGray
 
-    Call ALRINO.SetLinkTables(LinkTable_RowCodPC_Dare, GEA_SetLinkTable.Piano_dei_conti, "Conto Dare")
-    Call ALRINO.SetLinkTables(LinkTable_RowCodPC_Avere, GEA_SetLinkTable.Piano_dei_conti, "Conto Avere")
+    Call ALRINO.SetLinkTables(LinkTable_RowCodPC_Dare, GEA_SetLinkTable.Contropartita, "Conto Dare")
+    Call ALRINO.SetLinkTables(LinkTable_RowCodPC_Avere, GEA_SetLinkTable.Contropartita, "Conto Avere")
 
     BtnInsertResiduo.ToolTip = "Residuo"
     LabelTotDare.Foreground = Brushes.Black

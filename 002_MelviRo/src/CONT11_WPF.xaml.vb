@@ -34,7 +34,7 @@ Partial Public Class ChartOfAccountsWindow
         '--------MENUBAR---------------------------------
         '------------------------------------------------
         '------------------------------------------------
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.IsSearch, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Search, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -49,7 +49,7 @@ Partial Public Class ChartOfAccountsWindow
 
         Call CreaBarraMenu()
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.IsComandoSQL, "", [Global].GlobalFileType.GBL_FOR_CONTI, New Conti("", Nothing, False, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", [Global].GlobalFileType.GBL_FOR_CONTI, New Conti("", Nothing, False, Nothing, Nothing))
 
 
         If GetGBL_MSG_TOOLTIP_SHOW() = True Then

@@ -34,7 +34,7 @@ Partial Public Class JournalEntriesWindow
 
         Call GeaForm.VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ListManager)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
@@ -49,7 +49,7 @@ Partial Public Class JournalEntriesWindow
         ComboBoxTipoEstr.SelectedIndex = 0
 
         Call Gea.SetComboBox_CausaleCont(ComboCausale)
-        Call AlriNo.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.PIANO_DEI_CONTI, , , True)
+        Call AlriNo.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.Contropartita, , , True)
 
         PanelDettaglio.Visibility = Visibility.Hidden
 
@@ -61,7 +61,7 @@ Partial Public Class JournalEntriesWindow
         LabelTotAvere.Foreground = Brushes.Black
         LabelSaldo.Foreground = Brushes.Black
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", [Global].GlobalFileType.FT_ALL, New MovimentoContabilita)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", [Global].GlobalFileType.FT_ALL, New MovimentoContabilita)
 
         Call CreaBarraMenu()
 
@@ -192,9 +192,9 @@ Partial Public Class JournalEntriesWindow
         V = V.GetKeyDefaultValue()
 
         If UCase(Microsoft.VisualBasic.Mid(IB, 1, 1)) = "P" Then
-            V.Tipo = GEA_TipoScadenze.FAT_ACQ
+            V.Tipo = GEA_TipoScadenze.Passive
         Else
-            V.Tipo = GEA_TipoScadenze.FAT_VEN
+            V.Tipo = GEA_TipoScadenze.Attive
         End If
 
         AlriNo.FormGestioneScadenza(V)

@@ -112,12 +112,12 @@ Partial Public Class CustomerOrderWindow
         ' The DDT section is not used on order documents.
         UC_Documenti_DatiSped1.PanelDDT.Visibility = Windows.Visibility.Collapsed
 
-        SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.MagazzinoPrelievoCarico, "Magazzino Prelievo/Carico Merce")
+        SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Magaz, "Magazzino Prelievo/Carico Merce")
         AddHandler LinkTable_Magaz.CodChanged, AddressOf MagazChanged
 
         UC_Documenti_Jolly1.SetControl(UC_Documenti_CliFor1)
 
-        SuperTextNomeFileCliFor.SetControl(UCWPF_SuperText.TypeOfText.Client_Forn_FileName, "Nome File Cliente/Fornitore", GlobalFileType.None)
+        SuperTextNomeFileCliFor.SetControl(UCWPF_SuperText.TypeOfText.File, "Nome File Cliente/Fornitore", GlobalFileType.None)
 
         ' Hidden for everyone except administrators, who see it read-only.
         PanelAmministratore.Visibility = Windows.Visibility.Collapsed
@@ -161,7 +161,7 @@ Partial Public Class CustomerOrderWindow
 
             PanelInsRighe.Background = Brushes.DarkGray
 
-            SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.ArticoliCodArtDescr, "Codice/Descrizione Articolo")
+            SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo")
             LinkTableCodArt.TxtDesc.Background = Brushes.White
             ' Descriptions typed in the quick-insert panel are limited to 50 characters.
             LinkTableCodArt.TxtDesc.MaxLength = 50

@@ -41,13 +41,13 @@ Partial Public Class DdtRowWindow
         AddHandler Me.UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler Me.UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Articoli, "Codice/Descrizione Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         Me.LinkTableCodArt.TxtDesc.Background = Brushes.White
         Me.LinkTableCodArt.TxtDesc.MaxLength = 50
 
         Gea.SetComboBox_Esenzione(Me.ComboEsenz)
 
-        ALRINO.SetLinkTables(Me.LinkTableContr, GEA_SetLinkTable.ContrVen, "", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableContr, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
 
         Gea.SetComboBox_Variante(Me.ComboVariante)
         If Not GBL_VARIANTI Then
@@ -370,7 +370,7 @@ Partial Public Class DdtRowWindow
 
             Dim Chiave As New Listino_Chiave
 
-            Chiave.Tipo = GEA_TipoListino.Vendita
+            Chiave.Tipo = GEA_TipoListino.Vendite
             Chiave.CliFor = Conv(Me.CodCliFor, VariantType.String, "")
             Chiave.Valuta = Conv(Me.Valuta, VariantType.String, "")
             Chiave.CodArt = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
@@ -380,7 +380,7 @@ Partial Public Class DdtRowWindow
             ' used instead of the customer's sales list.
             If Me.IsIntervento And GBL_LISTINI_PREZZOACQ_SUINTEVENTI Then
                 ' Per gli interventi si legge il listino di acquisto dell'articolo
-                Chiave.Tipo = GEA_TipoListino.Acquisto
+                Chiave.Tipo = GEA_TipoListino.Acquisti
                 Dim Maga As New Maga(Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, ""), False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 Chiave.CliFor = Conv(Maga.Forn, VariantType.String, "")
             End If

@@ -17,7 +17,7 @@ Public Class DocumentLineEntryWindow
     ''' <summary>
     ''' btnOk_Click builds a document only for Vendite (delivery note) and FattureClienti (invoice).
     ''' </summary>
-    Public TipoDoc As GEA_TipoDocumento = GEA_TipoDocumento.FattureClienti
+    Public TipoDoc As GEA_TipoDocumento = GEA_TipoDocumento.FatturaClienti
     Public Numero As Long = 0
     Public CliFor As String = ""
     Public Valuta As String = ""
@@ -122,9 +122,9 @@ Public Class DocumentLineEntryWindow
         Dim DDT As DDTClienti = Nothing
         Dim Fat As FatturaClienti = Nothing
         Select Case TipoDoc
-            Case GEA_TipoDocumento.Vendite
+            Case GEA_TipoDocumento.DDTClienti
                 DDT = New DDTClienti(Numero, True, Nothing, Nothing, Nothing, Nothing)
-            Case GEA_TipoDocumento.FattureClienti
+            Case GEA_TipoDocumento.FatturaClienti
                 Fat = New FatturaClienti(Numero, True, Nothing, Nothing, False, Nothing, Nothing, Nothing)
         End Select
 
@@ -140,9 +140,9 @@ Public Class DocumentLineEntryWindow
             If Art <> "" Then
                 Dim mRiga As Documenti_Riga = SetProdotto(Art, Qta)
                 Select Case TipoDoc
-                    Case GEA_TipoDocumento.Vendite
+                    Case GEA_TipoDocumento.DDTClienti
                         DDT.AggiungiRigaDaProdotto(mRiga)
-                    Case GEA_TipoDocumento.FattureClienti
+                    Case GEA_TipoDocumento.FatturaClienti
                         Fat.AggiungiRigaDaProdotto(mRiga)
                 End Select
             End If
@@ -152,14 +152,14 @@ Public Class DocumentLineEntryWindow
                                 "Verificare che nessun altro utente abbia il documento aperto"
 
         Select Case TipoDoc
-            Case GEA_TipoDocumento.Vendite
+            Case GEA_TipoDocumento.DDTClienti
                 ' A result above zero counts as a failed save. The window stays open and nothing
                 ' is committed.
                 If DDT.Salva(True, Nothing, Nothing, 0, True, True) > 0 Then
                     Messaggio(msgErrore, "", True, False, False)
                     Exit Sub
                 End If
-            Case GEA_TipoDocumento.FattureClienti
+            Case GEA_TipoDocumento.FatturaClienti
                 If Fat.Salva(True, Nothing, Nothing, 0, True, 0, True) > 0 Then
                     Messaggio(msgErrore, "", True, False, False)
                     Exit Sub
@@ -259,7 +259,7 @@ Public Class DocumentLineEntryWindow
     Private Function SetProdotto(Codice As String, Qta As Double) As Documenti_Riga
         Dim Riga As New Documenti_Riga
         Try
-            Riga = SetProdotto2(Codice, Qta, GEA_TipoListino.Vendita, CliFor, Valuta)
+            Riga = SetProdotto2(Codice, Qta, GEA_TipoListino.Vendite, CliFor, Valuta)
         Catch ex As Exception
         End Try
         Return Riga
@@ -286,7 +286,7 @@ Public Class DocumentLineEntryWindow
             Riga.Iva.Esenz = Prodotto.Esenz
 
             ' Sales lists post to the sales account, all other lists to the purchase account.
-            If TipoListino = GEA_TipoListino.Vendita Then
+            If TipoListino = GEA_TipoListino.Vendite Then
                 Riga.Contropartita = Prodotto.ContrVen
             Else
                 Riga.Contropartita = Prodotto.ContrAcq
@@ -303,7 +303,7 @@ Public Class DocumentLineEntryWindow
             ' Price list for this customer, currency and item, as of today.
             Dim Listino As New Listino(ListinoChiave, Nothing, Now.Date)
 
-            If ListinoChiave.Tipo = GEA_TipoListino.Vendita Then
+            If ListinoChiave.Tipo = GEA_TipoListino.Vendite Then
                 LabelNotePromo.Text = ""
                 ' CalcolaPrezzoFinito writes promotion text into LabelNotePromo, and that text is
                 ' read back below. The label therefore shows the last priced item's promotion, and

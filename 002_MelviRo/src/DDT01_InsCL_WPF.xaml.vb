@@ -36,7 +36,7 @@ Public Class ProcessCycleWindow
 
         txtHeader.Text = "Lavorazioni per n." + Conv(QtaPezzi, VariantType.String, "") + " " + Conv(DescArt, VariantType.String, "") + " [" + Conv(CodArt, VariantType.String, "") + "]"
 
-        ALRINO.SetLinkTables(LinkTableCodMP, GEA_SetLinkTable.Articoli, "Materia Prima", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodMP, GEA_SetLinkTable.Magaz, "Materia Prima", "", True, True, False)
 
         ' The combos are filled before LeggiMaga so that the stored variant and work centre can be
         ' selected among their items.

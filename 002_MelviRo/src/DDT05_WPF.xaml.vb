@@ -33,7 +33,7 @@ Public Class ServiceInvoiceWindow
 
         CreaBarraMenu()
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Cliente, "Cliente", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.ArticoliTipoAssistenza, "Codice/Descrizione Articolo o Tipo Assistenza", "", True, True, False)
         LinkTableCodArt.TxtDesc.Background = Media.Brushes.White
         ' This matches the length 35 used when binding Descri.
@@ -65,7 +65,7 @@ Public Class ServiceInvoiceWindow
         DataUltMod.IsEnabled = False
 
         ' Permesso Modifica Anagrafica (non di config)
-        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Modifica) = True Then
+        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Scrittura) = True Then
         Else
             ' Without edit permission the popup OK is hidden, and CreaBarraMenu adds no Funzioni
             ' menu.
@@ -88,7 +88,7 @@ Public Class ServiceInvoiceWindow
 
     Sub CreaBarraMenu()
         ' Menu delle funzioni
-        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Modifica) = True Then
+        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Scrittura) = True Then
             Dim mnuf As Controls.MenuItem
             mnuf = ClsB_Base.GlobalF35.Wpf_SetMenuItem("Funzioni", Nothing, "", "", Nothing, Nothing, "", Input.ModifierKeys.None, Input.Key.None)
             mnuf.Items.Add(ClsB_Base.GlobalF35.Wpf_SetMenuItem("Verifica e Invio Avviso di Scadenza", AddressOf AvvisoScadenza, "", "", Nothing, Nothing, "", Input.ModifierKeys.None, Input.Key.None))

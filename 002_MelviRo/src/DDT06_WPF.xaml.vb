@@ -23,14 +23,14 @@ Partial Public Class MaintenanceFeesWindow
     Private Sub DDT06_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         GlobalF35.SetWindow(Me, "Canoni Assistenza", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.MenuItem, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
         RBSospesiNO.IsChecked = True
-        ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
-        ALRINO.SetLinkTables(Me.LinkTableForn, GEA_SetLinkTable.AnagraficheClienti, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableForn, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         Me.DateTimeDaDataInizio.DateValue = Conv("01/01/2000", VariantType.Date)
         Me.DateTimeADataInizio.DateValue = Conv("31/12/2100", VariantType.Date)
         SetPanelAggAssistenza()

@@ -67,7 +67,7 @@ Partial Public Class DdtListWindow
         If TIPO_FORM = "I" Then [Global].VENDOR_SITE_HELP_PAGETOVIEW = "DDT11B"
 
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Elenchi)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -106,7 +106,7 @@ Partial Public Class DdtListWindow
 
         Gea.SetComboBox_Dipendente(ComboDipendente)
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.TestoSQL, , , New DDTClienti)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New DDTClienti)
 
         'Visualizzazione dipendente
         If Dipendente <> "" Then ComboDipendente.Text = Dipendente

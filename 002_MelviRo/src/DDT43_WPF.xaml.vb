@@ -17,7 +17,7 @@ Public Class DdtImportWindow
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
         'Set possibili valori MenuBar
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.DDT, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf StartImport
 
 
@@ -25,8 +25,8 @@ Public Class DdtImportWindow
         ' The blank entry lets the import run with no origin selected.
         ComboProven.Items.Add("")
 
-        SuperTextArchivio.SetControl(UCWPF_SuperText.TypeOfText.FILESelect, "File da Importare", GlobalFileType.TXT, Nothing)
-        SuperTextArchConf.SetControl(UCWPF_SuperText.TypeOfText.FILESelect, "File di configurazione", GlobalFileType.TXT, Nothing)
+        SuperTextArchivio.SetControl(UCWPF_SuperText.TypeOfText.File, "File da Importare", GlobalFileType.TXT, Nothing)
+        SuperTextArchConf.SetControl(UCWPF_SuperText.TypeOfText.File, "File di configurazione", GlobalFileType.TXT, Nothing)
 
         CheckBoxAbilitaTrans.IsChecked = True
         ' Without database transaction support the option is forced off and locked, so StartImport

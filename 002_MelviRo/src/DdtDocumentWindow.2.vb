@@ -19,7 +19,7 @@ Partial Public Class DdtDocumentWindow
         '----------------------------------------------------------------
 
 
-        If ClsB_Base.Form.IsFormPermit((Name), "", ClsB_Base.FormPermit_Verify.Write) = False Then
+        If ClsB_Base.Form.IsFormPermit((Name), "", ClsB_Base.FormPermit_Verify.Scrittura) = False Then
 
             Me.Cursor = System.Windows.Input.Cursors.Wait
 

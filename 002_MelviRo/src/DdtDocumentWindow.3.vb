@@ -92,7 +92,7 @@ Partial Public Class DdtDocumentWindow
     ''' </summary>
     Public Sub ScriviListino()
         Dim objChiave As New Listino_Chiave
-        objChiave.Tipo = LormeTo.GEA_TipoListino.Vendita
+        objChiave.Tipo = LormeTo.GEA_TipoListino.Vendite
         objChiave.CliFor = Conv(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, VariantType.String, "")
         objChiave.Valuta = Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Divisa, True)
         objChiave.CodArt = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")

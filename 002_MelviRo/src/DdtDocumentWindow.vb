@@ -21,7 +21,7 @@ Partial Public Class DdtDocumentWindow
 
         'GESTIONE MENUBAR PERLE
         Dim bPuoModificare As Boolean = False
-        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.MODIFICARE) = True Then
+        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) = True Then
             bPuoModificare = True
         End If
         ' The menu bar is given a new DDTClienti built with 0L, not ClsObj.
@@ -68,7 +68,7 @@ Partial Public Class DdtDocumentWindow
         Gea.SetComboBox_Dipendente(Me.ComboDipendente)
         ' Changing the transport or intervention start date also overwrites the document date.
         AddHandler Me.DateTimePicker_OraInizTrasp.DateChanged, AddressOf DataOraInizTrasp_DateChanged
-        ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.Magazzino, "Mag. Provenienza Merce", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.Magaz, "Mag. Provenienza Merce", "", True, True, False)
         AddHandler Me.LinkTable_Magaz.CodChanged, AddressOf MagazChanged
 
         ' Failures while clearing the effects are ignored, so they cannot stop the window from
@@ -119,7 +119,7 @@ Partial Public Class DdtDocumentWindow
             AddHandler Me.UC_ListWiewRighe.AllowInsRigheVeloci_Click, AddressOf ListView_AllowInsRigheVeloci
 
             PanelInsRighe.Background = Brushes.DarkGray
-            ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magazzino_Articolo, "Codice/Descrizione Articolo", "", True, True, False)
+            ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
             Me.LinkTableCodArt.TxtDesc.Background = Brushes.White
             ' Descriptions typed in quick entry are limited to 50 characters.
             Me.LinkTableCodArt.TxtDesc.MaxLength = 50
@@ -157,7 +157,7 @@ Partial Public Class DdtDocumentWindow
         End If
         ' This uses the same modify-permission check as the menu bar. Without that permission the
         ' popup has no OK button.
-        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.MODIFICARE) = False Then
+        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) = False Then
             UC_MenuBarPopup.BtnOK.Visibility = Visibility.Hidden
         End If
 

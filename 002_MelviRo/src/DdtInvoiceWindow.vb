@@ -28,7 +28,7 @@ Public Class DdtInvoiceWindow
         Call GlobalF35.SetWindow(Me, "Genera Fatture", True, True)
         Call GeaForm.VerificaCodiceIdentificazione(False)
 
-        Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Normale, Nothing, "")
+        Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         ' The menu bar's FGo event and the BtnConfirm_Genera button both run RunInvoicing.
         AddHandler UC_MenuBar.FGo, AddressOf RunInvoicing  'Add event handler 
@@ -37,7 +37,7 @@ Public Class DdtInvoiceWindow
         ' to.
         Call Gea.SetComboBox_Tipofattura(ComboTipoFattura, "F")
         Call SetComboBox_Value(ComboTipoFattura, Gea.GetGBL_TIPOFATTURA_FATTURA)
-        Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Solo Cliente", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Solo Cliente", "", True, True, False)
 
         CheckBoxDDT.IsChecked = True
         CheckBoxRicFisc.IsChecked = True

@@ -15,7 +15,7 @@ Partial Public Class CustomerOrderWindow
     Private IsInsert As Boolean
 
     Public Function FSave(Optional ChiediConferma As Boolean = True) As Boolean
-        If ClsB_Base.Form.IsFormPermit(Name, , FormPermit_Verify.write) = False Then
+        If ClsB_Base.Form.IsFormPermit(Name, , FormPermit_Verify.Scrittura) = False Then
             Call ClsB_Base.Global.Messaggio("Non si posseggono i permessi in scrittura")
             Return True
         End If

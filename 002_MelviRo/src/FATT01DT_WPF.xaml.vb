@@ -58,7 +58,7 @@ Public Class InvoiceRowEditor
         '------------------------
         '   link table
         '------------------------
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "Codice/Descrizione Articolo")
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo")
         LinkTableCodArt.TxtDesc.Background = Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
         Gea.SetComboBox_Dipendente(ComboDipendente)
@@ -112,7 +112,7 @@ Public Class InvoiceRowEditor
         '   LinkTable Comboboxes
         '----------------------------------------------------------------------
         Gea.SetComboBox_Esenzione(ComboEsenz)
-        ALRINO.SetLinkTables(LinkTableContr, GEA_SetLinkTable.Contropartite_Vendita)
+        ALRINO.SetLinkTables(LinkTableContr, GEA_SetLinkTable.Contropartita)
 
         '-----------------------------------------------------
         '   Radio Button Rif. Ricevuta Fiscale
@@ -503,7 +503,7 @@ Public Class InvoiceRowEditor
         Try
             ris = New Listino_Chiave()
             With ris
-                .Tipo = GEA_TipoListino.Vendita
+                .Tipo = GEA_TipoListino.Vendite
                 .CliFor = Conv(CodCliFor, VariantType.String)
                 .Valuta = Conv(Valuta, VariantType.String)
                 .CodArt = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)

@@ -255,7 +255,7 @@ Partial Public Class InvoiceWindow
 
                         ' INVIATA records only that the mail was handed over. As the prompt says,
                         ' acceptance or rejection arrives later by reply in the mailbox.
-                        ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.INVIATA, "")
+                        ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.InviataSDI, "")
                         SuperRadioButtonStato.SelectedIndex = ClsObj.StatoFattura
                     End If
                 Else
@@ -280,7 +280,7 @@ Partial Public Class InvoiceWindow
             ' Only the exact reply OK counts as success. Any other string is treated as an error
             ' text, translated and shown to the user.
             If Ritorno = "OK" Then
-                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.INVIATA, "")
+                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.InviataSDI, "")
                 SuperRadioButtonStato.SelectedIndex = ClsObj.StatoFattura
                 Call [Global].Messaggio("Operazione eseguita correttamente", "", True, False, False)
             Else
@@ -311,13 +311,13 @@ Partial Public Class InvoiceWindow
             ' the note MC, which the message explains as not delivered to the recipient. Any other
             ' reply is shown as error text and leaves the state unchanged.
             If Ritorno = "SCA" Then
-                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.SCARTATA, "")
+                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.RifiutataSDI, "")
                 SuperRadioButtonStato.SelectedIndex = ClsObj.StatoFattura
             ElseIf Ritorno = "OK" Then
-                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.ACCETTATA, "")
+                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.AccettataSDI, "")
                 SuperRadioButtonStato.SelectedIndex = ClsObj.StatoFattura
             ElseIf Ritorno = "OK_MC" Then
-                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.ACCETTATA, "MC")
+                ClsObj.CambiaStatoFattura(GEA_StatoFatturaClienti.AccettataSDI, "MC")
                 SuperRadioButtonStato.SelectedIndex = ClsObj.StatoFattura
                 Call [Global].Messaggio("Il documento è stato accettato ma non è stato consegnato al destinatario", "", True, False, False)
             Else

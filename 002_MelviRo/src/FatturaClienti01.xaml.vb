@@ -214,7 +214,7 @@ Partial Public Class InvoiceWindow
     Public Sub ScriviListino()
         Dim Chiave As Listino_Chiave
         Chiave = New Listino_Chiave()
-        Chiave.Tipo = GEA_TipoListino.Vendita
+        Chiave.Tipo = GEA_TipoListino.Vendite
         Chiave.CliFor = Conv(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, VariantType.String, "")
         Chiave.Valuta = GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Divisa, True)
         Chiave.CodArt = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")

@@ -240,7 +240,7 @@ Partial Public Class InvoiceWindow
         Opacity = 0.5
         Dim FrmRighe As New DocumentLineEntryWindow
         FrmRighe.Owner = Me
-        FrmRighe.TipoDoc = GEA_TipoDocumento.FatturaCliente
+        FrmRighe.TipoDoc = GEA_TipoDocumento.FatturaClienti
         FrmRighe.Numero = Kid
         FrmRighe.CliFor = ClsObj.CliForFat
         FrmRighe.Valuta = ClsObj.Valuta
@@ -310,7 +310,7 @@ Partial Public Class InvoiceWindow
             Opacity = 0.5
 
             Dim SearchDDT As New SelectDocument_WPF
-            SearchDDT.TipoDocumento = GEA_TipoDocumento.DdTCliente
+            SearchDDT.TipoDocumento = GEA_TipoDocumento.DDTClienti
             SearchDDT.TipoDocumentoModalita = "FATTURA"
             SearchDDT.InputCodCli = ClsObj.CliForDest
             If SearchDDT.ShowDialog = True Then
@@ -423,7 +423,7 @@ Partial Public Class InvoiceWindow
         Opacity = 0.5
 
         Dim SearchDDT As New SelectDocument_WPF
-        SearchDDT.TipoDocumento = GEA_TipoDocumento.FatturaCliente
+        SearchDDT.TipoDocumento = GEA_TipoDocumento.FatturaClienti
         SearchDDT.TipoDocumentoModalita = "DACOMPENSARE"
         SearchDDT.InputCodCli = ClsObj.CliForDest
         ' The selection is limited to documents up to this invoice's total.
@@ -506,10 +506,10 @@ Partial Public Class InvoiceWindow
         Opacity = 0.5
 
         Dim SearchDDT As New SelectDocument_WPF
-        SearchDDT.TipoDocumento = GEA_TipoDocumento.OrdineCliente
+        SearchDDT.TipoDocumento = GEA_TipoDocumento.OrdineClienti
         ' The optional flag switches the selection from orders to quotes.
         If Preventivi = True Then
-            SearchDDT.TipoDocumento = GEA_TipoDocumento.PreventivoCliente
+            SearchDDT.TipoDocumento = GEA_TipoDocumento.PreventivoClienti
         End If
         SearchDDT.InputCodCli = ClsObj.CliForDest
         If SearchDDT.ShowDialog = True Then

@@ -41,7 +41,7 @@ Public Class MAGA02DT_WPF
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.CodArt_Descr, "Codice/Descrizione Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
 
         Gea.SetComboBox_Variante(ComboVariante)
         If GBL_VARIANTI = False Then

@@ -52,8 +52,8 @@ Public Class StockMovementWindow
         'gestione ComboBox 
         SetComboBox_CausaleMagaz(ComboCausale)
         ' gestione LinkTables
-        SetLinkTables(LinkTableMagazProv, GEA_SetLinkTable.Magazzino, "Magazzino Provenienza")
-        SetLinkTables(LinkTableMagazDest, GEA_SetLinkTable.Magazzino, "Magazzino Destinazione")
+        SetLinkTables(LinkTableMagazProv, GEA_SetLinkTable.Magaz, "Magazzino Provenienza")
+        SetLinkTables(LinkTableMagazDest, GEA_SetLinkTable.Magaz, "Magazzino Destinazione")
         'Setting Progetto
         SetComboBox_Progetto(ComboProgetto)
         ' Setting Controllo Numero Documento
@@ -77,7 +77,7 @@ Public Class StockMovementWindow
             PanelInsRighe.Background = Brushes.DarkGray
 
             ' Setting Link table
-            SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articolo, "Codice/Descrizione Articolo")
+            SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo")
             SettaControlQta("")
             ' Setting Varianti 
             Call SetComboBox_Variante(ComboVariante)
@@ -424,7 +424,7 @@ Public Class StockMovementWindow
         Me.Opacity = 0.5
         ' Selezione dell'ordine da Importare
         Dim Finestra As New SelectDocument_WPF
-        Finestra.TipoDocumento = GEA_TipoDocumento.OrdineAcquisto
+        Finestra.TipoDocumento = GEA_TipoDocumento.OrdineFornitori
         Finestra.InputCodCli = ClsObj.MagazProv
         If Finestra.ShowDialog Then
             ' Orders are imported only if a selection is confirmed; the reload below runs either

@@ -54,7 +54,7 @@ Partial Public Class OrderListWindow
   Private Sub ORDI11_WPF_Loaded ( ByVal sender As Object , ByVal e As System . Windows . RoutedEventArgs ) Handles Me . Loaded
     GlobalF35.SetWindow ( Me, GetWindowTitle ( ), True, True )
     GeaForm . VerificaCodiceIdentificazione ( False )
-    Me.UC_MenuBar . SetControl ( UCWPF_MenuBar.TypeOfMenuBar.Lista, Nothing , "" )
+    Me.UC_MenuBar . SetControl ( UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing , "" )
     AddHandler Me.UC_MenuBar.FGo, AddressOf Me.FGo
     AddHandler Me.UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
     AddHandler Me.UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
@@ -72,14 +72,14 @@ Partial Public Class OrderListWindow
     Gea.SetComboBox_CausaleMagaz ( Me . ComboCausale )
     Gea.SetComboBox_StatoOrdine ( Me . ComboStato )
 
-    ALRINO . SetLinkTables ( Me.LinkTableCliFor, GEA_SetLinkTable.Anagrafica, "Cliente/Fornitore", "" , True , True, False )
+    ALRINO . SetLinkTables ( Me.LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "" , True , True, False )
     LinkTableCliFor.TxtDesc.Background = Brushes.White
 
     Gea.SetComboBox_Progetto ( Me.ComboProgetto )
     Gea.SetComboBox_Pagamento ( Me.ComboPagam )
     Gea.SetComboBox_CliFor ( Me.ComboAgente , GetGBL_LISTE_TIPOLOGIAANAG_AGENTE ( ) , 0 )
 
-    ALRINO . SetLinkTables ( Me.LinkTableArticolo, GEA_SetLinkTable.Articolo_CodA, "Articolo / Da Codice Articolo" , "" , True, True, False )
+    ALRINO . SetLinkTables ( Me.LinkTableArticolo, GEA_SetLinkTable.Magaz, "Articolo / Da Codice Articolo" , "" , True, True, False )
     LinkTableArticolo.TxtDesc.Background = Brushes.White
 
     Me.PanelDettagli.Visibility = Windows.Visibility.Hidden
@@ -107,7 +107,7 @@ Partial Public Class OrderListWindow
       TxtVsRif.Width = TxtVsRif.Width + 110
     End If
 
-    Me.SuperTextComandoSQL.SetControl ( UCWPF_SuperText.TypeOfText.SQLCommand, "", [Global].GlobalFileType.All, New OrdineClienti ( 0 , False , Nothing , Nothing , Nothing , Nothing ) )
+    Me.SuperTextComandoSQL.SetControl ( UCWPF_SuperText.TypeOfText.ComandoSQL, "", [Global].GlobalFileType.All, New OrdineClienti ( 0 , False , Nothing , Nothing , Nothing , Nothing ) )
 
     CreaBarraMenu ( )
 

@@ -51,9 +51,9 @@ Partial Public Class OrderStatusWindow
 
         SetComboBox_TipoOrdine(Me.ComboTipoOrdine, Me.AttiviPassivi)
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Clienti_Fornitori, "Cliente/Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         SetComboBox_Progetto(Me.ComboProgetto)
 
@@ -63,7 +63,7 @@ Partial Public Class OrderStatusWindow
         Me.DateTimeaDataRichConsegna.DateValue = ClsB_Base.Conv([Global].UltimoDelMese(Month(Now), Year(Now)), VariantType.Date, "")
 
         Me.RBEvasiNonEvasi.IsChecked = True
-        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Query_Select, "", GlobalFileType.OrdineClienti, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
+        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.OrdineClienti, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
 
         CreaBarraMenu()
 

@@ -543,10 +543,10 @@ Public Class OrderLineWindow
 
             If IsCliente = True Then
                 'listino vendita
-                PK.Tipo = GEA_TipoListino.Vendita
+                PK.Tipo = GEA_TipoListino.Vendite
             Else
                 'Listino Acquisto
-                PK.Tipo = GEA_TipoListino.Acquisto
+                PK.Tipo = GEA_TipoListino.Acquisti
             End If
 
             PK.CliFor = Conv(CodCliFor, VariantType.String, "")

@@ -44,7 +44,7 @@ Public Class BookingStatusWindow
         GarroNor.GeaForm.VerificaCodiceIdentificazione()
 
         '..........................................................................................impostiamo la barra menu
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.NORMAL)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         '................................................................................................impostiamo gli eventi
         AddHandler UC_MenuBar.FGo, AddressOf FGo

@@ -32,7 +32,7 @@ Public Class RentEditWindow
 
         CreaBarraMenu()
 
-        SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Clienti, "Cliente")
+        SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Anag, "Cliente")
         SetLinkTables(LinkTableRentObj, GEA_SetLinkTable.RentObj)
         AddHandler LinkTableRentObj.CodChanged, AddressOf RentObjChanged
 
@@ -49,7 +49,7 @@ Public Class RentEditWindow
             PanelKey.IsEnabled = False
         End If
 
-        If IsFormPermit(Me.Name, "", FormPermit_Verify.Modify) = False Then
+        If IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) = False Then
             btnOk.Visibility = Windows.Visibility.Hidden
         End If
 
@@ -64,7 +64,7 @@ Public Class RentEditWindow
 
         Dim MenuInsert As MenuItem
         ' Without modify permission, neither the OK button nor the functions menu is offered.
-        If IsFormPermit(Me.Name, "", FormPermit_Verify.Modify) Then
+        If IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) Then
             MenuInsert = Wpf_SetMenuItem("Funzioni", Nothing)
             MenuInsert.Items.Add(Wpf_SetMenuItem("Ricalcola Prezzo", AddressOf BTNTOTAL_Prezzo_Click))
             MenuInsert.Items.Add(Wpf_SetMenuItem("Fattura Prenotazione", AddressOf FatturaPren))

@@ -27,7 +27,7 @@ Partial Public Class InvoiceDetailWindow
 		AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
 		AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-		GarroNor.ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.MASTRO, "", "", True, True, False)
+		GarroNor.ALRINO.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
 		AddHandler LinkTableCodPC.CodChanged, AddressOf CodPCChanged
 
 		' The non-deductible VAT share is hidden on sales invoices but is still bound.

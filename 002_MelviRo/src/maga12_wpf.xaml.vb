@@ -29,7 +29,7 @@ Partial Public Class StockMovementsWindow
 
         GlobalF35.SetWindow(Me, "Elenco Movimenti di Magazzino")
         GeaForm.VerificaCodiceIdentificazione()
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Elenco)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
         AddHandler UC_MenuBar.FGo, AddressOf LoadGrid
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -45,7 +45,7 @@ Partial Public Class StockMovementsWindow
 
         Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino")
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino")
         ' When the user profile restricts the visible warehouse, the code is forced and the field
         ' is locked.
         If Gea.Profili_VisualizzaSoloMagaz() <> "" Then
@@ -53,8 +53,8 @@ Partial Public Class StockMovementsWindow
             LinkTableMagaz.IsEnabled = False
         End If
         If InStr(UCase([Global].COMPANY_NAME), "OVALE") > 0 Then LinkTableMagaz.TxtCod.Text = GetGBL_MAGAZ()
-        ALRINO.SetLinkTables(LinkTableMagazProvDest, GEA_SetLinkTable.Magazzino, "Provenienza/Destinazione")
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo)
+        ALRINO.SetLinkTables(LinkTableMagazProvDest, GEA_SetLinkTable.Magaz, "Provenienza/Destinazione")
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
 
         Gea.SetComboBox_Variante(ComboVariante)
         If Not Gea.GBL_VARIANTI Then PanelVariante.Visibility = Visibility.Collapsed
@@ -76,7 +76,7 @@ Partial Public Class StockMovementsWindow
 
         'Campo di testo SQL
         Dim Gf As New MovimentoMagazzino
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.MemoSQL_1, "", GlobalFileType.All, Gf)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.All, Gf)
 
         LabelTotCar.Foreground = Brushes.Black
         LabelTotScar.Foreground = Brushes.Black

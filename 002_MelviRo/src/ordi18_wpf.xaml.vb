@@ -43,7 +43,7 @@ Partial Public Class OrdersListWindow
 
         Call VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.DocumentList)
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         ' Link agli eventi della MenuBar
         AddHandler UC_MenuBar.FGo, Sub() LoadGrid(True, False)
@@ -78,7 +78,7 @@ Partial Public Class OrdersListWindow
         Me.DateTimeADataDoc.DateValue = Conv(Now.Date, VariantType.Date)
         ' By default only requests not yet fulfilled are listed.
         Me.RBEvasiNonEvasi.IsChecked = True
-        Me.SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.SuperTestoSQL, "", GlobalFileType.NONE, New WWW_ECommerce(0, False))
+        Me.SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.NONE, New WWW_ECommerce(0, False))
         Call CreaBarraMenu()
         PanelSel.Visibility = Visibility.Visible
         ' Without automatic loading, the grid waits for the user to start the search.

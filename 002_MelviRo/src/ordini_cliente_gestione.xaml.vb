@@ -53,9 +53,9 @@ Partial Public Class CustomerOrderWindow
 
         Dim Chiave As New Listino_Chiave
         If Me.IsCliente Then
-            Chiave.Tipo = GEA_TipoListino.Cliente
+            Chiave.Tipo = GEA_TipoListino.Vendite
         Else
-            Chiave.Tipo = GEA_TipoListino.Fornitore
+            Chiave.Tipo = GEA_TipoListino.Acquisti
         End If
         Chiave.CliFor = Conv(UC_Documenti_CliFor1.LinkTableCliForFatt.TxtCod.Text, VariantType.String, "")
         Chiave.Valuta = GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Divisa, True)
