@@ -36,27 +36,27 @@ Public Class ProcessCycleWindow
 
         txtHeader.Text = "Lavorazioni per n." + Conv(QtaPezzi, VariantType.String, "") + " " + Conv(DescArt, VariantType.String, "") + " [" + Conv(CodArt, VariantType.String, "") + "]"
 
-        ALRINO.SetLinkTables(LinkTableCodMP, GEA_SetLinkTable.Articoli, "Materia Prima", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodMP, GEA_SetLinkTable.Magaz, "Materia Prima", "", True, True, False)
 
         ' The combos are filled before LeggiMaga so that the stored variant and work centre can be
         ' selected among their items.
-        AmountCalculator.SetComboBox_TipoArt(ComboTipoArt)
-        AmountCalculator.SetComboBox_Variante(ComboVariante1)
-        AmountCalculator.SetComboBox_Variante(ComboVariante2)
-        AmountCalculator.SetComboBox_Variante(ComboVariante3)
-        AmountCalculator.SetComboBox_Variante(ComboVariante4)
-        AmountCalculator.SetComboBox_Variante(ComboVariante5)
-        AmountCalculator.SetComboBox_Variante(ComboVariante6)
-        AmountCalculator.SetComboBox_Variante(ComboVariante7)
-        AmountCalculator.SetComboBox_Variante(ComboVariante8)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK1)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK2)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK3)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK4)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK5)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK6)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK7)
-        AmountCalculator.SetComboBox_DALRIVIK(ComboDALRIVIK8)
+        Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Gea.SetComboBox_Variante(ComboVariante1)
+        Gea.SetComboBox_Variante(ComboVariante2)
+        Gea.SetComboBox_Variante(ComboVariante3)
+        Gea.SetComboBox_Variante(ComboVariante4)
+        Gea.SetComboBox_Variante(ComboVariante5)
+        Gea.SetComboBox_Variante(ComboVariante6)
+        Gea.SetComboBox_Variante(ComboVariante7)
+        Gea.SetComboBox_Variante(ComboVariante8)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK1)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK2)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK3)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK4)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK5)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK6)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK7)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK8)
 
         ' Rows with no stored operation keep "0" as their time.
         TextBox1.Text = "0"
