@@ -39,7 +39,7 @@ Partial Public Class TrialBalanceWindow
     Private Sub CONT14_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GlobalF35.SetWindow(Me, "Bilancio di verifica", True, True)
         Call GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.TypeMenuNothing, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         ' The lock taken here is released by the Closed handler using the same window name.
@@ -60,8 +60,8 @@ Partial Public Class TrialBalanceWindow
         Me.DateTimeDaDataEstr.DateValue = Conv("01/01/" & AnnoSerialePartenza, VariantType.Date, "")
         Me.DateTimeADataEstr.DateValue = Conv("31/12/" & AnnoSerialePartenza, VariantType.Date, "")
 
-        Call ALRINO.SetLinkTables(LinkTableDaConto, GEA_SetLinkTable.Conto, "Da conto", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableAConto, GEA_SetLinkTable.Conto, "A conto", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableDaConto, GEA_SetLinkTable.Contropartita, "Da conto", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableAConto, GEA_SetLinkTable.Contropartita, "A conto", "", True, True, False)
 
         ' The order of these items fixes the SelectedIndex values that StampaBilancio maps to "S",
         ' "NOC", "A" and "CEE".

@@ -35,8 +35,8 @@ Partial Public Class RateiRiscontiWindow
         '-------------------------------------
         CreaBarraMenu()
         '-------------------------------------
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.NonSelezionata, "Cliente/Fornitore", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.RateiRisconti, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
         '-------------------------------------
         Gea.SetRadioButton_CostoRicavo(SuperRadioButtonCostoRicavo)
         Gea.SetRadioButton_PagamentoAntPost(SuperRadioButtonAntPost)
@@ -58,7 +58,7 @@ Partial Public Class RateiRiscontiWindow
             PanelKey.IsEnabled = False
         End If
         '-------------------------------------
-        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Modifica) = False Then
+        If Form.IsFormPermit(Me.Name, "", FormPermit_Verify.Scrittura) = False Then
             btnOk.Visibility = Windows.Visibility.Hidden
         End If
         '-------------------------------------

@@ -9,7 +9,6 @@ Imports LormeTo.Gea
 Imports ClsB_Base.IO
 Imports System.Net.Mail
 Imports System.ComponentModel
-Imports LormeTo.Gea
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports ClsB_Base.Enums.BaseEnums
@@ -93,7 +92,7 @@ Public Class PaymentDeadlinesWindow
         '
         ' Inizializzazione barra dei menu
         '
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.SuperList, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -107,7 +106,7 @@ Public Class PaymentDeadlinesWindow
         '
         Gea.SetComboBox_TipoScadenze(ComboTipo)
         Gea.SetComboBox_Modalita(ComboModalita)
-        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.CliFor, "Debitore/Creditore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Debitore/Creditore", "", True, True, False)
         Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE())
         Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
         Gea.SetComboBox_Progetto(ComboProgetto)
@@ -151,7 +150,7 @@ Public Class PaymentDeadlinesWindow
         Label_Totali.Text = ""
         UC_ListWiew.Visibility = Windows.Visibility.Collapsed
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.FunctionSQL, "", GlobalFileType.AllFile, New LormeTo.Scadenzario())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.AllFile, New LormeTo.Scadenzario())
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", Global.ClsB_Base.GlobalLanguage.Language_IT)
@@ -960,7 +959,7 @@ Public Class PaymentDeadlinesWindow
                                         CodPC = NewCliFor.ContoCliente
                                     End If
                                     If Me.ComboTipo.Text <> "PASSIVE" Then
-                                        If GetGBL_OPZIONEEFFETTI() = LormeTo.Gea_Constants.ParamPath_OpzioneEffetti.EFFETTIDAPRESENTARE Then
+                                        If GetGBL_OPZIONEEFFETTI() = 1 Then
                                             If NewModalita = "RB" Or NewModalita = "TR" Or Modalita_RBATT = "RI" Then
                                                 CodPC = GBL_CONTOEFFETTIDAPRES
                                             End If

@@ -35,14 +35,14 @@ Public Class AccrualsDeferralsWindow
         ' CONTROLLO IDENTIFICATIVO IVA E FISCALE
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Elenco, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
 
         ' SELECTION
-        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.PianoDeiContiPerMovCont, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
 
         RBCR_Tutti.IsChecked = True
         DateTimeDataChiusura.DateValue = Conv("31/12/" & (Year(Now) - 1), VariantType.Date, "")
@@ -50,7 +50,7 @@ Public Class AccrualsDeferralsWindow
             DateTimeDataChiusura.DateValue = Conv("31/12/" & Year(Now), VariantType.Date, "")
         End If
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Select, "", GlobalFileType.None, New RateiRisconti(""))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.None, New RateiRisconti(""))
 
         CreaBarraMenu()
 

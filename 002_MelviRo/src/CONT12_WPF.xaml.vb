@@ -34,7 +34,7 @@ Partial Public Class JournalEntriesWindow
 
         Call GeaForm.VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ListManager)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
@@ -48,8 +48,8 @@ Partial Public Class JournalEntriesWindow
         ComboBoxTipoEstr.Items.Add(ClsB_Base.Global.Traduci("Bilancio", GlobalLanguage.BASIC))
         ComboBoxTipoEstr.SelectedIndex = 0
 
-        Call AmountCalculator.SetComboBox_CausaleCont(ComboCausale)
-        Call AlriNo.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.PIANO_DEI_CONTI, , , True)
+        Call Gea.SetComboBox_CausaleCont(ComboCausale)
+        Call AlriNo.SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.Contropartita, , , True)
 
         PanelDettaglio.Visibility = Visibility.Hidden
 
@@ -61,7 +61,7 @@ Partial Public Class JournalEntriesWindow
         LabelTotAvere.Foreground = Brushes.Black
         LabelSaldo.Foreground = Brushes.Black
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", [Global].GlobalFileType.FT_ALL, New MovimentoContabilita)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", [Global].GlobalFileType.FT_ALL, New MovimentoContabilita)
 
         Call CreaBarraMenu()
 
@@ -182,7 +182,7 @@ Partial Public Class JournalEntriesWindow
 
     Public Sub InsIncPag(ByVal IB As String)
 
-        If AmountCalculator.IsStartVersion Then
+        If Gea.IsStartVersion Then
             Call InsIncPag_GNSTART(IB)
             Exit Sub
         End If
@@ -192,9 +192,9 @@ Partial Public Class JournalEntriesWindow
         V = V.GetKeyDefaultValue()
 
         If UCase(Microsoft.VisualBasic.Mid(IB, 1, 1)) = "P" Then
-            V.Tipo = GEA_TipoScadenze.FAT_ACQ
+            V.Tipo = GEA_TipoScadenze.Passive
         Else
-            V.Tipo = GEA_TipoScadenze.FAT_VEN
+            V.Tipo = GEA_TipoScadenze.Attive
         End If
 
         AlriNo.FormGestioneScadenza(V)
@@ -236,7 +236,7 @@ Partial Public Class JournalEntriesWindow
             Exit Sub
         End If
 
-        Anag = AmountCalculator.GetAnag(TotNumDoc)
+        Anag = Gea.GetAnag(TotNumDoc)
 
         Contocoge = ""
         If Pagamento = True Then
@@ -246,28 +246,28 @@ Partial Public Class JournalEntriesWindow
         End If
 
         CodicePc = ""
-        CodicePcSuperconto = AmountCalculator.GBL_CONTOCASSA
+        CodicePcSuperconto = Gea.GBL_CONTOCASSA
 
         CodicePc = GlobForm.LoadSearchForm("TA_CONTOCORRENTE", "TA_COD", "TA_BANCA", "", "", "Conto Corrente (Annulla=CASSA)", "", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         If CodicePc <> "" Then
-            CodicePcSuperconto = AmountCalculator.GBL_MASTROBANCHE & CodicePc
+            CodicePcSuperconto = Gea.GBL_MASTROBANCHE & CodicePc
         End If
 
         NUMMOVCONT = 0
         M = Nothing
         R = Nothing
 
-        NUMMOVCONT = AmountCalculator.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
+        NUMMOVCONT = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
 
         M = New MovimentoContabilita(NUMMOVCONT, True)
 
-        M.Causale = AmountCalculator.GetGBL_CAUSCONT_INCASSO
+        M.Causale = Gea.GetGBL_CAUSCONT_INCASSO
 
         If Pagamento = True Then
-            M.Causale = AmountCalculator.GetGBL_CAUSCONT_PAGAMENTO
+            M.Causale = Gea.GetGBL_CAUSCONT_PAGAMENTO
         Else
-            M.Causale = AmountCalculator.GetGBL_CAUSCONT_INCASSO
+            M.Causale = Gea.GetGBL_CAUSCONT_INCASSO
         End If
 
         M.DataComp = Now.Date

@@ -33,19 +33,19 @@ Public Class ServiceInvoiceWindow
 
         CreaBarraMenu()
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Cliente, "Cliente", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.ArticoliTipoAssistenza, "Codice/Descrizione Articolo o Tipo Assistenza", "", True, True, False)
         LinkTableCodArt.TxtDesc.Background = Media.Brushes.White
         ' This matches the length 35 used when binding Descri.
         LinkTableCodArt.TxtDesc.MaxLength = 35
 
-        LormeTo.AmountCalculator.SetComboBox_Variante(ComboVariante)
-        If LormeTo.AmountCalculator.GBL_VARIANTI = False Then
+        LormeTo.Gea.SetComboBox_Variante(ComboVariante)
+        If LormeTo.Gea.GBL_VARIANTI = False Then
             ' Hidden, not Collapsed, so the wrap layout keeps the same spacing.
             PanelVariante.Visibility = Visibility.Hidden
         End If
-        LormeTo.AmountCalculator.SetComboBox_Esenzione(ComboEsenz)
-        If LormeTo.AmountCalculator.GBL_PROVVIGIONI = False Then
+        LormeTo.Gea.SetComboBox_Esenzione(ComboEsenz)
+        If LormeTo.Gea.GBL_PROVVIGIONI = False Then
             PanelProvvigioni.Visibility = Visibility.Hidden
         End If
 
@@ -65,7 +65,7 @@ Public Class ServiceInvoiceWindow
         DataUltMod.IsEnabled = False
 
         ' Permesso Modifica Anagrafica (non di config)
-        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Modifica) = True Then
+        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Scrittura) = True Then
         Else
             ' Without edit permission the popup OK is hidden, and CreaBarraMenu adds no Funzioni
             ' menu.
@@ -88,7 +88,7 @@ Public Class ServiceInvoiceWindow
 
     Sub CreaBarraMenu()
         ' Menu delle funzioni
-        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Modifica) = True Then
+        If ClsB_Base.Form.IsFormPermit(Name, "", ClsB_Base.FormPermit_Verify.Scrittura) = True Then
             Dim mnuf As Controls.MenuItem
             mnuf = ClsB_Base.GlobalF35.Wpf_SetMenuItem("Funzioni", Nothing, "", "", Nothing, Nothing, "", Input.ModifierKeys.None, Input.Key.None)
             mnuf.Items.Add(ClsB_Base.GlobalF35.Wpf_SetMenuItem("Verifica e Invio Avviso di Scadenza", AddressOf AvvisoScadenza, "", "", Nothing, Nothing, "", Input.ModifierKeys.None, Input.Key.None))
@@ -229,7 +229,7 @@ Public Class ServiceInvoiceWindow
 
             ' crea fattura con il prodotto di servizio assistenza
             Dim OFat As New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
-            OFat.TipoDocumento = LormeTo.AmountCalculator.GBL_TIPOFATTURA_FATTURA
+            OFat.TipoDocumento = LormeTo.Gea.GBL_TIPOFATTURA_FATTURA
             OFat.Num_Es.Data = Cls.GetChiave.DataFatturazione
             OFat.DataReg = Cls.GetChiave.DataFatturazione
             OFat.DataComp = Cls.GetChiave.DataFatturazione
@@ -241,7 +241,7 @@ Public Class ServiceInvoiceWindow
             ' Under this company-name check the invoice becomes a pro-forma dated today, and its
             ' lines are built here instead of by CreaRigaFatturazione.
             If UCase(Mid(ClsB_Base.Global.GetCOMPANY_NAME, 1, 15)) = "VERDI GIANLUIGI" Then
-                OFat.TipoDocumento = LormeTo.AmountCalculator.GBL_TIPOFATTURA_FATTURAPROFORMA
+                OFat.TipoDocumento = LormeTo.Gea.GBL_TIPOFATTURA_FATTURAPROFORMA
                 OFat.Num_Es.Data = Now.Date
                 OFat.DataReg = Now.Date
                 OFat.DataComp = Now.Date

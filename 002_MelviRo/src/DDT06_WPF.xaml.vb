@@ -23,20 +23,20 @@ Partial Public Class MaintenanceFeesWindow
     Private Sub DDT06_WPF_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         GlobalF35.SetWindow(Me, "Canoni Assistenza", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.MenuItem, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
         RBSospesiNO.IsChecked = True
-        ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
-        ALRINO.SetLinkTables(Me.LinkTableForn, GEA_SetLinkTable.AnagraficheClienti, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableForn, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         Me.DateTimeDaDataInizio.DateValue = Conv("01/01/2000", VariantType.Date)
         Me.DateTimeADataInizio.DateValue = Conv("31/12/2100", VariantType.Date)
         SetPanelAggAssistenza()
         ListKey = ListKey.GetKeyDefaultValue
         SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Assistenza, New Assistenza)
-        If AmountCalculator.GBL_VARIANTI Then
+        If Gea.GBL_VARIANTI Then
             ReDim Preserve SoloCampi(UBound(SoloCampi) + 1)
             SoloCampi(UBound(SoloCampi)) = "AS_VAR"
         End If
@@ -269,7 +269,7 @@ Partial Public Class MaintenanceFeesWindow
                             MESS &= Riga & Chr(13) & Chr(10)
                         Next
 
-                        Dim IS_SEND As Integer = AmountCalculator.InvioEMail_e_LogComunicazione(COMPANY_EMAIL, Conv(MailTo, VariantType.String), SUBJ, MESS, "", "", "", "", False, False, False)
+                        Dim IS_SEND As Integer = Gea.InvioEMail_e_LogComunicazione(COMPANY_EMAIL, Conv(MailTo, VariantType.String), SUBJ, MESS, "", "", "", "", False, False, False)
                         If IS_SEND = 0 Then
                         Else
                             ReDim Preserve ARR(UBound(ARR) + 1)
@@ -329,7 +329,7 @@ Partial Public Class MaintenanceFeesWindow
             RVAL.Var = ""
             RVAL.Var = Conv(DRV.Item("AS_VAR"), VariantType.String)
         Catch ex As Exception
-            If AmountCalculator.GetGBL_VARIANTI Then
+            If Gea.GetGBL_VARIANTI Then
                 GetPK_COlOK = False
             End If
         End Try
@@ -433,7 +433,7 @@ Partial Public Class MaintenanceFeesWindow
             TxtSc3.Text = "0"
             TxtProvvAg.Text = "0"
             TxtProvvSub.Text = "0"
-            If AmountCalculator.GBL_PROVVIGIONI = False Then
+            If Gea.GBL_PROVVIGIONI = False Then
                 BtnAggProvv.Visibility = Visibility.Collapsed
             End If
         Else

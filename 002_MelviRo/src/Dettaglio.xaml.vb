@@ -4,20 +4,18 @@ Imports ClsB_Base.Attributi.Attributi
 Imports ClsB_Base.Collection_T
 Imports ClsB_BaseUC.UCBase_tabellaWPF
 Imports LormeTo.base.Partite.INDIRIZZI_DI_CONSEGNA
-Imports GarroNor.NumDocPanel
+Imports GarroNor.NumberDocControl
 Imports System.Windows.Markup
 
 Partial Public Class CustomerOrderWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents TxtCod As System.Windows.Controls.TextBlock
-    Friend WithEvents UC_NumDoc As GarroNor.NumDocPanel
 
     Private KeyID As Long
     Private IsInsert As Boolean
 
     Public Function FSave(Optional ChiediConferma As Boolean = True) As Boolean
-        If ClsB_Base.Form.IsFormPermit(Name, , FormPermit_Verify.write) = False Then
+        If ClsB_Base.Form.IsFormPermit(Name, , FormPermit_Verify.Scrittura) = False Then
             Call ClsB_Base.Global.Messaggio("Non si posseggono i permessi in scrittura")
             Return True
         End If

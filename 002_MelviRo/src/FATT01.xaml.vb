@@ -3,7 +3,7 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 Imports ClsB_Base.DB_EXEC
 Imports LormeTo
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports LormeTo.ALRINO
 Imports GarroNor.GeaForm
 Imports GarroNor.ALRINO
@@ -33,46 +33,6 @@ Partial Public Class InvoiceWindow
     Dim wPrezzoLetto As Double = 0.0 '--- serve a verificare le condizioni praticate ai clienti
     '----------------------------------------------------------
 
-    Friend WithEvents UC_MenuBar As ClsB_BaseUC.UCWPF_MenuBarGestione
-    Friend WithEvents PanelKey As System.Windows.Controls.WrapPanel
-    Friend WithEvents TxtCod As System.Windows.Controls.TextBlock
-    Friend WithEvents PanelAutoff As System.Windows.Controls.StackPanel
-    Friend WithEvents ComboTipoFattura As System.Windows.Controls.ComboBox
-    Friend WithEvents UC_NumDoc As GarroNor.NumDocPanel
-    Friend WithEvents DateTimeDataReg As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents CheckBoxNotUpdatable As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxStampata As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxFatturata As System.Windows.Controls.CheckBox
-    Friend WithEvents UC_Documenti_CliFor1 As GarroNor.UCWPF_Documenti_CliFor
-    Friend WithEvents SuperRadioButtonStato As ClsB_BaseUC.UCWPF_RadioButton
-    Friend WithEvents PanelAmministratore As System.Windows.Controls.WrapPanel
-    Friend WithEvents TxtOperatore As System.Windows.Controls.TextBox
-    Friend WithEvents TxtRifMovCont As System.Windows.Controls.TextBox
-    Friend WithEvents TxtRifMovMag As System.Windows.Controls.TextBox
-    Friend WithEvents DateTimeDataUltMod As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents UC_ListWiewRighe As ClsB_BaseUC.UCWPF_SuperListView
-    Friend WithEvents PanelInsRighe As System.Windows.Controls.WrapPanel
-    Friend WithEvents LinkTableCodArt As ClsB_BaseUC.UCWPF_LinkTable
-    Friend WithEvents UC_Qta As GarroNor.UCWPF_Quantita
-    Friend WithEvents UC_Prezzo As GarroNor.UCWPF_Prezzo
-    Friend WithEvents TxtPercProvvAg As System.Windows.Controls.TextBox
-    Friend WithEvents TxtPercProvvSub As System.Windows.Controls.TextBox
-    Friend WithEvents TxtLottoInsRighe As System.Windows.Controls.TextBox
-    Friend WithEvents BtnInsertRow As System.Windows.Controls.Button
-    Friend WithEvents BTNRicDatiPA As System.Windows.Controls.Button
-    Friend WithEvents PanelDataLiqIVA As System.Windows.Controls.StackPanel
-    Friend WithEvents UC_NumPartita As GarroNor.NumDocPanel
-    Friend WithEvents UC_Documenti_DatiFatt1 As GarroNor.UCWPF_Documenti_DatiFatt
-    Friend WithEvents ComboContoCorrente As System.Windows.Controls.ComboBox
-    Friend WithEvents PanelCodiceMAV As System.Windows.Controls.StackPanel
-    Friend WithEvents LinkTable_Magaz As ClsB_BaseUC.UCWPF_LinkTable
-    Friend WithEvents UC_Documenti_DatiSped1 As GarroNor.UCWPF_Documenti_DatiSped
-    Friend WithEvents UC_Documenti_Jolly1 As GarroNor.UCWPF_Documenti_Jolly
-    Friend WithEvents SuperTextNomeFileAllegato1_XmlEFatt As ClsB_BaseUC.UCWPF_SuperText
-    Friend WithEvents UC_MenuBarPopup As ClsB_BaseUC.UCWPF_MenuBarPopup
-    Friend WithEvents LabelTotImpon As System.Windows.Controls.TextBlock
-    Friend WithEvents LabelTotImpos As System.Windows.Controls.TextBlock
-    Friend WithEvents LabelTotFat As System.Windows.Controls.TextBlock
 
     '---------------------------------------------------------------------------------------------
     '---------------------------------------------------------------------------------------------
@@ -128,11 +88,11 @@ Partial Public Class InvoiceWindow
 
         UC_NumDoc.SetControl("Documento", True, 1000)
         UC_NumPartita.SetControl("Partita", False, 1000)
-        AmountCalculator.SetComboBox_Tipofattura(ComboTipoFattura, "F")
+        Gea.SetComboBox_Tipofattura(ComboTipoFattura, "F")
 
-        LormeTo.AmountCalculator.SetRadioButton_StatoFatturaClienti(SuperRadioButtonStato)
+        LormeTo.Gea.SetRadioButton_StatoFatturaClienti(SuperRadioButtonStato)
 
-        AmountCalculator.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
 
         UC_Documenti_CliFor1.SetControl(True, True, "F")
         AddHandler UC_Documenti_CliFor1.CodCliForFattChanged, AddressOf CodCliForFattChanged
@@ -146,9 +106,9 @@ Partial Public Class InvoiceWindow
         AddHandler UC_Documenti_DatiSped1.CalcolaAspettoColliPeso, AddressOf CalcolaAspettoColliPeso
         UC_Documenti_Jolly1.SetControl(UC_Documenti_CliFor1)
 
-        GarroNor.ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.SetLinkTable_Magazzini, "Magazzino Provenienza Merce", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Magaz, "Magazzino Provenienza Merce", "", True, True, False)
 
-        SuperTextNomeFileAllegato1_XmlEFatt.SetControl(UCWPF_SuperText.TypeOfText.SuperString, "Nome File da allegare", GlobalFileType.GlobalFileTye_XmlFattElettronica)
+        SuperTextNomeFileAllegato1_XmlEFatt.SetControl(UCWPF_SuperText.TypeOfText.SimpleText, "Nome File da allegare", GlobalFileType.GlobalFileTye_XmlFattElettronica)
 
 
         PanelAmministratore.Visibility = Windows.Visibility.Hidden
@@ -164,12 +124,12 @@ Partial Public Class InvoiceWindow
         End If
 
         ' Sale prices are hidden when the user may not see them.
-        If Not AmountCalculator.VisualizzaPrezziVendita() Then
+        If Not Gea.VisualizzaPrezziVendita() Then
             UC_Prezzo.Visibility = Windows.Visibility.Hidden
         End If
 
         ' The VAT settlement date panel is shown only when the matching global setting is on.
-        If Not AmountCalculator.GetGBL_LIQIVAxDATADOC_DATAUTENTE() Then
+        If Not Gea.GetGBL_LIQIVAxDATADOC_DATAUTENTE() Then
             PanelDataLiqIVA.Visibility = Windows.Visibility.Hidden
         End If
         CheckBoxNotUpdatable.Foreground = Brushes.Navy
@@ -208,7 +168,7 @@ Partial Public Class InvoiceWindow
 
             SettaControlQta("")
             ' The quantity starts at the global default quantity.
-            UC_Qta.Quantita = AmountCalculator.GEAQTA_SetQta(UC_Qta.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
+            UC_Qta.Quantita = Gea.GEAQTA_SetQta(UC_Qta.Quantita, GBL_DEFAULTQTA, GBL_DEFAULTQTA)
 
             UC_Prezzo.TxtPrezzo.Text = "0" '< prezzo
             UC_Prezzo.TxtSc1.Text = "0"

@@ -2,7 +2,7 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 Imports ClsB_Base
 
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports LormeTo
 Imports GarroNor
 
@@ -15,16 +15,6 @@ Imports System.Windows.Input
 Partial Public Class InvoiceWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents LabelTipoFattura As System.Windows.Controls.TextBlock
-    Friend WithEvents TxtRitAcc As System.Windows.Controls.TextBox
-    Friend WithEvents TxtRitCassaProf As System.Windows.Controls.TextBox
-    Friend WithEvents CheckBoxIVAxCassa As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxSplitPayment As System.Windows.Controls.CheckBox
-    Friend WithEvents DateTimeDataLiqProvv As ClsB_BaseUC.UCWPF_Date
-    Friend WithEvents TxtCodiciMAV As System.Windows.Controls.TextBox
-    Friend WithEvents PanelDatiSped As System.Windows.Controls.WrapPanel
-    Friend WithEvents TxtNote As System.Windows.Controls.TextBox
-    Friend WithEvents ComboModuloStampa As System.Windows.Controls.ComboBox
 
 
     Public Function GetPDFName() As String
@@ -142,7 +132,7 @@ Partial Public Class InvoiceWindow
 
         ' While the threshold is positive, codes shorter than it are ignored so partial typing
         ' doesn't load defaults. A threshold of 0 disables the check.
-        If (LormeTo.AmountCalculator.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.AmountCalculator.GBL_MINCAR_ANAG) Then
+        If (LormeTo.Gea.GBL_MINCAR_ANAG > 0 And Cod.Length < LormeTo.Gea.GBL_MINCAR_ANAG) Then
             Exit Sub
         End If
 
@@ -161,7 +151,7 @@ Partial Public Class InvoiceWindow
             If WCF.NOTEFATTURAESTERO <> "" Then
                 TxtNote.Text = WCF.NOTEFATTURAESTERO
             Else
-                TxtNote.Text = LormeTo.AmountCalculator.GBL_NOTEFATTURE
+                TxtNote.Text = LormeTo.Gea.GBL_NOTEFATTURE
             End If
 
             UC_Documenti_DatiSped1.TxtPercConai.Text = Conv(WCF.PercConai, VariantType.String, "")
@@ -389,7 +379,7 @@ Partial Public Class InvoiceWindow
     End Sub
 
     Public Sub DatiFatt_CodCliforFatChanged(ByVal NewCod As String)
-        If (LormeTo.AmountCalculator.GBL_MINCAR_ANAG > 0 And NewCod.Length < LormeTo.AmountCalculator.GBL_MINCAR_ANAG) Then
+        If (LormeTo.Gea.GBL_MINCAR_ANAG > 0 And NewCod.Length < LormeTo.Gea.GBL_MINCAR_ANAG) Then
             Exit Sub
         End If
 

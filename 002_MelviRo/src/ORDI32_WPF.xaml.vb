@@ -4,7 +4,7 @@ Imports ClsB_Base
 Imports LormeTo
 Imports ClsB_BaseUC.UCWPF_MenuBar
 Imports ClsB_BaseUC
-Imports LormeTo.AmountCalculator
+Imports LormeTo.Gea
 Imports GarroNor
 Imports System.Windows.Controls
 
@@ -51,9 +51,9 @@ Partial Public Class OrderStatusWindow
 
         SetComboBox_TipoOrdine(Me.ComboTipoOrdine, Me.AttiviPassivi)
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Clienti_Fornitori, "Cliente/Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         SetComboBox_Progetto(Me.ComboProgetto)
 
@@ -63,7 +63,7 @@ Partial Public Class OrderStatusWindow
         Me.DateTimeaDataRichConsegna.DateValue = ClsB_Base.Conv([Global].UltimoDelMese(Month(Now), Year(Now)), VariantType.Date, "")
 
         Me.RBEvasiNonEvasi.IsChecked = True
-        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Query_Select, "", GlobalFileType.OrdineClienti, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
+        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.OrdineClienti, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
 
         CreaBarraMenu()
 
@@ -182,7 +182,7 @@ Partial Public Class OrderStatusWindow
 
         Dim objOrdine As New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing)
         If (Me.AttiviPassivi = "P") Then
-            objOrdine.TipoDocumento = AmountCalculator.GetGBL_TIPOORDINE_ORDFOR
+            objOrdine.TipoDocumento = Gea.GetGBL_TIPOORDINE_ORDFOR
         End If
         objOrdine.UCWPF_SLV_StatoAvanzamentoOrdini(ComponiSELEZ, Me.UC_ListWiew, Nothing, Me.LinkTableCodArt.TxtCod.Text, Me.LinkTableCliFor.TxtCod.Text, Me)
 

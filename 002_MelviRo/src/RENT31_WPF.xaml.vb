@@ -44,14 +44,14 @@ Public Class BookingStatusWindow
         GarroNor.GeaForm.VerificaCodiceIdentificazione()
 
         '..........................................................................................impostiamo la barra menu
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.NORMAL)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         '................................................................................................impostiamo gli eventi
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_ListWiew.Selection_Click_Cella, AddressOf LV_Selection_Cella
 
         '.............................................................................................impostiamo le combobox
-        AmountCalculator.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_Categoria(ComboCategoria)
 
         '...........................................................................................impostiamo le date base
         DateTimeDaData.DateValue = DateSerial(Year(Now), Month(Now), 1)

@@ -304,7 +304,7 @@ Public Module ALRINO
                         ObjType = objAssembly.GetType(ClassName)
                         Dim AddInModule As ClsB_Base.Global.iBF_AddInModule
                         AddInModule = Activator.CreateInstance(ObjType)
-                        ret = AddInModule.SetSearch("FATT11")
+                        ret = AddInModule.SetSearch("FATT11", "", Nothing)
                         If ret <> "" Then
                             TB.Text = ret
                         End If
@@ -788,6 +788,16 @@ Public Module ALRINO
             msg = msg & Traduci("Questa utility deve essere richiesta a") & " " & VENDOR_EMAIL
 
             Messaggio(msg)
+        End If
+    End Sub
+    ''' <summary>
+    ''' Ends the program, closing the WPF application when there is one.
+    ''' </summary>
+    Public Sub End_AlriNo()
+        If System.Windows.Application.Current IsNot Nothing Then
+            System.Windows.Application.Current.Shutdown()
+        Else
+            Environment.Exit(0)
         End If
     End Sub
     Public Sub Tools_EseguiMDBConvert(Optional ByVal ConnStr As String = "")
