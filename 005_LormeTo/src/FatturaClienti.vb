@@ -160,7 +160,7 @@ Partial Public Class FatturaClienti
 
     End Sub
 
-    <CLSCompliant(False)> Public Sub Load_Details(Optional ByVal ListViewWpf_FatturaCliente_Riga As ClsB_BaseUC.UCWPF_SuperListView = Nothing)
+    Public Sub Load_Details(Optional ByVal ListViewWpf_FatturaCliente_Riga As Object = Nothing)
 
         IgnoreLinkTableDetails = False
 

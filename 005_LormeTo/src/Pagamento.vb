@@ -50,7 +50,7 @@ Public Class Pagamento
 
     Protected Overrides Sub TrattaListaChiavi(ByVal TIPO As TipoTrattaCampi)
         ' TA_COD is the single primary key, at most 3 characters.
-        Call TrattaCampi(TIPO, ListPrimaryKeys, "TA_COD", _Codice, vbString, 3, "Codice" & vbCrLf & "Il codice identifica in modo univoco una registrazione" & vbCrLf & "E' obbligatorio e non sono ammesse più registrazioni con lo stesso codice")
+        Call TrattaCampi(TIPO, ListPrimaryKeys, "TA_COD", _Codice, "", 3, "Codice" & vbCrLf & "Il codice identifica in modo univoco una registrazione" & vbCrLf & "E' obbligatorio e non sono ammesse più registrazioni con lo stesso codice")
         '--------
         WindowGestione_PKey = _Codice
     End Sub
@@ -58,33 +58,33 @@ Public Class Pagamento
     Protected Overrides Sub TrattaListaCampi(ByVal TIPO As TipoTrattaCampi)
         Dim xApp As String
         '----
-        Call TrattaCampi(TIPO, ListFields, "TA_DESCRI", Descrizione, vbString, 30, "Descrizione" & vbCrLf & "La descrizione indicata può comparire sulla stampa dei documenti")
+        Call TrattaCampi(TIPO, ListFields, "TA_DESCRI", Descrizione, "", 30, "Descrizione" & vbCrLf & "La descrizione indicata può comparire sulla stampa dei documenti")
         '---
         xApp = "Modalità (RB=Riba/BO=Bonifico)" & vbCrLf & "'RB' per i pagamenti con Ricevuta Bancaria" & vbCrLf & "'BO' per i pagamenti con Bonifico" & vbCrLf & "'RD' per tutte le altre modalità, non gestite in automatico"
-        Call TrattaCampi(TIPO, ListFields, "TA_MODALITA", Modalita, vbString, 2, xApp, "RD")
+        Call TrattaCampi(TIPO, ListFields, "TA_MODALITA", Modalita, "RD", 2, xApp)
         '--------
 
         xApp = "Indicare i giorni di scadenza che saranno calcolati dalla data di emissione del documento"
         ' The offsets are days from the document date, read by CalcolaScadenze in 360-day and
         ' 30-day blocks. A slot after the first counts only when it is greater than 0.
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_1", GGScad(1), vbInteger, 5, "GG 1^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_2", GGScad(2), vbInteger, 5, "GG 2^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_3", GGScad(3), vbInteger, 5, "GG 3^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_4", GGScad(4), vbInteger, 5, "GG 4^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_5", GGScad(5), vbInteger, 5, "GG 5^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_6", GGScad(6), vbInteger, 5, "GG 6^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_7", GGScad(7), vbInteger, 5, "GG 7^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_8", GGScad(8), vbInteger, 5, "GG 8^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_9", GGScad(9), vbInteger, 5, "GG 9^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_10", GGScad(10), vbInteger, 5, "GG 10^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_11", GGScad(11), vbInteger, 5, "GG 11^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_12", GGScad(12), vbInteger, 5, "GG 12^Scadenza" & vbCrLf & xApp)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_13", GGScad(13), vbInteger, 32000)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_14", GGScad(14), vbInteger, 32000)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_15", GGScad(15), vbInteger, 32000)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_16", GGScad(16), vbInteger, 32000)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_17", GGScad(17), vbInteger, 32000)
-        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_18", GGScad(18), vbInteger, 32000)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_1", GGScad(1), 0, 5, "GG 1^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_2", GGScad(2), 0, 5, "GG 2^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_3", GGScad(3), 0, 5, "GG 3^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_4", GGScad(4), 0, 5, "GG 4^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_5", GGScad(5), 0, 5, "GG 5^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_6", GGScad(6), 0, 5, "GG 6^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_7", GGScad(7), 0, 5, "GG 7^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_8", GGScad(8), 0, 5, "GG 8^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_9", GGScad(9), 0, 5, "GG 9^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_10", GGScad(10), 0, 5, "GG 10^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_11", GGScad(11), 0, 5, "GG 11^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_12", GGScad(12), 0, 5, "GG 12^Scadenza" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_13", GGScad(13), 0, 32000)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_14", GGScad(14), 0, 32000)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_15", GGScad(15), 0, 32000)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_16", GGScad(16), 0, 32000)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_17", GGScad(17), 0, 32000)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGSCAD_18", GGScad(18), 0, 32000)
 
         xApp = "Indicare il giorno di pagamento del mese dopo aver sommato il numero di giorni previsti dalla rata" & vbCrLf & _
         "  0 = Indica il che il pagamento deve sempre avvenire lo stesso giorno dell'amissione del documento" & vbCrLf & _
@@ -98,16 +98,16 @@ Public Class Pagamento
         "viene gestita nella scheda dell'anagrafica cliente"
         ' 0 keeps the computed date, 1-29 is a fixed pay day, 30 is month end, and 31-59 is month
         ' end plus GGPag-30 days.
-        Call TrattaCampi(TIPO, ListFields, "TA_GGPAG", GGPag, vbInteger, 5, "GG Pagamento (30=Fine mese / >30=FM+GG))" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_GGPAG", GGPag, 0, 5, "GG Pagamento (30=Fine mese / >30=FM+GG))" & vbCrLf & xApp)
 
-        Call TrattaCampi(TIPO, ListFields, "TA_SCCASSA", ScontoCassa, vbInteger, 5, "% Sconto" & vbCrLf & "Applica una percentuale di sconto sulla rata calcolata" & vbCrLf & "Usato solitamente per i pagamenti cash o con scadenze molto brevi")
-        Call TrattaCampi(TIPO, ListFields, "TA_SPINCASSO", SpIncasso, vbInteger, 5, "Spese Incasso" & vbCrLf & "Addebita l'importo indicato come spesa di incasso")
+        Call TrattaCampi(TIPO, ListFields, "TA_SCCASSA", ScontoCassa, 0, 5, "% Sconto" & vbCrLf & "Applica una percentuale di sconto sulla rata calcolata" & vbCrLf & "Usato solitamente per i pagamenti cash o con scadenze molto brevi")
+        Call TrattaCampi(TIPO, ListFields, "TA_SPINCASSO", SpIncasso, 0, 5, "Spese Incasso" & vbCrLf & "Addebita l'importo indicato come spesa di incasso")
 
         xApp = "Identifica il pagamento nella fattura elettronica" & vbCrLf & "I valori dei codici sono definiti dal Sistema Di Interscambio" & vbCrLf & _
             "Per maggiori informazioni si consulti" & vbCrLf & _
             "http://fatturapa.gov.it/export/fatturazione/it/index.htm"
-        Call TrattaCampi(TIPO, ListFields, "TA_FPA_TIPO", FPA_Tipo, vbString, 10, "Condizioni su Efattura" & vbCrLf & xApp, "TP01")
-        Call TrattaCampi(TIPO, ListFields, "TA_FPA_MODALITA", FPA_Modalita, vbString, 10, "Modalità su Efattura" & vbCrLf & xApp, "MP05")
+        Call TrattaCampi(TIPO, ListFields, "TA_FPA_TIPO", FPA_Tipo, "TP01", 10, "Condizioni su Efattura" & vbCrLf & xApp)
+        Call TrattaCampi(TIPO, ListFields, "TA_FPA_MODALITA", FPA_Modalita, "MP05", 10, "Modalità su Efattura" & vbCrLf & xApp)
     End Sub
 
     Public Function Elimina(ByVal CodInput As String, Optional ByVal DeleteDetails As Boolean = True, Optional ByVal LabelValidate As Object = Nothing, Optional ByVal NoVerify As Boolean = True) As Integer

@@ -48,4 +48,82 @@ Public Class EntityTests
         Assert.Equal(0L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM BO_TESTATA")))
     End Sub
 
+    <Fact>
+    Public Sub Article_WithPrices_IsSavedAndReadBack()
+        Dim M As New Maga
+        M.Descri = "VITE M8"
+        M.Forn = "F01"
+        M.PrezzoVendita.Prezzo = 12.5
+        M.PrezzoAcquisto.Prezzo = 8
+        Assert.Equal(0, M.Salva(True, Nothing, Nothing, "VM8", False, True))
+        Dim R As New Maga("VM8", False, True)
+        Assert.True(R.Exist)
+        Assert.Equal("VITE M8", R.Descri)
+        Assert.Equal(12.5, R.PrezzoVendita.Prezzo)
+        Assert.Equal(8.0, R.PrezzoAcquisto.Prezzo)
+    End Sub
+
+    <Fact>
+    Public Sub Invoice_TwoRatesGiveTotalsVatAndInstalments()
+        Dim P As New Pagamento
+        P.Descrizione = "30-60 GG"
+        P.GGScad(1) = 30
+        P.GGScad(2) = 60
+        Assert.Equal(0, P.Salva(True, Nothing, Nothing, "P36"))
+        Dim F As New FatturaClienti
+        F.Pagam = "P36"
+        F.Num_Es.Data = New Date(2026, 1, 15)
+        F.FattureCliente_Righe.Add(Riga(2, 50, 22))
+        F.FattureCliente_Righe.Add(Riga(1, 100, 10))
+        F.Valorizza()
+        Assert.Equal(200.0, F.GetTotImpon())
+        Assert.Equal(32.0, F.GetTotImpos())
+        Assert.Equal(232.0, F.GetTotDaPagare())
+        Assert.Equal(2, F.GetColl_Valorizza_IVA().Count)
+        Assert.Equal(2, F.CollScadenze.Count)
+        Dim S1 As Scadenze = F.CollScadenze(1)
+        Dim S2 As Scadenze = F.CollScadenze(2)
+        Assert.Equal(232.0, S1.ImpRata + S2.ImpRata)
+        Assert.Equal(New Date(2026, 2, 15), S1.DataScad)
+        Assert.Equal(New Date(2026, 3, 15), S2.DataScad)
+    End Sub
+
+    Private Function Riga(ByVal Qta As Single, ByVal Prezzo As Double, ByVal PercIVA As Single) As FattureCliente_Riga
+        Dim R As New FattureCliente_Riga
+        R.SetDefault()
+        R.Prodotto.DescrArt = "Riga IVA " & PercIVA
+        R.Prodotto.Qta.Qta = Qta
+        R.Prodotto.Pre.Prezzo = Prezzo
+        R.Prodotto.Iva.PercIVA = PercIVA
+        Return R
+    End Function
+
+    <Fact>
+    Public Sub DeliveryNote_InvoicingStopsAtTheLicenceDateCheck()
+        ' An invoice made from a delivery note refers to it, so its date must pass IsValidDateDoc,
+        ' which without a licence it never does: the invoice is rolled back and the note stays open.
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "BIANCHI SPA"
+        A.Cliente = True
+        Assert.Equal(0, A.Salva(True))
+        Dim D As New DDTClienti
+        D.CliForFat = A.Codice
+        D.Num_Es.Data = New Date(2026, 3, 2)
+        D.DocumentoStampato = True
+        D.DaFatturare = True
+        Dim R As New DDTCliente_Riga
+        R.SetDefault()
+        R.Prodotto.DescrArt = "Consegna"
+        R.Prodotto.Qta.Qta = 3
+        R.Prodotto.Pre.Prezzo = 10
+        R.Prodotto.Iva.PercIVA = 22
+        D.DDTCliente_Righe.Add(R)
+        Assert.Equal(0, D.Salva(True, Nothing, Nothing, 0, True))
+        Dim Elenco As New Collection
+        Elenco.Add(D.Numero)
+        Assert.Equal("ERROR", D.GeneraFattureDaDDT_Veloce_CreaNewFatt(Elenco, "", New Date(2026, 3, 31), System.IO.Path.GetTempFileName(), True))
+        Assert.Equal(0L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM FA_TFAT")))
+        Assert.False(New DDTClienti(D.Numero).Fatturata)
+    End Sub
+
 End Class
