@@ -368,6 +368,125 @@ Partial Public Class DBClass
         End If
     End Sub
 
+    ''' <summary>
+    ''' Prints the record on the layout NameOfPrint: the fields placed by Print_LoadModuleCollection_DefaultValue
+    ''' (or as saved for the class in TA_STAMPE / its XML), and the rows of RowsDetails as text lines inside the
+    ''' COLL.DETAILSPACE area, in the columns of the layout NameOfPrint_DETAIL. Fields of page 0 go on every page.
+    ''' </summary>
+    Public Sub Print(ByVal NameOfPrint As String, ByVal TableDetails As String, ByVal RowsDetails As Collection, Optional ByVal NOT_USED As Object = Nothing)
+        Dim P As Object = Print_SetDefaultPrinter(Printer.TypePrint.Graphic)
+        If P Is Nothing Then Exit Sub
+
+        ' Layout: the fields of the class, the defaults of the print, then the settings saved for it
+        ClearCollection(PrintListField)
+        ClearCollection(PrintListField_Detail)
+        ReDim PrintListField_FieldNameOrderByPriority(0)
+        TrattaListaChiavi(TipoTrattaCampi.PrintSetting)
+        TrattaListaCampi(TipoTrattaCampi.PrintSetting)
+        Dim CM As New DbClass_Module(Me.GetType.ToString, NameOfPrint)
+        Print_LoadModuleCollection_DefaultValue(CM, NameOfPrint)
+        Dim Campi As New Collection
+        Dim Spazio As New DbClass_Module_Struct
+        For Each F As DbClass_Module_Struct In PrintListField
+            F = CM.CaptureValue(F)
+            If F.FieldName = "COLL.DETAILSPACE" Then Spazio = F Else Campi.Add(F)
+        Next
+        CM.Close()
+
+        ClearCollection(PrintCollectionValue)
+        TrattaListaChiavi(TipoTrattaCampi.PrintCapture)
+        TrattaListaCampi(TipoTrattaCampi.PrintCapture)
+
+        ' Rows and their column heading, fields in the order of their column (POSX_IN)
+        ClearCollection(Print_DetailLine)
+        Print_DetailHeader = ""
+        If RowsDetails IsNot Nothing AndAlso RowsDetails.Count > 0 Then
+            CurrentTableDatails = TableDetails
+            TrattaDettagliListaCampi(TipoTrattaCampi.PrintSetting, RowsDetails(1), "")
+            Dim CMD As New DbClass_Module(Me.GetType.ToString, NameOfPrint & "_DETAIL")
+            Print_LoadModuleCollection_Detail_DefaultValue(CMD, NameOfPrint & "_DETAIL")
+            Print_LoadDetailsPrintLine(NameOfPrint, CMD, TableDetails, RowsDetails)
+            Dim Colonne(200) As String
+            For Each F As DbClass_Module_Struct In PrintListField_Detail
+                F = CMD.CaptureValue(F, "", "")
+                If F.POSX_IN > 0 And F.POSX_IN <= 200 Then
+                    If F.Length = 0 Then F.Length = 10
+                    Colonne(CInt(F.POSX_IN)) = ConvSSFixedLength(If(F.PrintHeader, F.DescFieldName, ""), F.Length, False)
+                End If
+            Next
+            CMD.Close()
+            For Each C As String In Colonne
+                If C IsNot Nothing Then Print_DetailHeader &= C & " "
+            Next
+        End If
+
+        Dim H As Single = Print_AltezzaInterlinea(Print_HeightStandardFont_Detail, Spazio.FontSize)
+        Dim RighePerPagina As Integer = 0
+        If Spazio.POSY_END > Spazio.POSY_IN Then RighePerPagina = Int((Spazio.POSY_END - Spazio.POSY_IN) / H) - If(Spazio.PrintHeader, 1, 0)
+        Dim Pagine As Integer = 1
+        If RighePerPagina > 0 Then Pagine = Math.Max(1, -Int(-Print_DetailLine.Count / RighePerPagina))
+
+        Dim R As Integer = 0
+        For Pagina As Integer = 1 To Pagine
+            If Pagina > 1 Then P.AddAfterPage()
+            For Each F As DbClass_Module_Struct In Campi
+                If (F.Page = 0 Or F.Page = Pagina) And (F.POSX_IN > 0 Or F.POSY_IN > 0) Then Print_StampaCampo(P, Print_StampaCampo_ModificaPrintField(F), Pagina)
+            Next
+            If RighePerPagina > 0 Then
+                Dim Y As Single = Spazio.POSY_IN
+                If Spazio.PrintHeader Then
+                    P.AddText(Print_DetailHeader, Spazio.POSX_IN, Y, Spazio.POSX_END, Y + H, "Courier New", Spazio.Header_FontSize, True)
+                    Y += H
+                End If
+                For N As Integer = 1 To RighePerPagina
+                    If R >= Print_DetailLine.Count Then Exit For
+                    R += 1
+                    P.AddText(Print_DetailLine(R), Spazio.POSX_IN, Y, Spazio.POSX_END, Y + H, "Courier New", Spazio.FontSize)
+                    Y += H
+                Next
+                If Spazio.PrintLine Then P.AddRect(Spazio.POSX_IN, Spazio.POSY_IN, Spazio.POSX_END, Spazio.POSY_END)
+            End If
+        Next
+
+        Print_Allegati(P)
+        Stampa_DbClassEseguiStampa(P, PrinterOffice_PDF, True)
+    End Sub
+
+    ''' <summary>
+    ''' One field of the layout: its heading, its value over Lines lines (an image or barcode by Type), its box.
+    ''' A field whose start and end have the same height is a line.
+    ''' </summary>
+    Private Sub Print_StampaCampo(ByVal P As Object, ByVal F As DbClass_Module_Struct, ByVal Pagina As Integer)
+        If F.POSY_END = F.POSY_IN And F.POSX_END > F.POSX_IN Then
+            P.AddLine(F.POSX_IN, F.POSY_IN, F.POSX_END, F.POSY_END)
+            Exit Sub
+        End If
+        Dim Valore As String = Print_PreparaCampo(F, Pagina)
+        Dim Y As Single = F.POSY_IN
+        If F.PrintHeader And F.DescFieldName <> "" Then
+            P.AddText(F.DescFieldName, F.POSX_IN + 0.05, Y, 0, 0, F.Header_FontName, F.Header_FontSize, F.Header_Bold)
+            Y += Print_AltezzaInterlinea(Print_HeightStandardFont, F.Header_FontSize)
+        End If
+        Select Case F.Type
+            Case DbClass_Module_Struct_Type.Image
+                If TypeOf Print_PreparaCampo_Valore Is Byte() Then
+                    P.AddImageFromByteArray(Print_PreparaCampo_Valore, F.FieldName, F.POSX_IN, Y, F.POSX_END, F.POSY_END)
+                ElseIf Valore <> "" Then
+                    P.AddImage(Valore, F.POSX_IN, Y, F.POSX_END, F.POSY_END)
+                End If
+            Case DbClass_Module_Struct_Type.Barcode
+                If Valore <> "" Then P.AddBarCode(Valore, F.POSX_IN, Y)
+            Case Else
+                Dim HR As Single = Print_AltezzaInterlinea(Print_HeightStandardFont, F.FontSize, F.Interlinea)
+                For I As Integer = 1 To Math.Max(F.Lines, 1)
+                    Dim Riga As String = RigaCampoMemo(Valore, I)
+                    If Riga <> "" Then P.AddText(Riga, F.POSX_IN + 0.05, Y, 0, 0, F.FontName, F.FontSize, F.Bold)
+                    Y += HR
+                Next
+        End Select
+        If F.PrintLine And F.POSX_END > F.POSX_IN And F.POSY_END > F.POSY_IN Then P.AddRect(F.POSX_IN, F.POSY_IN, F.POSX_END, F.POSY_END)
+    End Sub
+
     Public Function Print_WPF_SelectPrintType() As Boolean
         Dim New1 As New Wpf_SelectPrintType("", "", "")
         If New1.ShowDialog() Then
