@@ -28,10 +28,43 @@ Public Class ArticoloProva
         TrattaCampi(TIPO, ListFields, "AR_DATAINS", DataIns, #1/1/1900#, 10, "Data")
     End Sub
 
+    Protected Overrides Sub TrattaDettagliListaCampi(ByVal TIPO As TipoTrattaCampi, ByRef StruttDetails As Object, Optional ByVal ValueType As String = "")
+        Dim R As RigaProva = StruttDetails
+        TrattaDettagliCampi(TIPO, ListFields_Details, "RG_DESCRI", R.Descri, "", 20, "Descrizione")
+        TrattaDettagliCampi(TIPO, ListFields_Details, "RG_QTA", R.Qta, 0, 6, "Q.ta")
+    End Sub
+
+    Protected Overrides Sub Print_LoadModuleCollection_DefaultValue(ByVal CM As DbClass_Module, ByVal NameOfPrint As String)
+        SetPrintFieldValue("AR_DESCRI", 1, 3, 10, 4, 0, 1, 30, "Descrizione")
+        SetPrintFieldValue("COLL.DETAILSPACE", 1, 5, 19, 6.5, 0, 100, 0, "RIGHE", 0, False, "", 8, True, True, True, "", 8)
+    End Sub
+
+    Protected Overrides Sub Print_LoadModuleCollection_Detail_DefaultValue(ByVal CM As DbClass_Module, ByVal NameOfPrint As String)
+        SetPrintFieldValue("DETAIL.RG_DESCRI", 1, 0, 0, 0, 0, 1, 20, "Descrizione", 0, True, "Arial", 0, True, True, False, "Arial", 8, True)
+        SetPrintFieldValue("DETAIL.RG_QTA", 2, 0, 0, 0, 0, 1, 6, "Q.ta", 0, True, "Arial", 0, True, True, False, "Arial", 8, True)
+    End Sub
+
     Public Function Salva(ByVal iCod As String) As Integer
         _Cod = iCod
         Salva_Start(True, Nothing, Nothing)
         Return Salva_Stop(DBCLASS_ULTERR)
+    End Function
+End Class
+
+Public Class RigaProva
+    Public Descri As String
+    Public Qta As Double
+End Class
+
+''' <summary>A PDF printer whose queued texts the test reads.</summary>
+Public Class PrinterProva
+    Inherits PrinterDoc
+    Public Function Testi() As List(Of String)
+        Dim L As New List(Of String)
+        For Each G As GraphPrint In wc_GraphRows
+            L.Add(G.Text)
+        Next
+        Return L
     End Function
 End Class
 
@@ -78,6 +111,36 @@ Public Class DbLayerTests
         Dim Riga As DataRow = DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = 'V8'", "AR_DESCRI, AR_PREZZO")
         Assert.Equal("Vite dell'8", Riga("AR_DESCRI"))
         Assert.Equal(13.0, CDbl(DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = " & DBFunct.CSQL("V8", ConvSQL.CHAR_CV), "AR_PREZZO")))
+    End Sub
+
+    <Fact>
+    Public Sub Print_PutsTheRecordOnEveryPageAndTheRowsInTheDetailArea()
+        ' Layouts saved by an earlier run would take the place of the defaults below
+        If Directory.Exists(APPLICATION_DBPATH) Then
+            For Each F As String In Directory.GetFiles(APPLICATION_DBPATH, "*ArticoloProva*")
+                File.Delete(F)
+            Next
+        End If
+        Dim A As New ArticoloProva
+        A.Descri = "Bullone"
+        Dim Righe As New Collection
+        For I As Integer = 1 To 5
+            Righe.Add(New RigaProva With {.Descri = "Riga " & I, .Qta = I})
+        Next
+        Dim P As New PrinterProva With {.ViewFile = False, .FileName_PDF = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_print.pdf")}
+        APPLICATION_PRINTEROFFICE = P
+        Try
+            A.Print("Base", "T_RIGHE", Righe)
+        Finally
+            APPLICATION_PRINTEROFFICE = Nothing
+        End Try
+        Dim T As List(Of String) = P.Testi()
+        ' 1.5 cm of detail area at 0.3 cm a line: the heading and 4 rows a page, so 2 pages
+        Assert.Equal(2, T.FindAll(Function(X) X = "Bullone").Count)
+        Assert.Equal(1, T.FindAll(Function(X) X = "*AFTER PAGE*").Count)
+        Assert.Contains("Descrizione          Q.ta   ", T)
+        Assert.Equal(5, T.FindAll(Function(X) X.StartsWith("Riga ")).Count)
+        Assert.True(File.Exists(P.FileName_PDF))
     End Sub
 
     <Fact>
