@@ -159,4 +159,6 @@ Public Enum ConvSQL
         Bis = LONG_CV
         Should = LONG_CV
         GBL_PADL_MAX = LONG_CV
+        AddDelimitatoreDestra = CHAR_CV
+        K = CHAR_CV
 End Enum

@@ -373,7 +373,7 @@ Partial Public Class DBClass
     ''' (or as saved for the class in TA_STAMPE / its XML), and the rows of RowsDetails as text lines inside the
     ''' COLL.DETAILSPACE area, in the columns of the layout NameOfPrint_DETAIL. Fields of page 0 go on every page.
     ''' </summary>
-    Public Sub Print(ByVal NameOfPrint As String, ByVal TableDetails As String, ByVal RowsDetails As Collection, Optional ByVal NOT_USED As Object = Nothing)
+    Public Sub Print(Optional ByVal NameOfPrint As String = "Base", Optional ByVal TableDetails As String = "", Optional ByVal RowsDetails As Collection = Nothing, Optional ByVal NOT_USED As Object = Nothing)
         Dim P As Object = Print_SetDefaultPrinter(Printer.TypePrint.Graphic)
         If P Is Nothing Then Exit Sub
 

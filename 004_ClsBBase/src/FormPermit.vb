@@ -18,4 +18,30 @@ Public Enum FormPermit_Verify
     Lettura = 1
     Scrittura = 2
     Log = 3
+    'nomi usati dai chiamanti
+    Write = Scrittura
+    W = Scrittura
+    FP_Write = Scrittura
+    FormPermit_Write = Scrittura
+    Modifica = Scrittura
+    MODIFICARE = Scrittura
+    Modify = Scrittura
+    Varia = Scrittura
+    Update = Scrittura
+    Salva = Scrittura
+    Aggiornamento = Scrittura
+    ReadWrite = Scrittura
+    CreateOrDelete = Scrittura
+    Delete = Scrittura
+    ExistModify = Scrittura
+    CheckWriteRead = Scrittura
+    NoPermitAdd = Scrittura
+    FormPermit_Protect = Scrittura
+    Visualizza = Lettura
+    Sola_Visualizzazione = Lettura
+    Rights_Limited = Lettura
+    Execute = AllowEnter
+    QuickBar = AllowEnter
+    Verify_Permit = AllowEnter
+    PermitionType = AllowEnter
 End Enum

@@ -43,6 +43,7 @@ Public Class Printer
         Normale = Text
         DefaultPrinter = Text
         ExcelDoc = Text
+        PrinterTabloidDaDefinire = Text
         Etichette = Graphic
         Label = Graphic
         Laser = Graphic
