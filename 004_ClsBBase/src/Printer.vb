@@ -29,7 +29,6 @@ Public Class Printer
         Text = 1
         Graphic = 2
         'nomi usati dai chiamanti
-        TPStampa = Text
         BODYPrint = Text
         documento = Text
         Table = Text
@@ -40,8 +39,6 @@ Public Class Printer
         Printer = Text
         Report = Text
         A4_Landscape = Text
-        Normale = Text
-        DefaultPrinter = Text
         ExcelDoc = Text
         PrinterTabloidDaDefinire = Text
         Etichette = Graphic
@@ -50,6 +47,9 @@ Public Class Printer
         Office = Graphic
         PDF = Graphic
         Bottom = Graphic
+        TPStampa = Graphic
+        Normale = Graphic
+        DefaultPrinter = Graphic
     End Enum
     Private _Font As Font
 
