@@ -185,7 +185,7 @@ Partial Public Class PrintSettingsForm
         ' Saving without asking means the printout reflects the stored record. If the save fails,
         ' nothing is printed and False is returned.
         If FSave(False) Then
-            ClsObj.Print("Base")
+            ClsObj.Print("Base", "", Nothing, Nothing)
             bret = True
         Else
         End If
