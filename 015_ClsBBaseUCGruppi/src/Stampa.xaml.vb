@@ -4,7 +4,7 @@ Imports ClsB_BaseUC
 Imports ClsB_Base.Global
 Imports System.Windows
 
-Partial Public Class PrintSettingsWindow
+Partial Public Class TABE09_WPF
 
     ''' <summary>
     ''' Grid columns. LV_Selection_Click reads FIELDNAME from the selected row, so that column must
@@ -93,7 +93,7 @@ Partial Public Class PrintSettingsWindow
 
             GlobalF35.Wpf_MessageBox("Attenzione, le impostazioni di stampa su file XML sono OBSOLETE e le modifiche apportate potrebbero essere IGNORATE.", "", Forms.MessageBoxButtons.OK, MessageBoxImage.None, MessageBoxResult.None)
 
-            Dim WIN As New TableSelectionWindow
+            Dim WIN As New TABE00_WPF
 
             Dim DS As New DataSet
 

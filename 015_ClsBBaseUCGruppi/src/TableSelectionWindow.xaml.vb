@@ -4,7 +4,7 @@ Imports ClsB_Base.Form
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.Global
 
-Public Class TableSelectionWindow
+Public Class TABE00_WPF
     Public TableManagerFunctions As New Collection
     Private ListFields As FieldDataGrid() = Nothing 'Campi per la nuova creazione
 
