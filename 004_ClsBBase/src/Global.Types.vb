@@ -505,6 +505,35 @@ Partial Public Module [Global]
         CodiceDescrizione = 2
     End Enum
 
+    ''' <summary>An Italian town: name, postcode (CAP) and province.</summary>
+    Public Structure Global_ComuniItaliani
+        Dim NomeComune As String
+        Dim CodCAP As String
+        Dim Provincia As String
+        Public Sub SetDefault()
+            NomeComune = "" : CodCAP = "" : Provincia = ""
+        End Sub
+    End Structure
+
+    ''' <summary>
+    ''' Looks a town up in COMUNI.CSV (NomeComune;CodCAP;Provincia a line) in the program's folder:
+    ''' Modo 2 by the town's name, 6 by its CAP. An empty NomeComune when nothing is found.
+    ''' </summary>
+    Public Function RicercaComuneItaliano(ByVal Testo As String, ByVal Modo As Integer, Optional ByVal NOT_USED As Boolean = False) As Global_ComuniItaliani
+        Dim R As Global_ComuniItaliani = Nothing : R.SetDefault()
+        Dim NomeFile As String = System.IO.Path.Combine(APPLICATION_PATH, "COMUNI.CSV")
+        If Trim(Testo) = "" Or Not System.IO.File.Exists(NomeFile) Then Return R
+        For Each Riga As String In System.IO.File.ReadAllLines(NomeFile)
+            Dim C() As String = Riga.Split(";"c)
+            If C.Length < 3 Then Continue For
+            If (Modo = 2 And UCase(Trim(C(0))) = UCase(Trim(Testo))) Or (Modo = 6 And Trim(C(1)) = Trim(Testo)) Then
+                R.NomeComune = Trim(C(0)) : R.CodCAP = Trim(C(1)) : R.Provincia = Trim(C(2))
+                Exit For
+            End If
+        Next
+        Return R
+    End Function
+
     Public Class Global_DatiAnag
         Inherits ServiceReference1.Global_DatiAnag
         Public Sub SetDefault()
