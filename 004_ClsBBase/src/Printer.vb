@@ -29,7 +29,6 @@ Public Class Printer
         Text = 1
         Graphic = 2
         'nomi usati dai chiamanti
-        TPStampa = Text
         BODYPrint = Text
         documento = Text
         Table = Text
@@ -40,15 +39,17 @@ Public Class Printer
         Printer = Text
         Report = Text
         A4_Landscape = Text
-        Normale = Text
-        DefaultPrinter = Text
         ExcelDoc = Text
+        PrinterTabloidDaDefinire = Text
         Etichette = Graphic
         Label = Graphic
         Laser = Graphic
         Office = Graphic
         PDF = Graphic
         Bottom = Graphic
+        TPStampa = Graphic
+        Normale = Graphic
+        DefaultPrinter = Graphic
     End Enum
     Private _Font As Font
 
