@@ -407,7 +407,7 @@ Partial Public Class DDTClienti
                             Riga.Art = Gea.GBL_PROD_ASSIST
                             Riga.DescrArt = MagaProd.Descri
                             DesAgg1 = MagaProd.DesAgg
-                            If InfoDBAnagrafiche.Lingua <> GBL_Lingua.Italiano Then
+                            If InfoDBAnagrafiche.Lingua <> GlobalLanguage.Italian Then
                                 GEA.TraduzioneDescrizioneArticoli(InfoDBAnagrafiche.Lingua, Riga.Art, Riga.DescrArt, DesAgg1)
                             End If
                             If [Global].Conv(DesAgg1, VariantType.String) <> "" Then
@@ -424,7 +424,7 @@ Partial Public Class DDTClienti
                                 Else
                                     Descri = [Global].Conv(M2.Descri, VariantType.String)
                                     DesAgg1 = [Global].Conv(M2.DesAgg, VariantType.String)
-                                    If InfoDBAnagrafiche.Lingua <> GBL_Lingua.Italiano Then
+                                    If InfoDBAnagrafiche.Lingua <> GlobalLanguage.Italian Then
                                         GEA.TraduzioneDescrizioneArticoli(InfoDBAnagrafiche.Lingua, CodArt, Descri, DesAgg1)
                                     End If
                                     Var = [Global].Conv(Var, VariantType.String)

@@ -157,7 +157,7 @@ Partial Public Class DDTClienti
 
         Catch ex As Exception
             ' After an error, the rows gathered so far are still printed and written.
-            ErroreGestito(NomePagina, "Registro Vendite", ErrorTypeEnumeration.ErrorePrint, "Errore di impostazione stampa", Nothing)
+            ErroreGestito(NomePagina, "Registro Vendite", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
         End Try
 
         '-----------------------------------------------------------------------------

@@ -662,7 +662,7 @@ Partial Public Class Documenti
             Messaggio("Non caricato file " & FileXML & vbCrLf & wTesti_Info)
 
             Dim appErr As New Errore
-            appErr.UnExpectedError(ERR_FILEHASPROBLEMS, "Non caricato file " & FileXML & vbCrLf & "Il file potrebbe essere non formalmente corretto" & vbCrLf & wTesti_Info)
+            appErr.UnExpectedError(ErrInt.IO_InputNotRead, "Non caricato file " & FileXML & vbCrLf & "Il file potrebbe essere non formalmente corretto" & vbCrLf & wTesti_Info)
 
 
         Finally

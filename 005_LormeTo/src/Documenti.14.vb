@@ -181,7 +181,7 @@ Partial Public Class Documenti
         Catch ex As Exception
             Messaggio("Non caricato file " & FileXML & vbCrLf & ex.Message)
             Dim appErr As New Errore
-            appErr.UnExpectedError(ERR_FILEHASPROBLEMS, "Non caricato file " & FileXML & vbCrLf & "Il file potrebbe essere non formalmente corretto")
+            appErr.UnExpectedError(ErrInt.IO_InputNotRead, "Non caricato file " & FileXML & vbCrLf & "Il file potrebbe essere non formalmente corretto")
         End Try
 
         Return ElencoDocumenti

@@ -172,7 +172,7 @@ Partial Public Class Documenti
                 Rec_BODET = Nothing
             End If
         Catch ex As Exception
-            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrorTypeTipoErrore.ErrGrave, "Errore durante estrazione DDT")
+            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrInt.Generic, "Errore durante estrazione DDT")
         End Try
 
         ''''''''''''''''''''
@@ -252,7 +252,7 @@ Partial Public Class Documenti
                 Rec_BODET = Nothing
             End If
         Catch ex As Exception
-            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrorTypeTipoErrore.ErrGrave, "Errore durante estrazione Fatture Attive")
+            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrInt.Generic, "Errore durante estrazione Fatture Attive")
         End Try
 
         ''''''''''''''''''''
@@ -333,7 +333,7 @@ Partial Public Class Documenti
                 Rec_BODET = Nothing
             End If
         Catch ex As Exception
-            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrorTypeTipoErrore.ErrGrave, "Errore durante estrazione Fatture Passive")
+            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrInt.Generic, "Errore durante estrazione Fatture Passive")
         End Try
 
         '''''''''''''''''''''
@@ -419,7 +419,7 @@ Partial Public Class Documenti
 
             Next
         Catch ex As Exception
-            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrorTypeTipoErrore.ErrGrave, "Errore durante stampa")
+            ErroreGestito(NomePagina, "Stampa Registro Bio", ErrInt.Generic, "Errore durante stampa")
         End Try
 
 

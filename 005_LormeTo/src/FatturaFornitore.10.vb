@@ -124,7 +124,7 @@ Partial Public Class FatturaFornitore
 			End Try
 
 		Catch Err As Exception
-               Dim L As New Log("Caricata ListView Statistiche CQ. Oggetto " & Me.GetType.ToString, LogType.CCRLine)
+               Dim L As New Log("Caricata ListView Statistiche CQ. Oggetto " & Me.GetType.ToString, Log.LogType.CCRLine)
 		End Try
 	End Sub
 

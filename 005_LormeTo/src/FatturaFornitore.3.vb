@@ -115,11 +115,11 @@ Partial Public Class FatturaFornitore
         '*** OPERAZIONI PRE-VALIDAZIONE
 
         If ValidateOnError Then
-            Return ValidazioneEsito.KO    'return KO
+            Return DBClass.SalvaValidateResult.ERROR    'return KO
         End If
 
         If Not IsUpdatable(False) Then
-            Return ValidazioneEsito.KO    'return KO
+            Return DBClass.SalvaValidateResult.ERROR    'return KO
         End If
 
         '*** VALIDAZIONI
@@ -322,7 +322,7 @@ Partial Public Class FatturaFornitore
         '*** OPERAZIONI POST-VALIDAZIONE
 
         If ValidateOnError Then
-            Return ValidazioneEsito.KO    'return KO
+            Return DBClass.SalvaValidateResult.ERROR    'return KO
         End If
 
         ' result is never assigned, so a passing validation returns 0.
@@ -396,7 +396,7 @@ Partial Public Class FatturaFornitore
         '*** OPERAZIONI PRE-VALIDAZIONE
 
         If ValidateOnError Then
-            Return ValidazioneEsito.KO    'return KO
+            Return DBClass.SalvaValidateResult.ERROR    'return KO
         End If
 
         Return result
@@ -482,7 +482,7 @@ Partial Public Class FatturaFornitore
             End If
 
         Catch ex As Exception
-            DBCLASS_ULTERR = ENUM_ERRORI.GeneralError
+            DBCLASS_ULTERR = ErrInt.Generic
             Dim MyErr As New Errore
             MyErr.UnExpectedError(1, "Importazione Ordini fallita", Nothing, True, False)
         End Try
@@ -534,10 +534,10 @@ Partial Public Class FatturaFornitore
             FattureFornitore_Righe.Add(newRigaEntr)
 
         Catch ex As Exception
-            Return ENUM_ERRORI.InsertError
+            Return ErrInt.DbInsertFailed
         End Try
 
-        Return ENUM_ERRORI.ClsB_NoError
+        Return ErrInt.NoErr
 
     End Function
 

@@ -50,7 +50,7 @@ Partial Public Class Maga
                     Select Case Len(CodBar)
                         Case 8, 12, 13
                             If Not ControllaEAN(CodBar) Then
-                                ErroreValidazione(Traduci("Codice EAN non valido", CurrLanguage_Risorse))
+                                ErroreValidazione(Traduci("Codice EAN non valido", GlobalLanguage.CurrentLanguage))
                             End If
                     End Select
                 End If
@@ -435,7 +435,7 @@ Partial Public Class Maga
             dbread = Nothing
             If trovato Then
                 DBCLASS_ULTERR = 214
-                ErroreValidazione(Traduci("Cancellazione impossibile. L'articolo possiede movimenti di magazzino.", CurrLanguage_Risorse))
+                ErroreValidazione(Traduci("Cancellazione impossibile. L'articolo possiede movimenti di magazzino.", GlobalLanguage.CurrentLanguage))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
             '-------------------------------------------------
@@ -449,7 +449,7 @@ Partial Public Class Maga
             dbread = Nothing
             If trovato Then
                 DBCLASS_ULTERR = 214
-                ErroreValidazione(Traduci("Cancellazione impossibile. L'articolo è presente su almeno una distinta base.", CurrLanguage_Risorse))
+                ErroreValidazione(Traduci("Cancellazione impossibile. L'articolo è presente su almeno una distinta base.", GlobalLanguage.CurrentLanguage))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
         End If

@@ -266,7 +266,7 @@ Partial Public Class Scadenzario
             ' Any failure in the loop is reported here, but execution goes on to print the partial
             ' list and, if Errori is still empty, to generate files from what was added so far.
             Dim E As New Errore
-            E.ManagedInternalError("", "StampaEffetti", ErrorLevels.UnhandableWithReturn, "Fallita Stampa effetti e generazione file CBI, consultare il file di log per maggior informazioni")
+            E.ManagedInternalError("", "StampaEffetti", ErrInt.Generic, "Fallita Stampa effetti e generazione file CBI, consultare il file di log per maggior informazioni")
         End Try
         ' On the web, an empty TipoEstr_WebProject only prints and returns, with no error report
         ' and no files. Any other value skips printing, and only "CBI" then produces a file, and

@@ -143,7 +143,7 @@ Partial Public Class Scadenzario
         Catch ex As Exception
 
             Dim wErrore As New Errore
-            wErrore.ManagedInternalError("", "Effetti_Pagamento", ClsB_Base.EXIT_CODE.SQL_ERROR, _
+            wErrore.ManagedInternalError("", "Effetti_Pagamento", ErrInt.DbCommandFailed, _
                                          "Fallita generazione pagamento effetti")
             wIDMovimenti = 0
         End Try
