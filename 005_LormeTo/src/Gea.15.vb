@@ -307,6 +307,21 @@ Partial Public Module Gea
     Public Sub SetComboBox_IMBALLO(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_IMBALLI", "TA_DESCRI", "TA_COD")
     End Sub
+    Public Sub SetComboBox_Utente(ByVal CB As Object)
+        SetComboBox_Table(CB, "AN_UTENTE", "AN_NOME", "AN_OPER")
+    End Sub
+    ''' <summary>The document types already used in the archive.</summary>
+    Public Sub SetComboBox_GED_TIPODOC(ByVal CB As Object)
+        SetComboBox_Table(CB, "GED_DOCUMENTI", "GED_TIPODOC", "GED_TIPODOC", True)
+    End Sub
+    ''' <summary>The shift sequences (codes of TU_PROGRTURNI).</summary>
+    Public Sub SetComboBox_SequenzaTurni(ByVal CB As Object)
+        SetComboBox_Table(CB, "TU_PROGRTURNI", "TU_COD", "TU_COD", True)
+    End Sub
+    ''' <summary>The contact persons (marketing contacts) of the customer/supplier CodCliFor.</summary>
+    Public Sub SetComboBox_Contatti(ByVal CB As Object, ByVal CodCliFor As String)
+        SetComboBox_Table(CB, "AN_MARKETING", "AN_NOME", "AN_NOME", True, sWHERE:="WHERE AN_COD = " & CSQL(CodCliFor, ConvSQL.CHAR_CV))
+    End Sub
     Public Sub SetComboBox_Reparto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
     End Sub
@@ -1003,6 +1018,36 @@ Partial Public Module Gea
 
     Public Sub TemporaryExtractForm_UnLock(ByVal NomeForm As String)
         TemporaryExtractForm_Locked.Remove(NomeForm)
+    End Sub
+#End Region
+
+#Region " Radio buttons of fixed choices "
+    ''' <summary>Sets a UCWPF_RadioButton to one option per description, option i standing for value i.</summary>
+    Private Sub SetRadioButton_Opzioni(ByVal RB As Object, ByVal ParamArray Descrizioni() As String)
+        RB.SetControl(Descrizioni.Length - 1)
+        For i As Integer = 0 To Descrizioni.Length - 1
+            RB.SetDescription(Descrizioni(i), i)
+        Next
+    End Sub
+    ''' <summary>Ratei/risconti: 1 = cost (CostoRicavo of RateiRisconti), 0 = revenue.</summary>
+    Public Sub SetRadioButton_CostoRicavo(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Ricavo", "Costo")
+    End Sub
+    ''' <summary>Ratei/risconti: 1 = paid afterwards (rateo), 0 = paid in advance (risconto).</summary>
+    Public Sub SetRadioButton_PagamentoAntPost(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Anticipato", "Posticipato")
+    End Sub
+    ''' <summary>The states of a customer invoice, in the order of GEA_StatoFatturaClienti.</summary>
+    Public Sub SetRadioButton_StatoFatturaClienti(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Nessuno", "Stampata", "Generato XML", "Inviata SDI", "Rifiutata SDI", "Accettata SDI")
+    End Sub
+    ''' <summary>Block of a record: 0 = free, 1 = blocked.</summary>
+    Public Sub SetRadioButton_TipoBlocco(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Non bloccato", "Bloccato")
+    End Sub
+    ''' <summary>Transport by, in the order of GEA_TrasportoACuraDel.</summary>
+    Public Sub SetRadioButton_TrasportoACura(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Mittente", "Destinatario", "Vettore")
     End Sub
 #End Region
 
