@@ -473,4 +473,26 @@ Partial Public Module Gea
 
     End Function
 
+    ''' <summary>
+    ''' Sends an SMS (InvioSMS) and records it among the communications, channel "SM", as
+    ''' InvioEMail_e_LogComunicazione does for an e-mail. Returns 0.
+    ''' </summary>
+    Function InvioSMS_e_LogComunicazione(ByVal SMSNumber As String, ByVal Body As String, Optional ByVal Operation As String = "", Optional ByVal Quality As String = "") As Long
+        Call InvioSMS(SMSNumber, Body, Operation, Quality)
+
+        Dim CKey As New Comunicazioni_Chiave
+        CKey.GetKeyDefaultValue()
+        CKey.Canale = "SM"
+        CKey.Oggetto = "SMS"
+        CKey.IndirizzoDest = SMSNumber
+        CKey.DataCom = Now.Date
+        Dim cCOm As New Comunicazioni(CKey)
+        cCOm.CliFor = cCOm.GetCodiceCliente("", SMSNumber)
+        cCOm.CodArt = ""
+        cCOm.Note = "Body : " & Body & vbCrLf
+        cCOm.Salva()
+
+        Return 0
+    End Function
+
 End Module

@@ -1051,6 +1051,51 @@ Partial Public Module Gea
     End Sub
 #End Region
 
+#Region " Quantities, stock value, cost centres "
+    ''' <summary>The quantity of NConf cartons of the article (its pieces per carton); 0 when the article has none.</summary>
+    Public Function CalcolaQtaFromPezziConf(ByVal CodArt As String, ByVal NConf As Single) As GEA_Quantita
+        Dim Q As GEA_Quantita
+        Q.Qta = 0
+        Q.Qta_TC = ""
+        Dim M As New Maga(CodArt)
+        If M.Exist And M.PezziXCartone > 0 Then Q.Qta = NConf * M.PezziXCartone
+        Return Q
+    End Function
+
+    ''' <summary>Shows the article's stock today and the value of Qta of it at its current cost.</summary>
+    Public Sub CalcolaGiacenzaValore(ByVal CodArt As String, ByVal Qta As Single, Optional ByVal Mostra As Boolean = True)
+        Dim M As New Maga(CodArt)
+        If Not M.Exist Then Exit Sub
+        Dim Giac As Single = M.GetGiacenza(#1/1/1900#, Now.Date)(0)
+        Dim Valore As Double = M.GetValore(GEA_TipoValorizzazione.CostoCorrente, #1/1/1900#, Now.Date, "", "", Qta)
+        If Mostra Then
+            Messaggio(Traduci("Articolo") & " " & CodArt & vbCrLf &
+                      Traduci("Giacenza") & " : " & ConvNSFormat(Giac, GBL_DECIMALI_QTA, 0, True, True, False, False) & vbCrLf &
+                      Traduci("Valore di") & " " & Qta & " : " & ConvNSFormat(Valore, 2, 0, True, True, False, False), "", True, False, False)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The part of an account posting (net side Segno, amount Importo) that falls in DaData..AData
+    ''' for the cost centre DALRIVIK. RipartizioneDALRIVIK (DM_DALRIVIK_IMPO) holds lines
+    ''' "date;cost centre;amount": the amounts of the lines dated in the period, for that centre or
+    ''' for every centre when DALRIVIK is "", are summed. Without lines the posting goes to the
+    ''' centre by its share Perc of the account (1 = all of it).
+    ''' </summary>
+    Public Function CalcolaImportoMovContxDALRIVIK(ByVal Segno As String, ByVal Importo As Double, ByVal RipartizioneDALRIVIK As String, ByVal DaData As Date, ByVal AData As Date, ByVal DALRIVIK As String, ByVal Perc As Single) As Double
+        If Conv(RipartizioneDALRIVIK, VariantType.String, "") = "" Then Return Arrotonda(Importo * Perc, GBL_ARROTONDAMENTO_EURO)
+        Dim Tot As Double = 0
+        For i As Integer = 1 To NRigheCampoMemo(RipartizioneDALRIVIK)
+            Dim DataComp As Date = Conv(CampoMemoRigaColonna(RipartizioneDALRIVIK, i, 1, ";"), VariantType.Date)
+            Dim Centro As String = Conv(CampoMemoRigaColonna(RipartizioneDALRIVIK, i, 2, ";"), VariantType.String)
+            If DataComp >= DaData.Date And DataComp <= AData.Date And (DALRIVIK = "" Or Centro = DALRIVIK) Then
+                Tot += Conv(CampoMemoRigaColonna(RipartizioneDALRIVIK, i, 3, ";"), VariantType.Double)
+            End If
+        Next
+        Return Tot
+    End Function
+#End Region
+
 #Region " Corrispettivi e bollettini "
 
     ''' <summary>
