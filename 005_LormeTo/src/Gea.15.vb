@@ -1096,6 +1096,37 @@ Partial Public Module Gea
     End Function
 #End Region
 
+#Region " Link tables "
+    ''' <summary>
+    ''' Sets a UCWPF_LinkTable on the table of Tipo (code and description fields, the entity that
+    ''' manages it), with Descri as its caption. codFore and codClifor are not used by these tables.
+    ''' </summary>
+    Public Sub SetLinkTables_Generics(ByVal LT As Object, ByVal Tipo As GEA_SetLinkTable, Optional ByVal Descri As String = "", Optional ByVal codFore As Object = Nothing, Optional ByVal codClifor As Object = Nothing, Optional ByVal DefaultCodeValue As String = "", Optional ByVal bBtnManagerVisible As Boolean = True, Optional ByVal bBtnSearchVisible As Boolean = True, Optional ByVal bWndSearchStandard As Boolean = False)
+        Dim Tabella As String = "", CampoCod As String = "", CampoDes As String = ""
+        Dim Gestore As Object = Nothing
+        Select Case Tipo
+            Case GEA_SetLinkTable.Anag
+                Tabella = "AN_ANAG" : CampoCod = "AN_COD" : CampoDes = "AN_RAGSOC" : Gestore = New Anag
+            Case GEA_SetLinkTable.Magaz
+                Tabella = "MA_ANAG" : CampoCod = "MA_COD" : CampoDes = "MA_DESCRI" : Gestore = New Maga
+            Case GEA_SetLinkTable.Contropartita
+                Tabella = "PC_PIANOCONTI" : CampoCod = "PC_COD" : CampoDes = "PC_DESCR" : Gestore = New Conti
+            Case GEA_SetLinkTable.Pres_Dipe
+                Tabella = "CA_ANAG" : CampoCod = "AN_COD" : CampoDes = "AN_COGNOME" : Gestore = New Dipendente
+            Case GEA_SetLinkTable.RentObj
+                Tabella = "NO_RENTOBJ" : CampoCod = "RENTOBJ" : CampoDes = "DESCRIZIONE" : Gestore = New RentObj
+            Case GEA_SetLinkTable.Cespiti
+                Tabella = "CE_CESPITI" : CampoCod = "CE_COD" : CampoDes = "CE_DESCRI" : Gestore = New Cespite
+            Case GEA_SetLinkTable.PianoCEE
+                Tabella = "PC_PIANOCEE" : CampoCod = "PC_CODCEE" : CampoDes = "PC_DESCR"
+            Case Else
+                Exit Sub
+        End Select
+        LT.SetControl(Tabella, CampoCod, CampoDes, "", "", Nothing, Nothing, Nothing, DefaultCodeValue, 0, bBtnManagerVisible, bBtnSearchVisible, Gestore)
+        If Descri <> "" Then LT.LabelDesc.Text = Descri
+    End Sub
+#End Region
+
 #Region " Corrispettivi e bollettini "
 
     ''' <summary>
