@@ -1127,6 +1127,47 @@ Partial Public Module Gea
     End Sub
 #End Region
 
+#Region " Database statistics and checks "
+    Private Function Gea_ContaRighe(ByVal SQL As String) As Long
+        Dim R As New DBReader(Nothing, Nothing, SQL, False, Nothing, True)
+        Dim N As Long = 0
+        If R.Read Then N = Conv(R.FieldValue("N"), VariantType.Long)
+        R.Close()
+        Return N
+    End Function
+
+    ''' <summary>Shows how many records the main archives hold.</summary>
+    Public Sub Gea_StatisticheUtilizzoDatabase()
+        Dim Archivi() As String = {"AN_ANAG|Anagrafiche Clienti/Fornitori", "MA_ANAG|Articoli", "OR_TESTATA|Ordini/Offerte", "BO_TESTATA|DDT", "FA_TFAT|Fatture Clienti", "FF_TFAT|Fatture Fornitori", "MC_TMOV|Movimenti Contabili", "MM_TMOV|Movimenti di Magazzino", "CE_CESPITI|Cespiti"}
+        Dim Msg As String = Traduci("Statistiche utilizzo database") & vbCrLf & vbCrLf
+        For Each A As String In Archivi
+            Dim P() As String = A.Split("|"c)
+            Msg &= Traduci(P(1)) & " : " & Gea_ContaRighe("SELECT COUNT(*) AS N FROM " & P(0)) & vbCrLf
+        Next
+        Messaggio(Msg, "", True, False, False)
+    End Sub
+
+    ''' <summary>
+    ''' Looks for document and movement rows whose header is missing (rows left behind by an
+    ''' interrupted save or delete), logs them and shows how many there are.
+    ''' </summary>
+    Public Sub Gea_VerificaAnomalieDati()
+        Dim Controlli() As String = {"BO_DETTAGLIO|DB_NUMERO|BO_TESTATA|TB_NUMERO|DDT", "FA_DFAT|DF_NUMERO|FA_TFAT|TF_NUMERO|Fatture Clienti", "FF_DFAT|DF_NUMERO|FF_TFAT|TF_NUMERO|Fatture Fornitori", "OR_DETTAGLIO|DO_NUMERO|OR_TESTATA|TO_NUMERO|Ordini", "MC_DMOV|DM_NUMERO|MC_TMOV|TM_NUMERO|Movimenti Contabili", "MM_MOV|MM_NUMERO|MM_TMOV|TM_NUMERO|Movimenti di Magazzino"}
+        Dim Msg As String = ""
+        For Each C As String In Controlli
+            Dim P() As String = C.Split("|"c)
+            Dim N As Long = Gea_ContaRighe("SELECT COUNT(*) AS N FROM " & P(0) & " LEFT JOIN " & P(2) & " ON " & P(0) & "." & P(1) & " = " & P(2) & "." & P(3) & " WHERE " & P(2) & "." & P(3) & " IS NULL")
+            If N > 0 Then Msg &= Traduci(P(4)) & " : " & N & " " & Traduci("righe senza testata") & vbCrLf
+        Next
+        If Msg = "" Then
+            Msg = Traduci("Nessuna anomalia rilevata")
+        Else
+            Dim L As New Log(Msg, Log.LogType.Errore, "")
+        End If
+        Messaggio(Msg, "", True, False, False)
+    End Sub
+#End Region
+
 #Region " Corrispettivi e bollettini "
 
     ''' <summary>
