@@ -286,7 +286,7 @@ Public Class PaymentDeadlinesWindow
         Dim a_ImportoPag As Double = 0
 
         Try
-            For Each a_DRV As Data.DataRowView In Me.UC_ListWiew.ListView1.SelectedItems
+            For Each a_DRV As System.Data.DataRowView In Me.UC_ListWiew.ListView1.SelectedItems
 
                 Dim a_Imp As Double = 0
                 Dim a_ImpPag As Double = 0
@@ -747,7 +747,7 @@ Public Class PaymentDeadlinesWindow
         End If
 
 
-        Dim DRV As Data.DataRowView
+        Dim DRV As System.Data.DataRowView
 
         '
         ' Verifica delle colonne necessarie
@@ -1359,7 +1359,7 @@ Public Class PaymentDeadlinesWindow
             Dim CliFor_Collection As New Collection
             ClearCollection(CliFor_Collection)
             Dim CliForOk As Boolean = False
-            For Each DRV As Data.DataRowView In Me.UC_ListWiew.ListView1.SelectedItems
+            For Each DRV As System.Data.DataRowView In Me.UC_ListWiew.ListView1.SelectedItems
                 Try
                     Dim a_Var As String = Conv(DRV("SC_CLIFOR"), VariantType.String)
                     If a_Var <> "" Then
