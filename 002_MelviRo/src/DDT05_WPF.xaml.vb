@@ -34,7 +34,7 @@ Public Class ServiceInvoiceWindow
         CreaBarraMenu()
 
         GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.ArticoliTipoAssistenza, "Codice/Descrizione Articolo o Tipo Assistenza", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo o Tipo Assistenza", "", True, True, False)
         LinkTableCodArt.TxtDesc.Background = Media.Brushes.White
         ' This matches the length 35 used when binding Descri.
         LinkTableCodArt.TxtDesc.MaxLength = 35

@@ -561,7 +561,7 @@ Partial Public Class DdtListWindow
                 sMes = sMes & [Global].Traduci("Si vuole procedere ?", [Global].GlobalLanguage.NomeFunzione) & vbCrLf
                 ' The printer dialog also acts as the confirmation. Nothing means the user
                 ' cancelled, so the loop never starts.
-                ObjIdentEff = StampaDoc.Stampa_DbClassSetPrinter(Printer.TypePrint.Stampante, False, "", True, "ASK", sMes, False)
+                ObjIdentEff = StampaDoc.Stampa_DbClassSetPrinter(Printer.TypePrint.Printer, False, "", True, "ASK", sMes, False)
                 If ObjIdentEff Is Nothing Then Exit Sub
             End If
 

@@ -161,7 +161,7 @@ Partial Public Class InvoiceWindow
 
             '--- LINK TABLE ------------------------------------------
             PanelInsRighe.Background = Brushes.DarkGray
-            GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.SetLinkTable_ArtDesc, "Codice/Descrizione Articolo", "", True, True, False)
+            GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
             LinkTableCodArt.TxtDesc.Background = Brushes.White
             ' The article description typed here is limited to 50 characters.
             LinkTableCodArt.TxtDesc.MaxLength = 50

@@ -183,7 +183,7 @@ Partial Public Class DdtDocumentWindow
             MyBase.Opacity = 0.5
             Dim frmSelect As New DocumentLineEntryWindow()
             frmSelect.Owner = Me
-            frmSelect.TipoDoc = LormeTo.GEA_TipoDocumento.BollaDiConsegna
+            frmSelect.TipoDoc = LormeTo.GEA_TipoDocumento.DDTClienti
             frmSelect.Numero = KeyRef
             frmSelect.CliFor = ClsObj.CliForFat
             frmSelect.Valuta = ClsObj.Valuta
@@ -231,9 +231,9 @@ Partial Public Class DdtDocumentWindow
             MyBase.Opacity = 0.5
             Dim frmSelect As New GarroNor.SelectDocument_WPF()
             ' Orders are the default source. Quotes are used when Preventivi is True.
-            frmSelect.TipoDocumento = LormeTo.GEA_TipoDocumento.NotaDiConsegna
+            frmSelect.TipoDocumento = LormeTo.GEA_TipoDocumento.OrdineClienti
             If Preventivi Then
-                frmSelect.TipoDocumento = LormeTo.GEA_TipoDocumento.Preventivo
+                frmSelect.TipoDocumento = LormeTo.GEA_TipoDocumento.PreventivoClienti
             End If
             ' The selection is limited to documents of the destination customer.
             frmSelect.InputCodCli = ClsObj.CliForDest
@@ -329,7 +329,7 @@ Partial Public Class DdtDocumentWindow
             KeyID = KeyRef
             MyBase.Opacity = 0.5
             Dim frmSelect As New GarroNor.SelectDocument_WPF()
-            frmSelect.TipoDocumento = LormeTo.GEA_TipoDocumento.BollaDiConsegna
+            frmSelect.TipoDocumento = LormeTo.GEA_TipoDocumento.DDTClienti
             frmSelect.InputNumero = ClsObj.Num_Es.Numero
             frmSelect.InputCodCli = ClsObj.CliForDest
             If frmSelect.ShowDialog Then

@@ -68,9 +68,9 @@ Partial Public Class OrdersListWindow
             .SelectedIndex = 0
         End With
 
-        Call ALRINO.SetLinkTables(Me.LinkTableCliFor, LormeTo.GEA_SetLinkTable.TBCliFor, "Cliente")
+        Call ALRINO.SetLinkTables(Me.LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente")
         Call Gea.SetComboBox_StatoOrdine(Me.ComboStato)
-        Call ALRINO.SetLinkTables(Me.LinkTableArticolo, LormeTo.GEA_SetLinkTable.TBArtModello)
+        Call ALRINO.SetLinkTables(Me.LinkTableArticolo, LormeTo.GEA_SetLinkTable.Magaz)
         ' Shown only when 'Righe' is selected.
         LinkTableArticolo.Visibility = Visibility.Hidden
         ' Defaults to the last 60 days, up to today.
