@@ -182,7 +182,7 @@ Public Class Lavorazioni
     Protected Overrides Sub TrattaListaCampi(ByVal TIPO As ClsB_Base.DBClass.TipoTrattaCampi)
 
         ' A new header defaults to the global warehouse, and validation refuses an empty one.
-        TrattaCampi(TIPO, ListFields, "TM_MAGAZ", Magaz, ErpData.ErpGateway.GetGBL_MAGAZ(), 5, "Cod.Mag.Scarico")
+        TrattaCampi(TIPO, ListFields, "TM_MAGAZ", Magaz, Gea.GetGBL_MAGAZ(), 5, "Cod.Mag.Scarico")
         TrattaCampi(TIPO, ListFields, "TM_INIZIOLAV", InizioLav, Now, 10, "Inizio Lav.")
         TrattaCampi(TIPO, ListFields, "TM_FINELAV", FineLav, Now, 10, "Fine Lav.")
         TrattaCampi(TIPO, ListFields, "TM_NOTE", Note, "", 32000, "Note")
@@ -209,7 +209,7 @@ Public Class Lavorazioni
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' Campi gestiti in automatico
         If RifMovMag = 0 Then
-            RifMovMag = ErpData.ErpGateway.LeggiScriviTabellaProgressivi("TA_PRGEST", "MM", True)
+            RifMovMag = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "MM", True)
         End If
 
         ' Operator and last-change time are overwritten on every save, whoever created the record.
@@ -283,14 +283,14 @@ Public Class Lavorazioni
                 DBCLASS_ULTERR = ClsB_Base.Global.SommaErrore(DBCLASS_ULTERR, 212)
             Else
                 Try
-                    Dim W_ClsMM As ErpData.MovimentoMagazzino
-                    Dim W_ClsMM_Riga As ErpData.MovimentiMagazzino_Riga
+                    Dim W_ClsMM As LormeTo.MovimentoMagazzino
+                    Dim W_ClsMM_Riga As LormeTo.MovimentiMagazzino_Riga
                     ' The movement is keyed by RifMovMag, which stays the same across saves.
                     ' Passing Me as the father, as the constructor does with ClsFather, hands over
                     ' the connection information.
-                    W_ClsMM = New ErpData.MovimentoMagazzino(RifMovMag, True, Nothing, Me)
+                    W_ClsMM = New LormeTo.MovimentoMagazzino(RifMovMag, True, Nothing, Me)
                     W_ClsMM.DataMov = DataMov
-                    W_ClsMM.Causale = ErpData.ErpGateway.GetGBL_CAUSALI_LAVORAZIONE()
+                    W_ClsMM.Causale = Gea.GetGBL_CAUSALI_LAVORAZIONE()
                     W_ClsMM.MagazProv = Magaz
                     ' Source and destination are the same warehouse, so the movement only turns
                     ' raw material into products in place.
@@ -300,7 +300,7 @@ Public Class Lavorazioni
 
                     ' Built on CodArt, the raw material, not on each row's product, so every row's
                     ' dimensions are converted with the raw material's first unit of measure.
-                    Dim ArtProd As New ErpData.Maga(CodArt)
+                    Dim ArtProd As New LormeTo.Maga(CodArt)
 
                     ' Old lines are cleared so a repeated save rebuilds the movement from the
                     ' current rows instead of adding to it.
@@ -312,7 +312,7 @@ Public Class Lavorazioni
                             W_ClsMM_Riga.Var = W_LavRiga.VarProd
                             W_ClsMM_Riga.Magaz = Magaz
                             W_ClsMM_Riga.MagazCon = Magaz
-                            W_ClsMM_Riga.QtaScar = ErpData.ErpGateway.GEAQTA_SetQta(W_ClsMM_Riga.QtaCar, 0)
+                            W_ClsMM_Riga.QtaScar = Gea.GEAQTA_SetQta(W_ClsMM_Riga.QtaCar, 0)
                             W_ClsMM_Riga.QtaCar = W_LavRiga.Qta
                             W_ClsMM.MovimentiMagazzino_Righe.Add(W_ClsMM_Riga)
                         End If
@@ -328,11 +328,11 @@ Public Class Lavorazioni
                     W_ClsMM_Riga.Var = ""
                     W_ClsMM_Riga.Magaz = Magaz
                     W_ClsMM_Riga.MagazCon = Magaz
-                    W_ClsMM_Riga.QtaCar = ErpData.ErpGateway.GEAQTA_SetQta(W_ClsMM_Riga.QtaCar, 0)
+                    W_ClsMM_Riga.QtaCar = Gea.GEAQTA_SetQta(W_ClsMM_Riga.QtaCar, 0)
                     ' The raw-material line moves no loaded quantity and discharges the summed row
                     ' weight. For example, rows that convert to 1.2 and 0.8 give a discharge built
                     ' from 2.0.
-                    W_ClsMM_Riga.QtaScar = ErpData.ErpGateway.GEAQTA_SetQta(W_ClsMM_Riga.QtaCar, W_PesoTotaleComponenti)
+                    W_ClsMM_Riga.QtaScar = Gea.GEAQTA_SetQta(W_ClsMM_Riga.QtaCar, W_PesoTotaleComponenti)
                     W_ClsMM.MovimentiMagazzino_Righe.Add(W_ClsMM_Riga)
 
                     'Forza la modifica dello stato documento su salva
@@ -424,7 +424,7 @@ Public Class Lavorazioni
 
 
         Select Case ValueType
-            Case "ErpData.Lavorazioni_Riga", "QuaroBex.Lavorazioni_Riga" 'Eventualmente ciclare inserendo in una Collection documenti i tipi di documenti che hanno questi campi. (Ved quella della classe RM tipo 8, 10. 11...)
+            Case "LormeTo.Lavorazioni_Riga", "QuaroBex.Lavorazioni_Riga" 'Eventualmente ciclare inserendo in una Collection documenti i tipi di documenti che hanno questi campi. (Ved quella della classe RM tipo 8, 10. 11...)
                 Dim DCL As Lavorazioni_Riga = CurrentObject
                 ' Set here so that later calls without an object still resolve to the row table.
                 CurrentTableDatails = Table_Details_Righe
@@ -453,7 +453,7 @@ Public Class Lavorazioni
 
                 TrattaDettagliCampi(TIPO, ListFields_Details, "DM_VARPROD", DCL.VarProd, "", 4, "Variante" & vbCrLf & "Fase o Variante dell'articolo oggetto della compravendita e/o del carico/scarico" & vbCrLf & "Se non presente si intende il prodotto finito")
                 TrattaDettagliCampi(TIPO, ListFields_Details, "DM_UNMIS", DCL.Qta.UnMis, "", 3, "U.M.")
-                TrattaDettagliCampi(TIPO, ListFields_Details, "DM_QTA", DCL.Qta.Qta, ErpData.ErpGateway.GBL_DEFAULTQTA, 9, "Quantità")
+                TrattaDettagliCampi(TIPO, ListFields_Details, "DM_QTA", DCL.Qta.Qta, Gea.GBL_DEFAULTQTA, 9, "Quantità")
                 TrattaDettagliCampi(TIPO, ListFields_Details, "DM_QTA_TC", DCL.Qta.Qta_TC, "", 32000, "?")
                 ' Family and category come from MA_ANAG joined on DM_CODART, so they describe the
                 ' raw material, not the product.
@@ -587,7 +587,7 @@ Public Class Lavorazioni
                     Dim W_Collection As New Collection
                     For Each W_DM_DLAV In CollDett
 
-                        Dim W_Maga As New ErpData.Maga(CodArt)
+                        Dim W_Maga As New LormeTo.Maga(CodArt)
                         ' Weight comes from the raw-material article (CodArt) and the row
                         ' dimensions. A result of 0 or less keeps the weight the user typed, for
                         ' example when a dimension is missing.
@@ -644,7 +644,7 @@ Public Class Lavorazioni
             Dim W_Peso As Single = 0
 
             Dim W_ClsRiga As Lavorazioni_Riga
-            Dim W_ClsMM_Riga As ErpData.MovimentiMagazzino_Riga
+            Dim W_ClsMM_Riga As LormeTo.MovimentiMagazzino_Riga
             With Me
                 For Each W_ClsRiga In Lavorazioni_Righe
                     ' The running minute total is rounded at each step before conversion to Long.

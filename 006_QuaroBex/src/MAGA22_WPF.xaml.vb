@@ -7,7 +7,7 @@ Imports System.Windows.Input
 Imports ClsB_Base.Global
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports ErpData
+Imports LormeTo
 
 
 Partial Public Class PurchaseLotWindow2
@@ -42,7 +42,7 @@ Partial Public Class PurchaseLotWindow2
 
         LottoKey = LottoKey.GetKeyDefaultValue
 
-        If ErpGateway.GBL_VARIANTI Then
+        If Gea.GBL_VARIANTI Then
             Dim NewCount As Int32 = UBound(SoloCampi) + 1
             ReDim Preserve SoloCampi(NewCount)
             SoloCampi(NewCount) = "MA_VAR"

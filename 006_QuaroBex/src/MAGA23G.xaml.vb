@@ -1,8 +1,8 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports ErpData
-Imports ErpData.ErpGateway
+Imports LormeTo
+Imports LormeTo.Gea
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_Base.GlobalF35
@@ -18,7 +18,7 @@ Public Class ProductionLotWindow
 
   Private KeyList As LottiProduzione_Chiave
   Private IsInsert As Boolean
-  Private ClsObj As ErpData.LottiProduzione
+  Private ClsObj As LormeTo.LottiProduzione
 
 
 #Region "Init/Load"
@@ -44,7 +44,7 @@ Public Class ProductionLotWindow
 
     ' The menu bar gets a blank object here; AssociaControlli later links the loaded one through
     ' SetClsLink.
-    UC_MenuBar.SetControl(IsInsert, New ErpData.LottiProduzione(Nothing, "", "", "", False, Nothing, Nothing), False, Nothing, False, True, False, False)
+    UC_MenuBar.SetControl(IsInsert, New LormeTo.LottiProduzione(Nothing, "", "", "", False, Nothing, Nothing), False, Nothing, False, True, False, False)
     AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
     AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
     AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
@@ -262,7 +262,7 @@ Public Class ProductionLotWindow
     If Direction = GlobalIOMode.IO_Output Then
       ' ClsObj is created only on output, from KeyList. An input call relies on an earlier output
       ' call, which the Loaded handler makes.
-      ClsObj = New ErpData.LottiProduzione(KeyList.Magaz, KeyList.CodArt, KeyList.Var, KeyList.Lotto, True, Nothing, UC_ListWiewRighe)
+      ClsObj = New LormeTo.LottiProduzione(KeyList.Magaz, KeyList.CodArt, KeyList.Var, KeyList.Lotto, True, Nothing, UC_ListWiewRighe)
     End If
 
     If Direction = GlobalIOMode.IO_Input Then
@@ -305,13 +305,13 @@ Public Class ProductionLotWindow
   End Function
 
   Public Sub EliminaRecord()
-    Dim C As ErpData.LottiProduzione
+    Dim C As LormeTo.LottiProduzione
 
     ' The key is taken from the controls only when inserting, so editing always deletes the lot
     ' that was loaded.
     AssociaControlliKey(GlobalIOMode.IO_Input)
 
-    C = New ErpData.LottiProduzione(KeyList.Magaz, KeyList.CodArt, KeyList.Var, KeyList.Lotto, False, Nothing, Nothing)
+    C = New LormeTo.LottiProduzione(KeyList.Magaz, KeyList.CodArt, KeyList.Var, KeyList.Lotto, False, Nothing, Nothing)
 
     Dim NRC As Integer = C.Elimina("", "", "", "", Nothing, True, Nothing)
 

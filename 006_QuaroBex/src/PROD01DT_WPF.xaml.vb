@@ -2,7 +2,7 @@ Option Strict Off
 Imports System.Windows
 Imports System.Windows.Controls
 Imports ClsB_Base
-Imports ErpData
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 
@@ -13,7 +13,7 @@ Partial Public Class PROD01DT_WPF
     ''' Must be set before the window is shown; Loaded binds it into the controls.
     ''' </summary>
     Public Riga As PianiProduzione_Riga
-    Public Magaz As String = ErpGateway.GBL_MAGAZ
+    Public Magaz As String = Gea.GBL_MAGAZ
 
     ''' <summary>
     ''' The window has no title bar, so a left-button drag anywhere on it moves it.
@@ -27,20 +27,20 @@ Partial Public Class PROD01DT_WPF
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ErpGateway.SetComboBox_Variante(ComboTIPO_LAVORAZIONE)
+        Gea.SetComboBox_Variante(ComboTIPO_LAVORAZIONE)
 
         ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "Codice/Descrizione Articolo", "", True, True, False)
-        ErpGateway.SetComboBox_Variante(ComboVariante)
+        Gea.SetComboBox_Variante(ComboVariante)
 
         ' Hidden, not Collapsed, so the layout keeps the same size with or without variants.
-        If Not ErpGateway.GBL_VARIANTI Then PanelVariante.Visibility = Visibility.Hidden
+        If Not Gea.GBL_VARIANTI Then PanelVariante.Visibility = Visibility.Hidden
 
-        ErpGateway.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 
         ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Fornitori, "Lavorazione presso Terzista", "", True, True, False)
 
-        ErpGateway.SetComboBox_Dipendente(ComboControllore)
-        ErpGateway.SetComboBox_CRM_TIPODIFETTO(ComboTipoNC)
+        Gea.SetComboBox_Dipendente(ComboControllore)
+        Gea.SetComboBox_CRM_TIPODIFETTO(ComboTipoNC)
 
         ' The stock movement reference can only be opened with its button, never edited.
         TextRifMovMag.IsEnabled = False
@@ -172,7 +172,7 @@ Partial Public Class PROD01DT_WPF
     Public Sub CodArtChanged(Cod As String, DR As DataRow)
         ' A positive GBL_MINCAR_MAGA ignores codes shorter than that length; zero turns the length
         ' check off.
-        If ErpGateway.GBL_MINCAR_MAGA > 0 And Cod.Length < ErpGateway.GBL_MINCAR_MAGA Then Exit Sub
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then Exit Sub
         Dim MA As New MagaRead(Cod, "*", [Global].GlobalLanguage.Nessuna)
 
         ' An unknown code leaves the previous quantity setup and units of measure in place.

@@ -5,7 +5,7 @@ Imports ClsB_Base.DBClass
 Imports ClsB_Base.Form
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.Global
-Imports ErpData.ErpGateway
+Imports LormeTo.Gea
 Imports GarroNor.ALRINO
 Imports GarroNor.GeaForm
 Imports ClsB_BaseUC

@@ -6,7 +6,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 
-Imports ErpData
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 #End Region
@@ -78,7 +78,7 @@ Public Class ProductionPlanWindow2
 
         '------------ Gestione Opzioni Elenco
 
-        If ErpGateway.GBL_DISTINTABASE = False And ErpGateway.GBL_VARIANTI = False Then CheckSoloProposte.IsChecked = True
+        If Gea.GBL_DISTINTABASE = False And Gea.GBL_VARIANTI = False Then CheckSoloProposte.IsChecked = True
         '-- Seleziona obbligatoriamente la spunta 'solo Proposte' in quanto
         '-- essendoci solo la gestione ARTICOLO non ha senso gestire gli ordini
         '-- in produzione
@@ -152,7 +152,7 @@ Public Class ProductionPlanWindow2
 
         Dim W As Integer = 0
         ' The variant column width is 0 unless GBL_VARIANTI is on.
-        If ErpGateway.GBL_VARIANTI = True Then W = 40
+        If Gea.GBL_VARIANTI = True Then W = 40
         UC_ListWiew_DaOrdinare.AddColumn("VAR", W, "Variante", GetType(String))
 
         UC_ListWiew_DaOrdinare.AddColumn("CODFORN", 40, "Cod.", GetType(String))
@@ -279,7 +279,7 @@ Public Class ProductionPlanWindow2
 
             Dim Where As String = ""
 
-            Where &= " WHERE TO_TIPO = " & DBFunct.CSQL(ErpGateway.GBL_TIPOORDINE_ORDINE, ConvSQL.Stringa)
+            Where &= " WHERE TO_TIPO = " & DBFunct.CSQL(Gea.GBL_TIPOORDINE_ORDINE, ConvSQL.Stringa)
 
             Where &= " AND DO_QTACONS < DO_QTA "
             Where &= " AND DO_QTALAN < DO_QTA "
@@ -356,7 +356,7 @@ Public Class ProductionPlanWindow2
             UC_ListWiew.AddColumn("DESCRART", 150, "Articolo", GetType(String))
 
             Dim W12 As Integer = 0
-            If ErpGateway.GBL_VARIANTI = True Then W12 = 40
+            If Gea.GBL_VARIANTI = True Then W12 = 40
             UC_ListWiew.AddColumn("VAR", W12, "Variante", GetType(String))
 
             UC_ListWiew.AddColumn("DATACONS", 90, "Data Consegna", GetType(Date))
@@ -402,9 +402,9 @@ Public Class ProductionPlanWindow2
                     ' 100 and DO_QTACONS 20 give 80.
                     Dim Qta As Single = Conv(rd.FieldValue("DO_QTA"), VariantType.Single) - Conv(rd.FieldValue("DO_QTACONS"), VariantType.Single)
                     ' The TC text goes through the same subtraction with
-                    ' ErpGateway.GEAQTA_Sottrae, and is replaced below by whichever rule wins for
+                    ' Gea.GEAQTA_Sottrae, and is replaced below by whichever rule wins for
                     ' the numeric quantity.
-                    Dim Qta_TC As String = ErpGateway.GEAQTA_Sottrae(Conv(rd.FieldValue("DO_QTA_TC"), VariantType.String),
+                    Dim Qta_TC As String = Gea.GEAQTA_Sottrae(Conv(rd.FieldValue("DO_QTA_TC"), VariantType.String),
                                                               Conv(rd.FieldValue("DO_QTACONS_TC"), VariantType.String))
                     Dim Qta_GiaInLav As Single = Conv(rd.FieldValue("DO_QTALAN"), VariantType.Single)
                     Dim Qta_GiaInLav_TC As String = Conv(rd.FieldValue("DO_QTALAN_TC"), VariantType.String)
@@ -423,7 +423,7 @@ Public Class ProductionPlanWindow2
                     If Conv(rd.FieldValue("DO_QTALAN"), VariantType.Single) > Conv(rd.FieldValue("DO_QTACONS"), VariantType.Single) Then
 
                         Qta = Conv(rd.FieldValue("DO_QTA"), VariantType.Single) - Conv(rd.FieldValue("DO_QTALAN"), VariantType.Single)
-                        Qta_TC = ErpGateway.GEAQTA_Sottrae(Conv(rd.FieldValue("DO_QTA_TC"), VariantType.String),
+                        Qta_TC = Gea.GEAQTA_Sottrae(Conv(rd.FieldValue("DO_QTA_TC"), VariantType.String),
                                                     Conv(rd.FieldValue("DO_QTALAN_TC"), VariantType.String))
 
                     Else
@@ -433,7 +433,7 @@ Public Class ProductionPlanWindow2
                         If Conv(rd.FieldValue("DO_QTAPRO"), VariantType.Single) > Conv(rd.FieldValue("DO_QTACONS"), VariantType.Single) Then
 
                             Qta = Conv(rd.FieldValue("DO_QTA"), VariantType.Single) - Conv(rd.FieldValue("DO_QTAPRO"), VariantType.Single)
-                            Qta_TC = ErpGateway.GEAQTA_Sottrae(Conv(rd.FieldValue("DO_QTA_TC"), VariantType.String),
+                            Qta_TC = Gea.GEAQTA_Sottrae(Conv(rd.FieldValue("DO_QTA_TC"), VariantType.String),
                                                         Conv(rd.FieldValue("DO_QTAPRO_TC"), VariantType.String))
 
                         End If
@@ -489,7 +489,7 @@ Public Class ProductionPlanWindow2
 
                     ' Without GBL_TAGLIECOLORI the TC columns just hold the plain quantity as
                     ' text, so the simulation always receives a TC value.
-                    If ErpGateway.GBL_TAGLIECOLORI = False Then
+                    If Gea.GBL_TAGLIECOLORI = False Then
                         Row("QTA_TC") = Conv(Qta, VariantType.String)
                         Row("QTA_GIAINLAV_TC") = Conv(Qta_GiaInLav, VariantType.String)
                     End If
@@ -673,9 +673,9 @@ Public Class ProductionPlanWindow2
 
         Msg &= Traduci("Saranno analizzate giacenze e disponibilità dei componenti") & " "
 
-        If RBVerMagaz.IsChecked = True Then Msg &= Traduci("solo su magazzino principale") & " " & ErpGateway.GetGBL_MAGAZ() & vbCrLf
+        If RBVerMagaz.IsChecked = True Then Msg &= Traduci("solo su magazzino principale") & " " & Gea.GetGBL_MAGAZ() & vbCrLf
 
-        If RBVerMagazTerzista.IsChecked = True Then Msg &= Traduci("solo su magazzino principale") & " " & ErpGateway.GetGBL_MAGAZ() & " " &
+        If RBVerMagazTerzista.IsChecked = True Then Msg &= Traduci("solo su magazzino principale") & " " & Gea.GetGBL_MAGAZ() & " " &
             Traduci("e sul magazzino del terzista addetto all'assemblaggio") & vbCrLf
 
         If RBVerTutti.IsChecked = True Then Msg &= Traduci("su tutti i magazzini") & vbCrLf
@@ -783,7 +783,7 @@ Public Class ProductionPlanWindow2
 
                     '------------ Verifica che tutti gli articoli attivino una griglia taglie colori
 
-                    If ErpGateway.GBL_TAGLIECOLORI = True And ErpGateway.GBL_TAGLIECOLORI_COD1044 = True Then
+                    If Gea.GBL_TAGLIECOLORI = True And Gea.GBL_TAGLIECOLORI_COD1044 = True Then
                         ' Only codes of at most 10 characters are checked. The warning text refers
                         ' to the 10+4+4 composed code, so longer codes are not checked.
                         If Len(RParams.Art) <= 10 Then
@@ -818,7 +818,7 @@ Public Class ProductionPlanWindow2
             If CheckSoloProposte.IsChecked = True Then KeepTerzista = True
 
             Dim KeepMagaz As String = ""
-            If RBVerMagaz.IsChecked = True Then KeepMagaz = ErpGateway.GetGBL_MAGAZ()
+            If RBVerMagaz.IsChecked = True Then KeepMagaz = Gea.GetGBL_MAGAZ()
             ' KeepMagaz stays empty when every warehouse is chosen, or when the terzista option is
             ' chosen but no selected article has a terzista.
             If RBVerMagazTerzista.IsChecked = True Then KeepMagaz = VerMagazTerzista
@@ -848,7 +848,7 @@ Public Class ProductionPlanWindow2
                 row("UM") = Conv(rR.QtaPP.UnMis, VariantType.String)
                 Dim Desc As String = ""
                 If Conv(rR.DALRIVIK, VariantType.String) <> "" Then
-                    Dim DALRIVIK As DALRIVIK = ErpGateway.GetDALRIVIK(CStr(Conv(rR.DALRIVIK, VariantType.String)))
+                    Dim DALRIVIK As DALRIVIK = Gea.GetDALRIVIK(CStr(Conv(rR.DALRIVIK, VariantType.String)))
                     Desc = Conv(DALRIVIK.Descri, VariantType.String)
                 End If
                 row("DALRIVIK") = Conv(rR.DALRIVIK, VariantType.String)
@@ -856,7 +856,7 @@ Public Class ProductionPlanWindow2
 
                 Dim DescTerz As String = ""
                 If Conv(rR.Terzista, VariantType.String) <> "" Then
-                    Dim Terzista As AnagRead = ErpGateway.GetAnagRead(CStr(Conv(rR.Terzista, VariantType.String)))
+                    Dim Terzista As AnagRead = Gea.GetAnagRead(CStr(Conv(rR.Terzista, VariantType.String)))
                     DescTerz = Conv(Terzista.DatiAnag.RagSoc, VariantType.String)
                 End If
 
@@ -886,7 +886,7 @@ Public Class ProductionPlanWindow2
                 row("DESCRART") = Conv(rA.DescArt, VariantType.String)
                 row("VAR") = Conv(rA.Var, VariantType.String)
                 row("CODFORN") = Conv(rA.CodForn, VariantType.String)
-                Dim A As AnagRead = ErpGateway.GetAnagRead(CStr(Conv(rA.CodForn, VariantType.String)))
+                Dim A As AnagRead = Gea.GetAnagRead(CStr(Conv(rA.CodForn, VariantType.String)))
                 row("DESCRFORN") = Conv(A.DatiAnag.RagSoc, VariantType.String)
 
                 row("QTA") = Conv(rA.QtaDaAcq.Qta, VariantType.Single)

@@ -2,7 +2,7 @@ Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports ErpData
+Imports LormeTo
 
 
 ''' <summary>
@@ -46,7 +46,7 @@ Partial Public Class ComponentAvailabilityWindow
 
         ' magazzino preimpostato
         SetLinkTables(Me.LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino")
-        Me.LinkTableMagaz.TxtCod.Text = ErpGateway.GetGBL_MAGAZ()
+        Me.LinkTableMagaz.TxtCod.Text = Gea.GetGBL_MAGAZ()
 
         ' voci invisibili
         Me.UC_ListWiew.Visibility = Windows.Visibility.Hidden

@@ -6,8 +6,8 @@ Imports ClsB_Base                  'ConvSQL
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
 Imports ClsB_Base.Form
-Imports ErpData
-Imports ErpData.ErpGateway
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor.ALRINO
 Imports GarroNor.GeaForm
 

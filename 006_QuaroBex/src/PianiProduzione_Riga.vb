@@ -1,5 +1,5 @@
 Imports ClsB_BaseUC
-Imports ErpData
+Imports LormeTo
 Imports System.Windows.Controls
 
 ''' <summary>

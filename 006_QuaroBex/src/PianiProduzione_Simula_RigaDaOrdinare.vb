@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports ErpData
+Imports LormeTo
 ''' <summary>
 ''' Value type: unset Date fields hold Date.MinValue and unset strings hold Nothing.
 ''' </summary>

@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports ErpData
+Imports LormeTo
 ''' <summary>
 ''' Value type: assignment copies every field, so editing a copy leaves the original unchanged.
 ''' </summary>

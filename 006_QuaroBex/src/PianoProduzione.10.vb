@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports ErpData
+Imports LormeTo
 Imports System.Data.SqlClient
 Imports System.Linq
 
@@ -40,8 +40,8 @@ Partial Public Class PianoProduzione
         selT = selT & " INNER JOIN " & wTAB_TESTATE & " ON " & wTAB_TESTATE & ".TO_NUMERO = " & wTAB_DETTAGLI & ".DO_NUMERO "
         ' Only order lines not yet fully delivered count toward the next delivery.
         selT = selT & " WHERE DO_QTA > DO_QTACONS "
-        selT = selT & " AND TO_TIPO = " & CSQL(ErpGateway.GetGBL_TIPOORDINE_ORDFOR(), ConvSQL.Stringa, False)
-        selT = selT & " AND TO_STATO <> " & CSQL(ErpGateway.GBL_STATOORDINE_EVASO, ConvSQL.Stringa, False)
+        selT = selT & " AND TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDFOR(), ConvSQL.Stringa, False)
+        selT = selT & " AND TO_STATO <> " & CSQL(Gea.GBL_STATOORDINE_EVASO, ConvSQL.Stringa, False)
         selT = selT & " AND DO_ART = " & CSQL(Conv(wvalor.Art, VariantType.String, ""), ConvSQL.Stringa, False)
         selT = selT & " AND DO_VAR = " & CSQL(Conv(wvalor.Var, VariantType.String, ""), ConvSQL.Stringa, False)
         ' Sorting by planned row date makes the single row read below the earliest expected
@@ -66,49 +66,49 @@ Partial Public Class PianoProduzione
     
             ' Stock is counted from the day after GBL_DATACH_MAGAZ, summing the main warehouse
             ' and, when another code is given, that warehouse too.
-            If TipoMagazDaAnalizzarePerApprov = ErpGateway.GetGBL_MAGAZ() Then
+            If TipoMagazDaAnalizzarePerApprov = Gea.GetGBL_MAGAZ() Then
                 'Solo il magaz sotto forte
-            wValor1 = wArtAnag.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ)(0)
+            wValor1 = wArtAnag.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), Gea.GetGBL_MAGAZ)(0)
 
         ElseIf TipoMagazDaAnalizzarePerApprov = "" Then
                 'Tutti i magaz indifferenziati
-            wValor1 = wArtAnag.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), "")(0)
+            wValor1 = wArtAnag.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), "")(0)
             Else
                 'Magaz sotto forte + magaz cliente
             Dim codiceMag As String = wArtAnag.Codice
 
-            wValor1 = wArtAnag.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ)(0)
+            wValor1 = wArtAnag.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), Gea.GetGBL_MAGAZ)(0)
 
 
-            Dim wValor2Appo As GEA_Quantita = wArtAnag.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), TipoMagazDaAnalizzarePerApprov)(0)
-            wValor1 = ErpGateway.GEAQTA_Somma(wValor1, wValor2Appo)
+            Dim wValor2Appo As GEA_Quantita = wArtAnag.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(wvalor.Var, VariantType.String, ""), TipoMagazDaAnalizzarePerApprov)(0)
+            wValor1 = Gea.GEAQTA_Somma(wValor1, wValor2Appo)
 
         End If
 
         Dim wImpeg As New GEA_Quantita
 
         ' Starting at zero means bIgnoraImpegnato = True subtracts no committed quantity.
-        wImpeg = ErpGateway.GEAQTA_SetQta(wImpeg, 0, "")
+        wImpeg = Gea.GEAQTA_SetQta(wImpeg, 0, "")
             If bIgnoraImpegnato = False Then
-            If TipoMagazDaAnalizzarePerApprov = ErpGateway.GetGBL_MAGAZ() Then
+            If TipoMagazDaAnalizzarePerApprov = Gea.GetGBL_MAGAZ() Then
                 'Solo il magaz sotto forte
-                wImpeg = wArtAnag.GetImpegnato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ, #12/31/2100#)
+                wImpeg = wArtAnag.GetImpegnato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), Gea.GetGBL_MAGAZ, #12/31/2100#)
 
             ElseIf TipoMagazDaAnalizzarePerApprov = "" Then
                 'Tutti i magaz indifferenziati
                 wImpeg = wArtAnag.GetImpegnato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), "", #12/31/2100#)
             Else
                 'Magaz sotto forte + magaz cliente    
-                wImpeg = wArtAnag.GetImpegnato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ, #12/31/2100#)
+                wImpeg = wArtAnag.GetImpegnato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), Gea.GetGBL_MAGAZ, #12/31/2100#)
                 Dim wImpegAppo As GEA_Quantita = wArtAnag.GetImpegnato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), TipoMagazDaAnalizzarePerApprov, #12/31/2100#)
-                wImpeg = ErpGateway.GEAQTA_Somma(wImpeg, wImpegAppo)
+                wImpeg = Gea.GEAQTA_Somma(wImpeg, wImpegAppo)
             End If
 
         End If
 
         ' On-order quantity is taken from the main warehouse only, whatever warehouse choice was
         ' passed.
-        Dim wOrdin As GEA_Quantita = wArtAnag.GetOrdinato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ, #12/31/2100#)
+        Dim wOrdin As GEA_Quantita = wArtAnag.GetOrdinato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), Gea.GetGBL_MAGAZ, #12/31/2100#)
         Select Case TipoMagazDaAnalizzarePerApprov
             Case "" 'tutti
                 wArtAnag.GetOrdinato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), "", #12/31/2100#)
@@ -126,15 +126,15 @@ Partial Public Class PianoProduzione
         ' The size/colour path ignores GIACMIN and QTAMIN_ACQUISTO and works on GEA_Quantita
         ' values. Stock may be negative, so the difference can fall below zero before
         ' GEAQTA_SoloValoriPositivi.
-        If ErpGateway.GetGBL_TAGLIECOLORI = True Then
+        If Gea.GetGBL_TAGLIECOLORI = True Then
 
                 Dim wGiacenzaExImpegnOrdin As GEA_Quantita = wValor1
-            wGiacenzaExImpegnOrdin = ErpGateway.GEAQTA_Sottrae(wGiacenzaExImpegnOrdin, wImpeg)
-            wGiacenzaExImpegnOrdin = ErpGateway.GEAQTA_Somma(wGiacenzaExImpegnOrdin, wOrdin)
+            wGiacenzaExImpegnOrdin = Gea.GEAQTA_Sottrae(wGiacenzaExImpegnOrdin, wImpeg)
+            wGiacenzaExImpegnOrdin = Gea.GEAQTA_Somma(wGiacenzaExImpegnOrdin, wOrdin)
 
 
-                wValor.QtaDaAcq = ErpGateway.GEAQTA_Sottrae(wValor.QtaNecessaria, wGiacenzaExImpegnOrdin) 'ATTENZIONE: QtaGiac puo essere anche negativa per ragioni CDL bloccante
-            wValor.QtaDaAcq = ErpGateway.GEAQTA_SoloValoriPositivi(wValor.QtaDaAcq)
+                wValor.QtaDaAcq = Gea.GEAQTA_Sottrae(wValor.QtaNecessaria, wGiacenzaExImpegnOrdin) 'ATTENZIONE: QtaGiac puo essere anche negativa per ragioni CDL bloccante
+            wValor.QtaDaAcq = Gea.GEAQTA_SoloValoriPositivi(wValor.QtaDaAcq)
             Else
 
             ' Example: stock 10, committed 4, on order 2 gives 8. With GIACMIN 5 and need 6, 6 >

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports ErpData
+Imports LormeTo
 Imports ClsB_Base.Global
 Imports ClsB_BaseUC
 
@@ -11,7 +11,7 @@ Partial Public Class PianoProduzione
     <System.CLSCompliant(False)> _
     Public Sub UCWPF_SLV_VerificaDispoComponenti(ByVal UC_ListWiew As UCWPF_SuperListView, ByVal iDataFin As Date, Optional ByVal iMAGAZ As String = "")
         ' An empty warehouse falls back to the global one.
-        If iMAGAZ = "" Then iMAGAZ = ErpGateway.GetGBL_MAGAZ()
+        If iMAGAZ = "" Then iMAGAZ = Gea.GetGBL_MAGAZ()
 
         Dim SQLQry As String = "SELECT MM_PPROD_D.*, MM_PPROD_T.*, MA_ANAG.MA_DESCRI, MA_DISTINTA.MA_CODFIGLIO, MA_DISTINTA.MA_DESCRI, MA_DISTINTA.MA_QTA "
         SQLQry &= " FROM (((MM_PPROD_D INNER JOIN MM_PPROD_T ON MM_PPROD_D.MM_NUMERO = MM_PPROD_T.TM_NUMERO) "
@@ -84,7 +84,7 @@ Partial Public Class PianoProduzione
                             ' Stock and supplier orders are read only the first time a component
                             ' appears; later rows reuse the stored values.
                             Dim MagComp As New Maga(iCODCOMP, False, False)
-                            GIACCOMP = MagComp.GetGiacenza(ErpGateway.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, "*", iMAGAZ)(0)
+                            GIACCOMP = MagComp.GetGiacenza(Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, "*", iMAGAZ)(0)
                             Dim ordinato As GEA_Quantita = MagComp.GetOrdinato_GEAQTA("", iMAGAZ)
                             INORDFOR = ordinato.Qta
                         End If

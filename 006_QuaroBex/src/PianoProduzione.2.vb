@@ -1,6 +1,6 @@
 Imports ClsB_Base.Global
-Imports ErpData
-Imports ErpData.ErpGateway
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Class PianoProduzione
     Inherits ClsB_Base.DBClass
@@ -37,7 +37,7 @@ Partial Public Class PianoProduzione
                             ' progress writes 15.
                             If WQtaPP_GiaInLavorazione > 0 Then
                                 W_QtaImport = WQtaPP_GiaInLavorazione
-                                Dim wqta As GEA_Quantita = ErpGateway.GEAQTA_Somma(PianiProduzione_Riga.QtaPP, PianiProduzione_Riga.QtaPP_GiaInLavorazione)
+                                Dim wqta As GEA_Quantita = Gea.GEAQTA_Somma(PianiProduzione_Riga.QtaPP, PianiProduzione_Riga.QtaPP_GiaInLavorazione)
                                 W_QtaImpegnato = wqta.Qta
                                 s_QTA_TC = wqta.Qta_TC
                                 W_QtaPronta = wqta.Qta
@@ -126,7 +126,7 @@ Partial Public Class PianoProduzione
             For Each WNUM In ListOrdini
                 ' Each touched order is reloaded and saved to recalculate its totals, with its own
                 ' transaction disabled.
-                Dim ordc As New ErpData.OrdineClienti(WNUM, True, Nothing, Nothing, Nothing, Nothing)
+                Dim ordc As New LormeTo.OrdineClienti(WNUM, True, Nothing, Nothing, Nothing, Nothing)
                 ordc.DisableTransaction = True
                 Call ordc.Salva(True, Nothing, Nothing, 0, True)
             Next
@@ -141,7 +141,7 @@ Partial Public Class PianoProduzione
         ValidateError = ""
         If BErroreSuInsertImpegnato Then Call MyBase.ErroreValidazione("Impegnato non inserito correttamente", "")
         ' Movements dated before the stock closing date are rejected.
-        If DataMov < ErpGateway.GetGBL_DATACH_MAGAZ() Then
+        If DataMov < Gea.GetGBL_DATACH_MAGAZ() Then
             Call MyBase.ErroreValidazione(ClsB_Base.Global.Traduci("Periodo di Magazzino già chiuso", "98", True, True, False) & " (per consentire questa operazione, modificare la data di chiusura nelle impostazioni) ", "")
         End If
         ' Also rejects an unset Date, whose default is 1 January of year 1.
@@ -186,7 +186,7 @@ Partial Public Class PianoProduzione
 
     Private Function AssegnaProgr() As String
         ' Takes the next number from the progressive table under key "PP".
-        W_Numero = CLng(ErpGateway.LeggiScriviTabellaProgressivi("TA_PRGEST", "PP", True, 0, 0))
+        W_Numero = CLng(Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "PP", True, 0, 0))
         Return CStr(W_Numero)
     End Function
 
@@ -203,11 +203,11 @@ Partial Public Class PianoProduzione
 
         ' Composite size and colour items are split only when both settings are on. Any row whose
         ' lookup returns nothing is kept as it is.
-        If ErpGateway.GetGBL_TAGLIECOLORI() And ErpGateway.GetGBL_TAGLIECOLORI_COD1044() Then
+        If Gea.GetGBL_TAGLIECOLORI() And Gea.GetGBL_TAGLIECOLORI_COD1044() Then
             Dim PianiProduzione_RighiNEW As New Collection
             Dim PianiProduzione_Riga As PianiProduzione_Riga
             For Each PianiProduzione_Riga In PianiProduzione_Righe
-                Dim W_ArtComposto As String = ErpGateway.GEAQTA_GetQta1044(PianiProduzione_Riga.Art, PianiProduzione_Riga.QtaPP, Nothing, Nothing)
+                Dim W_ArtComposto As String = Gea.GEAQTA_GetQta1044(PianiProduzione_Riga.Art, PianiProduzione_Riga.QtaPP, Nothing, Nothing)
                 If Conv(W_ArtComposto, VariantType.String, "") = "" Then
                     PianiProduzione_RighiNEW.Add(PianiProduzione_Riga)
                 Else

@@ -9,13 +9,13 @@ Partial Public Class PianoProduzione
         Dim W_row As Integer
         Dim W_RifOrd As Long
         Dim W_OldRifOrd As Long
-        Dim w_OC As ErpData.OrdineClienti
+        Dim w_OC As LormeTo.OrdineClienti
         Dim w_RifOrdStr As String
-        Dim w_Magar As ErpData.MagaRead
+        Dim w_Magar As LormeTo.MagaRead
 
         ' The main file is named PP_<plan number>.CSV, so exporting the same plan again writes to
         ' the same path.
-        W_NomeFileCSV = Global_Auto.GetPath_Archivio("PRODUZ") & "\" & ErpData.ErpGateway.GED_AddPref2FileName() & "PP_" & Me.Numero & ".CSV"
+        W_NomeFileCSV = Global_Auto.GetPath_Archivio("PRODUZ") & "\" & Gea.GED_AddPref2FileName() & "PP_" & Me.Numero & ".CSV"
         Dim W_Prodotto As QuaroBex.PianiProduzione_Riga
         W_row = 0
         Dim W_Lista As New ArrayList
@@ -46,7 +46,7 @@ Partial Public Class PianoProduzione
                     W_RigaToPrint = W_RigaToPrint & w_RifOrdStr
                 Case Else
 
-                    w_OC = New ErpData.OrdineClienti(W_Prodotto.RifOrd)
+                    w_OC = New LormeTo.OrdineClienti(W_Prodotto.RifOrd)
 
                     w_RifOrdStr = ""
                     ' Series and number are joined with no separator between them.
@@ -64,7 +64,7 @@ Partial Public Class PianoProduzione
 
             W_RigaToPrint = W_RigaToPrint & Global_Auto.Conv(W_Prodotto.Art, VariantType.String) & ";"
 
-            w_Magar = ErpData.ErpGateway.GetMagaRead(Global_Auto.Conv(W_Prodotto.Art, VariantType.String))
+            w_Magar = Gea.GetMagaRead(Global_Auto.Conv(W_Prodotto.Art, VariantType.String))
             W_RigaToPrint = W_RigaToPrint & Global_Auto.Conv(w_Magar.Descri, VariantType.String) & ";"
 
             ' Assembly rows show ASS in the work-type column instead of their own type, and only
@@ -94,18 +94,18 @@ Partial Public Class PianoProduzione
 
             'ESPLODO LA DISTINTA PER PASSARE I FIGLI ALLA FASE
             If W_Prodotto.CAUSALE_LAVORAZIONE = "A" Then
-                Dim W_Reader As New ErpData.Maga(Global_Auto.Conv(W_Prodotto.Art, VariantType.String), True, False)
+                Dim W_Reader As New LormeTo.Maga(Global_Auto.Conv(W_Prodotto.Art, VariantType.String), True, False)
 
                 If W_Reader.HasDistintaBase Then
                     ' The suffix is this row's number in the main file. For plan 12, row 3 becomes
                     ' PP_12_3.CSV, which links the two files.
-                    Dim W_NomeFileCSVDistinta As String = Global_Auto.GetPath_Archivio("PRODUZ") & "\" & ErpData.ErpGateway.GED_AddPref2FileName() & "PP_" & Me.Numero & "_" & W_row & ".CSV"
+                    Dim W_NomeFileCSVDistinta As String = Global_Auto.GetPath_Archivio("PRODUZ") & "\" & Gea.GED_AddPref2FileName() & "PP_" & Me.Numero & "_" & W_row & ".CSV"
                     Dim W_ListaDB As New ArrayList
 
-                    Dim W_DB As ErpData.Maga_DistintaBase
+                    Dim W_DB As LormeTo.Maga_DistintaBase
                     For Each W_DB In W_Reader.DistintaBases
 
-                        Dim W_CompTC As New ErpData.Distinta_TC_DistintaBase
+                        Dim W_CompTC As New LormeTo.Distinta_TC_DistintaBase
                         W_CompTC.CodFiglio = W_DB.CodFiglio
                         W_CompTC.CodFiglio_Desc = W_DB.Descri
                         W_CompTC.VarFiglio = ""
@@ -151,7 +151,7 @@ Partial Public Class PianoProduzione
                     Dim w_CodFornit As String = Global_Auto.Conv(w_Prodotto.CodForn, VariantType.String)
                     ' An empty supplier falls back to the default warehouse code. The second loop
                     ' must apply the same fallback or those rows are lost.
-                    If Global_Auto.Conv(w_CodFornit, VariantType.String) = "" Then w_CodFornit = ErpData.ErpGateway.GetGBL_MAGAZ()
+                    If Global_Auto.Conv(w_CodFornit, VariantType.String) = "" Then w_CodFornit = Gea.GetGBL_MAGAZ()
                     'DEVONO ESSERE TUTTI UGUALI: UN FORNITORE UN ORDINE
                     w_Lista.Add(Global_Auto.Conv(w_CodFornit, VariantType.String), Global_Auto.Conv(w_CodFornit, VariantType.String))
                 End If
@@ -163,28 +163,28 @@ Partial Public Class PianoProduzione
         Dim W_Codice As String = ""
         For Each W_Codice In w_Lista
             'DEVONO ESSERE TUTTI UGUALI: UN FORNITORE UN ORDINE
-            Dim w_OC As New ErpData.OrdineClienti
+            Dim w_OC As New LormeTo.OrdineClienti
             w_OC.DisableTransaction = True
 
-            w_OC.TipoDocumento = ErpData.ErpGateway.GetGBL_TIPOORDINE_PROPOSTAORDINEACQUISTO()
+            w_OC.TipoDocumento = Gea.GetGBL_TIPOORDINE_PROPOSTAORDINEACQUISTO()
             w_OC.CliForFat = W_Codice
             w_OC.CambioCliForFat(W_Codice)
             w_OC.CliForDest = W_Codice
             w_OC.CambioCliForDest(W_Codice)
-            w_OC.DatiAnagSped = ErpData.ErpGateway.GetDatiAnagCompany
+            w_OC.DatiAnagSped = Gea.GetDatiAnagCompany
             w_OC.Num_Es.Data = Now.Date
             w_OC.Num_Es.Numero = 0
-            w_OC.Causale = ErpData.ErpGateway.GetGBL_CAUSALI_ACQUISTO()
+            w_OC.Causale = Gea.GetGBL_CAUSALI_ACQUISTO()
 
             For Each w_Prodotto In PianiProduzione_Simula_RigheDaOrdinare
                 If Global_Auto.Conv(w_Prodotto.QtaDaAcq.Qta, VariantType.Single) > 0 Then
                     Dim w_CodFornit As String = Global_Auto.Conv(w_Prodotto.CodForn, VariantType.String)
-                    If Global_Auto.Conv(w_CodFornit, VariantType.String) = "" Then w_CodFornit = ErpData.ErpGateway.GetGBL_MAGAZ()
+                    If Global_Auto.Conv(w_CodFornit, VariantType.String) = "" Then w_CodFornit = Gea.GetGBL_MAGAZ()
                     'DEVONO ESSERE TUTTI UGUALI: UN FORNITORE UN ORDINE
                     If Global_Auto.Conv(W_Codice, VariantType.String) = Global_Auto.Conv(w_CodFornit, VariantType.String) Then
-                        Dim w_Magar As New ErpData.MagaRead(Global_Auto.Conv(w_Prodotto.Art, VariantType.String))
+                        Dim w_Magar As New LormeTo.MagaRead(Global_Auto.Conv(w_Prodotto.Art, VariantType.String))
 
-                        Dim w_RigaOC As New ErpData.OrdiniCliente_Riga
+                        Dim w_RigaOC As New LormeTo.OrdiniCliente_Riga
                         w_RigaOC.SetDefault()
 
                         w_RigaOC.Prodotto.Art = Global_Auto.Conv(w_Prodotto.Art, VariantType.String)

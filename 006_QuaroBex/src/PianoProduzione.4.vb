@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports ErpData.ErpGateway
+Imports LormeTo.Gea
 
 Partial Class PianoProduzione
     Inherits DBClass

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports ErpData
+Imports LormeTo
 
 
 Partial Public Class PianoProduzione
@@ -148,7 +148,7 @@ Partial Public Class PianoProduzione
                             If oldValmm_DALRIVIK = "" Then
                                 DALRIVIK_Descri = ""
                             Else
-                                Dim DALRIVIK As DALRIVIK = ErpGateway.GetDALRIVIK(oldValmm_DALRIVIK)
+                                Dim DALRIVIK As DALRIVIK = Gea.GetDALRIVIK(oldValmm_DALRIVIK)
                                 DALRIVIK_Descri = Conv(DALRIVIK.Descri)
                             End If
                         End If
@@ -160,7 +160,7 @@ Partial Public Class PianoProduzione
                             If oldValmm_terzista = "" Then
                                 ANA_Ragsoc = ""
                             Else
-                                Dim ANA_Terzista As Anag = ErpGateway.GetAnagFromList(oldValmm_terzista)
+                                Dim ANA_Terzista As Anag = Gea.GetAnagFromList(oldValmm_terzista)
                                 ANA_Ragsoc = ANA_Terzista.DatiAnag.RagSoc
                             End If
                         End If

@@ -1,5 +1,5 @@
 Imports System.Math
-Imports ErpData
+Imports LormeTo
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
@@ -38,14 +38,14 @@ Partial Public Class PianoProduzione
         ' The subcontractor's code replaces the source warehouse only when that subcontractor
         ' record exists.
         If Conv(Riga.Terzista, VariantType.String) <> "" Then
-            Dim Ana2 = ErpGateway.GetAnagRead(Conv(Riga.Terzista, VariantType.String))
+            Dim Ana2 = Gea.GetAnagRead(Conv(Riga.Terzista, VariantType.String))
             If Ana2.Exist Then MagC = Conv(Riga.Terzista, VariantType.String)
         End If
         ' CREA NUOVO MOVIMENTO MAGAZZINO
 
         Dim Mag As New MovimentoMagazzino(, , )
         Mag.DataMov = Conv(Now.Date, VariantType.Date)
-        Mag.Causale = ErpGateway.GetGBL_CAUSALI_LAVORAZIONE
+        Mag.Causale = Gea.GetGBL_CAUSALI_LAVORAZIONE
         Mag.MagazProv = MagC
         Mag.MagazDest = MagC
         Mag.NumDoc.Numero = Numero
@@ -63,11 +63,11 @@ Partial Public Class PianoProduzione
                 .Art = CodArt
                 .Var = ""
                 ' An article with a cycle is loaded as the raw variant, ready for processing.
-                If Mag2.HasCiclo Then .Var = ErpGateway.GBL_VARIANTE_GREZZO
+                If Mag2.HasCiclo Then .Var = Gea.GBL_VARIANTE_GREZZO
                 .Magaz = MagC
                 .MagazCon = MagC
-                .QtaCar = ErpGateway.GEAQTA_SetQta(.QtaCar, QtaLav.Qta, QtaLav.Qta_TC)
-                .QtaScar = ErpGateway.GEAQTA_SetQta(.QtaScar, 0, "")
+                .QtaCar = Gea.GEAQTA_SetQta(.QtaCar, QtaLav.Qta, QtaLav.Qta_TC)
+                .QtaScar = Gea.GEAQTA_SetQta(.QtaScar, 0, "")
                 .NumPP = W_Numero
                 .Lotto = Lotto
                 Mag.MovimentiMagazzino_Righe.Add(RigaM)
@@ -94,10 +94,10 @@ Partial Public Class PianoProduzione
                                     RigaM.Var = DBR.VarFiglio
                                     RigaM.Magaz = MagC
                                     RigaM.MagazCon = MagC
-                                    RigaM.QtaCar = ErpGateway.GEAQTA_SetQta(RigaM.QtaCar, 0, "")
+                                    RigaM.QtaCar = Gea.GEAQTA_SetQta(RigaM.QtaCar, 0, "")
                                     ' Component quantity times cell quantity, e.g. 2 per piece and
                                     ' 5 pieces in the cell unload 10.
-                                    RigaM.QtaScar = ErpGateway.GEAQTA_SetQta(RigaM.QtaScar, DBR.Qta * qta_, ErpGateway.GEAQTA_Moltiplica(DBR.Qta_TC, qta_))
+                                    RigaM.QtaScar = Gea.GEAQTA_SetQta(RigaM.QtaScar, DBR.Qta * qta_, Gea.GEAQTA_Moltiplica(DBR.Qta_TC, qta_))
                                     RigaM.NumPP = W_Numero
                                     RigaM.Lotto = ""
                                     Mag.MovimentiMagazzino_Righe.Add(RigaM)
@@ -118,8 +118,8 @@ Partial Public Class PianoProduzione
                         RigaM.Var = ""
                         RigaM.Magaz = MagC
                         RigaM.MagazCon = MagC
-                        RigaM.QtaCar = ErpGateway.GEAQTA_SetQta(RigaM.QtaCar, 0, "")
-                        RigaM.QtaScar = ErpGateway.GEAQTA_SetQta(RigaM.QtaScar, DBR.Qta * QtaLav.Qta, ErpGateway.GEAQTA_Moltiplica(QtaLav, DBR.Qta).Qta_TC)
+                        RigaM.QtaCar = Gea.GEAQTA_SetQta(RigaM.QtaCar, 0, "")
+                        RigaM.QtaScar = Gea.GEAQTA_SetQta(RigaM.QtaScar, DBR.Qta * QtaLav.Qta, Gea.GEAQTA_Moltiplica(QtaLav, DBR.Qta).Qta_TC)
                         RigaM.NumPP = W_Numero
                         RigaM.Lotto = ""
                         Mag.MovimentiMagazzino_Righe.Add(RigaM)
@@ -142,8 +142,8 @@ Partial Public Class PianoProduzione
 
                 .Magaz = MagC
                 .MagazCon = MagC
-                .QtaCar = ErpGateway.GEAQTA_SetQta(.QtaCar, QtaLav.Qta, QtaLav.Qta_TC)
-                .QtaScar = ErpGateway.GEAQTA_SetQta(.QtaScar, 0, "")
+                .QtaCar = Gea.GEAQTA_SetQta(.QtaCar, QtaLav.Qta, QtaLav.Qta_TC)
+                .QtaScar = Gea.GEAQTA_SetQta(.QtaScar, 0, "")
                 .NumPP = W_Numero
                 .Lotto = Lotto
                 Mag.MovimentiMagazzino_Righe.Add(RigaM)
@@ -168,7 +168,7 @@ Partial Public Class PianoProduzione
                     If Conv(.Art, VariantType.String) = "" Then
                         .Art = CodArt
                         .DescrArt = Mag2.Descri
-                        .Var = ErpGateway.GBL_VARIANTE_GREZZO
+                        .Var = Gea.GBL_VARIANTE_GREZZO
                         QtaDalCiclo = 1
                     End If
                 Else
@@ -177,8 +177,8 @@ Partial Public Class PianoProduzione
                     .Var = Conv(Riga.Var, VariantType.String)
                 End If
 
-                .QtaCar = ErpGateway.GEAQTA_SetQta(.QtaCar, 0, "")
-                .QtaScar = ErpGateway.GEAQTA_SetQta(.QtaScar, QtaDalCiclo * QtaLav.Qta, ErpGateway.GEAQTA_Moltiplica(QtaLav, QtaDalCiclo).Qta_TC)
+                .QtaCar = Gea.GEAQTA_SetQta(.QtaCar, 0, "")
+                .QtaScar = Gea.GEAQTA_SetQta(.QtaScar, QtaDalCiclo * QtaLav.Qta, Gea.GEAQTA_Moltiplica(QtaLav, QtaDalCiclo).Qta_TC)
                 .NumPP = W_Numero
                 .Lotto = Lotto
                 Mag.MovimentiMagazzino_Righe.Add(RigaM)
@@ -211,8 +211,8 @@ Partial Public Class PianoProduzione
                 ' quantity and a new row carries the rest still to plan.
                 If QtaLav.Qta < Riga.QtaPP.Qta Then
                     RigaN = RigaO
-                    RigaN.QtaPP = ErpGateway.GEAQTA_Sottrae(RigaO.QtaPP, QtaLav)
-                    RigaN.QtaPP_GiaInLavorazione = ErpGateway.GEAQTA_Somma(RigaN.QtaPP_GiaInLavorazione, QtaLav)
+                    RigaN.QtaPP = Gea.GEAQTA_Sottrae(RigaO.QtaPP, QtaLav)
+                    RigaN.QtaPP_GiaInLavorazione = Gea.GEAQTA_Somma(RigaN.QtaPP_GiaInLavorazione, QtaLav)
                     CambiatoQtaPP = True
                     RigaO.QtaPP = QtaLav
                 End If
@@ -238,22 +238,22 @@ Partial Public Class PianoProduzione
 
 
         'AGGIUNTA INSERIMENTO LOTTO PRODUZIONE
-        If Riga.CAUSALE_LAVORAZIONE = "A" And ErpGateway.GetGBL_LOTTI And Lotto <> "" Then
+        If Riga.CAUSALE_LAVORAZIONE = "A" And Gea.GetGBL_LOTTI And Lotto <> "" Then
             Dim MagazLotto As String = MagC
-            If ErpGateway.GetGBL_LOTTI_SempreGBL_MAGAZ Then MagazLotto = ErpGateway.GetGBL_MAGAZ
+            If Gea.GetGBL_LOTTI_SempreGBL_MAGAZ Then MagazLotto = Gea.GetGBL_MAGAZ
 
             Dim Lotto_ = Lotto
             Dim nL_ As Integer = 0
-            Dim Lotto_1 As New ErpData.LottiProduzione(MagazLotto, CodArt, "", Lotto)
+            Dim Lotto_1 As New LormeTo.LottiProduzione(MagazLotto, CodArt, "", Lotto)
             ' An existing lot for this warehouse and article gets a numbered suffix, counting up
             ' from 1 until the code is free.
             While Lotto_1.Exist
                 nL_ += 1
                 Lotto = Lotto_ & "-" & ConvNSConZero(nL_, 3)
-                Lotto_1 = New ErpData.LottiProduzione(MagazLotto, CodArt, "", Lotto)
+                Lotto_1 = New LormeTo.LottiProduzione(MagazLotto, CodArt, "", Lotto)
             End While
             ' The final lot code, possibly suffixed, is published for the caller.
-            ErpGateway.Produzione_CreaAssemblaggio_LottoGen = Lotto
+            Gea.Produzione_CreaAssemblaggio_LottoGen = Lotto
             Lotto_1.RifMovMag = NMovMag
             Lotto_1.QtaProd = QtaLav
             Lotto_1.MagazProd = MagC

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports ErpData
+Imports LormeTo
 Imports ClsB_BaseUC
 Partial Public Class PianoProduzione
     Inherits DBClass
@@ -18,7 +18,7 @@ Partial Public Class PianoProduzione
 
         If xRiga.DDTTerzista Then Return -1 'Gia evaso
         Dim CodTerzista As String = Conv(xRiga.Terzista, VariantType.String)
-        Dim CFTerzista As Anag = ErpGateway.GetAnagFromList(CodTerzista)
+        Dim CFTerzista As Anag = Gea.GetAnagFromList(CodTerzista)
         If CFTerzista.Exist = False Then Return -2
 
         Dim xCodMag As String = Conv(xRiga.Art, VariantType.String)
@@ -29,7 +29,7 @@ Partial Public Class PianoProduzione
         ' number is returned.
         If xRiga.CAUSALE_LAVORAZIONE = "A" And xMag.HasDistintaBase = False Then Return -4
         Dim xNewDDT As New DDTClienti
-        xNewDDT.Causale = ErpGateway.GetGBL_CAUSALI_LAVORAZIONE
+        xNewDDT.Causale = Gea.GetGBL_CAUSALI_LAVORAZIONE
         xNewDDT.CliForFat = CodTerzista
         xNewDDT.CambioCliForFat(CodTerzista)
         xNewDDT.CliForDest = CodTerzista
@@ -68,7 +68,7 @@ Partial Public Class PianoProduzione
                                 xNewRigaDoc.Qta.UnMis = xMagComp.UnMis1
                                 ' Component quantity is the per-piece quantity times the cell
                                 ' quantity. For example, 2 per piece times 5 pieces gives 10.
-                                xNewRigaDoc.Qta = ErpGateway.GEAQTA_SetQta(xNewRigaDoc.Qta, xE.Qta * QtaTC, ErpGateway.GEAQTA_Moltiplica(xE.Qta_TC, QtaTC))
+                                xNewRigaDoc.Qta = Gea.GEAQTA_SetQta(xNewRigaDoc.Qta, xE.Qta * QtaTC, Gea.GEAQTA_Moltiplica(xE.Qta_TC, QtaTC))
                                 xNewDDT.AggiungiRigaDaProdotto(xNewRigaDoc)
                             Next
                         End If
@@ -89,7 +89,7 @@ Partial Public Class PianoProduzione
                     xNewRigaDoc.Qta.UnMis = xMagComp.UnMis1
                     ' Component quantity is the per-piece quantity times the row quantity. For
                     ' example, 3 times 10 gives 30.
-                    xNewRigaDoc.Qta = ErpGateway.GEAQTA_SetQta(xNewRigaDoc.Qta, XCom.Qta * xRiga.QtaPP.Qta, ErpGateway.GEAQTA_Moltiplica(xRiga.QtaPP, XCom.Qta).Qta_TC)
+                    xNewRigaDoc.Qta = Gea.GEAQTA_SetQta(xNewRigaDoc.Qta, XCom.Qta * xRiga.QtaPP.Qta, Gea.GEAQTA_Moltiplica(xRiga.QtaPP, XCom.Qta).Qta_TC)
                     xNewDDT.AggiungiRigaDaProdotto(xNewRigaDoc)
                 Next
             End If
@@ -122,7 +122,7 @@ Partial Public Class PianoProduzione
                 If Conv(xNewRigaDoc.Art, VariantType.String) = "" Then
                     xNewRigaDoc.Art = xCodMag
                     xNewRigaDoc.DescrArt = xMag.Descri
-                    xNewRigaDoc.Var = ErpGateway.GBL_VARIANTE_GREZZO
+                    xNewRigaDoc.Var = Gea.GBL_VARIANTE_GREZZO
                     QtaPer1Pezzo = 1
                 End If
             Else
@@ -131,7 +131,7 @@ Partial Public Class PianoProduzione
                 xNewRigaDoc.Var = Conv(xRiga.Var, VariantType.String)
             End If
 
-            xNewRigaDoc.Qta = ErpGateway.GEAQTA_SetQta(xNewRigaDoc.Qta, QtaPer1Pezzo * xRiga.QtaPP.Qta, ErpGateway.GEAQTA_Moltiplica(xRiga.QtaPP, QtaPer1Pezzo).Qta_TC)
+            xNewRigaDoc.Qta = Gea.GEAQTA_SetQta(xNewRigaDoc.Qta, QtaPer1Pezzo * xRiga.QtaPP.Qta, Gea.GEAQTA_Moltiplica(xRiga.QtaPP, QtaPer1Pezzo).Qta_TC)
             ' The unit is set after the quantity, so UMRole is the unit that stays on the row.
             xNewRigaDoc.Qta.UnMis = UMRole
             xNewDDT.AggiungiRigaDaProdotto(xNewRigaDoc)
@@ -169,7 +169,7 @@ Partial Public Class PianoProduzione
         ' Return codes match Esegui_InviaMerceTerzista, except there is no -4.
         If xRiga.OrdineTerzista Then Return -1 'Gia evaso
         Dim CodTerzista As String = Conv(xRiga.Terzista, VariantType.String)
-        Dim CFTerzista As Anag = ErpGateway.GetAnagFromList(CodTerzista)
+        Dim CFTerzista As Anag = Gea.GetAnagFromList(CodTerzista)
         If CFTerzista.Exist = False Then Return -2
 
         Dim xCodMag As String = Conv(xRiga.Art, VariantType.String)
@@ -177,8 +177,8 @@ Partial Public Class PianoProduzione
         If xMag.Exist = False Then Return -3
 
         Dim xNewOrdClie As New OrdineClienti
-        xNewOrdClie.TipoDocumento = ErpGateway.GetGBL_TIPOORDINE_ORDFOR
-        xNewOrdClie.Causale = ErpGateway.GetGBL_CAUSALI_LAVORAZIONE
+        xNewOrdClie.TipoDocumento = Gea.GetGBL_TIPOORDINE_ORDFOR
+        xNewOrdClie.Causale = Gea.GetGBL_CAUSALI_LAVORAZIONE
         xNewOrdClie.CliForFat = CodTerzista
         xNewOrdClie.CambioCliForFat(CodTerzista)
         xNewOrdClie.CliForDest = CodTerzista

@@ -1,5 +1,5 @@
 Imports ClsB_Base.[Global]
-Imports ErpData
+Imports LormeTo
 
 Partial Public Class PianoProduzione
     Inherits ClsB_Base.DBClass
@@ -49,12 +49,12 @@ Partial Public Class PianoProduzione
                                     Dim VarComp As String = CStr(Conv(DB.VarFiglio, VariantType.String))
                                     Dim Qta_Nec As BRINEBEX_Quantita
                                     Qta_Nec.Qta = CSng(Arrotonda(DB.Qta * Q))
-                                    Qta_Nec.Qta_TC = ErpGateway.GEAQTA_Moltiplica(DB.Qta_TC, Q)
+                                    Qta_Nec.Qta_TC = Gea.GEAQTA_Moltiplica(DB.Qta_TC, Q)
                                     Qta_Nec.UnMis = o.QtaDaProdurre.UnMis
                                     Dim Qta_Lav As Single = CSng(Conv(CampoMemoRigaColonna(o.QtaGiaInLav.Qta_TC, riga, colonna), VariantType.Single))
                                     Dim Qta_LavGE As BRINEBEX_Quantita
                                     Qta_LavGE.Qta = CSng(Arrotonda(DB.Qta * Qta_Lav))
-                                    Qta_LavGE.Qta_TC = ErpGateway.GEAQTA_Moltiplica(DB.Qta_TC, Qta_Lav)
+                                    Qta_LavGE.Qta_TC = Gea.GEAQTA_Moltiplica(DB.Qta_TC, Qta_Lav)
                                     Qta_LavGE.UnMis = o.QtaDaProdurre.UnMis
 
                                     Simula_AggiungiComponente(CodComp, VarComp, Qta_Nec, Qta_LavGE, o.DataScad, o.RifOrd, ggProd, TipoMagazDaAnalizzarePerApprov)
@@ -71,8 +71,8 @@ Partial Public Class PianoProduzione
                     If MagDB.ScaricareComponente Then
                         Dim CodComp As String = CStr(Conv(MagDB.CodFiglio, VariantType.String))
                         Dim QtaComp As Single = CSng(Conv(MagDB.Qta, VariantType.Single))
-                        Dim QtaComp_BRINEBEX As BRINEBEX_Quantita = ErpGateway.GEAQTA_Moltiplica(o.QtaDaProdurre, QtaComp)
-                        Dim QtaLav_BRINEBEX As BRINEBEX_Quantita = ErpGateway.GEAQTA_Moltiplica(o.QtaGiaInLav, QtaComp)
+                        Dim QtaComp_BRINEBEX As BRINEBEX_Quantita = Gea.GEAQTA_Moltiplica(o.QtaDaProdurre, QtaComp)
+                        Dim QtaLav_BRINEBEX As BRINEBEX_Quantita = Gea.GEAQTA_Moltiplica(o.QtaGiaInLav, QtaComp)
                         Simula_AggiungiComponente(CodComp, "", QtaComp_BRINEBEX, QtaLav_BRINEBEX, o.DataScad, o.RifOrd, ggProd, TipoMagazDaAnalizzarePerApprov)
                     End If
                 Next
@@ -102,7 +102,7 @@ Partial Public Class PianoProduzione
                 RP.Var = CStr(Conv(o.Var, VariantType.String))
                 RP.QtaPP = o.QtaDaProdurre
                 RP.QtaPP_GiaInLavorazione = o.QtaGiaInLav
-                RP.QtaPP_TotaleOrdine = ErpGateway.GEAQTA_Somma(o.QtaDaProdurre, o.QtaGiaInLav)
+                RP.QtaPP_TotaleOrdine = Gea.GEAQTA_Somma(o.QtaDaProdurre, o.QtaGiaInLav)
                 RP.RifOrd = CLng(Conv(o.RifOrd, VariantType.Long))
                 RP.LottoOrdine = CStr(Conv(o.LottoOrdine, VariantType.String))
                 RP.DataConsegnaOrdine = CDate(Conv(o.DataConsegnaOrdine, VariantType.Date))
@@ -160,7 +160,7 @@ Partial Public Class PianoProduzione
                     If IterCiclo = 1 Then
                         If Mag.HasDistintaBase Then
                             Art = o.Art
-                            Var = ErpGateway.GBL_VARIANTE_GREZZO
+                            Var = Gea.GBL_VARIANTE_GREZZO
                         Else
                             Art = Mag.Cicli_Deriv_Cod
                             Var = Mag.Cicli_Deriv_Var
@@ -180,7 +180,7 @@ Partial Public Class PianoProduzione
                     RP.Var = CStr(Conv(Var, VariantType.String))
                     RP.QtaPP = o.QtaDaProdurre
                     RP.QtaPP_GiaInLavorazione = o.QtaGiaInLav
-                    RP.QtaPP_TotaleOrdine = ErpGateway.GEAQTA_Somma(o.QtaDaProdurre, o.QtaGiaInLav)
+                    RP.QtaPP_TotaleOrdine = Gea.GEAQTA_Somma(o.QtaDaProdurre, o.QtaGiaInLav)
                     RP.RifOrd = CLng(Conv(o.RifOrd, VariantType.Long))
                     RP.LottoOrdine = CStr(Conv(o.LottoOrdine, VariantType.String))
                     RP.DataConsegnaOrdine = CDate(Conv(o.DataConsegnaOrdine, VariantType.Date))

@@ -1,4 +1,4 @@
-Imports ErpData
+Imports LormeTo
 Imports ClsB_Base.[Global]
 
 Partial Public Class PianoProduzione
@@ -8,42 +8,42 @@ Partial Public Class PianoProduzione
     ''' Checks one component against availability and either queues it for explosion or adds it to
     ''' the purchase need.
     ''' </summary>
-    Private Sub Simula_AggiungiComponente(CodComponente As String, VarComponente As String, ByVal QtaDaProd As ErpData.GEA_Quantita, ByVal QtaGiaInLav As ErpData.GEA_Quantita, DataScad As Date, RifOrd As Long, GGProdPadre As Integer, TipoMagazDaAnalizzarePerApprov As String)
+    Private Sub Simula_AggiungiComponente(CodComponente As String, VarComponente As String, ByVal QtaDaProd As LormeTo.GEA_Quantita, ByVal QtaGiaInLav As LormeTo.GEA_Quantita, DataScad As Date, RifOrd As Long, GGProdPadre As Integer, TipoMagazDaAnalizzarePerApprov As String)
         Dim oMAGA As New Maga(Conv(CodComponente, VariantType.String, ""), True, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
         QtaDaProd.UnMis = Conv(oMAGA.UnMis1, VariantType.String, "")
         Dim GGProd As Integer = Conv(oMAGA.GG_PRODUZIONE, VariantType.Integer, "")
 
         Dim mGiacenza As GEA_Quantita = New GEA_Quantita
         Select Case TipoMagazDaAnalizzarePerApprov
-            Case ErpGateway.GetGBL_MAGAZ  'SOLO MAGAZZINO DI REPARTO
-                mGiacenza = oMAGA.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ)(0)
+            Case Gea.GetGBL_MAGAZ  'SOLO MAGAZZINO DI REPARTO
+                mGiacenza = oMAGA.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), Gea.GetGBL_MAGAZ)(0)
             Case "" 'MAGAZZINO PRODUZIONE
-                mGiacenza = oMAGA.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), "")(0)
+                mGiacenza = oMAGA.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), "")(0)
             ' Any other warehouse code sums the department warehouse with that warehouse. The
             ' committed quantity below is combined the same way.
             Case Else '(TOTALI PRODUZIONE E REPARTO)
                 Dim mCodice As String
                 mCodice = oMAGA.Codice
-                mGiacenza = oMAGA.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ)(0)
-                Dim oGiacProd As GEA_Quantita = oMAGA.GetGiacenza_GEAQTA(ErpGateway.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), TipoMagazDaAnalizzarePerApprov)(0)
-                mGiacenza = ErpGateway.GEAQTA_Somma(mGiacenza, oGiacProd)
+                mGiacenza = oMAGA.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), Gea.GetGBL_MAGAZ)(0)
+                Dim oGiacProd As GEA_Quantita = oMAGA.GetGiacenza_GEAQTA(Gea.GetGBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, Conv(VarComponente, VariantType.String, ""), TipoMagazDaAnalizzarePerApprov)(0)
+                mGiacenza = Gea.GEAQTA_Somma(mGiacenza, oGiacProd)
         End Select
 
 
         Dim mImpegnato As GEA_Quantita = New GEA_Quantita
-        mImpegnato = ErpGateway.GEAQTA_SetQta(mImpegnato, 0!, "")
+        mImpegnato = Gea.GEAQTA_SetQta(mImpegnato, 0!, "")
         Select Case TipoMagazDaAnalizzarePerApprov
-            Case ErpGateway.GetGBL_MAGAZ  'SOLO MAGAZZINO DI REPARTO
-                mImpegnato = oMAGA.GetImpegnato_GEAQTA(Conv(VarComponente, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ, #12/31/2100#)
+            Case Gea.GetGBL_MAGAZ  'SOLO MAGAZZINO DI REPARTO
+                mImpegnato = oMAGA.GetImpegnato_GEAQTA(Conv(VarComponente, VariantType.String, ""), Gea.GetGBL_MAGAZ, #12/31/2100#)
             Case "" 'MAGAZZINO PRODUZIONE
                 mImpegnato = oMAGA.GetImpegnato_GEAQTA(Conv(VarComponente, VariantType.String, ""), "", #12/31/2100#)
             Case Else '(TOTALI PRODUZIONE E REPARTO)
-                mImpegnato = oMAGA.GetImpegnato_GEAQTA(Conv(VarComponente, VariantType.String, ""), ErpGateway.GetGBL_MAGAZ, #12/31/2100#)
+                mImpegnato = oMAGA.GetImpegnato_GEAQTA(Conv(VarComponente, VariantType.String, ""), Gea.GetGBL_MAGAZ, #12/31/2100#)
                 Dim oImpProd As GEA_Quantita = oMAGA.GetImpegnato_GEAQTA(Conv(VarComponente, VariantType.String, ""), TipoMagazDaAnalizzarePerApprov, #12/31/2100#)
-                mImpegnato = ErpGateway.GEAQTA_Somma(mImpegnato, oImpProd)
+                mImpegnato = Gea.GEAQTA_Somma(mImpegnato, oImpProd)
         End Select
 
-        Dim mDISPONIBILE As GEA_Quantita = ErpGateway.GEAQTA_Sottrae(mGiacenza, mImpegnato)
+        Dim mDISPONIBILE As GEA_Quantita = Gea.GEAQTA_Sottrae(mGiacenza, mImpegnato)
         Dim mStr As String
         mStr = "Cod.Art." + Conv(CodComponente, VariantType.String, "")
         mStr = mStr + "/" + Conv(VarComponente, VariantType.String, "")
@@ -107,7 +107,7 @@ Partial Public Class PianoProduzione
         Try
             oRigaDeOrd = PianiProduzione_Simula_RigheDaOrdinare(mChiave)
 
-            oRigaDeOrd.QtaNecessaria = ErpGateway.GEAQTA_Somma(oRigaDeOrd.QtaNecessaria, QtaOrd)
+            oRigaDeOrd.QtaNecessaria = Gea.GEAQTA_Somma(oRigaDeOrd.QtaNecessaria, QtaOrd)
             PianiProduzione_Simula_RigheDaOrdinare.Remove(mChiave)
         Catch ex As Exception
         End Try
@@ -150,8 +150,8 @@ Partial Public Class PianoProduzione
                                 Simula_CambioComponenti = Simula_CambioComponenti + "<CH>;" + Conv(oRigaN.QtaDaAcq.Qta, VariantType.String, "") + ";" + Conv(oRigaN.Art, VariantType.String, "") + ";" + Conv(oRigaSost.Art, VariantType.String, "") + vbCrLf
                                 ' Need is moved to zero and purchase drops by that need. The row
                                 ' survives the check below only if the purchase exceeded the need.
-                                oRigaN.QtaDaAcq = ErpGateway.GEAQTA_Sottrae(oRigaN.QtaDaAcq, oRigaN.QtaNecessaria)
-                                oRigaN.QtaNecessaria = ErpGateway.GEAQTA_Sottrae(oRigaN.QtaNecessaria, oRigaN.QtaNecessaria)
+                                oRigaN.QtaDaAcq = Gea.GEAQTA_Sottrae(oRigaN.QtaDaAcq, oRigaN.QtaNecessaria)
+                                oRigaN.QtaNecessaria = Gea.GEAQTA_Sottrae(oRigaN.QtaNecessaria, oRigaN.QtaNecessaria)
                                 mCodSost = oRigaSost.Art
                                 Exit For
                             End If

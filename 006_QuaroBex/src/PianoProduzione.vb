@@ -3,8 +3,8 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.DBBase
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC.WPF_Geax
-Imports ErpData
-Imports ErpData.ErpGateway
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Class PianoProduzione
     Inherits DBClass

@@ -4,52 +4,11 @@ Imports ClsB_Base.DBClass
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports GarroNor
-Imports ErpData
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Imports LormeTo
 Public Class PlanProductionWindow
-    Inherits Global.System.Windows.Window
-    Implements Global.System.Windows.Markup.IComponentConnector
 
     Dim SoloCampi() As String = {"TM_NUMERO", "TM_DATA", "TM_MAGAZ", "AN_ANAG.AN_RAGSOC", "TM_ESEGUITO"}
     Dim Tipo_Estrazione As String = ""
-
-    Friend WithEvents PROD11_WPF As Global.QuaroBex.PlanProductionWindow
-
-    Friend WithEvents MainBorder As Global.System.Windows.Controls.Border
-
-    Friend WithEvents UC_MenuBar As Global.ClsB_BaseUC.UCWPF_MenuBar
-
-    Friend WithEvents PanelSel As Global.System.Windows.Controls.StackPanel
-
-    Friend WithEvents ComboBoxTipoEstr As Global.System.Windows.Controls.ComboBox
-
-    Friend WithEvents GroupBox1 As Global.System.Windows.Controls.StackPanel
-
-    Friend WithEvents RBEvasiEvasi As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents RBEvasiNonEvasi As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents RBEvasiTutti As Global.System.Windows.Controls.RadioButton
-
-    Friend WithEvents TextNumero As Global.System.Windows.Controls.TextBox
-
-    Friend WithEvents DateTimeDaDataDoc As Global.ClsB_BaseUC.UCWPF_Date
-
-    Friend WithEvents DateTimeADataDoc As Global.ClsB_BaseUC.UCWPF_Date
-
-    Friend WithEvents LinkTableMagaz As Global.ClsB_BaseUC.UCWPF_LinkTable
-
-    Friend WithEvents LinkTableArticolo As Global.ClsB_BaseUC.UCWPF_LinkTable
-
-    Friend WithEvents SuperTextComandoSQL As Global.ClsB_BaseUC.UCWPF_SuperText
-
-    Friend WithEvents TextNote As Global.System.Windows.Controls.TextBox
-
-    Friend WithEvents UC_ListWiew As Global.ClsB_BaseUC.UCWPF_SuperListView
-
-    Friend WithEvents Label_WarningMod As Global.System.Windows.Controls.TextBlock
-
-    Private _contentLoaded As Boolean
 
     Sub New()
         InitializeComponent()
@@ -246,95 +205,5 @@ Public Class PlanProductionWindow
             LinkTableArticolo.Visibility = Windows.Visibility.Hidden
             LinkTableArticolo.TxtCod.Text = ""
         End If
-    End Sub
-
-    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")> _
-    Public Sub InitializeComponent() Implements Global.System.Windows.Markup.IComponentConnector.InitializeComponent
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = True
-        Dim resourceLocater As System.Uri = New System.Uri("/QuaroBex;component/prod11_wpf.xaml", System.UriKind.Relative)
-        System.Windows.Application.LoadComponent(Me, resourceLocater)
-    End Sub
-
-    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-     Global.System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"), _
-     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
-    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements Global.System.Windows.Markup.IComponentConnector.Connect
-        If (connectionId = 1) Then
-            Me.PROD11_WPF = CType(target, Global.QuaroBex.PlanProductionWindow)
-            Return
-        End If
-        If (connectionId = 2) Then
-            Me.MainBorder = CType(target, Global.System.Windows.Controls.Border)
-            Return
-        End If
-        If (connectionId = 3) Then
-            Me.UC_MenuBar = CType(target, Global.ClsB_BaseUC.UCWPF_MenuBar)
-            Return
-        End If
-        If (connectionId = 4) Then
-            Me.PanelSel = CType(target, Global.System.Windows.Controls.StackPanel)
-            Return
-        End If
-        If (connectionId = 5) Then
-            Me.ComboBoxTipoEstr = CType(target, Global.System.Windows.Controls.ComboBox)
-            Return
-        End If
-        If (connectionId = 6) Then
-            Me.GroupBox1 = CType(target, Global.System.Windows.Controls.StackPanel)
-            Return
-        End If
-        If (connectionId = 7) Then
-            Me.RBEvasiEvasi = CType(target, Global.System.Windows.Controls.RadioButton)
-            Return
-        End If
-        If (connectionId = 8) Then
-            Me.RBEvasiNonEvasi = CType(target, Global.System.Windows.Controls.RadioButton)
-            Return
-        End If
-        If (connectionId = 9) Then
-            Me.RBEvasiTutti = CType(target, Global.System.Windows.Controls.RadioButton)
-            Return
-        End If
-        If (connectionId = 10) Then
-            Me.TextNumero = CType(target, Global.System.Windows.Controls.TextBox)
-            Return
-        End If
-        If (connectionId = 11) Then
-            Me.DateTimeDaDataDoc = CType(target, Global.ClsB_BaseUC.UCWPF_Date)
-            Return
-        End If
-        If (connectionId = 12) Then
-            Me.DateTimeADataDoc = CType(target, Global.ClsB_BaseUC.UCWPF_Date)
-            Return
-        End If
-        If (connectionId = 13) Then
-            Me.LinkTableMagaz = CType(target, Global.ClsB_BaseUC.UCWPF_LinkTable)
-            Return
-        End If
-        If (connectionId = 14) Then
-            Me.LinkTableArticolo = CType(target, Global.ClsB_BaseUC.UCWPF_LinkTable)
-            Return
-        End If
-        If (connectionId = 15) Then
-            Me.SuperTextComandoSQL = CType(target, Global.ClsB_BaseUC.UCWPF_SuperText)
-            Return
-        End If
-        If (connectionId = 16) Then
-            Me.TextNote = CType(target, Global.System.Windows.Controls.TextBox)
-            Return
-        End If
-        If (connectionId = 17) Then
-            Me.UC_ListWiew = CType(target, Global.ClsB_BaseUC.UCWPF_SuperListView)
-            Return
-        End If
-        If (connectionId = 18) Then
-            Me.Label_WarningMod = CType(target, Global.System.Windows.Controls.TextBlock)
-            Return
-        End If
-        Me._contentLoaded = True
     End Sub
 End Class

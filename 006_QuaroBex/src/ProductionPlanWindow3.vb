@@ -7,7 +7,7 @@ Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.Form
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
-Imports ErpData
+Imports LormeTo
 Imports GarroNor
 
 Partial Public Class ProductionPlanWindow3
@@ -38,7 +38,7 @@ Partial Public Class ProductionPlanWindow3
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
         AddHandler UC_ListWiew.CheckBoxChecked, AddressOf Me.LV_Checked
 
-        ErpGateway.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
         ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anagrafica, "Terzista", "", True, True, False)
         ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo, "", "", True, True, False)
         ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anagrafica, "Magazzino", "", True, True, False)
@@ -316,7 +316,7 @@ Partial Public Class ProductionPlanWindow3
                     Loop
                 End If
 
-                If ErpGateway.GetGBL_LOTTI = True And Lotto = "" Then
+                If Gea.GetGBL_LOTTI = True And Lotto = "" Then
                     If LottoGen = "???" Then
                         Do
                             LottoGen = "AS" & ConvD_GGMMAA(Now)
@@ -358,7 +358,7 @@ Partial Public Class ProductionPlanWindow3
                 If UC_ListWiew.ListView1.SelectedItems.Count = 1 Then
                     ALRINO.FormGestioneMovMag(xResult)
 
-                    If CausLavorazione = "A" And ErpGateway.GetGBL_LOTTI = True And Lotto <> "" Then
+                    If CausLavorazione = "A" And Gea.GetGBL_LOTTI = True And Lotto <> "" Then
                         Dim Tmp_Magaz As String = Conv(DRV.Item("MAGAZ"), VariantType.String)
 
                         Dim Tmp_Terzista As String = Conv(DRV.Item("MM_TERZISTA"), VariantType.String)
@@ -368,12 +368,12 @@ Partial Public Class ProductionPlanWindow3
                                 Tmp_Magaz = Conv(Tmp_Terzista, VariantType.String)
                             End If
                         End If
-                        If ErpGateway.GetGBL_LOTTI_SempreGBL_MAGAZ = True Then Tmp_Magaz = ErpGateway.GBL_MAGAZ
+                        If Gea.GetGBL_LOTTI_SempreGBL_MAGAZ = True Then Tmp_Magaz = Gea.GBL_MAGAZ
                         Dim Key As New LottiProduzione_Chiave
                         Key.Magaz = Conv(Tmp_Magaz, VariantType.String)
                         Key.CodArt = Conv(CausProduzione, VariantType.String)
                         Key.Var = Conv("", VariantType.String)
-                        Key.Lotto = Conv(ErpGateway.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
+                        Key.Lotto = Conv(Gea.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
 
 
                         Dim Win1 As New ProductionLotWindow(Key, False)
@@ -453,7 +453,7 @@ Partial Public Class ProductionPlanWindow3
                 End If
 
 
-                If ErpGateway.GBL_LOTTI = True And CausLavorazione = "A" And Lotto = "" Then
+                If Gea.GBL_LOTTI = True And CausLavorazione = "A" And Lotto = "" Then
                     If LottoGen = "???" Then
                         Do
                             LottoGen = "AS" & ConvD_GGMMAA(Now)
@@ -496,7 +496,7 @@ Partial Public Class ProductionPlanWindow3
                 If UC_ListWiew.ListView1.SelectedItems.Count = 1 Then
                     ALRINO.FormGestioneMovMag(xResult)
 
-                    If CausLavorazione = "A" And ErpGateway.GBL_LOTTI = True And Lotto <> "" Then
+                    If CausLavorazione = "A" And Gea.GBL_LOTTI = True And Lotto <> "" Then
                         Dim Tmp_Magaz As String = Conv(DRV.Item("MAGAZ"), VariantType.String)
                         Dim Tmp_Terzista As String = Conv(DRV.Item("MM_TERZISTA"), VariantType.String)
                         If Conv(Tmp_Terzista, VariantType.String) <> "" Then
@@ -505,12 +505,12 @@ Partial Public Class ProductionPlanWindow3
                                 Tmp_Magaz = Conv(Tmp_Terzista, VariantType.String)
                             End If
                         End If
-                        If ErpGateway.GetGBL_LOTTI_SempreGBL_MAGAZ = True Then Tmp_Magaz = ErpGateway.GBL_MAGAZ
+                        If Gea.GetGBL_LOTTI_SempreGBL_MAGAZ = True Then Tmp_Magaz = Gea.GBL_MAGAZ
                         Dim Key As New LottiProduzione_Chiave
                         Key.Magaz = Conv(Tmp_Magaz, VariantType.String)
                         Key.CodArt = Conv(CausProduzione, VariantType.String)
                         Key.Var = Conv("", VariantType.String)
-                        Key.Lotto = Conv(ErpGateway.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
+                        Key.Lotto = Conv(Gea.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
                         Dim Win1 As New ProductionLotWindow(Key, False)
                         Win1.ShowDialog()
                     End If
@@ -607,14 +607,14 @@ Partial Public Class ProductionPlanWindow3
         End If
 
         If Tmp_TC_Taglie <> "" Then
-            EleTag = ErpGateway.GetLista_TaglieColori(Tmp_TC_Taglie, "T")
+            EleTag = Gea.GetLista_TaglieColori(Tmp_TC_Taglie, "T")
         Else
             ReDim EleTag(1)
             EleTag(1) = "T.UN."
         End If
 
         If Tmp_TC_Colori <> "" Then
-            EleCol = ErpGateway.GetLista_TaglieColori(Tmp_TC_Colori, "C")
+            EleCol = Gea.GetLista_TaglieColori(Tmp_TC_Colori, "C")
         Else
             ReDim EleCol(1)
             EleCol(1) = "C.UN."

@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports ClsB_Base.Global
-Imports LormeTo.GeaService
+Imports LormeTo.Gea
 Imports ClsB_Base
 Imports LormeTo
 
@@ -297,7 +297,7 @@ Public Class DeliveryNoteWindow
 
         Dim ClsEtic As New EtichettePacchi(False)
         ClsEtic.CodCli = ClsObj.Doc_CodDest
-        ClsEtic.CodCli_DatiAnag = GeaService.GetAnagRead(ClsEtic.CodCli).DatiAnag
+        ClsEtic.CodCli_DatiAnag = Gea.GetAnagRead(ClsEtic.CodCli).DatiAnag
         ClsEtic.NumDoc_Es = ClsObj.NumDoc
         ClsEtic.DataDoc = ClsObj.NumDoc.Data
         ' The SSCC on the label is this record's key.

@@ -1,8 +1,8 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports ErpData
-Imports ErpData.ErpGateway
+Imports LormeTo
+Imports LormeTo.Gea
 Imports System.Windows
 Imports System.Windows.Controls
 
@@ -27,7 +27,7 @@ Public Class Maga03dtWindow
 
         ' Imposto la combo delle varianti
         '------------------------------
-        Call ErpGateway.SetComboBox_Variante(ComboVariante)
+        Call Gea.SetComboBox_Variante(ComboVariante)
 
         ' Nascondo la combo senza varianti se non richiesto
         '-------------------------------------------------

@@ -9,7 +9,7 @@ Public Class DistintaBaseWindow
 
     Private IsInsert As Boolean
 
-    Private ClsObj As ErpData.Distinta_TC
+    Private ClsObj As LormeTo.Distinta_TC
 
     Public Sub New(iKeyCod As String, iIsInsert As Boolean)
 
@@ -54,7 +54,7 @@ Public Class DistintaBaseWindow
 
         GeaForm.VerificaCodiceIdentificazione()
 
-        Me.UC_MenuBar.SetControl(IsInsert, New ErpData.Distinta_TC("", "", 1, 1, VerificaClientePredefinito:=False))
+        Me.UC_MenuBar.SetControl(IsInsert, New LormeTo.Distinta_TC("", "", 1, 1, VerificaClientePredefinito:=False))
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
@@ -124,7 +124,7 @@ Public Class DistintaBaseWindow
 
                     Opacity = 0.5
 
-                    Dim Articoli As New ErpData.MagaRead(KeyCod, "*")
+                    Dim Articoli As New LormeTo.MagaRead(KeyCod, "*")
 
                     Dim Applic As New SizeColorRangeWindow
                     Applic.Riga = ClsObj.DistBase_Gen_Current
@@ -210,12 +210,12 @@ Public Class DistintaBaseWindow
 
     Function AssociaControlli(ByVal Direction As ClsB_Base.Global.GlobalIOMode, Optional ChiediConferma As Boolean = True) As Boolean
 
-        Dim DBDistBase As ErpData.Distinta_TC
+        Dim DBDistBase As LormeTo.Distinta_TC
 
         If Direction = ClsB_Base.Global.GlobalIOMode.Output Then
 
             ' Reloading rebuilds the object from KeyCod, so any unsaved rows are discarded.
-            ClsObj = New ErpData.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False, MultiTenantAllowRead:=True, UC_ListWiewDist:=UC_ListWiewDistintaBase)
+            ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False, MultiTenantAllowRead:=True, UC_ListWiewDist:=UC_ListWiewDistintaBase)
 
         End If
 
@@ -232,7 +232,7 @@ Public Class DistintaBaseWindow
                 ' asked.
                 If IsInsert Then
 
-                    DBDistBase = New ErpData.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False)
+                    DBDistBase = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False)
 
                     If DBDistBase.Exist Then
                         Testo = ""
@@ -291,7 +291,7 @@ Public Class DistintaBaseWindow
         ' This picks up a key typed by the user when the window is in insert mode.
         AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Input)
 
-        ClsObj = New ErpData.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False)
+        ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False)
 
         Dim Errore As Integer
         Errore = ClsObj.Elimina(KeyCod)

@@ -1,14 +1,14 @@
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports GarroNor
-Imports ErpData
+Imports LormeTo
 
 ''' <summary>
 ''' Edits one bill-of-materials component limited to a size and colour index range of ClsMagaPadre.
 ''' </summary>
 Public Class SizeColorRangeWindow
-    Public Riga As ErpData.Distinta_TC_DistBase_Gen
-    Public ClsMagaPadre As ErpData.MagaRead
+    Public Riga As LormeTo.Distinta_TC_DistBase_Gen
+    Public ClsMagaPadre As LormeTo.MagaRead
     Dim MAXTAGLIE As Integer = 0
     Dim MAXCOLORI As Integer = 0
 
@@ -18,12 +18,12 @@ Public Class SizeColorRangeWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ALRINO.SetLinkTables(LinkTableCodFiglio, ErpData.GEA_SetLinkTable.MAGA_DistBase, "Codice/Descrizione Articolo", , True)
+        ALRINO.SetLinkTables(LinkTableCodFiglio, LormeTo.GEA_SetLinkTable.MAGA_DistBase, "Codice/Descrizione Articolo", , True)
         LinkTableCodFiglio.TxtDesc.Background = System.Windows.Media.Brushes.White
         LinkTableCodFiglio.TxtDesc.MaxLength = 50
 
-        Dim ClsTaglie As New ErpData.TaglieColori("T", ClsMagaPadre.TC_Taglie, True)
-        Dim ClsColori As New ErpData.TaglieColori("C", ClsMagaPadre.TC_Colori, True)
+        Dim ClsTaglie As New LormeTo.TaglieColori("T", ClsMagaPadre.TC_Taglie, True)
+        Dim ClsColori As New LormeTo.TaglieColori("C", ClsMagaPadre.TC_Colori, True)
         MAXTAGLIE = ClsTaglie.TaglieColori_Righe.Count
         ' An empty size table still allows index 1, so the range 1..1 passes the checks below.
         If MAXTAGLIE = 0 Then MAXTAGLIE = 1

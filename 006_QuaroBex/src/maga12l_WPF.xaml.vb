@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports ErpData
+Imports LormeTo
 Imports GarroNor
 
 
@@ -32,8 +32,8 @@ Public Class ProcessingWindow2
         Me.ComboBoxTipoEstr.SelectedIndex = 0
 
         'Imposto le combos
-        Call ErpGateway.SetComboBox_Famiglia(Me.ComboFamiglia)
-        Call ErpGateway.SetComboBox_Categoria(Me.ComboCategoria, "")
+        Call Gea.SetComboBox_Famiglia(Me.ComboFamiglia)
+        Call Gea.SetComboBox_Categoria(Me.ComboCategoria, "")
 
 
         ALRINO.SetLinkTables(Me.LinkTableMateriaPrima, GEA_SetLinkTable.Componenti, "Materia Prima", "", True, True, False)
@@ -41,7 +41,7 @@ Public Class ProcessingWindow2
         ALRINO.SetLinkTables(Me.LinkTableArticolo, GEA_SetLinkTable.Componenti, "", "", True, True, False)
         Me.LinkTableArticolo.Visibility = Windows.Visibility.Collapsed
 
-        Me.DateTimeDaDataDoc.DateValue = ErpGateway.GBL_DATACH_MAGAZ.AddDays(1)
+        Me.DateTimeDaDataDoc.DateValue = Gea.GBL_DATACH_MAGAZ.AddDays(1)
         Me.DateTimeADataDoc.DateValue = CDate(Conv("31/12/" & Now.Year.ToString, VariantType.Date, ""))
 
         Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.WHERE, "", GlobalFileType.Table, New QuaroBex.Lavorazioni("", "", #1/1/2000#, False, Nothing, Nothing, False, Nothing))
@@ -193,7 +193,7 @@ Public Class ProcessingWindow2
 
         End Try
 
-        Call ErpGateway.SetComboBox_Categoria(Me.ComboCategoria, ValoreSelezionato_FAMIGLIA)
+        Call Gea.SetComboBox_Categoria(Me.ComboCategoria, ValoreSelezionato_FAMIGLIA)
         Me.ComboCategoria.Text = Combo
     End Sub
 

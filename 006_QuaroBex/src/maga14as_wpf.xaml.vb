@@ -5,7 +5,7 @@ Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports ErpData
+Imports LormeTo
 
 ''' <summary>
 ''' Interaction logic for maga14as_wpf.xaml
@@ -55,26 +55,26 @@ Partial Public Class ProductionAssemblyWindow
     ComboBoxTipoEstr.SelectedIndex = 0
 
     If APPLICATION_ISPDA Then
-      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzini, "Magazzino", ErpGateway.GBL_MAGAZ, True, True, True)
+      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzini, "Magazzino", Gea.GBL_MAGAZ, True, True, True)
       ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articoli, "", "", True, True, True)
     Else
-      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzini, "Magazzino", ErpGateway.GBL_MAGAZ, True, True, False)
+      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzini, "Magazzino", Gea.GBL_MAGAZ, True, True, False)
       ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articoli, "", "", True, True, False)
     End If
 
-    ErpGateway.SetComboBox_CausaleMagaz(ComboCausale)
-    ' The default reason is the processing reason from ErpGateway.GetGBL_CAUSALI_LAVORAZIONE.
-    Form.SetComboBox_Value(ComboCausale, ErpGateway.GetGBL_CAUSALI_LAVORAZIONE)
+    Gea.SetComboBox_CausaleMagaz(ComboCausale)
+    ' The default reason is the processing reason from Gea.GetGBL_CAUSALI_LAVORAZIONE.
+    Form.SetComboBox_Value(ComboCausale, Gea.GetGBL_CAUSALI_LAVORAZIONE)
     ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Magazzini, "Terzista", "", True, True, False)
-    ErpGateway.SetComboBox_Progetto(ComboProgetto)
-    ErpGateway.SetComboBox_StatoOrdine(ComboStatoOrd)
-    ErpGateway.SetComboBox_StatoOrdine(ComboStatoOrdFor)
+    Gea.SetComboBox_Progetto(ComboProgetto)
+    Gea.SetComboBox_StatoOrdine(ComboStatoOrd)
+    Gea.SetComboBox_StatoOrdine(ComboStatoOrdFor)
 
     '
     TxtLotto.MaxLength = 30
     ' With lots enabled, the proposed lot is "AS" followed by today's date from ConvD_GGMMAA.
     ' TxtLotto is limited to 30 characters.
-    If ErpGateway.GetGBL_LOTTI Then
+    If Gea.GetGBL_LOTTI Then
       TxtLotto.Text = "AS" & ConvD_GGMMAA(Now)
     Else
       LabelLotto.Visibility = Visibility.Hidden
@@ -110,7 +110,7 @@ Partial Public Class ProductionAssemblyWindow
     Dim miMenu As MenuItem = GlobalF35.Wpf_SetMenuItem("Funzioni")
     miMenu.Items.Add(GlobalF35.Wpf_SetMenuItem("Inserimento Veloce", AddressOf InserVeloce))
     ' The DDT function needs a lot code, so it is offered only when lots are enabled.
-    If ErpGateway.GetGBL_LOTTI Then
+    If Gea.GetGBL_LOTTI Then
       miMenu.Items.Add(GlobalF35.Wpf_SetMenuItem("Generazione Movimenti e Lotti di Produzione da righe DDT", AddressOf CreaLottiDaDDT))
     End If
     miMenu.Items.Add(GlobalF35.Wpf_SetMenuItem("Ubicazione Componenti", AddressOf Me.SHOW_Ubicazione))
@@ -198,8 +198,8 @@ Partial Public Class ProductionAssemblyWindow
       End If
 
       ' Test Codice Articolo con TC
-      If ErpGateway.GetGBL_TAGLIECOLORI And
-         ErpGateway.GetGBL_TAGLIECOLORI_COD1044 Then
+      If Gea.GetGBL_TAGLIECOLORI And
+         Gea.GetGBL_TAGLIECOLORI_COD1044 Then
         ' Only codes of at most 10 characters are checked. A longer composed code (10+4+4) is
         ' taken to be a child code and passes.
         If Len(CodArt) <= 10 Then
@@ -244,7 +244,7 @@ Partial Public Class ProductionAssemblyWindow
       If Not okEseg Then Exit Sub
 
       '
-      NewIdDoc = ErpGateway.Produzione_CreaAssemblaggio(TipoProduzione, CType(Conv(DateTimeDataMov.DateValue, VariantType.Date), Date),
+      NewIdDoc = Gea.Produzione_CreaAssemblaggio(TipoProduzione, CType(Conv(DateTimeDataMov.DateValue, VariantType.Date), Date),
                                                  GBL_MAGAZ, GBL_CAUSALE_MAGAZ, CodArt,
                                                  GEA_qta,
                                                  COD_TERZ_PRODUZIONE, GBL_PROGETTI,
@@ -264,19 +264,19 @@ Partial Public Class ProductionAssemblyWindow
         '
         If TipoProduzione = "Assemblaggio (1' Livello)" Or
            TipoProduzione = "Rientro materiale da Terzista (Assemblaggio 1'Livello)" Then
-          If ErpGateway.GetGBL_LOTTI And
+          If Gea.GetGBL_LOTTI And
              Lotto <> "" Then
             Dim MagazLotti As String = GBL_MAGAZ
             ' The lot can be recorded in the global warehouse instead of the one chosen on the
             ' form.
-            If ErpGateway.GetGBL_LOTTI_SempreGBL_MAGAZ Then MagazLotti = ErpGateway.GetGBL_MAGAZ
+            If Gea.GetGBL_LOTTI_SempreGBL_MAGAZ Then MagazLotti = Gea.GetGBL_MAGAZ
             Dim Chiave As New LottiProduzione_Chiave
             Chiave.Magaz = Conv(MagazLotti, VariantType.String)
             Chiave.CodArt = Conv(CodArt, VariantType.String)
             Chiave.Var = Conv("", VariantType.String)
-            ' The lot key takes its lot from ErpGateway.Produzione_CreaAssemblaggio_LottoGen, read
+            ' The lot key takes its lot from Gea.Produzione_CreaAssemblaggio_LottoGen, read
             ' after the assembly is created, not from TxtLotto.
-            Chiave.Lotto = Conv(ErpGateway.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
+            Chiave.Lotto = Conv(Gea.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
 
             Dim f As New ProductionLotWindow(Chiave)
             f.ShowDialog()
@@ -544,7 +544,7 @@ Partial Public Class ProductionAssemblyWindow
       '
       Dim GEA_Qta As New GEA_Quantita
       ' The quantity is passed both as a Single and as the raw text typed by the user.
-      GEA_Qta = ErpGateway.GEAQTA_SetQta(GEA_Qta, CType(Conv(Qta, VariantType.Single), Single), Qta)
+      GEA_Qta = Gea.GEAQTA_SetQta(GEA_Qta, CType(Conv(Qta, VariantType.Single), Single), Qta)
       UC_QtaProd.Quantita = GEA_Qta
 
       '

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports ErpData
+Imports LormeTo
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -57,23 +57,23 @@ Partial Public Class ProductionCyclesWindow
         AddHandler LinkTableArticolo.CodChanged, AddressOf CodArtChanged
 
         If ClsB_Base.Global.APPLICATION_ISPDA = True Then
-            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MAGAZ, "Magazzino", ErpGateway.GBL_MAGAZ, True, True, True)
+            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MAGAZ, "Magazzino", Gea.GBL_MAGAZ, True, True, True)
             GarroNor.ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.ARTIC, "", "", True, True, True)
         Else
-            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MAGAZ, "Magazzino", ErpGateway.GBL_MAGAZ, True, True, False)
+            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MAGAZ, "Magazzino", Gea.GBL_MAGAZ, True, True, False)
             GarroNor.ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.ARTIC, "", "", True, True, False)
         End If
 
-        ErpGateway.SetComboBox_CausaleMagaz(ComboCausale)
+        Gea.SetComboBox_CausaleMagaz(ComboCausale)
         ' The reason combo defaults to the configured processing reason.
-        Call ClsB_Base.Form.SetComboBox_Value(ComboCausale, ErpGateway.GetGBL_CAUSALI_LAVORAZIONE)
+        Call ClsB_Base.Form.SetComboBox_Value(ComboCausale, Gea.GetGBL_CAUSALI_LAVORAZIONE)
 
 
-        ErpGateway.SetComboBox_Progetto(ComboProgetto)
-        ErpGateway.SetComboBox_StatoOrdine(ComboStatoOrd)
-        ErpGateway.SetComboBox_StatoOrdine(ComboStatoOrdFor)
-        ErpGateway.SetComboBox_Variante(ComboDaVar)
-        ErpGateway.SetComboBox_Variante(ComboAVar)
+        Gea.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_StatoOrdine(ComboStatoOrd)
+        Gea.SetComboBox_StatoOrdine(ComboStatoOrdFor)
+        Gea.SetComboBox_Variante(ComboDaVar)
+        Gea.SetComboBox_Variante(ComboAVar)
 
         DateTimeDataMov.DateValue = Now
 
@@ -85,7 +85,7 @@ Partial Public Class ProductionCyclesWindow
         TxtLotto.MaxLength = 30
         ' When lots are not managed the lot fields are only hidden. Their text is still read and
         ' passed to the movement.
-        If ErpGateway.GetGBL_LOTTI = True Then
+        If Gea.GetGBL_LOTTI = True Then
             TxtLotto.Text = "AS" & ClsB_Base.Global.ConvD_GGMMAA(Now)
         Else
             LabelLotto.Visibility = Visibility.Hidden
@@ -210,7 +210,7 @@ Partial Public Class ProductionCyclesWindow
             ' With composite codes (10+4+4), a code of at most 10 characters is a parent. If it
             ' carries a size or colour grid it is refused, because production must be recorded on
             ' the child codes.
-            If ErpGateway.GetGBL_TAGLIECOLORI = True And ErpGateway.GetGBL_TAGLIECOLORI_COD1044 = True Then
+            If Gea.GetGBL_TAGLIECOLORI = True And Gea.GetGBL_TAGLIECOLORI_COD1044 = True Then
                 If Len(Cod) <= 10 Then
                     Dim Mg As MagaRead
                     Mg = New MagaRead(Cod, "*", ClsB_Base.Global.GlobalLanguage.Italiano)
@@ -242,7 +242,7 @@ Partial Public Class ProductionCyclesWindow
 
             ' The movement draws VarOrig and loads VarDest. The returned registration number is
             ' positive on success.
-            NRegAvanziCiclo = ErpGateway.Produzione_CreaLavorazione(ClsB_Base.Global.Conv(DateTimeDataMov.DateValue, VariantType.Date, ""), MagaOrig, CausMagaz, Cod, _
+            NRegAvanziCiclo = Gea.Produzione_CreaLavorazione(ClsB_Base.Global.Conv(DateTimeDataMov.DateValue, VariantType.Date, ""), MagaOrig, CausMagaz, Cod, _
                                             Qta1, VarOrig, VarDest, CodCommessa, NOrd, ClsB_Base.Global.Conv(ComboStatoOrd.Text, VariantType.String, ""), NOrdF, ClsB_Base.Global.Conv(ComboStatoOrdFor.Text, VariantType.String, ""), Lotto)
             ' No message is shown when the returned number is not positive.
             If NRegAvanziCiclo > 0 Then
@@ -297,7 +297,7 @@ Partial Public Class ProductionCyclesWindow
             Dim Q1 As GEA_Quantita
             Q1 = New GEA_Quantita
             ' The typed text is passed both as the converted number and as the raw entry.
-            Q1 = ErpGateway.GEAQTA_SetQta(Q1, ClsB_Base.Global.Conv(Qta, VariantType.Single, ""), Qta)
+            Q1 = Gea.GEAQTA_SetQta(Q1, ClsB_Base.Global.Conv(Qta, VariantType.Single, ""), Qta)
             UC_QtaProd.Quantita = Q1
 
             Dim Cicloris As String = ""

@@ -1,11 +1,11 @@
 Public Class PurchaseLotWindow
 
-    Dim KeyList As ErpData.LottiAcquisto_Chiave
+    Dim KeyList As LormeTo.LottiAcquisto_Chiave
     Dim IsInsert As Boolean
-    Dim ClsObj As ErpData.LottiAcquisto
+    Dim ClsObj As LormeTo.LottiAcquisto
 
 #Region "New e Load"
-    Public Sub New(ByVal iKeyList As ErpData.LottiAcquisto_Chiave, ByVal iIsInsert As Boolean)
+    Public Sub New(ByVal iKeyList As LormeTo.LottiAcquisto_Chiave, ByVal iIsInsert As Boolean)
         Me.InitializeComponent()
         Me.KeyList = iKeyList
         Me.IsInsert = iIsInsert
@@ -17,7 +17,7 @@ Public Class PurchaseLotWindow
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
 
-        UC_MenuBar.SetControl(Me.IsInsert, New ErpData.LottiAcquisto(Nothing, Nothing), False, Nothing, False, True, False, False)
+        UC_MenuBar.SetControl(Me.IsInsert, New LormeTo.LottiAcquisto(Nothing, Nothing), False, Nothing, False, True, False, False)
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
@@ -28,14 +28,14 @@ Public Class PurchaseLotWindow
 
         Me.CreaBarraMenu()
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, ErpData.GEA_SetLinkTable.CliFor, "Fornitore", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, ErpData.GEA_SetLinkTable.CodArt, "", "", True, True, False)
-        ErpData.ErpGateway.SetComboBox_Variante(Me.ComboVariante)
-        If ErpData.ErpGateway.GetGBL_VARIANTI() = False Then
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, LormeTo.GEA_SetLinkTable.CliFor, "Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, LormeTo.GEA_SetLinkTable.CodArt, "", "", True, True, False)
+        Gea.SetComboBox_Variante(Me.ComboVariante)
+        If Gea.GetGBL_VARIANTI() = False Then
             ' Hidden, not Collapsed, so the key row keeps its layout when variants are disabled.
             Me.PanelVariante.Visibility = System.Windows.Visibility.Hidden
         End If
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableMagaz, ErpData.GEA_SetLinkTable.CliFor, "Magazzino Stoccaggio", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableMagaz, LormeTo.GEA_SetLinkTable.CliFor, "Magazzino Stoccaggio", "", True, True, False)
 
         ' End and expiry dates are highlighted when they fall within the next 30 days.
         Me.DataFine.EvidenziaProssimaScadenza_Giorni = 30
@@ -67,11 +67,11 @@ Public Class PurchaseLotWindow
     Public Sub CodArtChanged(ByVal Cod As String, ByVal DR As DataRow)
         ' Codes shorter than the configured minimum are ignored when that minimum is positive. For
         ' example, with a minimum of 3, "AB" is ignored.
-        If ErpData.ErpGateway.GBL_MINCAR_MAGA > 0 And Cod.Length < ErpData.ErpGateway.GBL_MINCAR_MAGA Then
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then
             Exit Sub
         End If
 
-        Dim OBJMart As ErpData.MagaRead = ErpData.ErpGateway.GetMagaRead(Cod)
+        Dim OBJMart As LormeTo.MagaRead = Gea.GetMagaRead(Cod)
         ' An unknown article leaves the quantity controls as they were.
         If Not OBJMart.Exist Then
             Exit Sub
@@ -169,7 +169,7 @@ Public Class PurchaseLotWindow
     ''' No or the save reports an error.
     ''' </summary>
     Public Function AssociaControlli(ByVal Direction As ClsB_Base.Global.GlobalIOMode, Optional ChiediConferma As Boolean = True) As Boolean
-        Me.ClsObj = New ErpData.LottiAcquisto(KeyList, Nothing)
+        Me.ClsObj = New LormeTo.LottiAcquisto(KeyList, Nothing)
 
         If Direction = ClsB_Base.Global.GlobalIOMode.Scrivi Then
             If ChiediConferma Then
@@ -243,7 +243,7 @@ Public Class PurchaseLotWindow
         Me.AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Scrivi)
 
         ' This local object shadows the ClsObj field, which is left unchanged.
-        Dim ClsObj As New ErpData.LottiAcquisto(KeyList, Nothing)
+        Dim ClsObj As New LormeTo.LottiAcquisto(KeyList, Nothing)
         Dim Esito As Integer = ClsObj.Elimina(Nothing)
         If Esito > 0 Then
             ClsObj.WPF_VisuaErrore()
@@ -271,8 +271,8 @@ Public Class PurchaseLotWindow
     ''' Built from the current controls, not from KeyList, so tracing and calculation use the key as
     ''' shown, even before it is saved.
     ''' </summary>
-    Private Function GetPKey() As ErpData.LottiAcquisto_Chiave
-        Dim PKey As ErpData.LottiAcquisto_Chiave
+    Private Function GetPKey() As LormeTo.LottiAcquisto_Chiave
+        Dim PKey As LormeTo.LottiAcquisto_Chiave
 
         PKey.CodArt = ClsB_Base.Global.Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
         PKey.Var = ClsB_Base.Form.GetComboBox_Value(Me.ComboVariante, True)
@@ -308,7 +308,7 @@ Public Class PurchaseLotWindow
             txt = txt + "Lotto " + ClsB_Base.Global.Conv(Me.GetPKey().Lotto, VariantType.String, "") + ")"
             W.SetTitolo(txt)
 
-            Dim ClsObj As New ErpData.LottiAcquisto(Me.GetPKey(), Nothing)
+            Dim ClsObj As New LormeTo.LottiAcquisto(Me.GetPKey(), Nothing)
             ClsObj.Tracciabilita_Vendita_WPF(W.ListWiew1, IncludiDDT, IncludiFatture)
 
             W.ShowDialog()
@@ -341,13 +341,13 @@ Public Class PurchaseLotWindow
                 W.SetTitolo(txt)
 
 
-                Dim OBJ As New ErpData.LottiAcquisto(Me.GetPKey(), Nothing)
+                Dim OBJ As New LormeTo.LottiAcquisto(Me.GetPKey(), Nothing)
                 Me.UC_QtaUsata.Quantita = OBJ.CalcolaQtaUsata(W.ListWiew1)
                 Me.LinkTableMagaz.TxtCod.Text = OBJ.Magaz
 
                 W.ShowDialog()
             Else
-                Dim OBJ As New ErpData.LottiAcquisto(Me.GetPKey(), Nothing)
+                Dim OBJ As New LormeTo.LottiAcquisto(Me.GetPKey(), Nothing)
                 Me.UC_QtaUsata.Quantita = OBJ.CalcolaQtaUsata(Nothing)
                 Me.LinkTableMagaz.TxtCod.Text = OBJ.Magaz
             End If

@@ -4,7 +4,7 @@ Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports ErpData
+Imports LormeTo
 
 Partial Public Class LottiProduzioneWindow
     Dim SoloCampi() As String = {"MA_COD", "MA_ANAG.MA_DESCRI", "MA_MAGAZ", "AN_ANAG.AN_RAGSOC" _
@@ -44,7 +44,7 @@ Partial Public Class LottiProduzioneWindow
 
         LottoKey = LottoKey.GetKeyDefaultValue
 
-        If ErpGateway.GBL_VARIANTI Then
+        If Gea.GBL_VARIANTI Then
             Dim Arr As Integer = UBound(SoloCampi) + 1
             ReDim Preserve Me.SoloCampi(Arr)
             Me.SoloCampi(Arr) = "MA_VAR"
@@ -270,7 +270,7 @@ Partial Public Class LottiProduzioneWindow
 
         Call [Global].Messaggio(MsgStr, "", True, False, False)
 
-        Dim FileName As String = [Global].GetPath_Archivio("PRODUZ") & "\" & ErpGateway.GED_AddPref2FileName() & "Tracc_" & [Global].ConvD_AAAAMMGG(Now.Date, False) & ".CSV"
+        Dim FileName As String = [Global].GetPath_Archivio("PRODUZ") & "\" & Gea.GED_AddPref2FileName() & "Tracc_" & [Global].ConvD_AAAAMMGG(Now.Date, False) & ".CSV"
 
         Dim OutFile As String = GlobForm.SaveDialog(FileName, "Esporta CSV", GlobalFileType.ExportFile)
 

@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports ErpData
+Imports LormeTo
 Imports GarroNor
 
 Partial Public Class LotEntryWindow
@@ -12,7 +12,7 @@ Partial Public Class LotEntryWindow
     ''' Caller must set Riga before showing the window: Loaded reads it into the controls, and Save
     ''' writes the edits back into the same object.
     ''' </summary>
-    Public Riga As ErpData.Maga_DistBaseLotti
+    Public Riga As LormeTo.Maga_DistBaseLotti
 
 
     Private Sub MAGA23DT_WPF_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
@@ -20,8 +20,8 @@ Partial Public Class LotEntryWindow
         UC_MenuBarPopup.SetControl(False, True, False)
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, ErpData.GEA_SetLinkTable.Articoli, "", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, ErpData.GEA_SetLinkTable.Fornitori, "Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Fornitori, "Fornitore", "", True, True, False)
         AssociaControlli(ClsB_Base.Global.GlobalIOMode.PassValueToForm)
         ' Attached only after the initial binding, which sets up the quantity control for the
         ' loaded article itself.
@@ -65,9 +65,9 @@ Partial Public Class LotEntryWindow
     Sub CodArtChanged(ByVal Cod As String, ByVal DR As DataRow)
         ' With a minimum length set, shorter codes are ignored; for example, with a minimum of 4,
         ' "AB" triggers no lookup.
-        If ErpData.ErpGateway.GBL_MINCAR_MAGA > 0 And Cod.Length < ErpData.ErpGateway.GBL_MINCAR_MAGA Then Exit Sub
-        Dim MagaRead As ErpData.MagaRead
-        MagaRead = New ErpData.MagaRead(Cod, "*", ClsB_Base.Global.GlobalLanguage.Italiano)
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then Exit Sub
+        Dim MagaRead As LormeTo.MagaRead
+        MagaRead = New LormeTo.MagaRead(Cod, "*", ClsB_Base.Global.GlobalLanguage.Italiano)
         ' An unknown article leaves the quantity control as it was.
         If MagaRead.Exist = False Then Exit Sub
         SettaQtaTaglieColori(Cod)
@@ -95,8 +95,8 @@ Partial Public Class LotEntryWindow
 
         Dim Quantita As Single = ClsB_Base.Global.Conv(UC_Qta.TxtQta.Text, VariantType.Single, "")
         Dim QuantitaTC As String = ClsB_Base.Global.Conv(UC_Qta.TxtQta_TC.Text, VariantType.String, "")
-        Dim Qta As ErpData.GEA_Quantita = Nothing
-        Qta = ErpData.ErpGateway.GEAQTA_SetQta(Qta, Quantita, QuantitaTC)
+        Dim Qta As LormeTo.GEA_Quantita = Nothing
+        Qta = Gea.GEAQTA_SetQta(Qta, Quantita, QuantitaTC)
 
         Dim Rit As String
         Rit = GarroNor.ALRINO.GestioneColonneLotti_Ricerca(Articolo, Colore, Qta, "")

@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports ClsB_Base
 Imports GarroNor
-Imports ErpData
+Imports LormeTo
 
 
 Public Class ProcessingWindow
