@@ -52,10 +52,10 @@ Public Class ClsEFattura
     End Function
 
     Private Function H348Q01_InviaFileXML(ByVal NomeFile As String) As String
-        Return ""
+        Return New EFatturaSDI.SdiService(User, Pwd).InviaFile(NomeFile)
     End Function
 
     Private Function H348Q01_VerificaEsito(ByVal NomeFile As String) As String
-        Return ""
+        Return New EFatturaSDI.SdiService(User, Pwd).VerificaEsito(NomeFile)
     End Function
 End Class
