@@ -10,7 +10,7 @@ Public Class ClsQRCode
         If NomeFile = "" Then NomeFile = GetPath_Temp("") & "\" & "QRCODE.JPG"
         Dim Encoder As New QRCodeEncoder
         Using Img As System.Drawing.Bitmap = Encoder.Encode(Testo)
-            Img.Save(NomeFile)
+            Img.Save(NomeFile, System.Drawing.Imaging.ImageFormat.Jpeg)
         End Using
     End Sub
 
