@@ -116,7 +116,7 @@ Public Class DiagramsForm_SelectColumn
         BtnSelez_Click(Me, Nothing)
     End Sub
 
-    Private Sub ListBoxSelez_DoubleClick(sender As Object, e As System.EventArgs)
+    Private Sub ListBoxSelez_DoubleClick(sender As Object, e As System.EventArgs) Handles ListBoxSelez.DoubleClick
         BtnDel_Click(Me, Nothing)
     End Sub
 
