@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports ClsB_BaseUC
-Imports GeaLibrary
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_Base
 Public Class CurriculaListWindow
@@ -19,7 +19,7 @@ Public Class CurriculaListWindow
         SetWindow(Me, "Elenco Curricula")
         VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Elenchi, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -30,9 +30,9 @@ Public Class CurriculaListWindow
         DateTimeDaDataNasc.DateValue = #1/1/1940#
         DateTimeADataNasc.DateValue = #12/31/2100#
 
-        GeaHelper.SetComboBox_Competenze(ComboCompetenze1)
-        GeaHelper.SetComboBox_Competenze(ComboCompetenze2)
-        GeaHelper.SetComboBox_Competenze(ComboCompetenze3)
+        Gea.SetComboBox_Competenze(ComboCompetenze1)
+        Gea.SetComboBox_Competenze(ComboCompetenze2)
+        Gea.SetComboBox_Competenze(ComboCompetenze3)
 
         ' Clear first so the AND/OR items are not doubled if Loaded runs again.
         ComboCompetenze_AndOr1.Items.Clear()
@@ -42,16 +42,16 @@ Public Class CurriculaListWindow
         ComboCompetenze_AndOr2.Items.Add("AND")
         ComboCompetenze_AndOr2.Items.Add("OR")
 
-        GeaHelper.SetRadioButton_TipoBlocco(SuperRadioButtonBlocco)
+        Gea.SetRadioButton_TipoBlocco(SuperRadioButtonBlocco)
         SuperRadioButtonBlocco.SelectedIndex = 0
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.CliFor, "Colloquio presso l'azienda")
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Colloquio presso l'azienda")
         ' Changing the company reloads the contact combo with that company's code.
         AddHandler LinkTableCliFor.CodChanged, AddressOf CodTipoChanged
 
-        GeaHelper.SetComboBox_Contatti(ComboColloquioCon, "")
+        Gea.SetComboBox_Contatti(ComboColloquioCon, "")
 
-        TextProx.Text = GeaHelper.LeggiScriviTabellaProgressivi("TA_PRGEST", "AC")
+        TextProx.Text = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "AC")
 
         ' Without automatic loading, the grid shows its waiting state until Go is pressed.
         If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO = True Then
@@ -62,7 +62,7 @@ Public Class CurriculaListWindow
     End Sub
 
     Public Sub CodTipoChanged(ByVal Cod As String, ByVal DR As DataRow)
-        GeaHelper.SetComboBox_Contatti(ComboColloquioCon, Cod)
+        Gea.SetComboBox_Contatti(ComboColloquioCon, Cod)
     End Sub
 
     Public Sub FNewRecord()

@@ -27,7 +27,7 @@ Module Cartellini
         Dim DbC As New DBClass()
         Select Case TIPO
             Case "SC", "SP", "SL", "SR", "SP+R"
-                oPrinter = DbC.Stampa_DbClassSetPrinter(Printer.TypePrint.Impegni, False, "", True, "ASK", "", False)
+                oPrinter = DbC.Stampa_DbClassSetPrinter(Printer.TypePrint.Graphic, False, "", True, "ASK", "", False)
                 ' Cancelling the printer choice ends the whole job before any employee is touched.
                 If oPrinter Is Nothing Then Exit Sub
         End Select
@@ -164,11 +164,11 @@ Module Cartellini
                             ' If the shift cannot be loaded, the row keeps only the forced shift
                             ' name, without times.
                             Try
-                                Dim aTurni As GeaLibrary.Turni
+                                Dim aTurni As LormeTo.Turni
                                 If Ts.Contains(NomeTurno) Then
-                                    aTurni = CType(Ts(NomeTurno), GeaLibrary.Turni)
+                                    aTurni = CType(Ts(NomeTurno), LormeTo.Turni)
                                 Else
-                                    aTurni = New GeaLibrary.Turni(NomeTurno)
+                                    aTurni = New LormeTo.Turni(NomeTurno)
                                     Ts.Add(aTurni, NomeTurno)
                                 End If
                                 .Ent = aTurni.Ent

@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 
 Public Class Curricula : Inherits DBClass
     Private _Codice As String
@@ -165,14 +165,14 @@ Public Class Curricula : Inherits DBClass
 
         '--------ERRORE VALIDATE ?-----------------
         If Me.ValidateOnError Then
-            Return Esito.ERRORE_VALIDATE
+            Return ErrInt.NoValidate
         Else
-            Return Esito.OK
+            Return ErrInt.NoErr
         End If
     End Function
 
     Public Function AssegnaProgr() As String
-        _Codice = GeaHelper.LeggiScriviTabellaProgressivi("TA_PRGEST", "AC", True)
+        _Codice = Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "AC", True)
         Return _Codice
     End Function
 
@@ -185,12 +185,12 @@ Public Class Curricula : Inherits DBClass
         ' If no progressive could be obtained, the save stops with ERRORE_SALVA rather than
         ' writing an empty or placeholder key.
         If _Codice = "" Or _Codice = "*INS*" Then
-            Return Esito.ERRORE_SALVA
+            Return ErrInt.DbCommandFailed
         Else
             DataUltMod = Now
         End If
 
-        Return Esito.OK
+        Return ErrInt.NoErr
     End Function
 
     Public ReadOnly Property Codice() As String
@@ -292,7 +292,7 @@ Public Class Curricula : Inherits DBClass
         Dim Posizione As String = "________________________________________"
         If Azienda <> "" Then
             Dim DA As Anag
-            DA = GeaHelper.GetAnag(Azienda)
+            DA = Gea.GetAnag(Azienda)
             AziendaRagSoc = DA.DatiAnag.RagSoc
             AziendaRef = DA.Referente
             AziendaEMail = DA.DatiAnag.EMail
@@ -394,3 +394,8 @@ Public Class Curricula : Inherits DBClass
     End Sub
 
 End Class
+
+Friend Module DBBase
+    ' Massima lunghezza dei campi di testo libero (stesso valore predefinito di TrattaCampi)
+    Public Const MAX_LENGTH_SEND As Integer = 32000
+End Module

@@ -4,9 +4,9 @@ Imports System.Windows.Forms
 Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 
-Imports GeaLibrary
-Imports GeaLibrary.GeaPRM
-Imports GeaLibrary.ClsWrapper
+Imports LormeTo
+Imports LormeTo.GeaPRM
+Imports LormeTo.ClsWrapper
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
 Imports GarroNor
@@ -104,7 +104,7 @@ Public Class ObsaTor
             ' The tables window is registered with its tables and then opened modally with
             ' ShowDialog, not through LanciaWindow.
             Case "PRES99"
-                Dim F As New TABE00_WPF
+                Dim F As New TableSelectionWindow
 
                 FormGestioneTabellePresenze_Wpf(F)
 
@@ -188,7 +188,7 @@ Public Class ObsaTor
                 ClsB_Base.GlobForm.LanciaWindow(F, True, "")
 
             Case "PRES99"
-                Dim F As New TABE00_WPF
+                Dim F As New TableSelectionWindow
                 FormGestioneTabellePresenze_Wpf(F)
                 ' Parameters carries the table to open directly, after the tables have been
                 ' registered.

@@ -24,7 +24,7 @@ Public Class Orologi
         SetPropertiesDefault()
 
         'se la classe deriva da gea, ha sempre la funzione e raccolta gestione
-        If GeaLibrary.GeaHelper.GBL_TABE00_GESTWND Then
+        If LormeTo.Gea.GBL_TABE00_GESTWND Then
             WindowGestione_DLL = "ObsaTor.dll"
             WindowGestione_Nome = "TABE08OROL_WPF"
             ' The grid lists only code and description, ordered by code.

@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 Imports System.Windows
 Imports System.Windows.Controls
 
@@ -59,24 +59,24 @@ Partial Public Class EmployeeWindow
         '----------------------------------------------------------
         Call Me.UC_DatiAnag1.SetControl(True, True)
         '----------------------------------------------------------
-        Call GeaHelper.SetComboBox_Ruolo(Me.ComboRuolo)
+        Call Gea.SetComboBox_Ruolo(Me.ComboRuolo)
         ' All three expiry dates share the same 30-day threshold.
         Me.DateTimeScad_VisitaMedica.EvidenziaProssimaScadenza_Giorni = 30
         Me.DateTimeScad_DispositiviProtezIndividuale.EvidenziaProssimaScadenza_Giorni = 30
         Me.DateTimeScad_Patentino.EvidenziaProssimaScadenza_Giorni = 30
-        Call GeaHelper.SetComboBox_DALRIVIK(Me.ComboDALRIVIK)
-        Call GeaHelper.SetComboBox_Pres_Qualifiche(Me.ComboQual)
-        Call GeaHelper.SetComboBox_Pres_Orologi(Me.ComboOrologio)
+        Call Gea.SetComboBox_DALRIVIK(Me.ComboDALRIVIK)
+        Call Gea.SetComboBox_Pres_Qualifiche(Me.ComboQual)
+        Call Gea.SetComboBox_Pres_Orologi(Me.ComboOrologio)
 
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno1)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno2)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno3)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno4)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno5)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno6)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno7)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno8)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno9)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno1)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno2)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno3)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno4)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno5)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno6)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno7)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno8)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno9)
         ' The shared address control is relabelled for a person; its RagSoc field holds the
         ' surname and RagSoc2 the first name.
         Me.UC_DatiAnag1.LabelRagSoc.Text = "Cognome e Nome"
@@ -137,7 +137,7 @@ Partial Public Class EmployeeWindow
         Return Ris
     End Function
     Sub AssociaControlliKey(ByVal Direction As [Global].GlobalIOMode)
-        Dim ClsAnagKey As New GeaLibrary.Dipendente(Me.KeyCod, False)
+        Dim ClsAnagKey As New LormeTo.Dipendente(Me.KeyCod, False)
         '--Chiave ----------------------------------
         If (Direction = [Global].GlobalIOMode.OUTPUT) Or (Me.IsInsert = True) Then
             ' Outside insert mode an INPUT pass does nothing, so KeyCod keeps the value the window
@@ -149,7 +149,7 @@ Partial Public Class EmployeeWindow
         Dim Ris As Integer
         Dim Msg As String
         ' A new instance on every call, so nothing carries over from an earlier load or save.
-        Me.ClsAnag = New GeaLibrary.Dipendente(Me.KeyCod, False)
+        Me.ClsAnag = New LormeTo.Dipendente(Me.KeyCod, False)
         '-------------------------------------------------------
         If Direction = [Global].GlobalIOMode.INPUT Then
             If ChiediConferma = True Then
@@ -272,7 +272,7 @@ Partial Public Class EmployeeWindow
         ' Only in insert mode does this take the typed code; otherwise the key given at opening is
         ' deleted.
         Call AssociaControlliKey([Global].GlobalIOMode.INPUT)
-        Me.ClsAnag = New GeaLibrary.Dipendente(Me.KeyCod, False)
+        Me.ClsAnag = New LormeTo.Dipendente(Me.KeyCod, False)
         Ris = Me.ClsAnag.Elimina(Me.KeyCod, Nothing, True, Nothing)
         ' A result above zero means the delete failed and the window stays open. The message is
         ' shown only when there is error text.

@@ -8,7 +8,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base.TipoGriglie
 Imports ClsB_BaseUC.UCWPF_MenuBarPopup
-Imports GeaLibrary.GeaHelper
+Imports LormeTo.Gea
 
 Public Class AbsenceWindow
     Public Riga As PresenzeGiornata_Assenze

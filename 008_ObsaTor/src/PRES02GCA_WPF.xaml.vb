@@ -41,11 +41,11 @@ Public Class AttendanceDayDialog
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
         'Carica le Combo
-        GeaLibrary.GeaHelper.SetComboBox_Pres_Turni(ComboTurno)
+        LormeTo.Gea.SetComboBox_Pres_Turni(ComboTurno)
         ' The planned shift is shown but can't be changed here; only the forced shift is editable.
         ComboTurno.IsEnabled = False
         '
-        GeaLibrary.GeaHelper.SetComboBox_Pres_Turni(ComboTurnoForz)
+        LormeTo.Gea.SetComboBox_Pres_Turni(ComboTurnoForz)
 
         'Associa Controlli
         AssociaControlli(ClsB_Base.Global.GlobalIOMode.Load)

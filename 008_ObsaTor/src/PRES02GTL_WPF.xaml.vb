@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports GeaLibrary
+Imports LormeTo
 Imports GarroNor
 
 Partial Public Class TimeEntryWindow
@@ -18,7 +18,7 @@ Partial Public Class TimeEntryWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         Form.DoEvents()
         ' Fill the project list before binding, so the row's project can be shown in it.
-        GeaHelper.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_Progetto(ComboProgetto)
         Form.DoEvents()
         AssociaControlli(ClsB_Base.Global.GlobalIOMode.Input)
         TimeEnt.Focus()

@@ -3,7 +3,7 @@ Imports System.Windows.Input
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 
 Public Class MonthlyAttendanceForm
 
@@ -42,7 +42,7 @@ Public Class MonthlyAttendanceForm
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
-        ALRINO.SetLinkTables(LinkTableDipe, GEA_SetLinkTable.DIPENDENTI)
+        ALRINO.SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Pres_Dipe)
 
         TextAnno.Text = Conv(Now.Year)
         Form.SetComboBox_Mesi(ComboMese)

@@ -3,7 +3,7 @@ Imports ClsB_Base.Global
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports GarroNor.GeaForm
-Imports GeaLibrary
+Imports LormeTo
 
 Partial Public Class PresenzeWindow
 #Region "Variabili Globali"
@@ -64,7 +64,7 @@ Partial Public Class PresenzeWindow
         AddHandler UC_ListView_Compens.Row_KeyManagement, AddressOf ListView_Compens_KeyManagement
 
         CreaBarraMenu()
-        ALRINO.SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Badge, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Pres_Dipe, "", "", True, True, False)
 
         ' This runs after all handlers are attached and creates ClsObj. A list event that
         ' arrives earlier is stopped by the Nothing checks in the row handlers.
@@ -402,7 +402,7 @@ Partial Public Class PresenzeWindow
                 Dim sValore As String = Traduci("Si vuole salvare la registrazione ?", GlobalLanguage.Current, True, True, False)
                 ' The default button is No. Any answer other than Yes returns False and resets
                 ' the wait cursor, and nothing is saved.
-                If GlobalF35.Wpf_MessageBox(sValore, Title, MessageBoxButtons.YesNo, Windows.MessageBoxImage.Question, MessageBoxDefaultButton.Button2, False, False) <> System.Windows.Forms.DialogResult.Yes Then Me.Cursor = Nothing : Return False
+                If GlobalF35.Wpf_MessageBox(sValore, Title, System.Windows.Forms.MessageBoxButtons.YesNo, Windows.MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) <> System.Windows.Forms.DialogResult.Yes Then Me.Cursor = Nothing : Return False
             End If
         End If
 

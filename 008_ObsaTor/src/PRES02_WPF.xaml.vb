@@ -4,9 +4,9 @@ Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports GarroNor.GeaForm
-Imports GeaLibrary.GeaHelper
+Imports LormeTo.Gea
 Imports ObsaTor.Cartellini
-Imports GeaLibrary
+Imports LormeTo
 
 ''' <summary>
 ''' Monthly time card window: one employee, year and month are chosen in the key panel, and every
@@ -30,7 +30,7 @@ Class AttendanceWindow
         VerificaCodiceIdentificazione()
 
         'MENU'
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Menu_Tools)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         'End MENU'
 
@@ -42,7 +42,7 @@ Class AttendanceWindow
         CreaBarraMenu()
 
         'Riempimento link Tables'
-        Call SetLinkTables(LinkTableDipe, GEA_SetLinkTable.GEA_SetLinkTable_Dipendenti)
+        Call SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Pres_Dipe)
 
         TextAnno.Text = Conv(Now.Year, VariantType.String)
 
@@ -186,10 +186,10 @@ Class AttendanceWindow
         End If
 
         ' When the profile is limited to one DALRIVIK, only employees of that DALRIVIK can be loaded.
-        If GeaHelper.Profili_VisualizzaSoloDALRIVIK <> "" Then
+        If Gea.Profili_VisualizzaSoloDALRIVIK <> "" Then
             Dim CLS As New Dipendente(Conv(LinkTableDipe.TxtCod.Text, VariantType.String))
             If CLS.Exist Then
-                If CLS.DALRIVIK <> GeaHelper.Profili_VisualizzaSoloDALRIVIK Then
+                If CLS.DALRIVIK <> Gea.Profili_VisualizzaSoloDALRIVIK Then
                     ' On this exit and the others above, ClsObj keeps whatever card was loaded
                     ' before.
                     Messaggio("Operazione non consentita in questo contesto")
@@ -346,7 +346,7 @@ Class AttendanceWindow
         ' Totals edited here are overwritten the next time the card is recalculated.
         Messaggio("La gestione dei totali sarà ricoperta rieseguendo il calcolo cartellino")
 
-        Dim Cls As New MonthlyAttendanceForm(Conv(LinkTableDipe.TxtCod.Text, VariantType.String), Conv(TextAnno.Text, VariantType.Integer), Conv(GetNumeroMese(ComboMese.Text), VariantType.Integer))
+        Dim Cls As New MonthlyAttendanceForm(Conv(LinkTableDipe.TxtCod.Text, VariantType.String), Conv(TextAnno.Text, VariantType.Integer), Conv(GetNumeroMese(ComboMese.Text), VariantType.Integer), False)
         Cls.Owner = Me
         Dim r As Boolean? = Cls.ShowDialog()
         If r.GetValueOrDefault Then

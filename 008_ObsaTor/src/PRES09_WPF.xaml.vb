@@ -35,11 +35,11 @@ Public Class AttendanceImportWindow
         GlobalF35.SetWindow(CType(Me, System.Windows.Window), "Acquisizione Timbrature", True)
         VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.DoGoBack)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
         ' The menu bar's Go action and the Importa button both lead to the same confirmation.
         AddHandler UC_MenuBar.FGo, AddressOf ConfirmAndStartImport
 
-        SuperTextExeScaricoOrologi.SetControl(UCWPF_SuperText.TypeOfText.FileSelect, "Seleziona Software Scarico Orologi", GlobalFileType.Exe)
+        SuperTextExeScaricoOrologi.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona Software Scarico Orologi", GlobalFileType.Exe)
 
         TextBoxTipoFlusso.Text = Registry_Read(Registry.CurrentUser, "software\" & APPLICATION_NAME, "PRES09_TipoFileTimbrature")
 
@@ -223,13 +223,13 @@ Public Class AttendanceImportWindow
 
             Case "CSV"
 
-                SuperTextFileTimbrature.SetControl(UCWPF_SuperText.TypeOfText.FileSelect, "Seleziona File Importazione Cartellini e Assenze", GlobalFileType.PresenzeCSV)
+                SuperTextFileTimbrature.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona File Importazione Cartellini e Assenze", GlobalFileType.PresenzeCSV)
                 PanelExeAcqDaCSV.Visibility = Visibility.Visible
                 PanelExeScaricoOrologi.Visibility = Visibility.Hidden
                 LabelNote.Text = ""
             Case Else
 
-                SuperTextFileTimbrature.SetControl(UCWPF_SuperText.TypeOfText.FileSelect, "Seleziona File Timbrature", GlobalFileType.PresenzeTimb)
+                SuperTextFileTimbrature.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona File Timbrature", GlobalFileType.PresenzeTimb)
                 PanelExeAcqDaCSV.Visibility = Visibility.Hidden
                 PanelExeScaricoOrologi.Visibility = Visibility.Visible
                 LabelNote.Text = ""

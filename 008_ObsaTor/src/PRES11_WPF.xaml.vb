@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 
 Public Class CollaboratorListWindow
     Dim SoloCampi As String() = {"AN_COD", "AN_COGNOME", "AN_NOME", "AN_BADGE", "AN_DALRIVIK"}
@@ -16,20 +16,20 @@ Public Class CollaboratorListWindow
     Private Sub PRES11_WPF_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GlobalF35.SetWindow(Me, "Elenco Collaboratori", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.UCE, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
-        GeaHelper.SetComboBox_Ruolo(ComboRuolo)
-        GeaHelper.SetComboBox_DALRIVIK(ComboDALRIVIK)
-        If GeaHelper.Profili_VisualizzaSoloDALRIVIK <> "" Then
-            Form.SetComboBox_Value(ComboDALRIVIK, GeaHelper.Profili_VisualizzaSoloDALRIVIK)
+        Gea.SetComboBox_Ruolo(ComboRuolo)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        If Gea.Profili_VisualizzaSoloDALRIVIK <> "" Then
+            Form.SetComboBox_Value(ComboDALRIVIK, Gea.Profili_VisualizzaSoloDALRIVIK)
             ComboDALRIVIK.IsEnabled = False
         End If
         DateTimeDaDataUltRev.DateValue = Conv("01/01/2021", VariantType.Date)
         DateTimeADataUltRev.DateValue = Now.Date.AddDays(30)
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Inserire_SELEZ, "", GlobalFileType.Costante, New Dipendente("", False))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Costante, New Dipendente("", False))
         Me.PanelSel.Visibility = Visibility.Visible
         If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO = True Then
             Call FGo(False)

@@ -17,10 +17,10 @@ Public Class PayrollExportWindow
         GlobalF35.SetWindow(Me, "Esportazione Software Paghe", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.GO_ONLY, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
-        SuperTextFileTimbrature.SetControl(UCWPF_SuperText.TypeOfText.ONLY_FILE, "Seleziona File Timbrature", GlobalFileType.Text, Nothing)
+        SuperTextFileTimbrature.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona File Timbrature", GlobalFileType.Text, Nothing)
         SuperTextFileTimbrature.TextBase = Registry_Read(Registry.CurrentUser, "software\" & APPLICATION_NAME, "PRES19_FilePaghe", Nothing)
         If Conv(SuperTextFileTimbrature.TextBase, VariantType.String, "") = "" Then
             SuperTextFileTimbrature.TextBase = GetPath_Export("") & "\PAGHE.TXT" ' provvisorio 
@@ -63,7 +63,7 @@ Public Class PayrollExportWindow
         aw += vbCrLf
         aw += Traduci("Si vuole procedere ?", GlobalLanguage.Current, True, True, False) & vbCrLf
 
-        If GlobalF35.Wpf_MessageBox(aw, Title, MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
+        If GlobalF35.Wpf_MessageBox(aw, Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
 
             Esportazione()
         End If

@@ -2,7 +2,7 @@ Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 
 
 
@@ -21,18 +21,18 @@ Partial Public Class TimeCardErrorsWindow
         GeaForm.VerificaCodiceIdentificazione(False)
 
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.FMWPFEnanchedButtonAll, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf ReloadGrid
 
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        ALRINO.SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Dipendenti, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Pres_Dipe, "", "", True, True, False)
 
         DateTimePicker_DaDataScad.DateValue = Conv("01/01/2000", VariantType.Date, "")
         DateTimePicker_ADataScad.DateValue = Conv("31/12/2100", VariantType.Date, "")
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ControlloTestoSQL, "", GlobalFileType.Esterno, New PresenzeErrori("", Now, Now))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Esterno, New PresenzeErrori("", Now, Now))
 
         If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO Then
             Me.ReloadGrid(False, False)

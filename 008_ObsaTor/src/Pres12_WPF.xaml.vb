@@ -6,8 +6,8 @@ Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_Base.Enumerators
 
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelper
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor.ALRINO
 Imports ClsB_BaseUC
 
@@ -24,7 +24,7 @@ Partial Public Class AbsenceWindow2
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
 
-        SetLinkTables(LinkTableDipe, GEA_SetLinkTable.LinkTableDipe, "", "", True, True, False)
+        SetLinkTables(LinkTableDipe, GEA_SetLinkTable.Pres_Dipe, "", "", True, True, False)
         SetComboBox_Ruolo(ComboRuolo)
         SetComboBox_DALRIVIK(ComboDALRIVIK)
 
@@ -36,7 +36,7 @@ Partial Public Class AbsenceWindow2
 
         ProgressBar1.Visibility = Visibility.Hidden
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.DBTable, "", GlobalFileType.DBfile, New Dipendente("", False))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.DBfile, New Dipendente("", False))
 
         LinkTableDipe.Focus()
 

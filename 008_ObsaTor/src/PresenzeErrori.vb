@@ -72,21 +72,21 @@ Public Class PresenzeErrori
         If _Codice = "" Then ErroreValidazione("Codice non assegnato", "")
 
         If ValidateOnError = True Then
-            Return Errors.ErrorValida
+            Return ErrInt.NoValidate
         End If
-        Return Errors.NoError
+        Return ErrInt.NoErr
     End Function
 
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         If _Codice = "" Then
-            Return Errors.ERROR_SET_CODICE
+            Return ErrInt.DbCommandFailed
         End If
 
 
         Timb = ConvSO(Timb_S)
         Timb_S = ConvOS(Timb)
 
-        Return Errors.NoError
+        Return ErrInt.NoErr
     End Function
 
     Public Function Elimina(Optional ByVal LabelValidate As Object = Nothing, Optional ByVal NoVerify As Boolean = True) As Integer

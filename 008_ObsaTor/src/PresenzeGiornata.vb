@@ -133,7 +133,7 @@ Public Class PresenzeGiornata
 
         DescrizioneOggettoDBClass = "Giornata Presenze Codice " + _Codice + " Del " + ClsB_Base.Global.Conv(DataPr, VariantType.String)
 
-        Dim DatiIN As New GeaLibrary.Dipendente(_Codice, False)
+        Dim DatiIN As New LormeTo.Dipendente(_Codice, False)
 
         ' An employee with an empty RagSoc gets empty detail lists and no list view binding.
         If DatiIN.DatiAnag.RagSoc <> "" Then
@@ -483,7 +483,7 @@ Public Class PresenzeGiornata
                 ''''''''''''''''''''''''''''''''''''''''''''''''
 
                 ' --- INSERISCO COME CHIAVE ANCHE IL CAMPO CODDIP. SERVE PER LA LETTURA DELLA TABELLA DI LINK
-                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.TipoCaricaDB Then
+                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.CopyFromDB Then
                     Me.TrattaDettagliCampi(TIPO, ListFields_Details _
                            , "CA_CODDIP", Nothing, Nothing, 10, "?" _
                            )
@@ -579,7 +579,7 @@ Public Class PresenzeGiornata
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                 ' --- INSERISCO COME CHIAVE ANCHE IL CAMPO CODDIP. SERVE PER LA LETTURA DELLA TABELLA DI LINK
 
-                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.TipoCaricaDB Then
+                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.CopyFromDB Then
                     Me.TrattaDettagliCampi(TIPO, ListFields_Details _
                            , "TL_CODDIP", Nothing, Nothing, 10, "?" _
                            )
@@ -642,7 +642,7 @@ Public Class PresenzeGiornata
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                 ' --- INSERISCO COME CHIAVE ANCHE IL CAMPO CODDIP. SERVE PER LA LETTURA DELLA TABELLA DI LINK
 
-                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.TipoCaricaDB Then
+                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.CopyFromDB Then
                     Me.TrattaDettagliCampi(TIPO, ListFields_Details _
                            , "AS_CODDIP", Nothing, Nothing, 10, "?" _
                            )
@@ -674,7 +674,7 @@ Public Class PresenzeGiornata
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                 ' --- INSERISCO COME CHIAVE ANCHE IL CAMPO CODDIP. SERVE PER LA LETTURA DELLA TABELLA DI LINK
 
-                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.TipoCaricaDB Then
+                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.CopyFromDB Then
                     Me.TrattaDettagliCampi(TIPO, ListFields_Details _
                            , "CO_CODDIP", Nothing, Nothing, 10, "?" _
                            )
@@ -701,7 +701,7 @@ Public Class PresenzeGiornata
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                 ' --- INSERISCO COME CHIAVE ANCHE IL CAMPO CODDIP. SERVE PER LA LETTURA DELLA TABELLA DI LINK
 
-                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.TipoCaricaDB Then
+                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.CopyFromDB Then
                     Me.TrattaDettagliCampi(TIPO, ListFields_Details _
                            , "TP_CODDIP", Nothing, Nothing, 10, "?" _
                            )
@@ -900,7 +900,7 @@ Public Class PresenzeGiornata
         ' employee with an empty RagSoc is not in service.
         Dim Ok As Boolean = True
         Try
-            Dim DipeX As New GeaLibrary.Dipendente(_Codice, False)
+            Dim DipeX As New LormeTo.Dipendente(_Codice, False)
 
             If DipeX.DatiAnag.RagSoc <> "" Then
                 ' In Servizio
@@ -959,7 +959,7 @@ Public Class PresenzeGiornata
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             Dim RigaAssenza As PresenzeGiornata_Assenze
             For Each RigaAssenza In Assenze_Righe
-                Dim RecAssX As GeaLibrary.Assenze = GeaLibrary.GeaHelper.GetAssenze(RigaAssenza.Assenza)
+                Dim RecAssX As LormeTo.Assenze = LormeTo.Gea.GetAssenze(RigaAssenza.Assenza)
 
                 NoteAssenze &= RecAssX.Descri & " / "
 
@@ -992,7 +992,7 @@ Public Class PresenzeGiornata
         Try
             If ClsB_Base.Global.Conv(CodAssenza, VariantType.String) = "" Then Exit Sub
 
-            Dim DipeX As New GeaLibrary.Dipendente(_Codice, False)
+            Dim DipeX As New LormeTo.Dipendente(_Codice, False)
 
             Dim MinDaFare As Integer = DipeX.MinutiDaFare(DataPr)
             If MinutiAssenza = 0 And MinDaFare > 0 Then
@@ -1644,7 +1644,7 @@ Public Class PresenzeGiornata
                 ' A reason code equal to GBL_CAUSALEREPER marks the punch as on-call. The flag
                 ' reaches CA_MINCALC_P5 only when the punch inserts a new card row.
                 Select Case CausaleRitard
-                    Case GeaLibrary.GeaHelper.GBL_CAUSALEREPER
+                    Case LormeTo.Gea.GBL_CAUSALEREPER
                         ' RESP REPER
                         RespReper = True
                 End Select
@@ -1712,7 +1712,7 @@ Public Class PresenzeGiornata
                     ' AGGIORNAMENTO DEL CARTELLINO AL CAMBIO DI DATA
                     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
-                    If DataLettura > GeaLibrary.GeaHelper.GBL_DATAULTACQ Then
+                    If DataLettura > LormeTo.Gea.GBL_DATAULTACQ Then
 
                         ' This pass runs each time the sorted punches move past the last acquired
                         ' date, and only when the punch that triggers it has a known badge. It
@@ -1722,7 +1722,7 @@ Public Class PresenzeGiornata
                         BBSX = ""
 
                         BBSX &= "SELECT * FROM CA_CARTEL "
-                        BBSX &= " WHERE CA_DATA = " & ClsB_Base.DBFunct.CSQL(GeaLibrary.GeaHelper.GBL_DATAULTACQ, ClsB_Base.ConvSQL.Data)
+                        BBSX &= " WHERE CA_DATA = " & ClsB_Base.DBFunct.CSQL(LormeTo.Gea.GBL_DATAULTACQ, ClsB_Base.ConvSQL.Data)
                         BBSX &= " ORDER BY CA_CODDIP, CA_DATA, CA_PROGR"
 
                         SqlOrd.Open("", Nothing, BBSX)
@@ -1737,14 +1737,14 @@ Public Class PresenzeGiornata
                                 ' AGGIORNARE USCITA DEL CARTELLINO APERTO
 
                                 ' VERIFICO IL CODICE DIPENDENTE, SE DIPENDE DA UN TURNO RESPONSABILE A CAVALLO POSSO AGGIORNARE L'USCITA
-                                Dim Dipex As New GeaLibrary.Dipendente(CodicePres, False)
+                                Dim Dipex As New LormeTo.Dipendente(CodicePres, False)
                                 ' Only a night-shift employee whose new punch falls on the very
                                 ' next day gets this handling. The open card is closed at 23.59,
                                 ' and a new card starts at 00.00 on the following day with the
                                 ' same progressive. A gap of more days, or any other employee,
                                 ' gets a "Posizione Giornaliera Aperta" error instead, and the
                                 ' card stays open.
-                                If Dipex.TURNNOT = True And DataLettura = GeaLibrary.GeaHelper.GBL_DATAULTACQ.AddDays(1) Then
+                                If Dipex.TURNNOT = True And DataLettura = LormeTo.Gea.GBL_DATAULTACQ.AddDays(1) Then
 
                                     ResultUpdate = 0
 
@@ -1754,16 +1754,16 @@ Public Class PresenzeGiornata
                                     UpdatePresG = UpdatePresG & " CA_USC_STRING = " & ClsB_Base.DBFunct.CSQL("23.59", ClsB_Base.ConvSQL.Stringa) & " "
 
                                     UpdatePresG = UpdatePresG & " WHERE CA_CODDIP = " & ClsB_Base.DBFunct.CSQL(CodicePres, ClsB_Base.ConvSQL.Stringa)
-                                    UpdatePresG = UpdatePresG & " AND CA_DATA = " & ClsB_Base.DBFunct.CSQL(GeaLibrary.GeaHelper.GBL_DATAULTACQ, ClsB_Base.ConvSQL.Data)
+                                    UpdatePresG = UpdatePresG & " AND CA_DATA = " & ClsB_Base.DBFunct.CSQL(LormeTo.Gea.GBL_DATAULTACQ, ClsB_Base.ConvSQL.Data)
                                     UpdatePresG = UpdatePresG & " AND CA_PROGR = " & ClsB_Base.DBFunct.CSQL(ProgrPres, ClsB_Base.ConvSQL.Numero)
 
                                     ClsB_Base.DBFunct.ExecuteSQL(UpdatePresG, Nothing,, Nothing,,, ResultUpdate)
 
-                                    AcquisizioneTimbrature_InsertCartel(CodicePres, GeaLibrary.GeaHelper.GBL_DATAULTACQ.AddDays(1), ProgrPres, ClsB_Base.Global.ConvSO("00.00"), RespReper)
+                                    AcquisizioneTimbrature_InsertCartel(CodicePres, LormeTo.Gea.GBL_DATAULTACQ.AddDays(1), ProgrPres, ClsB_Base.Global.ConvSO("00.00"), RespReper)
                                 Else
                                     ' The error is dated on the last acquired day at 00.00, with
                                     ' no clock and no direction.
-                                    Dim ErrPres As New PresenzeErrori(CodicePres, GeaLibrary.GeaHelper.GBL_DATAULTACQ, ClsB_Base.Global.ConvSO("00.00"))
+                                    Dim ErrPres As New PresenzeErrori(CodicePres, LormeTo.Gea.GBL_DATAULTACQ, ClsB_Base.Global.ConvSO("00.00"))
                                     ErrPres.Descri = "Posizione Giornaliera Aperta"
                                     ErrPres.Orol = ""
                                     ErrPres.Senso = ""
@@ -1780,7 +1780,7 @@ Public Class PresenzeGiornata
                         SqlOrd = Nothing
 
                         ''''''''''''''''''''''''''''''''''''''''''''''''''''
-                        GeaLibrary.GeaHelper.GBL_DATAULTACQ = DataLettura
+                        LormeTo.Gea.GBL_DATAULTACQ = DataLettura
 
                         ''''''''''''''''''''''''''''''''''''''''''''''
                         ' 10-09-2008 MEMORIZZO DATA 
@@ -2101,7 +2101,7 @@ Public Class PresenzeGiornata
             '*************************************************************************************'
             ' ESPORTARE IL FLUSSO PER ARCHIVIAZIONE
             '*************************************************************************************'
-            Dim wFileToElimina As String = ClsB_Base.Global.GetPath_Archivio("PRESENZE") & "\" & GeaLibrary.GeaHelper.GED_AddPref2FileName() & "TIMB" _
+            Dim wFileToElimina As String = ClsB_Base.Global.GetPath_Archivio("PRESENZE") & "\" & LormeTo.Gea.GED_AddPref2FileName() & "TIMB" _
                                 & "_" & ClsB_Base.Global.ConvD_AAAAMMGG(Now(), False) _
                                 & "_" & ClsB_Base.Global.ConvNSConZero(Now().Hour, 2) _
                                 & ClsB_Base.Global.ConvNSConZero(Now().Minute, 2) _
@@ -2134,9 +2134,9 @@ Public Class PresenzeGiornata
         Dim ConfigKey As String = "GBL_DATAULTACQ"
         If ClsB_Base.Global.IsWebProject Then
             ' USO DI HTTPCONTEXT PER NON USARE DIRETTAMENTE WEB
-            System.Web.HttpContext.Current.Session(ConfigKey) = GeaLibrary.GeaHelper.GBL_DATAULTACQ
+            System.Web.HttpContext.Current.Session(ConfigKey) = LormeTo.Gea.GBL_DATAULTACQ
         End If
-        GeaLibrary.GeaHelper.InsertTACONFIG(ConfigKey, GeaLibrary.GeaHelper.GBL_DATAULTACQ)
+        LormeTo.Gea.InsertTACONFIG(ConfigKey, LormeTo.Gea.GBL_DATAULTACQ)
     End Sub
 
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -2266,7 +2266,7 @@ Public Class PresenzeGiornata
             Dim CurrentCodDipePRES As String = ""
             Dim CurrentDatagPRES As String = ""
 
-            Dim DipeX As GeaLibrary.Dipendente = Nothing
+            Dim DipeX As LormeTo.Dipendente = Nothing
 
             Dim TestoR As String
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -2286,7 +2286,7 @@ Public Class PresenzeGiornata
                     '''''''''''''''''''''''''''''''''''''''''''''''''''
 
 
-                    DipeX = New GeaLibrary.Dipendente(ClsB_Base.Global.Conv(CodiceCol, VariantType.String), False)
+                    DipeX = New LormeTo.Dipendente(ClsB_Base.Global.Conv(CodiceCol, VariantType.String), False)
 
                     ' An unknown employee clears the current code, so every day row up to the next
                     ' header is skipped.
@@ -2629,7 +2629,7 @@ Public Class PresenzeGiornata
             RigheCSV = ClsB_Base.IO.IOReadBinaryFile_ArrayList(FileCSV)
 
 
-            Dim DipeX As GeaLibrary.Dipendente = Nothing
+            Dim DipeX As LormeTo.Dipendente = Nothing
 
             Dim TestoR As String
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''

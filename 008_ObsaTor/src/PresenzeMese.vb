@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 
 ''' <summary>
 ''' Monthly attendance totals for one employee, stored in ST_GIORNATE keyed by employee code, year
@@ -74,7 +74,7 @@ Public Class PresenzeMese
 
     Public DataAss As String
     Public DataDim As String
-    Public MaxOreSett As Single 'E' impostato a = Dipe.MaxOreSett oppure GeaHelper.GBL_MAXORESETT
+    Public MaxOreSett As Single 'E' impostato a = Dipe.MaxOreSett oppure Gea.GBL_MAXORESETT
     ''' <summary>
     ''' Shift matching reads from index 1.
     ''' </summary>
@@ -157,15 +157,15 @@ Public Class PresenzeMese
                         ' Fixed codes are assigned, not added, so a second row for the same code
                         ' replaces the first.
                         Select Case GI_ASSENZA
-                            Case GeaHelper.GBL_ASS_FERIE : ASS_FERIE = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_PERMESSI : ASS_PERMESSI = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_SCIOPERI : ASS_SCIOPERI = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_MALATTIA : ASS_MALATTIA = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_MALATTIAPROF : ASS_MALATTIAPROF = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_INFORTUNIO : ASS_INFORTUNIO = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_ASPETTATIVA100 : ASS_ASPETTATIVA100 = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_ASPETTATIVA30 : ASS_ASPETTATIVA30 = CInt(Conv(GI_MMASS, VariantType.Integer))
-                            Case GeaHelper.GBL_ASS_RECUPFERIE_AP : ASS_RECUPFERIE_AP = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_FERIE : ASS_FERIE = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_PERMESSI : ASS_PERMESSI = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_SCIOPERI : ASS_SCIOPERI = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_MALATTIA : ASS_MALATTIA = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_MALATTIAPROF : ASS_MALATTIAPROF = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_INFORTUNIO : ASS_INFORTUNIO = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_ASPETTATIVA100 : ASS_ASPETTATIVA100 = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_ASPETTATIVA30 : ASS_ASPETTATIVA30 = CInt(Conv(GI_MMASS, VariantType.Integer))
+                            Case Gea.GBL_ASS_RECUPFERIE_AP : ASS_RECUPFERIE_AP = CInt(Conv(GI_MMASS, VariantType.Integer))
                             Case Else
                                 Try
                                     Dim Tmp As String = ""
@@ -207,14 +207,14 @@ Public Class PresenzeMese
         If Ferie_AA = 0 Then
             Ferie_AA = Me.ClsDipe.GGFERIE
             If Ferie_AA = 0 Then
-                Ferie_AA = GeaHelper.GBL_GGFERIE
+                Ferie_AA = Gea.GBL_GGFERIE
             End If
         End If
 
         ' The employee's weekly maximum is held in minutes and converted to hours: 2280 gives 38.
         ' Zero falls back to GBL_MAXORESETT.
         Me.MaxOreSett = CSng(Conv(ClsDipe.MAXORESETT / 60, VariantType.Single))
-        If Me.MaxOreSett = 0 Then Me.MaxOreSett = GeaHelper.GBL_MAXORESETT
+        If Me.MaxOreSett = 0 Then Me.MaxOreSett = Gea.GBL_MAXORESETT
 
         ' The employee is not in service when hired after the month's last day or dismissed before
         ' its first day.
@@ -240,7 +240,7 @@ Public Class PresenzeMese
             Select Case RecordLetti
                 ' The query reads Table, so the constructor sets Table before calling this.
                 Case 1 : TmpSql = "SELECT SUM(GI_ASS_FERIE) AS TOTASS FROM " & Table & " WHERE GI_CODDIP = " & CSQL(_Codice, ConvSQL.SQLText) & " AND GI_ANNO = " & CSQL(Anno, ConvSQL.Numero) & " AND GI_MESE <= " & CSQL(Mese, ConvSQL.Numero)
-                Case 2 : TmpSql = "SELECT SUM(GI_MMASS) AS TOTASS FROM ST_GIOASS WHERE GI_ASSENZA = " & CSQL(GeaHelper.GBL_ASS_FERIE, ConvSQL.SQLText) & " AND GI_CODDIP = " & CSQL(_Codice, ConvSQL.SQLText) & " AND GI_ANNO = " & CSQL(Anno, ConvSQL.Numero) & " AND GI_MESE <= " & CSQL(Mese, ConvSQL.Numero)
+                Case 2 : TmpSql = "SELECT SUM(GI_MMASS) AS TOTASS FROM ST_GIOASS WHERE GI_ASSENZA = " & CSQL(Gea.GBL_ASS_FERIE, ConvSQL.SQLText) & " AND GI_CODDIP = " & CSQL(_Codice, ConvSQL.SQLText) & " AND GI_ANNO = " & CSQL(Anno, ConvSQL.Numero) & " AND GI_MESE <= " & CSQL(Mese, ConvSQL.Numero)
             End Select
 
             Dim RRead As New DBReader(DBC_Command, DBC_CN, TmpSql)
@@ -310,7 +310,7 @@ Public Class PresenzeMese
             If Me.PrinterOffice_StampaMultipla Then
                 Stampante = PrinterOffice
             Else
-                Stampante = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.LAN, PDF, , , "ASK")
+                Stampante = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Graphic, PDF, , , "ASK")
 
                 ' When no printer is chosen, nothing is printed.
                 If Stampante Is Nothing Then Return ""
@@ -444,7 +444,7 @@ Public Class PresenzeMese
                     Dim StringAss As String = ""
 
                     For Each DAss As PresenzeGiornata_Assenze In PresenzeGiorno.Assenze_Righe
-                        Dim ClsAss As GeaLibrary.Assenze = GeaLibrary.GeaHelper.GetAssenze(DAss.Assenza)
+                        Dim ClsAss As LormeTo.Assenze = LormeTo.Gea.GetAssenze(DAss.Assenza)
                         Dim Assdescri As String = ClsAss.Descri
                         StringAss += Conv(DAss.Assenza) & " (" & Conv(Assdescri) & ") "
                         MinAss += DAss.Minuti
@@ -621,15 +621,15 @@ Public Class PresenzeMese
                     Dim AssMemo As String = ""
                     ' Built in the same "code;minutes;" line format as ALTRE_ASSENZE, so both are
                     ' read the same way. Lines with zero minutes are skipped below.
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_FERIE, 4) & ";" & Conv(ASS_FERIE) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_PERMESSI, 4) & ";" & Conv(ASS_PERMESSI) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_SCIOPERI, 4) & ";" & Conv(ASS_SCIOPERI) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_MALATTIA, 4) & ";" & Conv(ASS_MALATTIA) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_MALATTIAPROF, 4) & ";" & Conv(ASS_MALATTIAPROF) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_INFORTUNIO, 4) & ";" & Conv(ASS_INFORTUNIO) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_ASPETTATIVA100, 4) & ";" & Conv(ASS_ASPETTATIVA100) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_ASPETTATIVA30, 4) & ";" & Conv(ASS_ASPETTATIVA30) & ";" & vbCrLf
-                    AssMemo += ConvSSFixedLength(GeaHelper.GBL_ASS_RECUPFERIE_AP, 4) & ";" & Conv(ASS_RECUPFERIE_AP) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_FERIE, 4) & ";" & Conv(ASS_FERIE) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_PERMESSI, 4) & ";" & Conv(ASS_PERMESSI) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_SCIOPERI, 4) & ";" & Conv(ASS_SCIOPERI) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_MALATTIA, 4) & ";" & Conv(ASS_MALATTIA) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_MALATTIAPROF, 4) & ";" & Conv(ASS_MALATTIAPROF) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_INFORTUNIO, 4) & ";" & Conv(ASS_INFORTUNIO) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_ASPETTATIVA100, 4) & ";" & Conv(ASS_ASPETTATIVA100) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_ASPETTATIVA30, 4) & ";" & Conv(ASS_ASPETTATIVA30) & ";" & vbCrLf
+                    AssMemo += ConvSSFixedLength(Gea.GBL_ASS_RECUPFERIE_AP, 4) & ";" & Conv(ASS_RECUPFERIE_AP) & ";" & vbCrLf
 
                     AssMemo += Conv(ALTRE_ASSENZE)
 
@@ -643,7 +643,7 @@ Public Class PresenzeMese
                         Dim AssMin As Integer = Conv(CampoMemoRigaColonna(AssMemo, KkAss, 2, ";"), VariantType.Integer)
 
                         If AssMin > 0 Then
-                            Dim ClsAss As GeaLibrary.Assenze = GeaLibrary.GeaHelper.GetAssenze(Assenza)
+                            Dim ClsAss As LormeTo.Assenze = LormeTo.Gea.GetAssenze(Assenza)
                             Dim Assdescri As String = ClsAss.Descri
 
                             If KkAss = 1 Then
@@ -673,7 +673,7 @@ Public Class PresenzeMese
                 Me.Stampa_DbClassEseguiStampa(Stampante)
             End If
 
-            Dim LogX As New Log(".. Stampa Eseguita. Oggetto " & Me.GetType.ToString, Log.LogType.informazione)
+            Dim LogX As New Log(".. Stampa Eseguita. Oggetto " & Me.GetType.ToString, Log.LogType.Info)
 
         Catch ex As Exception
             Dim EE As New Errore
@@ -749,7 +749,7 @@ Public Class PresenzeMese
             TrattaCampi(TIPO, .ListFields, "GI_ALTRE_ASSENZE", .ALTRE_ASSENZE, "", 32000, "Altre Assenze nel mese" & vbCrLf & "Per ogni riga indicare [COD.ASSENZA];[MINUTI_NEL_MESE];")
 
             ' The blob is cleared before it is set into the record.
-            If TIPO = TipoTrattaCampi.TipoTrattaCampi_SetBlob Then .Blob = ""
+            If TIPO = TipoTrattaCampi.CopyToDB Then .Blob = ""
             TrattaCampi(TIPO, .ListFields, "GI_BLOB", .Blob, "", 32000)
 
         End With
@@ -910,7 +910,7 @@ Public Class PresenzeMese
                                 Dim iCont As Integer = 0
                                 If Conv(Turni(iTurni)) <> "" Then
 
-                                    Dim CTurnoCfr As GeaLibrary.Turni = GeaLibrary.GeaHelper.GetTurno(Turni(iTurni))
+                                    Dim CTurnoCfr As LormeTo.Turni = LormeTo.Gea.GetTurno(Turni(iTurni))
 
                                     'ANALISI DI compatibilita sull'ENTRATA e sulla USCITA
                                     If CTurnoCfr.Ent_TollDa <= rec_cartellino.Ent And CTurnoCfr.Ent_TollA >= rec_cartellino.Ent Then
@@ -940,7 +940,7 @@ Public Class PresenzeMese
 
                         ' Cut-offs, tolerance, rounding and the cap below apply only when the
                         ' matched shift exists.
-                        Dim CTurno As GeaLibrary.Turni = GeaLibrary.GeaHelper.GetTurno(rec_cartellino.Turno)
+                        Dim CTurno As LormeTo.Turni = LormeTo.Gea.GetTurno(rec_cartellino.Turno)
 
                         If CTurno.Exist Then
                             TurnoCompatibile = True
@@ -961,8 +961,8 @@ Public Class PresenzeMese
                                 ' Entry tolerance: an entry up to GBL_MINTOLLENT minutes after the
                                 ' shift start is moved back to the start. Example with start 08:00
                                 ' and tolerance 5: 08:04 becomes 08:00, while 08:06 stays.
-                                If GeaHelper.GBL_MINTOLLENT > 0 Then
-                                    If ConvOMinuti(Ent) > ConvOMinuti(CTurno.Ent) And ConvOMinuti(Ent) <= ConvOMinuti(CTurno.Ent) + GeaHelper.GBL_MINTOLLENT Then
+                                If Gea.GBL_MINTOLLENT > 0 Then
+                                    If ConvOMinuti(Ent) > ConvOMinuti(CTurno.Ent) And ConvOMinuti(Ent) <= ConvOMinuti(CTurno.Ent) + Gea.GBL_MINTOLLENT Then
                                         Ent = CTurno.Ent
                                     End If
                                 End If
@@ -1057,7 +1057,7 @@ Public Class PresenzeMese
                         For Each DAssenze As PresenzeGiornata_Assenze In PresenzeGiorno.Assenze_Righe
 
                             'VERIFICO LA DIFFERENZA IN TERMINI DI MINUTI
-                            If DAssenze.Minuti >= GeaHelper.GBL_ORELAV * 60 Then
+                            If DAssenze.Minuti >= Gea.GBL_ORELAV * 60 Then
 
                                 Dim R As PresenzeErrori = New PresenzeErrori(_Codice, DIN, rec_cartellino.Usc)
 
@@ -1347,15 +1347,15 @@ Public Class PresenzeMese
                         ' The fixed codes add to their own fields. Any other code is merged into
                         ' CollAss, which keeps one entry per code.
                         Select Case AssCod
-                            Case GeaHelper.GBL_ASS_FERIE : ASS_FERIE += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_PERMESSI : ASS_PERMESSI += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_SCIOPERI : ASS_SCIOPERI += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_MALATTIA : ASS_MALATTIA += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_MALATTIAPROF : ASS_MALATTIAPROF += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_INFORTUNIO : ASS_INFORTUNIO += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_ASPETTATIVA100 : ASS_ASPETTATIVA100 += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_ASPETTATIVA30 : ASS_ASPETTATIVA30 += Conv(AssMin, VariantType.Integer)
-                            Case GeaHelper.GBL_ASS_RECUPFERIE_AP : ASS_RECUPFERIE_AP += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_FERIE : ASS_FERIE += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_PERMESSI : ASS_PERMESSI += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_SCIOPERI : ASS_SCIOPERI += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_MALATTIA : ASS_MALATTIA += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_MALATTIAPROF : ASS_MALATTIAPROF += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_INFORTUNIO : ASS_INFORTUNIO += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_ASPETTATIVA100 : ASS_ASPETTATIVA100 += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_ASPETTATIVA30 : ASS_ASPETTATIVA30 += Conv(AssMin, VariantType.Integer)
+                            Case Gea.GBL_ASS_RECUPFERIE_AP : ASS_RECUPFERIE_AP += Conv(AssMin, VariantType.Integer)
                             Case Else
 
                                 Try
@@ -1485,7 +1485,7 @@ Public Class PresenzeMese
             If Ferie_AA = 0 Then
                 Ferie_AA = ClsDipe.GGFERIE
                 If Ferie_AA = 0 Then
-                    Ferie_AA = GeaHelper.GBL_GGFERIE
+                    Ferie_AA = Gea.GBL_GGFERIE
                 End If
             End If
 
@@ -1504,7 +1504,7 @@ Public Class PresenzeMese
             ' years' residual and the running balance restarts from 0. Example: a residual of 300
             ' and a December balance of 90 give 390 and 0. MSS above was computed before this
             ' step, so it still includes the December balance.
-            If DateAndTime.Month(ADATA) = 1 And GeaHelper.GBL_GESTRES_AP Then
+            If DateAndTime.Month(ADATA) = 1 And Gea.GBL_GESTRES_AP Then
                 MIN_Res_AP += MIN_Saldo_MP
                 MIN_Saldo_MP = 0
             End If
@@ -1950,7 +1950,7 @@ Public Class PresenzeMese
         End Try
 
 
-        Dim LogX As New Log("Caricata ListView Cartellino. Oggetto " & Me.GetType.ToString, Log.LogType.informazione)
+        Dim LogX As New Log("Caricata ListView Cartellino. Oggetto " & Me.GetType.ToString, Log.LogType.Info)
 
     End Sub
 
@@ -2218,17 +2218,17 @@ Public Class PresenzeMese
 
         Try
             UC_ListWiew.SetControl()
-            UC_ListWiew.AddColumn("GG", 30, "GG")
-            UC_ListWiew.AddColumn("Giorno", 90, "Giorno")
+            UC_ListWiew.AddColumn("GG", 30, "GG", Nothing)
+            UC_ListWiew.AddColumn("Giorno", 90, "Giorno", Nothing)
             ' A hidden column of width 0. Its value "1" drives the holiday row colouring.
-            UC_ListWiew.AddColumn("Festivo", 0, "Festivo")
-            UC_ListWiew.AddColumn("Presenze", 300, "Presenze")
-            UC_ListWiew.AddColumn("Assenze", 150, "Assenze")
-            UC_ListWiew.AddColumn("Compensazioni", 100, "Compensazioni")
-            UC_ListWiew.AddColumn("TempiLav", 240, "Tempi Lavorazione")
+            UC_ListWiew.AddColumn("Festivo", 0, "Festivo", Nothing)
+            UC_ListWiew.AddColumn("Presenze", 300, "Presenze", Nothing)
+            UC_ListWiew.AddColumn("Assenze", 150, "Assenze", Nothing)
+            UC_ListWiew.AddColumn("Compensazioni", 100, "Compensazioni", Nothing)
+            UC_ListWiew.AddColumn("TempiLav", 240, "Tempi Lavorazione", Nothing)
 
             Dim SWC As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.Red)
-            UC_ListWiew.AddRowDataTrigger("Festivo", "1", System.Windows.Media.Colors.LightCoral, Nothing, Nothing, Nothing, SWC)
+            UC_ListWiew.AddRowDataTrigger(New ClsB_BaseUC.WPF_ListView_Trigger With {.FieldName = "Festivo", .Value = "1", .BackColor = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.LightCoral), .ForeColor = SWC})
 
             Dim RighePresenzeMese As Integer = 0
 
@@ -2364,7 +2364,7 @@ Public Class PresenzeMese
 
         End Try
 
-        Dim LogX As New Log("Caricata ListView Cartellino. Oggetto " & Me.GetType.ToString, Log.LogType.informazione)
+        Dim LogX As New Log("Caricata ListView Cartellino. Oggetto " & Me.GetType.ToString, Log.LogType.Info)
 
     End Sub
 

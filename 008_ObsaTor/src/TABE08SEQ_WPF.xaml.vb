@@ -6,7 +6,7 @@ Imports ClsB_Base.[Global]
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.Form
 Imports GarroNor.GeaForm
-Imports GeaLibrary
+Imports LormeTo
 
 Public Class ShiftSequenceWindow
     Private KeyCodSeq As String
@@ -34,9 +34,9 @@ Public Class ShiftSequenceWindow
 
         ' The combos are filled before the Read binding below so the loaded timetables have items
         ' to select.
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno1)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno2)
-        Call GeaHelper.SetComboBox_Pres_Turni(Me.ComboTurno3)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno1)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno2)
+        Call Gea.SetComboBox_Pres_Turni(Me.ComboTurno3)
 
         Call AssociaControlliKey(GlobalIOMode.Read)
         Call AssociaControlli(GlobalIOMode.Read)

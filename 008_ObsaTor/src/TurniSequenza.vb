@@ -1,9 +1,9 @@
 Imports System.Data.OleDb
-Imports BrinebexLibrary
+Imports LormeTo
 Imports ClsB_Base.DBFunct
 Imports ClsB_Base.Global
 Imports ClsB_Base.Form
-Imports GarroNor.BrinebexForm
+Imports GarroNor.GeaForm
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC.UCWPF
 Imports ClsB_Base
@@ -34,7 +34,7 @@ Public Class TurniSequenza
   Public Sub New(Optional ByVal CodInput As String = "", Optional ByVal ProgrInput As Integer = 0)
     SetPropertiesDefault()
 
-    If BrinebexHelper.GBL_TABE00_GESTWND = True Then
+    If Gea.GBL_TABE00_GESTWND = True Then
       WindowGestione_DLL = "ObsaTor.dll"
       WindowGestione_Nome = "TABE08SEQ_WPF"
 

@@ -39,26 +39,26 @@ Class CurriculumWindow
 
         CreaBarraMenu()
 
-        Me.SuperTextFileCV.SetControl(UCWPF_SuperText.TypeOfText.GESTFile, "File Curriculum", GlobalFileType.curriculum, Nothing)
+        Me.SuperTextFileCV.SetControl(UCWPF_SuperText.TypeOfText.File, "File Curriculum", GlobalFileType.curriculum, Nothing)
 
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze1)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze2)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze3)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze4)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze5)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze6)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze7)
-        GeaLibrary.GeaHelper.SetComboBox_Competenze(Me.ComboCompetenze8)
-        GeaLibrary.GeaHelper.SetComboBox_ValLing(Me.ComboInglese)
-        GeaLibrary.GeaHelper.SetComboBox_ValLing(Me.ComboFrancese)
-        GeaLibrary.GeaHelper.SetComboBox_ValLing(Me.ComboSpagnolo)
-        GeaLibrary.GeaHelper.SetComboBox_ValLing(Me.ComboTedesco)
-        GeaLibrary.GeaHelper.SetComboBox_Diploma(Me.ComboDiploma)
-        GeaLibrary.GeaHelper.SetComboBox_Laurea(Me.ComboLaurea)
-        GeaLibrary.GeaHelper.SetComboBox_Dipendente(Me.ComboCollDa)
-        Me.SuperTextEMail.SetControl(UCWPF_SuperText.TypeOfText.Mail, "")
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze1)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze2)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze3)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze4)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze5)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze6)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze7)
+        LormeTo.Gea.SetComboBox_Competenze(Me.ComboCompetenze8)
+        LormeTo.Gea.SetComboBox_ValLing(Me.ComboInglese)
+        LormeTo.Gea.SetComboBox_ValLing(Me.ComboFrancese)
+        LormeTo.Gea.SetComboBox_ValLing(Me.ComboSpagnolo)
+        LormeTo.Gea.SetComboBox_ValLing(Me.ComboTedesco)
+        LormeTo.Gea.SetComboBox_Diploma(Me.ComboDiploma)
+        LormeTo.Gea.SetComboBox_Laurea(Me.ComboLaurea)
+        LormeTo.Gea.SetComboBox_Dipendente(Me.ComboCollDa)
+        Me.SuperTextEMail.SetControl(UCWPF_SuperText.TypeOfText.EmailAddress, "")
 
-        GeaLibrary.GeaHelper.SetRadioButton_TipoBlocco(Me.SuperRadioButtonBlocco)
+        LormeTo.Gea.SetRadioButton_TipoBlocco(Me.SuperRadioButtonBlocco)
 
         ' Shows DataUltMod, bound below, and is read only.
         Me.DateTimeDataInser.IsEnabled = False
@@ -130,7 +130,7 @@ Class CurriculumWindow
                     ' plain save question.
                     If ClsAnag.Exist Then
                         Mess = ""
-                        Mess += Traduci("Attenzione !!") & " " & Traduci("Esiste già una registrazione con lo stesso codice o chiave") & " : " + Conv(Me.KeyCod, Vt.stringa) + vbCrLf
+                        Mess += Traduci("Attenzione !!") & " " & Traduci("Esiste già una registrazione con lo stesso codice o chiave") & " : " + Conv(Me.KeyCod, VariantType.String) + vbCrLf
                         Mess += Traduci("Si vuole sovrascrivere ?")
                     End If
                 End If
@@ -147,7 +147,7 @@ Class CurriculumWindow
         Dim Risultato As Integer
 
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Nome, Me.TxtNome)
-        Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Sesso, Me.TxtSesso, adim:=1)
+        Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Sesso, Me.TxtSesso, MaxLength:=1)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Indirizzo, Me.TxtIndirizzo)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.LuogoNasc, Me.TxtLuogoNasc)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.DataNasc, Me.DateTimeDataNasc)
@@ -159,14 +159,14 @@ Class CurriculumWindow
         If Direction = ClsB_Base.Global.GlobalIOMode.GET Then
             ListaCompetenze = ClsAnag.GetCompetenze
             ' GetCompetenze is read from index 1 to 8, one per combo; index 0 is never read.
-            Me.ComboCompetenze1.Text = Conv(ListaCompetenze(1), Vt.stringa)
-            Me.ComboCompetenze2.Text = Conv(ListaCompetenze(2), Vt.stringa)
-            Me.ComboCompetenze3.Text = Conv(ListaCompetenze(3), Vt.stringa)
-            Me.ComboCompetenze4.Text = Conv(ListaCompetenze(4), Vt.stringa)
-            Me.ComboCompetenze5.Text = Conv(ListaCompetenze(5), Vt.stringa)
-            Me.ComboCompetenze6.Text = Conv(ListaCompetenze(6), Vt.stringa)
-            Me.ComboCompetenze7.Text = Conv(ListaCompetenze(7), Vt.stringa)
-            Me.ComboCompetenze8.Text = Conv(ListaCompetenze(8), Vt.stringa)
+            Me.ComboCompetenze1.Text = Conv(ListaCompetenze(1), VariantType.String)
+            Me.ComboCompetenze2.Text = Conv(ListaCompetenze(2), VariantType.String)
+            Me.ComboCompetenze3.Text = Conv(ListaCompetenze(3), VariantType.String)
+            Me.ComboCompetenze4.Text = Conv(ListaCompetenze(4), VariantType.String)
+            Me.ComboCompetenze5.Text = Conv(ListaCompetenze(5), VariantType.String)
+            Me.ComboCompetenze6.Text = Conv(ListaCompetenze(6), VariantType.String)
+            Me.ComboCompetenze7.Text = Conv(ListaCompetenze(7), VariantType.String)
+            Me.ComboCompetenze8.Text = Conv(ListaCompetenze(8), VariantType.String)
         Else
             ' ReDim(10) makes eleven slots, 0 to 10; only 1 to 8 are filled, so slot 0 and slots 9
             ' and 10 stay Nothing when passed to SetCompetenze.
@@ -182,9 +182,9 @@ Class CurriculumWindow
             ClsAnag.SetCompetenze(ListaCompetenze)
         End If
 
-        Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.AttCorr, Me.TxtAttCorr, adim:=30000)
+        Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.AttCorr, Me.TxtAttCorr, MaxLength:=30000)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Ditta, Me.TxtDitta)
-        Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Note, Me.TextNote, adim:=30000)
+        Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Note, Me.TextNote, MaxLength:=30000)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Inglese, Me.ComboInglese)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Francese, Me.ComboFrancese)
         Global.ClsB_Base.Global.BindControl(Direction, ClsAnag.Spagnolo, Me.ComboSpagnolo)
@@ -204,7 +204,7 @@ Class CurriculumWindow
 
         If Direction = ClsB_Base.Global.GlobalIOMode.SET Then
             ' A result above zero means the save failed; returning False keeps the window open.
-            Risultato = ClsAnag.Salva(Me.UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(Me.TxtCod.Text, Vt.stringa))
+            Risultato = ClsAnag.Salva(Me.UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(Me.TxtCod.Text, VariantType.String))
             If Risultato > 0 Then
                 Return False
             End If
@@ -237,7 +237,7 @@ Class CurriculumWindow
         ' is not empty.
         Dim Risultato As Integer = Me.ClsAnag.Elimina(Me.KeyCod, Nothing, True, Nothing)
         If Risultato > 0 Then
-            Dim IsErrorValidate As String = Conv(Me.ClsAnag.ValidateError, Vt.stringa)
+            Dim IsErrorValidate As String = Conv(Me.ClsAnag.ValidateError, VariantType.String)
             If IsErrorValidate <> "" Then
                 Messaggio(IsErrorValidate, "", True, False, False)
             End If

@@ -25,17 +25,17 @@ Public Class ShiftPlanningWindow
         '-------------------------------------------------------------------------------------------------
         Call GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.None, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf OnGoClicked
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
 
-        GeaLibrary.GeaHelper.SetComboBox_SequenzaTurni(ComboSeq)
-        GeaLibrary.GeaHelper.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        LormeTo.Gea.SetComboBox_SequenzaTurni(ComboSeq)
+        LormeTo.Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
         ' A profile limited to one cost centre locks the combo to that value, so the list cannot
         ' be widened.
-        If GeaLibrary.GeaHelper.Profili_VisualizzaSoloDALRIVIK() <> "" Then
-            ClsB_Base.Form.SetComboBox_Value(ComboDALRIVIK, GeaLibrary.GeaHelper.Profili_VisualizzaSoloDALRIVIK())
+        If LormeTo.Gea.Profili_VisualizzaSoloDALRIVIK() <> "" Then
+            ClsB_Base.Form.SetComboBox_Value(ComboDALRIVIK, LormeTo.Gea.Profili_VisualizzaSoloDALRIVIK())
             ComboDALRIVIK.IsEnabled = False
         End If
 
