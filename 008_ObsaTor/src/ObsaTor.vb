@@ -104,7 +104,7 @@ Public Class ObsaTor
             ' The tables window is registered with its tables and then opened modally with
             ' ShowDialog, not through LanciaWindow.
             Case "PRES99"
-                Dim F As New TableSelectionWindow
+                Dim F As New TABE00_WPF
 
                 FormGestioneTabellePresenze_Wpf(F)
 
@@ -188,7 +188,7 @@ Public Class ObsaTor
                 ClsB_Base.GlobForm.LanciaWindow(F, True, "")
 
             Case "PRES99"
-                Dim F As New TableSelectionWindow
+                Dim F As New TABE00_WPF
                 FormGestioneTabellePresenze_Wpf(F)
                 ' Parameters carries the table to open directly, after the tables have been
                 ' registered.
