@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 
 Partial Public Class BudgetProjectsWindow
     Dim SoloCampi() As String = {"BU_PROGETTO", "TA_PROGETTI.TA_DESCRI", "BU_CONTO", "BU_DESCRI", "BU_DATASC", "BU_CHIUSO"}
@@ -22,11 +22,11 @@ Partial Public Class BudgetProjectsWindow
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        GeaHelpers.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_Progetto(ComboProgetto)
         ALRINO.SetLinkTables(LinkTableCli, GEA_SetLinkTable.TYPE_GCLI_WPF, "Cliente", "", True, True, False)
         ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.TYPE_GCLI_WPF, "Fornitore", "", True, True, False)
-        GeaHelpers.SetComboBox_DALRIVIK(ComboDALRIVIK)
-        GeaHelpers.SetComboBox_Dipendente(ComboDipendente)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        Gea.SetComboBox_Dipendente(ComboDipendente)
         CheckBoxScadenzeAperte.IsChecked = True
         DateTimePicker_DaDataScad.DateValue = Conv("01/01/2000", VariantType.Date, "")
         DateTimePicker_ADataScad.DateValue = Conv("31/12/2100", VariantType.Date, "")

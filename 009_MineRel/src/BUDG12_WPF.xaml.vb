@@ -15,7 +15,7 @@ Public Class DocumentFlowWindow
     ''' </summary>
     Private Sub BUDG12_WPF_Closed(sender As Object, e As System.EventArgs) Handles Me.Closed
         ProcessNumber = 0
-        LormeTo.GeaLocks.TemporaryExtractForm_UnLock(Name)
+        LormeTo.Gea.TemporaryExtractForm_UnLock(Name)
     End Sub
 
 
@@ -28,7 +28,7 @@ Public Class DocumentFlowWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
         'blocco funzioni
-        LormeTo.GeaLocks.TemporaryExtractForm_Lock(Name)
+        LormeTo.Gea.TemporaryExtractForm_Lock(Name)
         'Link Table
         GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.ClientiFornitori, "Cliente/Fornitore", "", True, True, False)
 

@@ -1,4 +1,4 @@
-Imports GeaLibrary
+Imports LormeTo
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports System.Data
@@ -31,8 +31,8 @@ Class AgentEarningsWindow
         ' Default end is month 12 of 2099, so by default only the start date limits the range.
         DateTimeADataEstr.DateValue = ClsB_Base.[Global].UltimoDelMese(12, 2099)
 
-        GeaLibrary.GeaHelpers.SetComboBox_CliFor(ComboAgente, GeaLibrary.GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GeaLibrary.GEA_SetLinkTable.CliFor, "Cliente", "", True, True, False)
+        LormeTo.Gea.SetComboBox_CliFor(ComboAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.CliFor, "Cliente", "", True, True, False)
         CheckBoxSoloScadAperte.IsChecked = True
 
         ' This runs last because RefreshList reads the combo, dates and checkbox set above.
@@ -51,7 +51,7 @@ Class AgentEarningsWindow
         Me.Cursor = Cursors.Wait
         Dim CodAgente As String = ClsB_Base.Form.GetComboBox_Value(ComboAgente, True)
 
-        Dim MyDoc As GeaLibrary.FatturaClienti = New GeaLibrary.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        Dim MyDoc As LormeTo.FatturaClienti = New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
         ' IsChecked.Value needs a non-null value; the checkbox is not three-state and starts
         ' checked.
         MyDoc.UCWPF_SLV_MaturatoAgente2ListView_Wpf(UC_ListWiew, DateTimeDaDataEstr.DateValue, DateTimeADataEstr.DateValue, CodAgente, LinkTableCliFor.TxtCod.Text, CheckBoxSoloScadAperte.IsChecked.Value)

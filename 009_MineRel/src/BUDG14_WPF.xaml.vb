@@ -39,7 +39,7 @@ Class ProjectProfitabilityWindow
         DateTimeDaDataEstr.DateValue = CDate(ClsB_Base.[Global].Conv("01/" & Now.AddMonths(-6).Month & "/" & Now.AddMonths(-6).Year, VariantType.Date, ""))
         ' Date drops the time of day, so the end value is today with no time part.
         DateTimeADataEstr.DateValue = Now.Date
-        GeaLibrary.GeaHelpers.SetComboBox_Progetto(ComboProgetto)
+        LormeTo.Gea.SetComboBox_Progetto(ComboProgetto)
 
         RefreshList()
     End Sub
@@ -57,7 +57,7 @@ Class ProjectProfitabilityWindow
         Dim TipoEstrazione As String = ClsB_Base.[Global].Conv(ComboTipoEstr.SelectedIndex, VariantType.String, "")
         Dim Progetto As String = ClsB_Base.Form.GetComboBox_Value(ComboProgetto, True)
 
-        Dim MyDoc As GeaLibrary.Documenti = New GeaLibrary.Documenti
+        Dim MyDoc As LormeTo.Documenti = New LormeTo.Documenti
         MyDoc.UCWPF_SLV_RedditivitaProgetto(UC_ListWiew, Nothing, TipoEstrazione, DateTimeDaDataEstr.DateValue, DateTimeADataEstr.DateValue, Progetto, Me)
 
         Me.Cursor = Nothing

@@ -8,7 +8,7 @@ Imports System.IO
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 
 
 Partial Public Class BankMovementsWindow
@@ -29,7 +29,7 @@ Partial Public Class BankMovementsWindow
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        GeaHelpers.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
 
         'Memorizzo l'ultimo codice inserito
         Try
@@ -91,7 +91,7 @@ Partial Public Class BankMovementsWindow
 
         ' The registry keeps the bare code so that the saved value can reselect the combo entry on
         ' load. The prefix is added only afterwards.
-        ContoBanca = GeaHelpers.GetGBL_MASTROBANCHE & ContoBanca
+        ContoBanca = Gea.GetGBL_MASTROBANCHE & ContoBanca
 
         Me.Cursor = Cursors.Wait
 
@@ -121,7 +121,7 @@ Partial Public Class BankMovementsWindow
             Exit Sub
         End If
 
-        ContoBanca = GeaHelpers.GetGBL_MASTROBANCHE & ContoBanca
+        ContoBanca = Gea.GetGBL_MASTROBANCHE & ContoBanca
 
         Dim wRiconcilia As Boolean = False
 
@@ -211,11 +211,11 @@ Partial Public Class BankMovementsWindow
             Exit Sub
         End If
 
-        ContoBanca = GeaHelpers.GetGBL_MASTROBANCHE & ContoBanca
+        ContoBanca = Gea.GetGBL_MASTROBANCHE & ContoBanca
 
         Dim wDataCont_MovBanca As Date = DateAndTime.Now.Date
         Dim wCausale_MC_PrimaRiga As String = ""
-        Dim wCausale_MC As String = GeaHelpers.GetGBL_CAUSCONT_GIROCONTO
+        Dim wCausale_MC As String = Gea.GetGBL_CAUSCONT_GIROCONTO
 
         Dim wCredDeb_PrimaRiga As String = "C"
 
@@ -245,7 +245,7 @@ Partial Public Class BankMovementsWindow
             If IMPORTO_D > 0 Then wCredDeb_PrimaRiga = "D"
 
             Dim Causale As String = Conv(wDRV.Item("CAUSALE"), VariantType.String, "")
-            Dim wCausaleCBI As CausaleCBI = GeaHelpers.GetCausaleCBI(Causale)
+            Dim wCausaleCBI As CausaleCBI = Gea.GetCausaleCBI(Causale)
             ' The accounting causale comes from the CBI causale of that first row. It decides
             ' whether RicercaIDMovCont offers the scadenze search (incasso or pagamento) or goes
             ' straight to the journal lines.
@@ -267,8 +267,8 @@ Partial Public Class BankMovementsWindow
                 Dim wNomeControparte As String = ""
                 ' The counterparty explanation appears only for incasso or pagamento, the same
                 ' causali that send RicercaIDMovCont to the scadenze search.
-                If wCausale_MC = GeaHelpers.GetGBL_CAUSCONT_INCASSO Then wNomeControparte = "Debitore"
-                If wCausale_MC = GeaHelpers.GetGBL_CAUSCONT_PAGAMENTO Then wNomeControparte = "Creditore"
+                If wCausale_MC = Gea.GetGBL_CAUSCONT_INCASSO Then wNomeControparte = "Debitore"
+                If wCausale_MC = Gea.GetGBL_CAUSCONT_PAGAMENTO Then wNomeControparte = "Creditore"
                 If wNomeControparte <> "" Then
                     Testo &= vbNewLine
                     Testo &= "Verrà richiesto di associare il " & wNomeControparte & " quindi verranno "
@@ -451,8 +451,8 @@ Partial Public Class BankMovementsWindow
         Dim SCADENZIARIO As Boolean = True
 
         Dim ENTINT As String = ""
-        If wCausale_MC_PrimaRiga = GeaHelpers.GetGBL_CAUSCONT_INCASSO Then ENTINT = "I"
-        If wCausale_MC_PrimaRiga = GeaHelpers.GetGBL_CAUSCONT_PAGAMENTO Then ENTINT = "P"
+        If wCausale_MC_PrimaRiga = Gea.GetGBL_CAUSCONT_INCASSO Then ENTINT = "I"
+        If wCausale_MC_PrimaRiga = Gea.GetGBL_CAUSCONT_PAGAMENTO Then ENTINT = "P"
 
         Try
 

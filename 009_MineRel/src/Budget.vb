@@ -5,8 +5,8 @@ Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_Base.DBFunct
 Imports GarroNor
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 
 #End Region
@@ -314,7 +314,7 @@ Public Class Budget
     ''' differs or is missing.
     ''' </summary>
     Public Sub SetCambioEUR()
-        Dim EUR As New Valuta(GeaHelpers.GetGBL_EURO)
+        Dim EUR As New Valuta(Gea.GetGBL_EURO)
         If EUR.Cambio <> 1 Then
             EUR.Cambio = 1
             EUR.Salva(True)
@@ -419,12 +419,12 @@ Public Class Budget
             ' uses the supplier document types.
             If CICLO_ATT_PASS = "A" Then
                 If iIncludiPrev And iIncludiOfferte Then
-                    QSWHR = QSWHR & " AND (TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI, ConvSQL.Stringa, False)
-                    QSWHR = QSWHR & " OR TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_ORDINE, ConvSQL.Stringa, False) & ") "
+                    QSWHR = QSWHR & " AND (TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI, ConvSQL.Stringa, False)
+                    QSWHR = QSWHR & " OR TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDINE, ConvSQL.Stringa, False) & ") "
                 ElseIf iIncludiPrev And Not iIncludiOfferte Then
-                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI, ConvSQL.Stringa, False)
+                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI, ConvSQL.Stringa, False)
                 ElseIf Not iIncludiPrev And iIncludiOfferte Then
-                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_ORDINE, ConvSQL.Stringa, False)
+                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDINE, ConvSQL.Stringa, False)
                 ElseIf Not iIncludiPrev And Not iIncludiOfferte Then
                     ' With both document kinds excluded, the filter matches no row: the total
                     ' stays 0 and the grid gets columns but no rows.
@@ -432,12 +432,12 @@ Public Class Budget
                 End If
             Else
                 If iIncludiPrev And iIncludiOfferte Then
-                    QSWHR = QSWHR & " AND (TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_PREVENTIVOFORNITORI, ConvSQL.Stringa, False)
-                    QSWHR = QSWHR & " OR TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_ORDFOR, ConvSQL.Stringa, False) & ") "
+                    QSWHR = QSWHR & " AND (TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_PREVENTIVOFORNITORI, ConvSQL.Stringa, False)
+                    QSWHR = QSWHR & " OR TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDFOR, ConvSQL.Stringa, False) & ") "
                 ElseIf iIncludiPrev And Not iIncludiOfferte Then
-                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_PREVENTIVOFORNITORI, ConvSQL.Stringa, False)
+                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_PREVENTIVOFORNITORI, ConvSQL.Stringa, False)
                 ElseIf Not iIncludiPrev And iIncludiOfferte Then
-                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(GeaHelpers.GetGBL_TIPOORDINE_ORDFOR, ConvSQL.Stringa, False)
+                    QSWHR = QSWHR & " AND TO_TIPO = " & CSQL(Gea.GetGBL_TIPOORDINE_ORDFOR, ConvSQL.Stringa, False)
                 ElseIf Not iIncludiPrev And Not iIncludiOfferte Then
                     QSWHR = QSWHR & " AND 0=1 "
                 End If
@@ -804,7 +804,7 @@ Public Class Budget
 
                     ' The cost centre comes from the employee record (CA_ANAG.AN_DALRIVIK), not from
                     ' the budget row.
-                    Dim TCDC As GeaLibrary.DALRIVIK = GetDALRIVIK(DALRIVIK)
+                    Dim TCDC As LormeTo.DALRIVIK = GetDALRIVIK(DALRIVIK)
                     RowX("CDL") = Conv(TCDC.Descri, VariantType.String)
 
                     Dim Minuti As Long = Conv(RRSE.FieldValue("TL_MINCALC"), VariantType.Long)

@@ -1,12 +1,12 @@
 Option Explicit On
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports GeaLibrary.Global
+Imports LormeTo.Gea
 Imports ClsB_Base.Form
 Imports ClsB_BaseUC.Global
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 Imports System.Windows
 
 ''' <summary>
@@ -18,7 +18,7 @@ Public Class DeliveryNoteWindow
     Dim KeyID As String
     Dim IsInsert As Boolean
     Dim TipoTrasporto As GEA_TipoListino
-    Dim ClsObj As GeaLibrary.ImballoSSCC
+    Dim ClsObj As LormeTo.ImballoSSCC
 
     Public Sub New(ByVal iKeyID As String, ByVal iIsInsert As Boolean, ByVal iTipoTrasporto As GEA_TipoListino)
         InitializeComponent()
@@ -38,7 +38,7 @@ Public Class DeliveryNoteWindow
         VENDOR_SITE_HELP_PAGETOVIEW = "DDT18"
 
         ' MENU BAR
-        UC_MenuBar.SetControl(IsInsert, New GeaLibrary.ImballoSSCC("", False, Nothing, Nothing, "", Nothing), False, Nothing, False, False, False, False)
+        UC_MenuBar.SetControl(IsInsert, New LormeTo.ImballoSSCC("", False, Nothing, Nothing, "", Nothing), False, Nothing, False, False, False, False)
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
@@ -298,7 +298,7 @@ Public Class DeliveryNoteWindow
         If Direction = GlobalIOMode.BindId_ToControl Then
             ' Loading builds a fresh object tied to the list view so it can fill the package
             ' rows. Saving reuses this same ClsObj.
-            ClsObj = New GeaLibrary.ImballoSSCC(KeyID, True, Nothing, Nothing, "", UC_ListWiew)
+            ClsObj = New LormeTo.ImballoSSCC(KeyID, True, Nothing, Nothing, "", UC_ListWiew)
 
         End If
 
@@ -306,7 +306,7 @@ Public Class DeliveryNoteWindow
             ' se inserimento resetto il codice
             If IsInsert Then KeyID = ""
 
-            Dim NuovoObj As New GeaLibrary.ImballoSSCC(KeyID, False, Nothing, Nothing, "", Nothing)
+            Dim NuovoObj As New LormeTo.ImballoSSCC(KeyID, False, Nothing, Nothing, "", Nothing)
 
             If ChiediConferma Then
                 ' Answering No (the default button) leaves the function without setting a
@@ -425,7 +425,7 @@ Public Class DeliveryNoteWindow
         ' and deleted.
         AssociaControlliKey(GlobalIOMode.BindControl_ToId)
 
-        ClsObj = New GeaLibrary.ImballoSSCC(KeyID, False, Nothing, Nothing, "", Nothing)
+        ClsObj = New LormeTo.ImballoSSCC(KeyID, False, Nothing, Nothing, "", Nothing)
 
         Err = ClsObj.Elimina(KeyID, Nothing, True, Nothing)
         ' On failure the error is shown and the window stays open. On success it closes with
@@ -477,7 +477,7 @@ Public Class DeliveryNoteWindow
         ClsObj.SetDatiDocFromDocPKey()
 
         ' Frm peer immagine su stampa				
-        Dim AnagEtich As New GeaLibrary.EtichettePacchi(False, "", True)  ' pring  in false carico tutto senza campare su frmPAr
+        Dim AnagEtich As New LormeTo.EtichettePacchi(False, "", True)  ' pring  in false carico tutto senza campare su frmPAr
 
         AnagEtich.CodCli = ClsObj.Doc_CodDest
         Dim r As AnagRead = GetAnagRead(AnagEtich.CodCli)
@@ -489,7 +489,7 @@ Public Class DeliveryNoteWindow
         AnagEtich.SSCC = KeyID
 
         ' ARRICCHISCO CON I DATI DEL PRODOTTO
-        Dim i As GeaLibrary.Imballi_Riga
+        Dim i As LormeTo.Imballi_Riga
         For Each i In ClsObj.Imballi_Righe
             Dim p As Documenti_Riga
             p = New Documenti_Riga

@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 
 Partial Public Class ShipmentReceiptsWindow
 
@@ -33,7 +33,7 @@ Partial Public Class ShipmentReceiptsWindow
         CreaBarraMenu()
 
 
-        GeaHelpers.SetComboBox_TipoListino(ComboTipoTrasporto)
+        Gea.SetComboBox_TipoListino(ComboTipoTrasporto)
 
         ComboTipoTrasporto.SelectedIndex = 0
 
@@ -43,7 +43,7 @@ Partial Public Class ShipmentReceiptsWindow
         ComboBoxTipoEstr.Items.Add(Traduci("Righe e Lotti"))
         ComboBoxTipoEstr.SelectedIndex = 0
 
-        GeaHelpers.SetComboBox_StatoTrasportoMerce(ComboStatoTrasporto)
+        Gea.SetComboBox_StatoTrasportoMerce(ComboStatoTrasporto)
 
 
         ALRINO.SetLinkTables(LinkTable_CliForFatt, GEA_SetLinkTable.Clienti)
@@ -57,7 +57,7 @@ Partial Public Class ShipmentReceiptsWindow
         LabelLotto.Visibility = Windows.Visibility.Hidden
         TxtLotto.Visibility = Windows.Visibility.Hidden
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.AllTypes, New GeaLibrary.ImballoSSCC)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.AllTypes, New LormeTo.ImballoSSCC)
 
         'Esecuzione Query e Visualizzazione della Listview
         If [Global].APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO = True Then
@@ -82,7 +82,7 @@ Partial Public Class ShipmentReceiptsWindow
         Dim TipoTrasporto As GEA_TipoListino = GEA_TipoListino.ACQUISTI
         If ComboTipoTrasporto.Text = "VENDITE" Then
             TipoTrasporto = GEA_TipoListino.VENDITE
-            If GeaHelpers.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
+            If Gea.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
                 Messaggio("Perfisso Azienda x Cod. GS1 SSCC non valorizzato")
                 Exit Sub
             End If
@@ -123,7 +123,7 @@ Partial Public Class ShipmentReceiptsWindow
                 Exit Sub
             End If
 
-            Dim ImpballoSSCC As New GeaLibrary.ImballoSSCC(IDRecord)
+            Dim ImpballoSSCC As New LormeTo.ImballoSSCC(IDRecord)
             Dim TipoOrdine As GEA_TipoListino = ImpballoSSCC.TipoTrasporto
 
             GestioneRecord(IDRecord, False, TipoOrdine)
@@ -133,7 +133,7 @@ Partial Public Class ShipmentReceiptsWindow
 
     End Sub
 
-    Public Sub GestioneRecord(ByVal NumeroSSCC As String, ByVal IsInsert As Boolean, ByVal wTipoTrasporto As GeaLibrary.GEA_TipoListino)
+    Public Sub GestioneRecord(ByVal NumeroSSCC As String, ByVal IsInsert As Boolean, ByVal wTipoTrasporto As LormeTo.GEA_TipoListino)
         Dim GestDDT18 As New DeliveryNoteWindow(NumeroSSCC, IsInsert, wTipoTrasporto)
         GestDDT18.Owner = Me
 
@@ -198,7 +198,7 @@ Partial Public Class ShipmentReceiptsWindow
 
     Public Sub FGo(Optional ByVal LoadCollectionManager As Boolean = True, Optional ByVal ReloadDataSetOnly As Boolean = False)
 
-        Dim Consolid As New GeaLibrary.ImballoSSCC
+        Dim Consolid As New LormeTo.ImballoSSCC
 
         Dim COMANDOSQL = ComponiSELEZ(False)
         If Me.ComboBoxTipoEstr.SelectedItem = Traduci("Righe e Lotti") Then

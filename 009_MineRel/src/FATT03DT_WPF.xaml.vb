@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 Imports System.Windows
@@ -13,7 +13,7 @@ Partial Public Class InvoiceRowWindow
     Private ClsLinkFattura As FatturaClienti = Nothing
     Private IsAgente As Boolean = True
     Private CodCliFor As String = ""
-    Private CodPagam As String = GeaHelpers.GBL_PAGAM_RIMDIR
+    Private CodPagam As String = Gea.GBL_PAGAM_RIMDIR
     Private DataDoc As DateTime = Now().Date
     Private PrezzoModificato_EventEnabled As Boolean = False
     Private PrezzoModificato As Boolean = False
@@ -33,8 +33,8 @@ Partial Public Class InvoiceRowWindow
         LinkTableCodArt.TxtDesc.Background = System.Windows.Media.Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
 
-        GeaHelpers.SetComboBox_Variante(ComboVariante)
-        If GeaHelpers.GBL_VARIANTI = False Then PanelVariante.Visibility = Windows.Visibility.Hidden
+        Gea.SetComboBox_Variante(ComboVariante)
+        If Gea.GBL_VARIANTI = False Then PanelVariante.Visibility = Windows.Visibility.Hidden
 
         UC_NumDDT.SetControl("DDT", False, 1000)
 
@@ -90,10 +90,10 @@ Partial Public Class InvoiceRowWindow
         [Global].BindControl(Verso, Riga.Prodotto.Pre, UC_Prezzo.Prezzo, 0, "UC", "")
         If Verso = GlobalIOMode.A_CONTROLLO Then
             Dim wPrezzo As GEA_Prezzi = UC_Prezzo.Prezzo
-            Dim TotalePrezzo As Double = GeaHelpers.CalcolaImporto(wPrezzo, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+            Dim TotalePrezzo As Double = Gea.CalcolaImporto(wPrezzo, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
             ' The stored amount is rounded to the euro rounding setting. The total label uses the
             ' unrounded amount.
-            TotalePrezzo = [Global].Arrotonda(TotalePrezzo, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+            TotalePrezzo = [Global].Arrotonda(TotalePrezzo, Gea.GBL_ARROTONDAMENTO_EURO, False)
             Riga.Prodotto.Importo = Conv(TotalePrezzo, VariantType.Double, "")
         End If
         [Global].BindControl(Verso, Riga.Prodotto.Pre.ProvvAg, TxtPercProvvAg, 0, "", "")
@@ -132,28 +132,28 @@ Partial Public Class InvoiceRowWindow
         End If
         Dim wPrezzo As GEA_Prezzi = UC_Prezzo.Prezzo
 
-        Dim TotalePrezzo As Double = GeaHelpers.CalcolaImporto(wPrezzo, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+        Dim TotalePrezzo As Double = Gea.CalcolaImporto(wPrezzo, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
         ' The base is converted to euro from the row currency before the percentage is applied.
-        Dim TotalePrezzoConvertito As Double = GeaHelpers.ConvertiValutaEuro(TotalePrezzo, Riga.Valuta)
+        Dim TotalePrezzoConvertito As Double = Gea.ConvertiValutaEuro(TotalePrezzo, Riga.Valuta)
         Dim TotaleProvvAg As Double = Conv(TotalePrezzoConvertito, VariantType.Double, "")
 
         ' When this setting is on, the referrer amount is taken from the base first: 1000 base,
         ' 100 referrer, 5% gives 45.
-        If GeaHelpers.GetGBL_PROVVIGIONI_DETRAI_IMPSEGNALATORE() Then       'Importo provv.Segnalatore
+        If Gea.GetGBL_PROVVIGIONI_DETRAI_IMPSEGNALATORE() Then       'Importo provv.Segnalatore
             TotaleProvvAg -= Conv(TxtImpProvvSegnalatore.Text, VariantType.Double, "")
         End If
 
-        TotaleProvvAg = [Global].Arrotonda((TotaleProvvAg * Conv(TxtPercProvvAg.Text, VariantType.Single, "")) / 100, GeaHelpers.GBL_ARROTONDAMENTO_EURO, False)
+        TotaleProvvAg = [Global].Arrotonda((TotaleProvvAg * Conv(TxtPercProvvAg.Text, VariantType.Single, "")) / 100, Gea.GBL_ARROTONDAMENTO_EURO, False)
         [Global].BindControl([Global].GlobalIOMode.DA_CONTROLLO, TotaleProvvAg, TxtImpProvvAg, 0, "", "")
     End Sub
 
     Public Sub CodArtChanged(ByVal Cod As String, ByVal DR As DataRow)
         ' When a minimum length is set, shorter codes are ignored, so partial typing does not
         ' trigger article lookups.
-        If GeaHelpers.GBL_MINCAR_MAGA > 0 And Cod.Length < GeaHelpers.GBL_MINCAR_MAGA Then
+        If Gea.GBL_MINCAR_MAGA > 0 And Cod.Length < Gea.GBL_MINCAR_MAGA Then
             Exit Sub
         End If
-        Dim Maga As MagaRead = GeaHelpers.GetMagaRead(Cod)
+        Dim Maga As MagaRead = Gea.GetMagaRead(Cod)
         If Maga.Exist = False Then Exit Sub
 
         SettaControlQta(Cod)
@@ -240,7 +240,7 @@ Partial Public Class InvoiceRowWindow
         [Global].BindControl(GlobalIOMode.A_CONTROLLO, Listino.ProvvAg, TxtPercProvvAg, 0, "", "")
 
         'Aggiorno listino
-        GeaHelpers.AggiornaListino(Chiave, Listino, True)
+        Gea.AggiornaListino(Chiave, Listino, True)
     End Sub
 
     Public Sub PrezzoChanged(ByVal V As Double)
@@ -251,8 +251,8 @@ Partial Public Class InvoiceRowWindow
 
     Public Sub ScontiChanged(ByVal ScontoTot As Single)
         'Provvigioni per scaglioni
-        If GeaHelpers.GetGBL_PROVVIGIONI() Then
-            If GeaHelpers.GetGBL_PROVVIGIONI_SCAGLIONI() Then
+        If Gea.GetGBL_PROVVIGIONI() Then
+            If Gea.GetGBL_PROVVIGIONI_SCAGLIONI() Then
                 CaricaValoriFattura()
 
                 ' A total above 100 is the signal for a cumulative discount. Each discount applies
@@ -291,7 +291,7 @@ Partial Public Class InvoiceRowWindow
     Public Sub QtaDocChanged(ByVal V As Double, ByVal V_TC As String)
         ' With quantity-based price lists, a quantity change can change the price, so the list is
         ' read again.
-        If GeaHelpers.GetGBL_LISTINI_SCAGLIONI() = True And bSaving = False Then LeggiListino()
+        If Gea.GetGBL_LISTINI_SCAGLIONI() = True And bSaving = False Then LeggiListino()
 
         TotaleRiga()
     End Sub
@@ -354,7 +354,7 @@ Partial Public Class InvoiceRowWindow
 
     Public Sub TotaleRiga()
         Dim wPrezzo As GEA_Prezzi = UC_Prezzo.Prezzo
-        Dim TotaleImporto As Double = GeaHelpers.CalcolaImporto(wPrezzo, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
+        Dim TotaleImporto As Double = Gea.CalcolaImporto(wPrezzo, Conv(UC_Qta.Quantita.Qta, VariantType.Double, ""), 0)
 
         LabelTotale.Content = "Totale riga : " & String.Format("{0:n2}", (Conv(TotaleImporto, VariantType.Double, "")))
 
@@ -394,7 +394,7 @@ Partial Public Class InvoiceRowWindow
             Dim TOTFAT As String = ""
             Dim VALUTA As String = ""
 
-            VALUTA = GeaHelpers.GBL_EURO
+            VALUTA = Gea.GBL_EURO
             NUMDOC = Conv(ClsLinkFattura.Num_Es.Serie, VariantType.String, "") + Conv(ClsLinkFattura.Num_Es.Numero, VariantType.String, "") + Conv(ClsLinkFattura.Num_Es.Ext, VariantType.String, "")
             DATA_FATT = Conv(ClsLinkFattura.Num_Es.Data, VariantType.String, "")
             CLIFOR_C = Conv(ClsLinkFattura.CliForFat, VariantType.String, "")
@@ -415,7 +415,7 @@ Partial Public Class InvoiceRowWindow
             ' An invoice that does not exist restores the same defaults as a new dialog.
             IsAgente = True
             CodCliFor = ""
-            CodPagam = GeaHelpers.GBL_PAGAM_RIMDIR
+            CodPagam = Gea.GBL_PAGAM_RIMDIR
             DataDoc = Now().Date
 
             Label_Note_Riferimento.Text = ""

@@ -7,8 +7,8 @@ Imports ClsB_Base.Sql
 Imports ClsB_Base.Form
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.GlobalVar
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor.GeaForm
 Imports ClsB_BaseUC
 

@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base.Global.GlobalLanguage
 Imports ClsB_Base.DBFunct
-Imports GeaLibrary.GeaHelpers.GBL_GEA
+Imports LormeTo.Gea
 Imports ClsB_BaseUC.UCWPF_SuperListView
 
 ''' <summary>
@@ -65,11 +65,11 @@ Partial Public Class AgentCommissionWindow
         ' UCWPF_SLV_ProvvigioniAgente: 0 is the total and 5 is per invoice.
         ListBoxDettProvv.SelectedIndex = 0
 
-        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GeaLibrary.GEA_SetLinkTable.LinkTable, "Cliente", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.LinkTable, "Cliente", "", True, True, False)
         LinkTableCliFor.TxtDesc.Background = LinkTableCliFor.TxtCod.Background
 
-        Call GeaLibrary.GeaHelpers.SetComboBox_CliFor(ComboAgente, GeaLibrary.GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), GeaLibrary.TipoComboBoxCliFor.TuttiCli)
-        Call GeaLibrary.GeaHelpers.SetComboBox_CliFor(ComboSubAgente, GeaLibrary.GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), GeaLibrary.TipoComboBoxCliFor.TuttiCli)
+        Call LormeTo.Gea.SetComboBox_CliFor(ComboAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), LormeTo.TipoComboBoxCliFor.TuttiCli)
+        Call LormeTo.Gea.SetComboBox_CliFor(ComboSubAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), LormeTo.TipoComboBoxCliFor.TuttiCli)
 
         ' The default period is the whole calendar month that contains the date 14 days ago. On 10
         ' March it is 1 February to the end of February, and on 20 March it is 1 March to 31
@@ -235,7 +235,7 @@ Partial Public Class AgentCommissionWindow
 
         Cursor = Cursors.Wait
 
-        Dim objFatt As New GeaLibrary.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        Dim objFatt As New LormeTo.FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing)
 
         Dim Selez As String = Me.ComponiSELEZ
         objFatt.UCWPF_SLV_ProvvigioniAgente(UC_ListWiew, Selez, ipos, SOLO_AG, SOLO_SUBAG, SOLO_VUOTI, CheckBoxCalcoloSuMargine.IsChecked)
@@ -258,7 +258,7 @@ Partial Public Class AgentCommissionWindow
         Dim DataProvv As Date
         Dim AnnoMeseScad As Date
         Dim SQL As String = ""
-        Dim objProvv As GeaLibrary.Provvigioni
+        Dim objProvv As LormeTo.Provvigioni
 
         MsgTxt += MSG_BtnStorico + ClsB_Base.GlobalF35.CR + ClsB_Base.GlobalF35.CR
         MsgTxt += ClsB_Base.Global.Traduci("Tipologia di calcolo", LINGUADEFAULT, True, True, False) + " : " + ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, VariantType.String, "") + _
@@ -298,7 +298,7 @@ Partial Public Class AgentCommissionWindow
             ' This closes the BETWEEN opened in either branch, and the end date is inclusive.
             SQL += " AND " & CSQL(AnnoMeseScad, ClsB_Base.ConvSQL.DataAmericana, False)
 
-            objProvv = New GeaLibrary.Provvigioni(0, False, Nothing, Nothing, Nothing, Nothing)
+            objProvv = New LormeTo.Provvigioni(0, False, Nothing, Nothing, Nothing, Nothing)
             Call objProvv.ArchiviazioneScadenze(AnnoMeseScad, DataProvv, SQL, CheckBoxCalcoloSuMargine.IsChecked)
 
 

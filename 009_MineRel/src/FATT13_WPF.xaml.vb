@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 Imports System.Windows.Input
 
 ''' <summary>
@@ -40,7 +40,7 @@ Partial Public Class StoricoProvvigioniWindow
         ComboBoxTipoEstr.Items.Add([Global].Traduci("Righe", [Global].GlobalLanguage.Corrente, True, True, False))
         ComboBoxTipoEstr.SelectedIndex = 0
         ''-------------------------------------------------------------------
-        Call GeaHelpers.SetComboBox_CliFor(ComboAgente, GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
+        Call Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
         DateTimeDaDataDoc.DateValue = [Global].Conv(Now.AddMonths(-6), VariantType.Date, "")
         DateTimeADataDoc.DateValue = [Global].Conv("31/12/" & Now.Year.ToString, VariantType.Date, "")
 
@@ -124,7 +124,7 @@ Partial Public Class StoricoProvvigioniWindow
         End Try
     End Sub
     Public Sub GestioneRecord(Numero As Long, IsInsert As Boolean)
-        If GeaHelpers.VisualizzaPrezziVendita() = False Then
+        If Gea.VisualizzaPrezziVendita() = False Then
 
             Call [Global].Messaggio("Operazione non consentita", "", True, False, False)
 

@@ -1,9 +1,9 @@
 Imports System.Windows
 
 Public Class AgentCommissionWindow2
-    Dim KeyList As GeaLibrary.Listino_ProvvAgente_XSconto_Chiave
-    Dim ClsList As GeaLibrary.Listino_ProvvAgente_XSconto
-    Public Sub New(ByVal iKeyID As GeaLibrary.Listino_ProvvAgente_XSconto_Chiave)
+    Dim KeyList As LormeTo.Listino_ProvvAgente_XSconto_Chiave
+    Dim ClsList As LormeTo.Listino_ProvvAgente_XSconto
+    Public Sub New(ByVal iKeyID As LormeTo.Listino_ProvvAgente_XSconto_Chiave)
         InitializeComponent()
         KeyList = iKeyID
     End Sub
@@ -15,14 +15,14 @@ Public Class AgentCommissionWindow2
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        GeaLibrary.GeaHelpers.SetComboBox_CliFor(ComboAgente, GeaLibrary.GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE, 0)
-        GeaLibrary.GeaHelpers.SetComboBox_Pagamento(ComboPagam)
-        GeaLibrary.GeaHelpers.SetComboBox_Famiglia(ComboFamiglia)
-        GeaLibrary.GeaHelpers.SetComboBox_Categoria(ComboCategoria, "")
+        LormeTo.Gea.SetComboBox_CliFor(ComboAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE, 0)
+        LormeTo.Gea.SetComboBox_Pagamento(ComboPagam)
+        LormeTo.Gea.SetComboBox_Famiglia(ComboFamiglia)
+        LormeTo.Gea.SetComboBox_Categoria(ComboCategoria, "")
 
         ' Must exist before AssociaControlli, which reads ClsList.ProvvAg and would fail on
         ' Nothing.
-        ClsList = New GeaLibrary.Listino_ProvvAgente_XSconto(KeyList)
+        ClsList = New LormeTo.Listino_ProvvAgente_XSconto(KeyList)
         ClsList.SetDefaultListaChiavi()
 
         AssociaControlli(1)
@@ -46,7 +46,7 @@ Public Class AgentCommissionWindow2
         ' Rebuilt from KeyList only after the first pass has taken the chosen key from the
         ' controls, so the record matches that key; the second pass then puts the commission into
         ' this new record.
-        ClsList = New GeaLibrary.Listino_ProvvAgente_XSconto(KeyList)
+        ClsList = New LormeTo.Listino_ProvvAgente_XSconto(KeyList)
         AssociaControlli(2)
         ' Only a negative commission deletes the row; zero is saved like any other value.
         If ClsList.ProvvAg < 0 Then

@@ -2,7 +2,7 @@ Imports System
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo.Gea
 
 Imports ClsB_Base.DBClass
 Imports ClsB_Base.Global
@@ -16,7 +16,7 @@ Imports ClsB_BaseUC.UCWPF_MenuBar
 Imports GarroNor.GeaForm
 Imports GarroNor.ALRINO
 
-Imports GeaLibrary
+Imports LormeTo
 
 
 Public Class SalesStatisticsWindow

@@ -11,9 +11,9 @@ Imports ClsB_BaseUC
 Imports ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar
 Imports GarroNor.ALRINO
 Imports GarroNor.GeaForm
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
-Imports GeaLibrary.GEA_SetLinkTable
+Imports LormeTo
+Imports LormeTo.Gea
+Imports LormeTo.GEA_SetLinkTable
 Imports GarroNor.DIZ_PRIVACY
 Imports System.Windows.Input
 
@@ -262,7 +262,7 @@ Public Class PurchaseStatisticsWindow
         ' Counts the runs since the window opened. The Closed handler resets it to 0.
         ProcessNumber += 1
         '*****************Lancio la procedura in libreria***************
-        Dim Fatt As New GeaLibrary.FatturaFornitore()
+        Dim Fatt As New LormeTo.FatturaFornitore()
 
         ' The grouping is passed as the translated combo label, so the library sees the text shown
         ' to the user.

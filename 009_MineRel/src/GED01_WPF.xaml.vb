@@ -11,8 +11,8 @@ Imports System.Windows.Forms
 Imports System.Windows.Input
 Imports System.Data.SqlClient
 
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor.ALRINO
 Imports GarroNor
 Imports ClsB_BaseUC

@@ -1,6 +1,6 @@
 Imports System.Windows
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 Imports ClsB_BaseUC
 Imports GarroNor
 
@@ -38,7 +38,7 @@ Class DocumentManagerWindow
         '----------------------------------------------------------------------------------------------
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        GeaHelpers.SetComboBox_GED_TIPODOC(ComboTipoDoc)
+        Gea.SetComboBox_GED_TIPODOC(ComboTipoDoc)
         ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.ClienteFornitore)
         DateTimeDaDataOrdine.DateValue = [Global].Conv("01/01/" & Year(Now) - 1, VariantType.Date)
         DateTimeADataOrdine.DateValue = [Global].Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date)
@@ -82,7 +82,7 @@ Class DocumentManagerWindow
     End Sub
 
     Sub MostraDoc()
-        Dim DRV As Data.DataRowView
+        Dim DRV As System.Data.DataRowView
 
         DRV = UC_ListWiew.ListView1.SelectedItem
         Dim LottoKey As GED_Documenti_Chiave = GetPKLotto(DRV)
@@ -94,7 +94,7 @@ Class DocumentManagerWindow
     '----------------------------------------------------------------------------------------------
     ' FUNZIONI PER GESTIRE LA LISTA
     '----------------------------------------------------------------------------------------------
-    Function GetPKLotto(ByVal DRV As Data.DataRowView) As GED_Documenti_Chiave
+    Function GetPKLotto(ByVal DRV As System.Data.DataRowView) As GED_Documenti_Chiave
         Dim Chiave As New GED_Documenti_Chiave
 
         Try
@@ -122,7 +122,7 @@ Class DocumentManagerWindow
     End Sub
 
     Sub FOpenRecord()
-        Dim DRV As Data.DataRowView
+        Dim DRV As System.Data.DataRowView
 
         If UC_ListWiew.ListView1.SelectedIndex >= 0 Then
             DRV = UC_ListWiew.ListView1.SelectedItem
@@ -132,7 +132,7 @@ Class DocumentManagerWindow
         End If
     End Sub
 
-    Sub LV_Selection_Click(ByVal DRV As Data.DataRowView)
+    Sub LV_Selection_Click(ByVal DRV As System.Data.DataRowView)
         Dim LottoKey As GED_Documenti_Chiave
 
         LottoKey = GetPKLotto(DRV)

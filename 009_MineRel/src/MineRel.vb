@@ -1,9 +1,9 @@
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_Base.Global
-Imports GeaLibrary.Global
-Imports GeaLibrary.GeaPRM
+Imports LormeTo.Gea
+Imports LormeTo.GeaPRM
 Imports ClsB_BaseUC_Gruppi
 Imports ClsB_Base.BASE_PRM
 Public Class MineRel : Implements iBF_AddInModule

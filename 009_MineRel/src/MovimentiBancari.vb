@@ -1,7 +1,7 @@
 Imports System.Windows.Media
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports GeaLibrary
+Imports LormeTo
 
 Public Class MovimentiBancari
     Inherits DBClass
@@ -207,7 +207,7 @@ Public Class MovimentiBancari
                         IMPORTO_C = Conv(DBRead.FieldValue("MC_IMPORTO"), VariantType.Double)
                     End If
                     Dim CAUSALE_CBI As String = Conv(DBRead.FieldValue("MC_CAUSALE_CBI"), VariantType.String)
-                    Dim CausaleCBI As CausaleCBI = GeaHelpers.GetCausaleCBI(CAUSALE_CBI)
+                    Dim CausaleCBI As CausaleCBI = Gea.GetCausaleCBI(CAUSALE_CBI)
                     ' The causale is shown as "code - description" only when the causale table
                     ' supplies a description.
                     If Conv(CausaleCBI.Descri, VariantType.String) <> "" Then
@@ -593,34 +593,34 @@ NextI:
     Public Function Riconciliazione_CreaMovCont(iPK As MovimentiBancari_Chiave) As Long
         If Stato <> "" Then Return 0
         Dim CausaleCBI As CausaleCBI
-        CausaleCBI = GeaHelpers.GetCausaleCBI(CAUSALE_CBI)
-        If CausaleCBI.CAUS_MOVCONT = GeaHelpers.GetGBL_CAUSCONT_INCASSO Then Return 0
-        If CausaleCBI.CAUS_MOVCONT = GeaHelpers.GetGBL_CAUSCONT_PAGAMENTO Then Return 0
+        CausaleCBI = Gea.GetCausaleCBI(CAUSALE_CBI)
+        If CausaleCBI.CAUS_MOVCONT = Gea.GetGBL_CAUSCONT_INCASSO Then Return 0
+        If CausaleCBI.CAUS_MOVCONT = Gea.GetGBL_CAUSCONT_PAGAMENTO Then Return 0
 
         Dim NewMovCont As Long = 0
 
         Dim Causale As String = Conv(CausaleCBI.CAUS_MOVCONT, VariantType.String, "")
         ' A causale with no ledger causale configured is posted as a giroconto.
-        If Causale = "" Then Causale = GeaHelpers.GBL_CAUSCONT_GIROCONTO
+        If Causale = "" Then Causale = Gea.GBL_CAUSCONT_GIROCONTO
         Dim DataCont As Date = Conv(_Chiave.DataCont, VariantType.Date)
         Dim Conto As String = Conv(_Chiave.Conto, VariantType.String)
         Dim ContoRif As String = Conv(CausaleCBI.Controp, VariantType.String)
 
         Dim Descri As String = Conv(_Chiave.Descri, VariantType.String)
-        Dim Num_Partita As GeaLibrary.GEA_Numero_Esterno
+        Dim Num_Partita As LormeTo.GEA_Numero_Esterno
         Num_Partita.Serie = ""
         Num_Partita.Numero = 0
         Num_Partita.Ext = ""
         Num_Partita.Data = DataCont
 
-        Dim Obj_Rec As GeaLibrary.MovimentoContabilita = Nothing
-        Dim Riga As GeaLibrary.MovimentiContabilita_Riga
+        Dim Obj_Rec As LormeTo.MovimentoContabilita = Nothing
+        Dim Riga As LormeTo.MovimentiContabilita_Riga
 
 
         ' The progressive number is reserved before the posting is built, and it becomes the
         ' ledger movement id stored back in MovCont.
-        Dim PRG As Long = Conv(GeaHelpers.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True, 0, 0), VariantType.Long)
-        Obj_Rec = New GeaLibrary.MovimentoContabilita(PRG, True, Nothing, Me, Nothing, Nothing, Nothing)
+        Dim PRG As Long = Conv(Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True, 0, 0), VariantType.Long)
+        Obj_Rec = New LormeTo.MovimentoContabilita(PRG, True, Nothing, Me, Nothing, Nothing, Nothing)
 
         Obj_Rec.Causale = Causale
         Obj_Rec.DataComp = DataCont

@@ -13,8 +13,8 @@ Imports GarroNor
 Imports GarroNor.GeaForm
 Imports GarroNor.ALRINO
 
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 
 Partial Public Class OrderStatisticsWindow
@@ -97,14 +97,14 @@ Partial Public Class OrderStatisticsWindow
 
         'Per Tipo Ordine
         '--------------------------------------------------------------------
-        GeaHelpers.SetComboBox_TipoOrdine(ComboTipoOrdine, "")
+        Gea.SetComboBox_TipoOrdine(ComboTipoOrdine, "")
         ' The order type combo is preselected with the global order type value.
-        SetComboBox_Value(ComboTipoOrdine, GeaHelpers.GetGBL_TIPOORDINE_ORDINE)
+        SetComboBox_Value(ComboTipoOrdine, Gea.GetGBL_TIPOORDINE_ORDINE)
         '--------------------------------------------------------------------
 
 
-        GeaHelpers.SetComboBox_Zona(ComboZona)
-        GeaHelpers.SetComboBox_Tipologia(ComboTipologia)
+        Gea.SetComboBox_Zona(ComboZona)
+        Gea.SetComboBox_Tipologia(ComboTipologia)
 
 
 
@@ -118,11 +118,11 @@ Partial Public Class OrderStatisticsWindow
 
         'Tipo articolo
         '--------------------------------------------------------------------
-        GeaHelpers.SetComboBox_TipoArt(ComboTipoArt)
+        Gea.SetComboBox_TipoArt(ComboTipoArt)
         '--------------------------------------------------------------------
 
-        GeaHelpers.SetComboBox_Famiglia(ComboFamiglia)
-        GeaHelpers.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria)
 
 
         '--------------------------------------------------------------------
@@ -313,7 +313,7 @@ Partial Public Class OrderStatisticsWindow
 
         End Try
 
-        GeaHelpers.SetComboBox_Categoria(ComboCategoria, Tmp_Famiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria, Tmp_Famiglia)
         ' Setting Text rather than SelectedItem restores the previous category even if it is no
         ' longer in the refilled list.
         ComboCategoria.Text = Tmp_Categoria

@@ -4,8 +4,8 @@ Imports ClsB_Base.Global
 Imports GarroNor.ALRINO
 Imports ClsB_BaseUC
 Imports GarroNor
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Class RigaEditWindow
 
@@ -112,7 +112,7 @@ Partial Public Class RigaEditWindow
         ' The first container box is taken as the pieces per package.
         Dim PzConf As Single = Conv(TextCont1.Text, VariantType.Single, "")
 
-        Dim QCalc As GEA_Quantita = GeaHelpers.CalcolaQtaFromPezziConf(CodArt, PzConf)
+        Dim QCalc As GEA_Quantita = Gea.CalcolaQtaFromPezziConf(CodArt, PzConf)
         ' A zero result leaves the quantities already entered unchanged.
         If QCalc.Qta = 0 Then Exit Sub
 

@@ -1,6 +1,6 @@
 Imports System.Windows
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC.UCWPF_Logic
 Imports ClsB_Base.Form
@@ -36,7 +36,7 @@ Public Class CashFlowWindow
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        GeaHelpers.SetComboBox_ContoCorrente(ComboContoCorrente)
+        Gea.SetComboBox_ContoCorrente(ComboContoCorrente)
 
         DateTimePicker_DaDataScad.DateValue = Now.Date
         DateTimePicker_ADataScad.DateValue = Now.Date.AddMonths(1)
@@ -44,7 +44,7 @@ Public Class CashFlowWindow
         RBSaldoAdOggi.IsChecked = True
         TxtSaldoIniziale.Text = 0
 
-        GeaHelpers.SetComboBox_Modalita(ComboModalita)
+        Gea.SetComboBox_Modalita(ComboModalita)
 
         ' These defaults sit on the 2000 and 2100 bounds that ComponiSELEZ compares against.
         DateTimeDaDataFat.DateValue = Conv("01/01/2000", VariantType.Date, "")

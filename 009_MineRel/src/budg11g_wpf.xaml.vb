@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports ClsB_Base
-Imports GeaLibrary
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
@@ -40,12 +40,12 @@ Partial Public Class BudgetWindow
 
         CreaBarraMenu()
 
-        GeaHelpers.SetComboBox_Progetto(ComboProgetto)
+        Gea.SetComboBox_Progetto(ComboProgetto)
         ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.EspStd_vsContoSpesaRicavo, "Conto Spesa/Ricavo (alternativo a Progetto)", "", True, True, False)
         ALRINO.SetLinkTables(LinkTableCli, GEA_SetLinkTable.EspStd_vsClienti, "Cliente", "", True, True, False)
         ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.EspStd_vsFornitori, "Fornitore", "", True, True, False)
-        GeaHelpers.SetComboBox_DALRIVIK(ComboDALRIVIK)
-        GeaHelpers.SetComboBox_Dipendente(ComboDipendente)
+        Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
+        Gea.SetComboBox_Dipendente(ComboDipendente)
         CheckBoxVociAtt_Prev.IsChecked = True
         CheckBoxVociAtt_Ordini.IsChecked = True
         CheckBoxVociPass_Prev.IsChecked = True
@@ -279,7 +279,7 @@ Partial Public Class BudgetWindow
             lst = New SuperListViewWindow("Dettaglio")
             Totale = ClsObj.GetOfferteAttive(lst.ListWiew1, Me.CheckBoxVociAtt_Prev.IsChecked, Me.CheckBoxVociAtt_Ordini.IsChecked)
 
-            Titolo = "Dettaglio Offerte/Ordini Emessi. Totale  : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & GeaHelpers.GetGBL_EURO
+            Titolo = "Dettaglio Offerte/Ordini Emessi. Totale  : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
             lst.ShowDialog()
 
@@ -300,7 +300,7 @@ Partial Public Class BudgetWindow
 
             lst = New SuperListViewWindow("Dettaglio")
             Totale = ClsObj.GetOffertePassive(lst.ListWiew1, Me.CheckBoxVociPass_Prev.IsChecked, Me.CheckBoxVociPass_Ordini.IsChecked)
-            Titolo = "Dettaglio Offerte/Ordini Ricevuti. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & GeaHelpers.GetGBL_EURO
+            Titolo = "Dettaglio Offerte/Ordini Ricevuti. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
             lst.ShowDialog()
 
@@ -320,7 +320,7 @@ Partial Public Class BudgetWindow
 
             lst = New SuperListViewWindow("Dettaglio")
             Totale = ClsObj.GetRicavoConsuntivo(lst.ListWiew1)
-            Titolo = "Dettaglio Ricavi. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & GeaHelpers.GetGBL_EURO
+            Titolo = "Dettaglio Ricavi. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
             lst.ShowDialog()
 
@@ -340,7 +340,7 @@ Partial Public Class BudgetWindow
 
             lst = New SuperListViewWindow("Dettaglio")
             Totale = ClsObj.GetCostoConsuntivo(lst.ListWiew1)
-            Titolo = "Dettaglio Costi. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & GeaHelpers.GetGBL_EURO
+            Titolo = "Dettaglio Costi. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
             lst.ShowDialog()
 

@@ -2,8 +2,8 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 Imports ClsB_BaseUC
 Imports ClsB_Base
-Imports GeaLibrary
-Imports GeaLibrary.GeaHelpers
+Imports LormeTo
+Imports LormeTo.Gea
 Imports ClsB_BaseUC_Gruppi
 Imports ClsB_BaseUC_Gruppi.Distinta_WPF
 Imports GarroNor.GeaForm
@@ -30,10 +30,10 @@ Public Class AgentCommissionWindow3
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
         'SET-COMBO
-        GeaHelpers.SetComboBox_CliFor(ComboAgente, GeaHelpers.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE)
-        GeaHelpers.SetComboBox_Pagamento(ComboPagam)
-        GeaHelpers.SetComboBox_Famiglia(ComboFamiglia)
-        GeaHelpers.SetComboBox_Categoria(ComboCategoria)
+        Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE)
+        Gea.SetComboBox_Pagamento(ComboPagam)
+        Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria)
         If GBL_PROVVIGIONI_SCAGLIONI = False Then
             Messaggio("Per utilizzare i valori impostastati da questa funzione occorre attivare 'Provvigioni a Scaglioni'")
         End If
@@ -129,7 +129,7 @@ Public Class AgentCommissionWindow3
         Catch ex As Exception
 
         End Try
-        GeaHelpers.SetComboBox_Categoria(ComboCategoria, Famiglia)
+        Gea.SetComboBox_Categoria(ComboCategoria, Famiglia)
         ComboCategoria.Text = Categoria
     End Sub
 End Class

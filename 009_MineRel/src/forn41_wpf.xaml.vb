@@ -5,7 +5,7 @@ Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
 Imports System.Windows.Controls
 Imports GarroNor
-Imports GeaLibrary
+Imports LormeTo
 
 Public Class PurchaseQualityStatsWindow
 

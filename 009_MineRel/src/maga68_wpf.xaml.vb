@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports ClsB_BaseUC
-Imports GeaLibrary
+Imports LormeTo
 Imports GarroNor
 Imports System.Windows
 Imports System.Windows.Controls
@@ -46,17 +46,17 @@ Partial Public Class RegistriWindow
         DateTimeDaDataMov.DateValue = Conv(Dadalla, VariantType.Date, "")
         DateTimeADataMov.DateValue = Conv(Aallamm, VariantType.Date, "")
 
-        GeaHelpers.SetComboBox_Famiglia(ComboFamiglia)
+        Gea.SetComboBox_Famiglia(ComboFamiglia)
 
         ' A register type the user may not see prices for starts unchecked and is disabled, so it
         ' cannot be selected for printing.
-        If GeaHelpers.VisualizzaPrezziVendita() Then
+        If Gea.VisualizzaPrezziVendita() Then
             ChkVendite.IsChecked = True
         Else
             ChkVendite.IsChecked = False
             ChkVendite.IsEnabled = False
         End If
-        If GeaHelpers.VisualizzaPrezziAcquisto() Then
+        If Gea.VisualizzaPrezziAcquisto() Then
             ChkAcquisti.IsChecked = True
         Else
             ChkAcquisti.IsChecked = False
@@ -143,7 +143,7 @@ Partial Public Class RegistriWindow
                 objCice.RegistroVendite_SettoreTabacchi(fn, DaCodArt, ACodArt, Conv(DateTimeDaDataMov.DateValue, VariantType.Date, ""), Conv(DateTimeADataMov.DateValue, VariantType.Date, ""), ValoreCercato, "", "")
 
             Case 2
-                Dim Magazzino As String = GlobalF35.Wpf_InputBox("Inserire il codice del magazzino", "", GeaHelpers.GetGBL_MAGAZ(), False)
+                Dim Magazzino As String = GlobalF35.Wpf_InputBox("Inserire il codice del magazzino", "", Gea.GetGBL_MAGAZ(), False)
                 ' An empty warehouse code cancels the print. The wait cursor is reset before
                 ' returning so it does not stay on.
                 If Conv(Magazzino, VariantType.String, "") = "" Then Me.Cursor = Nothing : Return
