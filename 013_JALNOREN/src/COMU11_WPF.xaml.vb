@@ -26,7 +26,7 @@ Partial Public Class CommunicationsWindow
     GlobalF35.SetWindow(Me, "Comunicazioni")
     GeaForm.VerificaCodiceIdentificazione()
 
-    UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ModuleWithExtClose)       'qui non c'è Ripulisci
+    UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)       'qui non c'è Ripulisci
 
     AddHandler UC_MenuBar.FGo, AddressOf FGo
     AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -34,15 +34,15 @@ Partial Public Class CommunicationsWindow
 
     AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-    ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.COMU, , , True, True)
-    ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.ART)
+    ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Anag, , , True, True)
+    ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.Magaz)
 
     Gea.SetComboBox_CanaleTX(Me.ComboBoxCanale)
 
     Me.DateTimeDaData.DateValue = Conv("01/" & Month(Now) & "/" & Year(Now), VariantType.Date)
     Me.DateTimeAData.DateValue = Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date)
 
-    Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQLText, , , New Comunicazioni())
+    Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New Comunicazioni(New Comunicazioni_Chiave))
 
     CreaBarraMenu()
 
@@ -184,7 +184,7 @@ Partial Public Class CommunicationsWindow
     Dim strWhere As String = ComponiSELEZ()
     If strWhere = "" Then Exit Sub
 
-    Dim Lotto As New Comunicazioni
+    Dim Lotto As New Comunicazioni(LottoKey)
 
     If ReloadDataSetOnly Then
       Lotto.LoadGridWpf_ReloadDataSet(Me.UC_ListWiew, strWhere, SoloCampi)

@@ -39,15 +39,15 @@ Partial Public Class CustomerCard
         GlobalF35.SetWindow(Me, "Scheda Clienti", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
         'BARRA MENU
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.TypeCascade, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         'LISTVIEW
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
         'LINKTABLES
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         ' Every client change reloads the site combo from that client's alternative addresses.
         AddHandler LinkTableCliFor.CodChanged, AddressOf CodDestChanged
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
         'SEL:Date
         DateTimeDaData.DateValue = Conv(Now.AddDays(-120), VariantType.Date, "")
         If Month(Now) > 4 Then DateTimeDaData.DateValue = Conv("01/01/" & Year(Now), VariantType.Date, "")

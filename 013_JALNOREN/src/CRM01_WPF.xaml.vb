@@ -43,11 +43,11 @@ Partial Public Class ContactWindow
         Call CreaBarraMenu()
 
         ' ---- Riempo le combo
-        Call ALRINO.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.XCliente, "Cliente", "")
+        Call ALRINO.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Anag, "Cliente", "")
 
         Call Gea.SetComboBox_CRM_TIPOCONTATTO(ComboTipoContCRM)
 
-        SuperTextEmail.SetControl(UCWPF_SuperText.TypeOfText.EMail, "EMail")
+        SuperTextEmail.SetControl(UCWPF_SuperText.TypeOfText.EmailAddress, "EMail")
 
         Call Gea.SetComboBox_Dipendente(ComboDipendente)
 

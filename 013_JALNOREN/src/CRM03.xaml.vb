@@ -55,10 +55,10 @@ Public Class RepairTicketWindow
 
         CreaBarraMenu()
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliente, LormeTo.GEA_SetLinkTable.Anagrafica_per_Codice, "Cliente", "", True, True, False)   ' Setto Link Table
-        GarroNor.ALRINO.SetLinkTables(LinkTableArt, LormeTo.GEA_SetLinkTable.Codice_Articolo, "", "", True, True, False)                  ' Setto Link Table
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliente, LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)   ' Setto Link Table
+        GarroNor.ALRINO.SetLinkTables(LinkTableArt, LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)                  ' Setto Link Table
         LormeTo.Gea.SetComboBox_CRM_TIPOLAVORAZIONI(ComboTipoContCRM)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCentroRip, LormeTo.GEA_SetLinkTable.Anagrafica_per_Codice, "Centro Riparazioni", "", True, True, False)   ' Setto Link Table
+        GarroNor.ALRINO.SetLinkTables(LinkTableCentroRip, LormeTo.GEA_SetLinkTable.Anag, "Centro Riparazioni", "", True, True, False)   ' Setto Link Table
         LormeTo.Gea.SetComboBox_Dipendente(ComboDipendente)
         LormeTo.Gea.SetComboBox_StatoOrdine(ComboStato)
 

@@ -71,10 +71,10 @@ Partial Public Class EquipmentWindow
         '*************
         'LINK TABLES 
         '*************
-        ALRINO.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Clienti, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         ' Changing the customer reloads the list of operating sites.
         AddHandler LinkTableCliente.CodChanged, AddressOf CodDestChanged
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
 
         UC_DataGaranzia.EvidenziaScadenza = True

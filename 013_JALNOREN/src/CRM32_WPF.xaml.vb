@@ -29,7 +29,7 @@ Public Class CrmTicketWindow
         Call GlobalF35.SetWindow(Me, "Gestione Ticket Chiamate e Servizio Assistenza", True, True)
         Call GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.FileFind, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -42,13 +42,13 @@ Public Class CrmTicketWindow
         Call Gea.SetComboBox_CRM_TIPOCONTATTO((ComboTipoContCRM))
 
         Call ALRINO.SetLinkTables((LinkTableCliFor),
-                              LormeTo.GEA_SetLinkTable.Cliente,
+                              LormeTo.GEA_SetLinkTable.Anag,
                               "Cliente", "", True, True, False)
 
         LinkTableCliFor.TxtCod.Text = Input_CodCli
 
         Call ALRINO.SetLinkTables((LinkTableArt),
-                              LormeTo.GEA_SetLinkTable.Articolo,
+                              LormeTo.GEA_SetLinkTable.Magaz,
                               "", "", True, True, False)
 
         DateTimeDaDataOrdine.DateValue = CDate(Conv("01/01/" & Year(Now) - 1, VariantType.Date, ""))
@@ -60,7 +60,7 @@ Public Class CrmTicketWindow
         ContattiKey = ContattiKey.GetKeyDefaultValue
 
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQLComand, "", GlobalFileType.Nessuno,
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Nessuno,
                                        New CRM_Assistenze(Nothing, Nothing))
 
         If GetGBL_MSG_TOOLTIP_SHOW Then
@@ -215,7 +215,7 @@ Public Class CrmTicketWindow
         Dim Str As String = ComponiSELEZ()
         If Str = "" Then Exit Sub
 
-        Dim Mng1 As New CRM_Assistenze
+        Dim Mng1 As New CRM_Assistenze(ContattiKey)
 
         If ReloadDataSetOnly = True Then
             Call Mng1.LoadGridWpf_ReloadDataSet(UC_ListWiew, Str, SoloCampi)

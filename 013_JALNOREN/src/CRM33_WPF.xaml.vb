@@ -31,7 +31,7 @@ Partial Public Class CrmContactWindow
         VerificaCodiceIdentificazione(False)
 
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ElenchiSelezioni, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -39,8 +39,8 @@ Partial Public Class CrmContactWindow
 
         Gea.SetComboBox_CRM_TIPOLAVORAZIONI(ComboTipoContCRM)
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.LINKTABLECLI, "Cliente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.LINKTABLEART, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         Gea.SetComboBox_StatoOrdine(ComboStato)
 
@@ -62,7 +62,7 @@ Partial Public Class CrmContactWindow
         RBDaCont.IsChecked = True
         ContattiKey = ContattiKey.GetKeyDefaultValue
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.CRM_MACRO_RICERCA_COMMESSE, "", GlobalFileType.CRM_Lavorazioni, New CRM_Lavorazioni(Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.CRM_Lavorazioni, New CRM_Lavorazioni(Nothing, Nothing))
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", GlobalLanguage.Corrente, True, True, False)

@@ -27,14 +27,14 @@ Public Class EquipmentControlWindow
         GeaForm.VerificaCodiceIdentificazione(False)
 
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Base)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.TABELLA_ARTICOL)
-        ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.CLIENTE, "Cliente")
+        ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magaz)
+        ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente")
 
 
         DateTimeDaDataControllo.DateValue = Conv("01/" & Month(Now()) & "/" & Year(Now()), VariantType.Date)
@@ -44,7 +44,7 @@ Public Class EquipmentControlWindow
         If Not CheckSoloControlli.IsChecked Then CheckSoloControlli_UnChecked(Me, Nothing)
 
         EquipmentKey = EquipmentKey.GetKeyDefaultValue
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.LinkTableConSuffisso, DBClass:=New CRM_Equipment(New CRM_Equipment_Chiave()))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, DBClass:=New CRM_Equipment(New CRM_Equipment_Chiave()))
 
         CreaBarraMenu()
 

@@ -44,17 +44,17 @@ Public Class DefectManagementWindow
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
         ' --- LINK
-        Call ALRINO.SetLinkTables(LinkTableDest, GEA_SetLinkTable.CollaboratoreCompleto, "Collaboratore Destinatario", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableDest, GEA_SetLinkTable.Pres_Dipe, "Collaboratore Destinatario", "", True, True, False)
 
         ' --- COMBO
         Call Gea.SetComboBox_CRM_TIPODIFETTO(ComboTipoNC)
 
         ' --- COMBO CLIENTE/FORNITORE
-        Call ALRINO.SetLinkTables(LinkTableClifor, GEA_SetLinkTable.AnagraficaSoggetto, "Cliente", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableClifor, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         LinkTableClifor.TxtDesc.Background = Brushes.White
 
         ' --- LINK
-        Call ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         '------------------------------------------------------
         Call AssociaControlliKey(GlobalIOMode.INPUT)

@@ -30,7 +30,7 @@ Public Class ContactsWindow
         SetWindow(Me, "Gestione Contatti", True, True)
         Call GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
-        Call UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Elenchi)
+        Call UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Manager)
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf Me.FOpenRecord
@@ -38,7 +38,7 @@ Public Class ContactsWindow
 
         LormeTo.Gea.SetComboBox_CRM_TIPOCONTATTO(ComboTipoContCRM)
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.CliFor, "Cliente")
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente")
 
         DateTimeDaDataOrdine.DateValue = Conv("01/01/" & Year(Now()) - 1, VariantType.Date)
         DateTimeADataOrdine.DateValue = Conv(UltimoDelMese(Month(Now()), Year(Now())), VariantType.Date)
@@ -50,7 +50,7 @@ Public Class ContactsWindow
 
         ContattiKey = ContattiKey.GetKeyDefaultValue()
 
-        Call SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.UCST_CRM, "", , New CRM_Contatti(Nothing, Nothing))
+        Call SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", , New CRM_Contatti(Nothing, Nothing))
 
         Call CreaBarraMenu()
 

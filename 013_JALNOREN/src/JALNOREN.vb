@@ -220,3 +220,8 @@ Public Class JALNOREN
         Return ""
     End Function
 End Class
+
+''' <summary>Menu levels of the module's commands (Level of Add_DRATAVIO_Command).</summary>
+Public Enum GroupNum
+    G01 = 1
+End Enum

@@ -48,7 +48,7 @@ Partial Public Class VehicleForm
         Gea.SetComboBox_Dipendente(ComboConsegna_Collaboratore)
         Gea.SetComboBox_Auto_TipoIntervento(ComboCODICE_INTERVENTO)
 
-        AlriNo.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Clienti, "", "", True, True)
+        AlriNo.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Anag, "", "", True, True)
         CreaBarraMenu()
         AssociaControlliKey(GlobalIOMode.CLS2GUI)
         AssociaControlli(GlobalIOMode.CLS2GUI)

@@ -41,8 +41,8 @@ Partial Public Class ServiceTicketWindow
         Call CreaBarraMenu()
 
         '*** ASSOCIO I CAMPI CHIAVE DA VISUALIZZARE
-        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliente, Global.LormeTo.GEA_SetLinkTable.Cliente, "Cliente", "", True, True, False)
-        Call GarroNor.ALRINO.SetLinkTables(LinkTableArt, Global.LormeTo.GEA_SetLinkTable.Articolo, "", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliente, Global.LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(LinkTableArt, Global.LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
 
         '*** Associo le Combo

@@ -64,8 +64,8 @@ Partial Public Class CommunicationWindow
         GEA.SetComboBox_CanaleTX(ComboCanale)
 
         'link su tabelle
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.AnagAnag)
-        ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Art)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag)
+        ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Magaz)
 
 
         'associa controlli

@@ -22,7 +22,7 @@ Public Class ProductionDefectsWindow
 
         'MENU E TOOLBAR
         'GESTIONE GLOBALI (prima di inizializzare il menubar)
-        Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.StandardMenuWithSearch, Nothing, "")
+        Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
 
         AddHandler UC_MenuBar.FGo, Sub() FGo()
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -30,23 +30,23 @@ Public Class ProductionDefectsWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
 
         ''GESTIONE DEL PARAMETRO FORM
-        Call AlriNo.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Cliente", "", True, True, False)
+        Call AlriNo.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         LinkTableCliFor.TxtDesc.Background = Brushes.White
 
-        Call AlriNo.SetLinkTables(LinkTableMitt, GEA_SetLinkTable.Personale, "Mittente", "", True, True, False)
-        Call AlriNo.SetLinkTables(LinkTableDest, GEA_SetLinkTable.Personale, "Collaboratore Destinatario", "", True, True, False)
+        Call AlriNo.SetLinkTables(LinkTableMitt, GEA_SetLinkTable.Pres_Dipe, "Mittente", "", True, True, False)
+        Call AlriNo.SetLinkTables(LinkTableDest, GEA_SetLinkTable.Pres_Dipe, "Collaboratore Destinatario", "", True, True, False)
 
         Call Gea.SetComboBox_CRM_TIPODIFETTO(ComboTipoNC)
 
         '-TABELLA ARTICOLI
-        Call AlriNo.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Articolo, "", "", True, True, False)
+        Call AlriNo.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         '-DATA
         DateTimeDaData.DateValue = #1/1/2000#
         DateTimeAData.DateValue = CDate(Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date))
 
         'CARICAMENTO DELLA GRIGLIA
-        Call SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.Query, "", GlobalFileType.None, New NonConformita("", Nothing))
+        Call SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.None, New NonConformita("", Nothing))
         If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO Then
             Call FGo(False, False)
         Else
@@ -119,36 +119,36 @@ Public Class ProductionDefectsWindow
         'ALRINO TIPOLOGIA OPERAZIONI
         Item = Form.GetComboBox_Value(ComboTipoNC, True)
         If Item <> "" Then
-            ff &= " AND CA_TIPO = " & DBFunct.CSQL(Item, ConvSQL.Col)
+            ff &= " AND CA_TIPO = " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV)
         End If
 
         '--------CLIENTE
         Item = LinkTableCliFor.TxtCod.Text
         If Item <> "" Then
-            ff &= " AND CA_CODCLI = " & DBFunct.CSQL(Item, ConvSQL.Col)
+            ff &= " AND CA_CODCLI = " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV)
         Else
             Item = LinkTableCliFor.TxtDesc.Text
             If Item <> "" Then
-                ff &= " AND CA_DESCCLI LIKE " & DBFunct.CSQL(Item, ConvSQL.Col, True)
+                ff &= " AND CA_DESCCLI LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True)
             End If
         End If
 
         '--------PRODOTTO
         Item = LinkTableArt.TxtCod.Text
         If Item <> "" Then
-            ff &= " AND CA_ART = " & DBFunct.CSQL(Item, ConvSQL.Col)
+            ff &= " AND CA_ART = " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV)
         End If
 
         '--------MATRICOLA
         Item = TxtMatricola.Text
         If Item <> "" Then
-            ff &= " AND CA_MATRICOLA LIKE " & DBFunct.CSQL(Item, ConvSQL.Col, True)
+            ff &= " AND CA_MATRICOLA LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True)
         End If
 
         '--------NUMERO
         Item = TxtNumero.Text
         If Item <> "" Then
-            ff &= " AND CA_CODICE = " & DBFunct.CSQL(Item, ConvSQL.Col)
+            ff &= " AND CA_CODICE = " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV)
         End If
 
         'ALRINO OGGETTO NC
@@ -171,9 +171,9 @@ Public Class ProductionDefectsWindow
                 End If
 
                 If Conv(Item, VariantType.String) <> "" Then
-                    ff &= " (CA_RIFCLIENTE LIKE " & DBFunct.CSQL(Item, ConvSQL.Col, True)
-                    ff &= " OR CA_NOTE_SOLUZ LIKE " & DBFunct.CSQL(Item, ConvSQL.Col, True)
-                    ff &= " OR CA_NOTE_RIAP LIKE " & DBFunct.CSQL(Item, ConvSQL.Col, True) & ") "
+                    ff &= " (CA_RIFCLIENTE LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True)
+                    ff &= " OR CA_NOTE_SOLUZ LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True)
+                    ff &= " OR CA_NOTE_RIAP LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True) & ") "
                 End If
 
                 If K1 = 0 Then

@@ -42,7 +42,7 @@ Public Class VehicleListWindow
 
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.E, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, Sub() FGo(True, False)
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -51,13 +51,13 @@ Public Class VehicleListWindow
         LormeTo.Gea.SetComboBox_Auto_Marche(ComboMarca)
         LormeTo.Gea.SetComboBox_Auto_Tipo(ComboTipologia)
 
-        ALRINO.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.ADDACC, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliente, GEA_SetLinkTable.Anag, "", "", True, True, False)
         LormeTo.Gea.SetComboBox_Dipendente(ComboConsegna_Collaboratore)
 
         DateTimeDaDataUltRev.DateValue = [Global].Conv("01/01/2001", VariantType.Date, "")
         DateTimeADataUltRev.DateValue = Now.Date.AddDays(30)
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.M, "", GlobalFileType.COMANDI_SQL, New Automobili(""))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.COMANDI_SQL, New Automobili(""))
 
         Call CreaBarraMenu()
 
@@ -377,7 +377,7 @@ Public Class VehicleListWindow
                 DBC = New DBClass()
 
                 If TipoStampa = 1 Then
-                    Print = DBC.Stampa_DbClassSetPrinter(Printer.TypePrint.DirectPDF, False, "", True, "ASK", "", False)
+                    Print = DBC.Stampa_DbClassSetPrinter(Printer.TypePrint.PDF, False, "", True, "ASK", "", False)
                     If Print Is Nothing Then
                         Exit Sub
                     End If
