@@ -82,7 +82,7 @@ Partial Public Class ANAGRIC_WPF
 
         Gea.SetComboBox_Pagamento(ComboPagam)
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", ClsB_Base.Global.GlobalFileType.Nessuno, New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", ClsB_Base.Global.GlobalFileType.Nessuno, New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing))
 
         Dim Tipo As String = ClsB_Base.Global.CampoMemoRigaColonna(ClsB_Base.Global.GBL_W_PARAMETRI, 1, 1, vbTab)
         Dim CodFiscale_PIVA As String = ClsB_Base.Global.CampoMemoRigaColonna(ClsB_Base.Global.GBL_W_PARAMETRI, 1, 2, vbTab)

@@ -69,7 +69,7 @@ Partial Public Class MAGARIC_WPF
         Gea.SetComboBox_Famiglia(ComboFamiglia)
         Gea.SetComboBox_Categoria(ComboCategoria)
         ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore Abituale", "", True, True)
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.CmdSQL, , , New LormeTo.Maga)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New LormeTo.Maga)
         ' Registro
         Dim PersonalTable2 As String
         Dim PersonalCampo21 As String
@@ -166,7 +166,7 @@ Partial Public Class MAGARIC_WPF
     Public Function ComponiSELEZ(Optional ByVal OrderBY As Boolean = True) As String
         Dim MySQL As String = ""
         MySQL = MySQL & "WHERE 0 = 0"
-        If Not (Me.CheckNonAttivi.IsChecked) Then MySQL = MySQL & " AND MA_ANAG.MA_NONATTIVO = " & CSQL(False, ConvSQL.NonCrypt)
+        If Not (Me.CheckNonAttivi.IsChecked) Then MySQL = MySQL & " AND MA_ANAG.MA_NONATTIVO = " & CSQL(False, ConvSQL.BOOL_CV)
 
         If Conv(txtDaCod.Text, vbString) <> "" Then
             If Conv(txtACod.Text, vbString) = "ALTERNATIVE" Then
