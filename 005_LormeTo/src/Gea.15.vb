@@ -1022,32 +1022,43 @@ Partial Public Module Gea
 #End Region
 
 #Region " Radio buttons of fixed choices "
-    ''' <summary>Sets a UCWPF_RadioButton to one option per description, option i standing for value i.</summary>
-    Private Sub SetRadioButton_Opzioni(ByVal RB As Object, ByVal ParamArray Descrizioni() As String)
-        RB.SetControl(Descrizioni.Length - 1)
-        For i As Integer = 0 To Descrizioni.Length - 1
-            RB.SetDescription(Descrizioni(i), i)
-        Next
+    ''' <summary>Sets a UCWPF_RadioButton (as ClsB_Base.Form.SetRadioButton_Lingua does) to one option per description, option i standing for value i.</summary>
+    Private Sub SetRadioButton_Opzioni(ByVal RB As Object, ByVal Caption As String, ByVal ParamArray Descrizioni() As String)
+        Try
+            RB.SetControl(Descrizioni.Length - 1, Caption)
+            For i As Integer = 0 To Descrizioni.Length - 1
+                RB.SetDescription(Descrizioni(i), i)
+            Next
+        Catch ex As Exception
+        End Try
     End Sub
     ''' <summary>Ratei/risconti: 1 = cost (CostoRicavo of RateiRisconti), 0 = revenue.</summary>
     Public Sub SetRadioButton_CostoRicavo(ByVal RB As Object)
-        SetRadioButton_Opzioni(RB, "Ricavo", "Costo")
+        SetRadioButton_Opzioni(RB, "Tipo", "Ricavo", "Costo")
     End Sub
     ''' <summary>Ratei/risconti: 1 = paid afterwards (rateo), 0 = paid in advance (risconto).</summary>
     Public Sub SetRadioButton_PagamentoAntPost(ByVal RB As Object)
-        SetRadioButton_Opzioni(RB, "Anticipato", "Posticipato")
+        SetRadioButton_Opzioni(RB, "Pagamento", "Anticipato", "Posticipato")
     End Sub
     ''' <summary>The states of a customer invoice, in the order of GEA_StatoFatturaClienti.</summary>
     Public Sub SetRadioButton_StatoFatturaClienti(ByVal RB As Object)
-        SetRadioButton_Opzioni(RB, "Nessuno", "Stampata", "Generato XML", "Inviata SDI", "Rifiutata SDI", "Accettata SDI")
+        SetRadioButton_Opzioni(RB, "Stato", "Nessuno", "Stampata", "Generato XML", "Inviata SDI", "Rifiutata SDI", "Accettata SDI")
     End Sub
     ''' <summary>Block of a record: 0 = free, 1 = blocked.</summary>
     Public Sub SetRadioButton_TipoBlocco(ByVal RB As Object)
-        SetRadioButton_Opzioni(RB, "Non bloccato", "Bloccato")
+        SetRadioButton_Opzioni(RB, "Blocco", "Non bloccato", "Bloccato")
     End Sub
     ''' <summary>Transport by, in the order of GEA_TrasportoACuraDel.</summary>
     Public Sub SetRadioButton_TrasportoACura(ByVal RB As Object)
-        SetRadioButton_Opzioni(RB, "Mittente", "Destinatario", "Vettore")
+        SetRadioButton_Opzioni(RB, "Trasporto a cura", "Mittente", "Destinatario", "Vettore")
+    End Sub
+    ''' <summary>How delivery notes are grouped into invoices, in the order of GEA_TipoRaggruppamentoDDT.</summary>
+    Public Sub SetRadioButton_RaggrBolle(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Raggruppamento DDT", "Una fattura per DDT", "Una fattura per tutti i DDT", "Una fattura per destinazione", "Una fattura per progetto", "Fattura all'azienda capofila")
+    End Sub
+    ''' <summary>Nationality of a customer/supplier, in the order of GEA_AnagraficaITES.</summary>
+    Public Sub SetRadioButton_Nazionalita(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Nazionalità", "Italiana", "Intracomunitaria", "Extracomunitaria")
     End Sub
 #End Region
 
