@@ -4,6 +4,10 @@ Imports ClsB_Base
 Public Structure GED_Documenti_Chiave
     Dim TipoDoc As String
     Dim NomeFile As String
+
+    Public Function GetKeyDefaultValue() As GED_Documenti_Chiave
+        Return New GED_Documenti_Chiave With {.TipoDoc = "", .NomeFile = ""}
+    End Function
 End Structure
 
 Public Class GED_Documenti

@@ -322,6 +322,19 @@ Partial Public Module Gea
     Public Sub SetComboBox_Contatti(ByVal CB As Object, ByVal CodCliFor As String)
         SetComboBox_Table(CB, "AN_MARKETING", "AN_NOME", "AN_NOME", True, sWHERE:="WHERE AN_COD = " & CSQL(CodCliFor, ConvSQL.CHAR_CV))
     End Sub
+    Public Sub SetComboBox_CRM_TIPOCONTATTO(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CRM_TIPOCONTATTO", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_CRM_TIPOLAVORAZIONI(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CRM_TIPOLAVORAZIONI", "TA_DESCRI", "TA_COD")
+    End Sub
+    ''' <summary>The channels of the communications (LOG_COMUNICAZIONI.LG_CANALE).</summary>
+    Public Sub SetComboBox_CanaleTX(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_CANALE", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Auto_Tipo(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_AUTO_TIPO", "TA_DESCRI", "TA_COD")
+    End Sub
     Public Sub SetComboBox_Reparto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
     End Sub
@@ -357,6 +370,12 @@ Partial Public Module Gea
             Dim Riga As String = Conv(RigaCampoMemo(Lista, i), VariantType.String, "")
             If Riga <> "" Then SetComboBox_AddValue(CB, Riga, Riga)
         Next
+    End Sub
+    Public Sub SetComboBox_Auto_Marche(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_MARCHEAUTO())
+    End Sub
+    Public Sub SetComboBox_Auto_TipoIntervento(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_INTERVENTIAUTOMEZZI())
     End Sub
     Public Sub SetComboBox_Zona(ByVal CB As Object)
         SetComboBox_Lista(CB, GetGBL_LISTE_ZONA())
@@ -1063,6 +1082,18 @@ Partial Public Module Gea
 #End Region
 
 #Region " Quantities, stock value, cost centres "
+    ''' <summary>
+    ''' The employee code (CA_ANAG.AN_COD) of the Windows user Oper (the signed-in user when empty);
+    ''' also sets GetCodDipeFromUtenteWindows_CodiceOperatore and _NomeOperatore.
+    ''' </summary>
+    Public Function GetCodDipeFromUtenteWindows(Optional ByVal Oper As String = "") As String
+        If Oper = "" Then Oper = GBLUSER_NAME
+        Dim Cod As String = New Dipendente().GetIDFromWindowsUser(Oper)
+        GetCodDipeFromUtenteWindows_CodiceOperatore = Cod
+        GetCodDipeFromUtenteWindows_NomeOperatore = ""
+        If Cod <> "" Then GetCodDipeFromUtenteWindows_NomeOperatore = Trim(Conv(New Dipendente(Cod).DatiAnag.RagSoc, VariantType.String, ""))
+        Return Cod
+    End Function
     ''' <summary>The quantity of NConf cartons of the article (its pieces per carton); 0 when the article has none.</summary>
     Public Function CalcolaQtaFromPezziConf(ByVal CodArt As String, ByVal NConf As Single) As GEA_Quantita
         Dim Q As GEA_Quantita
