@@ -107,7 +107,7 @@ Partial Public Class BilancioChiusure
 
         X = ""
         If DALRIVIK <> "" Then
-            Dim GB_DALRIVIK As LormeTo.CostCentre
+            Dim GB_DALRIVIK As LormeTo.DALRIVIK
             GB_DALRIVIK = Gea.GetDALRIVIK(DALRIVIK)
             ' The cost centre description is cut to 15 chars to keep the heading on one line.
             X = " - DalriVik : " & DALRIVIK & " " & Mid(ClsB_Base.Global.Conv(GB_DALRIVIK.Descri, VariantType.String), 1, 15)
@@ -304,7 +304,7 @@ Partial Public Class BilancioChiusure
 
         X = ""
         If DALRIVIK <> "" Then
-            Dim GB_DALRIVIK As LormeTo.CostCentre
+            Dim GB_DALRIVIK As LormeTo.DALRIVIK
             GB_DALRIVIK = Gea.GetDALRIVIK(DALRIVIK)
             X = " - DalriVik : " & DALRIVIK & " " & Mid(ClsB_Base.Global.Conv(GB_DALRIVIK.Descri, VariantType.String), 1, 15)
         End If

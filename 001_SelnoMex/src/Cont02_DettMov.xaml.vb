@@ -292,7 +292,7 @@ Public Class RigaMovimentoWindow
         If Conv(CodCes, VariantType.String) = "" Then
 
             Dim CodCategCes As String
-            CodCategCes = LoadSearchForm("TA_CATEGCESP", "TA_COD", "TA_DESCRI")
+            CodCategCes = LoadSearchForm("TA_CATEGCESP", "TA_COD", "TA_DESCRI", "", "", "")
             Dim tipoOperazione As String = ""
             tipoOperazione = tipoOperazione & Traduci("Si vuole inserire il cespite con categoria") & " " & Conv(CodCategCes, VariantType.String) & " ?"
             If Wpf_MessageBox(tipoOperazione, "Acquisto Cespite", Forms.MessageBoxButtons.YesNo) = Forms.DialogResult.Yes Then
@@ -356,7 +356,7 @@ Public Class RigaMovimentoWindow
         ' Se il cespite è nuovo lo creo.
         If Conv(CodCes, VariantType.String) = "" Then
 
-            CodCes = LoadSearchForm("CE_CESPITI", "CE_COD", "CE_DESCRI")
+            CodCes = LoadSearchForm("CE_CESPITI", "CE_COD", "CE_DESCRI", "", "", "")
             If CodCes <> "" Then
 
                 Dim tipoOperazione As String = ""

@@ -138,8 +138,8 @@ Partial Public Class Contab_StampeElenchi
                             IMPONIBILE = Conv(CType(FattCli, Documenti).GetTotImpon(), VariantType.Double)
                             IMPOSTA = Conv(CType(FattCli, Documenti).GetTotImpos(), VariantType.Double)
                             PercIVA = Gea.GetGBL_IVAORD()
-                            If Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single) <> 0 Then
-                                PercIVA = Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single)
+                            If Conv(CType(FattCli, Documenti).Iva.PercIVA, VariantType.Single) <> 0 Then
+                                PercIVA = Conv(CType(FattCli, Documenti).Iva.PercIVA, VariantType.Single)
                             End If
                         End If
                     Else
@@ -168,8 +168,8 @@ Partial Public Class Contab_StampeElenchi
                             IMPONIBILE = Conv(CType(FattCli, Documenti).GetTotImpon(), VariantType.Double)
                             IMPOSTA = Conv(CType(FattCli, Documenti).GetTotImpos(), VariantType.Double)
                             PercIVA = Gea.GetGBL_IVAORD()
-                            If Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single) <> 0 Then
-                                PercIVA = Conv(CType(FattCli, Documenti).Iva.PercIVA(), VariantType.Single)
+                            If Conv(CType(FattCli, Documenti).Iva.PercIVA, VariantType.Single) <> 0 Then
+                                PercIVA = Conv(CType(FattCli, Documenti).Iva.PercIVA, VariantType.Single)
                             End If
                         End If
                     Else

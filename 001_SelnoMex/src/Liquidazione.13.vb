@@ -262,7 +262,7 @@ Partial Public Class Liquidazione
                     '-----------------------------------------------------------------------------------------------------------------------------------------------------
                     Dim CalcoloIvaSOSP As Double = Conv(Cursore_Liq.FieldValue("LT_IVADASOSP"), vbDouble, "")
                     If CalcoloIvaSOSP <> 0 Then
-                        Dim ContabStampe As New SelnoMex.Contab_StampeElenchi
+                        Dim ContabStampe As New Contab_StampeElenchi
                         'Legge gli imponibili di attive
                         ContabStampe.StampaRegIva_DifferenzeLIQIVA_FattAttive(False, DaData, AData, True, False)
                         Dim ImporImponibileSOSP_Vendite As Double = Conv(ContabStampe.CalcoloIVASOSP_Impon, vbDouble, "")
@@ -294,7 +294,7 @@ Partial Public Class Liquidazione
                     '-----------------------------------------------------------------------------------------------------------------------------------------------------
                     'calcolo IVA SPLIT PAYMENT
                     '-----------------------------------------------------------------------------------------------------------------------------------------------------
-                    Dim ContabStampeSPLIT As New SelnoMex.Contab_StampeElenchi
+                    Dim ContabStampeSPLIT As New Contab_StampeElenchi
                     ContabStampeSPLIT.RiepilogoFattSplitPayment_Stampa(DaData, AData, False, True)
                     Dim SplitImporImponibile_Vendite As Double = Conv(ContabStampeSPLIT.CalcoloIVASplitPayment_Impon, vbDouble, "")
 

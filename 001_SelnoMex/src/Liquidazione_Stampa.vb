@@ -267,7 +267,7 @@ Partial Public Class Liquidazione
                                             Dim ImponExcludeFromReverseCharge As Double = 0
                                             Dim IVAExcludeFromReverseCharge As Double = 0
 
-                                            Dim RifIVA As New LormeTo.VatRow
+                                            Dim RifIVA As New LormeTo.GEA_IVA
                                             RifIVA.PercIVA = MovRighe_RigaLetta.Fa_PercIVA
                                             RifIVA.PercINDED = MovRighe_RigaLetta.Fa_PercInded
                                             RifIVA.Esenz = MovRighe_RigaLetta.Fa_RaggrIVA

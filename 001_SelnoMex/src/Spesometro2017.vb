@@ -448,8 +448,8 @@ Module Spesometro2017
                      Dim pImpostaIva As Double = CurDocValoriva3.Impos
                      Dim pImposINDED As Double = 0
                      Dim pImponINDED As Double = 0
-                     Dim pIvaERRATO As LormeTo.VatRow
-                     pIvaERRATO = New LormeTo.VatRow()
+                     Dim pIvaERRATO As LormeTo.GEA_IVA
+                     pIvaERRATO = New LormeTo.GEA_IVA()
 
                      With pIvaERRATO
                         .PercIVA = CurDocValoriva3.PercIVA

@@ -104,7 +104,7 @@ Partial Public Class WithholdingTaxWindow
         ' Ordinamento finale
         Sql_Query += " ORDER BY SC_DATAEFFPAG "
 
-        Dim ObjStampeElenchi As New SelnoMex.Contab_StampeElenchi
+        Dim ObjStampeElenchi As New Contab_StampeElenchi
         Call ObjStampeElenchi.UCWPF_SLV_EstraiScadenzeRitenuteAcconto(UC_ListWiew, Sql_Query)
         UC_ListWiew.Visibility = Windows.Visibility.Visible
 
@@ -129,7 +129,7 @@ Partial Public Class WithholdingTaxWindow
             ' Unlike the extraction description, this filter text leaves out the supplier code.
             Dim Filtri As String = "dal " + Conv(DateTimeDaDataScad.DateValue, VariantType.String) + " al " + Conv(DateTimeADataScad.DateValue, VariantType.String)
 
-            Dim ObjStampeElenchi As New SelnoMex.Contab_StampeElenchi
+            Dim ObjStampeElenchi As New Contab_StampeElenchi
             Call ObjStampeElenchi.Stampa_CertificatoRitenuteAcconto(Sql_Query, Filtri)
 
         Catch ex As Exception

@@ -21,7 +21,7 @@ Public Class JobTests
                         R(0), R(1), R(2), R(3), R(4), New Date(2025, 3, 10))
         Next
 
-        Dim Bil As New SelnoMex.BilancioChiusure
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
         Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31)))
 
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE - BI_IMPAVERE FROM MC_BILANCIO WHERE BI_CODPC = '010100001'")), 2)
@@ -48,7 +48,7 @@ Public Class JobTests
         Movimento(2, "10", New Date(2025, 2, 20), 200, 10, 20)
         Movimento(3, "20", New Date(2025, 3, 5), 50, 22, 11)
 
-        Dim Liq As New SelnoMex.Liquidazione(New Date(2025, 3, 31))
+        Dim Liq As New Global.SelnoMex.Liquidazione(New Date(2025, 3, 31))
         Assert.Equal(0, Liq.Stampa_Registri(New Date(2025, 1, 1), False, False, False, True, False, 0, 0, 0, 0, 0, 0))
 
         Assert.Equal(42.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAVEN FROM MC_LIQUIDAZIONE_TESTATA")), 2)

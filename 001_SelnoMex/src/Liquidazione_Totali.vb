@@ -1,0 +1,36 @@
+Public Structure Liquidazione_Totali
+	Dim TABPERCIVA As Single
+	Dim TABPERCINDED As Single
+	Dim TABESENZ As String
+	Dim TABIMPOINDED As Double
+	Dim TABTOTIMPON As Double
+	Dim TABTOTIMPOSTA As Double
+	Dim TABIMPONINTRA As Double
+	Dim TABIMPOSTAINTRA As Double
+	Dim TABIMPONEXTRA As Double
+	Dim TABIMPOSTAEXTRA As Double
+	Dim TABIMPON_REVCHARGE As Double
+	Dim TABIMPOSTA_REVCHARGE As Double
+	Dim TABTOTIMPONIVASOSP As Double
+	Dim TABTOTIMPOSTAIVASOSP As Double
+
+	''' <summary>
+	''' Clears every total so one value can be reused for another rate.
+	''' </summary>
+	Public Sub SetDefault()
+		TABPERCIVA = 0
+		TABPERCINDED = 0
+		TABIMPOINDED = 0
+		TABESENZ = ""
+		TABTOTIMPON = 0
+		TABTOTIMPOSTA = 0
+		TABIMPONINTRA = 0
+		TABIMPOSTAINTRA = 0
+		TABIMPONEXTRA = 0
+		TABIMPOSTAEXTRA = 0
+		TABIMPON_REVCHARGE = 0
+		TABIMPOSTA_REVCHARGE = 0
+		TABTOTIMPONIVASOSP = 0
+		TABTOTIMPOSTAIVASOSP = 0
+	End Sub
+End Structure
