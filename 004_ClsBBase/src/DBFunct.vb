@@ -348,7 +348,9 @@ Partial Public Module DBFunct
     ''' <summary>
     ''' Shows the message of an ExecuteSQL result; nothing when it is 0.
     ''' </summary>
-    Public Sub ExecuteSQL_MostraMessaggio(ByVal Esito As Integer, Optional ByVal ErrorMsg As String = "", Optional ByVal SQL As String = "")
+    Public Sub ExecuteSQL_MostraMessaggio(ByVal Esito As Object, Optional ByVal ErrorMsg As String = "", Optional ByVal SQL As String = "")
+        ' A text instead of a result code is the message itself.
+        If TypeOf Esito Is String Then Messaggio(Esito, "", True, False, False) : Exit Sub
         If Esito = ErrInt.NoErr Then Exit Sub
         Dim Er As New Errore
         Messaggio(Trim(ErrorMsg & " " & Esito & " - " & Er.LoadDescError(Esito)) & IIf(SQL <> "", CRLF & SQL, ""), "", True, False, False)

@@ -534,8 +534,21 @@ Partial Public Module [Global]
         Return R
     End Function
 
-    Public Class Global_DatiAnag
-        Inherits ServiceReference1.Global_DatiAnag
+    Public Structure Global_DatiAnag
+        Dim RagSoc As String
+        Dim RagSoc2 As String
+        Dim Indi As String
+        Dim Indi2 As String
+        Dim CAP As Long
+        Dim Zip As String
+        Dim Com As String
+        Dim Prov As String
+        Dim Naz As String
+        Dim Telefono As String
+        Dim Fax As String
+        Dim Cell As String
+        Dim EMail As String
+        Dim Web As String
         Public Sub SetDefault()
             RagSoc = "" : RagSoc2 = "" : Indi = "" : Indi2 = "" : CAP = 0 : Zip = "" : Com = "" : Prov = "" : Naz = ""
             Telefono = "" : Fax = "" : Cell = "" : EMail = "" : Web = ""
@@ -550,7 +563,7 @@ Partial Public Module [Global]
             Return Conv(RagSoc, VariantType.String, "") & vbCrLf & Conv(RagSoc2, VariantType.String, "") & vbCrLf &
                    Conv(Indi, VariantType.String, "") & vbCrLf & Conv(Indi2, VariantType.String, "") & vbCrLf & Citta
         End Function
-    End Class
+    End Structure
 
     ''' <summary>
     ''' What the program passes to an add-in module.
@@ -622,13 +635,18 @@ Partial Public Module [Global]
     Public Sub ProgressBar_SetValue(ByVal ProgressBar As Object, ByVal Value As Double, Optional ByVal Visibile As Boolean = True)
         If ProgressBar Is Nothing Then Exit Sub
         Value = Math.Max(ProgressBar.Minimum, Math.Min(ProgressBar.Maximum, Value))
-        If TypeOf ProgressBar Is System.Windows.UIElement Then
-            ProgressBar.Value = Value
-            ProgressBar.Visibility = If(Visibile, System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed)
-        Else
+        If TypeOf ProgressBar Is System.Windows.Forms.Control Then
             ProgressBar.Value = CInt(Value)
             ProgressBar.Visible = Visibile
+        Else
+            ProgressBar_SetValue_Wpf(ProgressBar, Value, Visibile)
         End If
+    End Sub
+
+    ' Kept apart so that the WPF types are loaded only when a WPF bar is passed.
+    Private Sub ProgressBar_SetValue_Wpf(ByVal ProgressBar As Object, ByVal Value As Double, ByVal Visibile As Boolean)
+        ProgressBar.Value = Value
+        ProgressBar.Visibility = If(Visibile, System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed)
     End Sub
 
     ''' <summary>
