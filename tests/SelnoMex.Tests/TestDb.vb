@@ -9,6 +9,12 @@ Module TestDb
     Public Const ConnString As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_selnomex;USER=erp;PASSWORD=erp;OPTION=3"
 
     Public Sub NewDatabase()
+        ' WPF is not on this runtime: the first reference to a method taking a WPF list view fails once
+        ' while the assembly is looked for, later ones go on without it.
+        Try
+            WpfFirstLoad.Touch()
+        Catch ex As Exception
+        End Try
         Dim Dir As String = AppDomain.CurrentDomain.BaseDirectory
         Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LormeTo_schema.sql")) &
                                System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "SelnoMex_schema.sql"))
@@ -36,3 +42,11 @@ Module TestDb
     End Function
 
 End Module
+
+Friend Class WpfFirstLoad
+    Public Shared Sub Touch()
+        TakesWpfListView(Nothing)
+    End Sub
+    Private Shared Sub TakesWpfListView(ByVal L As ClsB_BaseUC.UCWPF_SuperListView)
+    End Sub
+End Class
