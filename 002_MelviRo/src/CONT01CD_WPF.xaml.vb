@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports System.Windows
 Imports ClsB_Base.Global
-Imports LormeTo.Gea
+Imports LormeTo
 
 Public Class CONT01CD_WPF
 
