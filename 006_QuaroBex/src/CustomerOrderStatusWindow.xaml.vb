@@ -35,8 +35,8 @@ Public Class CustomerOrderStatusWindow
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Cliente", "", True, True, False)
-        SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Materiale, "", "", True, True, False)
+        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
+        SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
         SetComboBox_Progetto(ComboProgetto)
 
         DateTimeDaDataConsegna.DateValue = CDate(Conv("01/01/" & Year(Now()) - 1, VariantType.Date, ""))

@@ -57,9 +57,9 @@ Public Class ProcessingWindow
         '********************************
         '*** Imposta LinkTable
         '********************************
-        ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Articolo, "Materia Prima", "", True, True)
+        ALRINO.SetLinkTables(Me.LinkTableCodArt, GEA_SetLinkTable.Magaz, "Materia Prima", "", True, True)
 
-        ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.MagazziniGeneric, "Magazzino Provenienza Merce", "", True, True)
+        ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.Anag, "Magazzino Provenienza Merce", "", True, True)
 
         '********************************
         '*** Pannello Amministratore

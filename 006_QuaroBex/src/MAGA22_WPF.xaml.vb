@@ -31,8 +31,8 @@ Partial Public Class PurchaseLotWindow2
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        CLS_WPF.ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.SetLinkArticoli)
-        CLS_WPF.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.SetLinkFornitori, "Fornitore")
+        CLS_WPF.ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Magaz)
+        CLS_WPF.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore")
 
         Me.DateTimeDaDataEstr.DateValue = Conv(Now.Date.AddDays(-90), VT.Data)
         Me.DateTimeADataEstr.DateValue = Conv(Now.Date, VT.Data)

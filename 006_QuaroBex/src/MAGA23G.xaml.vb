@@ -55,9 +55,9 @@ Public Class ProductionLotWindow
 
     CreaBarraMenu()
 
-    SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino di Produzione", "", True, True, False)
-    SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.CodArt, "", "", True, True, False)
-    SetLinkTables(LinkTableMagazProd, GEA_SetLinkTable.Magaz, "Magazzino di Produzione", "", True, True, False)
+    SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino di Produzione", "", True, True, False)
+    SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
+    SetLinkTables(LinkTableMagazProd, GEA_SetLinkTable.Anag, "Magazzino di Produzione", "", True, True, False)
 
     ' The movement reference is only shown; BtnGoMovMag opens whatever value the record loaded.
     TxtRifMovMag.IsEnabled = False

@@ -29,7 +29,7 @@ Partial Public Class PROD01DT_WPF
 
         Gea.SetComboBox_Variante(ComboTIPO_LAVORAZIONE)
 
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "Codice/Descrizione Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         Gea.SetComboBox_Variante(ComboVariante)
 
         ' Hidden, not Collapsed, so the layout keeps the same size with or without variants.
@@ -37,7 +37,7 @@ Partial Public Class PROD01DT_WPF
 
         Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 
-        ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Fornitori, "Lavorazione presso Terzista", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Lavorazione presso Terzista", "", True, True, False)
 
         Gea.SetComboBox_Dipendente(ComboControllore)
         Gea.SetComboBox_CRM_TIPODIFETTO(ComboTipoNC)

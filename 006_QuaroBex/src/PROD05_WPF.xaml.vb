@@ -72,8 +72,8 @@ Public Class ProductionPlanWindow2
 
         '------------ Gestione Link Table
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Cliente")
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente")
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
 
 
         '------------ Gestione Opzioni Elenco

@@ -45,7 +45,7 @@ Partial Public Class ComponentAvailabilityWindow
         Me.DateTimeAData.DateValue = Now.AddMonths(1).Date
 
         ' magazzino preimpostato
-        SetLinkTables(Me.LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino")
+        SetLinkTables(Me.LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino")
         Me.LinkTableMagaz.TxtCod.Text = Gea.GetGBL_MAGAZ()
 
         ' voci invisibili

@@ -25,7 +25,7 @@ Public Class StockAssignmentWindow
         AddHandler UC_MenuBar.FGo, AddressOf Search
         AddHandler UC_ListWiew.Selection_Changed, AddressOf LV_Selection_Changed
 
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         Call GEA.SetComboBox_Progetto(ComboProgetto)
 

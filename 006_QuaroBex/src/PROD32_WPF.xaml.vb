@@ -36,8 +36,8 @@ Public Class SupplierOrderStatusWindow
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Fornitore, "Fornitore", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.NonImpostato, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         '-----------------------------------------------------
         'Carica le combo

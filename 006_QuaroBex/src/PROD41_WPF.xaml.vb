@@ -39,8 +39,8 @@ Public Class QualityStatsWindow
         UC_MenuBar.SetControl(TypeOfMenuBar.Default, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         SetComboBox_DALRIVIK(ComboDALRIVIK)
-        SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Terzista, "Terzista", "", True, True, False)
-        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo, "", "", True, True, False)
+        SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)
+        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         DateTimeDaDataVer.DateValue = CType(Conv("01/01/2000", VariantType.Date, ""), Date)   'inizio data collaudo
         DateTimeADataVer.DateValue = CType(Conv("31/12/2100", VariantType.Date, ""), Date)    'fine data collaudo

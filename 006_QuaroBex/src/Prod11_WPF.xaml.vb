@@ -29,8 +29,8 @@ Public Class PlanProductionWindow
         ComboBoxTipoEstr.Items.Add([Global].Traduci("Piani di Produzione"))
         ComboBoxTipoEstr.Items.Add([Global].Traduci("Righe"))
         ComboBoxTipoEstr.SelectedIndex = 0
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino")
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino")
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
         LinkTableArticolo.Visibility = Windows.Visibility.Hidden
 
         DateTimeDaDataDoc.DateValue = Conv("01/01/" & Now.Year.ToString, VariantType.Date)

@@ -34,7 +34,7 @@ Partial Public Class RequirementsWindow
 
         Gea.TemporaryExtractForm_Lock(Me.Name)
 
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino", "", True, True)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", True, True)
         ' The warehouse defaults to the global warehouse and can be changed before running.
         LinkTableMagaz.TxtCod.Text = Gea.GBL_MAGAZ
 

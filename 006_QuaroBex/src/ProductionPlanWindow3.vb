@@ -39,9 +39,9 @@ Partial Public Class ProductionPlanWindow3
         AddHandler UC_ListWiew.CheckBoxChecked, AddressOf Me.LV_Checked
 
         Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
-        ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anagrafica, "Terzista", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo, "", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anagrafica, "Magazzino", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", True, True, False)
 
 
         DateTimeDaDataPian.DateValue = Conv("01/01/2000", VariantType.Date)

@@ -21,7 +21,7 @@ Public Class Maga03dtWindow
 
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        Call ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magazzino, "Codice/Descrizione Articolo", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
 
         LinkTableCodArt.TxtDesc.MaxLength = 50
 

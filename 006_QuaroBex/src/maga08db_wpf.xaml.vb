@@ -18,7 +18,7 @@ Public Class SizeColorRangeWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ALRINO.SetLinkTables(LinkTableCodFiglio, LormeTo.GEA_SetLinkTable.MAGA_DistBase, "Codice/Descrizione Articolo", , True)
+        ALRINO.SetLinkTables(LinkTableCodFiglio, LormeTo.GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", , True)
         LinkTableCodFiglio.TxtDesc.Background = System.Windows.Media.Brushes.White
         LinkTableCodFiglio.TxtDesc.MaxLength = 50
 

@@ -36,9 +36,9 @@ Public Class ProcessingWindow2
         Call Gea.SetComboBox_Categoria(Me.ComboCategoria, "")
 
 
-        ALRINO.SetLinkTables(Me.LinkTableMateriaPrima, GEA_SetLinkTable.Componenti, "Materia Prima", "", True, True, False)
-        ALRINO.SetLinkTables(Me.LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino", "", True, True, False)
-        ALRINO.SetLinkTables(Me.LinkTableArticolo, GEA_SetLinkTable.Componenti, "", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableMateriaPrima, GEA_SetLinkTable.Magaz, "Materia Prima", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
         Me.LinkTableArticolo.Visibility = Windows.Visibility.Collapsed
 
         Me.DateTimeDaDataDoc.DateValue = Gea.GBL_DATACH_MAGAZ.AddDays(1)

@@ -55,17 +55,17 @@ Partial Public Class ProductionAssemblyWindow
     ComboBoxTipoEstr.SelectedIndex = 0
 
     If APPLICATION_ISPDA Then
-      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzini, "Magazzino", Gea.GBL_MAGAZ, True, True, True)
-      ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articoli, "", "", True, True, True)
+      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", Gea.GBL_MAGAZ, True, True, True)
+      ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, True)
     Else
-      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzini, "Magazzino", Gea.GBL_MAGAZ, True, True, False)
-      ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+      ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", Gea.GBL_MAGAZ, True, True, False)
+      ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
     End If
 
     Gea.SetComboBox_CausaleMagaz(ComboCausale)
     ' The default reason is the processing reason from Gea.GetGBL_CAUSALI_LAVORAZIONE.
     Form.SetComboBox_Value(ComboCausale, Gea.GetGBL_CAUSALI_LAVORAZIONE)
-    ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Magazzini, "Terzista", "", True, True, False)
+    ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)
     Gea.SetComboBox_Progetto(ComboProgetto)
     Gea.SetComboBox_StatoOrdine(ComboStatoOrd)
     Gea.SetComboBox_StatoOrdine(ComboStatoOrdFor)

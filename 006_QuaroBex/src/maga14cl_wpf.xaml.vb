@@ -57,11 +57,11 @@ Partial Public Class ProductionCyclesWindow
         AddHandler LinkTableArticolo.CodChanged, AddressOf CodArtChanged
 
         If ClsB_Base.Global.APPLICATION_ISPDA = True Then
-            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MAGAZ, "Magazzino", Gea.GBL_MAGAZ, True, True, True)
-            GarroNor.ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.ARTIC, "", "", True, True, True)
+            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", Gea.GBL_MAGAZ, True, True, True)
+            GarroNor.ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, True)
         Else
-            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MAGAZ, "Magazzino", Gea.GBL_MAGAZ, True, True, False)
-            GarroNor.ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.ARTIC, "", "", True, True, False)
+            GarroNor.ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", Gea.GBL_MAGAZ, True, True, False)
+            GarroNor.ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
         End If
 
         Gea.SetComboBox_CausaleMagaz(ComboCausale)

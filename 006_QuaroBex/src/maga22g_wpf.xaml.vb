@@ -28,14 +28,14 @@ Public Class PurchaseLotWindow
 
         Me.CreaBarraMenu()
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, LormeTo.GEA_SetLinkTable.CliFor, "Fornitore", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, LormeTo.GEA_SetLinkTable.CodArt, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)
         Gea.SetComboBox_Variante(Me.ComboVariante)
         If Gea.GetGBL_VARIANTI() = False Then
             ' Hidden, not Collapsed, so the key row keeps its layout when variants are disabled.
             Me.PanelVariante.Visibility = System.Windows.Visibility.Hidden
         End If
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableMagaz, LormeTo.GEA_SetLinkTable.CliFor, "Magazzino Stoccaggio", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableMagaz, LormeTo.GEA_SetLinkTable.Anag, "Magazzino Stoccaggio", "", True, True, False)
 
         ' End and expiry dates are highlighted when they fall within the next 30 days.
         Me.DataFine.EvidenziaProssimaScadenza_Giorni = 30

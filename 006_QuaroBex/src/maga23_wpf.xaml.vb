@@ -34,8 +34,8 @@ Partial Public Class LottiProduzioneWindow
         AddHandler Me.UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
 
 
-        Call ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Articolo, "", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", True, True, False)
 
         Me.DateTimeDaDataEstr.DateValue = Conv(Now.Date.AddDays(-90), VariantType.Date, "")
         Me.DateTimeADataEstr.DateValue = Conv(Now.Date, VariantType.Date, "")

@@ -20,8 +20,8 @@ Partial Public Class LotEntryWindow
         UC_MenuBarPopup.SetControl(False, True, False)
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Articoli, "", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Fornitori, "Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
         AssociaControlli(ClsB_Base.Global.GlobalIOMode.PassValueToForm)
         ' Attached only after the initial binding, which sets up the quantity control for the
         ' loaded article itself.
