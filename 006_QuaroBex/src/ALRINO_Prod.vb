@@ -74,19 +74,19 @@ Module ALRINO_Prod
                     'RIGA ASSORTEddA NEL CONTENITORE DISPONIBILITA'
                     '-----------------------------------------------
                     Sql = "INSERT INTO FC_DISPONIBILITA (DC_PROGRRIGA, DC_DATADISP,DC_NUMERO,DC_ART,DC_VAR,DC_QTA,DC_QTA_TC,DC_QTAINIZ,DC_QTAINIZ_TC,DC_NOTE) VALUES ("
-                    Sql = Sql & CSQL(ProgrRiga, ConvSQL.Sistema) & ", "
+                    Sql = Sql & CSQL(ProgrRiga, ConvSQL.Lungo) & ", "
                     ' Stock rows are dated today with DC_NUMERO 0, and that zero is what labels an
                     ' allocation "Disponibile a magazzino". DC_QTAINIZ keeps the starting amount
                     ' while DC_QTA is consumed.
                     Sql = Sql & CSQL(Now.Date, ConvSQL.Data) & ", "
                     Sql = Sql & "0, "
-                    Sql = Sql & CSQL(Rsx.FieldValue("MM_CODART"), ConvSQL.Aperta) & ", "
-                    Sql = Sql & CSQL(Rsx.FieldValue("MM_VAR"), ConvSQL.Aperta) & ", "
+                    Sql = Sql & CSQL(Rsx.FieldValue("MM_CODART"), ConvSQL.Stringa) & ", "
+                    Sql = Sql & CSQL(Rsx.FieldValue("MM_VAR"), ConvSQL.Stringa) & ", "
                     Sql = Sql & CSQL(Rsx.FieldValue("GIAC"), ConvSQL.Numero) & ", "
-                    Sql = Sql & CSQL(giac, ConvSQL.Aperta) & ", "
+                    Sql = Sql & CSQL(giac, ConvSQL.Stringa) & ", "
                     Sql = Sql & CSQL(Rsx.FieldValue("GIAC"), ConvSQL.Numero) & ", "
-                    Sql = Sql & CSQL(giac, ConvSQL.Aperta) & ", "
-                    Sql = Sql & CSQL("' '", ConvSQL.Aperta) & ") "
+                    Sql = Sql & CSQL(giac, ConvSQL.Stringa) & ", "
+                    Sql = Sql & CSQL("' '", ConvSQL.Stringa) & ") "
 
                     Call ExecuteSQL(Sql)
 
@@ -112,8 +112,8 @@ Module ALRINO_Prod
             Sql = Sql & " INNER JOIN OR_TESTATA ON OR_TESTATA.TO_NUMERO = OR_DETTAGLIO.DO_NUMERO "
 
             Sql = Sql & " WHERE DO_QTA > DO_QTACONS "
-            Sql = Sql & " AND (TO_STATO <> " & CSQL(GBL_STATOORDINE_EVASO, ConvSQL.Aperta) & ") "
-            Sql = Sql & " AND TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_ORDFOR(), ConvSQL.Aperta)
+            Sql = Sql & " AND (TO_STATO <> " & CSQL(GBL_STATOORDINE_EVASO, ConvSQL.Stringa) & ") "
+            Sql = Sql & " AND TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_ORDFOR(), ConvSQL.Stringa)
 
             ' Delivery dates filter only when both bounds lie after 2001 and before 2100. Any
             ' other pair loads all open lines.
@@ -133,7 +133,7 @@ Module ALRINO_Prod
                 ' Lets the Windows Forms message loop run during long reads. This is skipped in a
                 ' web project.
                 If IsWebProject() = False Then
-                    Call Application.DoEvents()
+                    Call System.Windows.Forms.Application.DoEvents()
                 End If
 
                 Dim Data_PC As Date = Conv(Rsx.FieldValue("DO_DATAPCONS"), VariantType.Date)
@@ -163,16 +163,16 @@ Module ALRINO_Prod
                 ' table.
                 ProgrRiga = ProgrRiga + 1
                 Sql = "INSERT INTO FC_DISPONIBILITA (DC_PROGRRIGA, DC_DATADISP,DC_NUMERO,DC_ART,DC_VAR,DC_QTA,DC_QTA_TC,DC_QTAINIZ,DC_QTAINIZ_TC,DC_NOTE) VALUES ("
-                Sql = Sql & CSQL(ProgrRiga, ConvSQL.Sistema) & ", "
+                Sql = Sql & CSQL(ProgrRiga, ConvSQL.Lungo) & ", "
                 Sql = Sql & CSQL(Data_PC, ConvSQL.Data) & ", "
-                Sql = Sql & CSQL(Rsx.FieldValue("DO_NUMERO"), ConvSQL.Sistema) & ", "
-                Sql = Sql & CSQL(Rsx.FieldValue("DO_ART"), ConvSQL.Aperta) & ", "
-                Sql = Sql & CSQL(Rsx.FieldValue("DO_VAR"), ConvSQL.Aperta) & ", "
+                Sql = Sql & CSQL(Rsx.FieldValue("DO_NUMERO"), ConvSQL.Lungo) & ", "
+                Sql = Sql & CSQL(Rsx.FieldValue("DO_ART"), ConvSQL.Stringa) & ", "
+                Sql = Sql & CSQL(Rsx.FieldValue("DO_VAR"), ConvSQL.Stringa) & ", "
                 Sql = Sql & CSQL(QtaEvaderePrima, ConvSQL.Numero) & ", "
-                Sql = Sql & CSQL(QtaEvaderePrimaTC, ConvSQL.Aperta) & ", "
+                Sql = Sql & CSQL(QtaEvaderePrimaTC, ConvSQL.Stringa) & ", "
                 Sql = Sql & CSQL(QtaEvaderePrima, ConvSQL.Numero) & ", "
-                Sql = Sql & CSQL(QtaEvaderePrimaTC, ConvSQL.Aperta) & ", "
-                Sql = Sql & CSQL("' '", ConvSQL.Aperta) & ") "
+                Sql = Sql & CSQL(QtaEvaderePrimaTC, ConvSQL.Stringa) & ", "
+                Sql = Sql & CSQL("' '", ConvSQL.Stringa) & ") "
 
                 Call ExecuteSQL(Sql)
 
@@ -198,12 +198,12 @@ Module ALRINO_Prod
             Sql = Sql & " INNER JOIN OR_TESTATA ON OR_TESTATA.TO_NUMERO = OR_DETTAGLIO.DO_NUMERO "
 
             Sql = Sql & " WHERE DO_QTA > DO_QTACONS "
-            Sql = Sql & " AND (TO_STATO <> " & CSQL(GBL_STATOORDINE_EVASO, ConvSQL.Aperta) & ") "
-            Sql = Sql & " AND TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_ORDINE(), ConvSQL.Aperta)
+            Sql = Sql & " AND (TO_STATO <> " & CSQL(GBL_STATOORDINE_EVASO, ConvSQL.Stringa) & ") "
+            Sql = Sql & " AND TO_TIPO = " & CSQL(GetGBL_TIPOORDINE_ORDINE(), ConvSQL.Stringa)
 
             ' Filters on the external order number TO_NUMERO_ES. A value of 0 keeps all customer
             ' orders.
-            If OrdineCliente > 0 Then Sql = Sql & " AND TO_NUMERO_ES = " & CSQL(OrdineCliente, ConvSQL.Sistema)
+            If OrdineCliente > 0 Then Sql = Sql & " AND TO_NUMERO_ES = " & CSQL(OrdineCliente, ConvSQL.Lungo)
 
             If DaDataCons.Year > 2001 And ADataCons.Year < 2100 Then
                 Sql = Sql & " AND (DO_DATAPCONS BETWEEN " & CSQL(Conv(DaDataCons, VariantType.Date), ConvSQL.Data)
@@ -219,7 +219,7 @@ Module ALRINO_Prod
             Do While Rsx.Read()
 
                 If IsWebProject() = False Then
-                    Call Application.DoEvents()
+                    Call System.Windows.Forms.Application.DoEvents()
                 End If
 
                 Dim Data_PC As Date = Conv(Rsx.FieldValue("DO_DATAPCONS"), VariantType.Date)
@@ -244,15 +244,15 @@ Module ALRINO_Prod
                 'RIGA ASSORTEddA NEL CONTENITORE FABB. COMMESSE
                 '-----------------------------------------
                 Sql = "INSERT INTO FC_COMMESSE (OC_PROGRRIGA,OC_NUMERO,OC_ART,OC_VAR,OC_QTA,OC_QTA_TC,OC_DATADISP,OC_RIFER,OC_NOTE) VALUES ("
-                Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Sistema) & ", "
-                Sql = Sql & CSQL(Rsx.FieldValue("DO_NUMERO"), ConvSQL.Sistema) & ", "
-                Sql = Sql & CSQL(Rsx.FieldValue("DO_ART"), ConvSQL.Aperta) & ", "
-                Sql = Sql & CSQL(Rsx.FieldValue("DO_VAR"), ConvSQL.Aperta) & ", "
+                Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Lungo) & ", "
+                Sql = Sql & CSQL(Rsx.FieldValue("DO_NUMERO"), ConvSQL.Lungo) & ", "
+                Sql = Sql & CSQL(Rsx.FieldValue("DO_ART"), ConvSQL.Stringa) & ", "
+                Sql = Sql & CSQL(Rsx.FieldValue("DO_VAR"), ConvSQL.Stringa) & ", "
                 Sql = Sql & CSQL(QtaDispo, ConvSQL.Numero) & ", "
-                Sql = Sql & CSQL(QtaDispoTC, ConvSQL.Aperta) & ", "
+                Sql = Sql & CSQL(QtaDispoTC, ConvSQL.Stringa) & ", "
                 Sql = Sql & CSQL(Data_PC, ConvSQL.Data) & ", "
-                Sql = Sql & CSQL(" ", ConvSQL.Aperta) & ", "
-                Sql = Sql & CSQL(" ", ConvSQL.Aperta) & ") "
+                Sql = Sql & CSQL(" ", ConvSQL.Stringa) & ", "
+                Sql = Sql & CSQL(" ", ConvSQL.Stringa) & ") "
 
                 Call ExecuteSQL(Sql)
 
@@ -283,7 +283,7 @@ Module ALRINO_Prod
                 ' found by their translated label, so this text must stay identical to the
                 ' OC_RIFER written for components below. Level 1 reads every row, which at that
                 ' point are only customer order lines.
-                If Liv > 1 Then Sql = Sql & " WHERE OC_RIFER = " & CSQL(Traduci("Appr.Componenti Liv.") & CStr(Liv - 1), ConvSQL.Aperta) & " "
+                If Liv > 1 Then Sql = Sql & " WHERE OC_RIFER = " & CSQL(Traduci("Appr.Componenti Liv.") & CStr(Liv - 1), ConvSQL.Stringa) & " "
                 Sql = Sql & " ORDER BY OC_DATADISP, OC_NUMERO"
 
                 RigaInseriteCommesse = 0
@@ -296,7 +296,7 @@ Module ALRINO_Prod
                 Do While RsCom.EOF = False And RsCom.BOF = False
 
                     If IsWebProject() = False Then
-                        Call Application.DoEvents()
+                        Call System.Windows.Forms.Application.DoEvents()
                     End If
 
                     Dim CompLiv As String = ""
@@ -393,21 +393,21 @@ denonew:
                                                     '-----------------------------------------
 
                                                     Sql = "INSERT INTO FC_COMMESSE (OC_PROGRRIGA,OC_NUMERO,OC_ART,OC_VAR,OC_QTA,OC_QTA_TC,OC_DATADISP,OC_RIFER,OC_NOTE) VALUES ("
-                                                    Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Sistema) & ", "
-                                                    Sql = Sql & CSQL(RsCom.FieldValue("OC_NUMERO"), ConvSQL.Sistema) & ", "
-                                                    Sql = Sql & CSQL(RigaBase.CodFiglio, ConvSQL.Aperta) & ", "
-                                                    Sql = Sql & CSQL(RigaBase.VarFiglio, ConvSQL.Aperta) & ", "
+                                                    Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Lungo) & ", "
+                                                    Sql = Sql & CSQL(RsCom.FieldValue("OC_NUMERO"), ConvSQL.Lungo) & ", "
+                                                    Sql = Sql & CSQL(RigaBase.CodFiglio, ConvSQL.Stringa) & ", "
+                                                    Sql = Sql & CSQL(RigaBase.VarFiglio, ConvSQL.Stringa) & ", "
                                                     Sql = Sql & CSQL(Qta.Qta, ConvSQL.Numero) & ", "
-                                                    Sql = Sql & CSQL(Qta.Qta_TC, ConvSQL.Aperta) & ", "
+                                                    Sql = Sql & CSQL(Qta.Qta_TC, ConvSQL.Stringa) & ", "
                                                     Sql = Sql & CSQL(DataAppo1, ConvSQL.Data, True) & ", "
-                                                    Sql = Sql & CSQL(Traduci("Appr.Componenti Liv.") & CStr(Liv), ConvSQL.Aperta) & ", "
+                                                    Sql = Sql & CSQL(Traduci("Appr.Componenti Liv.") & CStr(Liv), ConvSQL.Stringa) & ", "
                                                     ' Components of level 1 have a blank OC_NOTE. Deeper
                                                     ' ones record the parent code, which later appears
                                                     ' in parentheses in the availability notes.
                                                     If Liv = 1 Then
-                                                        Sql = Sql & CSQL("", ConvSQL.Aperta) & ") "
+                                                        Sql = Sql & CSQL("", ConvSQL.Stringa) & ") "
                                                     Else
-                                                        Sql = Sql & CSQL(CodArt, ConvSQL.Aperta) & ") "
+                                                        Sql = Sql & CSQL(CodArt, ConvSQL.Stringa) & ") "
                                                     End If
 
                                                     Call ExecuteSQL(Sql)
@@ -456,22 +456,22 @@ denonew2:
                                             '-----------------------------------------
 
                                             Sql = "INSERT INTO FC_COMMESSE (OC_PROGRRIGA,OC_NUMERO,OC_ART,OC_VAR,OC_QTA,OC_QTA_TC,OC_DATADISP,OC_RIFER,OC_NOTE) VALUES ("
-                                            Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Sistema) & ", "
-                                            Sql = Sql & CSQL(RsCom.FieldValue("OC_NUMERO"), ConvSQL.Sistema) & ", "
-                                            Sql = Sql & CSQL(DistintaBaseMA.CodFiglio, ConvSQL.Aperta) & ", "
-                                            Sql = Sql & CSQL("", ConvSQL.Aperta) & ", "
+                                            Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Lungo) & ", "
+                                            Sql = Sql & CSQL(RsCom.FieldValue("OC_NUMERO"), ConvSQL.Lungo) & ", "
+                                            Sql = Sql & CSQL(DistintaBaseMA.CodFiglio, ConvSQL.Stringa) & ", "
+                                            Sql = Sql & CSQL("", ConvSQL.Stringa) & ", "
                                             ' Plain bills carry no variant and no grid. Quantity
                                             ' is the parent remainder times the bill quantity, and
                                             ' the same number is also stored as text. For example,
                                             ' 4 left and 2.5 per piece give 10 and "10".
                                             Sql = Sql & CSQL(Conv(QtaDispo, VariantType.Single) * DistintaBaseMA.Qta, ConvSQL.Numero) & ", "
-                                            Sql = Sql & CSQL(Conv(Conv(QtaDispo, VariantType.Single) * DistintaBaseMA.Qta, VariantType.String), ConvSQL.Aperta) & ", "
+                                            Sql = Sql & CSQL(Conv(Conv(QtaDispo, VariantType.Single) * DistintaBaseMA.Qta, VariantType.String), ConvSQL.Stringa) & ", "
                                             Sql = Sql & CSQL(DataAppo1, ConvSQL.Data, True) & ", "
-                                            Sql = Sql & CSQL(Traduci("Appr.Componenti Liv.") & CStr(Liv), ConvSQL.Aperta) & ", "
+                                            Sql = Sql & CSQL(Traduci("Appr.Componenti Liv.") & CStr(Liv), ConvSQL.Stringa) & ", "
                                             If Liv = 1 Then
-                                                Sql = Sql & CSQL("", ConvSQL.Aperta) & ") "
+                                                Sql = Sql & CSQL("", ConvSQL.Stringa) & ") "
                                             Else
-                                                Sql = Sql & CSQL(CodArt, ConvSQL.Aperta) & ") "
+                                                Sql = Sql & CSQL(CodArt, ConvSQL.Stringa) & ") "
                                             End If
 
                                             Call ExecuteSQL(Sql)
@@ -557,8 +557,8 @@ denonew2:
 
             Sql = "SELECT * FROM FC_DISPONIBILITA " &
                     " WHERE 0 = 0"
-            Sql = Sql & " AND DC_ART = " & CSQL(DBM.FieldValue("OC_ART"), ConvSQL.Aperta) & " "
-            Sql = Sql & " AND DC_VAR = " & CSQL(DBM.FieldValue("OC_VAR"), ConvSQL.Aperta) & " "
+            Sql = Sql & " AND DC_ART = " & CSQL(DBM.FieldValue("OC_ART"), ConvSQL.Stringa) & " "
+            Sql = Sql & " AND DC_VAR = " & CSQL(DBM.FieldValue("OC_VAR"), ConvSQL.Stringa) & " "
             Sql = Sql & " AND DC_DATADISP <= " & CSQL(DBM.FieldValue("OC_DATADISP"), ConvSQL.Data) & " "
 
             ' Exhausted sources are skipped. This filter only sees amounts saved by earlier calls,
@@ -577,7 +577,7 @@ denonew2:
                 If QTA <= 0 Then Exit Do
 
                 If IsWebProject() = False Then
-                    Call Application.DoEvents()
+                    Call System.Windows.Forms.Application.DoEvents()
                 End If
 
                 Qta_TC_Grilla = QTA
@@ -620,12 +620,12 @@ denonew2:
                     UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse += 1
 
                     Sql = "INSERT INTO FC_COMMESSE (OC_PROGRRIGA,OC_NUMERO,OC_ART,OC_VAR,OC_QTA,OC_QTA_TC,OC_DATADISP,OC_RIFER,OC_NOTE) VALUES ("
-                    Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Sistema) & ", "
-                    Sql = Sql & CSQL(DBM.FieldValue("OC_NUMERO"), ConvSQL.Sistema) & ", "
-                    Sql = Sql & CSQL(DBM.FieldValue("OC_ART"), ConvSQL.Aperta) & ", "
-                    Sql = Sql & CSQL(DBM.FieldValue("OC_VAR"), ConvSQL.Aperta) & ", "
+                    Sql = Sql & CSQL(UCWPF_SLV_CalcolaFabbisogno_ProgrRiga_Commesse, ConvSQL.Lungo) & ", "
+                    Sql = Sql & CSQL(DBM.FieldValue("OC_NUMERO"), ConvSQL.Lungo) & ", "
+                    Sql = Sql & CSQL(DBM.FieldValue("OC_ART"), ConvSQL.Stringa) & ", "
+                    Sql = Sql & CSQL(DBM.FieldValue("OC_VAR"), ConvSQL.Stringa) & ", "
                     Sql = Sql & CSQL(QtaDispo, ConvSQL.Numero) & ", "
-                    Sql = Sql & CSQL(QtaDispoTC, ConvSQL.Aperta) & ", "
+                    Sql = Sql & CSQL(QtaDispoTC, ConvSQL.Stringa) & ", "
                     Sql = Sql & CSQL(DBM.FieldValue("OC_DATADISP"), ConvSQL.Data) & ", "
 
                     Dim Note As String = ""
@@ -642,8 +642,8 @@ denonew2:
                     End If
                     Note = ConvSSFixedLength(Note, 50)
 
-                    Sql = Sql & CSQL(Note, ConvSQL.Aperta) & ", "
-                    Sql = Sql & CSQL(" ", ConvSQL.Aperta) & ") "
+                    Sql = Sql & CSQL(Note, ConvSQL.Stringa) & ", "
+                    Sql = Sql & CSQL(" ", ConvSQL.Stringa) & ") "
 
                     Call ExecuteSQL(Sql)
 
@@ -738,7 +738,7 @@ denonew2:
         Sql = ""
         SqlJ = ""
         SqlJ = SqlJ & " WHERE 0 = 0"
-        If Conv(SoloOrdine, VariantType.Long) > 0 Then SqlJ = SqlJ & " AND OR_TESTATA.TO_NUMERO_ES = " & CSQL(Conv(SoloOrdine, VariantType.Long), ConvSQL.Sistema)
+        If Conv(SoloOrdine, VariantType.Long) > 0 Then SqlJ = SqlJ & " AND OR_TESTATA.TO_NUMERO_ES = " & CSQL(Conv(SoloOrdine, VariantType.Long), ConvSQL.Lungo)
         SqlJ = SqlJ & " ORDER BY OC_NUMERO, OC_ART"
 
         Sql = "SELECT FC_COMMESSE.*, OR_TESTATA.TO_NUMERO_ES, MA_ANAG.MA_DESCRI" &
@@ -780,11 +780,11 @@ denonew2:
         Sql = ""
         SqlJ = ""
         SqlJ = SqlJ & " WHERE 0 = 0"
-        If Conv(SoloOrdine, VariantType.Long) > 0 Then SqlJ = SqlJ & " AND OR_TESTATA.TO_NUMERO_ES = " & CSQL(Conv(SoloOrdine, VariantType.Long), ConvSQL.Sistema)
-        SqlJ = SqlJ & " AND OC_RIFER LIKE " & CSQL(Traduci("Non presente a magazzino"), ConvSQL.Aperta, True)
+        If Conv(SoloOrdine, VariantType.Long) > 0 Then SqlJ = SqlJ & " AND OR_TESTATA.TO_NUMERO_ES = " & CSQL(Conv(SoloOrdine, VariantType.Long), ConvSQL.Lungo)
+        SqlJ = SqlJ & " AND OC_RIFER LIKE " & CSQL(Traduci("Non presente a magazzino"), ConvSQL.Stringa, True)
         ' Rows without a supplier are excluded. This includes rows with no MA_ANAG match, since a
         ' NULL never passes <>.
-        SqlJ = SqlJ & " AND MA_ANAG.MA_FORN <> " & CSQL("", ConvSQL.Aperta)
+        SqlJ = SqlJ & " AND MA_ANAG.MA_FORN <> " & CSQL("", ConvSQL.Stringa)
         SqlJ = SqlJ & " ORDER BY MA_ANAG.MA_FORN, OC_NUMERO, OC_ART"
 
         Sql = "SELECT FC_COMMESSE.*, OR_TESTATA.TO_NUMERO_ES, MA_ANAG.MA_DESCRI, MA_ANAG.MA_FORN" &

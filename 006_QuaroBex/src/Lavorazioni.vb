@@ -172,7 +172,7 @@ Public Class Lavorazioni
 
         ' Field metadata is refreshed for the current row so the list view columns match the row
         ' fields.
-        TrattaDettagliListaCampi(ClsB_Base.DBClass.TipoTrattaCampi.AggiornaCampi, Lavorazioni_Riga_Current)
+        TrattaDettagliListaCampi(ClsB_Base.DBClass.TipoTrattaCampi.LoadGridWpf_AddColumn, Lavorazioni_Riga_Current)
 
     End Sub
 
@@ -431,7 +431,7 @@ Public Class Lavorazioni
 
                 ' Key columns are only listed for AggiornaCampi. On write they are forced from the
                 ' header in SaveLavorazioni_Righe.
-                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.AggiornaCampi Then
+                If TIPO = ClsB_Base.DBClass.TipoTrattaCampi.LoadGridWpf_AddColumn Then
                     TrattaDettagliCampi(TIPO, ListFields_Details, "DM_MACCHINA", Nothing, Nothing, 4, "?")
                     TrattaDettagliCampi(TIPO, ListFields_Details, "DM_CODART", Nothing, Nothing, 18, "?")
                     TrattaDettagliCampi(TIPO, ListFields_Details, "DM_DATAMOV", Nothing, Nothing, 10, "?")
@@ -712,18 +712,18 @@ Public Class Lavorazioni
     '*********************************************************
     Protected Overrides Sub Print_LoadModuleCollection_Detail_DefaultValue(ByVal CM As ClsB_Base.DbClass_Module, ByVal NameOfPrint As String)
         SetPrintFieldValue("DETAIL.DM_MINLAV", 1, 0, 0, 0, , , 6, "Minuti", , , , , , , , , , True, True)
-        SetPrintFieldValue("DETAIL.DM_PROGRAMMA", 2, , , , , , 20, "Programma", , , , , , , , , , True, True)
-        SetPrintFieldValue("DETAIL.DM_LUNGH", 3, , , , , , 10, "Lungh.(mm)", , , , , , , , , , True, False)
-        SetPrintFieldValue("DETAIL.DM_LARGH", 4, , , , , , 10, "Largh.(mm)", , , , , , , , , , True, False)
-        SetPrintFieldValue("DETAIL.DM_ALT", 5, , , , , , 10, "Alt.(mm)", , , , , , , , , , True, False)
-        SetPrintFieldValue("DETAIL.DM_PESO", 6, , , , , , 8, "Peso Kg.", , , , , , , , , , True, False)
-        SetPrintFieldValue("DETAIL.DM_NOTE", 7, , , , , , 20, "Note", , , , , , , , , , True, True)
+        SetPrintFieldValue("DETAIL.DM_PROGRAMMA", 2, 0, 0, 0, , , 20, "Programma", , , , , , , , , , True, True)
+        SetPrintFieldValue("DETAIL.DM_LUNGH", 3, 0, 0, 0, , , 10, "Lungh.(mm)", , , , , , , , , , True, False)
+        SetPrintFieldValue("DETAIL.DM_LARGH", 4, 0, 0, 0, , , 10, "Largh.(mm)", , , , , , , , , , True, False)
+        SetPrintFieldValue("DETAIL.DM_ALT", 5, 0, 0, 0, , , 10, "Alt.(mm)", , , , , , , , , , True, False)
+        SetPrintFieldValue("DETAIL.DM_PESO", 6, 0, 0, 0, , , 8, "Peso Kg.", , , , , , , , , , True, False)
+        SetPrintFieldValue("DETAIL.DM_NOTE", 7, 0, 0, 0, , , 20, "Note", , , , , , , , , , True, True)
 
 
-        SetPrintFieldValue("DETAIL.DM_CODPROD", , , , , , , 18, "Cod.Articolo", , , , , , , , , , True, True)
-        SetPrintFieldValue("DETAIL.DM_VARPROD", , , , , , , 4, "Var.", , , , , , , , , , True, True)
-        SetPrintFieldValue("DETAIL.DM_UNMIS", , , , , , , 3, "U.M", , , , , , , , , , True, True)
-        SetPrintFieldValue("DETAIL.DM_QTA", , , , , , , 6, "Quant.", , , , , , , , , , True, False)
+        SetPrintFieldValue("DETAIL.DM_CODPROD", 0, 0, 0, 0, , , 18, "Cod.Articolo", , , , , , , , , , True, True)
+        SetPrintFieldValue("DETAIL.DM_VARPROD", 0, 0, 0, 0, , , 4, "Var.", , , , , , , , , , True, True)
+        SetPrintFieldValue("DETAIL.DM_UNMIS", 0, 0, 0, 0, , , 3, "U.M", , , , , , , , , , True, True)
+        SetPrintFieldValue("DETAIL.DM_QTA", 0, 0, 0, 0, , , 6, "Quant.", , , , , , , , , , True, False)
 
     End Sub
 

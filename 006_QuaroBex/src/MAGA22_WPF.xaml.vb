@@ -259,7 +259,7 @@ Partial Public Class PurchaseLotWindow2
     End Sub
 
 
-    Function VerificaPresenzaCampiChiave(ByVal DRV As Data.DataRowView) As Boolean
+    Function VerificaPresenzaCampiChiave(ByVal DRV As System.Data.DataRowView) As Boolean
         Try
             Dim T As String = Conv(DRV("MA_CODART"), VT.Stringa)
             T = Conv(DRV("MA_CODFORN"), VT.Stringa)

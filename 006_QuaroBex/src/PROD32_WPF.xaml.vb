@@ -105,7 +105,7 @@ Public Class SupplierOrderStatusWindow
         '----DOCUMENTI
         '-----------------------------------------------------
         Stringa = TxtNOrdine.Text
-        If Stringa <> "" Then ComponiSELEZ = ComponiSELEZ & " AND TO_NUMERO_ES = " & CSQL(Stringa, ConvSQL.Doc)
+        If Stringa <> "" Then ComponiSELEZ = ComponiSELEZ & " AND TO_NUMERO_ES = " & CSQL(Stringa, ConvSQL.Stringa)
         Stringa = TxtVsRif.Text
         If Stringa <> "" Then ComponiSELEZ = ComponiSELEZ & " AND TO_VSRIF = " & CSQL(Stringa, ConvSQL.Text)
 

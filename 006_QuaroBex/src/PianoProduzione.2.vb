@@ -63,9 +63,9 @@ Partial Public Class PianoProduzione
                                 Dim WSQL As String = ""
                                 WSQL = WSQL & "UPDATE OR_DETTAGLIO "
                                 WSQL = WSQL & " SET DO_QTALAN = " & ClsB_Base.DBFunct.CSQL(W_QtaImpegnato, ClsB_Base.ConvSQL.Table_Decimal, False) & ", "
-                                WSQL = WSQL & " DO_QTALAN_TC = " & ClsB_Base.DBFunct.CSQL(s_QTA_TC, ClsB_Base.ConvSQL.Table_String_Trim, False) & " "
+                                WSQL = WSQL & " DO_QTALAN_TC = " & ClsB_Base.DBFunct.CSQL(s_QTA_TC, ClsB_Base.ConvSQL.Stringa, False) & " "
                                 WSQL = WSQL & " WHERE DO_NUMERO = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.RifOrd, ClsB_Base.ConvSQL.Table_Number, False)
-                                WSQL = WSQL & " AND DO_ART = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.Art, ClsB_Base.ConvSQL.Table_String_Trim, False)
+                                WSQL = WSQL & " AND DO_ART = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.Art, ClsB_Base.ConvSQL.Stringa, False)
                                 WSQL = WSQL & " AND DO_QTA = " & ClsB_Base.DBFunct.CSQL(ss_QTA, ClsB_Base.ConvSQL.Table_Decimal, False)
                                 Dim Wrec As Long = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
 
@@ -74,7 +74,7 @@ Partial Public Class PianoProduzione
                                 ' the user is warned to set the quantity by hand, since the order
                                 ' may hold several lines that match.
                                 If Wrec Then
-                                    WSQL = WSQL & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Table_String_Trim, False)
+                                    WSQL = WSQL & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Stringa, False)
                                     WSQL = WSQL & " AND DO_DATAPCONS = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.DataConsegnaOrdine, ClsB_Base.ConvSQL.Table_Date, False)
                                     Wrec = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
                                     If Wrec Then Call ClsB_Base.Global.Messaggio(WSegnalAttenzione, "", True, False, False)
@@ -94,13 +94,13 @@ Partial Public Class PianoProduzione
                                 Dim WSQL As String = ""
                                 WSQL = WSQL & "UPDATE OR_DETTAGLIO "
                                 WSQL = WSQL & " SET DO_QTAPRO = " & ClsB_Base.DBFunct.CSQL(W_QtaPronta, ClsB_Base.ConvSQL.Table_Decimal, False) & ", "
-                                WSQL = WSQL & " DO_QTAPRO_TC = " & ClsB_Base.DBFunct.CSQL(W_QtaPronta_TC, ClsB_Base.ConvSQL.Table_String_Trim, False) & " "
+                                WSQL = WSQL & " DO_QTAPRO_TC = " & ClsB_Base.DBFunct.CSQL(W_QtaPronta_TC, ClsB_Base.ConvSQL.Stringa, False) & " "
                                 WSQL = WSQL & " WHERE DO_NUMERO = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.RifOrd, ClsB_Base.ConvSQL.Table_Number, False)
-                                WSQL = WSQL & " AND DO_ART = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.Art, ClsB_Base.ConvSQL.Table_String_Trim, False)
+                                WSQL = WSQL & " AND DO_ART = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.Art, ClsB_Base.ConvSQL.Stringa, False)
                                 WSQL = WSQL & " AND DO_QTA = " & ClsB_Base.DBFunct.CSQL(ss_QTA, ClsB_Base.ConvSQL.Table_Decimal, False)
                                 Dim Wrec As Long = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
                                 If Wrec Then
-                                    WSQL = WSQL & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Table_String_Trim, False)
+                                    WSQL = WSQL & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Stringa, False)
                                     WSQL = WSQL & " AND DO_DATAPCONS = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.DataConsegnaOrdine, ClsB_Base.ConvSQL.Table_Date, False)
                                     Wrec = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
                                     If Wrec Then Call ClsB_Base.Global.Messaggio(WSegnalAttenzione, "", True, False, False)

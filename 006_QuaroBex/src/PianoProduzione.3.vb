@@ -16,7 +16,7 @@ Partial Public Class PianoProduzione
         ' The main file is named PP_<plan number>.CSV, so exporting the same plan again writes to
         ' the same path.
         W_NomeFileCSV = Global_Auto.GetPath_Archivio("PRODUZ") & "\" & Gea.GED_AddPref2FileName() & "PP_" & Me.Numero & ".CSV"
-        Dim W_Prodotto As QuaroBex.PianiProduzione_Riga
+        Dim W_Prodotto As Global.QuaroBex.PianiProduzione_Riga
         W_row = 0
         Dim W_Lista As New ArrayList
 
@@ -142,7 +142,7 @@ Partial Public Class PianoProduzione
 
         Global_Auto.ClearCollection(w_Lista)
 
-        Dim w_Prodotto As QuaroBex.PianiProduzione_Simula_RigaDaOrdinare
+        Dim w_Prodotto As Global.QuaroBex.PianiProduzione_Simula_RigaDaOrdinare
         For Each w_Prodotto In PianiProduzione_Simula_RigheDaOrdinare
             Try
                 ' Rows with nothing to buy are skipped here and again when the rows are built, so
