@@ -150,7 +150,7 @@ Partial Public Class PianoProduzione
 
         ' Returns 0 unless a validation error was recorded.
         If ValidateOnError Then
-            Salva_ValidaClasse = MaskValidateResult.ErrorsFindInvalidate
+            Salva_ValidaClasse = SalvaValidateResult.ERROR
         End If
     End Function
 
@@ -180,7 +180,7 @@ Partial Public Class PianoProduzione
         End Select
 
         If ValidateOnError Then
-            Salva_ValidaClasseDettagli = MaskValidateResult.ErrorsFindInvalidate
+            Salva_ValidaClasseDettagli = SalvaValidateResult.ERROR
         End If
     End Function
 

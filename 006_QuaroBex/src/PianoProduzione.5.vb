@@ -16,7 +16,7 @@ Partial Public Class PianoProduzione
                 SetPrintFieldValue(Table & ".TM_DATA", 1 + 3, 1, 6.8, 1.8, 0, 1, 0, "Data")
                 SetPrintFieldValue(Table & ".TM_DESCRI", 4 + 3, 1, 19.5, 1.8, 0, 1, 0, "Descrizione Piano Produzione")
 
-                SetPrintFieldValue("COLL.DETAILSPACE", 1, 2, 19.5, 25.8, 0, 100, 0, "RIGHE", DbClass_Module_Struct_Type.NoCampo, False, "", 8, True)
+                SetPrintFieldValue("COLL.DETAILSPACE", 1, 2, 19.5, 25.8, 0, 100, 0, "RIGHE", DbClass_Module_Struct_Type.Text, False, "", 8, True)
 
         End Select
 

@@ -47,12 +47,12 @@ Partial Public Class PianoProduzione
 
                                     Dim CodComp As String = CStr(Conv(DB.CodFiglio, VariantType.String))
                                     Dim VarComp As String = CStr(Conv(DB.VarFiglio, VariantType.String))
-                                    Dim Qta_Nec As BRINEBEX_Quantita
+                                    Dim Qta_Nec As GEA_Quantita
                                     Qta_Nec.Qta = CSng(Arrotonda(DB.Qta * Q))
                                     Qta_Nec.Qta_TC = Gea.GEAQTA_Moltiplica(DB.Qta_TC, Q)
                                     Qta_Nec.UnMis = o.QtaDaProdurre.UnMis
                                     Dim Qta_Lav As Single = CSng(Conv(CampoMemoRigaColonna(o.QtaGiaInLav.Qta_TC, riga, colonna), VariantType.Single))
-                                    Dim Qta_LavGE As BRINEBEX_Quantita
+                                    Dim Qta_LavGE As GEA_Quantita
                                     Qta_LavGE.Qta = CSng(Arrotonda(DB.Qta * Qta_Lav))
                                     Qta_LavGE.Qta_TC = Gea.GEAQTA_Moltiplica(DB.Qta_TC, Qta_Lav)
                                     Qta_LavGE.UnMis = o.QtaDaProdurre.UnMis
@@ -71,14 +71,14 @@ Partial Public Class PianoProduzione
                     If MagDB.ScaricareComponente Then
                         Dim CodComp As String = CStr(Conv(MagDB.CodFiglio, VariantType.String))
                         Dim QtaComp As Single = CSng(Conv(MagDB.Qta, VariantType.Single))
-                        Dim QtaComp_BRINEBEX As BRINEBEX_Quantita = Gea.GEAQTA_Moltiplica(o.QtaDaProdurre, QtaComp)
-                        Dim QtaLav_BRINEBEX As BRINEBEX_Quantita = Gea.GEAQTA_Moltiplica(o.QtaGiaInLav, QtaComp)
+                        Dim QtaComp_BRINEBEX As GEA_Quantita = Gea.GEAQTA_Moltiplica(o.QtaDaProdurre, QtaComp)
+                        Dim QtaLav_BRINEBEX As GEA_Quantita = Gea.GEAQTA_Moltiplica(o.QtaGiaInLav, QtaComp)
                         Simula_AggiungiComponente(CodComp, "", QtaComp_BRINEBEX, QtaLav_BRINEBEX, o.DataScad, o.RifOrd, ggProd, TipoMagazDaAnalizzarePerApprov)
                     End If
                 Next
 
             ElseIf Mag.HasCiclo And Conv(Mag.Cicli_Deriv_Cod, VariantType.String) <> "" Then
-                Dim NecDeriv As New BRINEBEX_Quantita
+                Dim NecDeriv As New GEA_Quantita
                 NecDeriv.Qta = CSng(Conv(Mag.Cicli_Deriv_Qta, VariantType.Single))
                 NecDeriv.Qta_TC = CStr(Conv(Mag.Cicli_Deriv_Qta, VariantType.String))
                 Simula_AddQtaNecessaria(CStr(Conv(Mag.Cicli_Deriv_Cod, VariantType.String)),
@@ -156,7 +156,7 @@ Partial Public Class PianoProduzione
 
                     Dim Art As String = o.Art
                     Dim Var As String = LastVar
-                    Dim Qta As BRINEBEX_Quantita = o.QtaDaProdurre
+                    Dim Qta As GEA_Quantita = o.QtaDaProdurre
                     If IterCiclo = 1 Then
                         If Mag.HasDistintaBase Then
                             Art = o.Art

@@ -143,7 +143,7 @@ Partial Public Class PianoProduzione
         _DBReader.Close()
         _DBReader = Nothing
 
-        TrattaDettagliListaCampi(TipoTrattaCampi.Intestazione_ComboBox, PianiProduzione_Riga_Current)
+        TrattaDettagliListaCampi(TipoTrattaCampi.LoadListViewCaption, PianiProduzione_Riga_Current)
 
     End Sub
 

@@ -135,7 +135,7 @@ Partial Public Class PianoProduzione
             End Try
         Catch ex As Exception
             ' This log is reached only when setting up the columns or triggers fails.
-            Dim Log As ClsB_Base.Log = New ClsB_Base.Log("Caricata ListView Stato Avanzamento Piano Produzione. Oggetto " & Me.GetType.ToString, ClsB_Base.Log.LogType.STANDARD)
+            Dim Log As ClsB_Base.Log = New ClsB_Base.Log("Caricata ListView Stato Avanzamento Piano Produzione. Oggetto " & Me.GetType.ToString, ClsB_Base.Log.LogType.LTInfo)
         End Try
     End Sub
 

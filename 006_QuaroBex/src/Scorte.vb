@@ -124,7 +124,7 @@ Public Class Scorte
         ' Both checks run first, so every missing key part is reported before the error is
         ' returned.
         If Me.ValidateOnError Then
-            Salva_ValidaClasse = ClsB_Base.DBClass.DBClassReturn.ERRORVALIDATION
+            Salva_ValidaClasse = ClsB_Base.DBClass.SalvaValidateResult.ERROR
 
         Else
 
