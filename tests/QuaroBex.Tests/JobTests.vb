@@ -7,7 +7,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub ProcessingJob_IsSavedWithItsRowsAndItsStockMovement()
+    Public Sub ProcessingJob_IsSavedWithItsRowAndBooksItsStockMovement()
         Gea.GBL_MAGAZ = "MAG01"
         Gea.GBL_CAUSALI_LAVORAZIONE = "LA"
         TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO, TA_SCARICO) VALUES ('LA', 'Lavorazione', 1, 1)")
