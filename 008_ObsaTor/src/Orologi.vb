@@ -51,7 +51,7 @@ Public Class Orologi
 
         ' TA_COD is the primary key. The same code is handed to the maintenance window as its key,
         ' so both always refer to the current record.
-        TrattaCampi(TIPO, ListPrimaryKeys, "TA_COD", _Codice, "", 100,,,, True)
+        TrattaCampi(TIPO, ListPrimaryKeys, "TA_COD", _Codice, "", 100)
         WindowGestione_PKey = _Codice
 
     End Sub

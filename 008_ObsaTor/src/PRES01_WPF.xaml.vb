@@ -81,7 +81,7 @@ Partial Public Class EmployeeWindow
         ' surname and RagSoc2 the first name.
         Me.UC_DatiAnag1.LabelRagSoc.Text = "Cognome e Nome"
         '----------------------------------------------------------------
-        Call Me.SuperTextFoto.SetControl(UCWPF_SuperText.TypeOfText.SelectFile, "Seleziona Logo", [Global].GlobalFileType.Image, Nothing)
+        Call Me.SuperTextFoto.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona Logo", [Global].GlobalFileType.Image, Nothing)
         '----------------------------------------------------------------
         Call AssociaControlliKey([Global].GlobalIOMode.OUTPUT)
         ' Runs after every combo has been filled, so the stored codes have items to match when

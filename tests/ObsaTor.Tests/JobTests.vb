@@ -115,7 +115,7 @@ Public Class JobTests
         Dim C As New Curricula()
         C.Nome = "Mario Rossi"
         C.EMail = "mario@example.com"
-        Assert.Equal(0, C.Salva())
+        Assert.Equal(0, C.Salva(False))
         Dim Cod As String = CStr(Exec("SELECT CV_Codice FROM CV_ANAGCAND"))
         Assert.NotEqual("", Cod)
         Assert.Equal("Mario Rossi", New Curricula(Cod).Nome)
@@ -123,7 +123,7 @@ Public Class JobTests
         Dim D As New Curricula()
         D.Nome = "Anna Bianchi"
         D.EMail = "anna @example.com"
-        Assert.NotEqual(0, D.Salva())
+        Assert.NotEqual(0, D.Salva(False))
         Assert.Equal(1L, CLng(Exec("SELECT COUNT(*) FROM CV_ANAGCAND")))
     End Sub
 

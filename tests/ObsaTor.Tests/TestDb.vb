@@ -22,6 +22,7 @@ Module TestDb
         ClsB_Base.Global.APPLICATION_DBCONNSTRING = ConnString
         ClsB_Base.DBFunct.SetTIPODB(ConnString)
         Gea.GBL_DATAULTACQ = #1/1/2000#
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")   ' dates as the program writes them
     End Sub
 
     Public Function Exec(ByVal Sql As String, ByVal ParamArray Values() As Object) As Object
