@@ -15,7 +15,7 @@ Partial Public Class BudgetProjectsWindow
     Private Sub BUDG11_WPF_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GlobalF35.SetWindow(Me, "Budget Progetti", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.TYPE_MENU_FINESTRA_ELENCO, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         '--- Eventi necessari per le righe che il MenuBar mette a disposizione
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -23,8 +23,8 @@ Partial Public Class BudgetProjectsWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
         Gea.SetComboBox_Progetto(ComboProgetto)
-        ALRINO.SetLinkTables(LinkTableCli, GEA_SetLinkTable.TYPE_GCLI_WPF, "Cliente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.TYPE_GCLI_WPF, "Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCli, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
         Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
         Gea.SetComboBox_Dipendente(ComboDipendente)
         CheckBoxScadenzeAperte.IsChecked = True
@@ -32,7 +32,7 @@ Partial Public Class BudgetProjectsWindow
         DateTimePicker_ADataScad.DateValue = Conv("31/12/2100", VariantType.Date, "")
         LottoKey = LottoKey.GetKeyDefaultValue()
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", GlobalFileType.NESSUNO, New Budget(Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.NESSUNO, New Budget(Nothing, Nothing))
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", GlobalLanguage.LINGUA_DEFAULT, True, True, False)
             SuperTextComandoSQL.ToolTip = Traduci("Permette di eseguire una selezione personalizzata inserendo direttamente il comando SQL", GlobalLanguage.LINGUA_DEFAULT, True, True, False) & vbNewLine &
@@ -132,27 +132,27 @@ Partial Public Class BudgetProjectsWindow
         End If
         RetSel = Form.GetComboBox_Value(ComboProgetto, True)
         If RetSel <> "" Then
-            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_PROGETTO = " & DBFunct.CSQL(RetSel, ConvSQL.CONV_SQL_DB, False)
+            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_PROGETTO = " & DBFunct.CSQL(RetSel, ConvSQL.Stringa, False)
         End If
         RetSel = TxtDescri.Text
         If RetSel <> "" Then
-            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DESCRI LIKE " & DBFunct.CSQL(RetSel, ConvSQL.CONV_SQL_DB, True)
+            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DESCRI LIKE " & DBFunct.CSQL(RetSel, ConvSQL.Stringa, True)
         End If
         RetSel = LinkTableCli.TxtCod.Text
         If RetSel <> "" Then
-            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_CLI = " & DBFunct.CSQL(RetSel, ConvSQL.CONV_SQL_DB, False)
+            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_CLI = " & DBFunct.CSQL(RetSel, ConvSQL.Stringa, False)
         End If
         RetSel = LinkTableForn.TxtCod.Text
         If RetSel <> "" Then
-            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_FORN = " & DBFunct.CSQL(RetSel, ConvSQL.CONV_SQL_DB, False)
+            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_FORN = " & DBFunct.CSQL(RetSel, ConvSQL.Stringa, False)
         End If
         Centro_Di_Costo = Form.GetComboBox_Value(ComboDALRIVIK, True)
         If Centro_Di_Costo <> "" Then
-            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DALRIVIK = " & DBFunct.CSQL(Centro_Di_Costo, ConvSQL.CONV_SQL_DB, False)
+            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DALRIVIK = " & DBFunct.CSQL(Centro_Di_Costo, ConvSQL.Stringa, False)
         End If
         RetSel = ComboDipendente.Text
         If RetSel <> "" Then
-            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DIPENDENTE = " & DBFunct.CSQL(RetSel, ConvSQL.CONV_SQL_DB, False)
+            COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DIPENDENTE = " & DBFunct.CSQL(RetSel, ConvSQL.Stringa, False)
         End If
 
         If CheckBoxScadenzeAperte.IsChecked Then

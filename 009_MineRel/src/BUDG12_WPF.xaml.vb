@@ -23,14 +23,14 @@ Public Class DocumentFlowWindow
         SetWindow(Me, "Flusso Documenti", True)
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Funzioni, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, Sub() FGo(True, False)
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
         'blocco funzioni
         LormeTo.Gea.TemporaryExtractForm_Lock(Name)
         'Link Table
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.ClientiFornitori, "Cliente/Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
 
         ' The default range runs from the first day of last month to the last day of this month.
         ' On 15 March that is 1 February to 31 March. In January, AddMonths gives December of the
@@ -39,7 +39,7 @@ Public Class DocumentFlowWindow
         DateTimeDaDataEstr.DateValue = ClsB_Base.Conv("01" & "/" & D1.Month & "/" & D1.Year, VariantType.Date, "")
         DateTimeADataEstr.DateValue = UltimoDelMese(Now.Month, Now.Year)
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         ' Checking this fires the Checked handler, which enables both filter panels.
         CheckBoxEstrai.IsChecked = True

@@ -20,7 +20,7 @@ Class AgentEarningsWindow
 
         REM Inizializzo la WPF ( è stata istanziata nella Maschera Creata da @ )
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ButtonGo, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         REM Aggancio l'evento
         AddHandler UC_MenuBar.FGo, AddressOf RefreshList
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
@@ -32,7 +32,7 @@ Class AgentEarningsWindow
         DateTimeADataEstr.DateValue = ClsB_Base.[Global].UltimoDelMese(12, 2099)
 
         LormeTo.Gea.SetComboBox_CliFor(ComboAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.CliFor, "Cliente", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         CheckBoxSoloScadAperte.IsChecked = True
 
         ' This runs last because RefreshList reads the combo, dates and checkbox set above.

@@ -19,7 +19,7 @@ Class ProjectProfitabilityWindow
 
         REM Inizializzo la WPF ( è stata istanziata nella Maschera Creata da @ )
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ButtonGo, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         REM Aggancio l'evento
         AddHandler UC_MenuBar.FGo, AddressOf RefreshList
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click

@@ -477,10 +477,10 @@ Partial Public Class BankMovementsWindow
                     End If
 
                     If ENTINT = "I" Then
-                        mfiWhere &= " AND SC_TIPO = " & CSQL(SCADENZIARIO_TIPO.Attivo, ConvSQL.Intero, False)
+                        mfiWhere &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.Intero, False)
                         wCond_Tipo = "Attiva"
                     Else
-                        mfiWhere &= " AND SC_TIPO = " & CSQL(SCADENZIARIO_TIPO.Passivo, ConvSQL.Intero, False)
+                        mfiWhere &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Passive, ConvSQL.Intero, False)
                         wCond_Tipo = "Passiva"
                     End If
 

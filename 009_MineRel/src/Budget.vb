@@ -832,4 +832,136 @@ Public Class Budget
     End Function
 #End Region
 
+#Region "Controllo di gestione"
+    ''' <summary>
+    ''' Recomputes the actual values of the open budget rows whose period meets DaData..AData (and
+    ''' whose customer or supplier is CliFor, when given): revenue when Attivi, cost when Passivi,
+    ''' hours always, each saved on its row. CodArt has no bearing on budget rows. Returns the rows
+    ''' saved.
+    ''' </summary>
+    Public Function EstraiControlloGestione(ByVal Attivi As Boolean, ByVal Passivi As Boolean, ByVal DaData As Date, ByVal AData As Date, ByVal CliFor As String, ByVal CodArt As String, Optional ByVal ProgressBar1 As Object = Nothing) As Integer
+        Dim Chiavi As New List(Of Budget_Chiave)
+        Dim CN As Object = ApriConnection("")
+        Try
+            Dim QS As String = "SELECT BU_PROGETTO, BU_CONTO, BU_DESCRI, BU_DATASC FROM BU_BUDGET WHERE BU_CHIUSO = @p0 AND BU_DATASC >= @p1 AND BU_DATAIN <= @p2"
+            If CliFor <> "" Then QS &= " AND (BU_CLI = @p3 OR BU_FORN = @p3)"
+            Dim CMD As Object = ApriCommand(QS, CN)
+            AddParametro(CMD, "@p0", False)
+            AddParametro(CMD, "@p1", DaData.Date)
+            AddParametro(CMD, "@p2", AData.Date)
+            If CliFor <> "" Then AddParametro(CMD, "@p3", CliFor)
+            Dim R As Object = CMD.ExecuteReader()
+            While R.Read()
+                Dim K As Budget_Chiave
+                K.Progetto = Conv(R("BU_PROGETTO"), VariantType.String)
+                K.Conto = Conv(R("BU_CONTO"), VariantType.String)
+                K.Descri = Conv(R("BU_DESCRI"), VariantType.String)
+                K.DataScad = Conv(R("BU_DATASC"), VariantType.Date)
+                Chiavi.Add(K)
+            End While
+            R.Close()
+        Finally
+            ChiudiConnection(CN)
+        End Try
+
+        If ProgressBar1 IsNot Nothing Then
+            ProgressBar1.Maximum = Math.Max(Chiavi.Count, 1)
+            ProgressBar1.Value = 0
+        End If
+        Dim Salvati As Integer = 0
+        For Each K As Budget_Chiave In Chiavi
+            Dim B As New Budget(K)
+            If Attivi Then B.Ricavo_Cons = B.GetRicavoConsuntivo()
+            If Passivi Then B.Costo_Cons = B.GetCostoConsuntivo()
+            B.OreLav_Cons = B.GetLavorazioniConsuntivo()
+            If B.Salva(True) = 0 Then Salvati += 1
+            If ProgressBar1 IsNot Nothing Then ProgressBar1.Value += 1
+        Next
+        Return Salvati
+    End Function
+
+    ''' <summary>
+    ''' Fills ListView1 with the invoice rows of DaData..AData (customer invoices when Attivi,
+    ''' supplier invoices when Passivi), filtered by CliFor and CodArt when given. CICLO is "Attivo"
+    ''' or "Passivo"; RIFORD, RIFDDT and RIFFATT describe the order, delivery note and invoice
+    ''' behind the row and end with the key of the document to open, in brackets. With VerifPagam
+    ''' the column RESIDUO gives what is still to be paid on the invoice's schedule. Returns the rows.
+    ''' </summary>
+    Public Function EstraiControlloGestione2ListView_Wpf(ByVal ListView1 As Object, ByVal Attivi As Boolean, ByVal Passivi As Boolean, ByVal DaData As Date, ByVal AData As Date, ByVal CliFor As String, ByVal CodArt As String, ByVal VerifPagam As Boolean, Optional ByVal Finestra As Object = Nothing) As Integer
+        ListView1.SetControl()
+        ListView1.AddColumn("CICLO", 60, "Ciclo", GetType(String))
+        ListView1.AddColumn("DATA", 90, "Data", GetType(Date))
+        ListView1.AddColumn("CLIFOR", 60, "Cod.Cli/For", GetType(String))
+        ListView1.AddColumn("RAGSOC", 150, "Cliente/Fornitore", GetType(String))
+        ListView1.AddColumn("ART", 90, "Articolo", GetType(String))
+        ListView1.AddColumn("DESCRART", 150, "Descrizione", GetType(String))
+        ListView1.AddColumn("QTA", 70, "Quantità", GetType(Double), , , , , "{0:n2}")
+        ListView1.AddColumn("IMPORTO", 90, "Importo", GetType(Double), , , , , "{0:n2}")
+        ListView1.AddColumn("RIFORD", 120, "Ordine", GetType(String))
+        ListView1.AddColumn("RIFDDT", 120, "Documento di Trasporto", GetType(String))
+        ListView1.AddColumn("RIFFATT", 150, "Fattura", GetType(String))
+        If VerifPagam Then ListView1.AddColumn("RESIDUO", 90, "Da Pagare", GetType(Double), , , , , "{0:n2}")
+
+        Dim N As Integer = 0
+        Dim CN As Object = ApriConnection("")
+        Try
+            For Each Ciclo As String In New String() {"Attivo", "Passivo"}
+                If Ciclo = "Attivo" And Not Attivi Then Continue For
+                If Ciclo = "Passivo" And Not Passivi Then Continue For
+                Dim T As String = If(Ciclo = "Attivo", "FA", "FF")
+                Dim CampoCF As String = If(Ciclo = "Attivo", "TF_CLIFAT", "TF_FORN")
+                Dim CampoSC As String = If(Ciclo = "Attivo", "SC_RIFFATT", "SC_RIFFATTFORN")
+                Dim QS As String = "SELECT T.TF_NUMERO, T.TF_TIPO_ES, T.TF_NUMERO_ES, T.TF_DATAFAT_ES, T." & CampoCF & " AS CLIFOR, T.TF_RAGSOC, " &
+                                   "D.DF_ART, D.DF_DESCRART, D.DF_QTA, D.DF_IMPORTORIGA, D.DF_NUMORD, " &
+                                   If(Ciclo = "Attivo", "D.DF_TIPOBOL AS TIPOBOL, D.DF_NUMBOL AS NUMBOL", "D.DF_TIPOBOL_ES AS TIPOBOL, D.DF_NUMBOL_ES AS NUMBOL") &
+                                   If(VerifPagam, ", (SELECT SUM(SC_IMPORTO - SC_IMPPAGATO) FROM SC_SCADENZIARIO WHERE " & CampoSC & " = T.TF_NUMERO) AS RESIDUO", "") &
+                                   " FROM " & T & "_TFAT T INNER JOIN " & T & "_DFAT D ON T.TF_NUMERO = D.DF_NUMERO" &
+                                   " WHERE T.TF_DATAFAT_ES >= @p0 AND T.TF_DATAFAT_ES < @p1"
+                If CliFor <> "" Then QS &= " AND T." & CampoCF & " = @p2"
+                If CodArt <> "" Then QS &= " AND D.DF_ART = @p3"
+                QS &= " ORDER BY T.TF_DATAFAT_ES, T.TF_NUMERO, D.DF_PROGR"
+                Dim CMD As Object = ApriCommand(QS, CN)
+                AddParametro(CMD, "@p0", DaData.Date)
+                AddParametro(CMD, "@p1", AData.Date.AddDays(1))
+                If CliFor <> "" Then AddParametro(CMD, "@p2", CliFor)
+                If CodArt <> "" Then AddParametro(CMD, "@p3", CodArt)
+                Dim R As Object = CMD.ExecuteReader()
+                While R.Read()
+                    Dim RowX As DataRow = ListView1.table.NewRow
+                    Dim DataFat As Date = Conv(R("TF_DATAFAT_ES"), VariantType.Date)
+                    Dim Fatt As Long = Conv(R("TF_NUMERO"), VariantType.Long)
+                    Dim NumOrd As Long = Conv(R("DF_NUMORD"), VariantType.Long)
+                    Dim NumBol As Long = Conv(R("NUMBOL"), VariantType.Long)
+                    RowX("CICLO") = Ciclo
+                    RowX("DATA") = DataFat
+                    RowX("CLIFOR") = Conv(R("CLIFOR"), VariantType.String)
+                    RowX("RAGSOC") = Conv(R("TF_RAGSOC"), VariantType.String)
+                    RowX("ART") = Conv(R("DF_ART"), VariantType.String)
+                    RowX("DESCRART") = Conv(R("DF_DESCRART"), VariantType.String)
+                    RowX("QTA") = Conv(R("DF_QTA"), VariantType.Double)
+                    RowX("IMPORTO") = Conv(R("DF_IMPORTORIGA"), VariantType.Double)
+                    RowX("RIFORD") = If(NumOrd > 0, "Ordine (" & NumOrd & ")", "")
+                    ' A customer delivery note opens by its own number; a supplier's is kept in its invoice.
+                    RowX("RIFDDT") = If(NumBol > 0, "DDT " & Conv(R("TIPOBOL"), VariantType.String) & "/" & NumBol & " (" & If(Ciclo = "Attivo", NumBol, Fatt) & ")", "")
+                    RowX("RIFFATT") = "Fatt. " & Conv(R("TF_TIPO_ES"), VariantType.String) & "/" & Conv(R("TF_NUMERO_ES"), VariantType.Long) & " del " & Format(DataFat, "dd/MM/yyyy") & " (" & Fatt & ")"
+                    If VerifPagam Then RowX("RESIDUO") = Arrotonda(Conv(R("RESIDUO"), VariantType.Double), 0.01)
+                    ListView1.table.Rows.Add(RowX)
+                    N += 1
+                End While
+                R.Close()
+            Next
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        Return N
+    End Function
+
+    Private Sub AddParametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
+        Dim P As Object = CMD.CreateParameter()
+        P.ParameterName = Nome
+        P.Value = Valore
+        CMD.Parameters.Add(P)
+    End Sub
+#End Region
+
 End Class

@@ -56,7 +56,7 @@ Public Class DeliveryNoteWindow
         TxtCod.IsEnabled = False
         ' The SSCC code can be typed only when inserting a purchase. In every other case the
         ' key field stays disabled.
-        If IsInsert And TipoTrasporto = GEA_TipoListino.FORNITORE Then
+        If IsInsert And TipoTrasporto = GEA_TipoListino.Acquisti Then
             TxtCod.IsEnabled = True
         End If
 
@@ -69,12 +69,12 @@ Public Class DeliveryNoteWindow
         Dim IDMagaz As String
         IDCliente = "Cliente"
         IDMagaz = "Mag. Destinazione Merce"
-        If TipoTrasporto = GEA_TipoListino.FORNITORE Then
+        If TipoTrasporto = GEA_TipoListino.Acquisti Then
             IDCliente = "Fornitore"
             IDMagaz = "Mag. Provenienza Merce"
         End If
-        ALRINO.SetLinkTables(LinkTable_CliForFatt, GEA_SetLinkTable.CLIFOR, IDCliente, "", True, True, False)
-        ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.CLIFOR, IDMagaz, "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable_CliForFatt, GEA_SetLinkTable.Anag, IDCliente, "", True, True, False)
+        ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Anag, IDMagaz, "", True, True, False)
 
 
         ' Tipo documento di riferimento
@@ -223,7 +223,7 @@ Public Class DeliveryNoteWindow
             w0.Items.Add(GlobalF35.Wpf_SetMenuItem("Tracciatura Posizione", Sub() Monitoraggio(), "search.png", "", Nothing, Nothing, "", Input.ModifierKeys.None, Input.Key.None))
 
             ' SOLO SE INSERIMENTO VENDITA
-            If TipoTrasporto = GEA_TipoListino.CLIENTE Then
+            If TipoTrasporto = GEA_TipoListino.Vendite Then
                 ' Duplicating and importing also need permission on this form, the same check
                 ' that hides OK.
                 If IsFormPermit(Me.Name) Then
@@ -258,7 +258,7 @@ Public Class DeliveryNoteWindow
 
         ' A purchase cannot be saved without an SSCC code. The check runs before the window is
         ' disabled.
-        If TipoTrasporto = GEA_TipoListino.FORNITORE Then
+        If TipoTrasporto = GEA_TipoListino.Acquisti Then
             If Conv(TxtCod.Text, VariantType.String, "") = "" Then
                 Wpf_MessageBox("Inserire il codice SSCC", "", Forms.MessageBoxButtons.OK, MessageBoxImage.None, MessageBoxResult.None, False, False)
                 Return False
@@ -284,7 +284,7 @@ Public Class DeliveryNoteWindow
         ' because the key of an existing record cannot change.
         If Direction = GlobalIOMode.BindId_ToControl Or IsInsert Then
             LabelTipoTrasporto.Text = "VENDITA"
-            If TipoTrasporto = GEA_TipoListino.FORNITORE Then
+            If TipoTrasporto = GEA_TipoListino.Acquisti Then
                 LabelTipoTrasporto.Text = "ACQUISTO"
             End If
             ' CODICE
@@ -528,9 +528,9 @@ Public Class DeliveryNoteWindow
 
             Me.Opacity = 0.5
             Dim f As New SelectDocument_WPF
-            f.TipoDocumento = GEA_TipoDocumento.Ordini
+            f.TipoDocumento = GEA_TipoDocumento.OrdineClienti
             If Preventivi Then
-                f.TipoDocumento = GEA_TipoDocumento.Preventivi
+                f.TipoDocumento = GEA_TipoDocumento.PreventivoClienti
             End If
 
             ' The document picker is limited to the invoicing customer or supplier of this

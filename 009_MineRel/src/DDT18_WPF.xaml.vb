@@ -23,7 +23,7 @@ Partial Public Class ShipmentReceiptsWindow
         [Global].VENDOR_SITE_HELP_PAGETOVIEW = "DDT18"
 
         'Set del controllo UC_MenuBar
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.WindowsFunction, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, New UCWPF_MenuBar.FGoEventHandler(Sub() FGo())
         AddHandler UC_MenuBar.FNewRecord, New UCWPF_MenuBar.FNewRecordEventHandler(AddressOf FNewRecord)
         AddHandler UC_MenuBar.FOpenRecord, New UCWPF_MenuBar.FOpenRecordEventHandler(AddressOf FOpenRecord)
@@ -46,12 +46,12 @@ Partial Public Class ShipmentReceiptsWindow
         Gea.SetComboBox_StatoTrasportoMerce(ComboStatoTrasporto)
 
 
-        ALRINO.SetLinkTables(LinkTable_CliForFatt, GEA_SetLinkTable.Clienti)
+        ALRINO.SetLinkTables(LinkTable_CliForFatt, GEA_SetLinkTable.Anag)
 
         DateTimeDaDataDoc.DateValue = Conv(Now.AddDays(-7), VariantType.Date)
         DateTimeADataDoc.DateValue = Conv(Now.AddMonths(+1), VariantType.Date)
 
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articoli)
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
 
         LinkTableArticolo.Visibility = Windows.Visibility.Hidden
         LabelLotto.Visibility = Windows.Visibility.Hidden
@@ -79,9 +79,9 @@ Partial Public Class ShipmentReceiptsWindow
     End Sub
 
     Public Sub FNewRecord()
-        Dim TipoTrasporto As GEA_TipoListino = GEA_TipoListino.ACQUISTI
+        Dim TipoTrasporto As GEA_TipoListino = GEA_TipoListino.Acquisti
         If ComboTipoTrasporto.Text = "VENDITE" Then
-            TipoTrasporto = GEA_TipoListino.VENDITE
+            TipoTrasporto = GEA_TipoListino.Vendite
             If Gea.GetGBL_EAN_CIFRAESTENSIONE() = "0" Then
                 Messaggio("Perfisso Azienda x Cod. GS1 SSCC non valorizzato")
                 Exit Sub
@@ -147,9 +147,9 @@ Partial Public Class ShipmentReceiptsWindow
         ComponiSELEZ = "WHERE 0 = 0"
 
         If ComboTipoTrasporto.Text = "ACQUISTI" Then
-            ComponiSELEZ = ComponiSELEZ & " AND TI_TIPO = " & CSQL(GEA_TipoListino.ACQUISTI, ConvSQL.Intero, False)
+            ComponiSELEZ = ComponiSELEZ & " AND TI_TIPO = " & CSQL(GEA_TipoListino.Acquisti, ConvSQL.Intero, False)
         Else
-            ComponiSELEZ = ComponiSELEZ & " AND TI_TIPO = " & CSQL(GEA_TipoListino.VENDITE, ConvSQL.Intero, False)
+            ComponiSELEZ = ComponiSELEZ & " AND TI_TIPO = " & CSQL(GEA_TipoListino.Vendite, ConvSQL.Intero, False)
         End If
 
 

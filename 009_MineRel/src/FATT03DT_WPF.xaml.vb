@@ -29,7 +29,7 @@ Partial Public Class InvoiceRowWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.ART, "Codice/Descrizione Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         LinkTableCodArt.TxtDesc.Background = System.Windows.Media.Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
 
@@ -187,7 +187,7 @@ Partial Public Class InvoiceRowWindow
 
         Try
             Chiave = New Listino_Chiave
-            Chiave.Tipo = GEA_TipoListino.PREZZO
+            Chiave.Tipo = GEA_TipoListino.Vendite
             Chiave.CliFor = Conv(CodCliFor, VariantType.String, "")
             Chiave.Valuta = Conv(Riga.Valuta, VariantType.String, "")
             Chiave.CodArt = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")

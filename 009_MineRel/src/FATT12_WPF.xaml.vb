@@ -48,28 +48,28 @@ Partial Public Class AgentCommissionWindow
         AddHandler UC_MenuBar.FGo, AddressOf RefreshResults
 
         ComboBoxTipoEstr.Items.Clear()
-        ComboBoxTipoEstr.Items.Add(ClsB_Base.Global.Traduci("Su Fatturato", LINGUADEFAULT, True, True, False))
-        ComboBoxTipoEstr.Items.Add(ClsB_Base.Global.Traduci("Su Pagato", LINGUADEFAULT, True, True, False))
+        ComboBoxTipoEstr.Items.Add(ClsB_Base.Global.Traduci("Su Fatturato", Corrente, True, True, False))
+        ComboBoxTipoEstr.Items.Add(ClsB_Base.Global.Traduci("Su Pagato", Corrente, True, True, False))
         ' Setting the index raises SelectionChanged, which sets the date labels, so the items must
         ' already be in the list.
         ComboBoxTipoEstr.SelectedIndex = 1
 
         ListBoxDettProvv.Items.Clear() ' Resetto la lista
-        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("TOTALE", LINGUADEFAULT, True, True, False))
-        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Provvigione", LINGUADEFAULT, True, True, False))
-        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Cliente", LINGUADEFAULT, True, True, False))
-        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Prodotto", LINGUADEFAULT, True, True, False))
-        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Famiglia", LINGUADEFAULT, True, True, False))
-        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Fattura", LINGUADEFAULT, True, True, False))
+        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("TOTALE", Corrente, True, True, False))
+        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Provvigione", Corrente, True, True, False))
+        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Cliente", Corrente, True, True, False))
+        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Prodotto", Corrente, True, True, False))
+        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Famiglia", Corrente, True, True, False))
+        ListBoxDettProvv.Items.Add(ClsB_Base.Global.Traduci("Per Fattura", Corrente, True, True, False))
         ' The item order matters because RefreshResults passes the selected position to
         ' UCWPF_SLV_ProvvigioniAgente: 0 is the total and 5 is per invoice.
         ListBoxDettProvv.SelectedIndex = 0
 
-        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.LinkTable, "Cliente", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
         LinkTableCliFor.TxtDesc.Background = LinkTableCliFor.TxtCod.Background
 
-        Call LormeTo.Gea.SetComboBox_CliFor(ComboAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), LormeTo.TipoComboBoxCliFor.TuttiCli)
-        Call LormeTo.Gea.SetComboBox_CliFor(ComboSubAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), LormeTo.TipoComboBoxCliFor.TuttiCli)
+        Call LormeTo.Gea.SetComboBox_CliFor(ComboAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE())
+        Call LormeTo.Gea.SetComboBox_CliFor(ComboSubAgente, LormeTo.Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE())
 
         ' The default period is the whole calendar month that contains the date 14 days ago. On 10
         ' March it is 1 February to the end of February, and on 20 March it is 1 March to 31
@@ -81,11 +81,11 @@ Partial Public Class AgentCommissionWindow
         Call CreaBarraMenu()
 
         If ClsB_Base.Global.GetGBL_MSG_TOOLTIP_SHOW() = True Then
-            PanelSel.ToolTip = ClsB_Base.Global.Traduci("Inserire il valore di filtro sulla selezione", LINGUADEFAULT, True, True, False)
+            PanelSel.ToolTip = ClsB_Base.Global.Traduci("Inserire il valore di filtro sulla selezione", Corrente, True, True, False)
             CheckBoxCalcoloSuMargine.ToolTip = ClsB_Base.Global.Traduci("Il valore della % provvigionale spettante" & vbCrLf & _
                                                                         "sarà calcolato sul Margine (Ricavo - Costo)" & vbCrLf & _
-                                                                        "invece che sul Prezzo di Vendita (Ricavo)", LINGUADEFAULT, True, True, False)
-            BtnStoricizza.ToolTip = ClsB_Base.Global.Traduci(MSG_BtnStorico, LINGUADEFAULT, True, True, False)
+                                                                        "invece che sul Prezzo di Vendita (Ricavo)", Corrente, True, True, False)
+            BtnStoricizza.ToolTip = ClsB_Base.Global.Traduci(MSG_BtnStorico, Corrente, True, True, False)
         End If
 
         PanelSel.Visibility = Windows.Visibility.Visible
@@ -119,7 +119,7 @@ Partial Public Class AgentCommissionWindow
         ' The check compares the translated item text, so it must call Traduci exactly as the item
         ' was added at load time. "Su Pagato" filters on the commission settlement date and the
         ' other choice filters on the invoice date.
-        If ComboBoxTipoEstr.SelectedItem = ClsB_Base.Global.Traduci("Su Pagato", LINGUADEFAULT, True, True, False) Then
+        If ComboBoxTipoEstr.SelectedItem = ClsB_Base.Global.Traduci("Su Pagato", Corrente, True, True, False) Then
             Selez = Selez & " AND TF_DATA_LIQPROVV BETWEEN " & CSQL(ClsB_Base.Global.Conv(DateTimeDaDataDoc.DateValue, VariantType.Date, ""), ClsB_Base.ConvSQL.DataAmericana, False)
         Else
             Selez = Selez & " AND TF_DATAFAT_ES BETWEEN " & CSQL(ClsB_Base.Global.Conv(DateTimeDaDataDoc.DateValue, VariantType.Date, ""), ClsB_Base.ConvSQL.DataAmericana, False)
@@ -260,17 +260,17 @@ Partial Public Class AgentCommissionWindow
         Dim SQL As String = ""
         Dim objProvv As LormeTo.Provvigioni
 
-        MsgTxt += MSG_BtnStorico + ClsB_Base.GlobalF35.CR + ClsB_Base.GlobalF35.CR
-        MsgTxt += ClsB_Base.Global.Traduci("Tipologia di calcolo", LINGUADEFAULT, True, True, False) + " : " + ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, VariantType.String, "") + _
-                  ClsB_Base.GlobalF35.CR
-        MsgTxt += ClsB_Base.Global.Traduci("Data Provvigione", LINGUADEFAULT, True, True, False) + " : " + ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.String, "") + _
-                  ClsB_Base.GlobalF35.CR
-        MsgTxt += ClsB_Base.Global.Traduci("Periodo", LINGUADEFAULT, True, True, False) + " : " + ClsB_Base.Global.Conv(DateTimeDaDataDoc.DateValue, VariantType.String, "") + " - " + _
-                  ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.String, "") + ClsB_Base.GlobalF35.CR
-        MsgTxt += "" + ClsB_Base.GlobalF35.CR
-        MsgTxt += ClsB_Base.Global.Traduci("Saranno ELIMINATE e RIGENERATE TUTTE le provvigioni ora archiviate in data", LINGUADEFAULT, True, True, False) + " " + ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.String, "") + ClsB_Base.GlobalF35.CR
-        MsgTxt += "" + ClsB_Base.GlobalF35.CR
-        MsgTxt += ClsB_Base.Global.Traduci("Si vuole procedere ?", LINGUADEFAULT, True, True, False) + ClsB_Base.GlobalF35.CR
+        MsgTxt += MSG_BtnStorico + vbCrLf + vbCrLf
+        MsgTxt += ClsB_Base.Global.Traduci("Tipologia di calcolo", Corrente, True, True, False) + " : " + ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, VariantType.String, "") + _
+                  vbCrLf
+        MsgTxt += ClsB_Base.Global.Traduci("Data Provvigione", Corrente, True, True, False) + " : " + ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.String, "") + _
+                  vbCrLf
+        MsgTxt += ClsB_Base.Global.Traduci("Periodo", Corrente, True, True, False) + " : " + ClsB_Base.Global.Conv(DateTimeDaDataDoc.DateValue, VariantType.String, "") + " - " + _
+                  ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.String, "") + vbCrLf
+        MsgTxt += "" + vbCrLf
+        MsgTxt += ClsB_Base.Global.Traduci("Saranno ELIMINATE e RIGENERATE TUTTE le provvigioni ora archiviate in data", Corrente, True, True, False) + " " + ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.String, "") + vbCrLf
+        MsgTxt += "" + vbCrLf
+        MsgTxt += ClsB_Base.Global.Traduci("Si vuole procedere ?", Corrente, True, True, False) + vbCrLf
 
 
         ' Archiving runs only when the user answers Yes.
@@ -281,7 +281,7 @@ Partial Public Class AgentCommissionWindow
             DataProvv = ClsB_Base.Global.Conv(DateTimeDaDataDoc.DateValue, VariantType.Date, "")
             AnnoMeseScad = ClsB_Base.Global.Conv(DateTimeADataDoc.DateValue, VariantType.Date, "")
 
-            If ComboBoxTipoEstr.SelectedItem = ClsB_Base.Global.Traduci("Su Pagato", LINGUADEFAULT, True, True, False) Then
+            If ComboBoxTipoEstr.SelectedItem = ClsB_Base.Global.Traduci("Su Pagato", Corrente, True, True, False) Then
 
                 ' This fragment starts with " AND" and has no WHERE because ArchiviazioneScadenze
                 ' receives it as a condition fragment. It carries only the agent and date
@@ -316,11 +316,11 @@ Partial Public Class AgentCommissionWindow
 
         Select Case ComboBoxTipoEstr.SelectedIndex
             Case 0
-                LblDaData.Text = ClsB_Base.Global.Traduci("Da Data Documento", LINGUADEFAULT, True, True, False)
-                LblAData.Text = ClsB_Base.Global.Traduci("A Data Documento", LINGUADEFAULT, True, True, False)
+                LblDaData.Text = ClsB_Base.Global.Traduci("Da Data Documento", Corrente, True, True, False)
+                LblAData.Text = ClsB_Base.Global.Traduci("A Data Documento", Corrente, True, True, False)
             Case 1
-                LblDaData.Text = ClsB_Base.Global.Traduci("Da Data Scadenza", LINGUADEFAULT, True, True, False)
-                LblAData.Text = ClsB_Base.Global.Traduci("A Data Scadenza", LINGUADEFAULT, True, True, False)
+                LblDaData.Text = ClsB_Base.Global.Traduci("Da Data Scadenza", Corrente, True, True, False)
+                LblAData.Text = ClsB_Base.Global.Traduci("A Data Scadenza", Corrente, True, True, False)
         End Select
     End Sub
 

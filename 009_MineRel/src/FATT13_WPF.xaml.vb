@@ -28,7 +28,7 @@ Partial Public Class StoricoProvvigioniWindow
         ''Controllo del coice identificazione
         Call GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.SELEZ, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf ReloadGrid
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -45,7 +45,7 @@ Partial Public Class StoricoProvvigioniWindow
         DateTimeADataDoc.DateValue = [Global].Conv("31/12/" & Now.Year.ToString, VariantType.Date, "")
 
         ''Inizializzo la TextBox di scrittura della SELEZIONE SQL
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SELEZ, "", Nothing, New Provvigioni(0, False, Nothing, Nothing, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", Nothing, New Provvigioni(0, False, Nothing, Nothing, Nothing, Nothing))
 
         ''Creazione Barra Menu
         Call CreaBarraMenu()
@@ -247,7 +247,7 @@ Partial Public Class StoricoProvvigioniWindow
         Dim TmpClass As New Global.ClsB_Base.DBClass
 
 
-        Dim Printer = TmpClass.Stampa_DbClassSetPrinter(Global.ClsB_Base.Printer.TypePrint.All, False, "", True, "ASK", "", False)
+        Dim Printer = TmpClass.Stampa_DbClassSetPrinter(Global.ClsB_Base.Printer.TypePrint.Graphic, False, "", True, "ASK", "", False)
 
         '--------------------------------------------------------------------
         'ANNULLA .. CI RINUNCIO

@@ -49,7 +49,7 @@ Public Class SalesStatisticsWindow
 
         VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(TypeOfMenuBar.AllToolBar, Nothing, "")
+        UC_MenuBar.SetControl(TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         ComboBoxTipoEstr.Items.Clear()
@@ -78,14 +78,14 @@ Public Class SalesStatisticsWindow
         DateTimeDaDataEstr.DateValue = CDate(Conv(VarDataIniz.AddDays(1).AddYears(-2), VariantType.Date, ""))
         DateTimeADataEstr.DateValue = CDate(Conv(VarDataIniz, VariantType.Date, ""))
 
-        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.TYP_CLIFOR, "Cliente", "", True, True, False)
+        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
 
         SetComboBox_CliFor(ComboAgente, GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
         SetComboBox_Zona(ComboZona)
         SetComboBox_Tipologia(ComboTipologia)
         SetComboBox_Dipendente(ComboDipendente)
 
-        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.TYP_ARTICOLI, "", "", True, True, False)
+        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         SetComboBox_TipoArt(ComboTipoArt)
         SetComboBox_Famiglia(ComboFamiglia)
@@ -101,7 +101,7 @@ Public Class SalesStatisticsWindow
         ComboBoxValPerRicavo.Items.Add("FIFO")
         ComboBoxValPerRicavo.SelectedIndex = 0
 
-        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSql, "", ClsB_Base.Global.GlobalFileType.Xls, New FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", ClsB_Base.Global.GlobalFileType.Xls, New FatturaClienti(0, False, Nothing, Nothing, False, Nothing, Nothing, Nothing))
 
         CreaBarraMenu()
 

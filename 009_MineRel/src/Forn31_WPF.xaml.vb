@@ -48,7 +48,7 @@ Public Class PurchaseStatisticsWindow
         ' --------------------------
         ' inizializzo menu principale
         ' --------------------------
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.SoloMenuItems)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         ' ----------------------------------
         ' richiamo l'esecuzione dell'elenco
@@ -90,7 +90,7 @@ Public Class PurchaseStatisticsWindow
         ' -----------------
         ' Imposto LinkTable
         ' -----------------
-        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.FORNITORE, "Fornitore")
+        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore")
 
         ' -----------------
         ' Imposto ComboBox
@@ -112,7 +112,7 @@ Public Class PurchaseStatisticsWindow
         ' -----------------
         ' Imposto LinkTable
         ' -----------------
-        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.ARTICOLO, "")
+        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "")
 
         ' -----------------
         ' Imposto ComboBox
@@ -129,7 +129,7 @@ Public Class PurchaseStatisticsWindow
         ' -----------------
         SetComboBox_Categoria(ComboCategoria)
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SelectCommand, "", GlobalFileType.ARTI, New FatturaFornitore())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.ARTI, New FatturaFornitore())
 
         ' ---------------------
         ' creazione Barra Menu

@@ -51,7 +51,7 @@ Public Class GedDocumentWindow
 
 		Call UC_NumDoc.SetControl("Documento", False, 1000)
 
-		Call SetLinkTables(Me.LinkTableForn, GEA_SetLinkTable.Forn, "Cliente/Fornitore", "", True, True, False)
+		Call SetLinkTables(Me.LinkTableForn, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
 
 		Call AssociaControlliKey(GlobalIOMode.BindToControl)
 		Call AssociaControlli(GlobalIOMode.BindToControl)

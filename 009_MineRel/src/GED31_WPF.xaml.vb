@@ -26,7 +26,7 @@ Class DocumentManagerWindow
 
         GeaForm.VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ListaDocumenti)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -39,12 +39,12 @@ Class DocumentManagerWindow
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
         Gea.SetComboBox_GED_TIPODOC(ComboTipoDoc)
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.ClienteFornitore)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag)
         DateTimeDaDataOrdine.DateValue = [Global].Conv("01/01/" & Year(Now) - 1, VariantType.Date)
         DateTimeADataOrdine.DateValue = [Global].Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date)
         LottoKey = LottoKey.GetKeyDefaultValue
         RBTutti.IsChecked = True
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.WhereExtraChoice, , , New GED_Documenti())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New GED_Documenti(Nothing))
 
         CreaBarraMenu()
 
@@ -224,7 +224,7 @@ Class DocumentManagerWindow
 
         If ComandoSql = "" Then Exit Sub
 
-        G_Doc = New GED_Documenti
+        G_Doc = New GED_Documenti(LottoKey)
 
         If ReloadDataSetOnly Then
             G_Doc.LoadGridWpf_ReloadDataSet(UC_ListWiew, ComandoSql, SoloCampi)

@@ -144,8 +144,8 @@ Public Class MineRel : Implements iBF_AddInModule
                 Dim CodDoc As String = Conv(Parameters, VariantType.String, "")
                 Dim ChiediLis As Boolean = False
                 If CodDoc = "" Then ChiediLis = True
-                Dim TipoListino As GEA_TipoListino = GEA_TipoListino.Vendita
-                If FormName = "DDT08A" Then TipoListino = GEA_TipoListino.Acquisto
+                Dim TipoListino As GEA_TipoListino = GEA_TipoListino.Vendite
+                If FormName = "DDT08A" Then TipoListino = GEA_TipoListino.Acquisti
                 Dim A As New DeliveryNoteWindow(CodDoc, ChiediLis, TipoListino)
                 ' Modal, so StartForm does not return until the window is closed.
                 A.ShowDialog()

@@ -468,7 +468,7 @@ Public Class MovimentiBancari
                     Msg = Msg & vbCrLf
                     Msg = Msg & Traduci("Si vuole procedere ?") & vbCrLf
                     If iChiedereConferma AndAlso
-                    Wpf_MessageBox(Msg, Traduci("Conferma"), MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question) = Windows.Forms.DialogResult.No Then
+                    Wpf_MessageBox(Msg, Traduci("Conferma"), Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question) = Windows.Forms.DialogResult.No Then
                         GoTo NextI
                     End If
 

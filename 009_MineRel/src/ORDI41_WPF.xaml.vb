@@ -88,7 +88,7 @@ Partial Public Class OrderStatisticsWindow
 
         'Link su INTESTAZLORO
         '--------------------------------------------------------------------
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cli_For,
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag,
                              "Cliente/Fornitore",
                              "",
                              True)
@@ -110,7 +110,7 @@ Partial Public Class OrderStatisticsWindow
 
         'Link su ART_ICOLI
         '--------------------------------------------------------------------
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.art_icolo,
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz,
                              "",
                              "",
             True)
@@ -128,7 +128,7 @@ Partial Public Class OrderStatisticsWindow
         '--------------------------------------------------------------------
         'Gestione linguaggio SQL
         '--------------------------------------------------------------------
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.LinguaggioSQL, "", GlobalFileType.DBFiles, New OrdineClienti)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.DBFiles, New OrdineClienti)
         '--------------------------------------------------------------------
 
         '--------------------------------------------------------------------

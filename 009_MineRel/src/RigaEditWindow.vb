@@ -21,7 +21,7 @@ Partial Public Class RigaEditWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        Call SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.MaterialiEProdotti, "Codice/Descrizione Articolo", "", True, True, False)
+        Call SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         Call SetComboBox_Variante(ComboVariante)
 
         ' The variant is still loaded and saved while hidden.

@@ -50,7 +50,7 @@ Public Class CashFlowWindow
         DateTimeDaDataFat.DateValue = Conv("01/01/2000", VariantType.Date, "")
         DateTimeADataFat.DateValue = Conv("31/12/2100", VariantType.Date, "")
 
-        SetLinkTables(LinkTableForn, GEA_SetLinkTable.NO_QUESTION, "Anagrafica Debitore/Creditore", "", True, True, False)
+        SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Anagrafica Debitore/Creditore", "", True, True, False)
 
         If Par_Clifor <> "" Then
             ' A code passed in pre-fills the customer filter, so the first query is limited to
@@ -71,9 +71,9 @@ Public Class CashFlowWindow
     Public Function GetPKScad(DRV As System.Data.DataRowView) As Scadenzario_Chiave
 
         If Conv(DRV("IsATTIVA"), VariantType.Boolean, "") Then
-            GetPKScad.Tipo = GEA_TipoScadenze.ATTIVA
+            GetPKScad.Tipo = GEA_TipoScadenze.Attive
         Else
-            GetPKScad.Tipo = GEA_TipoScadenze.PASSIVA
+            GetPKScad.Tipo = GEA_TipoScadenze.Passive
         End If
 
         GetPKScad.CliFor = Conv(DRV("CliFor"), VariantType.String, "")

@@ -41,9 +41,9 @@ Partial Public Class BudgetWindow
         CreaBarraMenu()
 
         Gea.SetComboBox_Progetto(ComboProgetto)
-        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.EspStd_vsContoSpesaRicavo, "Conto Spesa/Ricavo (alternativo a Progetto)", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableCli, GEA_SetLinkTable.EspStd_vsClienti, "Cliente", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.EspStd_vsFornitori, "Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableConto, GEA_SetLinkTable.Contropartita, "Conto Spesa/Ricavo (alternativo a Progetto)", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCli, GEA_SetLinkTable.Anag, "Cliente", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
         Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
         Gea.SetComboBox_Dipendente(ComboDipendente)
         CheckBoxVociAtt_Prev.IsChecked = True
@@ -197,7 +197,7 @@ Partial Public Class BudgetWindow
 
         If Direction = Gbl.GlobalIOMode.FormToClass Then
             ' A result above zero means the save failed; returning False keeps the window open.
-            If ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione(), Nothing, Nothing) > 0 Then
+            If ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing) > 0 Then
                 Return False
             End If
         End If
@@ -266,7 +266,7 @@ Partial Public Class BudgetWindow
     '--------------------------------------- dettagli ------------------------------------------------
     Public Sub EvDettOfferteAttive()
         Dim ClsObj As Budget
-        Dim lst As SuperListViewWindow
+        Dim lst As ListViewWindow
         Dim Totale As Double
         Dim Titolo As String
 
@@ -276,7 +276,7 @@ Partial Public Class BudgetWindow
             ' in the calculations shows DataInizio - DataFine as the period used.
             ClsObj.DataIn = Gbl.Conv(Me.DataInizio.DateValue, VariantType.Date, "")
 
-            lst = New SuperListViewWindow("Dettaglio")
+            lst = New ListViewWindow("Dettaglio")
             Totale = ClsObj.GetOfferteAttive(lst.ListWiew1, Me.CheckBoxVociAtt_Prev.IsChecked, Me.CheckBoxVociAtt_Ordini.IsChecked)
 
             Titolo = "Dettaglio Offerte/Ordini Emessi. Totale  : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
@@ -290,7 +290,7 @@ Partial Public Class BudgetWindow
     End Sub
     Public Sub EvDettOffertePassive()
         Dim ClsObj As Budget
-        Dim lst As SuperListViewWindow
+        Dim lst As ListViewWindow
         Dim Totale As Double
         Dim Titolo As String
 
@@ -298,7 +298,7 @@ Partial Public Class BudgetWindow
             ClsObj = New Budget(GetKey, Nothing)
             ClsObj.DataIn = Gbl.Conv(Me.DataInizio.DateValue, VariantType.Date, "")
 
-            lst = New SuperListViewWindow("Dettaglio")
+            lst = New ListViewWindow("Dettaglio")
             Totale = ClsObj.GetOffertePassive(lst.ListWiew1, Me.CheckBoxVociPass_Prev.IsChecked, Me.CheckBoxVociPass_Ordini.IsChecked)
             Titolo = "Dettaglio Offerte/Ordini Ricevuti. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
@@ -310,7 +310,7 @@ Partial Public Class BudgetWindow
     End Sub
     Public Sub EvDettRicavi()
         Dim ClsObj As Budget
-        Dim lst As SuperListViewWindow
+        Dim lst As ListViewWindow
         Dim Totale As Double
         Dim Titolo As String
 
@@ -318,7 +318,7 @@ Partial Public Class BudgetWindow
             ClsObj = New Budget(GetKey, Nothing)
             ClsObj.DataIn = Gbl.Conv(Me.DataInizio.DateValue, VariantType.Date, "")
 
-            lst = New SuperListViewWindow("Dettaglio")
+            lst = New ListViewWindow("Dettaglio")
             Totale = ClsObj.GetRicavoConsuntivo(lst.ListWiew1)
             Titolo = "Dettaglio Ricavi. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
@@ -330,7 +330,7 @@ Partial Public Class BudgetWindow
     End Sub
     Public Sub EvDettCosti(ByVal sender As Object, ByVal e As EventArgs)
         Dim ClsObj As Budget
-        Dim lst As SuperListViewWindow
+        Dim lst As ListViewWindow
         Dim Totale As Double
         Dim Titolo As String
 
@@ -338,7 +338,7 @@ Partial Public Class BudgetWindow
             ClsObj = New Budget(GetKey, Nothing)
             ClsObj.DataIn = Gbl.Conv(Me.DataInizio.DateValue, VariantType.Date, "")
 
-            lst = New SuperListViewWindow("Dettaglio")
+            lst = New ListViewWindow("Dettaglio")
             Totale = ClsObj.GetCostoConsuntivo(lst.ListWiew1)
             Titolo = "Dettaglio Costi. Totale : " & Gbl.ConvNSFormat(Totale, 2, 0, True, True, False, False) & " " & Gea.GetGBL_EURO
             lst.SetTitolo(Titolo)
@@ -349,7 +349,7 @@ Partial Public Class BudgetWindow
         End Try
     End Sub
     Public Sub EvDettLavorazioni(ByVal sender As Object, ByVal e As EventArgs)
-        Dim lst As SuperListViewWindow
+        Dim lst As ListViewWindow
         Dim Totale As Double
         Dim ClsObj As Budget
 
@@ -357,7 +357,7 @@ Partial Public Class BudgetWindow
             ClsObj = New Budget(GetKey, Nothing)
             ClsObj.DataIn = Gbl.Conv(Me.DataInizio.DateValue, VariantType.Date, "")
 
-            lst = New SuperListViewWindow("Dettaglio Lavorazioni")
+            lst = New ListViewWindow("Dettaglio Lavorazioni")
             Totale = ClsObj.GetLavorazioniConsuntivo(lst.ListWiew1)
             lst.ShowDialog()
 

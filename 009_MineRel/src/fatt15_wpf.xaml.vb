@@ -24,7 +24,7 @@ Public Class AgentCommissionWindow3
     Private Sub FATT15_WPF_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GlobalF35.SetWindow(Me, "Provvigioni Agenti a Scaglioni")
         VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Lista)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
         AddHandler UC_MenuBar.FGo, Sub() FGo()
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -37,7 +37,7 @@ Public Class AgentCommissionWindow3
         If GBL_PROVVIGIONI_SCAGLIONI = False Then
             Messaggio("Per utilizzare i valori impostastati da questa funzione occorre attivare 'Provvigioni a Scaglioni'")
         End If
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Search, , , New Listino())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New Listino(Nothing))
         'OK
         PanelSel.Visibility = Windows.Visibility.Visible
         If APPLICATION_ELENCHI_CARICA_GRIGLIA_AUTO Then

@@ -30,8 +30,8 @@ Public Class PurchaseQualityStatsWindow
         Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.SEARCH, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf RunStatistics
 
-        Call ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Fornitore, "Fornitore", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo, "", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         DateTimeDaDataVer.DateValue = Conv("01/01/2000", VariantType.Date, "")
         DateTimeADataVer.DateValue = Conv("31/12/2100", VariantType.Date, "")

@@ -20,12 +20,12 @@ Partial Public Class RegistriWindow
         GlobalF35.SetWindow(Me, "Stampa Registro Vendite/Acquisti", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.TraInizioEFine, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
 
-        ALRINO.SetLinkTables(LinkTableDaCliFor, GEA_SetLinkTable.F_Organization, "Da Cliente/Fornitore", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableACliFor, GEA_SetLinkTable.F_Organization, "A Cliente/Fornitore", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableDaCodArt, GEA_SetLinkTable.Articoli_Articolo, "Da Articolo", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableACodArt, GEA_SetLinkTable.Articoli_Articolo, "Ad Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableDaCliFor, GEA_SetLinkTable.Anag, "Da Cliente/Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableACliFor, GEA_SetLinkTable.Anag, "A Cliente/Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableDaCodArt, GEA_SetLinkTable.Magaz, "Da Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableACodArt, GEA_SetLinkTable.Magaz, "Ad Articolo", "", True, True, False)
 
         Dim Dadalla As Date = Now
         Dim Aallamm As Date = Now
@@ -158,23 +158,3 @@ Partial Public Class RegistriWindow
     End Sub
 
 End Class
-Public Structure MovimentiBancari_Chiave
-    Dim Conto As String
-    Dim DataCont As Date
-    Dim Importo As Double
-    Dim Segno As String
-    Dim Descri As String
-    ''' <summary>
-    ''' Builds and returns a new key with default values; the instance it is called on is left
-    ''' unchanged. DataCont takes today's date without the time.
-    ''' </summary>
-    Public Function GetKeyDefaultValue() As MovimentiBancari_Chiave
-        Dim CLSMovimentiBancari_Chiave As New MovimentiBancari_Chiave
-        CLSMovimentiBancari_Chiave.Conto = "1501001"
-        CLSMovimentiBancari_Chiave.DataCont = Now.Date
-        CLSMovimentiBancari_Chiave.Importo = 0
-        CLSMovimentiBancari_Chiave.Segno = "C"
-        CLSMovimentiBancari_Chiave.Descri = ""
-        Return CLSMovimentiBancari_Chiave
-    End Function
-End Structure
