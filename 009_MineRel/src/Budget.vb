@@ -192,9 +192,9 @@ Public Class Budget
             TrattaCampi(TIPO, ListFields, "BU_CLI", Cli, "", 5, "Cod.Cliente" & vbNewLine & "Cliente di riferimento")
             TrattaCampi(TIPO, ListFields, "AN_RAGSOC", Cli_Desc, "", 32000, "Cliente", "AN_ANAG", , True)
             'RICAVI PREVENTIVI
-            TrattaCampi(TIPO, ListFields, "BU_RICAVO_PREV", Ricavo_Prev, 0, 11, "Ricavo Preventivo" & vbNewLine & "Importo derivato dai documenti di offerta", , , , "{0:n2}")
+            TrattaCampi(TIPO, ListFields, "BU_RICAVO_PREV", Ricavo_Prev, 0, 11, "Ricavo Preventivo" & vbNewLine & "Importo derivato dai documenti di offerta", , , , , "{0:n2}")
             'RICAVI CONSUNTIVI
-            TrattaCampi(TIPO, ListFields, "BU_RICAVO_CONS", Ricavo_Cons, 0, 11, "Ricavo Consuntivo" & vbNewLine & "Importo derivato dai documenti di vendita", , , , "{0:n2}")
+            TrattaCampi(TIPO, ListFields, "BU_RICAVO_CONS", Ricavo_Cons, 0, 11, "Ricavo Consuntivo" & vbNewLine & "Importo derivato dai documenti di vendita", , , , , "{0:n2}")
             ' The field name here is the SQL expression with its alias built in SetQS, not a
             ' column of BU_BUDGET.
             TrattaCampi(TIPO, ListFields, QS_Ricavo_Diff, Ricavo_Diff, 0, 11, "Ricavo Maggiore (Cons.-Prev.)" & vbNewLine & "Differenza valori tra Preventivo e Consuntivo", , , True, , "{0:n2}")
@@ -204,9 +204,9 @@ Public Class Budget
             TrattaCampi(TIPO, ListFields, "BU_FORN", Forn, "", 5, "Cod.Fornitore" & vbNewLine & "Fornitore di riferimento")
             TrattaCampi(TIPO, ListFields, "AN_RAGSOC", Forn_Desc, "", 32000, "Fornitore", "AN_ANAG_FO", , True)
             'PARTE costi PREVENTIVI
-            TrattaCampi(TIPO, ListFields, "BU_COSTO_PREV", Costo_Prev, 0, 11, "Costo Preventivo" & vbNewLine & "Importo derivato dai documenti di offerte/ordini", , , , "{0:n2}")
+            TrattaCampi(TIPO, ListFields, "BU_COSTO_PREV", Costo_Prev, 0, 11, "Costo Preventivo" & vbNewLine & "Importo derivato dai documenti di offerte/ordini", , , , , "{0:n2}")
             'PARTE costi CONSUNTIVI
-            TrattaCampi(TIPO, ListFields, "BU_COSTO_CONS", Costo_Cons, 0, 11, "Costo Consuntivo" & vbNewLine & "Importo derivato dai documenti di acquisto", , , , "{0:n2}")
+            TrattaCampi(TIPO, ListFields, "BU_COSTO_CONS", Costo_Cons, 0, 11, "Costo Consuntivo" & vbNewLine & "Importo derivato dai documenti di acquisto", , , , , "{0:n2}")
             'PARTE DIFFERENZA
             TrattaCampi(TIPO, ListFields, QS_Costi_Diff, Costo_Diff, 0, 11, "Costi Maggiori (Cons.-Prev.)" & vbNewLine & "Differenza valori tra Preventivo e Consuntivo", , , True, , "{0:n2}")
             'PARTE MARGINE
@@ -218,8 +218,8 @@ Public Class Budget
             TrattaCampi(TIPO, ListFields, "BU_DALRIVIK", DALRIVIK, "", 5, "DALRIVIK" & vbNewLine & "Centro di Costo che ha svolto la lavorazione")
             TrattaCampi(TIPO, ListFields, "AN_DESCRI", DALRIVIK_Desc, "", 32000, "Centro di Costo", "AN_DALRIVIK", , True)
             TrattaCampi(TIPO, ListFields, "BU_DIPENDENTE", Dipendente, "", 20, "Addetto Lavorazione" & vbNewLine & "Addetto che ha svolto la lavorazione")
-            TrattaCampi(TIPO, ListFields, "BU_ORELAV_PREV", OreLav_Prev, 0, 7, "Ore Da Lavorare" & vbNewLine & "Ore di lavoro previste in sede di offerte/ordini", , , , "{0:n2}")
-            TrattaCampi(TIPO, ListFields, "BU_ORELAV_CONS", OreLav_Cons, 0, 7, "Ore Lavorate" & vbNewLine & "Ore di lavoro calcolate dai Tempi di Lavorazione inseriti nel modulo Presenze", , , , "{0:n2}")
+            TrattaCampi(TIPO, ListFields, "BU_ORELAV_PREV", OreLav_Prev, 0, 7, "Ore Da Lavorare" & vbNewLine & "Ore di lavoro previste in sede di offerte/ordini", , , , , "{0:n2}")
+            TrattaCampi(TIPO, ListFields, "BU_ORELAV_CONS", OreLav_Cons, 0, 7, "Ore Lavorate" & vbNewLine & "Ore di lavoro calcolate dai Tempi di Lavorazione inseriti nel modulo Presenze", , , , , "{0:n2}")
             TrattaCampi(TIPO, ListFields, QS_Lav_Diff, OreLav_Diff, 0, 11, "Risp.Lav" & vbNewLine & "Differenza ore lavorate tra Preventivo e Consuntivo", , , True, , "{0:n2}")
         End If
 
@@ -911,11 +911,11 @@ Public Class Budget
                 Dim T As String = If(Ciclo = "Attivo", "FA", "FF")
                 Dim CampoCF As String = If(Ciclo = "Attivo", "TF_CLIFAT", "TF_FORN")
                 Dim CampoSC As String = If(Ciclo = "Attivo", "SC_RIFFATT", "SC_RIFFATTFORN")
-                Dim QS As String = "SELECT T.TF_NUMERO, T.TF_TIPO_ES, T.TF_NUMERO_ES, T.TF_DATAFAT_ES, T." & CampoCF & " AS CLIFOR, T.TF_RAGSOC, " &
+                Dim QS As String = "SELECT T.TF_NUMERO, T.TF_TIPO_ES, T.TF_NUMERO_ES, T.TF_DATAFAT_ES, T." & CampoCF & " AS CLIFOR, " & If(Ciclo = "Attivo", "T.TF_RAGSOC", "A.AN_RAGSOC") & " AS RAGSOC, " &
                                    "D.DF_ART, D.DF_DESCRART, D.DF_QTA, D.DF_IMPORTORIGA, D.DF_NUMORD, " &
                                    If(Ciclo = "Attivo", "D.DF_TIPOBOL AS TIPOBOL, D.DF_NUMBOL AS NUMBOL", "D.DF_TIPOBOL_ES AS TIPOBOL, D.DF_NUMBOL_ES AS NUMBOL") &
                                    If(VerifPagam, ", (SELECT SUM(SC_IMPORTO - SC_IMPPAGATO) FROM SC_SCADENZIARIO WHERE " & CampoSC & " = T.TF_NUMERO) AS RESIDUO", "") &
-                                   " FROM " & T & "_TFAT T INNER JOIN " & T & "_DFAT D ON T.TF_NUMERO = D.DF_NUMERO" &
+                                   " FROM (" & T & "_TFAT T INNER JOIN " & T & "_DFAT D ON T.TF_NUMERO = D.DF_NUMERO) LEFT JOIN AN_ANAG A ON T." & CampoCF & " = A.AN_COD" &
                                    " WHERE T.TF_DATAFAT_ES >= @p0 AND T.TF_DATAFAT_ES < @p1"
                 If CliFor <> "" Then QS &= " AND T." & CampoCF & " = @p2"
                 If CodArt <> "" Then QS &= " AND D.DF_ART = @p3"
@@ -935,7 +935,7 @@ Public Class Budget
                     RowX("CICLO") = Ciclo
                     RowX("DATA") = DataFat
                     RowX("CLIFOR") = Conv(R("CLIFOR"), VariantType.String)
-                    RowX("RAGSOC") = Conv(R("TF_RAGSOC"), VariantType.String)
+                    RowX("RAGSOC") = Conv(R("RAGSOC"), VariantType.String)
                     RowX("ART") = Conv(R("DF_ART"), VariantType.String)
                     RowX("DESCRART") = Conv(R("DF_DESCRART"), VariantType.String)
                     RowX("QTA") = Conv(R("DF_QTA"), VariantType.Double)
