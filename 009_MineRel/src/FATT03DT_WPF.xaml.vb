@@ -212,7 +212,7 @@ Partial Public Class InvoiceRowWindow
             ClsLinkFattura.Agente = Conv(CodAgente, VariantType.String, "")
             ClsLinkFattura.Num_Es.Data = Conv(DataDoc, VariantType.Date, "")
 
-            Dim wPrezzo As GEA_Prezzi = ClsLinkFattura.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), GetComboBox_Value(ComboVariante, True), Conv(UC_Qta.TxtQta.Text, VariantType.Single, ""), Nothing)
+            Dim wPrezzo As GEA_Prezzi = ClsLinkFattura.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), GetComboBox_Value(ComboVariante, True), Conv(UC_Qta.QuantityInput.Text, VariantType.Single, ""), Nothing)
             ' A zero price is treated as "not in the list", and the current price, discounts and
             ' percentage stay as they are.
             If wPrezzo.Prezzo <> 0 Then

@@ -116,8 +116,8 @@ Partial Public Class RigaEditWindow
         ' A zero result leaves the quantities already entered unchanged.
         If QCalc.Qta = 0 Then Exit Sub
 
-        UC_Qta.TxtQta.Text = Conv(QCalc.Qta, VariantType.String, "")
-        UC_Qta.TxtQta_TC.Text = Conv(QCalc.Qta_TC, VariantType.String, "")
+        UC_Qta.QuantityInput.Text = Conv(QCalc.Qta, VariantType.String, "")
+        UC_Qta.SizeColorInput.Text = Conv(QCalc.Qta_TC, VariantType.String, "")
     End Sub
 
     Sub SettaControlQta(ByVal CodiceArticolo As String)
