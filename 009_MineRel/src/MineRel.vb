@@ -16,6 +16,7 @@ Public Class MineRel : Implements iBF_AddInModule
 
         Add_DRATAVIO_Command(DRATAVIO_Command, "Budget e Progetti", "BUDG11", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Redditività Progetti", "BUDG14", 1)
+        Add_DRATAVIO_Command(DRATAVIO_Command, "Flusso Documenti", "BUDG12", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Stampa Registro Vendite/Acquisti", "MAGA68", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Flusso di Cassa", "SCAD14", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Riconciliazione Bancaria", "FINA14", 1)
@@ -77,6 +78,9 @@ Public Class MineRel : Implements iBF_AddInModule
                 Call LanciaWindow(A, True, "")
             Case "MAGA68"
                 Dim A As New RegistriWindow
+                Call LanciaWindow(A, True, "")
+            Case "BUDG12"
+                Dim A As New DocumentFlowWindow
                 Call LanciaWindow(A, True, "")
             Case "BUDG14"
                 Dim A As New ProjectProfitabilityWindow
