@@ -29,7 +29,7 @@ Partial Public Class InvoiceRowWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.ART, "Codice/Descrizione Articolo", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         LinkTableCodArt.TxtDesc.Background = System.Windows.Media.Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
 
@@ -187,7 +187,7 @@ Partial Public Class InvoiceRowWindow
 
         Try
             Chiave = New Listino_Chiave
-            Chiave.Tipo = GEA_TipoListino.PREZZO
+            Chiave.Tipo = GEA_TipoListino.Vendite
             Chiave.CliFor = Conv(CodCliFor, VariantType.String, "")
             Chiave.Valuta = Conv(Riga.Valuta, VariantType.String, "")
             Chiave.CodArt = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")
@@ -212,7 +212,7 @@ Partial Public Class InvoiceRowWindow
             ClsLinkFattura.Agente = Conv(CodAgente, VariantType.String, "")
             ClsLinkFattura.Num_Es.Data = Conv(DataDoc, VariantType.Date, "")
 
-            Dim wPrezzo As GEA_Prezzi = ClsLinkFattura.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), GetComboBox_Value(ComboVariante, True), Conv(UC_Qta.TxtQta.Text, VariantType.Single, ""), Nothing)
+            Dim wPrezzo As GEA_Prezzi = ClsLinkFattura.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), GetComboBox_Value(ComboVariante, True), Conv(UC_Qta.QuantityInput.Text, VariantType.Single, ""), Nothing)
             ' A zero price is treated as "not in the list", and the current price, discounts and
             ' percentage stay as they are.
             If wPrezzo.Prezzo <> 0 Then
