@@ -44,7 +44,7 @@ Public Class EquipmentControlWindow
         If Not CheckSoloControlli.IsChecked Then CheckSoloControlli_UnChecked(Me, Nothing)
 
         EquipmentKey = EquipmentKey.GetKeyDefaultValue
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, DBClass:=New CRM_Equipment(New CRM_Equipment_Chiave()))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, iClsObj:=New CRM_Equipment(New CRM_Equipment_Chiave()))
 
         CreaBarraMenu()
 

@@ -21,6 +21,7 @@ Module TestDb
         ClsB_Base.Global.APPLICATION_ISWEBSERVICE = True   ' messages without windows
         ClsB_Base.Global.APPLICATION_DBCONNSTRING = ConnString
         ClsB_Base.DBFunct.SetTIPODB(ConnString)
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")   ' dates as the program writes them
     End Sub
 
     Public Function Exec(ByVal Sql As String, ByVal ParamArray Values() As Object) As Object
