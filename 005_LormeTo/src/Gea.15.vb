@@ -307,6 +307,21 @@ Partial Public Module Gea
     Public Sub SetComboBox_IMBALLO(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_IMBALLI", "TA_DESCRI", "TA_COD")
     End Sub
+    Public Sub SetComboBox_Utente(ByVal CB As Object)
+        SetComboBox_Table(CB, "AN_UTENTE", "AN_NOME", "AN_OPER")
+    End Sub
+    ''' <summary>The document types already used in the archive.</summary>
+    Public Sub SetComboBox_GED_TIPODOC(ByVal CB As Object)
+        SetComboBox_Table(CB, "GED_DOCUMENTI", "GED_TIPODOC", "GED_TIPODOC", True)
+    End Sub
+    ''' <summary>The shift sequences (codes of TU_PROGRTURNI).</summary>
+    Public Sub SetComboBox_SequenzaTurni(ByVal CB As Object)
+        SetComboBox_Table(CB, "TU_PROGRTURNI", "TU_COD", "TU_COD", True)
+    End Sub
+    ''' <summary>The contact persons (marketing contacts) of the customer/supplier CodCliFor.</summary>
+    Public Sub SetComboBox_Contatti(ByVal CB As Object, ByVal CodCliFor As String)
+        SetComboBox_Table(CB, "AN_MARKETING", "AN_NOME", "AN_NOME", True, sWHERE:="WHERE AN_COD = " & CSQL(CodCliFor, ConvSQL.CHAR_CV))
+    End Sub
     Public Sub SetComboBox_Reparto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
     End Sub
@@ -1003,6 +1018,153 @@ Partial Public Module Gea
 
     Public Sub TemporaryExtractForm_UnLock(ByVal NomeForm As String)
         TemporaryExtractForm_Locked.Remove(NomeForm)
+    End Sub
+#End Region
+
+#Region " Radio buttons of fixed choices "
+    ''' <summary>Sets a UCWPF_RadioButton to one option per description, option i standing for value i.</summary>
+    Private Sub SetRadioButton_Opzioni(ByVal RB As Object, ByVal ParamArray Descrizioni() As String)
+        RB.SetControl(Descrizioni.Length - 1)
+        For i As Integer = 0 To Descrizioni.Length - 1
+            RB.SetDescription(Descrizioni(i), i)
+        Next
+    End Sub
+    ''' <summary>Ratei/risconti: 1 = cost (CostoRicavo of RateiRisconti), 0 = revenue.</summary>
+    Public Sub SetRadioButton_CostoRicavo(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Ricavo", "Costo")
+    End Sub
+    ''' <summary>Ratei/risconti: 1 = paid afterwards (rateo), 0 = paid in advance (risconto).</summary>
+    Public Sub SetRadioButton_PagamentoAntPost(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Anticipato", "Posticipato")
+    End Sub
+    ''' <summary>The states of a customer invoice, in the order of GEA_StatoFatturaClienti.</summary>
+    Public Sub SetRadioButton_StatoFatturaClienti(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Nessuno", "Stampata", "Generato XML", "Inviata SDI", "Rifiutata SDI", "Accettata SDI")
+    End Sub
+    ''' <summary>Block of a record: 0 = free, 1 = blocked.</summary>
+    Public Sub SetRadioButton_TipoBlocco(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Non bloccato", "Bloccato")
+    End Sub
+    ''' <summary>Transport by, in the order of GEA_TrasportoACuraDel.</summary>
+    Public Sub SetRadioButton_TrasportoACura(ByVal RB As Object)
+        SetRadioButton_Opzioni(RB, "Mittente", "Destinatario", "Vettore")
+    End Sub
+#End Region
+
+#Region " Quantities, stock value, cost centres "
+    ''' <summary>The quantity of NConf cartons of the article (its pieces per carton); 0 when the article has none.</summary>
+    Public Function CalcolaQtaFromPezziConf(ByVal CodArt As String, ByVal NConf As Single) As GEA_Quantita
+        Dim Q As GEA_Quantita
+        Q.Qta = 0
+        Q.Qta_TC = ""
+        Dim M As New Maga(CodArt)
+        If M.Exist And M.PezziXCartone > 0 Then Q.Qta = NConf * M.PezziXCartone
+        Return Q
+    End Function
+
+    ''' <summary>Shows the article's stock today and the value of Qta of it at its current cost.</summary>
+    Public Sub CalcolaGiacenzaValore(ByVal CodArt As String, ByVal Qta As Single, Optional ByVal Mostra As Boolean = True)
+        Dim M As New Maga(CodArt)
+        If Not M.Exist Then Exit Sub
+        Dim Giac As Single = M.GetGiacenza(#1/1/1900#, Now.Date)(0)
+        Dim Valore As Double = M.GetValore(GEA_TipoValorizzazione.CostoCorrente, #1/1/1900#, Now.Date, "", "", Qta)
+        If Mostra Then
+            Messaggio(Traduci("Articolo") & " " & CodArt & vbCrLf &
+                      Traduci("Giacenza") & " : " & ConvNSFormat(Giac, GBL_DECIMALI_QTA, 0, True, True, False, False) & vbCrLf &
+                      Traduci("Valore di") & " " & Qta & " : " & ConvNSFormat(Valore, 2, 0, True, True, False, False), "", True, False, False)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The part of an account posting (net side Segno, amount Importo) that falls in DaData..AData
+    ''' for the cost centre DALRIVIK. RipartizioneDALRIVIK (DM_DALRIVIK_IMPO) holds lines
+    ''' "date;cost centre;amount": the amounts of the lines dated in the period, for that centre or
+    ''' for every centre when DALRIVIK is "", are summed. Without lines the posting goes to the
+    ''' centre by its share Perc of the account (1 = all of it).
+    ''' </summary>
+    Public Function CalcolaImportoMovContxDALRIVIK(ByVal Segno As String, ByVal Importo As Double, ByVal RipartizioneDALRIVIK As String, ByVal DaData As Date, ByVal AData As Date, ByVal DALRIVIK As String, ByVal Perc As Single) As Double
+        If Conv(RipartizioneDALRIVIK, VariantType.String, "") = "" Then Return Arrotonda(Importo * Perc, GBL_ARROTONDAMENTO_EURO)
+        Dim Tot As Double = 0
+        For i As Integer = 1 To NRigheCampoMemo(RipartizioneDALRIVIK)
+            Dim DataComp As Date = Conv(CampoMemoRigaColonna(RipartizioneDALRIVIK, i, 1, ";"), VariantType.Date)
+            Dim Centro As String = Conv(CampoMemoRigaColonna(RipartizioneDALRIVIK, i, 2, ";"), VariantType.String)
+            If DataComp >= DaData.Date And DataComp <= AData.Date And (DALRIVIK = "" Or Centro = DALRIVIK) Then
+                Tot += Conv(CampoMemoRigaColonna(RipartizioneDALRIVIK, i, 3, ";"), VariantType.Double)
+            End If
+        Next
+        Return Tot
+    End Function
+#End Region
+
+#Region " Link tables "
+    ''' <summary>
+    ''' Sets a UCWPF_LinkTable on the table of Tipo (code and description fields, the entity that
+    ''' manages it), with Descri as its caption. codFore and codClifor are not used by these tables.
+    ''' </summary>
+    Public Sub SetLinkTables_Generics(ByVal LT As Object, ByVal Tipo As GEA_SetLinkTable, Optional ByVal Descri As String = "", Optional ByVal codFore As Object = Nothing, Optional ByVal codClifor As Object = Nothing, Optional ByVal DefaultCodeValue As String = "", Optional ByVal bBtnManagerVisible As Boolean = True, Optional ByVal bBtnSearchVisible As Boolean = True, Optional ByVal bWndSearchStandard As Boolean = False)
+        Dim Tabella As String = "", CampoCod As String = "", CampoDes As String = ""
+        Dim Gestore As Object = Nothing
+        Select Case Tipo
+            Case GEA_SetLinkTable.Anag
+                Tabella = "AN_ANAG" : CampoCod = "AN_COD" : CampoDes = "AN_RAGSOC" : Gestore = New Anag
+            Case GEA_SetLinkTable.Magaz
+                Tabella = "MA_ANAG" : CampoCod = "MA_COD" : CampoDes = "MA_DESCRI" : Gestore = New Maga
+            Case GEA_SetLinkTable.Contropartita
+                Tabella = "PC_PIANOCONTI" : CampoCod = "PC_COD" : CampoDes = "PC_DESCR" : Gestore = New Conti
+            Case GEA_SetLinkTable.Pres_Dipe
+                Tabella = "CA_ANAG" : CampoCod = "AN_COD" : CampoDes = "AN_COGNOME" : Gestore = New Dipendente
+            Case GEA_SetLinkTable.RentObj
+                Tabella = "NO_RENTOBJ" : CampoCod = "RENTOBJ" : CampoDes = "DESCRIZIONE" : Gestore = New RentObj
+            Case GEA_SetLinkTable.Cespiti
+                Tabella = "CE_CESPITI" : CampoCod = "CE_COD" : CampoDes = "CE_DESCRI" : Gestore = New Cespite
+            Case GEA_SetLinkTable.PianoCEE
+                Tabella = "PC_PIANOCEE" : CampoCod = "PC_CODCEE" : CampoDes = "PC_DESCR"
+            Case Else
+                Exit Sub
+        End Select
+        LT.SetControl(Tabella, CampoCod, CampoDes, "", "", Nothing, Nothing, Nothing, DefaultCodeValue, 0, bBtnManagerVisible, bBtnSearchVisible, Gestore)
+        If Descri <> "" Then LT.LabelDesc.Text = Descri
+    End Sub
+#End Region
+
+#Region " Database statistics and checks "
+    Private Function Gea_ContaRighe(ByVal SQL As String) As Long
+        Dim R As New DBReader(Nothing, Nothing, SQL, False, Nothing, True)
+        Dim N As Long = 0
+        If R.Read Then N = Conv(R.FieldValue("N"), VariantType.Long)
+        R.Close()
+        Return N
+    End Function
+
+    ''' <summary>Shows how many records the main archives hold.</summary>
+    Public Sub Gea_StatisticheUtilizzoDatabase()
+        Dim Archivi() As String = {"AN_ANAG|Anagrafiche Clienti/Fornitori", "MA_ANAG|Articoli", "OR_TESTATA|Ordini/Offerte", "BO_TESTATA|DDT", "FA_TFAT|Fatture Clienti", "FF_TFAT|Fatture Fornitori", "MC_TMOV|Movimenti Contabili", "MM_TMOV|Movimenti di Magazzino", "CE_CESPITI|Cespiti"}
+        Dim Msg As String = Traduci("Statistiche utilizzo database") & vbCrLf & vbCrLf
+        For Each A As String In Archivi
+            Dim P() As String = A.Split("|"c)
+            Msg &= Traduci(P(1)) & " : " & Gea_ContaRighe("SELECT COUNT(*) AS N FROM " & P(0)) & vbCrLf
+        Next
+        Messaggio(Msg, "", True, False, False)
+    End Sub
+
+    ''' <summary>
+    ''' Looks for document and movement rows whose header is missing (rows left behind by an
+    ''' interrupted save or delete), logs them and shows how many there are.
+    ''' </summary>
+    Public Sub Gea_VerificaAnomalieDati()
+        Dim Controlli() As String = {"BO_DETTAGLIO|DB_NUMERO|BO_TESTATA|TB_NUMERO|DDT", "FA_DFAT|DF_NUMERO|FA_TFAT|TF_NUMERO|Fatture Clienti", "FF_DFAT|DF_NUMERO|FF_TFAT|TF_NUMERO|Fatture Fornitori", "OR_DETTAGLIO|DO_NUMERO|OR_TESTATA|TO_NUMERO|Ordini", "MC_DMOV|DM_NUMERO|MC_TMOV|TM_NUMERO|Movimenti Contabili", "MM_MOV|MM_NUMERO|MM_TMOV|TM_NUMERO|Movimenti di Magazzino"}
+        Dim Msg As String = ""
+        For Each C As String In Controlli
+            Dim P() As String = C.Split("|"c)
+            Dim N As Long = Gea_ContaRighe("SELECT COUNT(*) AS N FROM " & P(0) & " LEFT JOIN " & P(2) & " ON " & P(0) & "." & P(1) & " = " & P(2) & "." & P(3) & " WHERE " & P(2) & "." & P(3) & " IS NULL")
+            If N > 0 Then Msg &= Traduci(P(4)) & " : " & N & " " & Traduci("righe senza testata") & vbCrLf
+        Next
+        If Msg = "" Then
+            Msg = Traduci("Nessuna anomalia rilevata")
+        Else
+            Dim L As New Log(Msg, Log.LogType.Errore, "")
+        End If
+        Messaggio(Msg, "", True, False, False)
     End Sub
 #End Region
 

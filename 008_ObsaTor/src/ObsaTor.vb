@@ -4,9 +4,9 @@ Imports System.Windows.Forms
 Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 
-Imports GeaLibrary
-Imports GeaLibrary.GeaPRM
-Imports GeaLibrary.ClsWrapper
+Imports LormeTo
+Imports LormeTo.GeaPRM
+Imports LormeTo.ClsWrapper
 Imports ClsB_BaseUC
 Imports ClsB_BaseUC_Gruppi
 Imports GarroNor
