@@ -8,7 +8,20 @@ Module TestDb
 
     Public Const ConnString As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_jalnoren;USER=erp;PASSWORD=erp;OPTION=3"
 
+    Private Made As Boolean = False
+    Private ReadOnly Written As String() = {"CRM_CONTATTI", "CRM_ASSISTENZA", "CRM_LAVORAZIONI", "CRM_DIFETTI", "LOG_COMUNICAZIONI",
+                                            "AN_ANAG", "CA_ANAG", "TA_AUTO_TIPO", "MA_AUTOMOBILI", "TA_PRGEST"}
+
+    ''' <summary>Makes the database once per run; later calls empty the tables the tests write.</summary>
     Public Sub NewDatabase()
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")   ' dates as the program writes them
+        If Made Then
+            For Each T As String In Written
+                Exec("DELETE FROM " & T)
+            Next
+            Return
+        End If
+        Made = True
         Dim Dir As String = AppDomain.CurrentDomain.BaseDirectory
         Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LormeTo_schema.sql")) &
                                System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "JALNOREN_schema.sql"))
@@ -21,7 +34,6 @@ Module TestDb
         ClsB_Base.Global.APPLICATION_ISWEBSERVICE = True   ' messages without windows
         ClsB_Base.Global.APPLICATION_DBCONNSTRING = ConnString
         ClsB_Base.DBFunct.SetTIPODB(ConnString)
-        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")   ' dates as the program writes them
     End Sub
 
     Public Function Exec(ByVal Sql As String, ByVal ParamArray Values() As Object) As Object
