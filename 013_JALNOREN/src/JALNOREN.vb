@@ -21,7 +21,8 @@ Public Class JALNOREN
         ' GetMenu_Wpf and SetMenu does not add the commands twice.
         ReDim DRATAVIO_Command(0)
 
-        Espand = True
+        ' Add_DRATAVIO_Command's fifth argument marks the entry NotAllowed (left out of the menu).
+        Espand = False
 
         Add_DRATAVIO_Command(DRATAVIO_Command, "Scheda Cliente", "CRM00", GroupNum.G01, Espand)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Attrezzature e Pianificazione Controlli", "CRM34", GroupNum.G01, Espand)
