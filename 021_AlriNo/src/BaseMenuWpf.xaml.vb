@@ -206,7 +206,7 @@ Partial Public Class BaseMenuWpf
             StrEsito = StrEsito & ex.StackTrace()
             Messaggio(StrEsito)
             Dim EL As New Errore
-            EL.UnExpectedError(ErrInt.errGenerico, StrEsito)
+            EL.UnExpectedError(ErrInt.Generic, StrEsito)
         End Try
 
         ' The splash screen is closed outside the Try, so an error during load does not leave it
@@ -382,7 +382,7 @@ Partial Public Class BaseMenuWpf
             StrEsito = StrEsito & ex.StackTrace()
             Messaggio(StrEsito)
             Dim EL As New Errore
-            EL.UnExpectedError(ErrInt.errGenerico, StrEsito)
+            EL.UnExpectedError(ErrInt.Generic, StrEsito)
         End Try
 
         ' Polls are fetched only after the window has loaded, so any prompt appears over a window
@@ -636,7 +636,7 @@ Partial Public Class BaseMenuWpf
             StrEsito = StrEsito & ex.StackTrace()
             Messaggio(StrEsito)
             Dim EL As New Errore
-            EL.UnExpectedError(ErrInt.errGenerico, StrEsito)
+            EL.UnExpectedError(ErrInt.Generic, StrEsito)
         End Try
 
         BaseMenuWpf_Activated_DisabledHelp = False
@@ -708,7 +708,7 @@ Partial Public Class BaseMenuWpf
             ' GBL_VDB and the last table/field names in New_SetMe must be raised together when the
             ' schema grows.
             Dim errConn As Object = DBFunct.ExecuteSQL(StulSQL)
-            If errConn <> ErrInt.errNoError Then
+            If errConn <> ErrInt.NoErr Then
                 Ris = False
                 ' A later failure overwrites the text of an earlier one, so the message names the
                 ' last check that failed.
@@ -1141,7 +1141,7 @@ Riprova_007:
             End If
         Catch ex As Exception
             Dim EL As New Errore
-            EL.UnExpectedError(ErrInt.errGenerico, "Database non aggiornato", Nothing, True, True)
+            EL.UnExpectedError(ErrInt.Generic, "Database non aggiornato", Nothing, True, True)
         End Try
 
         ' False means no import ran: files missing, the user declined, or an error occurred.
@@ -2260,5 +2260,32 @@ Riprova_007:
         End Try
 
     End Sub
+
+    ''' <summary>The Start edition is the one the registration names among the optional functions.</summary>
+    Private Function Init_VerifyIfIsStartVersion() As Boolean
+        Return InStr(UCase(Conv(APPLICATION_OPTIONAL_FUNCTION, VariantType.String, "")), "START") > 0
+    End Function
+
+    ''' <summary>Orders, delivery notes, invoices and supplier invoices dated in the year up to Data.</summary>
+    Private Function CalcolaDocumentiUltimoAnno(ByVal Data As Date) As Integer
+        Dim Tot As Integer = 0
+        Dim CN As Object = ApriConnection("")
+        Try
+            For Each TD As String In {"OR_TESTATA|TO_DATAORD", "BO_TESTATA|TB_DATABOL", "FA_TFAT|TF_DATAFAT", "FF_TFAT|TF_DATAFAT"}
+                Dim P() As String = TD.Split("|"c)
+                Dim CMD As Object = ApriCommand("SELECT COUNT(*) FROM " & P(0) & " WHERE " & P(1) & " > @p0 AND " & P(1) & " <= @p1", CN)
+                For Each PV As Object() In {New Object() {"@p0", Data.AddYears(-1)}, New Object() {"@p1", Data}}
+                    Dim Par As Object = CMD.CreateParameter()
+                    Par.ParameterName = PV(0)
+                    Par.Value = PV(1)
+                    CMD.Parameters.Add(Par)
+                Next
+                Tot += Conv(CMD.ExecuteScalar(), VariantType.Integer, "")
+            Next
+        Finally
+            ChiudiConnection(CN)
+        End Try
+        Return Tot
+    End Function
 
 End Class

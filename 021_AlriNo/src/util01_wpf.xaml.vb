@@ -63,8 +63,8 @@ Public Class CompanySettingsWindow
         CheckBoxUsaSSL.Visibility = Visibility.Hidden
 
         ' Creazione Flags per selezionare Logo
-        SuperTextLogo.SetControl(UCWPF_SuperText.TypeOfText.Directory, "Seleziona Logo", GlobalFileType.Immagine)
-        SuperTextSkype.SetControl(UCWPF_SuperText.TypeOfText.SkypeName)
+        SuperTextLogo.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona Logo", GlobalFileType.Immagine)
+        SuperTextSkype.SetControl(UCWPF_SuperText.TypeOfText.Skype)
 
 
         ' Connection string and licence fields are read-only until ModificaTutto unlocks them.
@@ -1271,6 +1271,16 @@ Public Class CompanySettingsWindow
 
         End If
         Me.Cursor = Nothing
+    End Sub
+
+    ''' <summary>Compacts the Access file through the Jet engine into a copy, then puts the copy in its place.</summary>
+    Private Sub CompactDatabase(ByVal FileMDB As String)
+        Dim Tmp As String = FileMDB & ".compact.tmp"
+        If System.IO.File.Exists(Tmp) Then System.IO.File.Delete(Tmp)
+        Dim JRO As Object = CreateObject("JRO.JetEngine")
+        JRO.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FileMDB, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Tmp)
+        System.IO.File.Copy(Tmp, FileMDB, True)
+        System.IO.File.Delete(Tmp)
     End Sub
 
 End Class
