@@ -126,7 +126,7 @@ Partial Public Class JournalEntriesWindow
 
     Public Sub InsFattVen(sender As System.Object, e As System.EventArgs)
 
-        Call AlriNo.FormGestioneFattureCliente()
+        Call AlriNo.FormGestioneFattureCliente(0)
 
         Call Me.FGo(False, True)
 
@@ -149,7 +149,7 @@ Partial Public Class JournalEntriesWindow
 
         Dim VRB As Boolean = False
 
-        Call AlriNo.FormGestioneFatturaFornitore()
+        Call AlriNo.FormGestioneFatturaFornitore(0)
 
         Call Me.FGo(False, True)
 

@@ -132,10 +132,10 @@ Partial Public Class StockMovementsWindow
 
 
     Sub DDTAttivi()
-        ALRINO.FormGestioneDDTCliente()
+        ALRINO.FormGestioneDDTCliente(0)
     End Sub
     Sub DDTPassivi()
-        ALRINO.FormGestioneDDTFornitore()
+        ALRINO.FormGestioneDDTFornitore(0)
     End Sub
 
 
