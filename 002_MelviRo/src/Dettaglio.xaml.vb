@@ -4,7 +4,7 @@ Imports ClsB_Base.Attributi.Attributi
 Imports ClsB_Base.Collection_T
 Imports ClsB_BaseUC.UCBase_tabellaWPF
 Imports LormeTo.base.Partite.INDIRIZZI_DI_CONSEGNA
-Imports GarroNor.NumberDocControl
+Imports GarroNor.NumDocPanel
 Imports System.Windows.Markup
 
 Partial Public Class CustomerOrderWindow
