@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports ClsB_Base.Global
-Imports LormeTo.GeaHelper
+Imports LormeTo.Gea
 Imports GarroNor
 Imports ClsB_BaseUC_Gruppi
 

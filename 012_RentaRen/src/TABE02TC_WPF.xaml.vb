@@ -36,11 +36,11 @@ Partial Public Class TaglieColoriWindow
         End If
     End Sub
     Public Sub CaricaListe()
-        GeaHelper.SetComboBox_TaglieColori(ComboBoxTC_Taglie, "T")
+        Gea.SetComboBox_TaglieColori(ComboBoxTC_Taglie, "T")
         ' The first entry is replaced by the marker for creating a new code; the selection
         ' handlers compare against this exact text.
         ComboBoxTC_Taglie.Items(0) = "* NUOVO *"
-        GeaHelper.SetComboBox_TaglieColori(ComboBoxTC_Colori, "C")
+        Gea.SetComboBox_TaglieColori(ComboBoxTC_Colori, "C")
         ComboBoxTC_Colori.Items(0) = "* NUOVO *"
     End Sub
     Private Sub ComboBoxTC_Taglie_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboBoxTC_Taglie.SelectionChanged
@@ -194,7 +194,7 @@ Partial Public Class TaglieColoriWindow
         ' These are emptied before CaricaListe so the combos are not rebuilt from lists held
         ' before the change.
         Form.GBL_COMBOSAVED.Clear()
-        GeaHelper.GetTagliaColori_List.Clear()
+        Gea.GetTagliaColori_List.Clear()
 
         CaricaListe()
         GoSelezionaTC()
@@ -211,7 +211,7 @@ Partial Public Class TaglieColoriWindow
         T_C.Elimina(PK_Cod, Nothing, True, Nothing)
 
         Form.GBL_COMBOSAVED.Clear()
-        GeaHelper.GetTagliaColori_List.Clear()
+        Gea.GetTagliaColori_List.Clear()
 
 
         CaricaListe()

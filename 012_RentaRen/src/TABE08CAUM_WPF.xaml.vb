@@ -2,7 +2,7 @@ Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.Form
-Imports LormeTo.GeaHelper
+Imports LormeTo.Gea
 Imports GarroNor.GeaForm
 Imports ClsB_BaseUC
 

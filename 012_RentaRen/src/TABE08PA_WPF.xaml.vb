@@ -25,7 +25,7 @@ Public Class PaymentEntryWindow
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
-        LormeTo.GeaHelper.SetComboBox_Modalita(ComboBoxModalita)
+        LormeTo.Gea.SetComboBox_Modalita(ComboBoxModalita)
         ' The first mode is selected before the bindings below run, so they can replace it with
         ' the stored value.
         ComboBoxModalita.SelectedIndex = 0

@@ -30,7 +30,7 @@ Public Class OrderTypeWindow
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
 
-        Call GeaHelper.SetComboBox_CausaleMagaz(ComboCausale)
+        Call Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
         Call AssociaControlliKey(GlobalIOMode.Output)
         Call AssociaControlli(GlobalIOMode.Output, True)

@@ -51,8 +51,8 @@ Partial Public Class ProjectWindow
 
 
         ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.ListaClienti_Fornitori, "Cliente/Fornitore", "", True, True, False)
-        GeaHelper.SetComboBox_Pagamento(ComboPagam)
-        GeaHelper.SetComboBox_Esenzione(ComboEsenz)
+        Gea.SetComboBox_Pagamento(ComboPagam)
+        Gea.SetComboBox_Esenzione(ComboEsenz)
 
 
         AssociaControlliKey(GlobalIOMode.ModeInput)
