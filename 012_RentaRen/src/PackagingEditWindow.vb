@@ -31,7 +31,7 @@ Partial Public Class PackagingEditWindow
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
-        ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.PREDISPOSIZIONI_ARTICOLO, "Cod. Articolo dell'Imballo", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTableArt, GEA_SetLinkTable.Magaz, "Cod. Articolo dell'Imballo", "", True, True, False)
         AssociaControlliKey(GlobalIOMode.ToControls)
         AssociaControlli(GlobalIOMode.ToControls, True)
         ' The key panel is locked on edit to match this, because a changed code would be ignored.

@@ -149,13 +149,13 @@ Partial Public Class TaglieColoriWindow
             Return False
         End If
         Dim mex As String = ""
-        mex += Traduci("Attenzione !!", Global.GlobalLanguage.Corrente, True, True, False) + vbNewLine
+        mex += Traduci("Attenzione !!", [Global].GlobalLanguage.Corrente, True, True, False) + vbNewLine
         mex += vbNewLine
-        mex += Traduci("Modificare o eliminare la lista delle Taglie/Colori ha effetto su tutti gli articoli a cui essa è associata.", Global.GlobalLanguage.Corrente, True, True, False) + vbNewLine
-        mex += Traduci("Cambiando l'ordine o eliminando le voci, le quantità associate agli articoli potrebbero non essere più corrette.", Global.GlobalLanguage.Corrente, True, True, False) + vbNewLine
-        mex += Traduci("Dopo avere confermato l'operazione è necessario riavviare l'ERP perchè le modifiche siano acquisite.", Global.GlobalLanguage.Corrente, True, True, False) + vbNewLine
+        mex += Traduci("Modificare o eliminare la lista delle Taglie/Colori ha effetto su tutti gli articoli a cui essa è associata.", [Global].GlobalLanguage.Corrente, True, True, False) + vbNewLine
+        mex += Traduci("Cambiando l'ordine o eliminando le voci, le quantità associate agli articoli potrebbero non essere più corrette.", [Global].GlobalLanguage.Corrente, True, True, False) + vbNewLine
+        mex += Traduci("Dopo avere confermato l'operazione è necessario riavviare l'ERP perchè le modifiche siano acquisite.", [Global].GlobalLanguage.Corrente, True, True, False) + vbNewLine
         mex += vbNewLine
-        mex += Traduci("Si vuole procedere ?", Global.GlobalLanguage.Corrente, True, True, False)
+        mex += Traduci("Si vuole procedere ?", [Global].GlobalLanguage.Corrente, True, True, False)
 
         ' No is the default button, so an accidental Enter does not confirm.
         If Wpf_MessageBox(mex, "Aggiornamento", Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No, False, False) = Windows.Forms.DialogResult.Yes Then

@@ -44,9 +44,9 @@ Partial Public Class CausaleContabilitaWindow
         AddHandler UC_MenuBar.FPrint, Function() Me.FPrint()
 
         '-----------
-        ALRINO.SetLinkTables(LinkTableConto, LormeTo.GEA_SetLinkTable.TABE07CONT, "Conto Dare proposto su Movimento Contabile", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableControp, LormeTo.GEA_SetLinkTable.TABE07CONT, "Conto Avere proposto su Movimento Contabile", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableContoIVA, LormeTo.GEA_SetLinkTable.TABE07CONT, "Conto IVA proposto su Movimento Contabile", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableConto, LormeTo.GEA_SetLinkTable.Contropartita, "Conto Dare proposto su Movimento Contabile", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableControp, LormeTo.GEA_SetLinkTable.Contropartita, "Conto Avere proposto su Movimento Contabile", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableContoIVA, LormeTo.GEA_SetLinkTable.Contropartita, "Conto IVA proposto su Movimento Contabile", "", True, True, False)
         '---------------------
 
         AssociaControlliKey(GlobalIOMode.LEGGE_CONTROLLI)

@@ -32,10 +32,10 @@ Partial Public Class FixedAssetCategoryForm
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
         'IMPOSTAZIONI INIZIALI LINKTABLE
-        Call ALRINO.SetLinkTables(LinkTableConto_AO, GEA_SetLinkTable.Conti, "Conto Ammortamento Ordinario", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableFondo_AO, GEA_SetLinkTable.Conti, "Fondo Ammortamento Ordinario", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableConto_AA, GEA_SetLinkTable.Conti, "Conto Ammortamento Anticipato", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableFondo_AA, GEA_SetLinkTable.Conti, "Fondo Ammortamento Anticipato", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableConto_AO, GEA_SetLinkTable.Contropartita, "Conto Ammortamento Ordinario", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableFondo_AO, GEA_SetLinkTable.Contropartita, "Fondo Ammortamento Ordinario", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableConto_AA, GEA_SetLinkTable.Contropartita, "Conto Ammortamento Anticipato", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableFondo_AA, GEA_SetLinkTable.Contropartita, "Fondo Ammortamento Anticipato", "", True, True, False)
 
         Call Me.AssociaControlliKey([Global].GlobalIOMode.DbToCtrl)
         Call Me.AssociaControlli([Global].GlobalIOMode.DbToCtrl)
@@ -74,7 +74,7 @@ Partial Public Class FixedAssetCategoryForm
     Public Sub AssociaControlliKey(ByVal Direction As [Global].GlobalIOMode)
         'LEGAME FRA LE KEY E I CONTROLLI E OPERAZIONI PER ATTIVARE/DISATTIVARE LE KEY
         If Direction = [Global].GlobalIOMode.DbToCtrl OrElse Me.IsInsert = True Then
-            Call [Global].BindControl(Direction, KeyCod, TxtCod, [Global].Enumeratori.BindControl_TipiControlli.TextBox, "", "")
+            Call [Global].BindControl(Direction, KeyCod, TxtCod, 3, "", "")
         End If
     End Sub
 
@@ -107,13 +107,13 @@ Partial Public Class FixedAssetCategoryForm
 
         'DESCRIZIONE BINDING BETWEEN DB and CONTROL 
         TxtCod.ToolTip = "Il codice identifica in modo univoco una registrazione" & vbCrLf & "E' obbligatorio e non sono ammesse più registrazioni con lo stesso codice"
-        Call [Global].BindControl(Direction, ClsObj.Descrizione, TxtDescri, [Global].Enumeratori.BindControl_TipiControlli.TextBox_Descrizione, "", "TA_DESCRI")
-        Call [Global].BindControl(Direction, ClsObj.PercAO, TxtPerc_AO, [Global].Enumeratori.BindControl_TipiControlli.TextBox_Perc, "", "TA_PERC_AO")
-        Call [Global].BindControl(Direction, ClsObj.ContoAO, LinkTableConto_AO, [Global].Enumeratori.BindControl_TipiControlli.LinkTable, "", "TA_CONTO_AO")
-        Call [Global].BindControl(Direction, ClsObj.FondoAO, LinkTableFondo_AO, [Global].Enumeratori.BindControl_TipiControlli.LinkTable, "", "TA_FONDO_AO")
-        Call [Global].BindControl(Direction, ClsObj.PercAA, TxtPerc_AA, [Global].Enumeratori.BindControl_TipiControlli.TextBox_Perc, "", "TA_PERC_AA")
-        Call [Global].BindControl(Direction, ClsObj.ContoAA, LinkTableConto_AA, [Global].Enumeratori.BindControl_TipiControlli.LinkTable, "", "TA_CONTO_AA")
-        Call [Global].BindControl(Direction, ClsObj.FondoAA, LinkTableFondo_AA, [Global].Enumeratori.BindControl_TipiControlli.LinkTable, "", "TA_FONDO_AA")
+        Call [Global].BindControl(Direction, ClsObj.Descrizione, TxtDescri, 30, "", "TA_DESCRI")
+        Call [Global].BindControl(Direction, ClsObj.PercAO, TxtPerc_AO, 0, "", "TA_PERC_AO")
+        Call [Global].BindControl(Direction, ClsObj.ContoAO, LinkTableConto_AO, 0, "", "TA_CONTO_AO")
+        Call [Global].BindControl(Direction, ClsObj.FondoAO, LinkTableFondo_AO, 0, "", "TA_FONDO_AO")
+        Call [Global].BindControl(Direction, ClsObj.PercAA, TxtPerc_AA, 0, "", "TA_PERC_AA")
+        Call [Global].BindControl(Direction, ClsObj.ContoAA, LinkTableConto_AA, 0, "", "TA_CONTO_AA")
+        Call [Global].BindControl(Direction, ClsObj.FondoAA, LinkTableFondo_AA, 0, "", "TA_FONDO_AA")
 
         'CARICO SU DISCO LE MODIFICHE
         If Direction = [Global].GlobalIOMode.CtrlToDb Then

@@ -74,7 +74,7 @@ Partial Public Class ExemptionEditWindow
 		' The key is bound on every read, but written back only when inserting; when editing,
 		' KeyCod keeps the value passed to the constructor.
 		If (Direction = GlobalIOMode.READ Or IsInsert) Then
-            Call BindControl(Direction, KeyCod, TxtCod, DBLEN_CODIN)
+            Call BindControl(Direction, KeyCod, TxtCod, 4)
         End If
     End Sub
 

@@ -29,8 +29,8 @@ Public Class InvoiceTypeEditWindow
         AddHandler UC_MenuBar.FPrint, AddressOf Me.FPrint
 
         'Associa i controlli chiave
-        Call AssociaControlliKey(gsgioToControl)
-        Call AssociaControlli(gsgioToControl, True)
+        Call AssociaControlliKey(GlobalIOMode.Input)
+        Call AssociaControlli(GlobalIOMode.Input, True)
 
 
         If IsInsert = False Then
@@ -64,14 +64,14 @@ Public Class InvoiceTypeEditWindow
         End If
         ' Reads the typed code into KeyCod first, so the existence check below uses the code on
         ' screen and not the one the window opened with.
-        Call AssociaControlliKey(gsgioToClass)
-        Return AssociaControlli(gsgioToClass, ChiediConferma)
+        Call AssociaControlliKey(GlobalIOMode.Output)
+        Return AssociaControlli(GlobalIOMode.Output, ChiediConferma)
     End Function
 
     Public Sub AssociaControlliKey(ByVal Direction As GlobalIOMode)
         ' The key is copied back from the text box only on insert; when editing, the code cannot
         ' change, so KeyCod keeps the value passed to the constructor.
-        If Direction = gsgioToControl Or IsInsert Then
+        If Direction = GlobalIOMode.Input Or IsInsert Then
             BindControl(Direction, KeyCod, Me.TxtCod, 2, "", "")
         End If
     End Sub
@@ -81,13 +81,13 @@ Public Class InvoiceTypeEditWindow
         Dim DomandaOk As String
 
         'Recupera
-        If Direction = gsgioToControl Then
+        If Direction = GlobalIOMode.Input Then
             ' ClsObj is created only when loading; saving writes into that same instance, so the
             ' window must have loaded before any save.
             ClsObj = New TipoFatture(KeyCod)
         End If
 
-        If Direction = gsgioToClass Then
+        If Direction = GlobalIOMode.Output Then
             ' Used only to check whether the code already exists; the values are saved through
             ' ClsObj.
             Dim lTipoFatture As New TipoFatture(KeyCod)
@@ -138,7 +138,7 @@ Public Class InvoiceTypeEditWindow
         BindControl(Direction, ClsObj.FPA_TIPO, Me.TxtFPA_Tipo, 4, "", "TA_FPA_TIPO")
 
         'Salva
-        If Direction = gsgioToClass Then
+        If Direction = GlobalIOMode.Output Then
             Ris = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(Me.TxtCod.Text, VariantType.String, ""))
             ' A positive result means the save failed; the window stays open and
             ' GBL_W_CODICE_MODIFICATO is left unchanged.
@@ -166,7 +166,7 @@ Public Class InvoiceTypeEditWindow
 
     Public Sub EliminaRecord()
         Dim Ris As Integer
-        Call AssociaControlliKey(gsgioToClass)
+        Call AssociaControlliKey(GlobalIOMode.Output)
 
         ' Rebuilds the object from the current key before deleting; on error the window stays
         ' open.

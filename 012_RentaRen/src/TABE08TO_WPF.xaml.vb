@@ -94,12 +94,12 @@ Public Class OrderTypeWindow
                 ' In edit mode, or when the code is new, the user sees a plain save question. Only
                 ' an insert over an existing code gets the overwrite warning. The default button
                 ' is No.
-                Dim StrMsg$ = Traduci("Si vuole salvare la registrazione ?", LNG_ITALIAN, True, True, False)
+                Dim StrMsg$ = Traduci("Si vuole salvare la registrazione ?", GlobalLanguage.Italian, True, True, False)
                 If IsInsert = True Then
                     If TmpClsObj.Exist = True Then
                         StrMsg = ""
-                        StrMsg += Traduci("Attenzione !!", LNG_ITALIAN, True, True, False) + " " + Traduci("Esiste già una registrazione con lo stesso codice o chiave", LNG_ITALIAN, True, True, False) + " : " + Conv(KeyCod, VariantType.String, "") + Chr(13) + Chr(10)
-                        StrMsg += Traduci("Si vuole sovrascrivere ?", LNG_ITALIAN, True, True, False)
+                        StrMsg += Traduci("Attenzione !!", GlobalLanguage.Italian, True, True, False) + " " + Traduci("Esiste già una registrazione con lo stesso codice o chiave", GlobalLanguage.Italian, True, True, False) + " : " + Conv(KeyCod, VariantType.String, "") + Chr(13) + Chr(10)
+                        StrMsg += Traduci("Si vuole sovrascrivere ?", GlobalLanguage.Italian, True, True, False)
                     End If
                 End If
                 If Wpf_MessageBox(StrMsg, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult), False, False) = Forms.DialogResult.Yes Then

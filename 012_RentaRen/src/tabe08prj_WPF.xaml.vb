@@ -50,7 +50,7 @@ Partial Public Class ProjectWindow
         PanelAggiungiInElenco.Visibility = Windows.Visibility.Hidden
 
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.ListaClienti_Fornitori, "Cliente/Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
         Gea.SetComboBox_Pagamento(ComboPagam)
         Gea.SetComboBox_Esenzione(ComboEsenz)
 
