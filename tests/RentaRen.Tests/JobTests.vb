@@ -10,11 +10,11 @@ Public Class JobTests
 
     <Fact>
     Public Sub AddIn_FillsTheComboOfTheCodeTableItsCallerNames()
-        Scalar("INSERT INTO TA_PROGETTI (TA_COD, TA_DESCRI) VALUES ('P1', 'Progetto uno')")
+        Gea.GBL_LISTE_ZONA = "Nord" & vbCrLf & "Sud"
         Dim CB As New FakeCombo
-        Assert.Equal("", New Global.RentaRen.RentaRen().DoSomething("SetComboBoxTA_PROGETTI", CB, Nothing))
-        Assert.Equal(2, CB.Items.Count)   ' the empty entry, then the project
-        Assert.Equal("P1", CB.Items(1).Value)
+        Assert.Equal("", New Global.RentaRen.RentaRen().DoSomething("SetComboBoxTA_ZONA", CB, Nothing))
+        Assert.Equal(3, CB.Items.Count)   ' the empty entry, then each zone
+        Assert.Equal("Sud", CB.Items(2).Value)
     End Sub
 
     <Fact>
@@ -33,11 +33,11 @@ Public Class JobTests
     Public Sub CbiCausal_IsRefusedWithAnUnknownCounterpartAndSavedWithAKnownOne()
         Dim C As New CausaleCBI("")
         C.Descri = "Bonifico" : C.Controp = "1501001"
-        Assert.NotEqual(0, C.Salva(True, Nothing, Nothing, "48"))
+        Assert.NotEqual(0, C.Salva(False, Nothing, Nothing, "48"))
         Assert.False(New CausaleCBI("48").Exist)
 
         Scalar("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR) VALUES ('1501001', 'Banca')")
-        Assert.Equal(0, C.Salva(True, Nothing, Nothing, "48"))
+        Assert.Equal(0, C.Salva(False, Nothing, Nothing, "48"))
         Assert.Equal("1501001", New CausaleCBI("48").Controp)
     End Sub
 
