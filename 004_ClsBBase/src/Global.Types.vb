@@ -505,6 +505,33 @@ Partial Public Module [Global]
         CodiceDescrizione = 2
     End Enum
 
+    ''' <summary>Text of the information windows: the system, the program's threads, its folders.</summary>
+    Public Function GetInfo_System() As String
+        Return "Sistema operativo : " & Environment.OSVersion.VersionString & vbCrLf &
+               "Computer : " & Environment.MachineName & vbCrLf &
+               "Utente : " & Environment.UserName & vbCrLf &
+               "Processori : " & Environment.ProcessorCount & vbCrLf &
+               "Framework : " & Environment.Version.ToString & vbCrLf &
+               "Memoria in uso (KB) : " & (Environment.WorkingSet \ 1024) & vbCrLf &
+               "Applicazione : " & APPLICATION_NAME & " " & APPLICATION_VERSION
+    End Function
+
+    Public Function GetInfo_Thread(Optional ByVal Filtro As String = "") As String
+        Dim S As String = ""
+        For Each T As System.Diagnostics.ProcessThread In System.Diagnostics.Process.GetCurrentProcess.Threads
+            Dim Riga As String = T.Id & " : " & T.ThreadState.ToString
+            If Filtro = "" OrElse InStr(Riga, Filtro, CompareMethod.Text) > 0 Then S = S & Riga & vbCrLf
+        Next
+        Return S
+    End Function
+
+    Public Function GetInfo_SystemFolder() As String
+        Return "Programma : " & APPLICATION_PATH & vbCrLf &
+               "Database : " & APPLICATION_DBPATH & vbCrLf &
+               "Immagini : " & APPLICATION_IMAGEPATH & vbCrLf &
+               "Temporanei : " & System.IO.Path.GetTempPath
+    End Function
+
     ''' <summary>An Italian town: name, postcode (CAP) and province.</summary>
     Public Structure Global_ComuniItaliani
         Dim NomeComune As String
