@@ -30,7 +30,7 @@ Public Class CustomerOrderStatusWindow
 
         VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.EmptyMenuBar, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
@@ -45,7 +45,7 @@ Public Class CustomerOrderStatusWindow
         DateTimeADataOrdine.DateValue = CDate(Conv(UltimoDelMese(Month(Now), Year(Now())), VariantType.Date, ""))
         RBEvasiNonEvasi.IsChecked = True
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Generico, "", GlobalFileType.Nessuno, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SimpleText, "", GlobalFileType.Nessuno, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
 
         UC_ListWiew.Visibility = Visibility.Hidden
         Messaggio("Questa funzione è obsoleta. Usare 'Piano di Produzione'", "", True, False)

@@ -25,7 +25,7 @@ Partial Public Class PurchaseLotWindow2
     Private Sub MAGA22_WPF_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         CLS.GlobalF35.SetWindow(Me, "Lotti Acquisto", True)
         CLS_WPF.GeaForm.VerificaCodiceIdentificazione(False)
-         UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.TYPE_ELENCHI)
+         UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
         AddHandler UC_MenuBar.FGo, Sub() FGo()
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -34,10 +34,10 @@ Partial Public Class PurchaseLotWindow2
         CLS_WPF.ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Magaz)
         CLS_WPF.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore")
 
-        Me.DateTimeDaDataEstr.DateValue = Conv(Now.Date.AddDays(-90), VT.Data)
-        Me.DateTimeADataEstr.DateValue = Conv(Now.Date, VT.Data)
-        DateTimeDaDataScad.DateValue = Conv("01/01/2000", VT.Data)
-        DateTimeADataScad.DateValue = Conv("31/12/2100", VT.Data)
+        Me.DateTimeDaDataEstr.DateValue = Conv(Now.Date.AddDays(-90), VariantType.Date)
+        Me.DateTimeADataEstr.DateValue = Conv(Now.Date, VariantType.Date)
+        DateTimeDaDataScad.DateValue = Conv("01/01/2000", VariantType.Date)
+        DateTimeADataScad.DateValue = Conv("31/12/2100", VariantType.Date)
         Me.RBEvasiNonEvasi.IsChecked = True
 
         LottoKey = LottoKey.GetKeyDefaultValue
@@ -47,7 +47,7 @@ Partial Public Class PurchaseLotWindow2
             ReDim Preserve SoloCampi(NewCount)
             SoloCampi(NewCount) = "MA_VAR"
         End If
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSelect, "", GlobalFileType.TypeLottiAcquisto, New LottiAcquisto)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.TypeLottiAcquisto, New LottiAcquisto(Nothing))
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             Me.PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione")
@@ -99,7 +99,7 @@ Partial Public Class PurchaseLotWindow2
             Msg &= "In caso di DdT di Conto Lavorazione a terzisti, verrà anche modificato il magazzino in cui la merce risiede." & vbCrLf
 
             Msg &= Traduci("Si vuole procedere ?") & vbCrLf
-            If CLS.GlobalF35.Wpf_MessageBox(Msg, Title:=Me.Title) = System.Windows.Forms.DialogResult.Yes Then
+            If CLS.GlobalF35.Wpf_MessageBox(Msg, Header:=Me.Title) = System.Windows.Forms.DialogResult.Yes Then
                 Me.Cursor = Cursors.Wait
 
                 For Each DRV In UC_ListWiew.ListView1.SelectedItems
@@ -108,8 +108,8 @@ Partial Public Class PurchaseLotWindow2
                     PK_Lotto = GetPKLotto(DRV)
 
                     ArtCorrente = ""
-                    ArtCorrente = ArtCorrente + " Art. " + Conv(PK_Lotto.CodArt, VT.Stringa)
-                    ArtCorrente = ArtCorrente + ", Lotto " + Conv(PK_Lotto.Lotto, VT.Stringa)
+                    ArtCorrente = ArtCorrente + " Art. " + Conv(PK_Lotto.CodArt, VariantType.String)
+                    ArtCorrente = ArtCorrente + ", Lotto " + Conv(PK_Lotto.Lotto, VariantType.String)
 
                     LabelEstr_SetText(UC_MenuBar.LabelEstr, Traduci("Elaborazione in corso") & " : " & ArtCorrente, True)
 
@@ -139,26 +139,26 @@ Partial Public Class PurchaseLotWindow2
         Dim TmpKey As New LottiAcquisto_Chiave
 
         Try
-            TmpKey.CodArt = Conv(Me.LinkTableDaArt.TxtCod.Text, VT.Stringa)
-            TmpKey.CodArt = Conv(DRV("MA_CODART"), VT.Stringa)
+            TmpKey.CodArt = Conv(Me.LinkTableDaArt.TxtCod.Text, VariantType.String)
+            TmpKey.CodArt = Conv(DRV("MA_CODART"), VariantType.String)
         Catch ex As Exception
         End Try
 
         Try
             TmpKey.Var = ""
-            TmpKey.Var = Conv(DRV("MA_VAR"), VT.Stringa)
+            TmpKey.Var = Conv(DRV("MA_VAR"), VariantType.String)
         Catch ex As Exception
         End Try
 
         Try
-            TmpKey.CliFor = Conv(Me.LinkTableForn.TxtCod.Text, VT.Stringa)
-            TmpKey.CliFor = Conv(DRV("MA_CODFORN"), VT.Stringa)
+            TmpKey.CliFor = Conv(Me.LinkTableForn.TxtCod.Text, VariantType.String)
+            TmpKey.CliFor = Conv(DRV("MA_CODFORN"), VariantType.String)
         Catch ex As Exception
         End Try
 
         Try
-            TmpKey.Lotto = Conv(Me.TxtLotto.Text, VT.Stringa)
-            TmpKey.Lotto = Conv(DRV("MA_LOTTO"), VT.Stringa)
+            TmpKey.Lotto = Conv(Me.TxtLotto.Text, VariantType.String)
+            TmpKey.Lotto = Conv(DRV("MA_LOTTO"), VariantType.String)
         Catch ex As Exception
         End Try
 
@@ -188,8 +188,8 @@ Partial Public Class PurchaseLotWindow2
 
     Sub GestioneRecord(ByVal PK As LottiAcquisto_Chiave, ByVal IsInsert As Boolean)
         If IsInsert Then
-            PK.CliFor = Conv(Me.LinkTableForn.TxtCod.Text, VT.Stringa)
-            PK.CodArt = Conv(LinkTableDaArt.TxtCod.Text, VT.Stringa)
+            PK.CliFor = Conv(Me.LinkTableForn.TxtCod.Text, VariantType.String)
+            PK.CodArt = Conv(LinkTableDaArt.TxtCod.Text, VariantType.String)
         End If
 
         Dim Gst As New PurchaseLotWindow(PK, IsInsert)
@@ -202,30 +202,30 @@ Partial Public Class PurchaseLotWindow2
         Dim strWHERE As String = "WHERE 0 = 0"
         Dim TMP As String
 
-        TMP = Conv(TxtLotto.Text, VT.Stringa)
+        TMP = Conv(TxtLotto.Text, VariantType.String)
         If TMP <> "" Then strWHERE += " AND MA_LOTTO = " & CSQL(TMP, ConvSQL.Stringa) : LottoKey.Lotto = TMP
 
-        TMP = Conv(LinkTableForn.TxtCod.Text, VT.Stringa)
+        TMP = Conv(LinkTableForn.TxtCod.Text, VariantType.String)
         If TMP <> "" Then strWHERE += " AND MA_CODFORN = " & CSQL(TMP, ConvSQL.Stringa) : LottoKey.CliFor = TMP
 
-        TMP = Conv(LinkTableDaArt.TxtCod.Text, VT.Stringa)
+        TMP = Conv(LinkTableDaArt.TxtCod.Text, VariantType.String)
         If TMP <> "" Then strWHERE += " AND MA_CODART = " & CSQL(TMP, ConvSQL.Stringa) : LottoKey.CodArt = TMP
 
-        strWHERE += " AND (MA_DATA_INIZIO < " & CSQL(Conv(DateTimeADataEstr.DateValue.AddHours(23), VT.Data), ConvSQL.Data)
-        strWHERE += " AND MA_DATA_FINE > " & CSQL(Conv(DateTimeDaDataEstr.DateValue.AddHours(-1), VT.Data), ConvSQL.Data) & ") "
+        strWHERE += " AND (MA_DATA_INIZIO < " & CSQL(Conv(DateTimeADataEstr.DateValue.AddHours(23), VariantType.Date), ConvSQL.Data)
+        strWHERE += " AND MA_DATA_FINE > " & CSQL(Conv(DateTimeDaDataEstr.DateValue.AddHours(-1), VariantType.Date), ConvSQL.Data) & ") "
 
-        strWHERE += " AND MA_DATA_SCADENZA BETWEEN " & CSQL(Conv(DateTimeDaDataScad.DateValue, VT.Data), ConvSQL.Data)
-        strWHERE += " AND " & CSQL(Conv(DateTimeADataScad.DateValue.AddHours(23), VT.Data), ConvSQL.Data)
+        strWHERE += " AND MA_DATA_SCADENZA BETWEEN " & CSQL(Conv(DateTimeDaDataScad.DateValue, VariantType.Date), ConvSQL.Data)
+        strWHERE += " AND " & CSQL(Conv(DateTimeADataScad.DateValue.AddHours(23), VariantType.Date), ConvSQL.Data)
 
         If RBEvasiEvasi.IsChecked Then
-            strWHERE += " AND (MA_QTAUSATA >= MA_QTA OR MA_DATA_FINE < " & CSQL(Conv(Now.Date, VT.Data), ConvSQL.Data) & ") "
+            strWHERE += " AND (MA_QTAUSATA >= MA_QTA OR MA_DATA_FINE < " & CSQL(Conv(Now.Date, VariantType.Date), ConvSQL.Data) & ") "
         End If
 
         If RBEvasiNonEvasi.IsChecked Then
-            strWHERE += " AND (MA_QTAUSATA < MA_QTA AND MA_DATA_FINE >= " & CSQL(Conv(Now.Date, VT.Data), ConvSQL.Data) & ") "
+            strWHERE += " AND (MA_QTAUSATA < MA_QTA AND MA_DATA_FINE >= " & CSQL(Conv(Now.Date, VariantType.Date), ConvSQL.Data) & ") "
         End If
 
-        TMP = Conv(SuperTextComandoSQL.TextBase, VT.Stringa)
+        TMP = Conv(SuperTextComandoSQL.TextBase, VariantType.String)
         If TMP <> "" Then strWHERE += " AND (" & TMP & ")"
 
         strWHERE &= " ORDER BY MA_CODART, MA_VAR, MA_CODFORN, MA_LOTTO"
@@ -240,7 +240,7 @@ Partial Public Class PurchaseLotWindow2
         Dim strWHERE As String = ComponiSELEZ()
         If strWHERE = "" Then Exit Sub
 
-        Dim lotto As New LottiAcquisto
+        Dim lotto As New LottiAcquisto(Nothing)
 
         If ReloadDataSetOnly Then
             lotto.LoadGridWpf_ReloadDataSet(UC_ListWiew, strWHERE, SoloCampi)
@@ -261,9 +261,9 @@ Partial Public Class PurchaseLotWindow2
 
     Function VerificaPresenzaCampiChiave(ByVal DRV As System.Data.DataRowView) As Boolean
         Try
-            Dim T As String = Conv(DRV("MA_CODART"), VT.Stringa)
-            T = Conv(DRV("MA_CODFORN"), VT.Stringa)
-            T = Conv(DRV("MA_LOTTO"), VT.Stringa)
+            Dim T As String = Conv(DRV("MA_CODART"), VariantType.String)
+            T = Conv(DRV("MA_CODFORN"), VariantType.String)
+            T = Conv(DRV("MA_LOTTO"), VariantType.String)
             Return True
         Catch ex As Exception
             Return False

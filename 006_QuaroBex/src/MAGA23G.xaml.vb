@@ -356,7 +356,7 @@ Public Class ProductionLotWindow
 
   Private Sub GrigliaTracciabilita(ByVal IncludiDDT As Boolean, ByVal IncludiFatture As Boolean)
     Dim CurrentKey As LottiProduzione_Chiave
-    Dim SupGridWin As SuperListViewWindow
+    Dim SupGridWin As ClsB_BaseUC_Gruppi.ListViewWindow
     Dim MainTitle As String
     Dim SubTitle As String
 
@@ -372,7 +372,7 @@ Public Class ProductionLotWindow
 
 
       MainTitle = "Rintracciabilità Lotti Produzione"
-      SupGridWin = New SuperListViewWindow(MainTitle)
+      SupGridWin = New ClsB_BaseUC_Gruppi.ListViewWindow(MainTitle)
 
       SubTitle = MainTitle & " ("
       ' Code and variant are joined with no separator. Example: article A1, variant B, lot L5

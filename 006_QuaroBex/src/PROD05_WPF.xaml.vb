@@ -53,7 +53,7 @@ Public Class ProductionPlanWindow2
 
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.None, Nothing, "Filtro Ordini")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "Filtro Ordini")
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FExit, AddressOf FExit

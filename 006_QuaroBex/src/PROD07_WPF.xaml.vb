@@ -36,7 +36,7 @@ Partial Public Class ComponentAvailabilityWindow
         SetWindow(Me, "Verifica Disponibilità Netta dei Componenti", True, True)
 
         VerificaCodiceIdentificazione(False)
-        Me.UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.onlyGo)
+        Me.UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard)
         AddHandler Me.UC_MenuBar.FGo, AddressOf FGo
 
 

@@ -35,7 +35,7 @@ Public Class StockAssignmentWindow
         DateTimeDaDataOrdine.DateValue = Conv("01/01/" & (Year(Now) - 1), VariantType.Date, "")
         DateTimeADataOrdine.DateValue = Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date, "")
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Standard, "", GlobalFileType.Nessuno, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SimpleText, "", GlobalFileType.Nessuno, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
 
         ViewLV(Visibility.Hidden)
 

@@ -59,7 +59,7 @@ Public Class SupplierOrderStatusWindow
         '-----------------------------------------------------
         'FCOMANDO SQL
         '-----------------------------------------------------
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SelectCommandSql, , , New OrdineClienti)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New OrdineClienti)
 
         '-----------------------------------------------
         'NASCONDO LISTWIEW

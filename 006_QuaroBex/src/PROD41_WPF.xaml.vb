@@ -36,7 +36,7 @@ Public Class QualityStatsWindow
     Private Sub PROD41_WPF_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ClsB_Base.GlobalF35.SetWindow(Me, "Statistiche Controllo Qualità della Produzione", True, True)
         VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(TypeOfMenuBar.Default, Nothing, "")
+        UC_MenuBar.SetControl(TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         SetComboBox_DALRIVIK(ComboDALRIVIK)
         SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)

@@ -19,7 +19,7 @@ Public Class PlanProductionWindow
     Private Sub PROD11_WPF_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GlobalF35.SetWindow(Me, "Elenco Piani di Produzione", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.ControlloSel, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Search, Nothing, "")
         AddHandler UC_MenuBar.FGo, Sub() RefreshList()
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -37,7 +37,7 @@ Public Class PlanProductionWindow
         DateTimeADataDoc.DateValue = Conv("31/12/" & Now.Year.ToString, VariantType.Date)
         RBEvasiTutti.IsChecked = True
 
-        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.Select, "", GlobalFileType.Piano_Prod, New PianoProduzione(0, False))
+        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Piano_Prod, New PianoProduzione(0, False))
         CreaBarraMenu()
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = [Global].Traduci("Inserire il valore di filtro sulla selezione")

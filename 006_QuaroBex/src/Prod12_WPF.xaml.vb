@@ -28,7 +28,7 @@ Partial Public Class RequirementsWindow
         GlobalF35.SetWindow(Me, "Calcolo Fabbisogno (OBSOLETO)", True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.CLOSE, Nothing)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing)
 
         AddHandler UC_MenuBar.FGo, AddressOf RefreshRequirements
 

@@ -32,7 +32,7 @@ Partial Public Class ProductionPlanWindow3
         End If
         SetWindow(Me, Tmp_Title, True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.NoMenu, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         AddHandler UC_MenuBar.FGo, Sub() RefreshList()
         AddHandler UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
@@ -70,7 +70,7 @@ Partial Public Class ProductionPlanWindow3
 
         UC_ListWiew.Visibility = Visibility.Hidden
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", [Global].GlobalFileType.None, New PianoProduzione(0, False))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", [Global].GlobalFileType.None, New PianoProduzione(0, False))
 
 
         CreaBarraMenu()
@@ -245,7 +245,7 @@ Partial Public Class ProductionPlanWindow3
             Dim magaPT As New Maga(CodArt, False, False)
 
             Dim TmpTitol As String = "Griglia Ubicazione Componenti"
-            Dim Win As New SuperListViewWindow(TmpTitol)
+            Dim Win As New ClsB_BaseUC_Gruppi.ListViewWindow(TmpTitol)
             TmpTitol = TmpTitol & " " + Conv(magaPT.Descri, VariantType.String) + " (cod." + Conv(magaPT.Codice, VariantType.String) + ")"
             Win.SetTitolo(TmpTitol)
             magaPT.UCWPF_SLV_DistintaBaseValorizzata(Win.ListWiew1)
@@ -329,7 +329,7 @@ Partial Public Class ProductionPlanWindow3
                 End If
 
                 Dim PianoP As New PianoProduzione(Numero)
-                xResult = PianoP.Esegui_Produzione(Progr, CausLavorazione, TipoLavorazione, CausProduzione, , Lotto)
+                xResult = PianoP.Esegui_Produzione(Progr, CausLavorazione, TipoLavorazione, CausProduzione, Nothing, Lotto)
                 If xResult = 0 Then
                     Messaggio("Lavorazione non eseguita. Il Piano di produzione potrebbe essere stato modificato")
                     Continue For

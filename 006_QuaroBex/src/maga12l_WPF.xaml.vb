@@ -19,7 +19,7 @@ Public Class ProcessingWindow2
         '-0- Verifica licenza
         Call GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.List, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, Sub() FGo()
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -44,7 +44,7 @@ Public Class ProcessingWindow2
         Me.DateTimeDaDataDoc.DateValue = Gea.GBL_DATACH_MAGAZ.AddDays(1)
         Me.DateTimeADataDoc.DateValue = CDate(Conv("31/12/" & Now.Year.ToString, VariantType.Date, ""))
 
-        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.WHERE, "", GlobalFileType.Table, New QuaroBex.Lavorazioni("", "", #1/1/2000#, False, Nothing, Nothing, False, Nothing))
+        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Table, New Global.QuaroBex.Lavorazioni("", "", #1/1/2000#, False, Nothing, Nothing, False, Nothing))
 
         If GetGBL_MSG_TOOLTIP_SHOW() = True Then
             Me.PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", GlobalLanguage.Default, True, True, False)

@@ -42,7 +42,7 @@ Partial Public Class ProductionAssemblyWindow
       ScrollViewer1.VerticalScrollBarVisibility = ScrollBarVisibility.Disabled
     End If
 
-    UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Interrogazione,
+    UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Search,
                           Nothing, "")
     AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
 
@@ -278,7 +278,7 @@ Partial Public Class ProductionAssemblyWindow
             ' after the assembly is created, not from TxtLotto.
             Chiave.Lotto = Conv(Gea.Produzione_CreaAssemblaggio_LottoGen, VariantType.String)
 
-            Dim f As New ProductionLotWindow(Chiave)
+            Dim f As New ProductionLotWindow(Chiave, False)
             f.ShowDialog()
           End If
         End If
@@ -387,7 +387,7 @@ Partial Public Class ProductionAssemblyWindow
         '
         Dim Titolo As String
         Titolo = ("Articoli presenti su DDT con Lotto " + Conv(Lotto, VariantType.String))
-        Dim f As New ClsB_BaseUC_Gruppi.SuperListViewWindow(Titolo)
+        Dim f As New ClsB_BaseUC_Gruppi.ListViewWindow(Titolo)
         f.SetTitolo(Titolo)
 
         CreaLottiDaDDT_CaricaListView(f.ListWiew1, al_Articoli)
@@ -419,7 +419,7 @@ Partial Public Class ProductionAssemblyWindow
           For Each obj In al_Articoli
             '
             ObjOut = CType(obj, GEA_Quantita)
-            Dim CodArt As String = CampoMemoRigaColonna(ObjOut.UnMis)
+            Dim CodArt As String = CampoMemoRigaColonna(ObjOut.UnMis, 1, 1)
             Dim DescrArt As String = CampoMemoRigaColonna(ObjOut.UnMis, 1, 2)
 
             '
@@ -472,7 +472,7 @@ Partial Public Class ProductionAssemblyWindow
     For Each obj In al_Articoli
       '
       ObjOut = CType(obj, GEA_Quantita)
-      Dim CodArt As String = CampoMemoRigaColonna(ObjOut.UnMis)
+      Dim CodArt As String = CampoMemoRigaColonna(ObjOut.UnMis, 1, 1)
       Dim DescrArt As String = CampoMemoRigaColonna(ObjOut.UnMis, 1, 2)
 
       '
@@ -505,7 +505,7 @@ Partial Public Class ProductionAssemblyWindow
     '
     Dim Titolo As String
     Titolo = "Griglia Ubicazione Componenti"
-    Dim f As New ClsB_BaseUC_Gruppi.SuperListViewWindow(Titolo)
+    Dim f As New ClsB_BaseUC_Gruppi.ListViewWindow(Titolo)
     Titolo &= " " & Conv(MR.Descri, VariantType.String) & " (cod." & Conv(MR.Codice, VariantType.String) & ")"
     f.SetTitolo(Titolo)
 

@@ -301,7 +301,7 @@ Public Class PurchaseLotWindow
         Try
             Dim title As String = "Rintracciabilità Lotto Acquisto su Vendite/Uscite"
 
-            Dim W As New ClsB_BaseUC_Gruppi.SuperListViewWindow(title)
+            Dim W As New ClsB_BaseUC_Gruppi.ListViewWindow(title)
             Dim txt As String = title & " ("
             txt = txt + "Cod.Art." + ClsB_Base.Global.Conv(Me.GetPKey().CodArt, VariantType.String, "") + ClsB_Base.Global.Conv(Me.GetPKey().Var, VariantType.String, "") + ","
             txt = txt + "Cod.Forn." + ClsB_Base.Global.Conv(Me.GetPKey().CliFor, VariantType.String, "") + ","
@@ -334,7 +334,7 @@ Public Class PurchaseLotWindow
             If bAncheGriglia Then
                 Dim title As String = "Elenco Scarichi Lotto Acquisto"
 
-                Dim W As New ClsB_BaseUC_Gruppi.SuperListViewWindow(title)
+                Dim W As New ClsB_BaseUC_Gruppi.ListViewWindow(title)
                 Dim txt As String = title & " ("
                 txt = txt + "Cod.Art." + ClsB_Base.Global.Conv(Me.GetPKey().CodArt, VariantType.String, "") + ClsB_Base.Global.Conv(Me.GetPKey().Var, VariantType.String, "") + ","
                 txt = txt + "Lotto " + ClsB_Base.Global.Conv(Me.GetPKey().Lotto, VariantType.String, "") + ")"

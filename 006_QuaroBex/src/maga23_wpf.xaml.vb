@@ -26,7 +26,7 @@ Partial Public Class LottiProduzioneWindow
 
         Call GeaForm.VerificaCodiceIdentificazione(False)
 
-        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Type2, Nothing, "")
+        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         AddHandler Me.UC_MenuBar.FGo, Sub() Call Me.FGo()
         AddHandler Me.UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
@@ -50,7 +50,7 @@ Partial Public Class LottiProduzioneWindow
             Me.SoloCampi(Arr) = "MA_VAR"
         End If
 
-        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Type4, "", Nothing, New LottiProduzione("", "", "", "", False, Nothing, Nothing))
+        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", Nothing, New LottiProduzione("", "", "", "", False, Nothing, Nothing))
         'Carica immagine pulsante 
         Try
             Dim strImage As String = [Global].APPLICATION_PATH & "\registri.png"

@@ -93,8 +93,8 @@ Partial Public Class LotEntryWindow
         Dim Articolo As String = ClsB_Base.Global.Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")
         Dim Colore As String = ""
 
-        Dim Quantita As Single = ClsB_Base.Global.Conv(UC_Qta.TxtQta.Text, VariantType.Single, "")
-        Dim QuantitaTC As String = ClsB_Base.Global.Conv(UC_Qta.TxtQta_TC.Text, VariantType.String, "")
+        Dim Quantita As Single = ClsB_Base.Global.Conv(UC_Qta.QuantityInput.Text, VariantType.Single, "")
+        Dim QuantitaTC As String = ClsB_Base.Global.Conv(UC_Qta.SizeColorInput.Text, VariantType.String, "")
         Dim Qta As LormeTo.GEA_Quantita = Nothing
         Qta = Gea.GEAQTA_SetQta(Qta, Quantita, QuantitaTC)
 
