@@ -143,7 +143,7 @@ Public Class StockAssignmentWindow
 
             For Each ODC_S As OrdiniCliente_Scorte In ListaOrdini_DestScorte
                 CL = New OrdineClienti(ODC_S.NumIntCli, False, Nothing, Nothing, Nothing, Nothing)
-                Dim An As New Anag(CL.CliForFat, False, Nothing, Nothing, Nothing, "", Nothing, Nothing, Nothing)
+                Dim An As New Anag(CL.CliForFat, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 Dim RagSoc As String
                 RagSoc = An.DatiAnag.RagSoc
                 ListBoxAss.Items.Add(RagSoc)
@@ -169,7 +169,7 @@ Public Class StockAssignmentWindow
 
             Dim S As New SelectDocument_WPF
 
-            S.TipoDocumento = GEA_TipoDocumento.OrdineCliente
+            S.TipoDocumento = GEA_TipoDocumento.OrdineClienti
             S.InputCodArt = COdArt
             S.TipoDocumentoModalita = "SCO"
 
