@@ -68,6 +68,14 @@ Partial Public Module Gea
         Return W_ClsMagaRead
     End Function
 
+    ''' <summary>The article with its details (as GetMagaRead, cached while the same code is asked).</summary>
+    Public Function GetMagaPiuDettagli(ByVal Cod As String) As Maga
+        If W_CODMagaPiuDettagli <> "" And W_CODMagaPiuDettagli = Cod And Not W_ClsMagaPiuDettagli Is Nothing Then Return W_ClsMagaPiuDettagli
+        W_ClsMagaPiuDettagli = New Maga(Cod, True)
+        W_CODMagaPiuDettagli = Cod
+        Return W_ClsMagaPiuDettagli
+    End Function
+
     Public Function GetPagam(ByVal Cod As String) As Pagamento
         Dim K As String = GetKeyForClsList(Cod)
         Dim P As Pagamento = GetFromList(GetPagam_List, K)
