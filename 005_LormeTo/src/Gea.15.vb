@@ -403,6 +403,24 @@ Partial Public Module Gea
     Public Sub SetComboBox_ValLing(ByVal CB As Object)
         SetComboBox_Lista(CB, GetGBL_LISTE_HRM_VALLING())
     End Sub
+    Public Sub SetComboBox_Conti(ByVal CB As Object)
+        SetComboBox_Table(CB, "PC_PIANOCONTI", "PC_DESCR", "PC_COD")
+    End Sub
+    Public Sub SetComboBox_ContoCEE(ByVal CB As Object)
+        SetComboBox_Table(CB, "PC_PIANOCEE", "PC_DESCR", "PC_CODCEE")
+    End Sub
+    Public Sub SetComboBox_Pres_Assenze(ByVal CB As Object)
+        SetComboBox_Table(CB, "TA_ASSENZE", "TA_DESCRI", "TA_COD")
+    End Sub
+    Public Sub SetComboBox_Stagione(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TC_STAGIONE())
+    End Sub
+    Public Sub SetComboBox_Linea(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TC_LINEA())
+    End Sub
+    Public Sub SetComboBox_TipologiaConto(ByVal CB As Object)
+        SetComboBox_Lista(CB, GetGBL_LISTE_TIPOLOGIACONTO())
+    End Sub
     Public Sub SetComboBox_TipoArt(ByVal CB As Object)
         SetComboBox_Lista(CB, GetGBL_LISTE_TIPOARTICOLO())
     End Sub
