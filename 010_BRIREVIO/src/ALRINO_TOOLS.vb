@@ -3,11 +3,11 @@ Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.DBFunct
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports ClsB_Base.Form
-Imports GeaEntities
-Imports GeaEntities.AccountingUtils
-Imports GeaEntities.GeaPRM
+Imports LormeTo
+Imports LormeTo.Gea
+Imports LormeTo.GeaPRM
 
 Module ALRINO_TOOLS
 
@@ -111,7 +111,7 @@ Module ALRINO_TOOLS
     ColumnTag.Clear()
     '
     Dim Riga As String = ""
-    Dim LETTURA_XML() As String = ClsB_Base.FileIO.IOReadTextFile(APPLICATION_PATH & "\LIST_COLUMNS.XML") 'LISTA COLONNE DB DEFAULT
+    Dim LETTURA_XML() As String = ClsB_Base.IO.IOReadTextFile(APPLICATION_PATH & "\LIST_COLUMNS.XML") 'LISTA COLONNE DB DEFAULT
     For Each Riga In LETTURA_XML
       Dim IStart As Integer = InStr(Riga, "<Columns>")
       If IStart > 0 Then
@@ -179,7 +179,7 @@ Module ALRINO_TOOLS
 
     Next
     '######################################
-    ClsB_Base.FileIO.IOWriteTextFile(APPLICATION_PATH & "\LIST_COLUMNS_LIGHT.XML", ColumnTag)
+    ClsB_Base.IO.IOWriteTextFile(APPLICATION_PATH & "\LIST_COLUMNS_LIGHT.XML", ColumnTag)
 
 
     '####################################################################
@@ -188,7 +188,7 @@ Module ALRINO_TOOLS
     ClearCollection(DatiTabella)
     ColumnTag.Clear()
     Riga = ""
-    LETTURA_XML = ClsB_Base.FileIO.IOReadTextFile(APPLICATION_PATH & "\LIST_TABLES.XML") 'LISTA TABELLE DB DEFAULT
+    LETTURA_XML = ClsB_Base.IO.IOReadTextFile(APPLICATION_PATH & "\LIST_TABLES.XML") 'LISTA TABELLE DB DEFAULT
     For Each Riga In LETTURA_XML
       Dim IStart As Integer = InStr(Riga, "<Tables>")
       If IStart > 0 Then
@@ -230,7 +230,7 @@ Module ALRINO_TOOLS
 
     Next
     '######################################
-    ClsB_Base.FileIO.IOWriteTextFile(APPLICATION_PATH & "\LIST_TABLES_LIGHT.XML", ColumnTag)
+    ClsB_Base.IO.IOWriteTextFile(APPLICATION_PATH & "\LIST_TABLES_LIGHT.XML", ColumnTag)
 
   End Sub
 
@@ -376,7 +376,7 @@ Module ALRINO_TOOLS
         Dim txtMSG As String = "Questo è un PC di servizio (IsDeveloperStation)" & vbNewLine & "Si vogliono MANTENERE le vecchie colonne di tabelle non più usate dalla ver. 5.2 e successive ?"
         ' On a developer station, Yes keeps the old columns; any other answer lets them be
         ' dropped.
-        If Wpf_MessageBox(txtMSG, "Richiesta", MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = DialogResult.Yes Then FlagRedefineAllStruct = False
+        If Wpf_MessageBox(txtMSG, "Richiesta", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.Forms.DialogResult.Yes Then FlagRedefineAllStruct = False
       End If
     End If
 
@@ -486,8 +486,8 @@ Module ALRINO_TOOLS
       Return False
     End If
     ' The check is made on the last-write date of the columns file actually read.
-    Dim DateLastVer As Date = ClsB_Base.FileIO.IOFileProperty_DateLastWrite(ListColumnsName)
-    If Not GeaEntities.GeaPRM.IsValidDateFunction(DateLastVer) Then
+    Dim DateLastVer As Date = ClsB_Base.IO.IOFileProperty_DateLastWrite(ListColumnsName)
+    If Not LormeTo.GeaPRM.IsValidDateFunction(DateLastVer) Then
       Messaggio("Funzione di aggiornamento struttura DB non disponibile (codice funzioni PREMIUM non valido)")
       Return False
     End If
@@ -714,7 +714,7 @@ Module ALRINO_TOOLS
               If STRCMD <> "" Then
                 ' Failed statements are appended after the header at index 0, growing the array by
                 ' one each time.
-                If ExecuteSQL(STRCMD, , "", cmdB) = ErrInt.Exec_OK Then
+                If ExecuteSQL(STRCMD, , "", cmdB) = ErrInt.NoErr Then
                   Dim VALORE As String = ""
                 Else
                   Dim VALORE As String = ""
@@ -741,7 +741,7 @@ Module ALRINO_TOOLS
       Messaggio("Operazione fallita")
     End Try
     '
-    ClsB_Base.FileIO.IOWriteTextFile(LOGREDEFINE, arrSQLLOG)
+    ClsB_Base.IO.IOWriteTextFile(LOGREDEFINE, arrSQLLOG)
     ClsB_Base.Global.ExecuteWinCmd(LOGREDEFINE, "", False, True)
     '
     Try

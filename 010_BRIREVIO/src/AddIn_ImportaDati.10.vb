@@ -1,12 +1,12 @@
 #Region "Imports"
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports ClsB_BaseUC
 Imports System.Windows
 Imports System.Windows.Controls
 
-Imports GeaEntities
+Imports LormeTo
 Imports GarroNor
 Imports DorroVo
 Imports System.Xml.Serialization
@@ -144,7 +144,7 @@ Partial Public Module AddIn_ImportaDati
                 Str += Conv(myDoc.SpMontaggio, VariantType.String) + ";"
                 Str += Conv(myDoc.SpIncasso, VariantType.String) + ";"
 
-                If AccountingUtils.IsNotaDiCredito(myDoc.TipoDocumento) Then
+                If Gea.IsNotaDiCredito(myDoc.TipoDocumento) Then
                     Str += "SI;"
                 Else
                     Str += "NO;"
@@ -178,7 +178,7 @@ Partial Public Module AddIn_ImportaDati
                     ' A VAT line with a zero rate is written with the value from GetGBL_IVAORD
                     ' instead of 0.
                     If myDoc_Valorizza_IVA.PercIVA = 0 Then
-                        Str += Conv(AccountingUtils.GetGBL_IVAORD(), VariantType.String) + ";"
+                        Str += Conv(Gea.GetGBL_IVAORD(), VariantType.String) + ";"
                     Else
                         Str += Conv(myDoc_Valorizza_IVA.PercIVA, VariantType.String) + ";"
                     End If
@@ -372,7 +372,7 @@ Partial Public Module AddIn_ImportaDati
 
                     ' Company bank details come from the account named on the schedule row.
                     ' Customer or supplier bank details come from the row's own fields.
-                    MyCC = AccountingUtils.GetContoCorrente(Conv(MyReader.FieldValue("SC_CONTOCORRENTE"), VariantType.String))
+                    MyCC = Gea.GetContoCorrente(Conv(MyReader.FieldValue("SC_CONTOCORRENTE"), VariantType.String))
                     Str += Conv(MyCC.CC.Banca, VariantType.String) + ";"
                     Str += Conv(MyCC.CC.Abi, VariantType.String) + ";"
                     Str += Conv(MyCC.CC.Cab, VariantType.String) + ";"
@@ -401,7 +401,7 @@ Partial Public Module AddIn_ImportaDati
             Return True
         Catch ex As Exception
             Dim Err As New Errore
-            Err.UnExpectedError(ErrInt.Err_903, Traduci("Operazione fallita"), ex, True)
+            Err.UnExpectedError(ErrInt.Stream_Nowrite, Traduci("Operazione fallita"), ex, True)
             ' On any failure the rows gathered so far are still written to NomeFileExp, and False
             ' is returned after the error is reported.
             IOWriteTextFile(NomeFileExp, ColStr)

@@ -1,8 +1,8 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
-Imports GeaEntities
-Imports GeaEntities.AccountingUtils
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Module AddIn_ImportaDati
 
@@ -127,7 +127,7 @@ Partial Public Module AddIn_ImportaDati
 
     ' The file is written once, after all notes are read. With no matching notes it still holds
     ' the header and the trailer.
-    ClsB_Base.FileIO.IOWriteTextFile(NomeFile, TextFile, False, False)
+    ClsB_Base.IO.IOWriteTextFile(NomeFile, TextFile, False, False)
     Messaggio("Generato " & NomeFile, "", True, False, False)
   End Sub
 

@@ -3,8 +3,8 @@ Option Explicit On
 
 
 Imports ClsB_Base.Global
-Imports GeaEntities
-Imports GeaEntities.AccountingUtils
+Imports LormeTo
+Imports LormeTo.Gea
 Imports GarroNor
 
 Imports ClsB_Base.Folder

@@ -17,7 +17,7 @@ Partial Public Module AddIn_ImportaDati
         Path = InputBox(MSG, "Importa Artel Arca", Path)
         ' Every file below is read from this one folder. The two price lists are loaded first
         ' because the article step looks up prices in them.
-        If ClsB_Base.FileIO.IOPathExist(Path) Then
+        If ClsB_Base.IO.IOPathExist(Path) Then
 
             Dim buffer() As String
             Dim FileName As String
@@ -33,7 +33,7 @@ Partial Public Module AddIn_ImportaDati
             ' Each row is keyed by its column 2 (the article code). Collection.Add throws on a
             ' duplicate key, and the Catch swallows it, so the first row for a code wins.
             ' Collection keys ignore case. A row with no usable key is dropped the same way.
-            buffer = ClsB_Base.FileIO.IOReadTextFile(FileName)
+            buffer = ClsB_Base.IO.IOReadTextFile(FileName)
             For Each buf In buffer
                 Dim CodArt As String
                 Try
@@ -47,7 +47,7 @@ Partial Public Module AddIn_ImportaDati
             ' leggo fornitori
             FileName = Path & "\listinofornitori.csv"
             ' Same rule as the customer list: one row per article code, first occurrence kept.
-            buffer = ClsB_Base.FileIO.IOReadTextFile(FileName)
+            buffer = ClsB_Base.IO.IOReadTextFile(FileName)
             For Each buf In buffer
                 Dim CodArt As String
                 Try
@@ -60,15 +60,15 @@ Partial Public Module AddIn_ImportaDati
 
             ' leggo clienti
             FileName = Path & "\clienti.csv"
-            buffer = ClsB_Base.FileIO.IOReadTextFile(FileName)
+            buffer = ClsB_Base.IO.IOReadTextFile(FileName)
             kont = 0
-            Dim cli As New GeaEntities.Anag
+            Dim cli As New LormeTo.Anag
             For Each buf In buffer
                 ' This read is outside the Try, so a failure here stops the whole import instead
                 ' of skipping the row.
                 Dim CodCli As String = Conv(CampoMemoRigaColonna(buf, 1, 1), VariantType.String)
                 Try
-                    cli = New GeaEntities.Anag(CodCli)
+                    cli = New LormeTo.Anag(CodCli)
                     cli.Cliente = True
                     cli.Fornitore = False
                     cli.DatiAnag.RagSoc = Conv(CampoMemoRigaColonna(buf, 1, 2), VariantType.String)
@@ -127,7 +127,7 @@ Partial Public Module AddIn_ImportaDati
 
             ' leggo fornitori
             FileName = Path & "\fornitori.csv"
-            buffer = ClsB_Base.FileIO.IOReadTextFile(FileName)
+            buffer = ClsB_Base.IO.IOReadTextFile(FileName)
             kont = 0
             For Each buf In buffer
                 Dim CodFor As String = Conv(CampoMemoRigaColonna(buf, 1, 1), VariantType.String)
@@ -136,7 +136,7 @@ Partial Public Module AddIn_ImportaDati
                 ' differ only there map to the same record.
                 CodFor = "1" & Mid(CodFor, 2, 4)
                 Try
-                    cli = New GeaEntities.Anag(CodFor)
+                    cli = New LormeTo.Anag(CodFor)
                     cli.Cliente = False
                     cli.Fornitore = True
                     cli.DatiAnag.RagSoc = Conv(CampoMemoRigaColonna(buf, 1, 2), VariantType.String)
@@ -197,19 +197,19 @@ Partial Public Module AddIn_ImportaDati
 
             ' leggo articoli
             FileName = Path & "\articoli.csv"
-            buffer = ClsB_Base.FileIO.IOReadTextFile(FileName)
+            buffer = ClsB_Base.IO.IOReadTextFile(FileName)
             kont = 0
-            Dim ART As New GeaEntities.Maga()
+            Dim ART As New LormeTo.Maga()
             For Each buf In buffer
                 Dim CodArt As String = Conv(CampoMemoRigaColonna(buf, 1, 1), VariantType.String)
                 Try
-                    ART = New GeaEntities.Maga(CodArt)
+                    ART = New LormeTo.Maga(CodArt)
                     ' The barcode is always cleared on import.
                     ART.CodBar = ""
                     ART.Descri = Conv(CampoMemoRigaColonna(buf, 1, 2), VariantType.String)
 
                     ' cerco su colelction1 (clienti) e 2 ( fornitori)
-                    Dim cforn As String = GeaEntities.AccountingUtils.GetGBL_MAGAZ()
+                    Dim cforn As String = LormeTo.Gea.GetGBL_MAGAZ()
                     ' Both prices default to 0 when the article has no row in a price list.
                     Dim PrzAcq As Double = 0
                     Dim PrzVen As Double = 0

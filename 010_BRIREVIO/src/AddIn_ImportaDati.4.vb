@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
-Imports GeaEntities
-Imports GeaEntities.AccountingUtils
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Module AddIn_ImportaDati
 
@@ -17,7 +17,7 @@ Partial Public Module AddIn_ImportaDati
         Mess &= Traduci("Inserire il nome del database da importare.")
         ' The name typed by the user replaces the proposed default path.
         Nome = InputBox(Mess, "Importa EldaGest", Nome)
-        If FileIO.IOExist(Nome) Then
+        If ClsB_Base.IO.IOExist(Nome) Then
             Dim Connection As String
             ' The Jet 4.0 OLE DB provider is only available to 32-bit processes.
             Connection = "Provider=Microsoft.Jet.OleDb.4.0;Data Source="
@@ -78,7 +78,7 @@ Partial Public Module AddIn_ImportaDati
                     Dim CodPag As String
                     CodPag = Conv(DBReader.FieldValue("Cod_Pag"), VariantType.String)
                     Dim DBReaderPag As New DBReader
-                    DBReaderPag.Open("", DB, "SELECT * FROM CODPAGAM WHERE COD_PAGAM = " & CSQL(CodPag, ConvSQL.SENZAAPICI))
+                    DBReaderPag.Open("", DB, "SELECT * FROM CODPAGAM WHERE COD_PAGAM = " & CSQL(CodPag, ConvSQL.Stringa))
                     If DBReaderPag.Read Then
                         Anag.Pagam = ImportaDB_TipoPagamentoEsteso(Conv(DBReaderPag.FieldValue("Desc_Pag1"), VariantType.String))
                     End If
@@ -138,7 +138,7 @@ Partial Public Module AddIn_ImportaDati
                     Dim CodPag As String
                     CodPag = Conv(DBReader.FieldValue("Cod_Pag"), VariantType.String)
                     Dim DBReaderPag As New DBReader
-                    DBReaderPag.Open("", DB, "SELECT * FROM CODPAGAM WHERE COD_PAGAM = " & CSQL(CodPag, ConvSQL.SENZAAPICI))
+                    DBReaderPag.Open("", DB, "SELECT * FROM CODPAGAM WHERE COD_PAGAM = " & CSQL(CodPag, ConvSQL.Stringa))
                     If DBReaderPag.Read Then
                         Anag.Pagam_F = ImportaDB_TipoPagamentoEsteso(Conv(DBReaderPag.FieldValue("Desc_Pag1"), VariantType.String))
                     End If
@@ -171,7 +171,7 @@ Partial Public Module AddIn_ImportaDati
                     CodGrup = Conv(DBReader.FieldValue("Cod_gruppo"), VariantType.String)
                     DescGrup = ""
                     Dim DBReaderGrup As New DBReader
-                    DBReaderGrup.Open("", DB, "SELECT * FROM GRUPPIPROD WHERE Cod_GP = " & CSQL(CodGrup, ConvSQL.SENZAAPICI))
+                    DBReaderGrup.Open("", DB, "SELECT * FROM GRUPPIPROD WHERE Cod_GP = " & CSQL(CodGrup, ConvSQL.Stringa))
                     If DBReaderGrup.Read Then
                         DescGrup = Conv(DBReaderGrup.FieldValue("Desc_GP"), VariantType.String)
                     End If
@@ -196,7 +196,7 @@ Partial Public Module AddIn_ImportaDati
                     Dim DBReaderListV As New DBReader
                     ' Only the BASE list is read, and DESC puts the most recently valid price
                     ' first. Items with no BASE row are saved without a sale price.
-                    DBReaderListV.Open("", DB, "SELECT * FROM LISTVEND WHERE COD_LISTINO = 'BASE' AND Cod_articolo = " & CSQL(Codice, ConvSQL.SENZAAPICI) & " ORDER BY DATA_VALID DESC")
+                    DBReaderListV.Open("", DB, "SELECT * FROM LISTVEND WHERE COD_LISTINO = 'BASE' AND Cod_articolo = " & CSQL(Codice, ConvSQL.Stringa) & " ORDER BY DATA_VALID DESC")
                     If DBReaderListV.Read Then
                         Maga.PrezzoVendita.Prezzo = Conv(DBReaderListV.FieldValue("Prezzo"), VariantType.Double)
                         Maga.PrezzoVendita.Sc1 = Conv(DBReaderListV.FieldValue("Sconto1"), VariantType.Single)
@@ -209,7 +209,7 @@ Partial Public Module AddIn_ImportaDati
                     Dim DBReaderListA As New DBReader
                     ' The newest purchase price is taken. If several rows share the same date, the
                     ' lowest price wins.
-                    DBReaderListA.Open("", DB, "SELECT * FROM LISTACQ WHERE Cod_articolo = " & CSQL(Codice, ConvSQL.SENZAAPICI) & " ORDER BY DATA_VALID DESC, PREZZO")
+                    DBReaderListA.Open("", DB, "SELECT * FROM LISTACQ WHERE Cod_articolo = " & CSQL(Codice, ConvSQL.Stringa) & " ORDER BY DATA_VALID DESC, PREZZO")
                     If DBReaderListA.Read Then
                         Maga.PrezzoAcquisto.Prezzo = Conv(DBReaderListA.FieldValue("Prezzo"), VariantType.Double)
                         Maga.PrezzoAcquisto.Sc1 = Conv(DBReaderListA.FieldValue("Sconto1"), VariantType.Single)
@@ -264,7 +264,7 @@ Partial Public Module AddIn_ImportaDati
                     If StrListino_1 <> StrListino_2 Then
                         ' The customer key uses the same "0" prefix as the imported customers, and
                         ' every entry is a sale list in euro with no variant.
-                        Listino = New Listino(New Listino_Chiave With {.Tipo = GEA_TipoListino.LIST_VEND, .CliFor = Codice, .CodArt = CodArt, .Var = "", .Valuta = GBL_EURO, .SaltaLettura = True})
+                        Listino = New Listino(New Listino_Chiave With {.Tipo = GEA_TipoListino.Vendite, .CliFor = Codice, .CodArt = CodArt, .Var = "", .Valuta = GBL_EURO, .SaltaLettura = True})
                         Listino.Pre.Prezzo = Conv(DBReader.FieldValue("Prezzo"), VariantType.Double)
                         Listino.Pre.Sc1 = Conv(DBReader.FieldValue("Sconto1"), VariantType.Single)
                         Listino.Pre.Sc2 = Conv(DBReader.FieldValue("Sconto2"), VariantType.Single)

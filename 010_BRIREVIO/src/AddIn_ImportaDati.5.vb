@@ -1,6 +1,6 @@
 #Region "Imports"
 Imports ClsB_Base
-Imports GeaEntities
+Imports LormeTo
 Imports System.Data.SqlClient
 Imports DorroVo
 Imports System.Linq
@@ -36,7 +36,7 @@ Partial Public Module AddIn_ImportaDati
         Dim PartIVA As String = ""
         Dim Pagamento As String = ""
         Dim Banca As String = ""
-        Linee = FileIO.IOReadTextFile_ArrayList(NomeFileStampa, False)
+        Linee = ClsB_Base.IO.IOReadTextFile_ArrayList(NomeFileStampa, False)
         Lnn = 0
         Dim NrLineaRag As Integer = 0
 
@@ -85,7 +85,7 @@ Partial Public Module AddIn_ImportaDati
                     ' The record is loaded by code. A new one starts with both flags false because
                     ' the field is mandatory, and only the flags requested by the caller are set
                     ' to true.
-                    Dim CliFor As New GeaEntities.Anag(CodiceAnag, False)
+                    Dim CliFor As New LormeTo.Anag(CodiceAnag, False)
                     If CliFor.Exist = False Then
                         '12/04/2010 .. non è bloccante ed il campo è obbligatorio
                         CliFor.Cliente = False
@@ -148,7 +148,7 @@ Partial Public Module AddIn_ImportaDati
                         ' is used instead.
                         Case Else
                             CliFor.Jolly.J10 = Pagamento
-                            GblPagamRimdir = AccountingUtils.GetGBL_PAGAM_RIMDIR()
+                            GblPagamRimdir = Gea.GetGBL_PAGAM_RIMDIR()
                     End Select
 
                     If IsCliente Then
@@ -197,11 +197,11 @@ Partial Public Module AddIn_ImportaDati
     Public Function ImportaListinoNORRIVEL_melriRo(ByVal FileTxt As String, ByVal CodForn As String, Optional ByVal LabelCounter As Object = Nothing) As Integer
         ' Returns the number of lines whose statistical code matched an article. Both LS_LIST and
         ' LS_PREF are set to the same price.
-        Dim LogInizio As New Log("Inizio ImportaListino " + FileTxt, Log.LogType.Riservato)
+        Dim LogInizio As New Log("Inizio ImportaListino " + FileTxt, Log.LogType.LTInfo)
         Dim OldLogEnabled As Boolean = APPLICATION_LOG_ENABLED
         APPLICATION_LOG_ENABLED = False
         ImportaListinoNORRIVEL_melriRo = 0
-        Dim Lines As String() = FileIO.IOReadTextFile(FileTxt)
+        Dim Lines As String() = ClsB_Base.IO.IOReadTextFile(FileTxt)
         Dim Line As String = ""
         Dim CodREG_ART As String = ""
         Dim cod_stat As String = ""
@@ -261,7 +261,7 @@ Partial Public Module AddIn_ImportaDati
         Next
 
         APPLICATION_LOG_ENABLED = OldLogEnabled
-        Dim LogFine As New Log("Fine ImportaListino " + FileTxt, Log.LogType.Riservato)
+        Dim LogFine As New Log("Fine ImportaListino " + FileTxt, Log.LogType.LTInfo)
     End Function
 #End Region
 

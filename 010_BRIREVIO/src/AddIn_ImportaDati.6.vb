@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports ClsB_Base
-Imports GeaEntities
+Imports LormeTo
 Imports GarroNor
 Imports ClsB_BaseUC
 
@@ -39,7 +39,7 @@ Partial Public Module AddIn_ImportaDati
                 DBFunct.SetTIPODB(DBFunct.FindBasicConnectionString)
 
                 Dim CodAnagrafico As String = "0" & ClsB_Base.Global.ConvNSConZero(ClsB_Base.Global.Conv(REC.FieldValue("CodAnagrafico"), VariantType.String, ""), 4)
-                Dim Anagrafica As GeaEntities.Anag = New GeaEntities.Anag(CodAnagrafico, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+                Dim Anagrafica As LormeTo.Anag = New LormeTo.Anag(CodAnagrafico, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 Anagrafica.Cliente = True
                 Anagrafica.Fornitore = False
 
@@ -83,7 +83,7 @@ Partial Public Module AddIn_ImportaDati
                 DBFunct.SetTIPODB(DBFunct.FindBasicConnectionString)
 
                 Dim CodAnagrafico As String = "0" & ClsB_Base.Global.ConvNSConZero(ClsB_Base.Global.Conv(REC.FieldValue("CodAnagrafico"), VariantType.String, ""), 4)
-                Dim Anagrafica As GeaEntities.Anag = New GeaEntities.Anag(CodAnagrafico, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+                Dim Anagrafica As LormeTo.Anag = New LormeTo.Anag(CodAnagrafico, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 Anagrafica.Fornitore = True
 
 
@@ -98,7 +98,7 @@ Partial Public Module AddIn_ImportaDati
             'Inserisce gli articoli
             Contatore = 0
             Dim CodiceMerceologico As String = ""
-            Dim Merceologico As GeaEntities.Anag = New GeaEntities.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+            Dim Merceologico As LormeTo.Anag = New LormeTo.Anag("", False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
             CNCube = DBFunct.ApriConnection_NotGNDB([CSTR])
             REC = New DBReader(Nothing, CNCube, "", False, Nothing, True)
             ' ARTF0000 is joined twice. Rows with TipoMastro 'C' give the sale price, and the
@@ -116,7 +116,7 @@ Partial Public Module AddIn_ImportaDati
 
                 End If
 
-                Dim MagArt As GeaEntities.Maga = New GeaEntities.Maga(CodArt, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+                Dim MagArt As LormeTo.Maga = New LormeTo.Maga(CodArt, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 MagArt.Descri = ClsB_Base.Global.Conv(REC.FieldValue("Descrizione"), VariantType.String, "")
                 MagArt.TipoArt = CatMerc
                 MagArt.UnMis1 = ClsB_Base.Global.Conv(REC.FieldValue("UmMagazzino"), VariantType.String, "")
@@ -138,7 +138,7 @@ Partial Public Module AddIn_ImportaDati
 
                 ' A supplier is assigned only when there is a nonzero purchase price.
                 If MagArt.PrezzoAcquisto.Prezzo <> 0 Then
-                    MagArt.Forn = AccountingUtils.GetGBL_MAGAZ()
+                    MagArt.Forn = Gea.GetGBL_MAGAZ()
                 End If
 
                 ' Cost copies the last purchase price, so an article with no purchase row gets

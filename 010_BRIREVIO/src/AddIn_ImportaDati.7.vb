@@ -1,5 +1,5 @@
 Imports ClsB_Base
-Imports GeaEntities
+Imports LormeTo
 Imports ClsB_BaseUC
 
 Partial Public Module AddIn_ImportaDati
@@ -65,7 +65,7 @@ Partial Public Module AddIn_ImportaDati
                 FR = ";"
                 ' Credit notes are tagged NCC and every other document FAV. Both fit the
                 ' three-character field.
-                If AccountingUtils.IsNotaDiCredito(Fattura.TipoDocumento) = True Then
+                If Gea.IsNotaDiCredito(Fattura.TipoDocumento) = True Then
                     FR = FR & ConvSSFixedLength("NCC", 3) & ";"
                 Else
                     FR = FR & ConvSSFixedLength("FAV", 3) & ";"
@@ -105,7 +105,7 @@ Partial Public Module AddIn_ImportaDati
                     'IMPONIBILE E IMPOSTA
                     If Natt.PercIVA = 0 Then
                         ' A zero rate is written as the global ordinary VAT rate.
-                        FR = FR + Conv(AccountingUtils.GetGBL_IVAORD, VariantType.String) + ";"
+                        FR = FR + Conv(Gea.GetGBL_IVAORD, VariantType.String) + ";"
                     Else
                         FR = FR + Conv(Natt.PercIVA, VariantType.String) + ";"
                     End If
@@ -303,18 +303,18 @@ Partial Public Module AddIn_ImportaDati
                 NR.Add(Riga)
             Next
 
-            ClsB_Base.FileIO.IOWriteTextFile(NomeFileExp, NR)
+            ClsB_Base.IO.IOWriteTextFile(NomeFileExp, NR)
             Messaggio("Operazione eseguita correttamente", "", True)
 
             Return True
         Catch ex As Exception
 
             Dim Er As New Errore
-            Er.UnExpectedError(ErrInt.ErrGeaDrataVioTeam, Traduci("Operazione fallita", GlobalLanguage.LG_ITA), ex)
+            Er.UnExpectedError(ErrInt.Generic, Traduci("Operazione fallita", GlobalLanguage.LG_ITA), ex)
 
             ' On failure the file gets the document lines built so far, with no count header line
             ' in front.
-            ClsB_Base.FileIO.IOWriteTextFile(NomeFileExp, Fatture)
+            ClsB_Base.IO.IOWriteTextFile(NomeFileExp, Fatture)
             Return False
         End Try
     End Function

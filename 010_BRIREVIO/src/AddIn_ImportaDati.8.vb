@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_Base.[Global]
-Imports GeaEntities
-Imports GeaEntities.AccountingUtils
+Imports LormeTo
+Imports LormeTo.Gea
 
 Partial Public Module AddIn_ImportaDati
 
@@ -64,7 +64,7 @@ Partial Public Module AddIn_ImportaDati
                     Dim CodCliForFatt As String = Conv(DOCFatt.CliForFat, VariantType.String, "")
                     Dim Pagam As String = Conv(DOCFatt.Pagam, VariantType.String, "")
 
-                    Dim ANAGCliFor As New GeaEntities.Anag(CodCliForFatt, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+                    Dim ANAGCliFor As New LormeTo.Anag(CodCliForFatt, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
                     DOCFatt.Valorizza(False)
 
@@ -323,7 +323,7 @@ Partial Public Module AddIn_ImportaDati
                         Dim ImportoPag As String = Conv(.FieldValue("SC_IMPPAGATO"), VariantType.String, "")
 
 
-                        Dim ANAGCliFor As New GeaEntities.Anag(CodCliFor, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
+                        Dim ANAGCliFor As New LormeTo.Anag(CodCliFor, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 
                         Dim SR As String = ""
 
@@ -474,17 +474,17 @@ Partial Public Module AddIn_ImportaDati
 
 
             ' The file is written once, after both the invoice and the payment phases.
-            ClsB_Base.FileIO.IOWriteTextFile(NomeFileExp, LinesOUT, False, False)
+            ClsB_Base.IO.IOWriteTextFile(NomeFileExp, LinesOUT, False, False)
 
             Messaggio("Operazione eseguita correttamente", "", True, False, False)
             Return True
 
         Catch ex As Exception
             Dim ERR As New Errore
-            ERR.UnExpectedError(ErrInt.ErrIntERR, Traduci("Operazione fallita", GlobalLanguage.Corrente, True, True, False), ex, True, True)
+            ERR.UnExpectedError(ErrInt.Generic, Traduci("Operazione fallita", GlobalLanguage.Corrente, True, True, False), ex, True, True)
             ' The records finished before the exception are still written. The file can then hold
             ' only part of the range, and the record being built when the error hit is dropped.
-            ClsB_Base.FileIO.IOWriteTextFile(NomeFileExp, LinesOUT, False, False)
+            ClsB_Base.IO.IOWriteTextFile(NomeFileExp, LinesOUT, False, False)
 
             Return False
         End Try

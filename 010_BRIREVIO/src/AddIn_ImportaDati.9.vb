@@ -5,7 +5,7 @@ Imports ClsB_Base.DBFunct
 Imports System.Data.SqlClient
 Imports ClsB_Base.ExcelLib
 Imports System.Runtime
-Imports GeaEntities
+Imports LormeTo
 Imports ClsB_BaseUC
 Imports GarroNor
 Imports System.IO.Compression
@@ -433,7 +433,7 @@ Partial Public Module AddIn_ImportaDati
 
         Catch ex As Exception
             Dim ClsErrore As New Errore
-            ClsErrore.UnExpectedError(ErrInt.ERR_STD_CONVERSIONE, Traduci("Operazione fallita"), ex, True)
+            ClsErrore.UnExpectedError(ErrInt.NoCast, Traduci("Operazione fallita"), ex, True)
 
             ' On failure the lines collected so far are still written, so the file can be partial
             ' while the function returns False.

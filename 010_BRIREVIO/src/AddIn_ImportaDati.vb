@@ -1,6 +1,6 @@
 Imports ClsB_Base
 Imports System.Windows.Controls
-Imports GeaEntities
+Imports LormeTo
 Imports ClsB_BaseUC
 Imports GarroNor
 
@@ -134,7 +134,7 @@ Partial Public Module AddIn_ImportaDati
                     Maga.Forn = ArtForn
                     ' An article with no supplier matching its VAT number, or with no VAT number,
                     ' is assigned the code from GetGBL_MAGAZ instead.
-                    If Conv(Maga.Forn, VariantType.String, "") = "" Then Maga.Forn = AccountingUtils.GetGBL_MAGAZ()
+                    If Conv(Maga.Forn, VariantType.String, "") = "" Then Maga.Forn = Gea.GetGBL_MAGAZ()
                     ArtCostoUnLastEurWith4 = Conv(Rec.FieldValue("PREZZO_UN_LASTE"), VariantType.Double, "")
                     ArtScontoUnLast = Conv(Rec.FieldValue("SCONTO_UN_LAST"), VariantType.Double, "")
                     ' The net cost takes the percentage discount off the last unit price. For

@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports ClsB_Base.Global
 Imports ClsB_Base.GlobForm
-Imports GeaEntities
+Imports LormeTo
 Imports GarroNor
 
 ''' <summary>
@@ -19,13 +19,13 @@ Public Class BRIREVIO
   ''' </summary>
   Private Sub Set_DRATAVIO_Command()
     ReDim DRATAVIO_Command(0 To 0)
-    Add_DRATAVIO_Command(DRATAVIO_Command, "Console Amministrativa", "ConsAmm")
-    Add_DRATAVIO_Command(DRATAVIO_Command, "Interrogazione Database", "TABE98")
-    Add_DRATAVIO_Command(DRATAVIO_Command, "Importazione Dati", "UTIL91")
-    Add_DRATAVIO_Command(DRATAVIO_Command, "Rimozione Registrazioni Anni Precedenti", "UTIL92")
-    Add_DRATAVIO_Command(DRATAVIO_Command, "Allineamento Dati AlriNo DbService (OBSOLETO)", "UTIL93")
+    Add_DRATAVIO_Command(DRATAVIO_Command, "Console Amministrativa", "ConsAmm", 1)
+    Add_DRATAVIO_Command(DRATAVIO_Command, "Interrogazione Database", "TABE98", 1)
+    Add_DRATAVIO_Command(DRATAVIO_Command, "Importazione Dati", "UTIL91", 1)
+    Add_DRATAVIO_Command(DRATAVIO_Command, "Rimozione Registrazioni Anni Precedenti", "UTIL92", 1)
+    Add_DRATAVIO_Command(DRATAVIO_Command, "Allineamento Dati AlriNo DbService (OBSOLETO)", "UTIL93", 1)
 
-    Add_DRATAVIO_Command(DRATAVIO_Command, "Esportazione Fatture e Pagamenti", "TOOLS39")
+    Add_DRATAVIO_Command(DRATAVIO_Command, "Esportazione Fatture e Pagamenti", "TOOLS39", 1)
 
     VerPermit_DRATAVIO_Command(DRATAVIO_Command)
   End Sub
@@ -60,7 +60,7 @@ Public Class BRIREVIO
       Case "ConsAmm"
         ' Without the library in the application folder, the console is not opened and the
         ' download page is launched instead.
-        If ClsB_Base.FileIO.IOExist(APPLICATION_PATH & "\DockingLibrary.dll") = False Then
+        If ClsB_Base.IO.IOExist(APPLICATION_PATH & "\DockingLibrary.dll") = False Then
           Messaggio("DockingLibrary.dll mancante o non compatibile" & vbCrLf & _
                                       "Questa libreria può essere liberamente scaricata da Internet e copiata nella cartella dell'applicazione", "", True, False, False)
           ExecuteWinCmd("http://sourceforge.net/projects/wpfdockinglib/", "", False, True)

@@ -1,7 +1,7 @@
 Imports ClsB_Base
 Imports GarroNor
 Imports DockingLibrary
-Imports GeaEntities
+Imports LormeTo
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -40,7 +40,7 @@ Partial Public Class AdminConsoleWindow
         DateTimeLog.DateValue = Now.Date
         BtnGo.ToolTip = [Global].Traduci("Aggiorna", [Global].GlobalLanguage.ITL, True, True, False)
 
-        Call AccountingUtils.SetComboBox_Utente(ComboUtente)
+        Call Gea.SetComboBox_Utente(ComboUtente)
         Call Me.CreaBarraMenu()
 
         dockManager2.ParentWindow = Me
@@ -126,13 +126,13 @@ Partial Public Class AdminConsoleWindow
 
     Public Sub StatUtilizzoDatabase()
         Me.Cursor = Cursors.Wait
-        Call AccountingUtils.Gea_StatisticheUtilizzoDatabase()
+        Call Gea.Gea_StatisticheUtilizzoDatabase()
         Me.Cursor = Nothing
     End Sub
 
     Public Sub VerificaAnomalie()
         Me.Cursor = Cursors.Wait
-        Call AccountingUtils.Gea_VerificaAnomalieDati()
+        Call Gea.Gea_VerificaAnomalieDati()
         Me.Cursor = Nothing
         Dim Msg As String = ""
         Msg &= [Global].Traduci("Per completare l'operazione devono essere verificate anche le 'Incongruenze Dati' delle Impostazioni", [Global].GlobalLanguage.ITL, True, True, False) & vbCrLf
@@ -152,7 +152,7 @@ Partial Public Class AdminConsoleWindow
         ' The database update runs only after confirmation, and the success message follows it.
         If GlobalF35.Wpf_MessageBox(Msg, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(256, MessageBoxResult), False, False) = System.Windows.Forms.DialogResult.Yes Then
             Me.Cursor = Cursors.Wait
-            Call AccountingUtils.UDB_ValorizzaNull()
+            Call Gea.UDB_ValorizzaNull()
             Me.Cursor = Nothing
             Call [Global].Messaggio("Operazione eseguita correttamente", "", True, False, False)
         End If
@@ -325,8 +325,8 @@ Partial Public Class AdminConsoleWindow
         ' The log folder is per company, and it is created on every load so that later reads
         ' target an existing directory.
         FolderPrinc = [Global].GetPath_Log("") & "\" & [Global].GetCOMPANY_NAME()
-        FolderPrinc = ClsB_Base.FileIO.IOValidName(FolderPrinc)
-        Call ClsB_Base.FileIO.IOCreateDirectory(FolderPrinc)
+        FolderPrinc = ClsB_Base.IO.IOValidName(FolderPrinc)
+        Call ClsB_Base.IO.IOCreateDirectory(FolderPrinc)
 
         Select Case Tipo
             Case TipoWindow.Users
@@ -427,7 +427,7 @@ Partial Public Class AdminConsoleWindow
         IsScrivibile = False
 
         Ris = ""
-        Rec = ClsB_Base.FileIO.IOReadTextFile(FileLog, False)
+        Rec = ClsB_Base.IO.IOReadTextFile(FileLog, False)
         ' With no user selected every line is kept, so the whole file is shown unfiltered.
         For i As Integer = 0 To UBound(Rec)
             Scrivo = True

@@ -2,8 +2,6 @@ Imports System.Windows
 Imports System.Windows.Controls 
 Imports System.Windows.Data.CollectionViewSource
 Imports DockingLibrary
-Imports ERP_V2.ClsDataAccess
-Imports ERP_V2.ClsDataAccess.ClsDataAccess
 Imports ClsB_BaseUC.clsbaseuc
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Markup

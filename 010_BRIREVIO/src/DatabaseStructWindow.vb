@@ -8,7 +8,7 @@ Partial Public Class DatabaseStructWindow
     Private Sub UTIL90_WPF_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         ClsB_Base.GlobalF35.SetWindow(Me, "Gestione Struttura Database", True, True)
         GarroNor.GeaForm.VerificaCodiceIdentificazione()
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.MenuBar)
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard)
         AddHandler UC_MenuBar.FGo, Sub() FGo()
         ' The import, redefine and data-export commands read this box, so editing it points them
         ' at a different database. The unattended import always uses this pre-filled value.
@@ -78,10 +78,10 @@ Partial Public Class DatabaseStructWindow
         ' Creates 32 accounts, Tst1 to Tst32, each with one customer invoice whose CliForFat is
         ' set to the same code.
         For X = 1 To 32
-            Dim OA As New GeaEntities.Anag("Tst" & X)
+            Dim OA As New LormeTo.Anag("Tst" & X)
             OA.DatiAnag.RagSoc = "Desc" & X
             OA.Salva()
-            Dim [OF] As New GeaEntities.FatturaClienti(0)
+            Dim [OF] As New LormeTo.FatturaClienti(0)
             [OF].CliForFat = "Tst" & X
             [OF].Salva()
         Next
@@ -90,7 +90,7 @@ Partial Public Class DatabaseStructWindow
     Public Sub SVI_NO()
         ' The identification code is checked before the password prompt, so without a valid code
         ' the password is never requested.
-        If GeaEntities.GeaPRM.IsValid_CodiceIdentificazione = False Then
+        If LormeTo.GeaPRM.IsValid_CodiceIdentificazione = False Then
             ClsB_Base.Global.Messaggio("Inserire Codice Identificazione")
             Return
         End If
@@ -98,12 +98,12 @@ Partial Public Class DatabaseStructWindow
         ClsB_Base.Global.Messaggio("*NOPRINTEDBY*")
     End Sub
     Public Sub SVI_PREMIUM()
-        If GeaEntities.GeaPRM.IsValid_CodiceIdentificazione = False Then
+        If LormeTo.GeaPRM.IsValid_CodiceIdentificazione = False Then
             ClsB_Base.Global.Messaggio("Inserire Codice Identificazione")
             Return
         End If
         If ClsB_Base.GlobalF35.Wpf_InputBox("PRM : PWD") <> PWD Then Return
-        Dim OC As New Crypter
+        Dim OC As New Crypter("")
         Dim Str As String = ""
         Str = ClsB_Base.Global.APPLICATION_VERSION
         Dim CodCrypt As String = OC.Encrypt("GNPREMIUM" & Str & ClsB_Base.Global.GetCOMPANY_NAME)
@@ -111,15 +111,15 @@ Partial Public Class DatabaseStructWindow
         Dim CodAAcrypt As String = OC.Encrypt("GNPREMIUM_AA_" & Now.Year + 1)
         Dim NomeBat As String = ClsB_Base.Global.APPLICATION_PATH & "\__GNPR.txt"
         Dim BtArray As New ArrayList
-        ClsB_Base.FileIO.IOWriteTextFile(NomeBat, BtArray)
+        ClsB_Base.IO.IOWriteTextFile(NomeBat, BtArray)
         ClsB_Base.Global.ExecuteWinCmd(NomeBat)
         ClsB_Base.Global.Wait(5)
-        ClsB_Base.FileIO.IOKill(NomeBat, True)
+        ClsB_Base.IO.IOKill(NomeBat, True)
     End Sub
     Public Sub ExportStruct()
         ' The structure export reads the fixed empty template database, not the connection in the
         ' text box. It is unavailable where that file is absent.
-        If ClsB_Base.FileIO.IOExist("C:\AlriNo5\PRIVATO\dbvuoti\AZIENDA_VUOTO.mdb") = False Then
+        If ClsB_Base.IO.IOExist("C:\AlriNo5\PRIVATO\dbvuoti\AZIENDA_VUOTO.mdb") = False Then
             ClsB_Base.GlobalF35.Wpf_MessageBox("Funzione non disponibile")
             Return
         End If
@@ -183,7 +183,7 @@ Partial Public Class DatabaseStructWindow
         ALRINO_TOOLS.UDB_Import_PrimaDellaConversioneDatabase(txtDBConnectionString.Text)
         ClsB_Base.Form.DoEvents()
         ' False asks for structure only. The data variant passes True.
-        If GeaEntities.AccountingUtils.UDB_Import(False, LabelLoading, txtDBConnectionString.Text) = True Then
+        If LormeTo.Gea.UDB_Import(False, LabelLoading, txtDBConnectionString.Text) = True Then
             ClsB_Base.Form.DoEvents()
             ALRINO_TOOLS.UDB_Import_CampiPersonalizzati(txtDBConnectionString.Text)
             ALRINO_TOOLS.UDB_Import_DopoLaConversioneDatabase(txtDBConnectionString.Text)
@@ -213,7 +213,7 @@ Partial Public Class DatabaseStructWindow
         Me.Cursor = System.Windows.Input.Cursors.Wait
         ClsB_Base.Form.DoEvents()
         ALRINO_TOOLS.UDB_Import_PrimaDellaConversioneDatabase(txtDBConnectionString.Text)
-        If GeaEntities.AccountingUtils.UDB_Import(True, LabelLoading, txtDBConnectionString.Text, , ModoInserimentoVeloce) = True Then
+        If LormeTo.Gea.UDB_Import(True, LabelLoading, txtDBConnectionString.Text, , ModoInserimentoVeloce) = True Then
 
             ALRINO_TOOLS.UDB_Import_CampiPersonalizzati(txtDBConnectionString.Text)
             ALRINO_TOOLS.UDB_Import_DopoLaConversioneDatabase(txtDBConnectionString.Text)
@@ -235,13 +235,13 @@ Partial Public Class DatabaseStructWindow
         ' Shifting left by half of the extra 300 width keeps the progress box centred.
         F.Left = F.Left - 150
         F.Width = F.Width + 300
-        Dim IOArray() As String = ClsB_Base.FileIO.IOGetFileList(ClsB_Base.Global.APPLICATION_PATH & "\DATI", "XML")
+        Dim IOArray() As String = ClsB_Base.IO.IOGetFileList(ClsB_Base.Global.APPLICATION_PATH & "\DATI", "XML")
         Dim I As Integer
         For I = 0 To UBound(IOArray)
             Dim FileIn As String = IOArray(I)
             ' Only XML files whose name starts with "CONFIG", in any case, are treated as company
             ' settings. A name shorter than six characters simply fails the test.
-            If UCase(Mid(ClsB_Base.FileIO.IOFileProperty_Name(FileIn), 1, 6)) = "CONFIG" Then
+            If UCase(Mid(ClsB_Base.IO.IOFileProperty_Name(FileIn), 1, 6)) = "CONFIG" Then
                 Dim Azienda As String = ClsB_Base.Global.Conv(ClsB_Base.GlobalF35.ReadConfigXML_Linq("COMPANY_NAME", FileIn), VariantType.String)
                 Dim CnStr As String = ClsB_Base.Global.Conv(ClsB_Base.GlobalF35.ReadConfigXML_Linq("DBCONNSTRING", FileIn), VariantType.String)
                 ' Config files with an empty COMPANY_NAME are skipped, so the global settings are
@@ -254,7 +254,7 @@ Partial Public Class DatabaseStructWindow
                     ClsB_Base.DBFunct.ResetTIPODB(ClsB_Base.Global.APPLICATION_DBCONNSTRING)
                     ClsB_Base.Global.CN_GlobalConnection = ClsB_Base.DBFunct.ApriConnection(ClsB_Base.Global.APPLICATION_DBCONNSTRING)
                     ALRINO_TOOLS.UDB_Import_PrimaDellaConversioneDatabase(CnStr)
-                    If GeaEntities.AccountingUtils.UDB_Import(False, F.GetTxtMsg, CnStr, Azienda) = True Then
+                    If LormeTo.Gea.UDB_Import(False, F.GetTxtMsg, CnStr, Azienda) = True Then
 
                         ALRINO_TOOLS.UDB_Import_CampiPersonalizzati(CnStr)
                         ALRINO_TOOLS.UDB_Import_DopoLaConversioneDatabase(CnStr)

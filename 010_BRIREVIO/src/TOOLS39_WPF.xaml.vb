@@ -19,7 +19,7 @@ Partial Public Class InvoiceExportWindow
         GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
 
         '****************
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.GoAbbinaChiudi, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         PanelID_Ditta.Visibility = Windows.Visibility.Hidden
 
         '****************
@@ -32,9 +32,9 @@ Partial Public Class InvoiceExportWindow
         ' A failed registry read is ignored and leaves the defaults in place.
         Try
             Dim OldParameters As String = ClsB_Base.Global.Registry_Read(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_TipoEstr", Nothing)
-            If ClsB_Base.Global.Conv(OldParameters, ClsB_Base.Global.VariantType.String, "") <> "" Then
+            If ClsB_Base.Global.Conv(OldParameters, VariantType.String, "") <> "" Then
                 ' The stored text must equal one of the five item strings above to be selected.
-                ComboBoxTipoEstr.SelectedItem = ClsB_Base.Global.Conv(OldParameters, ClsB_Base.Global.VariantType.String, "")
+                ComboBoxTipoEstr.SelectedItem = ClsB_Base.Global.Conv(OldParameters, VariantType.String, "")
             Else
                 ComboBoxTipoEstr.SelectedItem = "Standard"
             End If
@@ -46,11 +46,11 @@ Partial Public Class InvoiceExportWindow
         Dim MeseAnnoODSP As String = "01/01/" + Now.Year.ToString
         ' Default start is 1 January of the current year, used when no previous export date is
         ' stored or the stored one cannot be read.
-        Dim DaData As Date = ClsB_Base.Global.Conv(MeseAnnoODSP, ClsB_Base.Global.VariantType.Date, "")
+        Dim DaData As Date = ClsB_Base.Global.Conv(MeseAnnoODSP, VariantType.Date, "")
         Try
             Dim OldParameters As String = ClsB_Base.Global.Registry_Read(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_DataUltimaExp", Nothing)
-            If ClsB_Base.Global.Conv(OldParameters, ClsB_Base.Global.VariantType.String, "") <> "" Then
-                DaData = ClsB_Base.Global.Conv(OldParameters, ClsB_Base.Global.VariantType.Date, "")
+            If ClsB_Base.Global.Conv(OldParameters, VariantType.String, "") <> "" Then
+                DaData = ClsB_Base.Global.Conv(OldParameters, VariantType.Date, "")
                 ' The range starts the day after the end date of the last successful export, so
                 ' back-to-back exports do not overlap. Example: last export ended 31/03, so this
                 ' one starts 01/04.
@@ -70,7 +70,7 @@ Partial Public Class InvoiceExportWindow
         SuperTextFileName.TextBase = ClsB_Base.Global.GetPath_Export("") + "\EXP_FATT.CSV"
         Try
             Dim OldParameters As String = ClsB_Base.Global.Registry_Read(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_File", Nothing)
-            If ClsB_Base.Global.Conv(OldParameters, ClsB_Base.Global.VariantType.String, "") <> "" Then
+            If ClsB_Base.Global.Conv(OldParameters, VariantType.String, "") <> "" Then
                 SuperTextFileName.TextBase = OldParameters
             End If
         Catch ex As Exception
@@ -80,7 +80,7 @@ Partial Public Class InvoiceExportWindow
         SuperTextFileNamePagam.TextBase = ClsB_Base.Global.GetPath_Export("") + "\EXP_PAG.CSV"
         Try
             Dim OldParameters As String = ClsB_Base.Global.Registry_Read(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_FilePagam", Nothing)
-            If ClsB_Base.Global.Conv(OldParameters, ClsB_Base.Global.VariantType.String, "") <> "" Then
+            If ClsB_Base.Global.Conv(OldParameters, VariantType.String, "") <> "" Then
                 SuperTextFileNamePagam.TextBase = OldParameters
             End If
         Catch ex As Exception
@@ -106,7 +106,7 @@ Partial Public Class InvoiceExportWindow
 
     '*****************************************************
     Private Sub ComboBoxTipoEstr_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboBoxTipoEstr.SelectionChanged
-        Dim TeamSystemBool As String = ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, ClsB_Base.Global.VariantType.String, "")
+        Dim TeamSystemBool As String = ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, VariantType.String, "")
 
         ' Resets everything to the Standard layout first, then the checks below override it per
         ' layout. Keep the resets before the checks.
@@ -160,18 +160,18 @@ Partial Public Class InvoiceExportWindow
                 ' EsportaFatture_Altri. It is the only routine that receives the payments file
                 ' path.
                 If ComboBoxTipoEstr.SelectedItem = "Team System" Then
-                    flgOK = EsportaFatture_TeamSystem(SuperTextFileName.TextBase, "", DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ChkTeamSystem_AnchePagam.IsChecked, ClsB_Base.Global.Conv(TxtDaNum.Text, ClsB_Base.Global.VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, ClsB_Base.Global.VariantType.Long, ""), UC_MenuBar.LabelEstr)
+                    flgOK = EsportaFatture_TeamSystem(SuperTextFileName.TextBase, "", DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ChkTeamSystem_AnchePagam.IsChecked, ClsB_Base.Global.Conv(TxtDaNum.Text, VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, VariantType.Long, ""), UC_MenuBar.LabelEstr)
 
                 ElseIf ComboBoxTipoEstr.SelectedItem = "Team System MULTI" Then
-                    flgOK = EsportaFatture_TeamSystemMULTI(SuperTextFileName.TextBase, Txt_ID_Ditta.Text, DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ChkTeamSystem_AnchePagam.IsChecked, ClsB_Base.Global.Conv(TxtDaNum.Text, ClsB_Base.Global.VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, ClsB_Base.Global.VariantType.Long, ""), UC_MenuBar.LabelEstr)
+                    flgOK = EsportaFatture_TeamSystemMULTI(SuperTextFileName.TextBase, Txt_ID_Ditta.Text, DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ChkTeamSystem_AnchePagam.IsChecked, ClsB_Base.Global.Conv(TxtDaNum.Text, VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, VariantType.Long, ""), UC_MenuBar.LabelEstr)
 
                 ElseIf ComboBoxTipoEstr.SelectedItem = "FILCONAD" Or ComboBoxTipoEstr.SelectedItem = "Realco" Then
                     ' The layout name is passed so the shared routine can tell FILCONAD from
                     ' Realco.
-                    flgOK = EsportaFatture_FILCONAD(SuperTextFileName.TextBase, Txt_ID_Ditta.Text, DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ComboBoxTipoEstr.SelectedItem, ClsB_Base.Global.Conv(TxtDaNum.Text, ClsB_Base.Global.VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, ClsB_Base.Global.VariantType.Long, ""), UC_MenuBar.LabelEstr)
+                    flgOK = EsportaFatture_FILCONAD(SuperTextFileName.TextBase, Txt_ID_Ditta.Text, DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ComboBoxTipoEstr.SelectedItem, ClsB_Base.Global.Conv(TxtDaNum.Text, VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, VariantType.Long, ""), UC_MenuBar.LabelEstr)
 
                 Else
-                    flgOK = EsportaFatture_Altri(SuperTextFileName.TextBase, DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ChkTeamSystem_AnchePagam.IsChecked, SuperTextFileNamePagam.TextBase, ClsB_Base.Global.Conv(TxtDaNum.Text, ClsB_Base.Global.VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, ClsB_Base.Global.VariantType.Long, ""), UC_MenuBar.LabelEstr)
+                    flgOK = EsportaFatture_Altri(SuperTextFileName.TextBase, DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, ChkTeamSystem_AnchePagam.IsChecked, SuperTextFileNamePagam.TextBase, ClsB_Base.Global.Conv(TxtDaNum.Text, VariantType.Long, ""), ClsB_Base.Global.Conv(TxtANum.Text, VariantType.Long, ""), UC_MenuBar.LabelEstr)
                 End If
 
                 Me.Cursor = Nothing
@@ -182,8 +182,8 @@ Partial Public Class InvoiceExportWindow
                     ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_TipoEstr", ComboBoxTipoEstr.SelectedItem)
                     ' Stores the "A data" end date, not the start; the next load adds one day to
                     ' it.
-                    ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_DataUltimaExp", ClsB_Base.Global.Conv(DateTimeADataComp.DateValue, ClsB_Base.Global.VariantType.String, ""))
-                    ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_TeamSystem_AnchePagam", ClsB_Base.Global.Conv(ChkTeamSystem_AnchePagam.IsChecked, ClsB_Base.Global.VariantType.String, ""))
+                    ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_DataUltimaExp", ClsB_Base.Global.Conv(DateTimeADataComp.DateValue, VariantType.String, ""))
+                    ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_TeamSystem_AnchePagam", ClsB_Base.Global.Conv(ChkTeamSystem_AnchePagam.IsChecked, VariantType.String, ""))
                     ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_File", SuperTextFileName.TextBase)
                     ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_FilePagam", SuperTextFileNamePagam.TextBase)
                     ClsB_Base.Global.Registry_Write(Registry.CurrentUser, "software\" + ClsB_Base.Global.APPLICATION_NAME, "TOOLS39_IDDITTA", Txt_ID_Ditta.Text)

@@ -4,13 +4,13 @@ Imports System.Collections.ArrayList
 Imports System.ComponentModel
 
 Imports ClsB_Base.Global
-Imports ClsB_Base.FileIO
+Imports ClsB_Base.IO
 Imports ClsB_Base.Form
 Imports ClsB_Base.GlobalF35
 Imports ClsB_Base.DBFunct
 
-Imports GeaEntities.AccountingUtils
-Imports GeaEntities.Global
+Imports LormeTo.Gea
+Imports LormeTo
 
 Imports GarroNor.GeaForm
 
@@ -20,7 +20,7 @@ Imports DorroVo.Zip
 #End Region
 
 Public Class DbSyncWindow
-    Public ServizioDatabase As ServiceReference1.DbServiceSoapClient = Nothing
+    Public ServizioDatabase As ClsB_Base.ServiceReference1.DbServiceSoapClient = Nothing
     Public LoginDataService As ClsB_Base.ServiceReference1.LoginData = Nothing
 
 #Region " Dichiarazioni "
@@ -175,7 +175,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_Cliente As New GeaEntities.Anag
+                    Dim Obj_Cliente As New LormeTo.Anag
                     test2 = Obj_Cliente.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -186,7 +186,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "ANAG", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -214,7 +214,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_Cliente As New GeaEntities.Maga
+                    Dim Obj_Cliente As New LormeTo.Maga
                     test2 = Obj_Cliente.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -225,7 +225,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "MAGA", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -252,7 +252,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_Cliente As New GeaEntities.Listino
+                    Dim Obj_Cliente As New LormeTo.Listino(Nothing)
                     test2 = Obj_Cliente.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -263,7 +263,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "LISTINO", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -276,7 +276,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Obj_Cliente = New GeaEntities.Listino
+                    Obj_Cliente = New LormeTo.Listino(Nothing)
                     Obj_Cliente.Table = "LS_PREF"
                     test2 = Obj_Cliente.EsportaXML(FileXML, ex_Where2)
 
@@ -288,7 +288,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "LISTINO_PREF", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -317,7 +317,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_Fattura As New GeaEntities.FatturaClienti
+                    Dim Obj_Fattura As New LormeTo.FatturaClienti
                     test2 = Obj_Fattura.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -328,7 +328,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "FATTURACLIENTI", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -359,7 +359,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_Fattura As New GeaEntities.OrdineClienti
+                    Dim Obj_Fattura As New LormeTo.OrdineClienti
                     test2 = Obj_Fattura.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -370,7 +370,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "ORDINECLIENTI", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -397,7 +397,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_Fattura As New GeaEntities.Scadenzario
+                    Dim Obj_Fattura As New LormeTo.Scadenzario(Nothing)
                     test2 = Obj_Fattura.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -408,7 +408,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "SCADENZARIO", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -436,7 +436,7 @@ Public Class DbSyncWindow
                     aL_strLog.Add("-------------------------------------------")
                     aL_strLog.Add("Inizio Gestione file " & FileXML)
 
-                    Dim Obj_MovimentoMagazzino As New GeaEntities.MovimentoMagazzino
+                    Dim Obj_MovimentoMagazzino As New LormeTo.MovimentoMagazzino
                     test2 = Obj_MovimentoMagazzino.EsportaXML(FileXML, ex_Where2)
 
                     aL_strLog.Add("Generato " & FileXML)
@@ -447,7 +447,7 @@ Public Class DbSyncWindow
                         aL_strLog.Add("   " & FileXML & " Inizio trasferimenti dati al servizio " & Now)
                         Dim FILE_TO_UPLOAD As String = FileXML
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then FILE_TO_UPLOAD = FILE_TO_UPLOAD & ".ZIP"
-                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.FileOpenReadOnly)
+                        Dim f As FileStream = IOGetStream(FILE_TO_UPLOAD, ClsB_Base.IOMode.Input)
                         Dim data As Byte() = IOGetBufferFromStream(f)
                         f.Close()
                         ServizioDatabase.UTL_ImportXML(LoginDataService, "MOVIMENTIMAGAZZINO", data, CheckGeaWeb_ZipImpExp.IsChecked.Value, CheckSaltaControlliValidazione.IsChecked.Value)
@@ -494,7 +494,7 @@ Public Class DbSyncWindow
 
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then UnZipFileImp()
 
-                        Dim Obj As New GeaEntities.WWW_Clienti("", "")
+                        Dim Obj As New LormeTo.WWW_Clienti("", "")
                         int_test2 = Obj.ImportaXML(FileXML)
                         aL_strLog.Add("Importato " & FileXML)
                         aL_strLog.Add("   " & Traduci("Registrazioni importate") & " : " & Conv(int_test2, VariantType.String))
@@ -544,7 +544,7 @@ Public Class DbSyncWindow
 
                         If CheckGeaWeb_ZipImpExp.IsChecked = True Then UnZipFileImp()
 
-                        Dim Obj As New GeaEntities.WWW_ECommerce
+                        Dim Obj As New LormeTo.WWW_ECommerce
                         int_test2 = Obj.ImportaXML(FileXML)
                         aL_strLog.Add("Importato " & FileXML)
                         aL_strLog.Add("   " & Traduci("Registrazioni importate") & " : " & Conv(int_test2, VariantType.String))
@@ -698,7 +698,7 @@ Public Class DbSyncWindow
             Dim UrlWebService As String = TxtGeaWeb_DbService.Text
 
             Try
-                ServizioDatabase = New ServiceReference1.DbServiceSoapClient()
+                ServizioDatabase = New ClsB_Base.ServiceReference1.DbServiceSoapClient()
                 ServizioDatabase.Endpoint.Address = New System.ServiceModel.EndpointAddress(New System.Uri(UrlWebService))
 
                 If InStr(UCase(UrlWebService), "HTTPS:") > 0 Then
