@@ -31,4 +31,31 @@ Public Class JobTests
         Assert.NotEqual(0, CInt(TestDb.Exec("SELECT AN_CLIENTE FROM AN_ANAG WHERE AN_COD = '00012'")))
     End Sub
 
+    <Fact>
+    Public Sub StructureExport_LightFilesKeepOnlyTheNewColumnsAndTheirTables()
+        ' UTIL90 export: from the column and table lists of the database, the light lists keep the
+        ' columns marked NUOVO and the tables holding them
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "brirevio_struct")
+        System.IO.Directory.CreateDirectory(Dir)
+        ClsB_Base.Global.APPLICATION_PATH = Dir
+        System.IO.File.WriteAllLines(System.IO.Path.Combine(Dir, "LIST_COLUMNS.XML"), {"<DocumentElement>",
+            "<Columns>", "<TABLE_NAME>MA_ANAG</TABLE_NAME>", "<COLUMN_NAME>MA_COD</COLUMN_NAME>", "</Columns>",
+            "<Columns>", "<TABLE_NAME>AN_ANAG</TABLE_NAME>", "<COLUMN_NAME>AN_WEB</COLUMN_NAME>", "<DESCRIPTION>NUOVO* 5.2</DESCRIPTION>", "</Columns>",
+            "</DocumentElement>"})
+        System.IO.File.WriteAllLines(System.IO.Path.Combine(Dir, "LIST_TABLES.XML"), {"<DocumentElement>",
+            "<Tables>", "<TABLE_NAME>MA_ANAG</TABLE_NAME>", "</Tables>",
+            "<Tables>", "<TABLE_NAME>AN_ANAG</TABLE_NAME>", "</Tables>",
+            "</DocumentElement>"})
+
+        ALRINO_TOOLS.UDB_Export_VerLight()
+
+        Dim Cols As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LIST_COLUMNS_LIGHT.XML"))
+        Dim Tabs As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LIST_TABLES_LIGHT.XML"))
+        Assert.Contains("<COLUMN_NAME>AN_WEB</COLUMN_NAME>", Cols)
+        Assert.DoesNotContain("MA_COD", Cols)
+        Assert.Contains("<TABLE_NAME>AN_ANAG</TABLE_NAME>", Tabs)
+        Assert.DoesNotContain("MA_ANAG", Tabs)
+        Assert.Contains("</DocumentElement>", Tabs)
+    End Sub
+
 End Class
