@@ -53,7 +53,7 @@ Public Class ProductionPlanWindow2
 
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.None, Nothing, "Filtro Ordini")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "Filtro Ordini")
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FExit, AddressOf FExit
@@ -72,8 +72,8 @@ Public Class ProductionPlanWindow2
 
         '------------ Gestione Link Table
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Cliente")
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente")
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
 
 
         '------------ Gestione Opzioni Elenco

@@ -25,7 +25,7 @@ Public Class StockAssignmentWindow
         AddHandler UC_MenuBar.FGo, AddressOf Search
         AddHandler UC_ListWiew.Selection_Changed, AddressOf LV_Selection_Changed
 
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Articoli, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         Call GEA.SetComboBox_Progetto(ComboProgetto)
 
@@ -35,7 +35,7 @@ Public Class StockAssignmentWindow
         DateTimeDaDataOrdine.DateValue = Conv("01/01/" & (Year(Now) - 1), VariantType.Date, "")
         DateTimeADataOrdine.DateValue = Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date, "")
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Standard, "", GlobalFileType.Nessuno, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SimpleText, "", GlobalFileType.Nessuno, New OrdineClienti(0, False, Nothing, Nothing, Nothing, Nothing))
 
         ViewLV(Visibility.Hidden)
 
@@ -143,7 +143,7 @@ Public Class StockAssignmentWindow
 
             For Each ODC_S As OrdiniCliente_Scorte In ListaOrdini_DestScorte
                 CL = New OrdineClienti(ODC_S.NumIntCli, False, Nothing, Nothing, Nothing, Nothing)
-                Dim An As New Anag(CL.CliForFat, False, Nothing, Nothing, Nothing, "", Nothing, Nothing, Nothing)
+                Dim An As New Anag(CL.CliForFat, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                 Dim RagSoc As String
                 RagSoc = An.DatiAnag.RagSoc
                 ListBoxAss.Items.Add(RagSoc)
@@ -169,7 +169,7 @@ Public Class StockAssignmentWindow
 
             Dim S As New SelectDocument_WPF
 
-            S.TipoDocumento = GEA_TipoDocumento.OrdineCliente
+            S.TipoDocumento = GEA_TipoDocumento.OrdineClienti
             S.InputCodArt = COdArt
             S.TipoDocumentoModalita = "SCO"
 

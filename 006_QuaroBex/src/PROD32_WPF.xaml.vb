@@ -36,8 +36,8 @@ Public Class SupplierOrderStatusWindow
 
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Fornitore, "Fornitore", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.NonImpostato, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         '-----------------------------------------------------
         'Carica le combo
@@ -59,7 +59,7 @@ Public Class SupplierOrderStatusWindow
         '-----------------------------------------------------
         'FCOMANDO SQL
         '-----------------------------------------------------
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SelectCommandSql, , , New OrdineClienti)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New OrdineClienti)
 
         '-----------------------------------------------
         'NASCONDO LISTWIEW
@@ -105,7 +105,7 @@ Public Class SupplierOrderStatusWindow
         '----DOCUMENTI
         '-----------------------------------------------------
         Stringa = TxtNOrdine.Text
-        If Stringa <> "" Then ComponiSELEZ = ComponiSELEZ & " AND TO_NUMERO_ES = " & CSQL(Stringa, ConvSQL.Doc)
+        If Stringa <> "" Then ComponiSELEZ = ComponiSELEZ & " AND TO_NUMERO_ES = " & CSQL(Stringa, ConvSQL.Stringa)
         Stringa = TxtVsRif.Text
         If Stringa <> "" Then ComponiSELEZ = ComponiSELEZ & " AND TO_VSRIF = " & CSQL(Stringa, ConvSQL.Text)
 

@@ -36,11 +36,11 @@ Public Class QualityStatsWindow
     Private Sub PROD41_WPF_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ClsB_Base.GlobalF35.SetWindow(Me, "Statistiche Controllo Qualità della Produzione", True, True)
         VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(TypeOfMenuBar.Default, Nothing, "")
+        UC_MenuBar.SetControl(TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         SetComboBox_DALRIVIK(ComboDALRIVIK)
-        SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Terzista, "Terzista", "", True, True, False)
-        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articolo, "", "", True, True, False)
+        SetLinkTables(LinkTableTerzista, GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)
+        SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         DateTimeDaDataVer.DateValue = CType(Conv("01/01/2000", VariantType.Date, ""), Date)   'inizio data collaudo
         DateTimeADataVer.DateValue = CType(Conv("31/12/2100", VariantType.Date, ""), Date)    'fine data collaudo

@@ -28,13 +28,13 @@ Partial Public Class RequirementsWindow
         GlobalF35.SetWindow(Me, "Calcolo Fabbisogno (OBSOLETO)", True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.CLOSE, Nothing)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing)
 
         AddHandler UC_MenuBar.FGo, AddressOf RefreshRequirements
 
         Gea.TemporaryExtractForm_Lock(Me.Name)
 
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino", "", True, True)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", True, True)
         ' The warehouse defaults to the global warehouse and can be changed before running.
         LinkTableMagaz.TxtCod.Text = Gea.GBL_MAGAZ
 

@@ -26,7 +26,7 @@ Partial Public Class LottiProduzioneWindow
 
         Call GeaForm.VerificaCodiceIdentificazione(False)
 
-        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Type2, Nothing, "")
+        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         AddHandler Me.UC_MenuBar.FGo, Sub() Call Me.FGo()
         AddHandler Me.UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
@@ -34,8 +34,8 @@ Partial Public Class LottiProduzioneWindow
         AddHandler Me.UC_ListWiew.Selection_Click, AddressOf Me.LV_Selection_Click
 
 
-        Call ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Articolo, "", "", True, True, False)
-        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magazzino, "Magazzino", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", True, True, False)
 
         Me.DateTimeDaDataEstr.DateValue = Conv(Now.Date.AddDays(-90), VariantType.Date, "")
         Me.DateTimeADataEstr.DateValue = Conv(Now.Date, VariantType.Date, "")
@@ -50,7 +50,7 @@ Partial Public Class LottiProduzioneWindow
             Me.SoloCampi(Arr) = "MA_VAR"
         End If
 
-        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Type4, "", Nothing, New LottiProduzione("", "", "", "", False, Nothing, Nothing))
+        Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", Nothing, New LottiProduzione("", "", "", "", False, Nothing, Nothing))
         'Carica immagine pulsante 
         Try
             Dim strImage As String = [Global].APPLICATION_PATH & "\registri.png"

@@ -20,8 +20,8 @@ Partial Public Class LotEntryWindow
         UC_MenuBarPopup.SetControl(False, True, False)
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Articoli, "", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Fornitori, "Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, LormeTo.GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
         AssociaControlli(ClsB_Base.Global.GlobalIOMode.PassValueToForm)
         ' Attached only after the initial binding, which sets up the quantity control for the
         ' loaded article itself.
@@ -93,8 +93,8 @@ Partial Public Class LotEntryWindow
         Dim Articolo As String = ClsB_Base.Global.Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, "")
         Dim Colore As String = ""
 
-        Dim Quantita As Single = ClsB_Base.Global.Conv(UC_Qta.TxtQta.Text, VariantType.Single, "")
-        Dim QuantitaTC As String = ClsB_Base.Global.Conv(UC_Qta.TxtQta_TC.Text, VariantType.String, "")
+        Dim Quantita As Single = ClsB_Base.Global.Conv(UC_Qta.QuantityInput.Text, VariantType.Single, "")
+        Dim QuantitaTC As String = ClsB_Base.Global.Conv(UC_Qta.SizeColorInput.Text, VariantType.String, "")
         Dim Qta As LormeTo.GEA_Quantita = Nothing
         Qta = Gea.GEAQTA_SetQta(Qta, Quantita, QuantitaTC)
 
