@@ -58,4 +58,13 @@ Public Class JobTests
         Assert.Contains("</DocumentElement>", Tabs)
     End Sub
 
+    <Fact>
+    Public Sub PaymentImport_FreeTextDescriptionGivesThePaymentCode()
+        ' The database imports turn the old program's payment text into a payment code
+        Assert.Equal("26", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("RB 30/60 FM"))
+        Assert.Equal("2P", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("Ricevuta 30/60/90/120/150"))
+        Assert.Equal("50", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("Bonifico"))
+        Assert.Equal("12", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("rimessa 30 fine mese"))
+    End Sub
+
 End Class
