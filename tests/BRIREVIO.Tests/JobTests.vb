@@ -67,4 +67,12 @@ Public Class JobTests
         Assert.Equal("12", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("rimessa 30 fine mese"))
     End Sub
 
+    <Fact>
+    Public Sub AddIn_MenuListsTheToolsTheHostStarts()
+        ' The host loads BRIREVIO.BRIREVIO and builds the "Utilita Database" menu from GetMenu_Wpf
+        Dim Cmds() As Global_AddInModule_Command = New Global.BRIREVIO.BRIREVIO().GetMenu_Wpf(Nothing)
+        Dim Codes = Cmds.Skip(1).Select(Function(C) C.Command).ToArray()
+        Assert.Equal({"ConsAmm", "TABE98", "UTIL91", "UTIL92", "UTIL93", "TOOLS39"}, Codes)
+    End Sub
+
 End Class
