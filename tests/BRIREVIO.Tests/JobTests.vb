@@ -1,0 +1,78 @@
+''' <summary>
+''' One test per job of the import tools, through the module the import window calls, on files the
+''' test writes and the database erp_brirevio.
+''' </summary>
+<Collection("erp_brirevio")>
+Public Class JobTests
+
+    Public Sub New()
+        TestDb.NewDatabase()
+    End Sub
+
+    Private Function WriteFile(ByVal ParamArray Lines() As String) As String
+        Dim F As String = System.IO.Path.GetTempFileName()
+        System.IO.File.WriteAllLines(F, Lines, System.Text.Encoding.Default)
+        Return F
+    End Function
+
+    <Fact>
+    Public Sub CustomerImport_PrintFileGivesTheCustomerRow()
+        ' Multigest customer list: four heading lines, then four lines per customer at fixed columns
+        Dim L1 As String = Space(4) & "00012 " & "ROSSI MARIO SRL".PadRight(41) & "RSSMRA80A01F205X".PadRight(22) & "01234567897".PadRight(18) & "RIMESSA DIRETTA"
+        Dim L2 As String = Space(10) & "VIA ROMA".PadRight(31) & "10".PadRight(32) & "02123456"
+        Dim L3 As String = Space(10) & "MILANO".PadRight(36) & "20100 " & "MI " & "ITALIA"
+        Dim F As String = WriteFile("h1", "h2", "h3", "h4", L1, L2, L3, "")
+        AddIn_ImportaDati.ImportaAnag_Multigest(F, True, False)
+
+        Assert.Equal("ROSSI MARIO SRL", CStr(TestDb.Exec("SELECT AN_RAGSOC FROM AN_ANAG WHERE AN_COD = '00012'")))
+        Assert.Equal("01234567897", CStr(TestDb.Exec("SELECT AN_PIVA FROM AN_ANAG WHERE AN_COD = '00012'")))
+        Assert.Equal("MILANO", CStr(TestDb.Exec("SELECT AN_COM FROM AN_ANAG WHERE AN_COD = '00012'")))
+        Assert.Equal("RD", CStr(TestDb.Exec("SELECT AN_PAGAM FROM AN_ANAG WHERE AN_COD = '00012'")))
+        Assert.NotEqual(0, CInt(TestDb.Exec("SELECT AN_CLIENTE FROM AN_ANAG WHERE AN_COD = '00012'")))
+    End Sub
+
+    <Fact>
+    Public Sub StructureExport_LightFilesKeepOnlyTheNewColumnsAndTheirTables()
+        ' UTIL90 export: from the column and table lists of the database, the light lists keep the
+        ' columns marked NUOVO and the tables holding them
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "brirevio_struct")
+        System.IO.Directory.CreateDirectory(Dir)
+        ClsB_Base.Global.APPLICATION_PATH = Dir
+        System.IO.File.WriteAllLines(System.IO.Path.Combine(Dir, "LIST_COLUMNS.XML"), {"<DocumentElement>",
+            "<Columns>", "<TABLE_NAME>MA_ANAG</TABLE_NAME>", "<COLUMN_NAME>MA_COD</COLUMN_NAME>", "</Columns>",
+            "<Columns>", "<TABLE_NAME>AN_ANAG</TABLE_NAME>", "<COLUMN_NAME>AN_WEB</COLUMN_NAME>", "<DESCRIPTION>NUOVO* 5.2</DESCRIPTION>", "</Columns>",
+            "</DocumentElement>"})
+        System.IO.File.WriteAllLines(System.IO.Path.Combine(Dir, "LIST_TABLES.XML"), {"<DocumentElement>",
+            "<Tables>", "<TABLE_NAME>MA_ANAG</TABLE_NAME>", "</Tables>",
+            "<Tables>", "<TABLE_NAME>AN_ANAG</TABLE_NAME>", "</Tables>",
+            "</DocumentElement>"})
+
+        ALRINO_TOOLS.UDB_Export_VerLight()
+
+        Dim Cols As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LIST_COLUMNS_LIGHT.XML"))
+        Dim Tabs As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LIST_TABLES_LIGHT.XML"))
+        Assert.Contains("<COLUMN_NAME>AN_WEB</COLUMN_NAME>", Cols)
+        Assert.DoesNotContain("MA_COD", Cols)
+        Assert.Contains("<TABLE_NAME>AN_ANAG</TABLE_NAME>", Tabs)
+        Assert.DoesNotContain("MA_ANAG", Tabs)
+        Assert.Contains("</DocumentElement>", Tabs)
+    End Sub
+
+    <Fact>
+    Public Sub PaymentImport_FreeTextDescriptionGivesThePaymentCode()
+        ' The database imports turn the old program's payment text into a payment code
+        Assert.Equal("26", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("RB 30/60 FM"))
+        Assert.Equal("2P", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("Ricevuta 30/60/90/120/150"))
+        Assert.Equal("50", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("Bonifico"))
+        Assert.Equal("12", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("rimessa 30 fine mese"))
+    End Sub
+
+    <Fact>
+    Public Sub AddIn_MenuListsTheToolsTheHostStarts()
+        ' The host loads BRIREVIO.BRIREVIO and builds the "Utilita Database" menu from GetMenu_Wpf
+        Dim Cmds() As Global_AddInModule_Command = New Global.BRIREVIO.BRIREVIO().GetMenu_Wpf(Nothing)
+        Dim Codes = Cmds.Skip(1).Select(Function(C) C.Command).ToArray()
+        Assert.Equal({"ConsAmm", "TABE98", "UTIL91", "UTIL92", "UTIL93", "TOOLS39"}, Codes)
+    End Sub
+
+End Class
