@@ -1,6 +1,7 @@
 Imports MySqlConnector
 
 ''' <summary>The e-invoice XML of an invoice, on the test database erp_mivalin made from LormeTo's schema.</summary>
+<Collection("mivalin globals")>
 Public Class EFatturaTests
 
     Private Const ConnString As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_mivalin;USER=erp;PASSWORD=erp;OPTION=3"
@@ -23,11 +24,12 @@ Public Class EFatturaTests
         [Global].APPLICATION_ISWEBSERVICE = True
         [Global].APPLICATION_PATH = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "mivalin_efatt")
         System.IO.Directory.CreateDirectory([Global].APPLICATION_PATH)
+        [Global].APPLICATION_DBPATH = [Global].APPLICATION_PATH
         [Global].APPLICATION_DBCONNSTRING = ConnString
         DBFunct.SetTIPODB(ConnString)
     End Sub
 
-    <Fact(Skip:="Not run yet: New Anag fails in main (DatiAnag is Nothing, LormeTo.Tests fail the same way)")>
+    <Fact>
     Public Sub Invoice_GivesXmlWithHeaderLinesAndVatSummary()
         Dim A As New Anag
         A.DatiAnag.RagSoc = "ROSSI SRL"
@@ -37,6 +39,7 @@ Public Class EFatturaTests
         A.DatiAnag.Prov = "MI"
         A.PartitaIva = "01234567897"
         A.CodDestinatarioFatturaPA = "ABC1234"
+        A.EmailFattCli = "fatture@pec.rossi.it"
         A.Cliente = True
         Assert.Equal(0, A.Salva(True))
         Dim F As New FatturaClienti

@@ -1,6 +1,7 @@
 Imports MIVALIN
 
 ''' <summary>The jobs ClsB_Base hands to MIVALIN.DLL by reflection, as the program calls them.</summary>
+<Collection("mivalin globals")>
 Public Class JobTests
     Implements IDisposable
 
