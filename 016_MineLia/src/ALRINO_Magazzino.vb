@@ -2,7 +2,7 @@ Imports ClsB_Base
 Imports LormeTo
 Imports ClsB_Base.Global
 Imports ClsB_Base.DBFunct
-Imports LormeTo.GeaFunctions
+Imports LormeTo.Gea
 
 
 
@@ -152,20 +152,20 @@ Module ALRINO_Magazzino
                                 If COSTO = 0 Then
 
                                     Maga = New Maga(CODART)
-                                    COSTO = Maga.GetValore(GEA_TipoValorizzazione.COSTO_CORRENTE, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
+                                    COSTO = Maga.GetValore(GEA_TipoValorizzazione.CostoCorrente, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
 
                                 End If
                             Case "Costo Medio"
                                 Maga = New Maga(CODART)
-                                COSTO = Maga.GetValore(GEA_TipoValorizzazione.COSTO_MEDIO, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
+                                COSTO = Maga.GetValore(GEA_TipoValorizzazione.CostoMedio, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
 
                             Case "LIFO"
                                 Maga = New Maga(CODART)
-                                COSTO = Maga.GetValore(GEA_TipoValorizzazione.COSTO_LIFO, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
+                                COSTO = Maga.GetValore(GEA_TipoValorizzazione.LIFO, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
 
                             Case "FIFO"
                                 Maga = New Maga(CODART)
-                                COSTO = Maga.GetValore(GEA_TipoValorizzazione.COSTO_FIFO, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
+                                COSTO = Maga.GetValore(GEA_TipoValorizzazione.FIFO, CType(Conv(DADATA, VariantType.Date, ""), Date), CType(Conv(ADATA, VariantType.Date, ""), Date), VAR, CType(Conv(MAGAZ, VariantType.String, ""), String), , , ArrotondamentoPrezzi(), , AggiornaCostoInAnag)
 
                             Case Else
 
@@ -438,18 +438,18 @@ Module ALRINO_Magazzino
                                 'per cui è inutile controllare prima sui movimenti; il valore viene ritornato dalla chiamata alla funzione
                                 'ed è sicuramente zero se non trova movimenti nel periodo o non trova un costo per l'articolo (caso ad es. che ci sono solo movimenti contabili)
                                 Dim MagaVal As New Maga(Articolo)
-                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.COSTO_CORRENTE, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
+                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.CostoCorrente, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
                             Case "Costo Medio"
                                 Dim MagaVal As New Maga(Articolo)
-                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.COSTO_MEDIO, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
+                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.CostoMedio, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
 
                             Case "LIFO"
                                 Dim MagaVal As New Maga(Articolo)
-                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.COSTO_LIFO, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
+                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.LIFO, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
 
                             Case "FIFO"
                                 Dim MagaVal As New Maga(Articolo)
-                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.COSTO_FIFO, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
+                                Costo = MagaVal.GetValore(GEA_TipoValorizzazione.FIFO, CType(Conv(DaData, VariantType.Date, ""), Date), CType(Conv(AData, VariantType.Date, ""), Date), Var, CType(Conv(Magaz, VariantType.String, ""), String), , , ArrotondamentoPrezzi())
                         End Select
 
                         Dim QtaScar As GEA_Quantita
@@ -599,8 +599,8 @@ Module ALRINO_Magazzino
         Dim CHIAVE As String = "GBL_DATACH_MAGAZ"
         ' In the web project, the session copy is updated too, so the current session sees the new
         ' date. The value is also stored in TACONFIG under the same key.
-        If IsWebProject() Then System.Web.HttpContext.Current.Session("GBL_DATACH_MAGAZ") = GeaFunctions.GBL_DATACH_MAGAZ
-        GeaFunctions.InsertTACONFIG(CHIAVE, GeaFunctions.GBL_DATACH_MAGAZ)
+        If IsWebProject() Then System.Web.HttpContext.Current.Session("GBL_DATACH_MAGAZ") = Gea.GBL_DATACH_MAGAZ
+        Gea.InsertTACONFIG(CHIAVE, Gea.GBL_DATACH_MAGAZ)
     End Sub
 
 

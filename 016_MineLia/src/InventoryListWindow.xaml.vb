@@ -4,7 +4,7 @@ Imports ClsB_Base
 Imports ClsB_Base.[Global]
 Imports ClsB_BaseUC
 Imports LormeTo
-Imports LormeTo.GeaFunctions
+Imports LormeTo.Gea
 Imports GarroNor
 Imports GarroNor.ALRINO
 
@@ -25,7 +25,7 @@ Public Class InventoryListWindow
 
         GlobalF35.SetWindow(Me, "Elenco Inventari", True)
         GeaForm.VerificaCodiceIdentificazione()
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Elenchi)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf Me.FNewRecord
@@ -38,7 +38,7 @@ Public Class InventoryListWindow
         ComboBoxTipoEstr.Items.Add(Traduci("Righe"))
         ComboBoxTipoEstr.SelectedIndex = 0
 
-        SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.MagazWithOutGestioneLogin, "Magazzino")
+        SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino")
 
         ' When the profile limits the user to one warehouse, the filter is set to it and locked.
         If Profili_VisualizzaSoloMagaz() <> "" Then

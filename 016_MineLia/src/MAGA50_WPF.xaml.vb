@@ -54,10 +54,10 @@ Partial Public Class InventoryManagementWindow
 
         'Link Table 
         'Magazzino
-        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Normale, "Magazzino", , True, True)
+        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino", , True, True)
         ' A profile limited to one warehouse presets that warehouse and locks the field.
-        If GeaFunctions.Profili_VisualizzaSoloMagaz() <> "" Then
-            LinkTableMagaz.TxtCod.Text = GeaFunctions.Profili_VisualizzaSoloMagaz()
+        If Gea.Profili_VisualizzaSoloMagaz() <> "" Then
+            LinkTableMagaz.TxtCod.Text = Gea.Profili_VisualizzaSoloMagaz()
             LinkTableMagaz.IsEnabled = False
         End If
 

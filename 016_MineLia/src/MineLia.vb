@@ -33,12 +33,12 @@ Public Class MineLia
         Add_DRATAVIO_Command(DRATAVIO_Command, "Stampa Schede", "MAGA21", 1)
 
         'Riordino
-        Add_DRATAVIO_Command(DRATAVIO_Command, "Riordino Prodotti", "MAGA11RI")
+        Add_DRATAVIO_Command(DRATAVIO_Command, "Riordino Prodotti", "MAGA11RI", 0)
 
         'Gestione Inventario
-        Add_DRATAVIO_Command(DRATAVIO_Command, "Inventario", "MAGA49")
+        Add_DRATAVIO_Command(DRATAVIO_Command, "Inventario", "MAGA49", 0)
 
-        Add_DRATAVIO_Command(DRATAVIO_Command, "Rimozione Movimenti Magazzino", "MAGA51")
+        Add_DRATAVIO_Command(DRATAVIO_Command, "Rimozione Movimenti Magazzino", "MAGA51", 0)
 
         VerPermit_DRATAVIO_Command(DRATAVIO_Command)
 

@@ -19,7 +19,7 @@ Public Class StockClosureWindow
         GlobalF35.SetWindow(Me, "Rimozione Movimenti Magazzino", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.MinimMenuEmission)
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard)
         ' The menu bar and the confirm button both run FGo, so both go through the same checks.
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
@@ -35,18 +35,18 @@ Public Class StockClosureWindow
         ComboBoxTipoEstr.SelectedIndex = 0
 
 
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.CANALE, "Solo Magazzino", "", True, True)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Solo Magazzino", "", True, True)
         ' A profile limited to one warehouse forces that code and locks the picker, so the closure
         ' cannot reach other warehouses.
-        If GeaFunctions.Profili_VisualizzaSoloMagaz <> "" Then
-            LinkTableMagaz.TxtCod.Text = GeaFunctions.Profili_VisualizzaSoloMagaz
+        If Gea.Profili_VisualizzaSoloMagaz <> "" Then
+            LinkTableMagaz.TxtCod.Text = Gea.Profili_VisualizzaSoloMagaz
             LinkTableMagaz.IsEnabled = False
         End If
 
         ' The default range starts the day after the last closure and ends at the close of last
         ' year. With a closure on 31/12/2022 and the current year 2024, the range is 01/01/2023 to
         ' 31/12/2023.
-        DateTimeDaDataEstr.DateValue = GeaFunctions.GBL_DATACH_MAGAZ.AddDays(1)
+        DateTimeDaDataEstr.DateValue = Gea.GBL_DATACH_MAGAZ.AddDays(1)
         DateTimeADataEstr.DateValue = CDate(Conv("31/12/" & CStr(Now.Year - 1), VariantType.Date))
 
 
@@ -78,13 +78,13 @@ Public Class StockClosureWindow
 
         Dim Msg As String = "Le causali di Apertura e Chiusura Schede devono accettare sia valori in carico che in scarico " & _
                            "altrimenti non saranno riportate eventuali giacenze negative"
-        Dim Causale As CausaleMagazzino = GeaFunctions.GetCausaleMagazzino(GeaFunctions.GetGBL_CAUSALI_APERTURA)
+        Dim Causale As CausaleMagazzino = Gea.GetCausaleMagazzino(Gea.GetGBL_CAUSALI_APERTURA)
         ' The closing causal is checked only when the opening one passes, so at most one warning
         ' appears. The warning does not stop the closure.
         If Causale.Carico = False Or Causale.Scarico = False Then
             Messaggio(Msg, "", True)
         Else
-            Causale = GeaFunctions.GetCausaleMagazzino(GeaFunctions.GetGBL_CAUSALI_CHIUSURA)
+            Causale = Gea.GetCausaleMagazzino(Gea.GetGBL_CAUSALI_CHIUSURA)
             If Causale.Carico = False Or Causale.Scarico = False Then
                 Messaggio(Msg, "", True)
             End If
@@ -103,7 +103,7 @@ Public Class StockClosureWindow
         Dim Msg As String
         ' Equal counts as closed. The end date must fall strictly after the stored closure date,
         ' so a period can never be closed twice.
-        If DateTimeADataEstr.DateValue.Date <= GeaFunctions.GBL_DATACH_MAGAZ Then
+        If DateTimeADataEstr.DateValue.Date <= Gea.GBL_DATACH_MAGAZ Then
             Messaggio("Periodo di Magazzino già chiuso", "", True)
             Exit Sub
         End If

@@ -34,23 +34,23 @@ Class ProductReorderWindow
         Call GeaForm.VerificaCodiceIdentificazione()
 
         '-- Controlla se esiste il menubar
-        Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Legacy)
+        Call UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         '--- Associa i links <F4>, <F9> e <F10> alla form chiamante
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_ListWiew.Selection_Changed, AddressOf LV_Selection_Changed
 
-        Call GeaFunctions.SetComboBox_TipoArt(ComboTipoArt)
-        Call GeaFunctions.SetComboBox_Famiglia(ComboFamiglia)
-        Call GeaFunctions.SetComboBox_Categoria(ComboCategoria)
+        Call Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Call Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Call Gea.SetComboBox_Categoria(ComboCategoria)
 
         '--- Inizializza anagrafiche usate spesso
-        Call ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.DefaultAbiRapido, "Fornitore Abituale")
-        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.DefaultAbiRapido, "Magazzino")
+        Call ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore Abituale")
+        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino")
 
         '--- Se è definito un profilo sola consultazione di mag, fissa questo
-        If GeaFunctions.Profili_VisualizzaSoloMagaz <> "" Then
-            LinkTableMagaz.TxtCod.Text = GeaFunctions.Profili_VisualizzaSoloMagaz()
+        If Gea.Profili_VisualizzaSoloMagaz <> "" Then
+            LinkTableMagaz.TxtCod.Text = Gea.Profili_VisualizzaSoloMagaz()
             LinkTableMagaz.IsEnabled = False
         End If
 
@@ -62,7 +62,7 @@ Class ProductReorderWindow
         PanelStat.Visibility = Windows.Visibility.Hidden
 
         '--- Prepara comando SQL avanzato
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQLReadHelper, "", [Global].GlobalFileType.Magazz, New Maga())
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", [Global].GlobalFileType.Magazz, New Maga())
 
         '--- Crea MENU Specifici
         Call CreaBarraMenu()
@@ -108,7 +108,7 @@ Class ProductReorderWindow
         MENU = GlobalF35.Wpf_SetMenuItem("Visualizza",, "")
         MENU.Items.Add(GlobalF35.Wpf_SetMenuItem("Listino Fornitore ", Sub() BtnListini_Click(), "", Msg_Listino))
         MENU.Items.Add(GlobalF35.Wpf_SetMenuItem("Prossimo Ordine", Sub() BtnOrd_Click(), "", Msg_Ordini))
-        If GeaFunctions.GBL_TAGLIECOLORI = True Then
+        If Gea.GBL_TAGLIECOLORI = True Then
             MENU.Items.Add(GlobalF35.Wpf_SetMenuItem("Quantità per Taglie/Colori", Sub() ListView_EsplodiMatrice()))
         End If
         UC_MenuBar.AddMenu(MENU)
@@ -180,7 +180,7 @@ Class ProductReorderWindow
                                           [Global].Conv(DateTimeADataDoc.DateValue, VariantType.Date),
                                           CodMagaz, Me)
 
-            If GeaFunctions.GBL_TAGLIECOLORI = True Then
+            If Gea.GBL_TAGLIECOLORI = True Then
             End If
 
         Catch ex As Exception
@@ -200,7 +200,7 @@ Class ProductReorderWindow
         Catch ex As Exception
 
         End Try
-        Call GeaFunctions.SetComboBox_Categoria(ComboCategoria, FAMIG)
+        Call Gea.SetComboBox_Categoria(ComboCategoria, FAMIG)
         ComboCategoria.Text = Categ
     End Sub
 
@@ -219,10 +219,10 @@ Class ProductReorderWindow
 
 
         Msg += Traduci("Acquistato") + " "
-        Msg += GeaFunctions.Statistiche_VendAcq("A", "UA", SelRowCodArt) + vbCrLf
+        Msg += Gea.Statistiche_VendAcq("A", "UA", SelRowCodArt) + vbCrLf
         '---------------------------------------------------
         Msg += Traduci("Acquistato") + " "
-        Msg += GeaFunctions.Statistiche_VendAcq("A", "UM", SelRowCodArt) + vbCrLf
+        Msg += Gea.Statistiche_VendAcq("A", "UM", SelRowCodArt) + vbCrLf
         '----------------------------------------------------------------------
         LabelAcquistatoGen.Text = Msg
 
@@ -370,16 +370,16 @@ Class ProductReorderWindow
                                       VAR, CodMa)(0)
             If TipoQta = 3 Then
                 Titolo = "Mancanti"
-                QTATC = GeaFunctions.GEAQTA_Sottrae(MA.GIACMIN.Qta_TC, QTATC)
+                QTATC = Gea.GEAQTA_Sottrae(MA.GIACMIN.Qta_TC, QTATC)
             End If
         End If
 
         '-----------------------------------------------------------------
-        Dim QTA As Single = GeaFunctions.GEAQTA_GetQtaFromTC(QTATC)
+        Dim QTA As Single = Gea.GEAQTA_GetQtaFromTC(QTATC)
         '-----------------------------------------------
         '--- Mostra griglia corrente x quantità attuale
         Dim GV As New GrigliaTC1
-        GV.SetTaglieColori(QTA, QTATC, GeaFunctions.GetLista_TaglieColori(MA.TC_Taglie, "T"), GeaFunctions.GetLista_TaglieColori(MA.TC_Colori, "C"), Titolo)
+        GV.SetTaglieColori(QTA, QTATC, Gea.GetLista_TaglieColori(MA.TC_Taglie, "T"), Gea.GetLista_TaglieColori(MA.TC_Colori, "C"), Titolo)
         GV.ShowDialog()
     End Sub
 
@@ -434,14 +434,14 @@ Class ProductReorderWindow
         For Each FORN In FornitoriDaAggiornare
             Dim OC As New OrdineClienti()
             OC.DisableTransaction = True
-            OC.TipoDocumento = GeaFunctions.GBL_TIPOORDINE_PROPOSTAORDINEACQUISTO
+            OC.TipoDocumento = Gea.GBL_TIPOORDINE_PROPOSTAORDINEACQUISTO
             OC.CliForFat = FORN
             OC.CambioCliForFat(FORN)
             OC.CliForDest = FORN
             OC.CambioCliForDest(FORN)
             OC.Num_Es.Data = Now.Date
             OC.Num_Es.Numero = 0
-            OC.Causale = GeaFunctions.GBL_CAUSALI_ACQUISTO
+            OC.Causale = Gea.GBL_CAUSALI_ACQUISTO
             '-------------------------------------------------------------
             '--- Legge le righe selezionate ed inserisce nell'ordine se il fornitore corrisponde
             For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems
@@ -460,7 +460,7 @@ Class ProductReorderWindow
                 '--- Inserimento riga prodotto
                 If FornRiga <> "" And Mancanti.Qta > 0 Then
 
-                    If GeaFunctions.GBL_TAGLIECOLORI = True Then
+                    If Gea.GBL_TAGLIECOLORI = True Then
                         '-- Calcola la giacenza minima
                         Dim MA As New Maga(CodArt)
                         Dim QtaTCMin As String = MA.GIACMIN.Qta_TC
@@ -474,7 +474,7 @@ Class ProductReorderWindow
                                                      [Global].Conv(DateTimeADataDoc.DateValue, VariantType.Date),
                                                      VAR, CodMa)(0)
 
-                        QtaTCMin = GeaFunctions.GEAQTA_Sottrae(MA.GIACMIN.Qta_TC, QtaTCMin)
+                        QtaTCMin = Gea.GEAQTA_Sottrae(MA.GIACMIN.Qta_TC, QtaTCMin)
 
                     End If
 

@@ -35,7 +35,7 @@ Public Class StockValuationWindow
 
         Call SetWindow(CType(Me, System.Windows.Window), "Elenco Giacenze e Valorizzazioni", True, True)
         Call GarroNor.GeaForm.VerificaCodiceIdentificazione(False)
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Finestra, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         '4) Funzione evento se si vuole forzare il click del tasto GO da codice
         AddHandler UC_MenuBar.FGo, Sub() FGo(True, False)
 
@@ -67,28 +67,28 @@ Public Class StockValuationWindow
         ComboBoxTipoEstrAggCosto.Items.Add("FIFO")
         ComboBoxTipoEstrAggCosto.SelectedIndex = 0
 
-        Call ALRINO.SetLinkTables(CType(LinkTableMagaz, ClsB_BaseUC.UCWPF_LinkTable), LormeTo.GEA_SetLinkTable.CLIFOR, "Magazzino", "", True, True)
+        Call ALRINO.SetLinkTables(CType(LinkTableMagaz, ClsB_BaseUC.UCWPF_LinkTable), LormeTo.GEA_SetLinkTable.Anag, "Magazzino", "", True, True)
         ' A profile limited to one warehouse gets that code fixed and the selector disabled.
-        If GeaFunctions.Profili_VisualizzaSoloMagaz <> "" Then
-            LinkTableMagaz.TxtCod.Text = GeaFunctions.Profili_VisualizzaSoloMagaz
+        If Gea.Profili_VisualizzaSoloMagaz <> "" Then
+            LinkTableMagaz.TxtCod.Text = Gea.Profili_VisualizzaSoloMagaz
             CType(LinkTableMagaz, UIElement).IsEnabled = False
         End If
-        If InStr(UCase(COMPANY_NAME), "ALFAVERDE") > 0 Then LinkTableMagaz.TxtCod.Text = GeaFunctions.GetGBL_MAGAZ
+        If InStr(UCase(COMPANY_NAME), "ALFAVERDE") > 0 Then LinkTableMagaz.TxtCod.Text = Gea.GetGBL_MAGAZ
 
-        Call GeaFunctions.SetComboBox_CausaleMagaz(ComboCausale)
+        Call Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
-        Call ALRINO.SetLinkTables(CType(LinkTableArticolo, ClsB_BaseUC.UCWPF_LinkTable), LormeTo.GEA_SetLinkTable.ARTICOLI, "", "", True, True)
+        Call ALRINO.SetLinkTables(CType(LinkTableArticolo, ClsB_BaseUC.UCWPF_LinkTable), LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True)
 
         ' By default the period starts the day after GBL_DATACH_MAGAZ and ends on 31 December of
         ' the current year.
-        DateTimeDaDataDoc.DateValue = GeaFunctions.GBL_DATACH_MAGAZ.AddDays(1)
+        DateTimeDaDataDoc.DateValue = Gea.GBL_DATACH_MAGAZ.AddDays(1)
         DateTimeADataDoc.DateValue = Conv("31/12/" & Now.Year.ToString, VariantType.Date)
 
-        Call GeaFunctions.SetComboBox_TipoArt(ComboTipoArt)
-        Call GeaFunctions.SetComboBox_Famiglia(ComboFamiglia)
-        Call GeaFunctions.SetComboBox_Categoria(ComboCategoria, "")
+        Call Gea.SetComboBox_TipoArt(ComboTipoArt)
+        Call Gea.SetComboBox_Famiglia(ComboFamiglia)
+        Call Gea.SetComboBox_Categoria(ComboCategoria, "")
         DateTimeConsegnaMax.DateValue = Conv("31/12/2100", VariantType.Date)
-        Call ALRINO.SetLinkTables(CType(LinkTableForn, ClsB_BaseUC.UCWPF_LinkTable), LormeTo.GEA_SetLinkTable.CLIFOR, "Fornitore Abituale", "", True, True)
+        Call ALRINO.SetLinkTables(CType(LinkTableForn, ClsB_BaseUC.UCWPF_LinkTable), LormeTo.GEA_SetLinkTable.Anag, "Fornitore Abituale", "", True, True)
 
         ' Applies the option visibility for the first extraction kind.
         Call ComboBoxTipoEstr_SelectionChanged(Me, Nothing)
@@ -139,7 +139,7 @@ Public Class StockValuationWindow
 
         Dim wMenuItemUserClick As MenuItem = Wpf_SetMenuItem("Funzioni")
         Call wMenuItemUserClick.Items.Add(Wpf_SetMenuItem("Visualizza Impegnato e Disponibilità", AddressOf VisuaImpegnato))
-        If GeaFunctions.GBL_TAGLIECOLORI = True Then
+        If Gea.GBL_TAGLIECOLORI = True Then
             Call wMenuItemUserClick.Items.Add(Wpf_SetMenuItem("Visualizza Quantità per Taglie/Colori", AddressOf VisuaTC))
             Call wMenuItemUserClick.Items.Add(Wpf_SetMenuItem("Stampe per Taglie/Colori", AddressOf StampaGiacenzePerTaglia))
         End If
@@ -336,7 +336,7 @@ Public Class StockValuationWindow
                 Call UC_ListWiew.AddColumn("MA_DESCRI", 120, "Articolo")
 
                 ' MM_VAR is always grouped, but it is shown only when variants are enabled.
-                If GeaFunctions.GBL_VARIANTI = True Then
+                If Gea.GBL_VARIANTI = True Then
                     Call UC_ListWiew.AddColumn("MM_VAR", 50, "Variante")
                 End If
 
@@ -544,7 +544,7 @@ Public Class StockValuationWindow
         Catch ex As Exception
 
         End Try
-        Call GeaFunctions.SetComboBox_Categoria(ComboCategoria, wTextFamiglia)
+        Call Gea.SetComboBox_Categoria(ComboCategoria, wTextFamiglia)
         ComboCategoria.Text = wTextCategoria
 
     End Sub
@@ -591,7 +591,7 @@ Public Class StockValuationWindow
                 Dim wMA_CODART, wMM_VAR As String
                 wMA_CODART = Conv(RowView.Item("MM_CODART"), VariantType.String)
                 wMM_VAR = ""
-                If GeaFunctions.GBL_VARIANTI = True Then
+                If Gea.GBL_VARIANTI = True Then
                     wMM_VAR = Conv(RowView.Item("MM_VAR"), VariantType.String)
                 End If
 
@@ -619,14 +619,14 @@ Public Class StockValuationWindow
 
                     If wMA.Exist = True Then
                         Dim wCosto_Altro As Double = Conv(wMA.Costo, VariantType.Double)
-                        Dim wTV As GEA_TipoValorizzazione = GEA_TipoValorizzazione.NonSpecificato
+                        Dim wTV As GEA_TipoValorizzazione = 0
                         ' Index 0 ("Costo Stesso") leaves NonSpecificato. The current cost is
                         ' kept, and markup and rounding are still applied to it.
                         Select Case ComboBoxTipoEstrAggCosto.SelectedIndex
                             Case 1
-                                wTV = GEA_TipoValorizzazione.Corrente
+                                wTV = GEA_TipoValorizzazione.CostoCorrente
                             Case 2
-                                wTV = GEA_TipoValorizzazione.Medio
+                                wTV = GEA_TipoValorizzazione.CostoMedio
                             Case 3
                                 wTV = GEA_TipoValorizzazione.LIFO
                             Case 4
@@ -634,7 +634,7 @@ Public Class StockValuationWindow
                         End Select
                         ' The valuation period always runs from the day after GBL_DATACH_MAGAZ to
                         ' 31/12/2100. It does not use the dates on screen.
-                        If wTV <> GEA_TipoValorizzazione.NonSpecificato Then wCosto_Altro = wMA.GetValore(wTV, GeaFunctions.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, wMM_VAR, , 1, , , , False)
+                        If wTV <> 0 Then wCosto_Altro = wMA.GetValore(wTV, Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, wMM_VAR, , 1, , , , False)
 
                         LabelEstr_SetText(UC_MenuBar.LabelEstr, Traduci("Elaborazione in corso") & " : " & Conv(wMA_CODART, VariantType.String))
 
@@ -684,7 +684,7 @@ Public Class StockValuationWindow
             Dim wMA_CODART, wMM_VAR, wMM_MAGAZ As String
             wMA_CODART = Conv(RowView.Item("MM_CODART"), VariantType.String)
             wMM_VAR = ""
-            If GeaFunctions.GBL_VARIANTI = True Then
+            If Gea.GBL_VARIANTI = True Then
                 wMM_VAR = Conv(RowView.Item("MM_VAR"), VariantType.String)
             End If
             wMM_MAGAZ = Conv(LinkTableMagaz.TxtCod.Text, VariantType.String)
@@ -706,16 +706,16 @@ Public Class StockValuationWindow
             Dim wQta As GEA_Quantita
 
             wQta = wMA.GetImpegnatoDaOrdini_GEAQTA(wMM_VAR, wMM_MAGAZ, #12/31/2100#)
-            wRes = wRes & Traduci("Impegnato Ordini Clienti") & " : " & ConvNSFormat(wQta.Qta, GeaFunctions.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
+            wRes = wRes & Traduci("Impegnato Ordini Clienti") & " : " & ConvNSFormat(wQta.Qta, Gea.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
 
             wQta = wMA.GetImpegnatoDaLavorazioni_GEAQTA(wMM_VAR, wMM_MAGAZ)
-            wRes = wRes & Traduci("Impegnato su Lavorazioni") & " : " & ConvNSFormat(wQta.Qta, GeaFunctions.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
+            wRes = wRes & Traduci("Impegnato su Lavorazioni") & " : " & ConvNSFormat(wQta.Qta, Gea.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
 
             wQta = wMA.GetOrdinato_GEAQTA(wMM_VAR, wMM_MAGAZ, #12/31/2100#)
-            wRes = wRes & Traduci("Ordinato a Fornitore") & " ....:  " & ConvNSFormat(wQta.Qta, GeaFunctions.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
+            wRes = wRes & Traduci("Ordinato a Fornitore") & " ....:  " & ConvNSFormat(wQta.Qta, Gea.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
 
             wQta = wMA.GetInLavorazioni_GEAQTA(wMM_VAR, wMM_MAGAZ)
-            wRes = wRes & Traduci("In Lavorazione") & " ..........: " & ConvNSFormat(wQta.Qta, GeaFunctions.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
+            wRes = wRes & Traduci("In Lavorazione") & " ..........: " & ConvNSFormat(wQta.Qta, Gea.GetGBL_DECIMALI_QTA, 11, True, True, False, False) & " " & Conv(wMA.UnMis1, VariantType.String) & vbCrLf
 
             Call Wpf_MessageBox(wRes)
 
@@ -756,7 +756,7 @@ Public Class StockValuationWindow
             Dim wMA_CODART, wMM_VAR, wMM_MAGAZ As String
             wMA_CODART = Conv(RowView.Item("MM_CODART"), VariantType.String)
             wMM_VAR = ""
-            If GeaFunctions.GBL_VARIANTI = True Then
+            If Gea.GBL_VARIANTI = True Then
                 wMM_VAR = Conv(RowView.Item("MM_VAR"), VariantType.String)
             End If
             wMM_MAGAZ = Conv(LinkTableMagaz.TxtCod.Text, VariantType.String)
@@ -787,8 +787,8 @@ Public Class StockValuationWindow
             Call wMA.VisuaGiacenze_TaglieColori(wSqlPart, wMM_VAR, wMM_MAGAZ, wTipoVal, wTotaleGiacenza, wJTaglie, wJColori, #12/31/2100#)
 
             Dim wGrigliaArtiColTag As ClsB_BaseUC.GrigliaTC1 = New ClsB_BaseUC.GrigliaTC1
-            Dim ArrTaglie() As String = GeaFunctions.GetLista_TaglieColori(wMA.TC_Taglie, "T")
-            Dim ArrColori() As String = GeaFunctions.GetLista_TaglieColori(wMA.TC_Colori, "C")
+            Dim ArrTaglie() As String = Gea.GetLista_TaglieColori(wMA.TC_Taglie, "T")
+            Dim ArrColori() As String = Gea.GetLista_TaglieColori(wMA.TC_Colori, "C")
 
             Call wGrigliaArtiColTag.SetTaglieColori(wTotaleGiacenza, wJTaglie, ArrTaglie, ArrColori, wJColori)
 
