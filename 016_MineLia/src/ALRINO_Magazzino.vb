@@ -333,7 +333,7 @@ Module ALRINO_Magazzino
 
     Function ChiusuraMagazzino(ByVal SoloMagaz As String, ByVal DaData As Date, ByVal AData As Date,
                                ByVal GeneraMovApert As Boolean, ByVal EliminaMovPrec As Boolean, ByVal TIPOESTR As String,
-                               Optional ByVal LabelEstr As System.Windows.Controls.TextBlock = Nothing,
+                               Optional ByVal LabelEstr As Object = Nothing,
                                Optional ByVal ProgressBar As Object = Nothing) As Long
 
         ProgressBar_SetValue(ProgressBar, 0)
