@@ -1,7 +1,7 @@
 Imports MineLia
 
 ''' <summary>
-''' Tests of MineLia's jobs (stock closure), on the MariaDB database
+''' One test per job of MineLia (stock closure, physical inventory), on the MariaDB database
 ''' erp_minelia, through the code its windows call.
 ''' </summary>
 Public Class JobTests
@@ -27,6 +27,29 @@ Public Class JobTests
         Assert.Equal(3L, CLng(Scalar("SELECT COUNT(*) FROM MM_MOV WHERE MM_DATAMOV <= '2024-12-31'")))
         ' their rows (closing unload 7, opening load 7) are not written yet: the row save of MovimentoMagazzino
         ' ends in 272, first at 005 MovimentoMagazzino.vb:784 (a format string where 004 TrattaDettagliCampi takes bTotalForColumn)
+    End Sub
+
+    <Fact>
+    Public Sub Inventory_CountSavedReadBackAndBookedAsAMovement()
+        Conta()
+    End Sub
+
+    Private Sub Conta()   ' apart: Inventario's constructor names a WPF list, looked for once on this runtime
+        Dim I As New Inventario("INV1")
+        I.DataInv = #12/31/2024# : I.Magaz = "M1" : I.DiffInv = True
+        Dim R As Inventario_Riga = Nothing
+        R.CodArt = "A1" : R.Var = "" : R.Qta = Gea.GEAQTA_SetQta(R.Qta, 10, "10")
+        I.Inventario_Rigas.Add(R)
+        Assert.Equal(0, I.Salva(True, Nothing, Nothing, "", True))
+
+        Dim Letto As New Inventario("INV1", True)
+        Assert.Equal("M1", Letto.Magaz)
+        Assert.Equal(1, Letto.Inventario_Rigas.Count)
+        Assert.Equal(10.0F, CType(Letto.Inventario_Rigas(1), Inventario_Riga).Qta.Qta)
+
+        ' counted 10 against a stock of 7: the movement books the difference
+        Assert.True(Letto.GeneraMovMag())
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM MM_TMOV WHERE TM_NUMERO = @p0 AND TM_DATAMOV = '2024-12-31'", Letto.RifMovMag)))
     End Sub
 
 End Class
