@@ -37,10 +37,12 @@ Public Class ImportListinoTests
 
     <Fact>
     Public Sub METEL_StoresArticlesWithPrices_AndReportsAFailingRowWithoutStoringIt()
+        ' The database refuses the third article (as a constraint of the installation would).
+        TestDb.Scalar("CREATE TRIGGER RIFIUTA_ART003 BEFORE INSERT ON MA_ANAG FOR EACH ROW BEGIN IF NEW.MA_COD = 'ART003' THEN SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'rifiutato'; END IF; END")
         Dim F As String = WriteFile(
             Metel("   ART001", "8001111111111", "Cavo unipolare 1,5 mmq", "00000012345", "00000020000", "MT", "FAM01"),
             Metel("ART002", "8002222222222", "Interruttore bipolare", "00000000990", "00000001500", "PZ", "FAM02"),
-            Metel("ART003", "8003333333333", "Famiglia troppo lunga", "00000000100", "00000000200", "PZ", "FAMIGLIATROPPOLUNGA"))
+            Metel("ART003", "8003333333333", "Rifiutato dal database", "00000000100", "00000000200", "PZ", "FAM01"))
 
         Dim Righe As Integer = ALRINO_MAIN.ImportaListinoMETEL(F, "F01")
 
@@ -54,9 +56,10 @@ Public Class ImportListinoTests
         Assert.Equal(123.45, A.PrezzoAcquisto.Prezzo, 2)
         Assert.Equal(200.0, A.PrezzoVendita.Prezzo, 2)
         Assert.Equal(15.0, New Maga("ART002", , True).PrezzoVendita.Prezzo, 2)
-        Assert.False(New Maga("ART003").Exist)
+        Assert.Equal(0L, CLng(TestDb.Scalar("SELECT COUNT(*) FROM MA_ANAG WHERE MA_COD = @p0", "ART003")))
         Assert.Equal(0L, CLng(TestDb.Scalar("SELECT COUNT(*) FROM LS_LIST WHERE LS_CODART = @p0", "ART003")))
-        Assert.Contains("ART003", [Global].GBL_WORKING_MONITOR)
+        ' The failed row is reported as a message that names it.
+        Assert.Contains("ART003", [Global].GBL_WORKING_MONITOR.Substring([Global].GBL_WORKING_MONITOR.IndexOf("MESSAGGIO : ")))
     End Sub
 
     <Fact>

@@ -1,5 +1,8 @@
 Imports MySqlConnector
 
+' The tests share the program's globals and one database: one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The test database erp_alrino on the MariaDB of this machine, and a fresh program folder per test.
 ''' The connection string has the form the program's settings window writes for MySQL.
@@ -8,21 +11,29 @@ Module TestDb
 
     Public Const ConnString As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_alrino;USER=erp;PASSWORD=erp;OPTION=3"
 
-    ' The settings table Gea.SetBase reads (TA_CONFIG) and the tables the article save writes
-    ' (MA_ANAG, and the sales and purchase price lists LS_LIST / LS_PREF).
-    Private ReadOnly Ddl() As String = {
-        "CREATE TABLE TA_CONFIG (FIELDNAME VARCHAR(100), VALORE TEXT)",
-        "CREATE TABLE MA_ANAG (MA_COD VARCHAR(18) NOT NULL PRIMARY KEY, MA_DESCRI VARCHAR(50), MA_CODBAR VARCHAR(13), MA_UNMIS1 VARCHAR(3), MA_FAMIGLIA VARCHAR(5), MA_CATEG VARCHAR(5), MA_FORN VARCHAR(5))",
-        "CREATE TABLE LS_LIST (LS_TIPO INT, LS_CODART VARCHAR(18), LS_VAR VARCHAR(4), LS_VALUTA VARCHAR(4), LS_NUMLIS VARCHAR(5), LS_PREZZO DOUBLE, LS_SC1 FLOAT, LS_SC2 FLOAT, LS_SC3 FLOAT, LS_PROVVAG FLOAT, LS_PROVVSUB FLOAT, LS_NOTE TEXT, LS_PRZXQTA TEXT, LS_STORICO TEXT, LS_DATAULT DATETIME, LS_DESAGG TEXT)",
-        "CREATE TABLE LS_PREF (LS_TIPO INT, LS_CLIFOR VARCHAR(5), LS_CODART VARCHAR(18), LS_VAR TEXT, LS_VALUTA VARCHAR(4), LS_PREZZO DOUBLE, LS_SC1 FLOAT, LS_SC2 FLOAT, LS_SC3 FLOAT, LS_PROVVAG FLOAT, LS_PROVVSUB FLOAT, LS_NOTE TEXT, LS_PRZXQTA TEXT, LS_STORICO TEXT, LS_DATAULT DATETIME, LS_DESAGG TEXT)"}
-
+    ' The database from the schema file of LormeTo (the tables Gea.SetBase reads and the article save writes).
     Public Sub NewDatabase()
-        Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=erp;Password=erp")
+        ' WPF is not on this runtime: the first reference to a method taking a WPF list view fails once
+        ' while the assembly is looked for, later ones go on without it.
+        Try
+            TouchWpfTypes()
+        Catch ex As Exception
+        End Try
+        Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LormeTo_schema.sql"))
+        Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=erp;Password=erp;AllowUserVariables=true")
             cn.Open()
-            Using cmd As New MySqlCommand("DROP DATABASE IF EXISTS erp_alrino; CREATE DATABASE erp_alrino; USE erp_alrino; " & String.Join("; ", Ddl), cn)
+            Using cmd As New MySqlCommand("DROP DATABASE IF EXISTS erp_alrino; CREATE DATABASE erp_alrino; USE erp_alrino; " & Schema, cn)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")   ' dates as the program writes them
+    End Sub
+
+    Private Sub TouchWpfTypes()
+        TakesWpfListView(Nothing)
+    End Sub
+
+    Private Sub TakesWpfListView(ByVal L As ClsB_BaseUC.UCWPF_SuperListView)
     End Sub
 
     Public Function Scalar(ByVal Sql As String, ByVal ParamArray Values() As Object) As Object
