@@ -16,6 +16,7 @@ Public Class MineRel : Implements iBF_AddInModule
 
         Add_DRATAVIO_Command(DRATAVIO_Command, "Budget e Progetti", "BUDG11", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Redditività Progetti", "BUDG14", 1)
+        Add_DRATAVIO_Command(DRATAVIO_Command, "Flusso Documenti", "BUDG12", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Stampa Registro Vendite/Acquisti", "MAGA68", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Flusso di Cassa", "SCAD14", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Riconciliazione Bancaria", "FINA14", 1)
@@ -77,6 +78,9 @@ Public Class MineRel : Implements iBF_AddInModule
                 Call LanciaWindow(A, True, "")
             Case "MAGA68"
                 Dim A As New RegistriWindow
+                Call LanciaWindow(A, True, "")
+            Case "BUDG12"
+                Dim A As New DocumentFlowWindow
                 Call LanciaWindow(A, True, "")
             Case "BUDG14"
                 Dim A As New ProjectProfitabilityWindow
@@ -144,8 +148,8 @@ Public Class MineRel : Implements iBF_AddInModule
                 Dim CodDoc As String = Conv(Parameters, VariantType.String, "")
                 Dim ChiediLis As Boolean = False
                 If CodDoc = "" Then ChiediLis = True
-                Dim TipoListino As GEA_TipoListino = GEA_TipoListino.Vendita
-                If FormName = "DDT08A" Then TipoListino = GEA_TipoListino.Acquisto
+                Dim TipoListino As GEA_TipoListino = GEA_TipoListino.Vendite
+                If FormName = "DDT08A" Then TipoListino = GEA_TipoListino.Acquisti
                 Dim A As New DeliveryNoteWindow(CodDoc, ChiediLis, TipoListino)
                 ' Modal, so StartForm does not return until the window is closed.
                 A.ShowDialog()

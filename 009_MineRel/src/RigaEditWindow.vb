@@ -21,7 +21,7 @@ Partial Public Class RigaEditWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        Call SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.MaterialiEProdotti, "Codice/Descrizione Articolo", "", True, True, False)
+        Call SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         Call SetComboBox_Variante(ComboVariante)
 
         ' The variant is still loaded and saved while hidden.
@@ -116,8 +116,8 @@ Partial Public Class RigaEditWindow
         ' A zero result leaves the quantities already entered unchanged.
         If QCalc.Qta = 0 Then Exit Sub
 
-        UC_Qta.TxtQta.Text = Conv(QCalc.Qta, VariantType.String, "")
-        UC_Qta.TxtQta_TC.Text = Conv(QCalc.Qta_TC, VariantType.String, "")
+        UC_Qta.QuantityInput.Text = Conv(QCalc.Qta, VariantType.String, "")
+        UC_Qta.SizeColorInput.Text = Conv(QCalc.Qta_TC, VariantType.String, "")
     End Sub
 
     Sub SettaControlQta(ByVal CodiceArticolo As String)
