@@ -31,7 +31,7 @@ Partial Public Class PriceListWindow2
         GlobalF35.SetWindow(Me, "Listini", True, True)
         GeaForm.VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.VisibleAndCollapsable)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
@@ -41,11 +41,11 @@ Partial Public Class PriceListWindow2
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
         Gea.SetComboBox_TipoListino(ComboListino)
-        GarroNor.ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Articoli, "Articolo / Da Codice Articolo")
-        GarroNor.ALRINO.SetLinkTables(LinkTableAdArt, GEA_SetLinkTable.Articoli, "Ad Articolo")
+        GarroNor.ALRINO.SetLinkTables(LinkTableDaArt, GEA_SetLinkTable.Magaz, "Articolo / Da Codice Articolo")
+        GarroNor.ALRINO.SetLinkTables(LinkTableAdArt, GEA_SetLinkTable.Magaz, "Ad Articolo")
 
         Gea.SetComboBox_Divisa(ComboDivisa)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.AnagClienteFornitore, "Cliente/Fornitore")
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore")
 
         Gea.SetComboBox_TipoArt(ComboTipoArt)
         Gea.SetComboBox_Famiglia(ComboFamiglia)
@@ -88,7 +88,7 @@ Partial Public Class PriceListWindow2
             CheckBoxAggListino.IsEnabled = False
         End If
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.Listini_ComandoSQL, "", GlobalFileType.Type_Excel, New Listino(Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.Type_Excel, New Listino(Nothing, Nothing))
 
         BtnAggPrezzi.Content = Traduci("Ricarica Prezzi")
         BtnAggPrezzi_DaListAcq.Content = Traduci("Ricarico sul Prezzo Acquisto")

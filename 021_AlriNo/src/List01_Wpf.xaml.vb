@@ -66,15 +66,15 @@ Public Class PriceListWindow
         'Gestisce il controllo LinkTable per il codice cliente o fornitore
         Dim con As String = "Cliente"
         LabelTipo.Text = "VENDITE"
-        If KeyList.Tipo = LormeTo.GEA_TipoListino.TIPO_ACQUISTI Then
+        If KeyList.Tipo = LormeTo.GEA_TipoListino.Acquisti Then
 
             con = "Fornitore"
             LabelTipo.Text = "ACQUISTI"
         End If
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.GEA_LNK_TABLE_ANAGRAFICA, con, "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, LormeTo.GEA_SetLinkTable.Anag, con, "", True, True, False)
 
         'Inserimento articolo
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.GEA_LNK_TABLE_ARTICOLI, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         'combo varianti
         LormeTo.Gea.SetComboBox_Variante(ComboVariante)
@@ -115,7 +115,7 @@ Public Class PriceListWindow
 
         PanelProvv.Visibility = Windows.Visibility.Hidden
         ' Commissions apply only to sales lists, and only when enabled globally.
-        If KeyList.Tipo = LormeTo.GEA_TipoListino.TIPO_VENDITA Then
+        If KeyList.Tipo = LormeTo.GEA_TipoListino.Vendite Then
             If LormeTo.Gea.GetGBL_PROVVIGIONI() Then
                 PanelProvv.Visibility = Windows.Visibility.Visible
             End If
@@ -145,7 +145,7 @@ Public Class PriceListWindow
 
         ' The common-conditions menu is added only for sales lists and only with write permission
         ' on this form.
-        If KeyList.Tipo = LormeTo.GEA_TipoListino.TIPO_ACQUISTI Then Exit Sub
+        If KeyList.Tipo = LormeTo.GEA_TipoListino.Acquisti Then Exit Sub
         If ClsB_Base.Form.IsFormPermit(Me.Name, "", ClsB_Base.FormPermit_Verify.FP_Write) = False Then Exit Sub
 
         Dim MenuVarie As System.Windows.Controls.MenuItem = ClsB_Base.GlobalF35.Wpf_SetMenuItem("Condizioni Comuni", Nothing, "", "Definisce valori validi per tutti i listini (orizzontali) se non diversamente definito nel singolo listino", Nothing, Nothing, "", System.Windows.Input.ModifierKeys.None, System.Windows.Input.Key.None)

@@ -38,8 +38,8 @@ Partial Public Class ArticleCodesWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         '
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anagrafica, "Cliente/Fornitore", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.DitteArticoli, "Ns.Codice Articolo", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Ns.Codice Articolo", "", True, True, False)
         '
         ClsObj = New CodiciArticoliClFor(PK, Nothing)
         '

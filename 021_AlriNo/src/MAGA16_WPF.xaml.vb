@@ -37,7 +37,7 @@ Public Class AlternativeCodesWindow
         GlobalF35.SetWindow(Me, "Codici Alternativi Clienti/Fornitori", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
         [Global].VENDOR_SITE_HELP_PAGETOVIEW = "ORDI00"
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Ricerca, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Search, Nothing, "")
 
 
         ' A lambda is needed because the menu event carries no arguments, while a manual search
@@ -50,8 +50,8 @@ Public Class AlternativeCodesWindow
         '--------------------------------------------------------------------------------------------
         ' LISTE LINK
         '--------------------------------------------------------------------------------------------
-        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.CliFor, "Cliente/Fornitore", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.CodArtServiziTutti, "Ns.Codice Articolo", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Ns.Codice Articolo", "", True, True, False)
         ListKey = ListKey.GetKeyDefaultValue()
 
         If ([Global].GetGBL_MSG_TOOLTIP_SHOW) Then PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", [Global].GlobalLanguage.Corrente, True, True, False)

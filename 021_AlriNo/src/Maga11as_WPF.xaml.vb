@@ -28,7 +28,7 @@ Partial Public Class AssemblyProductListWindow
         GlobalF35.SetWindow(Me, "Elenco Prodotti Assemblaggio", True, True)
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.InsertOnly, Nothing, "")
+        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler Me.UC_MenuBar.FGo, AddressOf FGo
         AddHandler Me.UC_ListWiew.Selection_Click, AddressOf LV_SelectionChanged
 
@@ -39,7 +39,7 @@ Partial Public Class AssemblyProductListWindow
         Gea.SetComboBox_Categoria(Me.ComboCategoria, "")
 
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTableTerzista, GEA_SetLinkTable.Terzista, "Terzista", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTableTerzista, GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)
 
 
         ' A subcontractor passed to the constructor is put into the link table before the first
