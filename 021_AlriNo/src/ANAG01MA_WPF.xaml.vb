@@ -20,7 +20,7 @@ Public Class MarketingContactWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         'Setting SuperTexts
-        SuperTextEmail.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.eMail, "", Nothing, Nothing)
+        SuperTextEmail.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.EmailAddress, "", Nothing, Nothing)
         SuperTextSkype.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.Skype, "", Nothing, Nothing)
         '----------------------------------------------------------------------------------------
         AssociaControlli([Global].GlobalIOMode.IOFromDB2Control)

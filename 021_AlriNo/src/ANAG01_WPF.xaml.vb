@@ -55,8 +55,8 @@ Partial Public Class AnagraficaWindow2
 
     Public Sub CaricaControlli()
         ' Key controls are read before the remaining record controls.
-        AssociaControlliKey(IO_Read)
-        AssociaControlli(IO_Read, True)
+        AssociaControlliKey(GlobalIOMode.Read)
+        AssociaControlli(GlobalIOMode.Read, True)
     End Sub
 
     Private Sub ANAG01_WPF_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles Me.Closing
@@ -103,7 +103,7 @@ Partial Public Class AnagraficaWindow2
         UC_DatiAnag_SedeLegale.SetControl(True, True)
 
         '*** Associa controlli da gestire 
-        SuperTextSkype.SetControl(UCWPF_SuperText.TypeOfText.Numerico, "", GlobalFileType.Unknown, Nothing)
+        SuperTextSkype.SetControl(UCWPF_SuperText.TypeOfText.SimpleText, "", GlobalFileType.Unknown, Nothing)
 
         '*** Abilita Combo di History
         SetComboBox_Tipologia(ComboTipologia)
@@ -111,7 +111,7 @@ Partial Public Class AnagraficaWindow2
         SetComboBox_Settore(ComboSettore)
         SetComboBox_DimensioniAzienda(ComboDimensioniAtt)
 
-        SetLinkTables(LinkTableFiliale, GEA_SetLinkTable.Link_Filiale, "Filiale", "", False, False, False)
+        SetLinkTables(LinkTableFiliale, GEA_SetLinkTable.Anag, "Filiale", "", False, False, False)
 
         '*** Abilita Combo di assegnazione Agenti e Capo Area
         SetComboBox_CliFor(ComboCapoArea, GetGBL_LISTE_TIPOLOGIAANAG_AGENTE(), 0)
@@ -120,7 +120,7 @@ Partial Public Class AnagraficaWindow2
 
         '*** Abilita Combo di History
         SetComboBox_Esenzione(ComboEsenz)
-        SetLinkTables(LinkTableArticoloSempreInFattura, GEA_SetLinkTable.Link_ArticoloSempreInFattura, "Articolo/i da riportare in Fattura", "", True, True, False)
+        SetLinkTables(LinkTableArticoloSempreInFattura, GEA_SetLinkTable.Magaz, "Articolo/i da riportare in Fattura", "", True, True, False)
 
         '*** Abilita Combo 
         SetComboBox_Pagamento(ComboBoxPagam)
@@ -134,7 +134,7 @@ Partial Public Class AnagraficaWindow2
         SetRadioButton_RaggrBolle(SuperRadioButtonRaggrDDT)
 
         '*** Marketing / Contropartita
-        SetLinkTables(LinkTableContrVen, GEA_SetLinkTable.Link_ContropartitaVen, "Contropartita Vendite", "", True, True, False)
+        SetLinkTables(LinkTableContrVen, GEA_SetLinkTable.Contropartita, "Contropartita Vendite", "", True, True, False)
 
         '*** Marketing / Contropartita F
         SetComboBox_Esenzione(ComboEsenz_F)
@@ -146,7 +146,7 @@ Partial Public Class AnagraficaWindow2
         SetComboBox_Resa(ComboBoxResa_F)
         SetRadioButton_TrasportoACura(SuperRadioButtonMezzo_F)
 
-        SetLinkTables(LinkTableContrAcq, GEA_SetLinkTable.Link_ContropartitaVen, "Contropartita Acquisti", "", True, True, False)
+        SetLinkTables(LinkTableContrAcq, GEA_SetLinkTable.Contropartita, "Contropartita Acquisti", "", True, True, False)
 
         SetRadioButton_Nazionalita(SuperRadioButtonITES)
         SetRadioButton_Lingua(SuperRadioButtonLingua)
@@ -164,14 +164,14 @@ Partial Public Class AnagraficaWindow2
         LabelRagSoc.Text = ""
 
         '*** Specifica il tipo di comportamento da avere per LOGO
-        SuperTextLogo.SetControl(UCWPF_SuperText.TypeOfText.NomeFile, "Seleziona Logo", GlobalFileType.LogoArticolo, Nothing)
+        SuperTextLogo.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona Logo", GlobalFileType.LogoArticolo, Nothing)
 
 
         '*** Specifica il tipo di comportamento da avere
-        TextEmailFattCli.SetControl(UCWPF_SuperText.TypeOfText.Mail, "", GlobalFileType.Unknown, Nothing)
-        TextEmailFattFor.SetControl(UCWPF_SuperText.TypeOfText.Mail, "", GlobalFileType.Unknown, Nothing)
-        TextEmailOrdCli.SetControl(UCWPF_SuperText.TypeOfText.Mail, "", GlobalFileType.Unknown, Nothing)
-        TextEmailOrdFor.SetControl(UCWPF_SuperText.TypeOfText.Mail, "", GlobalFileType.Unknown, Nothing)
+        TextEmailFattCli.SetControl(UCWPF_SuperText.TypeOfText.EmailAddress, "", GlobalFileType.Unknown, Nothing)
+        TextEmailFattFor.SetControl(UCWPF_SuperText.TypeOfText.EmailAddress, "", GlobalFileType.Unknown, Nothing)
+        TextEmailOrdCli.SetControl(UCWPF_SuperText.TypeOfText.EmailAddress, "", GlobalFileType.Unknown, Nothing)
+        TextEmailOrdFor.SetControl(UCWPF_SuperText.TypeOfText.EmailAddress, "", GlobalFileType.Unknown, Nothing)
 
         '*** Enabled / Disabled dei campi secondo volontà comunitarie
         If GBL_ANJOLLY1 <> "" Then LabelANJolly1.Text = GBL_ANJOLLY1
