@@ -23,7 +23,7 @@ Public Class BomItemEditWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        SetLinkTables(LinkTableCodFiglio, GEA_SetLinkTable.SoloMaga, "Codice/Descrizione Articolo", "", True, True, False)
+        SetLinkTables(LinkTableCodFiglio, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
         LinkTableCodFiglio.TxtDesc.Background = Media.Brushes.White
         ' Matches the 50-character limit bound to Descri in AssociaControlli.
         LinkTableCodFiglio.TxtDesc.MaxLength = 50
@@ -45,7 +45,7 @@ Public Class BomItemEditWindow
         ' If the user answers No, the dialog still returns True with a code that has no article.
         If articolo.Exist = False Then
             Dim msg As String = Traduci("Si vuole inserire su database il nuovo articolo", GlobalLanguage.Corrente, True, True, False) + " " + Riga.CodFiglio
-            If Wpf_MessageBox(msg, Title, MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxDefaultButton.Button2, False, False) = Forms.DialogResult.Yes Then
+            If Wpf_MessageBox(msg, Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, Forms.MessageBoxDefaultButton.Button2, False, False) = Forms.DialogResult.Yes Then
                 ' The new article gets only the row's description.
                 articolo.Descri = Riga.Descri
                 articolo.Salva(True, Nothing, Nothing, "", False, True)

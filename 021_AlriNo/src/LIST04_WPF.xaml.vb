@@ -38,7 +38,7 @@ Public Class QuotationWindow
         UC_MenuBarPopup.SetControl(False, False, False)
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
-        GarroNor.ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Articoli, , , True, True)
+        GarroNor.ALRINO.SetLinkTables(LinkTableArt, GEA_SetLinkTable.Magaz, , , True, True)
         If IsInsert = False Then
             PanelKey.IsEnabled = False
         End If

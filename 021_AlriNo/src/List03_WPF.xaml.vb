@@ -46,7 +46,7 @@ Public Class PromotionWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         '---------------------------------------------------------------------------------------
 
-        GarroNor.ALRINO.SetLinkTables(LinkCli, GEA_SetLinkTable.Conto, "Solo per i Clienti", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkCli, GEA_SetLinkTable.Contropartita, "Solo per i Clienti", "", True, True, False)
 
         AssociaControlliKey([Global].GlobalIOMode.Display)
         AssociaControlli([Global].GlobalIOMode.Display)

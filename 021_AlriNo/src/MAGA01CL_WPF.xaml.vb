@@ -34,7 +34,7 @@ Partial Public Class CicliLavorazioneWindow
         LormeTo.Gea.SetComboBox_Variante(ComboVariante)
         LormeTo.Gea.SetComboBox_DALRIVIK(ComboCDL)
 
-        Call GarroNor.ALRINO.SetLinkTables(Me.LinkTablePPROD_Terzista, LormeTo.GEA_SetLinkTable.Fornitore, "Terzista", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(Me.LinkTablePPROD_Terzista, LormeTo.GEA_SetLinkTable.Anag, "Terzista", "", True, True, False)
 
         ' Tipo calcolo is read-only here but is still bound in both directions.
         Me.TxtTipoCalc.IsEnabled = False

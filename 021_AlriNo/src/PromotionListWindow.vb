@@ -34,7 +34,7 @@ Public Class PromotionListWindow
         VENDOR_SITE_HELP_PAGETOVIEW = "LIST13"
 
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.TOMB_New_Find_Go, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         AddHandler UC_MenuBar.FGo, Sub() FGo(True, False)
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
@@ -44,7 +44,7 @@ Public Class PromotionListWindow
         DateTimeDaDataDoc.DateValue = Conv("01/01/" & Now.Year.ToString, VariantType.Date, "")
         DateTimeADataDoc.DateValue = Conv("31/12/" & Now.Year.ToString, VariantType.Date, "")
 
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.STOT_SelectSQL, "", , New Promozioni("", False, Nothing, Nothing))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", , New Promozioni("", False, Nothing, Nothing))
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", 98, True, True, False)

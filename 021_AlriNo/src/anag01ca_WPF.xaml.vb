@@ -21,7 +21,7 @@ Public Class ArticleCodeAltWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodAlt, GEA_SetLinkTable.ANAG_Artico, "", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodAlt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
 
         AssociaControlli(GlobalIOMode.IOMode_IO)
 

@@ -29,7 +29,7 @@ Partial Public Class PromotionRowWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        Call GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.ARTICOLI_SENZA_VARIANTI, "", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "", "", True, True, False)
     End Sub
 
     Private Sub LIST03AR_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded

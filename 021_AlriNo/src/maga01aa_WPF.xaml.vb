@@ -18,7 +18,7 @@ Public Class WarehouseAltArticleWindow
         AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 
-        GarroNor.ALRINO.SetLinkTables(LinkTableCodAlt, GEA_SetLinkTable.ANAG_Artico, "Articolo Alternativo", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableCodAlt, GEA_SetLinkTable.Magaz, "Articolo Alternativo", "", True, True, False)
 
         AssociaControlli(GlobalIOMode.IOMode_IO)
 
