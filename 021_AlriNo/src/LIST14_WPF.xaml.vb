@@ -36,7 +36,7 @@ Partial Public Class QuotazioniListWindow
 
 
         'Setto la MenuBar
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.genericList, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         'Abilito gli eventi provenienti dal controllo MenuBar
         AddHandler UC_MenuBar.FGo, AddressOf FGo
@@ -44,7 +44,7 @@ Partial Public Class QuotazioniListWindow
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
 
-        SetLinkTables(LinkTableArt, GEA_SetLinkTable.PER_tbMaster_COD_MAT, "Materia Prima", "", True, True, False)
+        SetLinkTables(LinkTableArt, GEA_SetLinkTable.Magaz, "Materia Prima", "", True, True, False)
 
         DateTimeDaDataQuota.DateValue = CDate(Conv("01/01/" & Now.Year.ToString, VariantType.Date, ""))
         DateTimeADataQuota.DateValue = CDate(Conv("31/12/" & Now.Year.ToString, VariantType.Date, ""))
@@ -56,7 +56,7 @@ Partial Public Class QuotazioniListWindow
         Catch ex As Exception
 
         End Try
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", GlobalFileType.PREINT_MOD_RIGHE, New Quotazioni("", #1/1/2000#))
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.PREINT_MOD_RIGHE, New Quotazioni("", #1/1/2000#))
 
         If GetGBL_MSG_TOOLTIP_SHOW() Then
             PanelSel.ToolTip = Traduci("Inserire il valore di filtro sulla selezione", GlobalLanguage.E_GB, True, True, False)
