@@ -21,7 +21,7 @@ Public Class DiscountManagementWindow
         ' Either a missing form permission or the global price-list flag being off makes the
         ' window read-only.
         If IsFormPermit(Me.Name) = False Or GBL_AGGIORNA_LISTINI = False Then PermitDenied = True
-        UC_MenuBar.setControl(IsInsert, New Sconti(), False, , PermitDenied, True, , PermitDenied)
+        UC_MenuBar.setControl(IsInsert, New Sconti(Nothing), False, , PermitDenied, True, , PermitDenied)
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
@@ -30,11 +30,11 @@ Public Class DiscountManagementWindow
         AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
         Dim TipoCliFor As String = "Cliente"
         LabelTipo.Text = "VENDITE"
-        If KeyList.Tipo = Global.LormeTo.GEA_TipoListino.CLIENTI_FORNITORI Then
+        If KeyList.Tipo = Global.LormeTo.GEA_TipoListino.Acquisti Then
             TipoCliFor = "Fornitore"
             LabelTipo.Text = "ACQUISTI"
         End If
-        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Clifor, TipoCliFor, , True, True)
+        SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, TipoCliFor, , True, True)
 
         SetComboBox_TipoArt(ComboTipoArt)
         SetComboBox_Famiglia(ComboFamiglia)

@@ -41,7 +41,7 @@ Partial Public Class DiscountListWindow
 
         '------------ParentMenuBar-----------------
         'ATTENZIONE deve 'SEMPRE' essere inserito prima di Me.DialogButtonOK.Visibility, ALTRIMENTI IL VISIBLE SETTATO DOPO VIENE RIMESSO A FALSE
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Navigazione, Nothing, "")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
 
         'Eventi standard Menubar
         AddHandler UC_MenuBar.FGo, AddressOf Me.FGo
@@ -52,7 +52,7 @@ Partial Public Class DiscountListWindow
         '-----------fine ParentMenuBar---------
 
         Call Gea.SetComboBox_TipoListino(ComboListino)
-        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.SoloClienti, "Cliente/Fornitore", "", True, True, False)
+        Call GarroNor.ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente/Fornitore", "", True, True, False)
         Call Gea.SetComboBox_TipoArt(ComboTipoArt)
         Call Gea.SetComboBox_Famiglia(ComboFamiglia)
         Call Gea.SetComboBox_Categoria(ComboCategoria, "")
@@ -96,9 +96,9 @@ Partial Public Class DiscountListWindow
 
         GetPKSconti = New Sconti_Chiave
         If ComboListino.Text = "ACQUISTI" Then
-            GetPKSconti.Tipo = GEA_TipoListino.PrezziAcquisto
+            GetPKSconti.Tipo = GEA_TipoListino.Acquisti
         Else
-            GetPKSconti.Tipo = GEA_TipoListino.PrezziVendita
+            GetPKSconti.Tipo = GEA_TipoListino.Vendite
         End If
 
         Try
@@ -177,34 +177,34 @@ Partial Public Class DiscountListWindow
 
         Dim CNOME As String = LinkTableCliFor.TxtCod.Text
         If CNOME <> "" Then
-            ComponiSELEZ = ComponiSELEZ & " AND LS_CLIFOR = " & CSQL(CNOME, ConvSQL.give_Apici_No_Conv, False)
+            ComponiSELEZ = ComponiSELEZ & " AND LS_CLIFOR = " & CSQL(CNOME, ConvSQL.CHAR_CV, False)
             ListKey.CliFor = CNOME
         End If
 
         If ComboListino.Text = "ACQUISTI" Then
-            ComponiSELEZ = ComponiSELEZ & " AND LS_TIPO = " & CSQL(GEA_TipoListino.PrezziAcquisto, ConvSQL.give_Intero, False)
-            ListKey.Tipo = GEA_TipoListino.PrezziAcquisto
+            ComponiSELEZ = ComponiSELEZ & " AND LS_TIPO = " & CSQL(GEA_TipoListino.Acquisti, ConvSQL.give_Intero, False)
+            ListKey.Tipo = GEA_TipoListino.Acquisti
         Else
-            ComponiSELEZ = ComponiSELEZ & " AND LS_TIPO = " & CSQL(GEA_TipoListino.PrezziVendita, ConvSQL.give_Intero, False)
-            ListKey.Tipo = GEA_TipoListino.PrezziVendita
+            ComponiSELEZ = ComponiSELEZ & " AND LS_TIPO = " & CSQL(GEA_TipoListino.Vendite, ConvSQL.give_Intero, False)
+            ListKey.Tipo = GEA_TipoListino.Vendite
         End If
 
 
         CNOME = GetComboBox_Value(ComboTipoArt, True)
         If CNOME <> "" Then
-            ComponiSELEZ = ComponiSELEZ & " AND LS_TIPOART = " & CSQL(CNOME, ConvSQL.give_Apici_No_Conv, False)
+            ComponiSELEZ = ComponiSELEZ & " AND LS_TIPOART = " & CSQL(CNOME, ConvSQL.CHAR_CV, False)
             ListKey.TipoArt = CNOME
         End If
 
         CNOME = ComboFamiglia.SelectedItem
         If CNOME <> "" Then
-            ComponiSELEZ = ComponiSELEZ & " AND LS_FAMIGLIA = " & CSQL(CNOME, ConvSQL.give_Apici_No_Conv, False)
+            ComponiSELEZ = ComponiSELEZ & " AND LS_FAMIGLIA = " & CSQL(CNOME, ConvSQL.CHAR_CV, False)
             ListKey.Famiglia = CNOME
         End If
 
         CNOME = ComboCategoria.SelectedItem
         If CNOME <> "" Then
-            ComponiSELEZ = ComponiSELEZ & " AND LS_CATEG = " & CSQL(CNOME, ConvSQL.give_Apici_No_Conv, False)
+            ComponiSELEZ = ComponiSELEZ & " AND LS_CATEG = " & CSQL(CNOME, ConvSQL.CHAR_CV, False)
             ListKey.Categ = CNOME
         End If
 
