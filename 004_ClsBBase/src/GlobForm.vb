@@ -520,6 +520,11 @@ Public Module GlobForm
     ''' Verifica la Code Access Security
     ''' </summary>
     ''' <remarks></remarks>
+    ' The WPF box stands apart, so that the check runs where WPF is missing.
+    Private Sub VerificaCodeAccessSecurity_Wpf(ByVal Comando As String)
+        Wpf_MessageBox(Comando, "Comando", MessageBoxButtons.OK, MessageBoxImage.None, MessageBoxResult.None, True, False)
+    End Sub
+
     Function VerificaCodeAccessSecurity() As Boolean
         Dim localPath As String = System.Windows.Forms.Application.StartupPath
         Dim Programma As String = "C:\WINDOWS\Microsoft.NET\Framework\v2.0.50727\CasPol.exe"
@@ -555,7 +560,7 @@ Public Module GlobForm
                         ' If the WPF box cannot be shown, the command text falls back to the plain
                         ' message.
                         Try
-                            Wpf_MessageBox(Programma & " " & Parametri, "Comando", MessageBoxButtons.OK, MessageBoxImage.None, MessageBoxResult.None, True, False)
+                            VerificaCodeAccessSecurity_Wpf(Programma & " " & Parametri)
                         Catch ex2 As Exception
                             Messaggio(Programma & " " & Parametri, "", True, False, False)
                         End Try

@@ -596,13 +596,13 @@ Partial Public Module [Global]
             '*** NB: Va inserita la riga .AddReference("System.Windows.Forms") nei Project/ConfigManage/Reference
             '***     Vedi GeneraProcedureXmswJob
             '***     VB.Net ne richiede l'uso......... bastard!
-            Wpf_MessageBox(Msg, APPLICATION_NAME, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.MessageBoxImage.None, System.Windows.MessageBoxResult.None, False, False)
+            Messaggio_Wpf(Msg, APPLICATION_NAME, False, False)
         Else
             Try
                 If HeaderOrPageName = "" Then
                     HeaderOrPageName = APPLICATION_NAME
                 End If
-                Wpf_MessageBox(Msg, HeaderOrPageName, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.MessageBoxImage.None, System.Windows.MessageBoxResult.None, inTextBox, ChrCourier)
+                Messaggio_Wpf(Msg, HeaderOrPageName, inTextBox, ChrCourier)
             Catch ex As Exception
                 ' If the WPF box fails, a plain MsgBox still shows the text.
                 MsgBox(Msg, , APPLICATION_NAME)
@@ -610,6 +610,11 @@ Partial Public Module [Global]
         End If
 
     End Sub
+    ' The WPF box stands apart, so that Messaggio runs where WPF is missing (web services, tests).
+    Private Sub Messaggio_Wpf(ByVal Msg As String, ByVal Header As String, ByVal inTextBox As Boolean, ByVal ChrCourier As Boolean)
+        Wpf_MessageBox(Msg, Header, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.MessageBoxImage.None, System.Windows.MessageBoxResult.None, inTextBox, ChrCourier)
+    End Sub
+
     Public Sub MessaggioWeb(ByVal Msg As String)
         Try
             ' Msg goes straight into a JavaScript literal, so callers must encode it first, as

@@ -647,9 +647,14 @@ Partial Public Module [Global]
     ''' Shows a progress text in a label (Content) or a text box / text block (Text); nothing when
     ''' there is no label.
     ''' </summary>
+    ' The WPF type stands apart, so that LabelEstr_SetText runs where WPF is missing.
+    Private Function LabelEstr_IsContentControl(ByVal Label As Object) As Boolean
+        Return TypeOf Label Is System.Windows.Controls.ContentControl
+    End Function
+
     Public Sub LabelEstr_SetText(ByVal Label As Object, ByVal Text As String, Optional ByVal NOT_USED As Boolean = False)
         If Label Is Nothing Then Exit Sub
-        If TypeOf Label Is System.Windows.Controls.ContentControl Then
+        If LabelEstr_IsContentControl(Label) Then
             Label.Content = Text
         Else
             Label.Text = Text

@@ -275,6 +275,10 @@ Re_Igs:
             IOFileRename = False
         End Try
     End Function
+    ' The WPF box stands apart, so that IOKill runs where WPF is missing.
+    Private Function IOKill_Conferma(ByVal sMsg As String) As Object
+        Return Wpf_MessageBox(sMsg, Traduci("Elimina files"), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2)
+    End Function
     Public Function IOKill(ByVal FileName As String, Optional ByVal ChiediConfermaDeleteMoltiFiles As Boolean = True, Optional ByVal SpostaNelCestino As Boolean = False) As Long
         Try
             ' Only "*" selects the multi-file branch; a pattern with just "?" goes through
@@ -291,7 +295,7 @@ Re_Igs:
                             sMsg = sMsg & Traduci("Dopo la cancellazione non saranno disponibili neppure nel Cestino di Windows") & vbCrLf
                         End If
                         sMsg = sMsg & Traduci("Si vuole procedere ?") & vbCrLf
-                        If Wpf_MessageBox(sMsg, Traduci("Elimina files"), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then bKill = False
+                        If IOKill_Conferma(sMsg) = System.Windows.Forms.DialogResult.No Then bKill = False
                     End If
                 End If
                 If bKill Then
@@ -1066,7 +1070,7 @@ Re_Igs:
                     Dim sMsg As String
                     sMsg = Traduci("Sta per essere eliminata la cartella") & " " & Directory & vbCrLf
                     sMsg = sMsg & Traduci("Si vuole procedere ?") & vbCrLf
-                    If Wpf_MessageBox(sMsg, Traduci("Elimina files"), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.No Then bKill = False
+                    If IOKill_Conferma(sMsg) = System.Windows.Forms.DialogResult.No Then bKill = False
                 End If
             End If
             If bKill Then

@@ -356,7 +356,7 @@ Partial Public Class Maga
 
 
         'Salva prezzi per vendita e acquisto
-        If bGestionePrezzi Or SavePrices Then
+        If (bGestionePrezzi Or SavePrices) And DBCLASS_ULTERR = 0 Then
             ' Price lists are left alone when the sales price is derived from value.
             If Not CALCOLAPREZZOV_DAVALORE Then
                 CaricaListini()
