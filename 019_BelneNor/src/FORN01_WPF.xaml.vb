@@ -99,16 +99,16 @@ Public Class PurchaseInvoiceWindow
         LormeTo.Gea.SetComboBox_ContoCorrente(Me.ComboContoCorrente)
         AddHandler Me.UC_Documenti_DatiFatt1.PagamChanged, AddressOf DatiFatt_PagamChanged
 
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTable_CliFor, LormeTo.GEA_SetLinkTable.Fornitori, "Fornitore", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTable_CliFor, LormeTo.GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
         AddHandler Me.LinkTable_CliFor.CodChanged, AddressOf CodCliForFattChanged
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTable_Magaz, , "Destinazione Merce", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTable_Magaz, LormeTo.GEA_SetLinkTable.Magaz, "Destinazione Merce", "", True, True, False)
         Me.UC_Documenti_DatiFatt1.SetControl_LT(LinkTable_CliFor)
         Me.UC_Documenti_DatiFatt1.SuperRadioButton_RaggrBolle.Visibility = System.Windows.Visibility.Hidden
         AddHandler Me.UC_Documenti_DatiFatt1.SpeseChanged, AddressOf DatiFatt_SpeseChanged
         AddHandler Me.UC_Documenti_DatiFatt1.CodCliForFatChanged, AddressOf DatiFatt_CodCliforFatChanged
 
-        Me.SuperTextNomeFileCliFor.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.TextBox, "Nome File Fornitore")
-        Me.SuperTextNomeFileCliFor2.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.TextBox, "Nome File Cert. Conformità")
+        Me.SuperTextNomeFileCliFor.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.SimpleText, "Nome File Fornitore")
+        Me.SuperTextNomeFileCliFor2.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.SimpleText, "Nome File Cert. Conformità")
 
         If LormeTo.Gea.VisualizzaPrezziAcquisto = False Then Me.UC_Prezzo.Visibility = System.Windows.Visibility.Hidden
 
@@ -144,8 +144,8 @@ Public Class PurchaseInvoiceWindow
                 Me.LinkTableContr.Visibility = System.Windows.Visibility.Hidden
             End If
 
-            GarroNor.ALRINO.SetLinkTables(Me.LinkTableContr, LormeTo.GEA_SetLinkTable.PanContr, "", "", True, True, False)
-            GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, LormeTo.GEA_SetLinkTable.PanArt, "Codice/Descrizione Articolo", "", True, True, False)
+            GarroNor.ALRINO.SetLinkTables(Me.LinkTableContr, LormeTo.GEA_SetLinkTable.Contropartita, "", "", True, True, False)
+            GarroNor.ALRINO.SetLinkTables(Me.LinkTableCodArt, LormeTo.GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo", "", True, True, False)
             ' The global default, replaced by the supplier's own purchase contra account once a
             ' supplier is chosen.
             Me.LinkTableContr.TxtCod.Text = wContrAcq_Default
@@ -829,7 +829,7 @@ Public Class PurchaseInvoiceWindow
             Me.LabelTotImpos.Text = String.Format("{0:n2}", Me.ClsObj.GetTotImpos)
             Me.LabelTotFat.Text = String.Format("{0:n2}", Me.ClsObj.GetTotFat)
 
-            ClsB_Base.Global.LabelEstr_SetText(Me.UC_MenuBar.LabelEstr)
+            ClsB_Base.Global.LabelEstr_SetText(Me.UC_MenuBar.LabelEstr, "")
 
             Me.Cursor = Nothing
 
@@ -996,8 +996,8 @@ Public Class PurchaseInvoiceWindow
         Me.Opacity = 0.5 '' Disattiva l'opacità in modo da far capire che la finestra è disattivata
 
         Dim Finestra As New GarroNor.SelectDocument_WPF()
-        Finestra.TipoDocumento = LormeTo.GEA_TipoDocumento.Ordini
-        If Preventivi = True Then Finestra.TipoDocumento = LormeTo.GEA_TipoDocumento.Preventivi
+        Finestra.TipoDocumento = LormeTo.GEA_TipoDocumento.OrdineFornitori
+        If Preventivi = True Then Finestra.TipoDocumento = LormeTo.GEA_TipoDocumento.PreventivoFornitori
         Finestra.InputCodCli = Me.ClsObj.CliForFat
 
         If Finestra.ShowDialog Then
@@ -1075,7 +1075,7 @@ Public Class PurchaseInvoiceWindow
         Me.Opacity = 0.5 '' Disattiva l'opacità in modo da far capire che la finestra è disattivata
 
         Dim Finestra As New GarroNor.SelectDocument_WPF()
-        Finestra.TipoDocumento = LormeTo.GEA_TipoDocumento.Fatture
+        Finestra.TipoDocumento = LormeTo.GEA_TipoDocumento.FatturaFornitori
         Finestra.TipoDocumentoModalita = "DACOMPENSARE"
         Finestra.InputCodCli = Me.ClsObj.CliForFat
         ' The invoice total is passed as the maximum amount for the selection.
@@ -1132,7 +1132,7 @@ Public Class PurchaseInvoiceWindow
     ''' </summary>
     Sub RiconciliazioneContabile(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim M As String
-        Dim NRec As ClsB_BaseUC_Gruppi.SuperListViewWindow
+        Dim NRec As ClsB_BaseUC_Gruppi.ListViewWindow
 
         M = ""
         M &= ClsB_Base.Global.Traduci("Questa funzione verifica quantità e prezzi delle righe con gli ordini e i DDT collegati per evidenziare eventuali differenze") & vbCrLf
@@ -1156,9 +1156,9 @@ Public Class PurchaseInvoiceWindow
 
         Me.CaricaControlli()
 
-        NRec = New ClsB_BaseUC_Gruppi.SuperListViewWindow("Riconciliazione Contabile")
+        NRec = New ClsB_BaseUC_Gruppi.ListViewWindow("Riconciliazione Contabile")
 
-        Me.ClsObj.UCWPF_SLV_RiconciliazioneContabile(NRec.ListWiew1)
+        Me.ClsObj.UCWPF_SLV_RiconciliazioneContabile(NRec.ListWiew1, Nothing)
 
         NRec.ShowDialog()
 
@@ -1439,10 +1439,10 @@ Public Class PurchaseInvoiceWindow
         R = LormeTo.Gea.GetMagaRead(Cod)
         If R.Exist = False Then Exit Sub
 
-        Qta_Articolo = ClsB_Base.Global.Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single)
+        Qta_Articolo = ClsB_Base.Global.Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single)
         ' The quantity is raised to the article's minimum billable quantity. With a minimum of 10
         ' and 4 typed, it becomes 10.
-        If ClsB_Base.Global.Conv(R.QTAMIN_FATTURABILE, VariantType.Single) > Qta_Articolo Then Me.UC_Qta.TxtQta.Text = R.QTAMIN_FATTURABILE
+        If ClsB_Base.Global.Conv(R.QTAMIN_FATTURABILE, VariantType.Single) > Qta_Articolo Then Me.UC_Qta.QuantityInput.Text = R.QTAMIN_FATTURABILE
         Me.SettaControlQta(Cod)
         Me.UC_Qta.SetUnMis(R.UnMis1)
         ' Lets the controls update before LeggiListino reads the quantity.
@@ -1471,7 +1471,7 @@ Public Class PurchaseInvoiceWindow
 
         Dim Prezz As LormeTo.GEA_Prezzi = F.LeggiListinoCompleto(
             ClsB_Base.Global.Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String), "",
-            ClsB_Base.Global.Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single), Nothing)
+            ClsB_Base.Global.Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single), Nothing)
 
         If Prezz.Prezzo <> 0 Then
             ClsB_Base.Global.BindControl(ClsB_Base.Global.GlobalIOMode.Read, Prezz, Me.UC_Prezzo.Prezzo, 0, "UC")

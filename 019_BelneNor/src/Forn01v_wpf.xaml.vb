@@ -38,7 +38,7 @@ Public Class PurchaseInvoiceEntry
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         '****** associa form di gestione a codici ******
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Fornitore, "Fornitore", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
 
 
         '***** Data Operazione *********
@@ -55,9 +55,9 @@ Public Class PurchaseInvoiceEntry
         GEA.SetComboBox_Divisa(ComboDivisa)
 
         '******* Movimenti Contabili e Analitica *********
-        ALRINO.SetLinkTables(LinkTableControp, GEA_SetLinkTable.RigaCE, "", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableControp2, GEA_SetLinkTable.RigaCE, "", "", True, True, False)
-        ALRINO.SetLinkTables(LinkTableControp3, GEA_SetLinkTable.RigaCE, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableControp, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableControp2, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
+        ALRINO.SetLinkTables(LinkTableControp3, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
 
         '***** Esenzioni *********
         GEA.SetComboBox_Esenzione(ComboEsenz)

@@ -63,7 +63,7 @@ Private Sub FORN01DT_WPF_Loaded(sender As System.Object, e As System.Windows.Rou
 	AddHandler UC_MenuBarPopup.FSave, AddressOf btnOk_Click
 	AddHandler UC_MenuBarPopup.FExit, AddressOf btnCancel_Click
 	
-    SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.MAGA, "Codice/Descrizione Articolo")
+    SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice/Descrizione Articolo")
     LinkTableCodArt.TxtDesc.Background = System.Windows.Media.Brushes.White
     LinkTableCodArt.TxtDesc.MaxLength = 50
 	
@@ -93,7 +93,7 @@ Private Sub FORN01DT_WPF_Loaded(sender As System.Object, e As System.Windows.Rou
 
     SetComboBox_Esenzione(ComboEsenz)
 
-    SetLinkTables(LinkTableContr, GEA_SetLinkTable.CNT)
+    SetLinkTables(LinkTableContr, GEA_SetLinkTable.Contropartita)
 
     UC_NumDDT.SetControl("DDT", False)
 
@@ -421,7 +421,7 @@ End Sub
 
 Private Function Listino_GetListPK() As Listino_Chiave
     Try
-        Dim LK As New Listino_Chiave With {.Tipo = GEA_TipoListino.Acquisto, _
+        Dim LK As New Listino_Chiave With {.Tipo = GEA_TipoListino.Acquisti, _
                                            .CliFor = Conv(Me.CodCliFor, VariantType.String), _
                                            .Valuta = Conv(Me.Valuta, VariantType.String), _
                                            .CodArt = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), _
@@ -443,7 +443,7 @@ Public Sub LeggiListino()
     Dim FF As New FatturaFornitore
     FF.CliForFat = Conv(Me.CodCliFor, VariantType.String)
     FF.Valuta = Conv(Me.Valuta, VariantType.String)
-    Dim Pre As GEA_Prezzi = FF.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), GetComboBox_Value(ComboVariante), Conv(UC_Qta.TxtQta.Text, VariantType.Single))
+    Dim Pre As GEA_Prezzi = FF.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), GetComboBox_Value(ComboVariante), Conv(UC_Qta.QuantityInput.Text, VariantType.Single))
     If Pre.Prezzo <> 0 Then
         BindControl(GlobalIOMode.BIND, Pre, UC_Prezzo.Prezzo, , "UC", "")
     End If
@@ -522,7 +522,7 @@ End Sub
 ''' </summary>
 Private Sub BtnMatricole_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
     Try
-        Dim Qta As Single = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single)
+        Dim Qta As Single = Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single)
         If Qta <= 0 Then
             Messaggio("Inserire la quantità")
             Exit Sub
