@@ -101,7 +101,7 @@ Public Class PurchaseInvoiceWindow
 
         GarroNor.ALRINO.SetLinkTables(Me.LinkTable_CliFor, LormeTo.GEA_SetLinkTable.Anag, "Fornitore", "", True, True, False)
         AddHandler Me.LinkTable_CliFor.CodChanged, AddressOf CodCliForFattChanged
-        GarroNor.ALRINO.SetLinkTables(Me.LinkTable_Magaz, LormeTo.GEA_SetLinkTable.Magaz, "Destinazione Merce", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(Me.LinkTable_Magaz, LormeTo.GEA_SetLinkTable.Anag, "Destinazione Merce", "", True, True, False)
         Me.UC_Documenti_DatiFatt1.SetControl_LT(LinkTable_CliFor)
         Me.UC_Documenti_DatiFatt1.SuperRadioButton_RaggrBolle.Visibility = System.Windows.Visibility.Hidden
         AddHandler Me.UC_Documenti_DatiFatt1.SpeseChanged, AddressOf DatiFatt_SpeseChanged

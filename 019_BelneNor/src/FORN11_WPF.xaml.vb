@@ -80,7 +80,7 @@ Class PurchaseInvoiceListWindow
 
         GeaForm.VerificaCodiceIdentificazione()
         ' Creazione Programmatica delle Toolbar (Barra di Salvataggio e di Menu) ------------------
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.eGestList_Iniziale)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 
 
         AddHandler UC_MenuBar.FGo, AddressOf Me.LoadData
@@ -109,13 +109,13 @@ Class PurchaseInvoiceListWindow
             Case Else
                 Gea.SetComboBox_Tipofattura(ComboTipoDocCausale, DDT_Fatt)
         End Select
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.eFornitore, "Fornitore / Provenienza Merce")
-        ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.eFornitore, "Destinazione Merce")
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore / Provenienza Merce")
+        ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Anag, "Destinazione Merce")
         Gea.SetComboBox_Tipologia(ComboTipologia)
         Gea.SetComboBox_Progetto(ComboProgetto)
         ' Dettagli 2º PANEL --------------------------------------------------------
         ' Link Table ARTICOLI
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.eArticolo)
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
         LinkTableArticolo.TxtDesc.Background = Brushes.White
 
         PanelRighe.Visibility = Windows.Visibility.Hidden
@@ -130,7 +130,7 @@ Class PurchaseInvoiceListWindow
 
         '------------------------------------------------------------------------------------------------------------
         'SUPER TEXT COMANDO SQL -----------------------------------------------
-        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.eSQL, "", GlobalFileType.ePaginaNonDefinito, New FatturaFornitore)
+        SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", GlobalFileType.ePaginaNonDefinito, New FatturaFornitore)
 
         LabelTotali.Text = ""
 
@@ -330,15 +330,15 @@ Class PurchaseInvoiceListWindow
         If Conv(txtDaNumero.Text, VariantType.String) <> "" And Conv(txtANumero.Text, VariantType.String) = "" Then
             ' A from-number alone gives an exact match and both numbers give the range below. A
             ' to-number alone adds no filter.
-            SELEZ &= " AND TF_NUMERO_ES = " & CSQL(Conv(txtDaNumero.Text, VariantType.String), ConvSQL.eCFC)
+            SELEZ &= " AND TF_NUMERO_ES = " & CSQL(Conv(txtDaNumero.Text, VariantType.String), ConvSQL.CHAR_CV)
             Tipo_Estrazione += ", numero " & Conv(txtDaNumero.Text, VariantType.String)
 
         End If
 
         'se abbiamo scelto un range di numero fattura WHERE TF_NUMFAT BETWEEN "10" AND "20"
         If Conv(txtDaNumero.Text, VariantType.String) <> "" And Conv(txtANumero.Text, VariantType.String) <> "" Then
-            SELEZ &= " AND TF_NUMERO_ES BETWEEN " & CSQL(Conv(txtDaNumero.Text, VariantType.String), ConvSQL.eCFC)
-            SELEZ &= " AND " & CSQL(Conv(txtANumero.Text, VariantType.String), ConvSQL.eCFC)
+            SELEZ &= " AND TF_NUMERO_ES BETWEEN " & CSQL(Conv(txtDaNumero.Text, VariantType.String), ConvSQL.CHAR_CV)
+            SELEZ &= " AND " & CSQL(Conv(txtANumero.Text, VariantType.String), ConvSQL.CHAR_CV)
             Tipo_Estrazione += ", dal numero " & Conv(txtDaNumero.Text, VariantType.String)
             Tipo_Estrazione += " al " & Conv(txtANumero.Text, VariantType.String)
 
@@ -368,7 +368,7 @@ Class PurchaseInvoiceListWindow
             ls1 = Conv(TextRifOrd.Text, VariantType.String)
             ' The order reference narrows the rows but is not added to Tipo_Estrazione.
             If ls1 <> "" Then
-                SELEZ &= " AND DF_NUMORD = " & CSQL(ls1, ConvSQL.eCFC)
+                SELEZ &= " AND DF_NUMORD = " & CSQL(ls1, ConvSQL.CHAR_CV)
             End If
         End If
 
