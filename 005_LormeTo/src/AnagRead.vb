@@ -51,7 +51,7 @@ Public Class AnagRead
             ' LISTACAMPI is placed in the SQL text exactly as given, so it must be "*" or a comma
             ' list of AN_ANAG column names. Only CodInput goes through CSQL.
             SQL = "SELECT " & LISTACAMPI & " FROM AN_ANAG WHERE AN_COD = " & ClsB_Base.DBFunct.CSQL(CodInput, ClsB_Base.ConvSQL.Normale)
-            drAnagra = New ClsB_Base.DBReader(SQL)
+            drAnagra = New ClsB_Base.DBReader(, , SQL)
             If drAnagra.Read Then
                 ' Exist only says that a row was found. An exception after this point ends
                 ' loading, and the remaining fields keep their defaults.

@@ -44,7 +44,7 @@ Partial Public Class FatturaFornitore
 
         Me.SetPropertiesDefault()
 
-        Me.WindowGestione_DLL = "SelnoMex.DLL"
+        Me.WindowGestione_DLL = "BelneNor.DLL"
         Me.WindowGestione_Nome = "FORN01_WPF"
         Table = "FF_TFAT"
 
