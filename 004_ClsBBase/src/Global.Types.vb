@@ -652,7 +652,7 @@ Partial Public Module [Global]
         Return TypeOf Label Is System.Windows.Controls.ContentControl
     End Function
 
-    Public Sub LabelEstr_SetText(ByVal Label As Object, ByVal Text As String, Optional ByVal NOT_USED As Boolean = False)
+    Public Sub LabelEstr_SetText(ByVal Label As Object, Optional ByVal Text As String = "", Optional ByVal NOT_USED As Boolean = False)
         If Label Is Nothing Then Exit Sub
         If LabelEstr_IsContentControl(Label) Then
             Label.Content = Text

@@ -705,7 +705,7 @@ Public Class Listino
                                     ByVal Ricarico As Single, _
                                     ByVal Arrotondamento As Single, _
                                     ByVal RicaricoSuPrezzoScontato As Boolean, _
-                                    ByVal CostoMatPrima As Double, _
+                                    Optional ByVal CostoMatPrima As Double = 0, _
                            Optional ByVal ProgressBar As Object = Nothing) As Integer
 
         Dim TotRec As Integer = 0
