@@ -99,6 +99,12 @@ Public Class BelneNor
                     Return ReturnForm
                 End If
 
+            ' The lists of supplier delivery notes (D) and invoices (F), "RIFORD=n" for those of an order.
+            Case "FORN11D", "FORN11F"
+                Dim F As New PurchaseInvoiceListWindow(Right(FormName, 1), Conv(Replace(Parameters, "RIFORD=", ""), VariantType.Long))
+                F.Show()
+                Return ReturnForm
+
             ' The management window of a supplier invoice (FatturaFornitore), by its number.
             Case "FORN01_WPF"
                 Dim F As New PurchaseInvoiceWindow(Conv(Parameters, VariantType.Long), NewRecord, "F")
