@@ -16,6 +16,8 @@ Imports ClsB_Base.IO
 ''' label sits beside each field, and a summary of the imported counts is shown at the end.
 ''' </summary>
 Public Class ImportDataWindow : Inherits System.Windows.Window
+    ' The line break of the notes text (vbCrLf, as the other copy of this window writes it).
+    Private Const NewLineChars As String = vbCrLf
   Public Sub New()
     InitializeComponent()
     ' Menu bar controls stay hidden until Loaded sets up the bar with SetControl.
@@ -29,7 +31,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
     ' Barra Operativa
     Call Me.UC_MenuBar.SetControl( _
-         UCWPF_MenuBar.TypeOfMenuBar.Empty, _
+         UCWPF_MenuBar.TypeOfMenuBar.Standard, _
          Nothing, _
          "")
 
@@ -38,49 +40,49 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
     AddHandler Me.UC_MenuBar.FGo, AddressOf Me.RunImport
 
     Call Me.SuperTextFileAnag.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Anagrafiche (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFileMaga.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Articoli (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFilePianoConti.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Piano Dei Conti (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFileOrdini.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Ordini (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFileDDT.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Documenti di Trasporto (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFileFatture.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Fatture (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFileFattForn.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Fatture e DDT Passivi (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
 
     Call Me.SuperTextFileMovMag.SetControl( _
-         UCWPF_SuperText.TypeOfText.Edit, _
+         UCWPF_SuperText.TypeOfText.File, _
          "Selezionare File Movimenti di Magazzino (CSV o XML)", _
          ClsB_Base.Global.GlobalFileType.Importa, _
          Nothing)
