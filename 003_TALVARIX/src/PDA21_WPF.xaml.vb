@@ -43,7 +43,7 @@ Public Class DdtWindow
 
 
         '-- Prepara Barra menu
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.PDA00, Nothing, "Crea/Stampa Documento")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "Crea/Stampa Documento")
 
         'Set Event Handler for Menu Bar
         AddHandler UC_MenuBar.FGo, AddressOf FGo
@@ -55,7 +55,7 @@ Public Class DdtWindow
 
 
         AddHandler LinkTableCliFor.CodChanged, AddressOf CodCliChanged
-        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Cliente, "Cliente", "", False, True, True)
+        ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente", "", False, True, True)
 
 
         ' The destination combo stays hidden until a customer with alternative addresses is
@@ -76,7 +76,7 @@ Public Class DdtWindow
 
 
         'Prendi Indirizzi alternativi
-        Dim PK As String = Conv(LinkTableCliFor.TxtCod.Text, GlobalVariableType.String, "")
+        Dim PK As String = Conv(LinkTableCliFor.TxtCod.Text, VariantType.String, "")
         ' The customer record is rebuilt on every code change, so ClsAnag always matches the code
         ' currently typed in.
         ClsAnag = New Anag(PK, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
@@ -120,10 +120,10 @@ Public Class DdtWindow
 
 
             'Cliente
-            ClsObj.CliForDest = Conv(LinkTableCliFor.TxtCod.Text, GlobalVariableType.String, "")
+            ClsObj.CliForDest = Conv(LinkTableCliFor.TxtCod.Text, VariantType.String, "")
             'Causale
             ClsObj.Causale = Form.GetComboBox_Value(ComboCausale, True)
-            ClsObj.CambioCliForFat(Conv(LinkTableCliFor.TxtCod.Text, GlobalVariableType.String, ""), False)
+            ClsObj.CambioCliForFat(Conv(LinkTableCliFor.TxtCod.Text, VariantType.String, ""), False)
 
             'Destinazione Merce Indirizzo Alternativo
             Riga = ComboDest.SelectedIndex
@@ -144,21 +144,21 @@ Public Class DdtWindow
             ClsObj.Resa = ClsAnag.RESA
 
             S = ""
-            S = S + Conv(ClsObj.DatiAnagSped.RagSoc, GlobalVariableType.String, "") _
-                  + Conv(ClsObj.DatiAnagSped.RagSoc2, GlobalVariableType.String, "") + vbCrLf
-            S = S + Conv(ClsObj.DatiAnagSped.Indi, GlobalVariableType.String, "") _
-                  + Conv(ClsObj.DatiAnagSped.Indi2, GlobalVariableType.String, "") + vbCrLf
-            S = S + Conv(ClsObj.DatiAnagSped.CAP, GlobalVariableType.String, "") + " " _
-                  + Conv(ClsObj.DatiAnagSped.Com, GlobalVariableType.String, "") + " " _
-                  + Conv(ClsObj.DatiAnagSped.Prov, GlobalVariableType.String, "") + " " _
-                  + Conv(ClsObj.DatiAnagSped.Naz, GlobalVariableType.String, "") + vbCrLf
-            S = S + "Porto:" + Conv(ClsObj.Porto, GlobalVariableType.String, "") + _
-                      ", Resa:" + Conv(ClsObj.Resa, GlobalVariableType.String, "") + _
-                      ", Vettore:" + Conv(ClsObj.Vettore, GlobalVariableType.String, "") + vbCrLf
+            S = S + Conv(ClsObj.DatiAnagSped.RagSoc, VariantType.String, "") _
+                  + Conv(ClsObj.DatiAnagSped.RagSoc2, VariantType.String, "") + vbCrLf
+            S = S + Conv(ClsObj.DatiAnagSped.Indi, VariantType.String, "") _
+                  + Conv(ClsObj.DatiAnagSped.Indi2, VariantType.String, "") + vbCrLf
+            S = S + Conv(ClsObj.DatiAnagSped.CAP, VariantType.String, "") + " " _
+                  + Conv(ClsObj.DatiAnagSped.Com, VariantType.String, "") + " " _
+                  + Conv(ClsObj.DatiAnagSped.Prov, VariantType.String, "") + " " _
+                  + Conv(ClsObj.DatiAnagSped.Naz, VariantType.String, "") + vbCrLf
+            S = S + "Porto:" + Conv(ClsObj.Porto, VariantType.String, "") + _
+                      ", Resa:" + Conv(ClsObj.Resa, VariantType.String, "") + _
+                      ", Vettore:" + Conv(ClsObj.Vettore, VariantType.String, "") + vbCrLf
 
-            S = S + "Banca:" + Conv(ClsObj.BancaAppoggio.Banca, GlobalVariableType.String, "") + vbCrLf
-            S = S + "Pagamento:" + Conv(ClsObj.Pagam, GlobalVariableType.String, "") + _
-                      ", Divisa:" + Conv(ClsObj.Valuta, GlobalVariableType.String, "") + vbCrLf
+            S = S + "Banca:" + Conv(ClsObj.BancaAppoggio.Banca, VariantType.String, "") + vbCrLf
+            S = S + "Pagamento:" + Conv(ClsObj.Pagam, VariantType.String, "") + _
+                      ", Divisa:" + Conv(ClsObj.Valuta, VariantType.String, "") + vbCrLf
             S = S + vbCrLf
 
             'Visualizza Info
@@ -173,8 +173,8 @@ Public Class DdtWindow
     Sub InserRighe(ByVal sender As Object, ByVal e As EventArgs)
 
         'Cliente
-        Dim Cod As String = Conv(LinkTableCliFor.TxtCod.Text, GlobalVariableType.String, "")
-        If Conv(Cod, GlobalVariableType.String, "") = "" Then
+        Dim Cod As String = Conv(LinkTableCliFor.TxtCod.Text, VariantType.String, "")
+        If Conv(Cod, VariantType.String, "") = "" Then
             Messaggio("Inserire il cliente", "", True, False, False)
             ' Lines cannot be added until a customer is chosen, because the quick-entry form needs
             ' the customer code.
@@ -222,12 +222,12 @@ Public Class DdtWindow
         UC_ListWiew_Articoli.table.Rows.Clear()
         For Each Riga In ClsObj.DDTCliente_Righe
             Dim R As DataRow = UC_ListWiew_Articoli.table.NewRow
-            R.Item("CODART") = Conv(Riga.Prodotto.Art, GlobalVariableType.String, "")
-            R.Item("DESCRART") = Conv(Riga.Prodotto.DescrArt, GlobalVariableType.String, "")
-            If GBL_VARIANTI Then R.Item("VAR") = Conv(Riga.Prodotto.Var, GlobalVariableType.String, "")
-            R.Item("QTA") = Conv(Riga.Prodotto.Qta.Qta, GlobalVariableType.Single, "")
-            R.Item("QTA_TC") = Conv(Riga.Prodotto.Qta.Qta_TC, GlobalVariableType.String, "")
-            R.Item("UNMIS") = Conv(Riga.Prodotto.Qta.UnMis, GlobalVariableType.String, "")
+            R.Item("CODART") = Conv(Riga.Prodotto.Art, VariantType.String, "")
+            R.Item("DESCRART") = Conv(Riga.Prodotto.DescrArt, VariantType.String, "")
+            If GBL_VARIANTI Then R.Item("VAR") = Conv(Riga.Prodotto.Var, VariantType.String, "")
+            R.Item("QTA") = Conv(Riga.Prodotto.Qta.Qta, VariantType.Single, "")
+            R.Item("QTA_TC") = Conv(Riga.Prodotto.Qta.Qta_TC, VariantType.String, "")
+            R.Item("UNMIS") = Conv(Riga.Prodotto.Qta.UnMis, VariantType.String, "")
             UC_ListWiew_Articoli.table.Rows.Add(R)
         Next
     End Sub
@@ -324,8 +324,8 @@ Public Class DdtWindow
 
     Sub ScriviNuovoDocumento()
         'Verifico campi input
-        Dim Cod As String = Conv(LinkTableCliFor.TxtCod.Text, GlobalVariableType.String, "")
-        If Conv(Cod, GlobalVariableType.String, "") = "" Then
+        Dim Cod As String = Conv(LinkTableCliFor.TxtCod.Text, VariantType.String, "")
+        If Conv(Cod, VariantType.String, "") = "" Then
             Messaggio("Inserire il cliente", "", True, False, False)
             Exit Sub
         End If
@@ -379,7 +379,7 @@ Public Class DdtWindow
         Dim K As String = ""
 
         Try
-            K = Conv(ComboCausale.SelectedValue.Value, GlobalVariableType.String, "")
+            K = Conv(ComboCausale.SelectedValue.Value, VariantType.String, "")
 
             'Prepara la Combo Moduli di Stampa
             Dim Y = GetCausaleMagazzino(K)
@@ -389,13 +389,13 @@ Public Class DdtWindow
             ' empty string.
             ComboModuloStampa.Items.Add("")
 
-            Dim AS2 As String = Conv(Y.ModuliAlternativi, GlobalVariableType.String, "")
+            Dim AS2 As String = Conv(Y.ModuliAlternativi, VariantType.String, "")
             ' Each line of the reason's ModuliAlternativi memo is one layout name. Lines are
             ' numbered from 1 to N.
             Dim N As Integer = NRigheCampoMemo(AS2)
             For K2 As Integer = 1 To N
-                Dim AS1 As String = Conv(RigaCampoMemo(AS2, K2), GlobalVariableType.String, "")
-                ComboModuloStampa.Items.Add(Conv(AS1, GlobalVariableType.String, ""))
+                Dim AS1 As String = Conv(RigaCampoMemo(AS2, K2), VariantType.String, "")
+                ComboModuloStampa.Items.Add(Conv(AS1, VariantType.String, ""))
             Next
 
 
@@ -410,7 +410,7 @@ Public Class DdtWindow
     Private Function GetModuloStampa() As String
         Dim K As String = ""
         Try
-            K = Conv(ComboModuloStampa.Text, GlobalVariableType.String, "")
+            K = Conv(ComboModuloStampa.Text, VariantType.String, "")
         Catch ex As Exception
 
         End Try

@@ -19,7 +19,7 @@ Public Class GoodsReceiptWindow
 
         VENDOR_SITE_HELP_PAGETOVIEW = "PDA31"
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Vuoto, Nothing, "Carica Magazzino")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "Carica Magazzino")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FExit, AddressOf FExit
         AddHandler UC_ListWiew.Selection_Click, AddressOf LV_Selection_Click
@@ -33,8 +33,8 @@ Public Class GoodsReceiptWindow
         DateTimeDaDataCons.DateValue = [Global].Conv("01/01/" & Year(Now).ToString, VariantType.Date)
         DateTimeADataCons.DateValue = [Global].Conv("31/12/" & Year(Now).ToString, VariantType.Date)
 
-        Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Fornitore, "Fornitore")
-        Call ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Articoli, "")
+        Call ALRINO.SetLinkTables(LinkTableCliFor, GEA_SetLinkTable.Anag, "Fornitore")
+        Call ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "")
         CheckBoxStaEtich.IsChecked = True
 
         CreaBarraMenu()
@@ -133,7 +133,7 @@ Public Class GoodsReceiptWindow
             T1 = DBCreaJoin(T1, "MA_ANAG", "OR_DETTAGLIO.DO_ART = MA_ANAG.MA_COD")
 
             T2 = ""
-            T2 = T2 & " WHERE TO_TIPO = " & DBFunct.CSQL(GBL_TIPOORDINE_ORDFOR, ConvSQL.Campo, False)
+            T2 = T2 & " WHERE TO_TIPO = " & DBFunct.CSQL(GBL_TIPOORDINE_ORDFOR, ConvSQL.CHAR_CV, False)
             ' Only lines not yet fully delivered are listed. The quantity shown is the outstanding
             ' remainder: 10 ordered with 4 delivered shows 6.
             T2 = T2 & " AND DO_QTACONS < DO_QTA "
@@ -154,18 +154,18 @@ Public Class GoodsReceiptWindow
 
             ValArt = LinkTableArticolo.TxtCod.Text
             If ValArt <> "" Then
-                T2 = T2 & " AND DO_ART = " & DBFunct.CSQL(ValArt, ConvSQL.Campo)
+                T2 = T2 & " AND DO_ART = " & DBFunct.CSQL(ValArt, ConvSQL.CHAR_CV)
             End If
 
             CliFor = LinkTableCliFor.TxtCod.Text
             ' The supplier code is matched exactly. Without a code, the supplier description is
             ' matched with LIKE on the company name.
             If CliFor <> "" Then
-                T2 = T2 & " AND TO_CLIFAT = " & DBFunct.CSQL(CliFor, ConvSQL.Campo)
+                T2 = T2 & " AND TO_CLIFAT = " & DBFunct.CSQL(CliFor, ConvSQL.CHAR_CV)
             Else
                 ValArt = LinkTableCliFor.TxtDesc.Text
                 If ValArt <> "" Then
-                    T2 = T2 & " AND TO_RAGSOC LIKE " & DBFunct.CSQL(ValArt, ConvSQL.Campo, True)
+                    T2 = T2 & " AND TO_RAGSOC LIKE " & DBFunct.CSQL(ValArt, ConvSQL.CHAR_CV, True)
                 End If
             End If
 
@@ -239,7 +239,7 @@ Public Class GoodsReceiptWindow
                             ' The price list key uses the supplier code typed in the filter. When
                             ' only a description was entered, the supplier part of the key is
                             ' empty.
-                            Dim newListino As New Listino(New Listino_Chiave With {.Tipo = GEA_TipoListino.Acquisto, _
+                            Dim newListino As New Listino(New Listino_Chiave With {.Tipo = GEA_TipoListino.Acquisti, _
                                                                        .CliFor = [Global].Conv(LinkTableCliFor.TxtCod.Text, VariantType.String), _
                                                                        .CodArt = [Global].Conv(r.FieldValue("DO_ART"), VariantType.String), _
                                                                        .Var = [Global].Conv(r.FieldValue("DO_VAR"), VariantType.String), _
@@ -595,7 +595,7 @@ Public Class GoodsReceiptWindow
 
             err = New Errore
 
-            err.UnExpectedError(ErrInt.MessageBox, "Creazione movimento di magazzino fallito", Nothing, True, True)
+            err.UnExpectedError(ErrInt.Generic, "Creazione movimento di magazzino fallito", Nothing, True, True)
 
         End Try
 
@@ -674,7 +674,7 @@ Public Class GoodsReceiptWindow
 
             err = New Errore
 
-            err.UnExpectedError(ErrInt.MessageBox, "Scarico Ordini fallito", Nothing, True, True)
+            err.UnExpectedError(ErrInt.Generic, "Scarico Ordini fallito", Nothing, True, True)
 
         End Try
 
@@ -762,7 +762,7 @@ Public Class GoodsReceiptWindow
             'PREZZO
             '----------------------------------------------------
             Dim Costo As Double
-            Dim newListino As New Listino(New Listino_Chiave With {.Tipo = GEA_TipoListino.Acquisto, _
+            Dim newListino As New Listino(New Listino_Chiave With {.Tipo = GEA_TipoListino.Acquisti, _
                                        .CliFor = Conv(LinkTableCliFor.TxtCod.Text, VariantType.String), _
                                        .CodArt = Conv(CodArt, VariantType.String), _
                                        .Var = Conv(ValVar, VariantType.String), _

@@ -23,13 +23,13 @@ Public Class LabelPrintWindow
         GeaForm.VerificaCodiceIdentificazione(False)
 
         VENDOR_SITE_HELP_PAGETOVIEW = "PDA32"
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.ModVuoto, Nothing, "Stampa Etichette")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "Stampa Etichette")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FExit, AddressOf FExit
 
         'LinkTableArticolo
         AddHandler LinkTableArticolo.PressKeyOnCod, AddressOf PressKeyOnCodArt
-        ALRINO.SetLinkTables(LinkTableArticolo, LormeTo.GEA_SetLinkTable.Articoli, "", "", False, True, True)
+        ALRINO.SetLinkTables(LinkTableArticolo, LormeTo.GEA_SetLinkTable.Magaz, "", "", False, True, True)
 
         CreaBarraMenu()
         CreaGridSelezionati()

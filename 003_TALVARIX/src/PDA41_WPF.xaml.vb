@@ -31,7 +31,7 @@ Public Class InventoryWindow
         [Global].VENDOR_SITE_HELP_PAGETOVIEW = "PDA41"
 
         'UC_MenuBar
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.None, Nothing, "Crea Differenza Inventariale")
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "Crea Differenza Inventariale")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FExit, AddressOf FExit
 
@@ -45,7 +45,7 @@ Public Class InventoryWindow
         LinkTableMagaz.TxtCod.Text = Gea.GBL_MAGAZ
 
         'Set Articolo
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Arti, "", "", False, True, True)
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz, "", "", False, True, True)
 
         ' The menu and the lower grid's columns must exist before the first search, because a
         ' selection writes rows into that grid by column name.
@@ -293,8 +293,8 @@ Public Class InventoryWindow
 
         If CodArt <> "" Then
             Dim objArt As New MagaRead(CodArt, "*", GlobalLanguage.Italiano)
-            TC_Taglie = objArt.TC_Taglie()
-            TC_Colori = objArt.TC_Colori()
+            TC_Taglie = objArt.TC_Taglie
+            TC_Colori = objArt.TC_Colori
         End If
 
         If TC_Taglie <> "" Then
@@ -438,7 +438,7 @@ Public Class InventoryWindow
             Catch ex As Exception
 
                 Dim errore As New Errore
-                errore.UnExpectedError(ErrInt.Messaggio, "Creazione movimento di magazzino fallito", Nothing, True, True)
+                errore.UnExpectedError(ErrInt.Generic, "Creazione movimento di magazzino fallito", Nothing, True, True)
 
             End Try
 
