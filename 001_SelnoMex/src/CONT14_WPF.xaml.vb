@@ -154,7 +154,7 @@ Partial Public Class TrialBalanceWindow
         '**************************************
         'Apertura Window di visualizzazione SuperListView
         Dim Titolo As String = "Griglia Dati Contabili"
-        Dim SuperListViewWindow1 As New SuperListViewWindow(Titolo)
+        Dim SuperListViewWindow1 As New ClsB_BaseUC_Gruppi.ListViewWindow(Titolo)
         ' A failure while building the title is swallowed, so the window still opens with the base
         ' title.
         Try
