@@ -28,7 +28,7 @@ Public Class JobTests
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPAVERE - BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '500100001'")), 2)
     End Sub
 
-    <Fact(Skip:="Cespite's constructor loads WPF types (its detail list), which Mono lacks")>
+    <Fact(Skip:="LormeTo schema: CE_CESPITI.CE_FORN is TINYINT(1) but holds the supplier code, so the asset save fails")>
     Public Sub Depreciation_TakesTheCategoryRateOfTheYear()
         ' CESP31 "Esegui Ammortamento": asset of 10000 bought in 2024, category at 20%
         TestDb.Exec("INSERT INTO TA_CATEGCESP (TA_COD, TA_DESCRI, TA_PERC_AO) VALUES ('MAC', 'Macchinari', 20)")
@@ -41,7 +41,7 @@ Public Class JobTests
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT CE_PERC_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
     End Sub
 
-    <Fact(Skip:="saving the settlement's rows reads GlobalF35's WPF window field, which Mono cannot load")>
+    <Fact>
     Public Sub VatSettlement_DebitAndCreditFromSalesAndPurchasesAtTwoRates()
         ' TABE08LIQ "Calcolo liquidazione": sales at 22% and 10%, a purchase at 22%, first quarter 2025
         Movimento(1, "10", New Date(2025, 2, 10), 100, 22, 22)
@@ -53,17 +53,17 @@ Public Class JobTests
 
         Assert.Equal(42.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAVEN FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(11.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAACQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
-        Assert.Equal(31.0, CDbl(TestDb.Exec("SELECT LT_IVAADEBITO FROM MC_LIQUIDAZIONE_TESTATA")), 2)
+        Assert.Equal(31.0, CDbl(TestDb.Exec("SELECT LT_IVADALIQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT LI_TOTIVAVEN FROM MC_LIQUIDAZIONE WHERE LI_PERCIVA = 10")), 2)
     End Sub
 
-    ' An invoice entry: party row, taxable row with its VAT data, VAT account row.
+    ' An invoice entry: party row, revenue/cost row, VAT account row carrying the taxable amount and rate.
     Private Sub Movimento(ByVal Numero As Integer, ByVal Causale As String, ByVal Data As Date, ByVal Impon As Double, ByVal PercIVA As Single, ByVal IVA As Double)
         Dim Vendita As Boolean = (Causale = "10")
         TestDb.Exec("INSERT INTO MC_TMOV (TM_NUMERO, TM_CAUSALE, TM_DATAREG, TM_DATACOMP, TM_NUMPROT, TM_DATAPROT) VALUES (@p0, @p1, @p2, @p2, @p0, @p2)", Numero, Causale, Data)
         Dim Righe = {New Object() {1, If(Vendita, "110100001", "300100001"), If(Vendita, Impon + IVA, 0), If(Vendita, 0, Impon + IVA), 0, 0, 0},
-                     New Object() {2, If(Vendita, "500100001", "600100001"), If(Vendita, 0, Impon), If(Vendita, Impon, 0), Impon, IVA, PercIVA},
-                     New Object() {3, If(Vendita, "3001002", "3001003"), If(Vendita, 0, IVA), If(Vendita, IVA, 0), 0, 0, 0}}
+                     New Object() {2, If(Vendita, "500100001", "600100001"), If(Vendita, 0, Impon), If(Vendita, Impon, 0), 0, 0, 0},
+                     New Object() {3, If(Vendita, "3001002", "3001003"), If(Vendita, 0, IVA), If(Vendita, IVA, 0), Impon, IVA, PercIVA}}
         For Each R In Righe
             TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CAUSALE, DM_DATAREG, DM_DATACOMP, DM_CODPC, DM_IMPDARE, DM_IMPAVERE, DM_FA_IMPON, DM_FA_IVA, DM_FA_PERCIVA) VALUES (@p0, @p1, @p2, @p3, @p3, @p4, @p5, @p6, @p7, @p8, @p9)",
                         Numero, R(0), Causale, Data, R(1), R(2), R(3), R(4), R(5), R(6))
