@@ -143,7 +143,7 @@ Partial Public Class JournalLineWindow
     ''' </summary>
     Sub AssociaControlli(ByVal Direction As GlobalIOMode)
 
-        BindControl(Direction, Riga.CodPC, LinkTableCodPC, LINKTABLECONTROLTYPE.CONTO, "", "DM_CODPC")
+        BindControl(Direction, Riga.CodPC, LinkTableCodPC, 9, "", "DM_CODPC")
         BindControl(Direction, Riga.ImpDare, TextImpDare, 0, "", "DM_IMPDARE")
         BindControl(Direction, Riga.ImpAvere, TextImpAvere, 0, "", "DM_IMPAVERE")
         BindControl(Direction, Riga.Descri, TextDescri, 50, "", "DM_DESCRI")

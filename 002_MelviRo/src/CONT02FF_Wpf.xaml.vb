@@ -115,7 +115,7 @@ Class SupplierInvoiceWindow
 
         ' A return of 0 means the invoice was posted, and only then is the accounting movement
         ' number read.
-        If FattForn.InserisciFattura(CodFornit, DescrPag, ValID, DataDoc, NumDoc, 0, 0, ColAliq, TotImpos, False, False, Gea.GetGBL_GESTIONE_IVAXCASSA) = 0 Then
+        If FattForn.InserisciFattura(CodFornit, DescrPag, ValID, DataDoc, NumDoc, 0, 0, ColAliq, TotImpos, False, False, Gea.GetGBL_GESTIONE_IVAXCASSA, False, 0) = 0 Then
 
             NumMovCont = FattForn.RifMovCont
 

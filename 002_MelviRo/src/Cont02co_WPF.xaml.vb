@@ -46,7 +46,7 @@ Partial Public Class CorrispettiviWindow
         TxtSerie.MaxLength = 1
         TxtSerie.IsEnabled = False
 
-        SetLinkTables(LinkTableCodPC, GEA_ST2_CODPCONTO, "", "", True, True, False)
+        SetLinkTables(LinkTableCodPC, GEA_SetLinkTable.Contropartita, "", "", True, True, False)
         LinkTableCodPC.TxtCod.Text = Gea.GetGBL_CONTOCORRISPETTIVI
         DateTimeDataReg.DateValue = Conv(Now.Date, VariantType.Date)
 
@@ -233,7 +233,7 @@ Partial Public Class CorrispettiviWindow
             Try
                 ' If the lookup fails, the defaults set above stay.
                 t_corr = LeggiTabella("TA_TIPOCORRISPETTIVI", "WHERE TA_COD = " + _
-                                                       CSQL(wrk, CNV_STR_NULL_FILTER), "*", Nothing, Nothing)
+                                                       CSQL(wrk, ConvSQL.CHAR_CV), "*", Nothing, Nothing)
                 If Conv(t_corr.Item("TA_PROGRGEST"), VariantType.String) <> "" Then
                     TxtTabProgrGest.Text = Conv(t_corr.Item("TA_PROGRGEST"), VariantType.String)
                     If TxtTabProgrGest.Text <> "ZC" Then

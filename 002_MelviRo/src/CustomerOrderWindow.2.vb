@@ -374,7 +374,7 @@ Partial Public Class CustomerOrderWindow
         End If
 
         Me.Cursor = Cursors.Wait
-        Dim LUVS As New ClsB_BaseUC_Gruppi.SuperListViewWindow("Verifica Prezzi")
+        Dim LUVS As New ClsB_BaseUC_Gruppi.ListViewWindow("Verifica Prezzi")
         ClsObj.UCWPF_SLV_VerificaPrezziListini(LUVS.ListWiew1, Nothing)
         LUVS.ShowDialog()
 
@@ -397,7 +397,7 @@ Partial Public Class CustomerOrderWindow
         End If
 
         Me.Cursor = Cursors.Wait
-        Dim LUVS As New ClsB_BaseUC_Gruppi.SuperListViewWindow("")
+        Dim LUVS As New ClsB_BaseUC_Gruppi.ListViewWindow("")
         ClsObj.UCWPF_SLV_VerificaDisponibilitaXCliFor(IsCliente, CodCli, LUVS.ListWiew1, Nothing)
         LUVS.ShowDialog()
 

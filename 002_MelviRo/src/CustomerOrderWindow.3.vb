@@ -323,13 +323,13 @@ Partial Public Class CustomerOrderWindow
         If IsCliente = True Then
             ' The quantity is only raised, never lowered. With a minimum of 10, a typed 4 becomes
             ' 10, while 15 stays 15.
-            If Conv(wMagaRead.QTAMIN_FATTURABILE, vbSingle, "") > Conv(UC_Qta.TxtQta.Text, vbSingle, "") Then
-                UC_Qta.TxtQta.Text = wMagaRead.QTAMIN_FATTURABILE
+            If Conv(wMagaRead.QTAMIN_FATTURABILE, vbSingle, "") > Conv(UC_Qta.QuantityInput.Text, vbSingle, "") Then
+                UC_Qta.QuantityInput.Text = wMagaRead.QTAMIN_FATTURABILE
             End If
         Else
             'se acquisto verifico quantita minima di acquisto
-            If Conv(wMagaRead.QTAMIN_ACQUISTO, vbSingle, "") > Conv(UC_Qta.TxtQta.Text, vbSingle, "") Then
-                UC_Qta.TxtQta.Text = wMagaRead.QTAMIN_ACQUISTO
+            If Conv(wMagaRead.QTAMIN_ACQUISTO, vbSingle, "") > Conv(UC_Qta.QuantityInput.Text, vbSingle, "") Then
+                UC_Qta.QuantityInput.Text = wMagaRead.QTAMIN_ACQUISTO
             End If
         End If
 
@@ -365,7 +365,7 @@ Partial Public Class CustomerOrderWindow
         MyObj.Num_Es.Data = CDate(Conv(UC_NumDoc.DateDataDoc.DateValue, vbDate))
 
         Dim wPrezzi As GEA_Prezzi
-        wPrezzi = MyObj.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, vbString), "", Conv(UC_Qta.TxtQta.Text, vbSingle))
+        wPrezzi = MyObj.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, vbString), "", Conv(UC_Qta.QuantityInput.Text, vbSingle))
 
         ' A price of 0 leaves the controls as they are but still stores 0. After that, any
         ' positive price typed in counts as changed.

@@ -117,7 +117,7 @@ Partial Public Class CustomerOrderWindow
 
         UC_Documenti_Jolly1.SetControl(UC_Documenti_CliFor1)
 
-        SuperTextNomeFileCliFor.SetControl(UCWPF_SuperText.TypeOfText.File, "Nome File Cliente/Fornitore", GlobalFileType.None)
+        SuperTextNomeFileCliFor.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.File, "Nome File Cliente/Fornitore", GlobalFileType.None)
 
         ' Hidden for everyone except administrators, who see it read-only.
         PanelAmministratore.Visibility = Windows.Visibility.Collapsed
@@ -207,7 +207,7 @@ Partial Public Class CustomerOrderWindow
         If IsInsert = False Then PanelKey.IsEnabled = False
 
         ' Without form permission the popup's confirm button is hidden.
-        If Not ClsB_Base.Form.IsFormPermit(Me.Name, "", VerificaAccessoInElemento) Then
+        If Not ClsB_Base.Form.IsFormPermit(Me.Name, "", FormPermit_Verify.AllowEnter) Then
             UC_MenuBarPopup.BtnOK.Visibility = Windows.Visibility.Collapsed
         End If
 

@@ -170,7 +170,7 @@ Partial Public Class DdtRowWindow
             If Conv(Me.Riga.Prodotto.Art, VariantType.String, "") <> "" Then
                 Dim MsgTxt As String = Traduci("Il codice non è presente a magazzino", GlobalLanguage.I, True, True, False) & vbCrLf
                 MsgTxt &= Traduci("Inserire il nuovo articolo ?", GlobalLanguage.I, True, True, False) & vbCrLf
-                If GlobalF35.Wpf_MessageBox(MsgTxt, Me.Title, MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
+                If GlobalF35.Wpf_MessageBox(MsgTxt, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
                     Dim Art As New Maga(Me.Riga.Prodotto.Art, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
                     Art.Descri = Riga.Prodotto.DescrArt
                     ' The unit of measure is copied only when the row has one, so an empty value
@@ -291,7 +291,7 @@ Partial Public Class DdtRowWindow
         End If
 
         ' La QtaMin in fatturazione è settata
-        If Conv(MaRead.QTAMIN_FATTURABILE, VariantType.Single, "") > Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "") Then Me.UC_Qta.TxtQta.Text = MaRead.QTAMIN_FATTURABILE
+        If Conv(MaRead.QTAMIN_FATTURABILE, VariantType.Single, "") > Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, "") Then Me.UC_Qta.QuantityInput.Text = MaRead.QTAMIN_FATTURABILE
 
         ' Collega il controllo Qta a C+S
         SettaControlQta(Cod)
@@ -406,7 +406,7 @@ Partial Public Class DdtRowWindow
         DDT.Agente = Conv(Me.CodAgente, VariantType.String, "")
         DDT.Num_Es.Data = Conv(Me.DataDoc, VariantType.Date, "")
 
-        Dim PREZZI As GEA_Prezzi = DDT.LeggiListinoCompleto(Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, ""), Form.GetComboBox_Value(Me.ComboVariante, True), Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, ""), Nothing)
+        Dim PREZZI As GEA_Prezzi = DDT.LeggiListinoCompleto(Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, ""), Form.GetComboBox_Value(Me.ComboVariante, True), Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, ""), Nothing)
 
         ' A zero list price leaves the current price, discounts and commission percentages as they
         ' are.
@@ -511,7 +511,7 @@ Partial Public Class DdtRowWindow
             If Not Gea.GBL_IMBALLI Then Exit Sub
             Dim DocR As New Documenti_Riga
             DocR.Art = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
-            DocR.Qta.Qta = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
+            DocR.Qta.Qta = Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, "")
             DocR.ImpConai = 0
             DocR.TotContrConai = 0
             Dim Doc As New Documenti
@@ -530,8 +530,8 @@ Partial Public Class DdtRowWindow
         If Not GetGBL_SOTTOSCORTA() Then Exit Sub
         Dim Cod As String = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
         Dim Variante As String = Form.GetComboBox_Value(Me.ComboVariante, True)
-        Dim Qta As Single = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
-        Dim QtaTC As String = Conv(Me.UC_Qta.TxtQta_TC.Text, VariantType.String, "")
+        Dim Qta As Single = Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, "")
+        Dim QtaTC As String = Conv(Me.UC_Qta.SizeColorInput.Text, VariantType.String, "")
         Dim Maga As New Maga(Cod, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
         Maga.IsSottoScorta(Qta, QtaTC, Variante, Me.Magaz, True, True)
 
@@ -562,10 +562,10 @@ Partial Public Class DdtRowWindow
         Dim RicMatr As New RICMATR
         RicMatr.Owner = Me
         RicMatr.Magaz = Me.Magaz
-        RicMatr.CodCli = Me.CodCliFor
+        RicMatr.CustomerCode = Me.CodCliFor
         RicMatr.CodSedeOp = Me.CodSedeOp
         RicMatr.Causale = Me.Causale
-        RicMatr.CodArt = Me.LinkTableCodArt.TxtCod.Text
+        RicMatr.ArticleCode = Me.LinkTableCodArt.TxtCod.Text
         RicMatr.CodVar = Form.GetComboBox_Value(Me.ComboVariante, True)
         RicMatr.IsIntervento = Me.IsIntervento
         If RicMatr.ShowDialog Then
@@ -576,7 +576,7 @@ Partial Public Class DdtRowWindow
 
     Private Sub BtnMatricole_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim Qta As Single = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
+            Dim Qta As Single = Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, "")
             ' Serials are generated one per unit, so a positive quantity is required first.
             If Qta <= 0 Then
                 Global.ClsB_Base.Global.Messaggio("Inserire la quantità", "", True, False, False)
@@ -601,8 +601,8 @@ Partial Public Class DdtRowWindow
 
         Dim CodArt As String = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
         Dim Variante As String = Form.GetComboBox_Value(Me.ComboVariante, True)
-        Dim Qta As Single = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
-        Dim TC As String = Conv(Me.UC_Qta.TxtQta_TC.Text, VariantType.String, "")
+        Dim Qta As Single = Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, "")
+        Dim TC As String = Conv(Me.UC_Qta.SizeColorInput.Text, VariantType.String, "")
         Dim GeaQta As New GEA_Quantita
         GeaQta = Gea.GEAQTA_SetQta(GeaQta, Qta, TC)
 
@@ -652,7 +652,7 @@ Partial Public Class DdtRowWindow
             Accessorio.TEXTBOX_Accessori = Me.TextAccessori
             Accessorio.TEXTBOX_Note = Me.TxtNote
             Accessorio.TEXTBOX_Prezzo = Me.UC_Prezzo.TxtPrezzo
-            Accessorio.Qta_Padre = Conv(Me.UC_Qta.TxtQta.Text, VariantType.Single, "")
+            Accessorio.Qta_Padre = Conv(Me.UC_Qta.QuantityInput.Text, VariantType.Single, "")
             Accessorio.CodAgente = Me.CodAgente
             Accessorio.CodCliFor = Me.CodCliFor
             Accessorio.Valuta = Me.Valuta
@@ -666,7 +666,7 @@ Partial Public Class DdtRowWindow
     Private Sub BtnScorporo_Click(sender As Object, e As RoutedEventArgs) Handles BtnScorporo.Click
         Dim Msg As String = ""
         Msg &= Traduci("Si vuole scorporare l'IVA dal prezzo ?", GlobalLanguage.I, True, True, False)
-        If GlobalF35.Wpf_MessageBox(Msg, Me.Title, MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
+        If GlobalF35.Wpf_MessageBox(Msg, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
             Dim Art As String = Conv(Me.LinkTableCodArt.TxtCod.Text, VariantType.String, "")
             Dim Prez As GEA_Prezzi = Me.UC_Prezzo.Prezzo
             Dim Aliq As Single = Conv(Me.TextPercIVA.Text, VariantType.Single, "")
@@ -708,8 +708,8 @@ Partial Public Class DdtRowWindow
         Dim QtaGea As GEA_Quantita = Gea.CalcolaQtaFromPezziConf(Cod, Conv(TextCont1.Text, VariantType.Single, ""))
         ' A zero result means no conversion was found, and the current quantity is kept.
         If QtaGea.Qta <> 0 Then
-            Me.UC_Qta.TxtQta.Text = Conv(QtaGea.Qta, VariantType.String, "")
-            Me.UC_Qta.TxtQta_TC.Text = Conv(QtaGea.Qta_TC, VariantType.String, "")
+            Me.UC_Qta.QuantityInput.Text = Conv(QtaGea.Qta, VariantType.String, "")
+            Me.UC_Qta.SizeColorInput.Text = Conv(QtaGea.Qta_TC, VariantType.String, "")
         End If
     End Sub
 
@@ -739,7 +739,7 @@ Partial Public Class DdtRowWindow
         Dim Msg As String = ""
         Msg &= Traduci("Saranno associate", GlobalLanguage.I, True, True, False) & " " & CStr(NumRighe) & " " & Traduci("nuove attrezzature nella Scheda Cliente del CRM", GlobalLanguage.I, True, True, False) & vbCrLf
         Msg &= "Si vuole procedere ?"
-        If GlobalF35.Wpf_MessageBox(Msg, Me.Title, MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
+        If GlobalF35.Wpf_MessageBox(Msg, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) = System.Windows.Forms.DialogResult.Yes Then
             ' One CRM equipment record is saved per line of the serial number box, all for the
             ' same item and customer.
             For i As Integer = 1 To NumRighe

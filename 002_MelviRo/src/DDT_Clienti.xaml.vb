@@ -483,7 +483,7 @@ Partial Public Class DdtDocumentWindow
 
         ' The quantity is only ever raised to the minimum billable, never lowered. With a minimum
         ' of 5, a typed 2 becomes 5.
-        If Conv(MA.QTAMIN_FATTURABILE, VariantType.Single) > Conv(UC_Qta.TxtQta.Text, VariantType.Single) Then UC_Qta.TxtQta.Text = CStr(MA.QTAMIN_FATTURABILE)
+        If Conv(MA.QTAMIN_FATTURABILE, VariantType.Single) > Conv(UC_Qta.QuantityInput.Text, VariantType.Single) Then UC_Qta.QuantityInput.Text = CStr(MA.QTAMIN_FATTURABILE)
 
         SettaControlQta(Cod)
         UC_Qta.SetUnMis(MA.UnMis1)

@@ -25,7 +25,7 @@ Partial Public Class DdtDocumentWindow
         objBox.Agente = Conv(Form.GetComboBox_Value(UC_Documenti_DatiFatt1.Combo_Agente, True), VariantType.String, "")
         objBox.Num_Es.Data = Conv(UC_NumDoc.DateDataDoc.DateValue, VariantType.Date, "")
         Dim obj As GEA_Prezzi
-        obj = objBox.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), "", Conv(UC_Qta.TxtQta.Text, VariantType.Single, ""), Nothing)
+        obj = objBox.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), "", Conv(UC_Qta.QuantityInput.Text, VariantType.Single, ""), Nothing)
         ' A zero price leaves the price and commission fields as the user typed them, and
         ' commissions are not recomputed.
         If obj.Prezzo <> 0 Then

@@ -208,11 +208,9 @@ Public Class DdtInvoiceWindow
         xMsg = xMsg & Traduci("Selezionare i documenti da eliminare quindi richiamare la voce presente nel Menù 'Speciali' presente a Barra Comandi") & vbNewLine
         Call Messaggio(xMsg)
 
-        Dim xForm As New InvoiceListWindow(0)
-        ' The list is filtered on the current invoice date field. The invoices just generated
-        ' appear only if that date was not changed after generation.
-        xForm.SoloDataDoc = DateTimeDataFattura.DateValue
-        Call LanciaWindow(xForm)
+        ' The invoice list is BradaLio's window (FATT11); the current invoice date goes as its parameter.
+        ' The invoices just generated appear only if that date was not changed after generation.
+        Call ClsB_Base.Global.StartFormFromAssembly("BradaLio.DLL", "FATT11", Conv(DateTimeDataFattura.DateValue, VariantType.String, ""))
 
     End Sub
 

@@ -102,7 +102,7 @@ Partial Public Class InvoiceWindow
         AddHandler UC_Documenti_DatiFatt1.PagamChanged, AddressOf DatiFatt_PagamChanged
         AddHandler UC_Documenti_DatiFatt1.CodCliForFatChanged, AddressOf DatiFatt_CodCliforFatChanged
         PanelCodiceMAV.Visibility = Windows.Visibility.Hidden
-        UC_Documenti_DatiSped1.SetControl(UC_Documenti_CliFor1, )
+        UC_Documenti_DatiSped1.SetControl(UC_Documenti_CliFor1)
         AddHandler UC_Documenti_DatiSped1.CalcolaAspettoColliPeso, AddressOf CalcolaAspettoColliPeso
         UC_Documenti_Jolly1.SetControl(UC_Documenti_CliFor1)
 

@@ -391,8 +391,8 @@ Public Class InvoiceRowEditor
         '-----------------
         '   Controllo Qta min fatturabile
         '---------------------------------
-        If Conv(MA.QTAMIN_FATTURABILE, VariantType.Single) > Conv(UC_Qta.TxtQta.Text, VariantType.Single) Then
-            UC_Qta.TxtQta.Text = CStr(MA.QTAMIN_FATTURABILE)
+        If Conv(MA.QTAMIN_FATTURABILE, VariantType.Single) > Conv(UC_Qta.QuantityInput.Text, VariantType.Single) Then
+            UC_Qta.QuantityInput.Text = CStr(MA.QTAMIN_FATTURABILE)
         End If
 
         SettaControlQta(Cod)
@@ -528,7 +528,7 @@ Public Class InvoiceRowEditor
         Doc.Agente = Conv(CodAgente, VariantType.String)
         Doc.Num_Es.Data = Conv(DataDoc, VariantType.Date)
 
-        Dim pre As GEA_Prezzi = Doc.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), Form.GetComboBox_Value(ComboVariante, True), Conv(UC_Qta.TxtQta.Text, VariantType.Single), TxtNote)
+        Dim pre As GEA_Prezzi = Doc.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String), Form.GetComboBox_Value(ComboVariante, True), Conv(UC_Qta.QuantityInput.Text, VariantType.Single), TxtNote)
         '-----------------
         '  Aggiorna prezzi
         '-----------------
@@ -657,7 +657,7 @@ Public Class InvoiceRowEditor
 
                 Dim rigaConai As New Documenti_Riga()
                 rigaConai.Art = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
-                rigaConai.Qta.Qta = Conv(UC_Qta.TxtQta.Text, VariantType.Single)
+                rigaConai.Qta.Qta = Conv(UC_Qta.QuantityInput.Text, VariantType.Single)
 
                 ' Starts from zero so CalcolaConai works on a clean row.
                 rigaConai.ImpConai = 0.0
@@ -684,8 +684,8 @@ Public Class InvoiceRowEditor
 
         Dim CodArt As String = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
         Dim CodVar As String = Form.GetComboBox_Value(ComboVariante, True)
-        Dim Qta As Single = Conv(UC_Qta.TxtQta.Text, VariantType.Single)
-        Dim QtaTC As String = Conv(UC_Qta.TxtQta_TC.Text, VariantType.String)
+        Dim Qta As Single = Conv(UC_Qta.QuantityInput.Text, VariantType.Single)
+        Dim QtaTC As String = Conv(UC_Qta.SizeColorInput.Text, VariantType.String)
 
         Dim articolo As New Maga(CodArt)
         articolo.IsSottoScorta(Qta, QtaTC, CodVar, Magaz, )
@@ -791,10 +791,10 @@ Public Class InvoiceRowEditor
         Dim frm As New RICMATR()
         frm.Owner = Me
         frm.Magaz = Magaz
-        frm.CodCli = CodCliFor
+        frm.CustomerCode = CodCliFor
         frm.CodSedeOp = CodSedeOp
         frm.Causale = Causale
-        frm.CodArt = LinkTableCodArt.TxtCod.Text
+        frm.ArticleCode = LinkTableCodArt.TxtCod.Text
         frm.CodVar = Form.GetComboBox_Value(ComboVariante, True)
         If frm.ShowDialog() Then
             '-------------------------------------------
@@ -810,7 +810,7 @@ Public Class InvoiceRowEditor
             '---------------------------------
             'Recupero Quantita' e unita' di misura
             '----------------------------------
-            Dim Qta As Single = Conv(UC_Qta.TxtQta.Text, VariantType.Single)
+            Dim Qta As Single = Conv(UC_Qta.QuantityInput.Text, VariantType.Single)
 
             ' Generation needs a positive quantity, which also sets how many numbers are produced.
             If Qta <= 0 Then
@@ -832,8 +832,8 @@ Public Class InvoiceRowEditor
 
         Dim CodArt As String = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
         Dim CodVar As String = Form.GetComboBox_Value(Me.ComboVariante, True)
-        Dim Qta As Single = Conv(UC_Qta.TxtQta.Text, VariantType.Single)
-        Dim Qta_TC As String = Conv(UC_Qta.TxtQta_TC.Text, VariantType.String)
+        Dim Qta As Single = Conv(UC_Qta.QuantityInput.Text, VariantType.Single)
+        Dim Qta_TC As String = Conv(UC_Qta.SizeColorInput.Text, VariantType.String)
 
         Dim MyQta As New GEA_Quantita
         MyQta = Gea.GEAQTA_SetQta(MyQta, Qta, Qta_TC)
@@ -884,7 +884,7 @@ Public Class InvoiceRowEditor
             frm.TEXTBOX_Note = TxtNote
             frm.TEXTBOX_Prezzo = UC_Prezzo.TxtPrezzo
 
-            frm.Qta_Padre = Conv(UC_Qta.TxtQta.Text, VariantType.Single)
+            frm.Qta_Padre = Conv(UC_Qta.QuantityInput.Text, VariantType.Single)
 
             frm.CodAgente = CodAgente
             frm.CodCliFor = CodCliFor
@@ -911,8 +911,8 @@ Public Class InvoiceRowEditor
         ' A zero result means no conversion is available, and the quantity is left as it is.
         If Qta.Qta = 0 Then Exit Sub
 
-        UC_Qta.TxtQta.Text = Conv(Qta.Qta, VariantType.String)
-        UC_Qta.TxtQta_TC.Text = Conv(Qta.Qta_TC, VariantType.String)
+        UC_Qta.QuantityInput.Text = Conv(Qta.Qta, VariantType.String)
+        UC_Qta.SizeColorInput.Text = Conv(Qta.Qta_TC, VariantType.String)
     End Sub
 
 #End Region

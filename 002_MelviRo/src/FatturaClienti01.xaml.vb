@@ -117,7 +117,7 @@ Partial Public Class InvoiceWindow
         If M.Exist Then
             ' The quantity is only raised to the article's minimum billable quantity, never
             ' lowered.
-            If Conv(M.QTAMIN_FATTURABILE, VariantType.Single, "") > Conv(UC_Qta.TxtQta.Text, VariantType.Single, "") Then UC_Qta.TxtQta.Text = M.QTAMIN_FATTURABILE
+            If Conv(M.QTAMIN_FATTURABILE, VariantType.Single, "") > Conv(UC_Qta.QuantityInput.Text, VariantType.Single, "") Then UC_Qta.QuantityInput.Text = M.QTAMIN_FATTURABILE
             SettaControlQta(Cod)
             UC_Qta.SetUnMis(M.UnMis1)
             DoEvents()
@@ -144,7 +144,7 @@ Partial Public Class InvoiceWindow
         listino.Num_Es.Data = Conv(UC_NumDoc.DateDataDoc.DateValue, VariantType.Date, "")
 
         Dim Prezzo As GEA_Prezzi
-        Prezzo = listino.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), "", Conv(UC_Qta.TxtQta.Text, VariantType.Single, ""), UC_MenuBar.LabelEstr)
+        Prezzo = listino.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), "", Conv(UC_Qta.QuantityInput.Text, VariantType.Single, ""), UC_MenuBar.LabelEstr)
         ' The price and commission fields are overwritten only when a price was found, but
         ' wPrezzoLetto is always updated, to 0 when none was found.
         If Prezzo.Prezzo <> 0 Then

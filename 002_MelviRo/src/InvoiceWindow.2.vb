@@ -246,7 +246,7 @@ Partial Public Class InvoiceWindow
         wMA_DescrArt = ""
         _articleQuantity = 1
         Try
-            Dim MyRow As Data.DataRowView = DirectCast(UC_ListWiewRighe.ListView1.SelectedItem, Data.DataRowView)
+            Dim MyRow As System.Data.DataRowView = DirectCast(UC_ListWiewRighe.ListView1.SelectedItem, System.Data.DataRowView)
 
             _articleCode = Conv(MyRow.Item("DF_ART"), VariantType.String, "")
             wMA_DescrArt = Conv(MyRow.Item("DF_DESCRART"), VariantType.String, "")
@@ -321,7 +321,7 @@ Partial Public Class InvoiceWindow
         Else
             Try
                 Dim Cont As Integer = -1
-                For Each it As Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems
+                For Each it As System.Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems
                     ' DoEvents keeps the window responsive while the loop runs.
                     ClsB_Base.Form.DoEvents()
                     Cont += 1
@@ -357,9 +357,9 @@ Partial Public Class InvoiceWindow
                 Exit Sub
             Else
                 Try
-                    Dim MyRow As Data.DataRowView = DirectCast(UC_ListWiewRighe.ListView1.SelectedItem, Data.DataRowView)
+                    Dim MyRow As System.Data.DataRowView = DirectCast(UC_ListWiewRighe.ListView1.SelectedItem, System.Data.DataRowView)
 
-                    For Each it As Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems
+                    For Each it As System.Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems
                         MyRow = it
                         ClsB_Base.Form.DoEvents()
 

@@ -180,8 +180,8 @@ Public Class MAGA02DT_WPF
             Dim CodVar As String = Form.GetComboBox_Value(ComboVariante, True)
 
 
-            Dim Giacenza As Single = Conv(UC_QtaScar.TxtQta.Text, VariantType.Single)
-            Dim GiacenzaTC As String = Conv(UC_QtaScar.TxtQta_TC.Text, VariantType.String)
+            Dim Giacenza As Single = Conv(UC_QtaScar.QuantityInput.Text, VariantType.Single)
+            Dim GiacenzaTC As String = Conv(UC_QtaScar.SizeColorInput.Text, VariantType.String)
 
             ' Only a positive unloading quantity is checked; loading never triggers the warning.
             If Giacenza > 0 Then
@@ -203,8 +203,8 @@ Public Class MAGA02DT_WPF
         FF.Owner = Me
 
         FF.Magaz = Magaz
-        FF.CodCli = ""
-        FF.CodArt = LinkTableCodArt.TxtCod.Text
+        FF.CustomerCode = ""
+        FF.ArticleCode = LinkTableCodArt.TxtCod.Text
         FF.CodVar = Form.GetComboBox_Value(ComboVariante, True)
 
 
@@ -226,8 +226,8 @@ Public Class MAGA02DT_WPF
 
             ' The loading quantity is used first; the unloading one only when loading is 0 or
             ' less.
-            Dim Q As Single = Conv(UC_QtaCar.TxtQta.Text, VariantType.Single)
-            If Q <= 0 Then Q = Conv(UC_QtaScar.TxtQta.Text, VariantType.Single)
+            Dim Q As Single = Conv(UC_QtaCar.QuantityInput.Text, VariantType.Single)
+            If Q <= 0 Then Q = Conv(UC_QtaScar.QuantityInput.Text, VariantType.Single)
             If Q <= 0 Then
                 Messaggio("Inserire la quantità", "", True, False, False)
                 Exit Sub
@@ -253,13 +253,13 @@ Public Class MAGA02DT_WPF
 
         Dim CodArt As String = Conv(LinkTableCodArt.TxtCod.Text, VariantType.String)
         Dim CodVar As String = Form.GetComboBox_Value(ComboVariante, True)
-        Dim Q As Single = Conv(UC_QtaCar.TxtQta.Text, VariantType.Single)
-        Dim TC As String = Conv(UC_QtaCar.TxtQta_TC.Text, VariantType.String)
+        Dim Q As Single = Conv(UC_QtaCar.QuantityInput.Text, VariantType.Single)
+        Dim TC As String = Conv(UC_QtaCar.SizeColorInput.Text, VariantType.String)
         ' The unit text is switched together with the quantity, so value and unit always come from
         ' the same control.
         If Q = 0 Then
-            Q = Conv(UC_QtaScar.TxtQta.Text, VariantType.Single)
-            TC = Conv(UC_QtaScar.TxtQta_TC.Text, VariantType.String)
+            Q = Conv(UC_QtaScar.QuantityInput.Text, VariantType.Single)
+            TC = Conv(UC_QtaScar.SizeColorInput.Text, VariantType.String)
         End If
 
 

@@ -199,6 +199,10 @@ Public Class MelviRo
                 Dim F As New RentManagementWindow(Parameters, NewRecord)
                 If F.ShowDialog = True Then Return ReturnForm
 
+            Case "FATT11"
+                ' The customer-invoice list is BradaLio's window.
+                Return StartFormFromAssembly("BradaLio.DLL", "FATT11", Parameters)
+
             Case Else
                 Execute_AddInModule_MostraMessaggio = False
                 Dim W_Command As New Global_AddInModule_Command

@@ -388,10 +388,10 @@ Public Class OrderLineWindow
             If Gea.Profili_GestisciSoloClienteDiRiferimento() <> "" Then
                 LinkTableCodArt.TxtDesc.IsEnabled = False
                 UC_Qta.ComboUnMis.IsEnabled = False
-                UC_QtaCons.TxtQta.IsEnabled = False
-                UC_QtaLan.TxtQta.IsEnabled = False
-                UC_QtaPro.TxtQta.IsEnabled = False
-                UC_QtaImp.TxtQta.IsEnabled = False
+                UC_QtaCons.QuantityInput.IsEnabled = False
+                UC_QtaLan.QuantityInput.IsEnabled = False
+                UC_QtaPro.QuantityInput.IsEnabled = False
+                UC_QtaImp.QuantityInput.IsEnabled = False
                 PanelIVA.IsEnabled = False
             End If
         End If
@@ -427,10 +427,10 @@ Public Class OrderLineWindow
 
         If IsCliente = True Then
             'vendita 
-            If Conv(MA.QTAMIN_FATTURABILE, VariantType.Single, "") > Conv(UC_Qta.TxtQta.Text, VariantType.Single, "") Then UC_Qta.TxtQta.Text = MA.QTAMIN_FATTURABILE
+            If Conv(MA.QTAMIN_FATTURABILE, VariantType.Single, "") > Conv(UC_Qta.QuantityInput.Text, VariantType.Single, "") Then UC_Qta.QuantityInput.Text = MA.QTAMIN_FATTURABILE
         Else
             'acquisto
-            If Conv(MA.QTAMIN_ACQUISTO, VariantType.Single, "") > Conv(UC_Qta.TxtQta.Text, VariantType.Single, "") Then UC_Qta.TxtQta.Text = MA.QTAMIN_ACQUISTO
+            If Conv(MA.QTAMIN_ACQUISTO, VariantType.Single, "") > Conv(UC_Qta.QuantityInput.Text, VariantType.Single, "") Then UC_Qta.QuantityInput.Text = MA.QTAMIN_ACQUISTO
         End If
 
         SettaControlQta(Cod)
@@ -588,7 +588,7 @@ Public Class OrderLineWindow
         P = LS.LeggiListinoCompleto( _
             Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), _
             Form.GetComboBox_Value(ComboVariante, True), _
-            Conv(UC_Qta.TxtQta.Text, VariantType.Single, ""), _
+            Conv(UC_Qta.QuantityInput.Text, VariantType.Single, ""), _
             Nothing _
             )
 
@@ -734,14 +734,14 @@ Public Class OrderLineWindow
         ' exceed the order.
         If Q.Qta > 0 Then
             UC_QtaRim.Quantita = Q
-            UC_QtaRim.TxtQta.Foreground = Brushes.Red
+            UC_QtaRim.QuantityInput.Foreground = Brushes.Red
         Else
             UC_QtaRim.Quantita = Gea.GEAQTA_SetQta(UC_QtaRim.Quantita, 0, "")
-            UC_QtaRim.TxtQta.Foreground = Brushes.Green
+            UC_QtaRim.QuantityInput.Foreground = Brushes.Green
         End If
 
         ' The remaining quantity is always derived, never typed.
-        UC_QtaRim.TxtQta.IsEnabled = False
+        UC_QtaRim.QuantityInput.IsEnabled = False
 
     End Sub
 
@@ -843,7 +843,7 @@ Public Class OrderLineWindow
             FORM.TEXTBOX_Accessori = TextAccessori
             FORM.TEXTBOX_Note = TxtNote
             FORM.TEXTBOX_Prezzo = UC_Prezzo.TxtPrezzo
-            FORM.Qta_Padre = Conv(UC_Qta.TxtQta.Text, VariantType.Single, "")
+            FORM.Qta_Padre = Conv(UC_Qta.QuantityInput.Text, VariantType.Single, "")
             FORM.CodAgente = CodAgente
             FORM.CodCliFor = CodCliFor
             FORM.Valuta = Valuta
@@ -878,8 +878,8 @@ Public Class OrderLineWindow
         Dim RETURN_GEA_Q As GEA_Quantita = Gea.CalcolaQtaFromPezziConf(CodArt, Conv(TextCont1.Text, VariantType.Single, ""))
         ' A zero result from the container conversion leaves the quantity unchanged.
         If RETURN_GEA_Q.Qta <> 0 Then
-            UC_Qta.TxtQta.Text = Conv(RETURN_GEA_Q.Qta, VariantType.String, "")
-            UC_Qta.TxtQta_TC.Text = Conv(RETURN_GEA_Q.Qta_TC, VariantType.String, "")
+            UC_Qta.QuantityInput.Text = Conv(RETURN_GEA_Q.Qta, VariantType.String, "")
+            UC_Qta.SizeColorInput.Text = Conv(RETURN_GEA_Q.Qta_TC, VariantType.String, "")
         End If
     End Sub
 
