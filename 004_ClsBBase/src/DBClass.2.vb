@@ -636,6 +636,13 @@ SkipCN:
         Close_AllObject()
     End Sub
 
+    ''' <summary>
+    ''' Releases what the record holds (its reader, command and connection), as Close does.
+    ''' </summary>
+    Public Sub Dispose()
+        Close()
+    End Sub
+
     Protected Overridable Sub Close_AllObject()
     End Sub
 

@@ -76,6 +76,15 @@ Public Class Errore
         Return ErrB
     End Function
 
+    ' The WPF window stands apart, so that errors are reported where WPF is missing.
+    Private Function UnExpectedError_MasterWindowName() As String
+        Dim ApplicationStr As String = ""
+        If Not IsNothing(GlobalF35.WPF_MASTER_WINDOW) Then
+            ApplicationStr = GlobalF35.WPF_MASTER_WINDOW.Name
+        End If
+        Return ApplicationStr
+    End Function
+
     ''' <summary>
     ''' Always returns ErrorInt, even when building, showing or logging the message fails, so
     ''' callers can return its result directly.
@@ -90,9 +99,7 @@ Public Class Errore
             ' Reading the window name has its own Try so that a failure leaves ApplicationStr
             ' empty instead of aborting the report.
             Try
-                If Not IsNothing(GlobalF35.WPF_MASTER_WINDOW) Then
-                    ApplicationStr = GlobalF35.WPF_MASTER_WINDOW.Name
-                End If
+                ApplicationStr = UnExpectedError_MasterWindowName()
             Catch ex As Exception
             End Try
 

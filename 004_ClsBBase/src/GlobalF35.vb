@@ -1477,6 +1477,29 @@ Public Module GlobalF35
     End Sub
 
     ''' <summary>
+    ''' For the TextChanged of a numeric TextBox: keeps only digits, '.', ',' and '-', and only the
+    ''' first comma, as Wpf_TextBox_EventoKeyUp_BLOCNUM_PUNTO does on KeyUp. E.g. "1a2,3,4" becomes
+    ''' "12,34"; the caret moves back by the characters removed.
+    ''' </summary>
+    Public Sub Wpf_FormattaTextBox_Numerico(ByVal Txt As Controls.TextBox)
+        Dim S1 As String = Txt.Text
+        Dim S2 As String = ""
+        For i As Integer = 1 To Len(S1)
+            Select Case Mid(S1, i, 1)
+                Case "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", ".", ",", "-"
+                    S2 = S2 + Mid(S1, i, 1)
+            End Select
+        Next
+        Dim P1 As Integer = InStr(S2, ",")
+        If P1 > 0 Then S2 = Mid(S2, 1, P1) + Mid(S2, P1 + 1).Replace(",", "")
+        If S1 <> S2 Then
+            Dim position As Integer = Txt.SelectionStart
+            Txt.Text = S2
+            Txt.Select(Math.Max(0, position - (Len(S1) - Len(S2))), 0)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Returns Nothing for a missing file or any load error. A width or height of 0 leaves that
     ''' dimension automatic. The path must be absolute, because new Uri(NomeFile) rejects relative
     ''' paths.

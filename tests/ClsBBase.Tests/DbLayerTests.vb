@@ -49,6 +49,13 @@ Public Class ArticoloProva
         Salva_Start(True, Nothing, Nothing)
         Return Salva_Stop(DBCLASS_ULTERR)
     End Function
+
+    Public Function SalvaRighe(ByVal Righe As Collection) As Integer
+        Dim Chiavi As New Collection
+        Chiavi.Add(New Cls_ListFields With {.FieldName = "RG_COD", .FieldObject = _Cod})
+        Chiavi.Add(New Cls_ListFields With {.FieldName = "RG_PROGR", .FieldObject = "*PROGR*"})
+        Return WriteRecordsDetails(Righe, Nothing, Chiavi, "T_RIGHE", "WHERE RG_COD = " & DBFunct.CSQL(_Cod, ConvSQL.CHAR_CV))
+    End Function
 End Class
 
 Public Class RigaProva
@@ -163,6 +170,26 @@ Public Class DbLayerTests
         Assert.Contains("errore n.211", Testo)
         Assert.Contains("Lettura prova Query failed : SELECT * FROM T_NESSUNA", Testo)
         Assert.Contains("errore n.213", Testo)
+    End Sub
+
+    <Fact>
+    Public Sub WriteRecordsDetails_WritesTheRowsOrReportsTheCommandsThatFailed()
+        DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_RIGHE")
+        DBFunct.ExecuteSQL("CREATE TABLE T_RIGHE (RG_COD VARCHAR(20), RG_PROGR INT, RG_DESCRI VARCHAR(20), RG_QTA DOUBLE)")
+        Dim Righe As New Collection
+        Righe.Add(New RigaProva With {.Descri = "a", .Qta = 1})
+        Righe.Add(New RigaProva With {.Descri = "b", .Qta = 2})
+        Dim A As New ArticoloProva("R1")
+        Assert.Equal(0, A.SalvaRighe(Righe))
+        Assert.Equal(2.0, CDbl(DBFunct.LeggiTabella("T_RIGHE", "WHERE RG_COD = 'R1' AND RG_PROGR = 2", "RG_QTA")))
+
+        ' A column the table lacks: the save fails and the error report (no window) logs the commands tried
+        DBFunct.ExecuteSQL("ALTER TABLE T_RIGHE DROP COLUMN RG_QTA")
+        Dim LogFile As String = System.IO.Path.Combine(GetPath_Log("PROVA"), "ErrorLog_" & ConvD_AAAAMMGG(Now.Date) & ".txt")
+        Dim Prima As Integer = If(File.Exists(LogFile), File.ReadAllText(LogFile).Length, 0)
+        Assert.Equal(272, A.SalvaRighe(Righe))
+        Assert.Contains("Errore in scrittura sulla riga di dettaglio", A.ValidateError_ForService)
+        Assert.Contains("I comandi che si è tentato di eseguire sono : " & vbCrLf & vbCrLf & "INSERT INTO T_RIGHE (RG_COD, RG_PROGR, RG_DESCRI, RG_QTA) VALUES ('R1', 1, 'a', 1)", File.ReadAllText(LogFile).Substring(Prima))
     End Sub
 
     <Fact>
