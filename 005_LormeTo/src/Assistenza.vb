@@ -13,7 +13,7 @@ Public Class Assistenza
     ''' The record is read only when CliFor is not empty. With an empty customer the object keeps
     ''' its defaults and can be used for a new contract.
     ''' </summary>
-    Public Sub New(ByVal Key As Assistenza_Chiave, Optional ByVal ClsFather As ClsB_Base.DBClass = Nothing)
+    Public Sub New(Optional ByVal Key As Assistenza_Chiave = Nothing, Optional ByVal ClsFather As ClsB_Base.DBClass = Nothing)
 
         If ClsFather IsNot Nothing Then
             Me.SetTransactionObject(ClsFather)

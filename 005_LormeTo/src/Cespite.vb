@@ -74,8 +74,8 @@ Public Class Cespite
                    Optional ByVal ListViewWpf_Anag_Variazioni As Object = Nothing)
         MyBase.SetPropertiesDefault()
         If GBL_TABE00_GESTWND = True Then
-            WindowGestione_DLL = "RentaRen.dll"
-            WindowGestione_Nome = "CESP01_WPF"
+            WindowGestione_DLL = "SelnoMex.DLL"
+            WindowGestione_Nome = "CESP01"
             WindowGestione_SoloCampiInGriglia = New String() {"CE_COD", "CE_DESCRI"}
             WindowGestione_OrderByGriglia = "CE_COD"
         End If
@@ -92,7 +92,9 @@ Public Class Cespite
         ' Without LoadDetails, Ammortamentis and Variazionis stay empty, and every value
         ' calculation treats the asset as having no rows.
         If LoadDetails = True Then
-            Load_Details(ListViewWpf_Anag_Ammortamenti, ListViewWpf_Anag_Variazioni)
+            Me.LoadAmmortamenti()
+            Me.LoadVariazioni()
+            If ListViewWpf_Anag_Ammortamenti IsNot Nothing Or ListViewWpf_Anag_Variazioni IsNot Nothing Then Load_Details_ListView(ListViewWpf_Anag_Ammortamenti, ListViewWpf_Anag_Variazioni)
         End If
     End Sub
     <CLSCompliant(False)>
@@ -100,7 +102,10 @@ Public Class Cespite
                             Optional ByVal ListViewWpf_Anag_Variazioni As Object = Nothing)
         Me.LoadAmmortamenti()
         Me.LoadVariazioni()
-
+        Load_Details_ListView(ListViewWpf_Anag_Ammortamenti, ListViewWpf_Anag_Variazioni)
+    End Sub
+    ''' <summary>Shows the loaded rows in the list views given (apart, so that loading without a view needs no WPF type).</summary>
+    Private Sub Load_Details_ListView(ByVal ListViewWpf_Anag_Ammortamenti As ClsB_BaseUC.UCWPF_SuperListView, ByVal ListViewWpf_Anag_Variazioni As Object)
         If ListViewWpf_Anag_Ammortamenti Is Nothing = False Then
             Me.Anag_Ammortamenti_LV = ListViewWpf_Anag_Ammortamenti
             Me.RefreshListView_Ammortamenti(False, False)

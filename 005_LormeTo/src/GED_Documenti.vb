@@ -68,22 +68,22 @@ Public Class GED_Documenti
 #Region "Procedure e Funzioni Protected/Private della classe "
 
     Protected Overrides Sub TrattaListaChiavi(ByVal TIPO As DBClass.TipoTrattaCampi)
-        MyBase.TrattaCampi(TIPO, ListPrimaryKeys, "GED_TIPODOC", _Chiave.TipoDoc, 5, "Tipo Documento")
-        MyBase.TrattaCampi(TIPO, ListPrimaryKeys, "GED_NOMEFILE", _Chiave.NomeFile, 90, "Nome File")
+        MyBase.TrattaCampi(TIPO, ListPrimaryKeys, "GED_TIPODOC", _Chiave.TipoDoc, , 5, "Tipo Documento")
+        MyBase.TrattaCampi(TIPO, ListPrimaryKeys, "GED_NOMEFILE", _Chiave.NomeFile, , 90, "Nome File")
     End Sub
 
     Protected Overrides Sub TrattaListaCampi(ByVal TIPO As DBClass.TipoTrattaCampi)
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_TIPO", NumDoc.Serie, 1, "Serie")
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_NUMERO", NumDoc.Numero, 10, "Numero Documento")
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_TIPOEXT", NumDoc.Ext, 50, "Estensione")
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_DATADOC", NumDoc.Data, 10, "Data Documento", , , , , , Now)
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_CLIFOR", CliFor, 5, "Cod.Mitt./Dest.")
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_TIPO", NumDoc.Serie, , 1, "Serie")
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_NUMERO", NumDoc.Numero, , 10, "Numero Documento")
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_TIPOEXT", NumDoc.Ext, , 50, "Estensione")
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_DATADOC", NumDoc.Data, Now, 10, "Data Documento")
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_CLIFOR", CliFor, , 5, "Cod.Mitt./Dest.")
         ' The name comes from AN_ANAG through the join on GED_CLIFOR = AN_COD in ComponiFromJoin.
-        MyBase.TrattaCampi(TIPO, ListFields, "AN_RAGSOC", CliFor_Desc, 30, "Mittente/Destinatario", "AN_ANAG", , True)
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_ATTIVO", Attivo, 10, "Attivo")
-        MyBase.TrattaCampi(TIPO, ListFields, "GED_NOTE", Note, 32000, "Note")
+        MyBase.TrattaCampi(TIPO, ListFields, "AN_RAGSOC", CliFor_Desc, , 30, "Mittente/Destinatario", "AN_ANAG", , True)
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_ATTIVO", Attivo, , 10, "Attivo")
+        MyBase.TrattaCampi(TIPO, ListFields, "GED_NOTE", Note, , 32000, "Note")
         MyBase.TrattaCampi(TIPO, ListFields, "GED_OPERATORE", Operatore)
-        MyBase.TrattaCampi(TIPO, ListFields, "DATAULTMOD", DataUltMod, 10, "Data Ult.Mod.", , , , , , Now)
+        MyBase.TrattaCampi(TIPO, ListFields, "DATAULTMOD", DataUltMod, Now, 10, "Data Ult.Mod.")
     End Sub
 
     Public Overrides Function ComponiFromJoin() As String

@@ -663,6 +663,29 @@ Partial Public Module Gea
             ChiudiConnection(CN)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Instalments of a payment "as agreed" (IsPagamentoComeConvenuto): one per line "date;amount" of
+    ''' the free text (the layout of Documenti_Scadenze_RigheSuTesto); a line without amount takes what
+    ''' is left of TotDaPagare. With no line the payment's own terms give them from DataDoc, with the
+    ''' months the customer skips.
+    ''' </summary>
+    Public Function GeneraCollectionScadenze(ByVal Pagam As String, ByVal TestoScadenze As String, ByVal TotDaPagare As Double, ByVal DataDoc As Date, ByVal CliFor As String) As Collection
+        Dim Coll As New Collection
+        Dim Resto As Double = TotDaPagare
+        For Each Riga As String In ConvMemoToArrayList(Conv(TestoScadenze, VariantType.String, ""))
+            If Trim(Riga) = "" Then Exit For
+            Dim S As Scadenze
+            S.DataScad = Conv(GetValueFromColumn(Riga, 1, ";"), VariantType.Date, "")
+            S.ImpRata = Conv(GetValueFromColumn(Riga, 2, ";"), VariantType.Double, "")
+            If S.ImpRata = 0 Then S.ImpRata = Resto
+            Resto = Arrotonda(Resto - S.ImpRata, GBL_ARROTONDAMENTO_EURO)
+            Coll.Add(S)
+        Next
+        If Coll.Count > 0 Then Return Coll
+        Dim An As Anag = GetAnag(CliFor)
+        Return GetPagam(Pagam).CalcolaScadenze(TotDaPagare, DataDoc, An.SPSCADAGO, An.SPSCADDIC)
+    End Function
 #End Region
 
 #Region " Blob "

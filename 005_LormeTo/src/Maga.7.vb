@@ -80,7 +80,7 @@ Partial Public Class Maga
   ''' adds neither.
   ''' </summary>
   <CLSCompliant(False)>
-   Public Sub UCWPF_SLV_DistintaBaseValorizzata(ByVal ListView1 As UCWPF_SuperListView, ByRef DT As DataTable, ByVal MaxLiv As Integer, Optional ByVal TIPOESTR As Integer = 0)
+   Public Sub UCWPF_SLV_DistintaBaseValorizzata(ByVal ListView1 As UCWPF_SuperListView, Optional ByRef DT As DataTable = Nothing, Optional ByVal MaxLiv As Integer = 1, Optional ByVal TIPOESTR As Integer = 0)
     Dim ssql As String = ""
 
     ssql = ssql & "SELECT * FROM " & Table_Details_DistintaBase

@@ -674,7 +674,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
                 Me.TrattaDettagliCampi(TIPO, Me.ListFields_Details,
                                                       "MM_DATAMOV", Me.DataMov, Now, 10,
                                                            "Data Movimento",
-                                           ,
+                                           , ,
                                                    False,
                                                    True
                                      )
@@ -788,7 +788,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
                                           ,
                                           ,
                                           False,
-                                          False,
+                                          False, ,
                                          [Global].GetGBL_FORMAT_DOUBLE_S
                                      )
                 Me.TrattaDettagliCampi(TIPO, Me.ListFields_Details,

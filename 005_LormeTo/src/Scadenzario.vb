@@ -67,7 +67,7 @@ Partial Public Class Scadenzario
         Return _Chiave
     End Function
 
-    Public Sub New(ByVal Key As Scadenzario_Chiave, Optional ByVal ClsFather As DBClass = Nothing)
+    Public Sub New(Optional ByVal Key As Scadenzario_Chiave = Nothing, Optional ByVal ClsFather As DBClass = Nothing)
         If Not (ClsFather Is Nothing) Then
             ' Done first, before any read below.
             SetTransactionObject(ClsFather)

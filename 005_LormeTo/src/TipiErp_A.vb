@@ -21,6 +21,8 @@ Public Enum GEA_SetLinkTable As Integer
     RentObj = 24
     Cespiti = 25
     PianoCEE = 39
+    Nessuno = Anag      ' any registry entry (customer, supplier, warehouse): no restriction on its kind
+    SoloClifor = Anag   ' customers and suppliers
 End Enum
 
 ''' <summary>How the commissions of a period are grouped.</summary>

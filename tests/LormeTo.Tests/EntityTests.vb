@@ -126,4 +126,22 @@ Public Class EntityTests
         Assert.False(New DDTClienti(D.Numero).Fatturata)
     End Sub
 
+    <Fact>
+    Public Sub StockMovement_LinesAreSaved()
+        TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO, TA_SCARICO) VALUES ('CA', 'Carico', 1, 0)")
+        Dim M As New MovimentoMagazzino
+        M.Causale = "CA"
+        M.DataMov = New Date(2026, 2, 10)
+        M.MagazDest = "M1"
+        Dim R As New MovimentiMagazzino_Riga
+        R.SetDefault()
+        R.Art = "VM8"
+        R.QtaCar.Qta = 5
+        R.CostoUnitario = 2.5
+        M.MovimentiMagazzino_Righe.Add(R)
+        Assert.Equal(0, M.Salva(True, Nothing, Nothing, 0, True))
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT MM_QTACAR FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_MAGAZ = 'M1' AND MM_CODART = 'VM8'", M.Numero)))
+        Assert.Equal(New Date(2026, 2, 10), Convert.ToDateTime(TestDb.Scalar("SELECT MM_DATAMOV FROM MM_MOV WHERE MM_NUMERO = @p0", M.Numero)))
+    End Sub
+
 End Class
