@@ -5,6 +5,177 @@ Partial Public Class FatturaFornitore
     Inherits Documenti
 
     ''' <summary>
+    ''' Purchase statistics into the list view: the supplier invoice rows of the period (gifts left
+    ''' out, credit notes subtracted), one line per article, supplier, zone, type, family, category,
+    ''' month or year as GroupBy says (its translated label), with the commercial summary (last year,
+    ''' last month, previous year...) and the last twelve months when asked. A new run of the window
+    ''' (its ProcessNumber) stops the one in progress.
+    ''' </summary>
+    <CLSCompliant(False)>
+    Public Sub UCWPF_SLV_Statistiche_Acquisti(ByVal UC_ListWiew As UCWPF_SuperListView, ByVal TipoFattura As String, ByVal DaData As Date, ByVal AData As Date, ByVal GroupBy As String, Optional ByVal CodFor As String = "", Optional ByVal CodArt As String = "", Optional ByVal Zona As String = "", Optional ByVal Tipologia As String = "", Optional ByVal TipoArt As String = "", Optional ByVal Famiglia As String = "", Optional ByVal Categoria As String = "", Optional ByVal StatPerQta As Boolean = False, Optional ByVal RiepilogoCommerciale As Boolean = False, Optional ByVal RiepilogoPerMese As Boolean = False, Optional ByVal ComandoSql As String = "", Optional ByVal Window As Object = Nothing)
+        Try
+            Dim InternalCounter As Integer = 0
+            If Window IsNot Nothing Then
+                Try
+                    InternalCounter = Window.ProcessNumber
+                Catch ex As Exception
+                End Try
+            End If
+
+            Dim CampoGruppo As String = ""
+            Dim P_JOIN_FOR As Boolean = False
+            Dim P_JOIN_ART As Boolean = False
+            Select Case GroupBy
+                Case [Global].Traduci("Fornitore")
+                    CampoGruppo = Table & ".TF_FORN" : P_JOIN_FOR = True
+                Case [Global].Traduci("Zona")
+                    CampoGruppo = "AN_ANAG.AN_ZONA" : P_JOIN_FOR = True
+                Case [Global].Traduci("Tipologia")
+                    CampoGruppo = "AN_ANAG.AN_TIPOLOGIA" : P_JOIN_FOR = True
+                Case [Global].Traduci("Tipo Articolo")
+                    CampoGruppo = "MA_ANAG.MA_TIPO" : P_JOIN_ART = True
+                Case [Global].Traduci("Famiglia")
+                    CampoGruppo = "MA_ANAG.MA_FAMIGLIA" : P_JOIN_ART = True
+                Case [Global].Traduci("Categoria")
+                    CampoGruppo = "MA_ANAG.MA_CATEG" : P_JOIN_ART = True
+                Case [Global].Traduci("Mese"), [Global].Traduci("Anno")
+                    CampoGruppo = Table & ".TF_DATAFAT_ES"
+                Case Else
+                    CampoGruppo = Table_Details_Righe & ".DF_ART"
+            End Select
+            If Zona <> "" Or Tipologia <> "" Then P_JOIN_FOR = True
+            If TipoArt <> "" Or Famiglia <> "" Or Categoria <> "" Then P_JOIN_ART = True
+
+            Dim P_SELECT As String = "SELECT " & CampoGruppo & " AS GRUPPO, "
+            If P_JOIN_FOR Then P_SELECT += "AN_ANAG.AN_RAGSOC, "
+            P_SELECT += Table_Details_Righe & ".DF_DESCRART, "
+            P_SELECT += Table_Details_Righe & ".DF_QTA, "
+            P_SELECT += Table_Details_Righe & ".DF_PREZZO, "
+            P_SELECT += Table_Details_Righe & ".DF_SC1, "
+            P_SELECT += Table_Details_Righe & ".DF_SC2, "
+            P_SELECT += Table_Details_Righe & ".DF_SC3, "
+            P_SELECT += Table & ".TF_DATAFAT_ES, "
+            P_SELECT += Table & ".TF_TIPO "
+
+            Dim P_SELECT_FROM As String = DBCreaJoin(Table_Details_Righe, Table, Table_Details_Righe & ".DF_NUMERO = " & Table & ".TF_NUMERO")
+            If P_JOIN_ART Then P_SELECT_FROM = DBCreaJoin(P_SELECT_FROM, "MA_ANAG", Table_Details_Righe & ".DF_ART = MA_ANAG.MA_COD")
+            If P_JOIN_FOR Then P_SELECT_FROM = DBCreaJoin(P_SELECT_FROM, "AN_ANAG", Table & ".TF_FORN = AN_ANAG.AN_COD")
+            P_SELECT += "FROM " & P_SELECT_FROM
+
+            P_SELECT += " WHERE (TF_DATAFAT_ES BETWEEN " & CSQL([Global].Conv(DaData, VariantType.Date), ConvSQL.Data)
+            P_SELECT += " AND " & CSQL([Global].Conv(AData, VariantType.Date), ConvSQL.Data) & ")"
+            ' Solo quelli NON OMAGGIO
+            P_SELECT += " AND " & Table_Details_Righe & ".DF_OMAGGIO <> " & CSQL(True, ConvSQL.Booleano)
+            If TipoFattura <> "" Then P_SELECT += " AND " & Table & ".TF_TIPO = " & CSQL(TipoFattura, ConvSQL.Stringa)
+            If CodFor <> "" Then P_SELECT += " AND " & Table & ".TF_FORN = " & CSQL(CodFor, ConvSQL.Stringa)
+            If CodArt <> "" Then P_SELECT += " AND " & Table_Details_Righe & ".DF_ART = " & CSQL(CodArt, ConvSQL.Stringa)
+            If Zona <> "" Then P_SELECT += " AND AN_ANAG.AN_ZONA = " & CSQL(Zona, ConvSQL.Stringa)
+            If Tipologia <> "" Then P_SELECT += " AND AN_ANAG.AN_TIPOLOGIA = " & CSQL(Tipologia, ConvSQL.Stringa)
+            If TipoArt <> "" Then P_SELECT += " AND MA_ANAG.MA_TIPO = " & CSQL(TipoArt, ConvSQL.Stringa)
+            If Famiglia <> "" Then P_SELECT += " AND MA_ANAG.MA_FAMIGLIA = " & CSQL(Famiglia, ConvSQL.Stringa)
+            If Categoria <> "" Then P_SELECT += " AND MA_ANAG.MA_CATEG = " & CSQL(Categoria, ConvSQL.Stringa)
+            If ComandoSql <> "" Then P_SELECT += " AND " + [Global].Conv(ComandoSql, VariantType.String) + " "
+            P_SELECT += " ORDER BY " & CampoGruppo
+
+            If UC_ListWiew IsNot Nothing Then
+                UC_ListWiew.SetControl(Nothing, False)
+                UC_ListWiew.AddColumn("CODART", 100, "Codice")
+                UC_ListWiew.AddColumn("DESCRART", 150, "Descrizione")
+                UC_ListWiew.AddColumn("IMPORTO", 110, "Importo", GetType(Double), True, , , , "{0:n2}")
+                UC_ListWiew.AddColumn("QTA", 90, "Quantità", GetType(Single), True, , , , "{0:n2}")
+                UC_ListWiew.AddColumn("PRMEDIO", 110, "Prezzo Medio", GetType(Double), True, , , , "{0:n2}")
+                If RiepilogoCommerciale Then
+                    UC_ListWiew.AddColumn("ULTANNO", 110, "Ultimo Anno", GetType(Double), True, , , , "{0:n2}")
+                    UC_ListWiew.AddColumn("ULTMESE", 110, "Ultimo Mese", GetType(Double), True, , , , "{0:n2}")
+                    UC_ListWiew.AddColumn("ANNOPREC", 110, "Anno Prec.", GetType(Double), True, , , , "{0:n2}")
+                    UC_ListWiew.AddColumn("ULTMESE_ANNOPREC", 110, "Ult.Mese Anno Prec.", GetType(Double), True, , , , "{0:n2}")
+                    UC_ListWiew.AddColumn("MESESUCC_ANNOPREC", 110, "Mese Succ. Anno Prec.", GetType(Double), True, , , , "{0:n2}")
+                End If
+                If RiepilogoPerMese Then
+                    For i As Integer = 12 To 1 Step -1
+                        Dim k As String = Mid(GetDescrizioneMese(Month(AData.AddMonths(1 - i))), 1, 3) & " " & Year(AData.AddMonths(1 - i))
+                        UC_ListWiew.AddColumn("MESE" & i, 110, k, GetType(Double), True, , , , "{0:n2}")
+                    Next
+                End If
+            End If
+
+            Stat_Cod = ""
+            Dim myCursor As New DBReader(, , P_SELECT)
+            While myCursor.Read
+                Try
+                    Form.DoEvents()
+                    If Window IsNot Nothing Then
+                        Try
+                            If InternalCounter <> Window.ProcessNumber Then Exit Sub
+                        Catch ex As Exception
+                        End Try
+                    End If
+
+                    Dim DF_Prezzi As New GEA_Prezzi
+                    DF_Prezzi.Prezzo = [Global].Conv(myCursor.FieldValue("DF_PREZZO"), VariantType.Double)
+                    DF_Prezzi.Sc1 = [Global].Conv(myCursor.FieldValue("DF_SC1"), VariantType.Double)
+                    DF_Prezzi.Sc2 = [Global].Conv(myCursor.FieldValue("DF_SC2"), VariantType.Double)
+                    DF_Prezzi.Sc3 = [Global].Conv(myCursor.FieldValue("DF_SC3"), VariantType.Double)
+                    Dim Qta As Double = [Global].Conv(myCursor.FieldValue("DF_QTA"), VariantType.Double)
+                    Dim Importo As Double = DF_Prezzi.Importo * Qta
+                    If Importo < 0 And Qta > 0 Then Qta = Qta * -1
+                    If Gea.IsNotaDiCredito([Global].Conv(myCursor.FieldValue("TF_TIPO"), VariantType.String)) Then
+                        Qta *= -1
+                        Importo *= -1
+                    End If
+
+                    Dim Data As Date = [Global].Conv(myCursor.FieldValue("TF_DATAFAT_ES"), VariantType.Date)
+                    Dim NewCodice As String = [Global].Conv(myCursor.FieldValue("GRUPPO"), VariantType.String)
+                    Dim NewDescr As String = ""
+                    Select Case GroupBy
+                        Case [Global].Traduci("Fornitore")
+                            NewDescr = [Global].Conv(myCursor.FieldValue("AN_RAGSOC"), VariantType.String)
+                        Case [Global].Traduci("Mese")
+                            NewCodice = Month(Data) & "/" & Year(Data)
+                        Case [Global].Traduci("Anno")
+                            NewCodice = Year(Data)
+                        Case [Global].Traduci("Zona"), [Global].Traduci("Tipologia"), [Global].Traduci("Tipo Articolo"), [Global].Traduci("Famiglia"), [Global].Traduci("Categoria")
+                        Case Else
+                            NewDescr = [Global].Conv(myCursor.FieldValue("DF_DESCRART"), VariantType.String)
+                    End Select
+
+                    If NewCodice <> Stat_Cod Then
+                        UCWPF_SLV_Statistiche_Acquisti_AggiungiRiga(UC_ListWiew, StatPerQta, RiepilogoCommerciale, RiepilogoPerMese)
+                        Stat_Cod = NewCodice
+                        Stat_Desc = NewDescr
+                        Stat_TotQta = 0
+                        For x As Integer = 0 To 34
+                            Stat_Impo(x) = 0
+                            Stat_Qta(x) = 0
+                        Next
+                    End If
+
+                    Stat_Impo(0) += Importo
+                    Stat_TotQta += Qta
+
+                    ' 1 = ultimo anno, 2 = ultimo mese, 3 = anno precedente, 4 = ultimo mese anno precedente,
+                    ' 5 = mese successivo anno precedente, 10 + n = n-esimo mese a ritroso
+                    Dim nMesiReal As Long = Date_DiffMesi(Data, AData) + 1
+                    If nMesiReal >= 1 And nMesiReal <= 12 Then Stat_Impo(1) += Importo : Stat_Qta(1) += Qta
+                    If nMesiReal = 1 Then Stat_Impo(2) += Importo : Stat_Qta(2) += Qta
+                    If nMesiReal >= 13 And nMesiReal <= 24 Then Stat_Impo(3) += Importo : Stat_Qta(3) += Qta
+                    If nMesiReal = 13 Then Stat_Impo(4) += Importo : Stat_Qta(4) += Qta
+                    If nMesiReal = 12 Then Stat_Impo(5) += Importo : Stat_Qta(5) += Qta
+                    If nMesiReal >= 1 And nMesiReal <= 24 Then Stat_Impo(10 + nMesiReal) += Importo : Stat_Qta(10 + nMesiReal) += Qta
+                Catch ex As Exception
+                End Try
+            End While
+            myCursor.Close()
+            myCursor = Nothing
+
+            UCWPF_SLV_Statistiche_Acquisti_AggiungiRiga(UC_ListWiew, StatPerQta, RiepilogoCommerciale, RiepilogoPerMese)
+        Catch ex As Exception
+        End Try
+
+        Dim aLog As New Log("Caricata ListView Statistiche Acquisti.", Log.LogType.Info)
+    End Sub
+
+    ''' <summary>
     ''' Adds one statistics row, or none when the code is empty. Any error drops the row
     ''' silently.
     ''' </summary>
