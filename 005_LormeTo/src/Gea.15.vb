@@ -566,7 +566,7 @@ Partial Public Module Gea
         End If
     End Sub
 
-    Private Sub Gea_AddParametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
+    Friend Sub Gea_AddParametro(ByVal CMD As Object, ByVal Nome As String, ByVal Valore As Object)
         Dim P As Object = CMD.CreateParameter()
         P.ParameterName = Nome
         P.Value = Valore

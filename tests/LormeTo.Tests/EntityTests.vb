@@ -144,4 +144,16 @@ Public Class EntityTests
         Assert.Equal(New Date(2026, 2, 10), Convert.ToDateTime(TestDb.Scalar("SELECT MM_DATAMOV FROM MM_MOV WHERE MM_NUMERO = @p0", M.Numero)))
     End Sub
 
+    <Fact>
+    Public Sub Collections_FromCsv_CloseTheMatchingInstalment()
+        TestDb.Scalar("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_IMPORTO) VALUES ('0', 'C01', '2026-02-28', 'F', 15, '2026-01-10', 122)")
+        Dim Csv As String = System.IO.Path.GetTempFileName()
+        System.IO.File.WriteAllLines(Csv, {"A;B;Data Fattura;Numero;Data Incasso;Importo;Descrizione",
+                                           "x;y;10/01/2026;15;03/03/2026;122,00;Bonifico",
+                                           "x;y;10/01/2026;99;03/03/2026;50,00;Bonifico"})
+        Assert.Equal(1, New Scadenzario().ImportaDaCSV_ChiudiScadAttive(Csv, Nothing, ""))
+        Assert.Equal(122.0, Convert.ToDouble(TestDb.Scalar("SELECT SC_IMPPAGATO FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 15 AND SC_PAGATO = 1")))
+        Assert.Equal(New Date(2026, 3, 3), Convert.ToDateTime(TestDb.Scalar("SELECT SC_DATAEFFPAG FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 15")))
+    End Sub
+
 End Class
