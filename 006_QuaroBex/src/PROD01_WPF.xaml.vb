@@ -258,8 +258,7 @@ Public Class ProductionPlanWindow
 
             'Aggiorna la "ListView" e la seleziona
             '=====================================
-            If ClsObj.RefreshListView_Righe(True) Then
-            End If
+            ClsObj.RefreshListView_Righe(True)
 
 
         Catch ex As Exception
