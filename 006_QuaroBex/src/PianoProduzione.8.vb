@@ -9,7 +9,7 @@ Partial Public Class PianoProduzione
 
         For Each o As PianiProduzione_Simula_RigaOrdCli In PianiProduzione_Simula_RigheOrdCli
 
-            Dim Mag As New Maga(CStr(Conv(o.Art, VariantType.String)))
+            Dim Mag As New Maga(CStr(Conv(o.Art, VariantType.String)), True)
             Dim ggProd As Integer = CInt(Conv(Mag.GG_PRODUZIONE, VariantType.Integer))
             Dim ggProdTot As Integer = ggProd
             Dim ggProdCicli As Integer = 0

@@ -27,4 +27,39 @@ Public Class JobTests
         Assert.Equal("MAG01", TestDb.Scalar("SELECT TM_PROV FROM MM_TMOV WHERE TM_NUMERO = @p0", L.RifMovMag))
     End Sub
 
+    <Fact>
+    Public Sub Plan_SimulatedFromTwoCustomerOrdersAndABillOfMaterials_GivesTheQuantitiesToOrder()
+        ' A table (P1) takes 4 legs (C1) and 1 top (C2); 5 legs are in stock, no tops.
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_FORN) VALUES ('P1', 'Tavolo', 'PZ', ''), ('C1', 'Gamba', 'PZ', 'F01'), ('C2', 'Piano', 'PZ', 'F02')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4), ('P1', 2, 'C2', 'Piano', 1)")
+        TestDb.Scalar("INSERT INTO MM_MOV (MM_NUMERO, MM_PROGR, MM_CAUSALE, MM_DATAMOV, MM_MAGAZ, MM_CODART, MM_QTACAR) VALUES (1, 1, 'CA', '2025-01-10', 'MAG01', 'C1', 5)")
+        Dim PP As New PianoProduzione
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(101, 2))
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(102, 3))
+        PP.Simula_Esegui("", False)
+        ' One plan row per order, and to buy: 20 legs less the 5 in stock, and 5 tops.
+        Assert.Equal(2, PP.PianiProduzione_Righe.Count)
+        Dim Buy As New Dictionary(Of String, Single)
+        For Each R As PianiProduzione_Simula_RigaDaOrdinare In PP.PianiProduzione_Simula_RigheDaOrdinare
+            Buy(R.Art) = R.QtaDaAcq.Qta
+        Next
+        Assert.Equal(15.0F, Buy("C1"))
+        Assert.Equal(5.0F, Buy("C2"))
+        Assert.Equal(2, Buy.Count)
+    End Sub
+
+    Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
+        Dim R As New PianiProduzione_Simula_RigaOrdCli
+        R.Art = "P1"
+        R.Var = ""
+        R.QtaDaProdurre.Qta = Qta
+        R.QtaDaProdurre.Qta_TC = CStr(Qta)
+        R.QtaDaProdurre.UnMis = "PZ"
+        R.QtaGiaInLav.Qta_TC = "0"
+        R.RifOrd = RifOrd
+        R.DataScad = New Date(2025, 6, 30)
+        Return R
+    End Function
+
 End Class
