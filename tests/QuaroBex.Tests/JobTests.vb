@@ -49,6 +49,25 @@ Public Class JobTests
         Assert.Equal(2, Buy.Count)
     End Sub
 
+    <Fact>
+    Public Sub Plan_Saved_CommitsTheComponentsAndShowsTheOrderLinesInProduction()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ'), ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_DATAORD) VALUES (101, 'OR', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA) VALUES (101, 1, 'P1', 2)")
+        Dim PP As New PianoProduzione
+        PP.DataMov = New Date(2025, 5, 5)
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(101, 2))
+        PP.Simula_Esegui("", True)
+        Assert.Equal(0, PP.Salva(True, , , , True))
+        Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_RIFORD = 101", PP.Numero)))
+        ' The plan commits 8 legs in its warehouse, and the order line shows its 2 tables in production.
+        Assert.Equal(8.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTA) FROM MM_IMPEGNATO WHERE MM_TIPO = 'P' AND MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", PP.Numero)))
+        Assert.Equal(2.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 101")))
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
