@@ -68,6 +68,24 @@ Public Class JobTests
         Assert.Equal(2.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 101")))
     End Sub
 
+    <Fact>
+    Public Sub StockAllocation_ToACustomerOrder_CountsAsLaunchedOnItsLine()
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ')")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_CLIFAT, TO_DATAORD) VALUES (201, 'OR', 'C0001', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA) VALUES (201, 1, 'P1', 5)")
+        Dim K As New Scorte_Chiave With {.NumInt = 900, .CodArt = "P1", .Var = "", .CliFor = "C0001", .NumIntCli = 201}
+        Dim S As New Scorte(K)
+        S.Qta = Gea.GEAQTA_SetQta(S.Qta, 3, "3")
+        Assert.Equal(0, S.Salva(True))
+        Assert.Equal(3.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+        ' Two more allocated as the assignment window does it: the record's total replaces the old one on the order.
+        S = New Scorte(K)
+        S.Qta = Gea.GEAQTA_Somma(S.Qta, Gea.GEAQTA_SetQta(New GEA_Quantita, 2, "2"))
+        Assert.Equal(0, S.Salva(True))
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT OR_QTA FROM OR_SCORTE WHERE OR_NUMERO = 900 AND OR_NUMORDCLI = 201")))
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
