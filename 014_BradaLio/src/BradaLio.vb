@@ -69,7 +69,7 @@ Public Class BradaLio
             Case "ORDI11_SH"
                 Dim W As New OrderListWindow
                 ClsB_Base.GlobForm.LanciaWindow(W, True)
-            Case "FATT11_SH"
+            Case "FATT11_SH", "FATT11"
                 Dim W0 As New SalesInvoiceListWindow
                 ClsB_Base.GlobForm.LanciaWindow(W0, True)
             Case "SCAD12_SH"

@@ -48,7 +48,7 @@ Partial Public Class SalesInvoiceListWindow
 
         GeaForm.VerificaCodiceIdentificazione(False)
 
-        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.PrintBar, Nothing, "")
+        Me.UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard_Print, Nothing, "")
         AddHandler Me.UC_MenuBar.FGo, AddressOf Me.RefreshGrid
 
         Gea.SetComboBox_CliFor(Me.ComboCli, "", 0)
@@ -264,7 +264,7 @@ Partial Public Class SalesInvoiceListWindow
         MyDigiDoc_EsDoc = New DBClass
         ' One printer is chosen for the whole batch. Nothing means no printer was chosen, and
         ' nothing is printed.
-        MyPrintDoc = MyDigiDoc_EsDoc.Stampa_DbClassSetPrinter(Printer.TypePrint.FattClient, False, , True)
+        MyPrintDoc = MyDigiDoc_EsDoc.Stampa_DbClassSetPrinter(Printer.TypePrint.Laser, False, , True)
         If IsNothing(MyPrintDoc) Then
             Exit Sub
         End If

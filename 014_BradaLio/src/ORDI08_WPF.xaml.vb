@@ -62,7 +62,7 @@ Public Class OrderRequestWindow
         Gea.SetComboBox_CliFor(ComboCli, "")
         Call Gea.SetComboBox_CliFor_ControllaDirittiStakeholder_AlriNoDeskTop(ComboCli)
 
-        Call ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.ArtMaga, "Codice" + ConvSSFixedLength("", 40, False) + "Descrizione Articolo")
+        Call ALRINO.SetLinkTables(LinkTableCodArt, GEA_SetLinkTable.Magaz, "Codice" + ConvSSFixedLength("", 40, False) + "Descrizione Articolo")
         LinkTableCodArt.TxtDesc.Background = Brushes.White
         LinkTableCodArt.TxtDesc.MaxLength = 50
 
@@ -267,7 +267,7 @@ Public Class OrderRequestWindow
 
     '------------------------------------------------------------------------------
     Private Sub BtnSelez_Click(sender As Object, e As RoutedEventArgs) Handles BtnAcquista.Click
-        Dim Qta As Double = Conv(UC_Qta.TxtQta.Text, VariantType.Double, "")
+        Dim Qta As Double = Conv(UC_Qta.QuantityInput.Text, VariantType.Double, "")
         ' Only zero is refused here. A negative quantity passes.
         If Qta = 0 Then
             Messaggio("Inserire la quantità")
@@ -442,9 +442,9 @@ Public Class OrderRequestWindow
         Try
             Dim Chiave As New LormeTo.Listino_Chiave
             If IsCliente Then
-                Chiave.Tipo = LormeTo.GEA_TipoListino.Vendita
+                Chiave.Tipo = LormeTo.GEA_TipoListino.Vendite
             Else
-                Chiave.Tipo = LormeTo.GEA_TipoListino.Acquisto
+                Chiave.Tipo = LormeTo.GEA_TipoListino.Acquisti
             End If
             Chiave.CliFor = Conv(CodCliFor, VariantType.String, "")
             Chiave.Valuta = Conv(CodValuta, VariantType.String, "")
@@ -494,7 +494,7 @@ Public Class OrderRequestWindow
 
         Ordi.Valuta = Conv(Valuta, VariantType.String, "")
         Dim cPrezzo As LormeTo.GEA_Prezzi = Ordi.LeggiListinoCompleto(Conv(LinkTableCodArt.TxtCod.Text, VariantType.String, ""), _
-                                                                  Form.GetComboBox_Value(ComboVariante), Conv(UC_Qta.TxtQta.Text, VariantType.Single, ""))
+                                                                  Form.GetComboBox_Value(ComboVariante), Conv(UC_Qta.QuantityInput.Text, VariantType.Single, ""))
 
         ' A zero list price leaves the current price in UC_Prezzo, so a price typed by hand is not
         ' wiped.

@@ -52,7 +52,7 @@ Public Class OrderListWindow
         ' ----------------------------
         ' COSTRUISCO LA BARRA DEI MENU
         ' ----------------------------
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.BOTTONI_STANDARD)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
         ' carico Combo e Date
@@ -216,7 +216,7 @@ Public Class OrderListWindow
 
         Dim DocOrdVen As New DBClass
 
-        Dim StampaCustom = DocOrdVen.Stampa_DbClassSetPrinter(Printer.TypePrint.PRINT_01, False, , , "ASK")
+        Dim StampaCustom = DocOrdVen.Stampa_DbClassSetPrinter(Printer.TypePrint.Laser, False, , , "ASK")
         ' If no printer setup is returned, nothing is printed.
         If StampaCustom Is Nothing Then Exit Sub
 

@@ -30,7 +30,7 @@ Partial Public Class OrderRequestListWindow
         SetWindow(Me, "Elenco Richieste Offerte/Ordini", True, True)
         VerificaCodiceIdentificazione(False)
 
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Lista, Nothing, "")
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Standard, Nothing, "")
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -247,7 +247,7 @@ Partial Public Class OrderRequestListWindow
 
         DD = New ClsB_Base.DBClass
         ' One printer is chosen for the whole batch. When none is returned, nothing is printed.
-        Printer = DD.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.OfficePrint, False, "", True, "ASK", "", False)
+        Printer = DD.Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Office, False, "", True, "ASK", "", False)
         If Printer Is Nothing Then
             Exit Sub
         End If
@@ -270,7 +270,7 @@ Partial Public Class OrderRequestListWindow
                 numero += [Global].Conv(Doc.Num_Es.Data, VariantType.String, "")
 
 
-                Dim Msg As String = Traduci("Elaborazione in corso", [Global].Language, True, True, False) & " : " & numero
+                Dim Msg As String = Traduci("Elaborazione in corso", GlobalLanguage.Current, True, True, False) & " : " & numero
                 LabelEstr_SetText(UC_MenuBar.LabelEstr, Msg, True)
                 Form.DoEvents()
                 ' forza la stampante
@@ -285,7 +285,7 @@ Partial Public Class OrderRequestListWindow
             Me.Cursor = Nothing
             ' numero still holds the last document attempted, which identifies where the batch
             ' stopped.
-            Messaggio(Traduci("Operazione fallita", [Global].Language, True, True, False) & " : " & numero, "", True, False, False)
+            Messaggio(Traduci("Operazione fallita", GlobalLanguage.Current, True, True, False) & " : " & numero, "", True, False, False)
         End Try
 
 

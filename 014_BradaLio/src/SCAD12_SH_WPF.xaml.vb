@@ -36,7 +36,7 @@ Public Class PaymentScheduleWindow
     '-------------------------------------------
 
     Public Function QS_SCAD() As String
-        Dim Classe As New Scadenzario()
+        Dim Classe As New Scadenzario(Nothing)
         Return Classe.Get_QS_SCADUTA()
     End Function
 
@@ -53,7 +53,7 @@ Public Class PaymentScheduleWindow
         GlobalF35.SetWindow(Me, "Scadenza", True)
         GeaForm.VerificaCodiceIdentificazione()
 
-        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Go)
+        UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Standard)
 
         AddHandler UC_MenuBar.FGo, AddressOf FGo
 
@@ -87,23 +87,23 @@ Public Class PaymentScheduleWindow
 
         End Try
         If CLIFOR <> "" Then
-            STR_Query += " AND SC_CLIFOR = " & CSQL(CLIFOR, ConvSQL.YesWithoutApice)
+            STR_Query += " AND SC_CLIFOR = " & CSQL(CLIFOR, ConvSQL.Stringa)
         End If
-        STR_Query += " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Cliente, ConvSQL.YesOnlyNumbers)
+        STR_Query += " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.YesOnlyNumbers)
         Dim iDaSC_DATASCAD As Date = Conv(DateTimePicker_DaDataScad.DateValue, VariantType.Date)
         Dim iASC_DATASCAD As Date = Conv(DateTimePicker_ADataScad.DateValue, VariantType.Date)
         ' With the default bounds (years 2000 and 2100) both tests are false and no date clause is
         ' added. Moving either bound adds a BETWEEN that uses both bounds.
         If iDaSC_DATASCAD.Year > 2000 Or iASC_DATASCAD.Year < 2100 Then
-            STR_Query = STR_Query & " AND SC_DATASCAD BETWEEN " & CSQL(iDaSC_DATASCAD, ConvSQL.YesSeparator)
-            STR_Query = STR_Query & " AND " & CSQL(iASC_DATASCAD, ConvSQL.YesSeparator)
+            STR_Query = STR_Query & " AND SC_DATASCAD BETWEEN " & CSQL(iDaSC_DATASCAD, ConvSQL.Data)
+            STR_Query = STR_Query & " AND " & CSQL(iASC_DATASCAD, ConvSQL.Data)
         End If
 
         Dim iDaSC_DATADOC As Date = Conv(DateTimeDaDataFat.DateValue, VariantType.Date)
         Dim iASC_DATADOC As Date = Conv(DateTimeADataFat.DateValue, VariantType.Date)
         If iDaSC_DATADOC.Year > 2000 Or iASC_DATADOC.Year < 2100 Then
-            STR_Query = STR_Query & " AND SC_DATADOC BETWEEN " & CSQL(iDaSC_DATADOC, ConvSQL.YesSeparator)
-            STR_Query = STR_Query & " AND " & CSQL(iASC_DATADOC, ConvSQL.YesSeparator)
+            STR_Query = STR_Query & " AND SC_DATADOC BETWEEN " & CSQL(iDaSC_DATADOC, ConvSQL.Data)
+            STR_Query = STR_Query & " AND " & CSQL(iASC_DATADOC, ConvSQL.Data)
         End If
 
         If CheckBoxScadenzeAperte.IsChecked Then
@@ -119,7 +119,7 @@ Public Class PaymentScheduleWindow
     End Function
 
     Public Sub FGo(Optional ByVal LoadCollectionManager As Boolean = True, Optional ByVal ReloadDataSetOnly As Boolean = False)
-        Dim Classe As New Scadenzario()
+        Dim Classe As New Scadenzario(Nothing)
         '-- Gestione della stringa di selezione
         Dim STR_Query As String = ComponiSELEZ()
         ' Row colour triggers are added only on the full-load branch.
