@@ -254,7 +254,7 @@ Public Class OrderRequestWindow
 
 
         '---------------------------------------------------------
-        If ClsOrdi.Salva(True) <> 0 Then
+        If ClsOrdi.Salva(True, SaveDetails:=True) <> 0 Then
             Messaggio("Errore durante la fase di salvataggio. Verificare l'integrità delle tabelle.")
             Exit Sub
         End If
