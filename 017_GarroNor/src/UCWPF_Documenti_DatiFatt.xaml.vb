@@ -319,6 +319,11 @@ Partial Public Class UCWPF_Documenti_DatiFatt
         End Set
     End Property
     Private _IsCliente As Boolean
+    ''' <summary>
+    ''' The order window sets it False. This panel holds no list view of customers/suppliers (its
+    ''' lists are the agent combos, which the order still binds and reads), so nothing here reads it.
+    ''' </summary>
+    Public Property AllowListview_CliFor As Boolean = True
     <CLSCompliant(False)> _
     Public Property Combo_Segnalatore() As Controls.ComboBox
         Get

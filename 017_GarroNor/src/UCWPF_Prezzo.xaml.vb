@@ -122,6 +122,73 @@ Partial Public Class UCWPF_Prezzo
         End Set
     End Property
 
+
+    ' Callers hide the discount labels and boxes, and size the inner row, from their XAML.
+    Public Property LblSconto1_Visibility() As Visibility
+        Get
+            Return LabelSc1.Visibility
+        End Get
+        Set(ByVal value As Visibility)
+            LabelSc1.Visibility = value
+        End Set
+    End Property
+    Public Property LblSconto2_Visibility() As Visibility
+        Get
+            Return LabelSc2.Visibility
+        End Get
+        Set(ByVal value As Visibility)
+            LabelSc2.Visibility = value
+        End Set
+    End Property
+    Public Property LblSconto3_Visibility() As Visibility
+        Get
+            Return LabelSc3.Visibility
+        End Get
+        Set(ByVal value As Visibility)
+            LabelSc3.Visibility = value
+        End Set
+    End Property
+    Public Property TxtSc1_Visibility() As Visibility
+        Get
+            Return Txt_Sc1.Visibility
+        End Get
+        Set(ByVal value As Visibility)
+            Txt_Sc1.Visibility = value
+        End Set
+    End Property
+    Public Property TxtSc2_Visibility() As Visibility
+        Get
+            Return Txt_Sc2.Visibility
+        End Get
+        Set(ByVal value As Visibility)
+            Txt_Sc2.Visibility = value
+        End Set
+    End Property
+    Public Property TxtSc3_Visibility() As Visibility
+        Get
+            Return Txt_Sc3.Visibility
+        End Get
+        Set(ByVal value As Visibility)
+            Txt_Sc3.Visibility = value
+        End Set
+    End Property
+    Public Property UCWPF_Prezzo_Width() As Double
+        Get
+            Return PanelPrezzo.Width
+        End Get
+        Set(ByVal value As Double)
+            PanelPrezzo.Width = value
+        End Set
+    End Property
+    Public Property UCWPF_Prezzo_Height() As Double
+        Get
+            Return PanelPrezzo.Height
+        End Get
+        Set(ByVal value As Double)
+            PanelPrezzo.Height = value
+        End Set
+    End Property
+
     Private Sub TxtPrezzo_TextChanged(sender As Object, e As TextChangedEventArgs) Handles Txt_Prezzo.TextChanged
         CImp()
     End Sub
