@@ -40,7 +40,7 @@ Public Class AnagListWindow
 
 		GarroNor.GeaForm.VerificaCodiceIdentificazione()
 
-		UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.WithOnlyNew)
+		UC_MenuBar.SetControl(UCWPF_MenuBar.TypeOfMenuBar.Manager)
 		AddHandler UC_MenuBar.FGo, Sub() FGo()
 		AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
 		AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -55,7 +55,7 @@ Public Class AnagListWindow
 		' changing the other.
 		DateTimeDaDataUltMod.DateValue = Conv("01/01/2000", VariantType.Date)
 
-		SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.SQL, "", Nothing, New Anag)
+		SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, "", Nothing, New Anag)
 
 		CreaBarraMenu()
 
@@ -143,7 +143,7 @@ Public Class AnagListWindow
 		' When "Non attivi" is unchecked, inactive records are excluded. Checking it adds no
 		' filter, so it shows active and inactive records together.
 		If Not ChkNonAttivi.IsChecked Then
-			SELEZ = SELEZ & " AND AN_ANAG.AN_NONATTIVO = " & CSQL(False, ConvSQL.SENZASTR)
+			SELEZ = SELEZ & " AND AN_ANAG.AN_NONATTIVO = " & CSQL(False, ConvSQL.BOOL_CV)
 		End If
 
 		' With both codes filled, a BETWEEN range is used. With only the first code filled, a LIKE
@@ -209,10 +209,10 @@ Public Class AnagListWindow
 		End If
 
 		If ChkCliente.IsChecked = True Then
-			SELEZ = SELEZ & " AND AN_ANAG.AN_CLIENTE = " & CSQL(ChkCliente.IsChecked, ConvSQL.SENZASTR)
+			SELEZ = SELEZ & " AND AN_ANAG.AN_CLIENTE = " & CSQL(ChkCliente.IsChecked, ConvSQL.BOOL_CV)
 		End If
 		If ChkFornitore.IsChecked = True Then
-			SELEZ = SELEZ & " AND AN_ANAG.AN_FORNITORE = " & CSQL(ChkFornitore.IsChecked, ConvSQL.SENZASTR)
+			SELEZ = SELEZ & " AND AN_ANAG.AN_FORNITORE = " & CSQL(ChkFornitore.IsChecked, ConvSQL.BOOL_CV)
 		End If
 		' The Loaded handler sets this date to 01/01/2000, and that default is not greater than
 		' the cutoff, so no date filter is added until the user picks a later date.
@@ -887,7 +887,7 @@ Public Class AnagListWindow
 							IOFileCopy(FileWORD, FileDocx, True)
 
 							Dim ElencoSostituzione As Collection = New Collection
-							ElencoSostituzione = Xanag.Get_WordCollReplaceText()
+							ElencoSostituzione = Xanag.Get_WordCollReplaceText(New OFFICE_WORD_ReplaceText)
 							Word_DocX_ReplaceTextAndSave(FileDocx, ElencoSostituzione)
 
 							If SoloEmail = True Then

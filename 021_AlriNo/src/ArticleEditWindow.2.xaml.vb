@@ -83,12 +83,12 @@ Partial Public Class ArticleEditWindow
                 Msg2 &= "Val.Unit. Costo Medio : " & Conv(Val, VariantType.String) & vbCrLf
 
             Case 3
-                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.COSTOLIFO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
+                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.LIFO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
                 Prezzo = Val
                 Msg2 &= "Val.Unit. LIFO : " & Conv(Val, VariantType.String) & vbCrLf
 
             Case 4
-                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.COSTOFIFO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
+                Dim Val As Double = mmaga.GetValore(LormeTo.GEA_TipoValorizzazione.FIFO, LormeTo.Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), New Date(2100, 12, 31), "", "", 1, 0, LormeTo.Gea.ArrotondamentoPrezzi, Nothing, AggRettifiche)
                 Prezzo = Val
                 Msg2 &= "Val.Unit. FIFO : " & Conv(Val, VariantType.String) & vbCrLf
 

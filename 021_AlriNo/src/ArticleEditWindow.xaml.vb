@@ -152,15 +152,15 @@ Partial Public Class ArticleEditWindow
 #Region " Finestre Integrate "
 
     Private Sub LabelQtaCar_Click()
-        VisuaTC(GEA_MagazCaricoScarico.CaricoMagazzino)
+        VisuaTC(GEA_MagazCaricoScarico.QCar)
     End Sub
 
     Private Sub LabelQtaScar_Click()
-        VisuaTC(GEA_MagazCaricoScarico.ScaricoMagazzino)
+        VisuaTC(GEA_MagazCaricoScarico.QScar)
     End Sub
 
     Private Sub LabelGiac_Click()
-        VisuaTC(GEA_MagazCaricoScarico.GiacenzaMagazzino)
+        VisuaTC(GEA_MagazCaricoScarico.Giacenza)
     End Sub
 
     Private Sub VisuaTC(ByVal TIPO As GEA_MagazCaricoScarico)
@@ -176,15 +176,15 @@ Partial Public Class ArticleEditWindow
             Dim Qta As Double = 0
             Dim Desc As String = ""
             Select Case TIPO
-                Case GEA_MagazCaricoScarico.GiacenzaMagazzino
+                Case GEA_MagazCaricoScarico.Giacenza
                     Qta = (Conv(LabelGiac.Text, VariantType.Double))
                     ' The stock view has no separate description label, so the quantity label
                     ' text is also used as the description.
                     Desc = (Conv(LabelGiac.Text, VariantType.String))
-                Case GEA_MagazCaricoScarico.CaricoMagazzino
+                Case GEA_MagazCaricoScarico.QCar
                     Qta = (Conv(LabelQtaCar.Text, VariantType.Double))
                     Desc = (Conv(LabelQtaCar_D.Text, VariantType.String))
-                Case GEA_MagazCaricoScarico.ScaricoMagazzino
+                Case GEA_MagazCaricoScarico.QScar
                     Qta = (Conv(LabelQtaScar.Text, VariantType.Double))
                     Desc = (Conv(LabelQtaScar_D.Text, VariantType.String))
             End Select
@@ -284,11 +284,11 @@ Partial Public Class ArticleEditWindow
             Dim iColore As Integer = Conv(CampoMemoRigaColonna(Prom, 1, 3, ";"), VariantType.Integer)
 
             Dim Grid_DistintaBase As String = "Griglia Ubicazione Componenti"
-            Dim SuperListViewWindow As New SuperListViewWindow(Grid_DistintaBase)
+            Dim SuperListViewWindow As New ClsB_BaseUC_Gruppi.ListViewWindow(Grid_DistintaBase)
             Grid_DistintaBase &= " " & Conv(ClsObj.Descri, VariantType.String) & " (cod." & Conv(ClsObj.Codice, VariantType.String) & ")"
             SuperListViewWindow.SetTitolo(Grid_DistintaBase)
 
-            ClsObj.OLD_UCWPF_SLV_DistintaBase_TC(SuperListViewWindow.ListWiew1, , Variante, iTaglia, iColore)
+            ClsObj.OLD_UCWPF_SLV_DistintaBase_TC(SuperListViewWindow.ListWiew1, Nothing, Variante, iTaglia, iColore)
 
             SuperListViewWindow.ShowDialog()
             Me.Cursor = Nothing
@@ -308,11 +308,11 @@ Partial Public Class ArticleEditWindow
         Dim Grid_DistintaBase As String = "Griglia Ubicazione Componenti"
         ' The window is built with the bare grid name; only the displayed title gets the
         ' description and code.
-        Dim SuperListViewWindow As New SuperListViewWindow(Grid_DistintaBase)
+        Dim SuperListViewWindow As New ClsB_BaseUC_Gruppi.ListViewWindow(Grid_DistintaBase)
         Grid_DistintaBase &= " " & Conv(ClsObj.Descri, VariantType.String) & " (cod." & Conv(ClsObj.Codice, VariantType.String) & ")"
         SuperListViewWindow.SetTitolo(Grid_DistintaBase)
 
-        ClsObj.UCWPF_SLV_DistintaBaseValorizzata(SuperListViewWindow.ListWiew1, , Liv)
+        ClsObj.UCWPF_SLV_DistintaBaseValorizzata(SuperListViewWindow.ListWiew1, Nothing, Liv)
 
         SuperListViewWindow.ShowDialog()
         Me.Cursor = Nothing
@@ -326,12 +326,12 @@ Partial Public Class ArticleEditWindow
         Me.Cursor = Input.Cursors.Wait
 
         Dim Grid_DistintaBase As String = "Griglia Ubicazione Componenti"
-        Dim SuperListViewWindow As New SuperListViewWindow(Grid_DistintaBase)
+        Dim SuperListViewWindow As New ClsB_BaseUC_Gruppi.ListViewWindow(Grid_DistintaBase)
         Grid_DistintaBase &= " " & Conv(ClsObj.Descri, VariantType.String) & " (cod." & Conv(ClsObj.Codice, VariantType.String) & ")"
         SuperListViewWindow.SetTitolo(Grid_DistintaBase)
 
         ' This is the same call as the valued view except for the trailing argument 1.
-        ClsObj.UCWPF_SLV_DistintaBaseValorizzata(SuperListViewWindow.ListWiew1, , Liv, 1)
+        ClsObj.UCWPF_SLV_DistintaBaseValorizzata(SuperListViewWindow.ListWiew1, Nothing, Liv, 1)
 
         SuperListViewWindow.ShowDialog()
         Me.Cursor = Nothing
@@ -342,7 +342,7 @@ Partial Public Class ArticleEditWindow
         Me.Cursor = Input.Cursors.Wait
 
         Dim Grid_DistintaBase As String = "Griglia Distinta Base"
-        Dim SuperListViewWindow As New SuperListViewWindow(Grid_DistintaBase)
+        Dim SuperListViewWindow As New ClsB_BaseUC_Gruppi.ListViewWindow(Grid_DistintaBase)
         Grid_DistintaBase &= " " & Conv(ClsObj.Descri, VariantType.String) & " (cod." & Conv(ClsObj.Codice, VariantType.String) & ")"
         SuperListViewWindow.SetTitolo(Grid_DistintaBase)
 
@@ -404,7 +404,7 @@ Partial Public Class ArticleEditWindow
         If NuovoCodice <> "" And NuovoCodice <> TxtCod.Text Then
             Dim Cls As New MagaRead(NuovoCodice)
             ' Duplication is refused if the new code already exists.
-            If Cls.Exist() Then
+            If Cls.Exist Then
                 Dim M As String = ""
                 M &= Traduci("Attenzione !!") & " " & _
                         Traduci("Esiste già una registrazione con lo stesso codice o chiave") & " : " & Conv(NuovoCodice, VariantType.String) & vbCrLf

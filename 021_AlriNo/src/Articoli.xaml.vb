@@ -329,7 +329,7 @@ Partial Public Class ArticleEditWindow
 
             ' The initial quantity is cleared only after a successful save, so a later save of the
             ' same window does not submit it again.
-            UC_QtaDaCaricare.TxtQta.Text = "0"
+            UC_QtaDaCaricare.QuantityInput.Text = "0"
 
         End If
 

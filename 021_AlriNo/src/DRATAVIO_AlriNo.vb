@@ -62,10 +62,18 @@ Public Class DRATAVIO_AlriNo
         Dim P() As String = Split(Conv(Parameters, VariantType.String, "") & ";;;;;;", ";")
 
         Select Case UCase(FormName)
+            Case "ANAG01"
+                Dim F As New AnagraficaWindow2(Parameters, NewRecord)
+                If F.ShowDialog = True Then Return "SAVED"
             Case "ANAG11"
                 ClsB_Base.GlobForm.LanciaWindow(New AnagListWindow, True, "")
+            Case "MAGA01"
+                Dim F As New ArticleEditWindow(Parameters, NewRecord)
+                If F.ShowDialog = True Then Return "SAVED"
             Case "MAGA11"
                 ClsB_Base.GlobForm.LanciaWindow(New ArticleListWindow, True, "")
+            Case "MAGA11AS"
+                ClsB_Base.GlobForm.LanciaWindow(New AssemblyProductListWindow(Parameters), True, "")
             Case "MAGA16"
                 ClsB_Base.GlobForm.LanciaWindow(New AlternativeCodesWindow(P(0), P(1)), True, "")
             Case "BOMTREE"
@@ -80,6 +88,12 @@ Public Class DRATAVIO_AlriNo
                 PK.ForceTableName = P(5)
                 Dim F As New PriceListWindow(PK, NewRecord)
                 If F.ShowDialog = True Then Return "SAVED"
+            Case "LIST11"
+                Dim F As New PriceListWindow2
+                F.ForceCodArt = P(0)
+                F.ForceListino = P(1)
+                F.ForceClifor = P(2)
+                ClsB_Base.GlobForm.LanciaWindow(F, True, "")
             Case "LIST12"
                 ClsB_Base.GlobForm.LanciaWindow(New DiscountListWindow, True, "")
             Case "LIST13"

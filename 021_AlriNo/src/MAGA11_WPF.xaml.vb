@@ -30,7 +30,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
         GeaForm.VerificaCodiceIdentificazione(False)
 
         'Dati di Magazzino:
-        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.NORMAL)
+        UC_MenuBar.SetControl(ClsB_BaseUC.UCWPF_MenuBar.TypeOfMenuBar.Manager)
         AddHandler UC_MenuBar.FGo, AddressOf FGo
         AddHandler UC_MenuBar.FNewRecord, AddressOf FNewRecord
         AddHandler UC_MenuBar.FOpenRecord, AddressOf FOpenRecord
@@ -41,7 +41,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
         Gea.SetComboBox_TipoArt(ComboTipoArt)
         Gea.SetComboBox_Famiglia(ComboFamiglia)
         Gea.SetComboBox_Categoria(ComboCategoria)
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.FORN, "Fornitore Abituale")
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore Abituale")
 
         If Not Gea.VisualizzaPrezziVendita() Then
             CheckBoxPrezzo.Visibility = Windows.Visibility.Hidden
@@ -69,7 +69,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
             SuperTextComandoSQL.ToolTip = Traduci("Permette di eseguire una selezione personalizzata inserendo direttamente il comando SQL") & vbCrLf & Traduci("Se a destra è visibile il pulsante di generazione, è possibile comporre il comando in modo più semplice")
         End If
 
-        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.CampoSQL, "", ClsB_Base.Global.GlobalFileType.Maga, New LormeTo.Maga)
+        SuperTextComandoSQL.SetControl(ClsB_BaseUC.UCWPF_SuperText.TypeOfText.ComandoSQL, "", ClsB_Base.Global.GlobalFileType.Maga, New LormeTo.Maga)
 
 
         PanelSel.Visibility = Windows.Visibility.Visible

@@ -1,4 +1,4 @@
-Imports System.Windows
+﻿Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Threading
 Imports ClsB_Base
@@ -112,19 +112,19 @@ Partial Public Class ArticleEditWindow
         LormeTo.Gea.SetComboBox_Esenzione(ComboEsenz)
 
         ' ........ Collega i LinkTable
-        GarroNor.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.AnagraficheFornitori_Choose, "Fornitore Abituale", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableContrVen, GEA_SetLinkTable.AnagraficheContropartiteVendite_Choose, "Contropartita Vendite", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableContrAcq, GEA_SetLinkTable.AnagraficheContropartiteVendite_Choose, "Contropartita Acquisti", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableContrLav, GEA_SetLinkTable.AnagraficheContropartiteVendite_Choose, "Contropartita Lavorazioni", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore Abituale", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableContrVen, GEA_SetLinkTable.Contropartita, "Contropartita Vendite", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableContrAcq, GEA_SetLinkTable.Contropartita, "Contropartita Acquisti", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableContrLav, GEA_SetLinkTable.Contropartita, "Contropartita Lavorazioni", "", True, True, False)
 
         ' . MULTIMEDIALE
-        SuperTextMultimedia1.SetControl(UCWPF_SuperText.TypeOfText.Multimedia, "Documentazione Articolo", GlobalFileType.All, Nothing)
-        SuperTextMultimedia2.SetControl(UCWPF_SuperText.TypeOfText.Multimedia, "Documentazione Articolo", GlobalFileType.All, Nothing)
-        SuperTextMultimedia3.SetControl(UCWPF_SuperText.TypeOfText.Multimedia, "Documentazione Articolo", GlobalFileType.All, Nothing)
+        SuperTextMultimedia1.SetControl(UCWPF_SuperText.TypeOfText.File, "Documentazione Articolo", GlobalFileType.All, Nothing)
+        SuperTextMultimedia2.SetControl(UCWPF_SuperText.TypeOfText.File, "Documentazione Articolo", GlobalFileType.All, Nothing)
+        SuperTextMultimedia3.SetControl(UCWPF_SuperText.TypeOfText.File, "Documentazione Articolo", GlobalFileType.All, Nothing)
 
         LormeTo.Gea.SetComboBox_Variante(ComboPPROD_DALRIVIK)
-        GarroNor.ALRINO.SetLinkTables(LinkTablePPROD_TERZISTA, GEA_SetLinkTable.AnagraficheFornitori_Choose, "Terzista Assemblaggio", "", True, True, False)
-        GarroNor.ALRINO.SetLinkTables(LinkTableDeriv_Cod, GEA_SetLinkTable.AnagraficheArticoli_Choose, "Codice Prodotto di Derivazione", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTablePPROD_TERZISTA, GEA_SetLinkTable.Anag, "Terzista Assemblaggio", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTableDeriv_Cod, GEA_SetLinkTable.Magaz, "Codice Prodotto di Derivazione", "", True, True, False)
         LormeTo.Gea.SetComboBox_Variante(ComboDeriv_Variante)
 
         ' 19/04/2021 Rendo visibili i pannelli in base alla configurazione
@@ -159,7 +159,7 @@ Partial Public Class ArticleEditWindow
 
         ' The department lists are filled only when the retail setting is on.
         If GBL_GRANDE_DISTRIBUZIONE = True Then
-            SetComboBox_GD_DIPARTIMENTO(ComboDipartimento)
+            Gea.SetComboBox_GRMERCEOLOGICO(ComboDipartimento)
             SetComboBox_GD_SUBDIPARTIMENTO(ComboSubDipartimento)
         Else
             PanelGDO.Visibility = Visibility.Collapsed
@@ -366,6 +366,11 @@ Partial Public Class ArticleEditWindow
         Catch ex As System.Exception
         End Try
 
+    End Sub
+
+    ''' <summary>Fills the combo with the sub-departments (table TA_GD_SUBDIPARTIMENTO), as Gea fills the departments.</summary>
+    Private Sub SetComboBox_GD_SUBDIPARTIMENTO(ByVal CB As Object)
+        Form.SetComboBox_Table(CB, "TA_GD_SUBDIPARTIMENTO", "TA_DESCRI", "TA_COD")
     End Sub
 
 End Class
