@@ -230,6 +230,14 @@ Partial Public Class UCWPF_SuperListView
             List_View1 = value
         End Set
     End Property
+    Public Property SelectionMode() As SelectionMode
+        Get
+            Return List_View1.SelectionMode
+        End Get
+        Set(ByVal value As SelectionMode)
+            List_View1.SelectionMode = value
+        End Set
+    End Property
     '****************************************************************************************************************
     Public Sub AddColumnFromDataTable()
         Try
