@@ -59,6 +59,20 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub StructureImport_StaysBehindThePremiumCheck()
+        ' UTIL90 import: with both list files there, redefining the database's structure is a
+        ' premium function; without a confirmed licence it is refused before the database is touched
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "brirevio_import")
+        System.IO.Directory.CreateDirectory(Dir)
+        ClsB_Base.Global.APPLICATION_PATH = Dir
+        System.IO.File.WriteAllText(System.IO.Path.Combine(Dir, "LIST_TABLES.XML"), "<DocumentElement><Tables><TABLE_NAME>ZZ_NEW</TABLE_NAME></Tables></DocumentElement>")
+        System.IO.File.WriteAllText(System.IO.Path.Combine(Dir, "LIST_COLUMNS.XML"), "<DocumentElement><Columns><TABLE_NAME>ZZ_NEW</TABLE_NAME><COLUMN_NAME>ZZ_COD</COLUMN_NAME></Columns></DocumentElement>")
+
+        Assert.False(ALRINO_TOOLS.UDB_RedefineStruct())
+        Assert.Equal(0L, CLng(TestDb.Exec("SELECT COUNT(*) FROM information_schema.TABLES WHERE TABLE_SCHEMA = 'erp_brirevio' AND TABLE_NAME = 'ZZ_NEW'")))
+    End Sub
+
+    <Fact>
     Public Sub PaymentImport_FreeTextDescriptionGivesThePaymentCode()
         ' The database imports turn the old program's payment text into a payment code
         Assert.Equal("26", AddIn_ImportaDati.ImportaDB_TipoPagamentoEsteso("RB 30/60 FM"))
@@ -73,6 +87,24 @@ Public Class JobTests
         Dim Cmds() As Global_AddInModule_Command = New Global.BRIREVIO.BRIREVIO().GetMenu_Wpf(Nothing)
         Dim Codes = Cmds.Skip(1).Select(Function(C) C.Command).ToArray()
         Assert.Equal({"ConsAmm", "TABE98", "UTIL91", "UTIL92", "UTIL93", "TOOLS39"}, Codes)
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceExport_PaidInstalmentGivesItsReceiptLineAfterTheCount()
+        ' TOOLS39 with payments: the instalments paid in the period follow the invoices, each as a
+        ' receipt (INC) against a sales invoice, after the line counting them all
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_PIVA) VALUES ('C0001', 'ROSSI SPA', '01234567897')")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_DATAEFFPAG, SC_IMPORTO, SC_IMPPAGATO) " &
+                    "VALUES ('0', 'C0001', '2026-03-31', 'F', 15, '2026-02-28', '2026-03-10', 122, 122)")
+        Dim F As String = System.IO.Path.GetTempFileName()
+
+        Assert.True(AddIn_ImportaDati.EsportaFatture_TeamSystem(F, "", #3/1/2026#, #3/31/2026#, True))
+
+        Dim Lines() As String = System.IO.File.ReadAllLines(F)
+        Assert.Equal(2, Lines.Length)
+        Assert.StartsWith("1;4.0;", Lines(0))
+        Assert.StartsWith("10/03/2026;INC;FV;28/02/2026;;F15;;122;;01234567897;", Lines(1))
+        Assert.Contains(";ROSSI SPA;", Lines(1))
     End Sub
 
 End Class
