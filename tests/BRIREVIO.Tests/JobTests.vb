@@ -107,4 +107,19 @@ Public Class JobTests
         Assert.Contains(";ROSSI SPA;", Lines(1))
     End Sub
 
+    <Fact>
+    Public Sub AdminConsole_FillingEmptyValuesDatesInvoicesAndTotalsTheirInstalments()
+        ' ConsAmm "Valorizza Null": an invoice without its last-instalment date takes the invoice
+        ' date, and the instalment totals per invoice are built while there are none yet
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_DATAFAT_ES) VALUES (7, '2026-02-28')")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_IMPORTO, SC_IMPPAGATO, SC_RIFFATT) VALUES " &
+                    "('0', 'C0001', '2026-03-31', 'F', 7, '2026-02-28', 100, 100, 7), ('0', 'C0001', '2026-04-30', 'F', 7, '2026-02-28', 50, 0, 7)")
+
+        LormeTo.Gea.UDB_ValorizzaNull()
+
+        Assert.Equal(#2/28/2026#, CDate(TestDb.Exec("SELECT TF_DATA_ULTIMARATA FROM FA_TFAT WHERE TF_NUMERO = 7")))
+        Assert.Equal(#2/28/2026#, CDate(TestDb.Exec("SELECT TF_DATA_LIQPROVV FROM FA_TFAT WHERE TF_NUMERO = 7")))
+        Assert.Equal("150/100/0", CStr(TestDb.Exec("SELECT CONCAT(TF_SCAD_TOTIMPORTO, '/', TF_SCAD_TOTIMPPAGATO, '/', TF_SCAD_PAGATE) FROM FA_TOTSCAD WHERE TF_NUMERO = 7")))
+    End Sub
+
 End Class
