@@ -309,7 +309,7 @@ Partial Public Class ProfileManagementWindow
 
     If Direction = GlobalIOMode.ToWrite Then
       ' Only a positive result counts as a failure. Zero or a negative value means success.
-      Dim Errore As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String), )
+      Dim Errore As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String), ClsObj.LoadListView_RowManagement_Accesso_Avvenuto)
       If Errore > 0 Then
         Return False
       End If

@@ -74,6 +74,7 @@ Module TestDb
         ClsB_Base.Global.APPLICATION_DBCONNSTRING = ""
         ClsB_Base.Global.HAVE_INIZIALIZE_Start = False
         ClsB_Base.Global.HAVE_INIZIALIZE_Finish = False
+        ClsB_Base.Global.APPLICATION_FORMPERMIT_ENABLED = False
         ALRINO_MAIN.MainWpf()
     End Sub
 
