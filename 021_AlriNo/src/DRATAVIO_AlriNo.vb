@@ -116,6 +116,9 @@ Public Class DRATAVIO_AlriNo
                 F.ShowDialog()
             Case "UTIL02"
                 Dim F As New SettingsWindow
+                ' The callers' sections: "*TABETI*" the labels (GarroNor.ALRINO), "*TABLISTE*" the lists (ClsB_Base Form).
+                If Parameters = "*TABETI*" Then F.ImpostaTabEtichette()
+                If Parameters = "*TABLISTE*" Then F.ImpostaTabListe()
                 F.ShowDialog()
             Case "UTIL91"
                 ClsB_Base.GlobForm.LanciaWindow(New ImportDataWindow, True, "")

@@ -26,18 +26,21 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub SavedSettings_GiveTheConnectionStringBackAtTheNextStart()
-        ' What the settings window (util01) does on OK: the string in APPLICATION_DBCONNSTRING, then SaveConfig.
+    Public Sub SavedSettings_TheConnectionAndTheProgramsOwn_ComeBackAtTheNextStart()
+        ' What the settings windows (util01, UTIL02) do on OK: the values in their variables, then SaveConfig.
         TestDb.NewDatabase()
         Dim Folder As String = TestDb.NewProgramFolder(True)
         TestDb.StartProgram(Folder)
         Dim Nuova As String = TestDb.ConnString.Replace("OPTION=3", "OPTION=18475")
         [Global].APPLICATION_DBCONNSTRING = Nuova
+        LormeTo.Gea.GBL_ANJOLLY1 = "Zona di consegna"   ' a field of the settings window (UTIL02), kept in TA_CONFIG
         LormeTo.Gea.SaveConfig()
+        LormeTo.Gea.GBL_ANJOLLY1 = ""
 
         TestDb.StartProgram(Folder)
 
         Assert.Equal(Nuova, [Global].APPLICATION_DBCONNSTRING)
+        Assert.Equal("Zona di consegna", LormeTo.Gea.GBL_ANJOLLY1)
         Assert.Equal(ConnectionState.Open, [Global].CN_GlobalConnection.State)
     End Sub
 
