@@ -15,7 +15,6 @@ Public Class DRATAVIO_AlriNo
         Add_DRATAVIO_Command(DRATAVIO_Command, "Clienti e Fornitori", "ANAG11", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Articoli", "MAGA11", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Prodotti Assemblati", "MAGA11AS", 1)
-        Add_DRATAVIO_Command(DRATAVIO_Command, "Distinta Base", "BOMTREE", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Listini e Promozioni", "MENU", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Listini", "LIST11", 2)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Sconti", "LIST12", 2)
@@ -77,7 +76,10 @@ Public Class DRATAVIO_AlriNo
             Case "MAGA16"
                 ClsB_Base.GlobForm.LanciaWindow(New AlternativeCodesWindow(P(0), P(1)), True, "")
             Case "BOMTREE"
-                ClsB_Base.GlobForm.LanciaWindow(New BomTreeWindow, True, "")
+                ' The tree of the article given (as the article window opens it).
+                Dim F As New BomTreeWindow
+                F.Codice = Parameters
+                ClsB_Base.GlobForm.LanciaWindow(F, True, "")
             Case "LIST01"
                 Dim PK As New LormeTo.Listino_Chiave
                 PK.Tipo = Conv(P(0), VariantType.Integer, "")
