@@ -16,7 +16,7 @@ Partial Public Class SettingsWindow
     ''' <summary>
     ''' Moves the settings between the window and the program's variables: SHOWING (Input) fills the controls
     ''' from the variables, SAVING/Write (Output) copies the controls back; the caller then saves them (Gea.SaveConfig).
-    ''' Each control is tied to the variable of the same name; a control with no such variable is not tied.
+    ''' Each control is tied to the variable it names (or, last, the one its name means); a control with no such variable is not tied.
     ''' </summary>
     Public Sub AssociaControlli(ByVal Direction As [Global].GlobalIOMode)
         [Global].BindControl(Direction, [Global].GBL_WPF_MAXIMIZED_WINDOWS, CheckBoxMaximizedWindows)
@@ -270,6 +270,38 @@ Partial Public Class SettingsWindow
         [Global].BindControl(Direction, Gea.GBL_SERIEPROTACQEXTRA_BENI, TxtSerieProtAcqExtra)
         [Global].BindControl(Direction, Gea.GBL_SERIEPROTACQINTRA_SERVIZI, TxtSerieProtAcqIntra_Servizi)
         [Global].BindControl(Direction, Gea.GBL_SERIEPROTACQEXTRA_SERVIZI, TxtSerieProtAcqExtra_Servizi)
+        [Global].BindControl(Direction, [Global].APPLICATION_TRANSLATE, CheckBoxTraduzioni)
+        [Global].BindControl(Direction, [Global].DB_USETRANSACTION, CheckDB_UseTransaction)
+        [Global].BindControl(Direction, Gea.GBL_DB_RISCRIVISEMPRERIGHEDOC, CheckDB_RiscriviSempreRigheDettaglio)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_XML_WITHOUT_BOM, CheckEfattSDI_XMLwithoutBOM)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_XML_INSERISCI_SEMPRE_CODFISC_CEDENTEPRESTATORE, CheckEfattSDI_InserisciSempreCodFiscCedente)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_XML_INSERISCI_SEMPRE_CODICE_ARTICOLO, CheckEfattSDI_InserisciSempreCodArt)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_XML_SENZA_SCONTI, CheckEfattSDI_NascondiSconti)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_XML_RAGGRUPPA_RIGHE_RIFDDT, CheckEfattSDI_Raggruppa_NRighe_RifDDT)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_INTERMEDIARIO_CODICE, TxtEfattSDI_Intermediario_CodDest)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_INTERMEDIARIO_INVIA_TRAMITE, CheckEfattSDI_Intermediario_Invia_Tramite)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_INTERMEDIARIO_RAGIONESOCIALE, TxtEfattSDI_Intermediario_RagioneSociale)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_INTERMEDIARIO_PARTITAIVA, TxtEfattSDI_Intermediario_PartitaIVA)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_INTERMEDIARIO_TELEFONO, TxtEfattSDI_Intermediario_Telefono)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_INTERMEDIARIO_EMAIL, TxtEfattSDI_Intermediario_Email)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_USER, TxtEfattSDI_UserName)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_PWD, TxtEfattSDI_Password)
+        [Global].BindControl(Direction, Gea.GBL_EFATT_INVIOSDI_PEC, TxtPECxEFattura)
+        [Global].BindControl(Direction, Gea.GEA_APPL_EFATT_FOLDER, TxtEfattSDI_Dir)
+        [Global].BindControl(Direction, Gea.GEA_APPL_FTP_USERNAME, Txt_APPL_FTP_USERNAME)
+        [Global].BindControl(Direction, Gea.GEA_APPL_FTP_PASSWORD, Txt_APPL_FTP_Password)
+        [Global].BindControl(Direction, Gea.GEA_APPL_FTP_GED_REMOTEFOLDER, Txt_APPL_FTP_GED_REMOTEFOLDER)
+        [Global].BindControl(Direction, Gea.GEA_APPL_COMMONFILES_FOLDER, TxtCOMMONFILES_Dir)
+        [Global].BindControl(Direction, Gea.GEA_APPL_IMMAGINI_FOLDER, TxtImmagini_Dir)
+        [Global].BindControl(Direction, Gea.GEA_APPL_SCHEDETECNICHE_FOLDER, TxtSchede_Dir)
+        [Global].BindControl(Direction, [Global].APPLICATION_SMS_PRODUCT, ComboSMSServer)
+        [Global].BindControl(Direction, [Global].APPLICATION_SMS_USERID, Txt_SMS_UID)
+        [Global].BindControl(Direction, [Global].APPLICATION_SMS_PASSWORD, Txt_SMS_PWD)
+        [Global].BindControl(Direction, [Global].APPLICATION_SMS_DEFAULT_QUALITY, Txt_SMS_Quality)
+        [Global].BindControl(Direction, Gea.GBL_ORDCLI_STAMPA_ALLEGATO_IMMAGINI, CheckOrdCli_AllegatoImmagini)
+        [Global].BindControl(Direction, Gea.GBL_ORDFOR_STAMPA_ALLEGATO_IMMAGINI, CheckOrdFor_AllegatoImmagini)
+        [Global].BindControl(Direction, [Global].GBL_BARCODE_ETICMAGADEFAULT, ComboEticMagaDefault)
+        [Global].BindControl(Direction, [Global].GBL_BARCODE_ETICPACCHIDEFAULT, ComboEticPacchiDefault)
     End Sub
 
 End Class
