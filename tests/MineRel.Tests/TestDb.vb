@@ -1,5 +1,7 @@
 Imports MySqlConnector
 
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The test database erp_minerel on the MariaDB of this machine, made from the schema files of
 ''' LormeTo and of this part,
