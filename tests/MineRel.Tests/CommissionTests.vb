@@ -27,4 +27,25 @@ Public Class CommissionTests
         Assert.Equal(70.0, P.Importo_Provvigioni, 2)
     End Sub
 
+    <Fact>
+    Public Sub CommissionScales_TheFamilyRowAndTheHighestDiscountReachedWin()
+        ' FATT15: scales saved as the edit window saves them; invoice lines read them by discount
+        Scala("A1", "", 0, 8)
+        Scala("A1", "", 10, 6)
+        Scala("A1", "FAM", 0, 4)
+        Dim L As New Listino_ProvvAgente_XSconto(New Listino_ProvvAgente_XSconto_Chiave)
+        Assert.Equal(8.0F, L.GetProvvigione("A1", "ALTRA", "", "", 5))
+        Assert.Equal(6.0F, L.GetProvvigione("A1", "ALTRA", "", "", 12))
+        Assert.Equal(4.0F, L.GetProvvigione("A1", "FAM", "", "", 12))
+        Assert.Equal(-1.0F, L.GetProvvigione("A2", "FAM", "", "", 12))
+    End Sub
+
+    Private Sub Scala(ByVal Agente As String, ByVal Famiglia As String, ByVal DaSconto As Single, ByVal Provv As Single)
+        Dim K As Listino_ProvvAgente_XSconto_Chiave = New Listino_ProvvAgente_XSconto_Chiave().GetKeyDefaultValue()
+        K.CodAge = Agente : K.Famiglia = Famiglia : K.DaSconto = DaSconto
+        Dim L As New Listino_ProvvAgente_XSconto(K)
+        L.ProvvAg = Provv
+        Assert.Equal(0, L.Salva(True, Nothing, Nothing))
+    End Sub
+
 End Class
