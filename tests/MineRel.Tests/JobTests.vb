@@ -33,6 +33,25 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Budget_PlanFromQuotesAndOrdersAndANewEndDate()
+        ' BUDG11's budget window: customer quotes and orders of the project in the period, then "Cambia data fine"
+        Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_TIPO_ES, TO_NUMERO_ES, TO_CLIFAT, TO_PROGETTO, TO_DATAORD, TO_VALUTA, TO_IMPONVAL) VALUES (1, @p0, 'P', 1, 'C1', 'P1', '2024-02-01', @p2, 300), (2, @p1, 'O', 2, 'C1', 'P1', '2024-02-10', @p2, 700), (3, @p1, 'O', 3, 'C1', 'P2', '2024-02-10', @p2, 50)",
+               Gea.GetGBL_TIPOORDINE_PREVENTIVOCLIENTI, Gea.GetGBL_TIPOORDINE_ORDINE, Gea.GetGBL_EURO)
+        Scalar("INSERT INTO BU_BUDGET (BU_PROGETTO, BU_CONTO, BU_DESCRI, BU_DATASC, BU_DATAIN, BU_CLI) VALUES ('P1', '', 'Sviluppo', '2024-12-31', '2024-01-01', 'C1')")
+        Dim K As Budget_Chiave
+        K.Progetto = "P1" : K.Conto = "" : K.Descri = "Sviluppo" : K.DataScad = #12/31/2024#
+        Dim B As New Budget(K)
+        Dim L As New FakeList
+        Assert.Equal(1000.0, B.GetOfferteAttive(L))
+        Assert.Equal(2, L.table.Rows.Count)
+        Assert.Equal(700.0, B.GetOfferteAttive(Nothing, False, True))
+
+        Assert.Equal(0L, B.CambioDataFine(#6/30/2025#))
+        K.DataScad = #6/30/2025#
+        Assert.True(New Budget(K).Exist)
+    End Sub
+
+    <Fact>
     Public Sub DocumentFlow_ListsBothCyclesWithKeysTheWindowOpens()
         Dim L As New FakeList
         Assert.Equal(2, New Budget(Nothing, Nothing).EstraiControlloGestione2ListView_Wpf(L, True, True, #3/1/2024#, #4/1/2024#, "", "", True))
