@@ -12,20 +12,27 @@ Public Class JobTests
     <Fact>
     Public Sub Balance_ExtractsAccountTotalsFromJournalEntries()
         ' CONT14 / CONT51: two entries cash (debit) against revenue (credit)
-        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
-        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
-        Dim Righe = {New Object() {1, 1, "010100001", 100.0, 0.0}, New Object() {1, 2, "500100001", 0.0, 100.0},
-                     New Object() {2, 1, "010100001", 50.5, 0.0}, New Object() {2, 2, "500100001", 0.0, 50.5}}
-        For Each R In Righe
-            TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_IMPAVERE, DM_DATAREG, DM_DATACOMP) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p5)",
-                        R(0), R(1), R(2), R(3), R(4), New Date(2025, 3, 10))
-        Next
+        DueIncassi()
 
         Dim Bil As New Global.SelnoMex.BilancioChiusure
         Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31)))
 
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE - BI_IMPAVERE FROM MC_BILANCIO WHERE BI_CODPC = '010100001'")), 2)
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPAVERE - BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '500100001'")), 2)
+    End Sub
+
+    <Fact>
+    Public Sub Closing_EntriesRefusedWithoutLicence()
+        ' CONT51 "Chiusura": the year's balance, then the closing and opening entries, which the
+        ' journal refuses to save without a licence valid at their date
+        DueIncassi()
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31), "", "", False, False, True, False, False, Nothing))
+        Dim MC As New MovimentoContabilita
+        MC.ChiusuraContabilePeriodo(New Date(2025, 1, 1), New Date(2025, 12, 31), New Date(2026, 1, 1), New Date(2025, 12, 31))
+
+        Assert.Equal(0L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_DMOV WHERE DM_CAUSALE IN ('98', '99')")))
+        Assert.Equal(4L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_DMOV")))
     End Sub
 
     <Fact(Skip:="LormeTo schema: CE_CESPITI.CE_FORN is TINYINT(1) but holds the supplier code, so the asset save fails")>
@@ -55,6 +62,17 @@ Public Class JobTests
         Assert.Equal(11.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAACQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(31.0, CDbl(TestDb.Exec("SELECT LT_IVADALIQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT LI_TOTIVAVEN FROM MC_LIQUIDAZIONE WHERE LI_PERCIVA = 10")), 2)
+    End Sub
+
+    Private Sub DueIncassi()
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
+        Dim Righe = {New Object() {1, 1, "010100001", 100.0, 0.0}, New Object() {1, 2, "500100001", 0.0, 100.0},
+                     New Object() {2, 1, "010100001", 50.5, 0.0}, New Object() {2, 2, "500100001", 0.0, 50.5}}
+        For Each R In Righe
+            TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_IMPAVERE, DM_DATAREG, DM_DATACOMP) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p5)",
+                        R(0), R(1), R(2), R(3), R(4), New Date(2025, 3, 10))
+        Next
     End Sub
 
     ' An invoice entry: party row, revenue/cost row, VAT account row carrying the taxable amount and rate.
