@@ -35,7 +35,7 @@ Public Class JobTests
         Assert.Equal(4L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_DMOV")))
     End Sub
 
-    <Fact(Skip:="LormeTo schema: CE_CESPITI.CE_FORN is TINYINT(1) but holds the supplier code, so the asset save fails")>
+    <Fact>
     Public Sub Depreciation_TakesTheCategoryRateOfTheYear()
         ' CESP31 "Esegui Ammortamento": asset of 10000 bought in 2024, category at 20%
         TestDb.Exec("INSERT INTO TA_CATEGCESP (TA_COD, TA_DESCRI, TA_PERC_AO) VALUES ('MAC', 'Macchinari', 20)")
