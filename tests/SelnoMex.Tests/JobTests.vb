@@ -22,6 +22,18 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Journal_PrintCarriesItsProgressivesAndMarksTheEntries()
+        ' CONT31 "Stampa Libro Giornale" (to PDF): four lines, their totals carried to the next print
+        DueIncassi()
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        Assert.Equal(0, St.Stampa_LibroGiornale(New Date(2025, 1, 1), New Date(2025, 12, 31), 0, 0, 0, 0, 90, False, True))
+
+        Assert.Equal("4", Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", 2025))
+        Assert.Equal(150.5, CDbl(Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GD", 2025), VariantType.Double)), 2)
+        Assert.Equal(2L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_TMOV WHERE TM_GIORNALE <> 0")))
+    End Sub
+
+    <Fact>
     Public Sub Closing_EntriesRefusedWithoutLicence()
         ' CONT51 "Chiusura": the year's balance, then the closing and opening entries, which the
         ' journal refuses to save without a licence valid at their date
@@ -72,6 +84,9 @@ Public Class JobTests
         For Each R In Righe
             TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_IMPAVERE, DM_DATAREG, DM_DATACOMP) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p5)",
                         R(0), R(1), R(2), R(3), R(4), New Date(2025, 3, 10))
+        Next
+        For N As Integer = 1 To 2
+            TestDb.Exec("INSERT INTO MC_TMOV (TM_NUMERO, TM_DATAREG, TM_DATACOMP) VALUES (@p0, @p1, @p1)", N, New Date(2025, 3, 10))
         Next
     End Sub
 

@@ -15,6 +15,7 @@ Module TestDb
             WpfFirstLoad.Touch()
         Catch ex As Exception
         End Try
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")   ' dates as the program writes them
         Dim Dir As String = AppDomain.CurrentDomain.BaseDirectory
         Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LormeTo_schema.sql")) &
                                System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "SelnoMex_schema.sql"))
