@@ -22,6 +22,20 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub CeeStatement_TakesTheLinkOfTheAccountOrElseOfItsMastro()
+        ' The CEE statement of the balance: cash linked on itself, revenue only through its mastro 50
+        DueIncassi()
+        TestDb.Exec("UPDATE PC_PIANOCONTI SET PC_CODCEE_D = 'ACIV3' WHERE PC_COD = '010100001'")
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_CODCEE_A) VALUES ('50', 'Ricavi', 'EA1')")
+        TestDb.Exec("INSERT INTO PC_PIANOCEE (PC_CODCEE, PC_DESCR) VALUES ('ACIV3', 'Disponibilita liquide'), ('EA1', 'Ricavi delle vendite')")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31)))
+
+        Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO_CEE WHERE BI_ANNO = 2025 AND BI_CODCEE = 'ACIV3'")), 2)
+        Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPAVERE FROM MC_BILANCIO_CEE WHERE BI_ANNO = 2025 AND BI_CODCEE = 'EA1'")), 2)
+    End Sub
+
+    <Fact>
     Public Sub Journal_PrintCarriesItsProgressivesAndMarksTheEntries()
         ' CONT31 "Stampa Libro Giornale" (to PDF): four lines, their totals carried to the next print
         DueIncassi()
