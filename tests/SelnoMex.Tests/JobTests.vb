@@ -36,6 +36,20 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub SuspendedVat_CollectedShareOfTheInvoiceVat()
+        ' CONT32 "Calcola incassi IVA sospesa": 610 collected in 2025 on a 2014 invoice of 1000 + 220
+        ' with VAT in suspension gives 500 taxable and 110 VAT for the settlement
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_IMPONVAL, TF_IMPOSVAL) VALUES (7, 1000, 220)")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_DATAEFFPAG, SC_IMPPAGATO, SC_VALUTA, SC_IVAINSOSPENSIONE, SC_RIFFATT) " &
+                    "VALUES ('0', 'C0001', '2025-02-28', 'F', 7, '2014-12-01', '2025-02-15', 610, 'EUR', 1, 7)")
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        St.IncassoFattIVASosp_Stampa(False, New Date(2025, 1, 1), New Date(2025, 3, 31), True, False)
+
+        Assert.Equal(500.0, St.CalcoloIVASOSP_Impon, 2)
+        Assert.Equal(110.0, St.CalcoloIVASOSP_Imposta, 2)
+    End Sub
+
+    <Fact>
     Public Sub Journal_PrintCarriesItsProgressivesAndMarksTheEntries()
         ' CONT31 "Stampa Libro Giornale" (to PDF): four lines, their totals carried to the next print
         DueIncassi()
