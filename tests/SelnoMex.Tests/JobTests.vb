@@ -50,6 +50,23 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub VatCommunication_WritesTheInvoiceWithItsVatSummary()
+        ' CONT38 "Spesometro": a sales invoice of 2 x 50 at 22% into the XML of issued invoices
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP, AN_PIVA, AN_NAZ) VALUES ('C0001', 'ROSSI SRL', '20100', '01234567890', 'ITA')")
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_CLIFAT, TF_NUMERO_ES, TF_DATAFAT_ES, TF_SPESOMETRO_INCLUDI_SEMPRE) VALUES (1, 'C0001', 5, '2018-03-10', 1)")
+        TestDb.Exec("INSERT INTO FA_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 2, 50, 22)")
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_spesometro")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+
+        Assert.Equal(0, Global.SelnoMex.Spesometro2017.Spesometro_2017(Dir, New Date(2018, 1, 1), New Date(2018, 3, 31), "RSSMRA80A01H501U", "1", 1000, True, False, Nothing))
+
+        Dim Xml As String = System.IO.File.ReadAllText(System.IO.Directory.GetFiles(Dir, "*.XML")(0))
+        Assert.Contains("<IdCodice>01234567890</IdCodice>", Xml)
+        Assert.Contains("<ImponibileImporto>100.00</ImponibileImporto>", Xml)
+        Assert.Contains("<Imposta>22.00</Imposta>", Xml)
+    End Sub
+
+    <Fact>
     Public Sub Journal_PrintCarriesItsProgressivesAndMarksTheEntries()
         ' CONT31 "Stampa Libro Giornale" (to PDF): four lines, their totals carried to the next print
         DueIncassi()
