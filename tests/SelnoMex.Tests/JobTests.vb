@@ -93,15 +93,17 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Depreciation_TakesTheCategoryRateOfTheYear()
-        ' CESP31 "Esegui Ammortamento": asset of 10000 bought in 2024, category at 20%
+    Public Sub Depreciation_TakesTheCategoryRateOnTheValueWithItsVariations()
+        ' CESP31 "Esegui Ammortamento": asset of 10000 bought in 2024, raised by 2000 in June 2025
+        ' (CESP01VA), category at 20%
         TestDb.Exec("INSERT INTO TA_CATEGCESP (TA_COD, TA_DESCRI, TA_PERC_AO) VALUES ('MAC', 'Macchinari', 20)")
         TestDb.Exec("INSERT INTO CE_CESPITI (CE_COD, CE_DESCRI, CE_ANNOINS, CE_IMPORTO_ACQ, CE_CATEGORIA, CE_AMMORTIZZATO) VALUES ('C0001', 'Tornio', 2024, 10000, 'MAC', 0)")
+        TestDb.Exec("INSERT INTO CE_VARIAZ (CE_COD, CE_PROGR, CE_DATA, CE_VARIAZ, CE_DESCRI) VALUES ('C0001', 1, '2025-06-30', 2000, 'Revisione')")
 
         Dim CC As New LormeTo.Cespite
         CC.EseguiAmmortamentoAnnuale(New Date(2025, 12, 31), False)
 
-        Assert.Equal(2000.0, CDbl(TestDb.Exec("SELECT CE_VALORE_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
+        Assert.Equal(2400.0, CDbl(TestDb.Exec("SELECT CE_VALORE_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT CE_PERC_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
     End Sub
 
