@@ -67,6 +67,24 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub PaymentSchedule_SelectedInstalmentsPaidAtTheGivenDate()
+        ' SCAD12 (its collections import closes instalments this way): the open instalment paid on 20/03/2025
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP) VALUES ('C0001', 'ROSSI SRL', '20100')")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_IMPORTO, SC_VALUTA) " &
+                    "VALUES ('0', 'C0001', '2025-03-31', 'F', 7, '2025-01-31', 610, 'EUR')")
+        Dim DT As New DataTable
+        DT.Columns.Add("SC_TIPO") : DT.Columns.Add("SC_CLIFOR") : DT.Columns.Add("SC_DATASCAD", GetType(Date))
+        DT.Columns.Add("SC_TIPODOC") : DT.Columns.Add("SC_NUMDOC", GetType(Long)) : DT.Columns.Add("SC_DATADOC", GetType(Date))
+        DT.Rows.Add("0", "C0001", New Date(2025, 3, 31), "F", 7L, New Date(2025, 1, 31))
+
+        Dim Scad As New Scadenzario()
+        Scad.PagamentoMultiplo(DT, GEA_TipoScadenze.Attive, "", "", New Date(2025, 3, 20))
+
+        Assert.Equal(610.0, CDbl(TestDb.Exec("SELECT SC_IMPPAGATO FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 7")), 2)
+        Assert.Equal(New Date(2025, 3, 20), CDate(TestDb.Exec("SELECT SC_DATAEFFPAG FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 7")))
+    End Sub
+
+    <Fact>
     Public Sub Journal_PrintCarriesItsProgressivesAndMarksTheEntries()
         ' CONT31 "Stampa Libro Giornale" (to PDF): four lines, their totals carried to the next print
         DueIncassi()
