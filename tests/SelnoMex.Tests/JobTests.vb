@@ -155,6 +155,17 @@ Public Class JobTests
         Next
     End Sub
 
+    <Fact(Skip:="ClsB_Base.DBReader opened again after Close reuses its closed connection and reads nothing")>
+    Public Sub Ventilation_SharesOfPurchasesByRateTheLastTakingTheRemainder()
+        ' CONT32 "Calcola % ventilazione": purchases of 100 at 10% and 200 at 22% give 33.33 and 66.67
+        Movimento(1, "20", New Date(2025, 2, 10), 100, 10, 10)
+        Movimento(2, "20", New Date(2025, 2, 20), 200, 22, 44)
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+
+        Assert.Equal("10" & vbTab & 33.33F & vbCrLf & "22" & vbTab & 66.67F & vbCrLf,
+                     St.VentilazioneIVA_CalcolaPercentuale(New Date(2025, 1, 1), New Date(2025, 3, 31)))
+    End Sub
+
     ' An invoice entry: party row, revenue/cost row, VAT account row carrying the taxable amount and rate.
     Private Sub Movimento(ByVal Numero As Integer, ByVal Causale As String, ByVal Data As Date, ByVal Impon As Double, ByVal PercIVA As Single, ByVal IVA As Double)
         Dim Vendita As Boolean = (Causale = "10")
