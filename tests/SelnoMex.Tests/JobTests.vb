@@ -155,6 +155,19 @@ Public Class JobTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub VatSettlement_MorePurchaseVatLeavesACreditAndNothingToPay()
+        ' Sale 100 + 22, purchase 300 + 66: 44 of VAT credit, nothing paid
+        Movimento(1, "10", New Date(2025, 2, 10), 100, 22, 22)
+        Movimento(2, "20", New Date(2025, 3, 5), 300, 22, 66)
+
+        Dim Liq As New Global.SelnoMex.Liquidazione(New Date(2025, 3, 31))
+        Assert.Equal(0, Liq.Stampa_Registri(New Date(2025, 1, 1), False, False, False, True, False, 0, 0, 0, 0, 0, 0))
+
+        Assert.Equal(44.0, CDbl(TestDb.Exec("SELECT LT_IVAACREDITO FROM MC_LIQUIDAZIONE_TESTATA")), 2)
+        Assert.Equal(0.0, CDbl(TestDb.Exec("SELECT LT_IVAVERSATA FROM MC_LIQUIDAZIONE_TESTATA")), 2)
+    End Sub
+
     <Fact(Skip:="ClsB_Base.DBReader opened again after Close reuses its closed connection and reads nothing")>
     Public Sub Ventilation_SharesOfPurchasesByRateTheLastTakingTheRemainder()
         ' CONT32 "Calcola % ventilazione": purchases of 100 at 10% and 200 at 22% give 33.33 and 66.67
