@@ -36,6 +36,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub CeeStatement_NotMadeForPartOfTheAccounts()
+        ' A balance of the cash account alone is extracted, but no CEE statement is made from it
+        DueIncassi()
+        TestDb.Exec("UPDATE PC_PIANOCONTI SET PC_CODCEE_D = 'ACIV3' WHERE PC_COD = '010100001'")
+        TestDb.Exec("INSERT INTO PC_PIANOCEE (PC_CODCEE, PC_DESCR) VALUES ('ACIV3', 'Disponibilita liquide')")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("010100001", "010100001", New Date(2025, 1, 1), New Date(2025, 12, 31)))
+
+        Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '010100001'")), 2)
+        Assert.Equal(0L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_BILANCIO_CEE")))
+    End Sub
+
+    <Fact>
     Public Sub SuspendedVat_CollectedShareOfTheInvoiceVat()
         ' CONT32 "Calcola incassi IVA sospesa": 610 collected in 2025 on a 2014 invoice of 1000 + 220
         ' with VAT in suspension gives 500 taxable and 110 VAT for the settlement
