@@ -22,7 +22,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CeeStatement_TakesTheLinkOfTheAccountOrElseOfItsMastro()
+    Public Sub CeeStatement_TakesTheLinkOfTheAccountOrElseOfItsMastro_AndIsExported()
         ' The CEE statement of the balance: cash linked on itself, revenue only through its mastro 50
         DueIncassi()
         TestDb.Exec("UPDATE PC_PIANOCONTI SET PC_CODCEE_D = 'ACIV3' WHERE PC_COD = '010100001'")
@@ -33,6 +33,17 @@ Public Class JobTests
 
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO_CEE WHERE BI_ANNO = 2025 AND BI_CODCEE = 'ACIV3'")), 2)
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPAVERE FROM MC_BILANCIO_CEE WHERE BI_ANNO = 2025 AND BI_CODCEE = 'EA1'")), 2)
+
+        ' CONT14 "Esporta Bilancio CEE in formato CSV e XBRL": the CSV of the items; the XBRL file only
+        ' with a licence valid at the year's end
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_xbrl")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+        System.IO.Directory.CreateDirectory(Dir)
+        Bil.EstraiBilancioCEE_Estrai_Stampa("X", New Date(2025, 1, 1), New Date(2025, 12, 31), False, False, System.IO.Path.Combine(Dir, "bil_2025.csv"))
+        Dim Csv As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "bil_2025.csv"))
+        Assert.Matches("(?m)^ACIV3;.*;" & 150.5.ToString("N2") & ";", Csv)
+        Assert.Matches("(?m)^EA1;.*;" & 150.5.ToString("N2") & ";", Csv)
+        Assert.Empty(System.IO.Directory.GetFiles(Dir, "*.xbrl"))
     End Sub
 
     <Fact>
