@@ -12,14 +12,7 @@ Public Class JobTests
     <Fact>
     Public Sub Balance_ExtractsAccountTotalsFromJournalEntries()
         ' CONT14 / CONT51: two entries cash (debit) against revenue (credit)
-        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
-        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
-        Dim Righe = {New Object() {1, 1, "010100001", 100.0, 0.0}, New Object() {1, 2, "500100001", 0.0, 100.0},
-                     New Object() {2, 1, "010100001", 50.5, 0.0}, New Object() {2, 2, "500100001", 0.0, 50.5}}
-        For Each R In Righe
-            TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_IMPAVERE, DM_DATAREG, DM_DATACOMP) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p5)",
-                        R(0), R(1), R(2), R(3), R(4), New Date(2025, 3, 10))
-        Next
+        DueIncassi()
 
         Dim Bil As New Global.SelnoMex.BilancioChiusure
         Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31)))
@@ -28,16 +21,131 @@ Public Class JobTests
         Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPAVERE - BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '500100001'")), 2)
     End Sub
 
-    <Fact(Skip:="LormeTo schema: CE_CESPITI.CE_FORN is TINYINT(1) but holds the supplier code, so the asset save fails")>
-    Public Sub Depreciation_TakesTheCategoryRateOfTheYear()
-        ' CESP31 "Esegui Ammortamento": asset of 10000 bought in 2024, category at 20%
+    <Fact>
+    Public Sub CeeStatement_TakesTheLinkOfTheAccountOrElseOfItsMastro_AndIsExported()
+        ' The CEE statement of the balance: cash linked on itself, revenue only through its mastro 50
+        DueIncassi()
+        TestDb.Exec("UPDATE PC_PIANOCONTI SET PC_CODCEE_D = 'ACIV3' WHERE PC_COD = '010100001'")
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_CODCEE_A) VALUES ('50', 'Ricavi', 'EA1')")
+        TestDb.Exec("INSERT INTO PC_PIANOCEE (PC_CODCEE, PC_DESCR) VALUES ('ACIV3', 'Disponibilita liquide'), ('EA1', 'Ricavi delle vendite')")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31)))
+
+        Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO_CEE WHERE BI_ANNO = 2025 AND BI_CODCEE = 'ACIV3'")), 2)
+        Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPAVERE FROM MC_BILANCIO_CEE WHERE BI_ANNO = 2025 AND BI_CODCEE = 'EA1'")), 2)
+
+        ' CONT14 "Esporta Bilancio CEE in formato CSV e XBRL": the CSV of the items; the XBRL file only
+        ' with a licence valid at the year's end
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_xbrl")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+        System.IO.Directory.CreateDirectory(Dir)
+        Bil.EstraiBilancioCEE_Estrai_Stampa("X", New Date(2025, 1, 1), New Date(2025, 12, 31), False, False, System.IO.Path.Combine(Dir, "bil_2025.csv"))
+        Dim Csv As String = System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "bil_2025.csv"))
+        Assert.Matches("(?m)^ACIV3;.*;" & 150.5.ToString("N2") & ";", Csv)
+        Assert.Matches("(?m)^EA1;.*;" & 150.5.ToString("N2") & ";", Csv)
+        Assert.Empty(System.IO.Directory.GetFiles(Dir, "*.xbrl"))
+    End Sub
+
+    <Fact>
+    Public Sub CeeStatement_NotMadeForPartOfTheAccounts()
+        ' A balance of the cash account alone is extracted, but no CEE statement is made from it
+        DueIncassi()
+        TestDb.Exec("UPDATE PC_PIANOCONTI SET PC_CODCEE_D = 'ACIV3' WHERE PC_COD = '010100001'")
+        TestDb.Exec("INSERT INTO PC_PIANOCEE (PC_CODCEE, PC_DESCR) VALUES ('ACIV3', 'Disponibilita liquide')")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("010100001", "010100001", New Date(2025, 1, 1), New Date(2025, 12, 31)))
+
+        Assert.Equal(150.5, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '010100001'")), 2)
+        Assert.Equal(0L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_BILANCIO_CEE")))
+    End Sub
+
+    <Fact>
+    Public Sub SuspendedVat_CollectedShareOfTheInvoiceVat()
+        ' CONT32 "Calcola incassi IVA sospesa": 610 collected in 2025 on a 2014 invoice of 1000 + 220
+        ' with VAT in suspension gives 500 taxable and 110 VAT for the settlement
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_IMPONVAL, TF_IMPOSVAL) VALUES (7, 1000, 220)")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_DATAEFFPAG, SC_IMPPAGATO, SC_VALUTA, SC_IVAINSOSPENSIONE, SC_RIFFATT) " &
+                    "VALUES ('0', 'C0001', '2025-02-28', 'F', 7, '2014-12-01', '2025-02-15', 610, 'EUR', 1, 7)")
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        St.IncassoFattIVASosp_Stampa(False, New Date(2025, 1, 1), New Date(2025, 3, 31), True, False)
+
+        Assert.Equal(500.0, St.CalcoloIVASOSP_Impon, 2)
+        Assert.Equal(110.0, St.CalcoloIVASOSP_Imposta, 2)
+    End Sub
+
+    <Fact>
+    Public Sub VatCommunication_WritesTheInvoiceWithItsVatSummary()
+        ' CONT38 "Spesometro": a sales invoice of 2 x 50 at 22% into the XML of issued invoices
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP, AN_PIVA, AN_NAZ) VALUES ('C0001', 'ROSSI SRL', '20100', '01234567890', 'ITA')")
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_CLIFAT, TF_NUMERO_ES, TF_DATAFAT_ES, TF_SPESOMETRO_INCLUDI_SEMPRE) VALUES (1, 'C0001', 5, '2018-03-10', 1)")
+        TestDb.Exec("INSERT INTO FA_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 2, 50, 22)")
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_spesometro")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+
+        Assert.Equal(0, Global.SelnoMex.Spesometro2017.Spesometro_2017(Dir, New Date(2018, 1, 1), New Date(2018, 3, 31), "RSSMRA80A01H501U", "1", 1000, True, False, Nothing))
+
+        Dim Xml As String = System.IO.File.ReadAllText(System.IO.Directory.GetFiles(Dir, "*.XML")(0))
+        Assert.Contains("<IdCodice>01234567890</IdCodice>", Xml)
+        Assert.Contains("<ImponibileImporto>100.00</ImponibileImporto>", Xml)
+        Assert.Contains("<Imposta>22.00</Imposta>", Xml)
+    End Sub
+
+    <Fact>
+    Public Sub PaymentSchedule_SelectedInstalmentsPaidAtTheGivenDate()
+        ' SCAD12 (its collections import closes instalments this way): the open instalment paid on 20/03/2025
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP) VALUES ('C0001', 'ROSSI SRL', '20100')")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_IMPORTO, SC_VALUTA) " &
+                    "VALUES ('0', 'C0001', '2025-03-31', 'F', 7, '2025-01-31', 610, 'EUR')")
+        Dim DT As New DataTable
+        DT.Columns.Add("SC_TIPO") : DT.Columns.Add("SC_CLIFOR") : DT.Columns.Add("SC_DATASCAD", GetType(Date))
+        DT.Columns.Add("SC_TIPODOC") : DT.Columns.Add("SC_NUMDOC", GetType(Long)) : DT.Columns.Add("SC_DATADOC", GetType(Date))
+        DT.Rows.Add("0", "C0001", New Date(2025, 3, 31), "F", 7L, New Date(2025, 1, 31))
+
+        Dim Scad As New Scadenzario()
+        Scad.PagamentoMultiplo(DT, GEA_TipoScadenze.Attive, "", "", New Date(2025, 3, 20))
+
+        Assert.Equal(610.0, CDbl(TestDb.Exec("SELECT SC_IMPPAGATO FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 7")), 2)
+        Assert.Equal(New Date(2025, 3, 20), CDate(TestDb.Exec("SELECT SC_DATAEFFPAG FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 7")))
+    End Sub
+
+    <Fact>
+    Public Sub Journal_PrintCarriesItsProgressivesAndMarksTheEntries()
+        ' CONT31 "Stampa Libro Giornale" (to PDF): four lines, their totals carried to the next print
+        DueIncassi()
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        Assert.Equal(0, St.Stampa_LibroGiornale(New Date(2025, 1, 1), New Date(2025, 12, 31), 0, 0, 0, 0, 90, False, True))
+
+        Assert.Equal("4", Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", 2025))
+        Assert.Equal(150.5, CDbl(Conv(Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GD", 2025), VariantType.Double)), 2)
+        Assert.Equal(2L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_TMOV WHERE TM_GIORNALE <> 0")))
+    End Sub
+
+    <Fact>
+    Public Sub Closing_EntriesRefusedWithoutLicence()
+        ' CONT51 "Chiusura": the year's balance, then the closing and opening entries, which the
+        ' journal refuses to save without a licence valid at their date
+        DueIncassi()
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31), "", "", False, False, True, False, False, Nothing))
+        Dim MC As New MovimentoContabilita
+        MC.ChiusuraContabilePeriodo(New Date(2025, 1, 1), New Date(2025, 12, 31), New Date(2026, 1, 1), New Date(2025, 12, 31))
+
+        Assert.Equal(0L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_DMOV WHERE DM_CAUSALE IN ('98', '99')")))
+        Assert.Equal(4L, CLng(TestDb.Exec("SELECT COUNT(*) FROM MC_DMOV")))
+    End Sub
+
+    <Fact>
+    Public Sub Depreciation_TakesTheCategoryRateOnTheValueWithItsVariations()
+        ' CESP31 "Esegui Ammortamento": asset of 10000 bought in 2024, raised by 2000 in June 2025
+        ' (CESP01VA), category at 20%
         TestDb.Exec("INSERT INTO TA_CATEGCESP (TA_COD, TA_DESCRI, TA_PERC_AO) VALUES ('MAC', 'Macchinari', 20)")
         TestDb.Exec("INSERT INTO CE_CESPITI (CE_COD, CE_DESCRI, CE_ANNOINS, CE_IMPORTO_ACQ, CE_CATEGORIA, CE_AMMORTIZZATO) VALUES ('C0001', 'Tornio', 2024, 10000, 'MAC', 0)")
+        TestDb.Exec("INSERT INTO CE_VARIAZ (CE_COD, CE_PROGR, CE_DATA, CE_VARIAZ, CE_DESCRI) VALUES ('C0001', 1, '2025-06-30', 2000, 'Revisione')")
 
         Dim CC As New LormeTo.Cespite
         CC.EseguiAmmortamentoAnnuale(New Date(2025, 12, 31), False)
 
-        Assert.Equal(2000.0, CDbl(TestDb.Exec("SELECT CE_VALORE_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
+        Assert.Equal(2400.0, CDbl(TestDb.Exec("SELECT CE_VALORE_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT CE_PERC_AO FROM CE_AMMORTAM WHERE CE_COD = 'C0001'")), 2)
     End Sub
 
@@ -55,6 +163,44 @@ Public Class JobTests
         Assert.Equal(11.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAACQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(31.0, CDbl(TestDb.Exec("SELECT LT_IVADALIQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT LI_TOTIVAVEN FROM MC_LIQUIDAZIONE WHERE LI_PERCIVA = 10")), 2)
+    End Sub
+
+    Private Sub DueIncassi()
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
+        Dim Righe = {New Object() {1, 1, "010100001", 100.0, 0.0}, New Object() {1, 2, "500100001", 0.0, 100.0},
+                     New Object() {2, 1, "010100001", 50.5, 0.0}, New Object() {2, 2, "500100001", 0.0, 50.5}}
+        For Each R In Righe
+            TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_IMPAVERE, DM_DATAREG, DM_DATACOMP) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p5)",
+                        R(0), R(1), R(2), R(3), R(4), New Date(2025, 3, 10))
+        Next
+        For N As Integer = 1 To 2
+            TestDb.Exec("INSERT INTO MC_TMOV (TM_NUMERO, TM_DATAREG, TM_DATACOMP) VALUES (@p0, @p1, @p1)", N, New Date(2025, 3, 10))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub VatSettlement_MorePurchaseVatLeavesACreditAndNothingToPay()
+        ' Sale 100 + 22, purchase 300 + 66: 44 of VAT credit, nothing paid
+        Movimento(1, "10", New Date(2025, 2, 10), 100, 22, 22)
+        Movimento(2, "20", New Date(2025, 3, 5), 300, 22, 66)
+
+        Dim Liq As New Global.SelnoMex.Liquidazione(New Date(2025, 3, 31))
+        Assert.Equal(0, Liq.Stampa_Registri(New Date(2025, 1, 1), False, False, False, True, False, 0, 0, 0, 0, 0, 0))
+
+        Assert.Equal(44.0, CDbl(TestDb.Exec("SELECT LT_IVAACREDITO FROM MC_LIQUIDAZIONE_TESTATA")), 2)
+        Assert.Equal(0.0, CDbl(TestDb.Exec("SELECT LT_IVAVERSATA FROM MC_LIQUIDAZIONE_TESTATA")), 2)
+    End Sub
+
+    <Fact(Skip:="ClsB_Base.DBReader opened again after Close reuses its closed connection and reads nothing")>
+    Public Sub Ventilation_SharesOfPurchasesByRateTheLastTakingTheRemainder()
+        ' CONT32 "Calcola % ventilazione": purchases of 100 at 10% and 200 at 22% give 33.33 and 66.67
+        Movimento(1, "20", New Date(2025, 2, 10), 100, 10, 10)
+        Movimento(2, "20", New Date(2025, 2, 20), 200, 22, 44)
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+
+        Assert.Equal("10" & vbTab & 33.33F & vbCrLf & "22" & vbTab & 66.67F & vbCrLf,
+                     St.VentilazioneIVA_CalcolaPercentuale(New Date(2025, 1, 1), New Date(2025, 3, 31)))
     End Sub
 
     ' An invoice entry: party row, revenue/cost row, VAT account row carrying the taxable amount and rate.
