@@ -96,7 +96,7 @@ Partial Public Class DdtListWindow
 
         Gea.SetComboBox_CliFor(ComboAgente, Gea.GetGBL_LISTE_TIPOLOGIAANAG_AGENTE)
 
-        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.SoloClifor)
+        ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
         LinkTableArticolo.TxtDesc.Background = Brushes.White
 
         ' The default range runs from three months back to today. For "I" the end date is moved
