@@ -166,4 +166,25 @@ Public Class JobTests
         Assert.Equal(2.33F, D2.Qta)
     End Sub
 
+    <Fact>
+    Public Sub InvoicePrint_AssignsTheNextNumberOfTheYear()
+        ' F_DOCUMENTI's print: an unnumbered invoice is flagged printed and saved, which numbers it.
+        Dim F As New FatturaClienti(0, True, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        F.CliForFat = Cliente()
+        F.Num_Es.Data = New Date(2026, 4, 8)
+        Assert.Equal(0, F.Salva(False, Nothing, Nothing, 0, True, 0, True))
+        Assert.Equal(0L, CLng(F.Num_Es.Numero))
+        F.DocumentoStampato = True
+        F.Salva(True, Nothing, Nothing, 0, False, 0, True)
+        Assert.Equal(1L, CLng(New FatturaClienti(F.Numero, False, Nothing, Nothing, False, Nothing, Nothing, Nothing).Num_Es.Numero))
+    End Sub
+
+    <Fact>
+    Public Sub AddIn_MenuHoldsTheSalesLists()
+        ' BaseMenuWpf loads MelviRo.DLL and asks MelviRo.MelviRo for its menu.
+        Dim M As New Global.MelviRo.MelviRo
+        Dim Codes = M.GetMenu_Wpf(Nothing).Skip(1).Select(Function(C) C.Command).ToArray()
+        Assert.Equal({"ORDI11", "ORDI32", "ORDI18", "DDT11", "DDT21", "DDT06", "DDT43", "CONT11", "CONT12", "MAGA12", "RENT31"}, Codes)
+    End Sub
+
 End Class
