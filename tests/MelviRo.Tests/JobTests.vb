@@ -47,6 +47,22 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Invoice_RefusedForACustomerWithIncompleteData()
+        ' The window's save validates the customer's registry data (no address here); the message
+        ' is kept for the window in ValidateError_ForService.
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "NERI"
+        A.Cliente = True
+        Assert.Equal(0, A.Salva(True))
+        Dim F As New FatturaClienti(0, True, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+        F.CliForFat = A.Codice
+        F.Num_Es.Data = New Date(2026, 4, 1)
+        Assert.NotEqual(0, F.Salva(False, Nothing, Nothing, 0, True, 0, True))
+        Assert.Contains("Dati cliente incompleti", F.ValidateError_ForService)
+        Assert.Equal(0L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM FA_TFAT")))
+    End Sub
+
+    <Fact>
     Public Sub DeliveryNote_PrintedGetsNumberAndStockMovement()
         ' DdtDocumentWindow: a one-row note flagged printed is numbered and gets its warehouse
         ' movement out of its warehouse (DocumentoDDTClienti's Salva, rows rewritten).
