@@ -83,9 +83,10 @@ Public Class JobTests
         Assert.Equal(0, D.Salva(False, Nothing, Nothing, 0, True))
         Assert.Equal(1, D.Num_Es.Numero)
         Assert.Equal("01", TestDb.Scalar("SELECT TM_PROV FROM MM_TMOV WHERE TM_NUMERO = @p0 AND TM_NUMDOC = 1 AND TM_CAUSALE = 'VE'", D.RifMovMag))
+        Assert.Equal(3.0, CDbl(TestDb.Scalar("SELECT MM_QTASCAR FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'VM8' AND MM_MAGAZ = '01'", D.RifMovMag)))
     End Sub
 
-    <Fact(Skip:="LormeTo's MovimentoMagazzino passes the cost format where a Boolean stands: no MM_MOV row is written (272)")>
+    <Fact(Skip:="LormeTo's MovimentoMagazzino, once its rows are loaded, writes the joined MA_DESCRI into MM_MOV (272)")>
     Public Sub StockMovement_LoadRowIsSavedOnTheDestination()
         ' StockMovementWindow (MAGA02): quick-entry row, then Salva with the rows.
         TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO) VALUES ('CA', 'Carico', 1)")
