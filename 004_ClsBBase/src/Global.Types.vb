@@ -610,16 +610,17 @@ Partial Public Module [Global]
     End Interface
 
     ''' <summary>
-    ''' Appends a menu entry; entry 0 stays empty, the list starts at 1.
+    ''' Appends a menu entry; entry 0 stays empty, the list starts at 1. Espandi (the caller's group
+    ''' shown open) is not kept: the menu tree opens its nodes by Wpf_TreeView_AddNode's ExpandNode;
+    ''' entries are made NotAllowed by VerPermit_DRATAVIO_Command.
     ''' </summary>
-    Public Sub Add_DRATAVIO_Command(ByRef Commands() As Global_AddInModule_Command, ByVal Description As String, ByVal Command As String, ByVal Level As Integer, Optional ByVal NotAllowed As Boolean = False)
+    Public Sub Add_DRATAVIO_Command(ByRef Commands() As Global_AddInModule_Command, ByVal Description As String, ByVal Command As String, ByVal Level As Integer, Optional ByVal Espandi As Boolean = False)
         Dim N As Integer = 1
         If Not Commands Is Nothing Then N = UBound(Commands) + 1
         ReDim Preserve Commands(N)
         Commands(N).Description = Description
         Commands(N).Command = Command
         Commands(N).Level = Level
-        Commands(N).NotAllowed = NotAllowed
     End Sub
 
     ''' <summary>
