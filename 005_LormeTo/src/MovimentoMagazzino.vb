@@ -704,7 +704,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
                                                 "MA_DESCRI", CurrentRow.DescrArt,
                                                        , 50,
                                                            "Articolo" & vbCrLf & "Codice e descrizione dell'articolo oggetto della compravendita e/o del carico/scarico" & vbCrLf & "Se presente solo la descrizione non verrà creato il movimento di magazzino" & vbCrLf & "Per rendere più veloce il caricamento, disattivare Provvigioni, Promozioni, Imballi, Sottoscorta, Articoli Alternativi",
-                                    "MA_ANAG"
+                                    "MA_ANAG", , True
                                      )
 
                 Me.TrattaDettagliCampi(TIPO, Me.ListFields_Details,
