@@ -27,4 +27,76 @@ Public Class JobTests
         Assert.Equal("MAG01", TestDb.Scalar("SELECT TM_PROV FROM MM_TMOV WHERE TM_NUMERO = @p0", L.RifMovMag))
     End Sub
 
+    <Fact>
+    Public Sub Plan_SimulatedFromTwoCustomerOrdersAndABillOfMaterials_GivesTheQuantitiesToOrder()
+        ' A table (P1) takes 4 legs (C1) and 1 top (C2); 5 legs are in stock, no tops.
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_FORN) VALUES ('P1', 'Tavolo', 'PZ', ''), ('C1', 'Gamba', 'PZ', 'F01'), ('C2', 'Piano', 'PZ', 'F02')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4), ('P1', 2, 'C2', 'Piano', 1)")
+        TestDb.Scalar("INSERT INTO MM_MOV (MM_NUMERO, MM_PROGR, MM_CAUSALE, MM_DATAMOV, MM_MAGAZ, MM_CODART, MM_QTACAR) VALUES (1, 1, 'CA', '2025-01-10', 'MAG01', 'C1', 5)")
+        Dim PP As New PianoProduzione
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(101, 2))
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(102, 3))
+        PP.Simula_Esegui("", False)
+        ' One plan row per order, and to buy: 20 legs less the 5 in stock, and 5 tops.
+        Assert.Equal(2, PP.PianiProduzione_Righe.Count)
+        Dim Buy As New Dictionary(Of String, Single)
+        For Each R As PianiProduzione_Simula_RigaDaOrdinare In PP.PianiProduzione_Simula_RigheDaOrdinare
+            Buy(R.Art) = R.QtaDaAcq.Qta
+        Next
+        Assert.Equal(15.0F, Buy("C1"))
+        Assert.Equal(5.0F, Buy("C2"))
+        Assert.Equal(2, Buy.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Plan_Saved_CommitsTheComponentsAndShowsTheOrderLinesInProduction()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ'), ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_DATAORD) VALUES (101, 'OR', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA) VALUES (101, 1, 'P1', 2)")
+        Dim PP As New PianoProduzione
+        PP.DataMov = New Date(2025, 5, 5)
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(101, 2))
+        PP.Simula_Esegui("", True)
+        Assert.Equal(0, PP.Salva(True, , , , True))
+        Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_RIFORD = 101", PP.Numero)))
+        ' The plan commits 8 legs in its warehouse, and the order line shows its 2 tables in production.
+        Assert.Equal(8.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTA) FROM MM_IMPEGNATO WHERE MM_TIPO = 'P' AND MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", PP.Numero)))
+        Assert.Equal(2.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 101")))
+    End Sub
+
+    <Fact>
+    Public Sub StockAllocation_ToACustomerOrder_CountsAsLaunchedOnItsLine()
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ')")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_CLIFAT, TO_DATAORD) VALUES (201, 'OR', 'C0001', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA) VALUES (201, 1, 'P1', 5)")
+        Dim K As New Scorte_Chiave With {.NumInt = 900, .CodArt = "P1", .Var = "", .CliFor = "C0001", .NumIntCli = 201}
+        Dim S As New Scorte(K)
+        S.Qta = Gea.GEAQTA_SetQta(S.Qta, 3, "3")
+        Assert.Equal(0, S.Salva(True))
+        Assert.Equal(3.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+        ' Two more allocated as the assignment window does it: the record's total replaces the old one on the order.
+        S = New Scorte(K)
+        S.Qta = Gea.GEAQTA_Somma(S.Qta, Gea.GEAQTA_SetQta(New GEA_Quantita, 2, "2"))
+        Assert.Equal(0, S.Salva(True))
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT OR_QTA FROM OR_SCORTE WHERE OR_NUMERO = 900 AND OR_NUMORDCLI = 201")))
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+    End Sub
+
+    Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
+        Dim R As New PianiProduzione_Simula_RigaOrdCli
+        R.Art = "P1"
+        R.Var = ""
+        R.QtaDaProdurre.Qta = Qta
+        R.QtaDaProdurre.Qta_TC = CStr(Qta)
+        R.QtaDaProdurre.UnMis = "PZ"
+        R.QtaGiaInLav.Qta_TC = "0"
+        R.RifOrd = RifOrd
+        R.DataScad = New Date(2025, 6, 30)
+        Return R
+    End Function
+
 End Class
