@@ -134,7 +134,7 @@ Partial Public Module Gea
 
             Dim ClsMovMag As New MovimentoMagazzino
 
-            Dim lClsMaga As New Maga(CodProd)
+            Dim lClsMaga As New Maga(CodProd, True)
 
             'HEADER
             ClsMovMag.DataMov = ClsB_Base.Conv(DataMov, VariantType.Date)
@@ -476,7 +476,7 @@ Partial Public Module Gea
             ClsMovMag.Progetto = Progetto
             ClearCollection(ClsMovMag.MovimentiMagazzino_Righe)
 
-            Dim lClsMaga As New Maga(CodProd)
+            Dim lClsMaga As New Maga(CodProd, True)
 
             Dim ClsMovMagRig As New MovimentiMagazzino_Riga
             ClsMovMagRig.Art = CodProd
