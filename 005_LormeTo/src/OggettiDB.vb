@@ -89,7 +89,7 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
     Protected Overrides Sub TrattaListaChiavi(ByVal TIPO As TipoTrattaCampi)
 
         TrattaCampi(TIPO, ListPrimaryKeys, "AN_PROFILO", _Codice, "", 10,
-                    , "Profilo")
+                    "Profilo")
 
     End Sub
 
