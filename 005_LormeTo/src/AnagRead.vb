@@ -64,7 +64,7 @@ Public Class AnagRead
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_RAGSOC2") > 0 Then DatiAnag.RagSoc2 = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_RAGSOC2"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_INDI") > 0 Then DatiAnag.Indi = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_INDI"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_INDI2") > 0 Then DatiAnag.Indi2 = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_INDI2"), VariantType.String, "")
-                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_CAP") > 0 Then DatiAnag.CAP = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_CAP"), VariantType.String, "")
+                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_CAP") > 0 Then DatiAnag.CAP = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_CAP"), VariantType.Long, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_ZIP") > 0 Then DatiAnag.Zip = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_ZIP"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_COM") > 0 Then DatiAnag.Com = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_COM"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_PROV") > 0 Then DatiAnag.Prov = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_PROV"), VariantType.String, "")

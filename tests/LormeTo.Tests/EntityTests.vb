@@ -18,6 +18,9 @@ Public Class EntityTests
         Assert.True(B.Exist)
         Assert.Equal("ROSSI SRL", B.DatiAnag.RagSoc)
         Assert.Equal("01234567897", B.PartitaIva)
+        ' the reader the documents use, on a customer whose postcode is blank (as imports leave it)
+        TestDb.Scalar("UPDATE AN_ANAG SET AN_CAP = '' WHERE AN_COD = @p0", A.Codice)
+        Assert.Equal("01234567897", New AnagRead(A.Codice).PartitaIva)
     End Sub
 
     <Fact>
