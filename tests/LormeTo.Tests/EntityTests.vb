@@ -159,4 +159,12 @@ Public Class EntityTests
         Assert.Equal(New Date(2026, 3, 3), Convert.ToDateTime(TestDb.Scalar("SELECT SC_DATAEFFPAG FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 15")))
     End Sub
 
+    <Fact>
+    Public Sub PaymentAsAgreed_InstalmentsFromTheText_LastTakesWhatIsLeft()
+        Dim C As Collection = Gea.GeneraCollectionScadenze("CC", "28/02/2026;100" & vbCrLf & "31/03/2026;" & vbCrLf, 250, New Date(2026, 1, 31), "")
+        Assert.Equal(2, C.Count)
+        Assert.Equal(New Date(2026, 3, 31), CType(C(2), Scadenze).DataScad)
+        Assert.Equal(150.0, CType(C(2), Scadenze).ImpRata)
+    End Sub
+
 End Class
