@@ -34,7 +34,7 @@ Public Class RentObj
     Public Optionals As String
 
     Private ListViewOptional As System.Windows.Forms.ListView
-    Private ListViewWpfOptional As UCWPF_SuperListView
+    Private ListViewWpfOptional As Object
 
     Private Table_Details_Prezzi As String = "NO_LISTINO"
 

@@ -31,7 +31,7 @@ Public Class Rent
     Public UltimoCalcoloPrezzo As String
 
     Dim ListViewOptional As ListView
-    Dim ListViewWpfOptional As UCWPF_SuperListView
+    Dim ListViewWpfOptional As Object
 #End Region
 
 
