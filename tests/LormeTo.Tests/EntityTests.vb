@@ -18,6 +18,9 @@ Public Class EntityTests
         Assert.True(B.Exist)
         Assert.Equal("ROSSI SRL", B.DatiAnag.RagSoc)
         Assert.Equal("01234567897", B.PartitaIva)
+        ' the reader the documents use, on a customer whose postcode is blank (as imports leave it)
+        TestDb.Scalar("UPDATE AN_ANAG SET AN_CAP = '' WHERE AN_COD = @p0", A.Codice)
+        Assert.Equal("01234567897", New AnagRead(A.Codice).PartitaIva)
     End Sub
 
     <Fact>
@@ -154,6 +157,14 @@ Public Class EntityTests
         Assert.Equal(1, New Scadenzario().ImportaDaCSV_ChiudiScadAttive(Csv, Nothing, ""))
         Assert.Equal(122.0, Convert.ToDouble(TestDb.Scalar("SELECT SC_IMPPAGATO FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 15 AND SC_PAGATO = 1")))
         Assert.Equal(New Date(2026, 3, 3), Convert.ToDateTime(TestDb.Scalar("SELECT SC_DATAEFFPAG FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 15")))
+    End Sub
+
+    <Fact>
+    Public Sub PaymentAsAgreed_InstalmentsFromTheText_LastTakesWhatIsLeft()
+        Dim C As Collection = Gea.GeneraCollectionScadenze("CC", "28/02/2026;100" & vbCrLf & "31/03/2026;" & vbCrLf, 250, New Date(2026, 1, 31), "")
+        Assert.Equal(2, C.Count)
+        Assert.Equal(New Date(2026, 3, 31), CType(C(2), Scadenze).DataScad)
+        Assert.Equal(150.0, CType(C(2), Scadenze).ImpRata)
     End Sub
 
 End Class
