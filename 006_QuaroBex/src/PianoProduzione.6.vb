@@ -29,7 +29,7 @@ Partial Public Class PianoProduzione
 
         Dim CodArt As String = Conv(Riga.Art, VariantType.String)
 
-        Dim Mag2 As New Maga(CodArt)
+        Dim Mag2 As New Maga(CodArt, True)
         If Not Mag2.Exist Then Return -3
 
         If Riga.CAUSALE_LAVORAZIONE = "A" And Not Mag2.HasDistintaBase Then Return -4
@@ -234,7 +234,7 @@ Partial Public Class PianoProduzione
 
         ' setta in classe collection
         PianiProduzione_Righe = PianiProduzione_Righe_1
-        Salva()
+        Salva(True, , , , True)
 
 
         'AGGIUNTA INSERIMENTO LOTTO PRODUZIONE

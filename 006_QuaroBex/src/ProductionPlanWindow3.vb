@@ -137,7 +137,7 @@ Partial Public Class ProductionPlanWindow3
                 TipoLavorazione = Conv(DRV.Item("MM_TIPO_LAVORAZIONE"), VariantType.String)
                 CausProduzione = Conv(DRV.Item("MM_CODART"), VariantType.String)
 
-                Dim PianoP As New PianoProduzione(Numero)
+                Dim PianoP As New PianoProduzione(Numero, True)
                 xResult = PianoP.Esegui_CreaOrdiniLavorazione(Progr, CausLavorazione, TipoLavorazione, CausProduzione)
                 If xResult = 0 Then
                     Messaggio("Ordine non eseguito. Il Piano di produzione potrebbe essere stato modificato")
@@ -192,7 +192,7 @@ Partial Public Class ProductionPlanWindow3
                 TipoLavorazione = Conv(DRV.Item("MM_TIPO_LAVORAZIONE"), VariantType.String)
                 CausProduzione = Conv(DRV.Item("MM_CODART"), VariantType.String)
 
-                Dim PianoP As New PianoProduzione(Numero)
+                Dim PianoP As New PianoProduzione(Numero, True)
                 xResult = PianoP.Esegui_InviaMerceTerzista(Progr, CausLavorazione, TipoLavorazione, CausProduzione)
                 If xResult = 0 Then
                     Messaggio("DDT non eseguito. Il Piano di produzione potrebbe essere stato modificato")
@@ -328,7 +328,7 @@ Partial Public Class ProductionPlanWindow3
                     Lotto = LottoGen
                 End If
 
-                Dim PianoP As New PianoProduzione(Numero)
+                Dim PianoP As New PianoProduzione(Numero, True)
                 xResult = PianoP.Esegui_Produzione(Progr, CausLavorazione, TipoLavorazione, CausProduzione, Nothing, Lotto)
                 If xResult = 0 Then
                     Messaggio("Lavorazione non eseguita. Il Piano di produzione potrebbe essere stato modificato")
@@ -466,7 +466,7 @@ Partial Public Class ProductionPlanWindow3
                 End If
 
 
-                Dim PianoP As New PianoProduzione(Numero)
+                Dim PianoP As New PianoProduzione(Numero, True)
                 xResult = PianoP.Esegui_Produzione(Progr, CausLavorazione, TipoLavorazione, CausProduzione, TmpQta, Lotto)
                 If xResult = 0 Then
                     Messaggio("Lavorazione non eseguita. Il Piano di produzione potrebbe essere stato modificato")
@@ -555,7 +555,7 @@ Partial Public Class ProductionPlanWindow3
     End Sub
 
     Public Sub GO_CQ_Esegui_PerProgr(ByVal Numero As Long, ByVal Progr As Integer, ByVal DRV As DataRowView)
-        Dim PianoP As New PianoProduzione(Numero)
+        Dim PianoP As New PianoProduzione(Numero, True)
 
         Me.Opacity = 0.5
         Try

@@ -86,6 +86,36 @@ Public Class JobTests
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
     End Sub
 
+    <Fact>
+    Public Sub PlanRow_ExecutedInPart_BooksTheWarehouseMovementAndKeepsTheRestPlanned()
+        Gea.GBL_MAGAZ = "MAG01"
+        Gea.GBL_CAUSALI_LAVORAZIONE = "LA"
+        TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO, TA_SCARICO) VALUES ('LA', 'Lavorazione', 1, 1)")
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ'), ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        Dim PP As New PianoProduzione
+        PP.DataMov = New Date(2025, 5, 5)
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(0, 2))
+        PP.Simula_Esegui("", True)
+        Assert.Equal(0, PP.Salva(True, , , , True))
+        ' One of the two tables made, as the plan-progress window runs it on a saved plan.
+        PP = New PianoProduzione(PP.Numero, True)
+        Dim Done As New GEA_Quantita
+        Done.Qta = 1
+        Done.Qta_TC = "1"
+        Dim MovId As Long = PP.Esegui_Produzione(1, "A", "", "P1", Done, "")
+        Assert.True(MovId > 0)
+        ' The movement is booked under the processing causale in the plan's warehouse, with the plan as its document
+        ' (its rows, 1 table in and 4 legs out, wait on LormeTo's movement-row save, which ends in 272 for now).
+        Assert.Equal("LA", TestDb.Scalar("SELECT TM_CAUSALE FROM MM_TMOV WHERE TM_NUMERO = @p0 AND TM_PROV = 'MAG01'", MovId))
+        Assert.Equal(PP.Numero, Convert.ToInt64(TestDb.Scalar("SELECT TM_NUMDOC FROM MM_TMOV WHERE TM_NUMERO = @p0", MovId)))
+        ' The executed row keeps the movement; a new row carries the table still to make, and only it commits legs.
+        Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MM_RIFMOVMAG FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_ESEGUITO = 1 AND MM_QTA = 1", PP.Numero)))
+        Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_ESEGUITO = 0 AND MM_QTA = 1", PP.Numero)))
+        Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTA) FROM MM_IMPEGNATO WHERE MM_TIPO = 'P' AND MM_NUMERO = @p0 AND MM_CODART = 'C1'", PP.Numero)))
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
