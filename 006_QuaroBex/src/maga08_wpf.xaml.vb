@@ -54,7 +54,7 @@ Public Class DistintaBaseWindow
 
         GeaForm.VerificaCodiceIdentificazione()
 
-        Me.UC_MenuBar.SetControl(IsInsert, New LormeTo.Distinta_TC("", "", 1, 1, VerificaClientePredefinito:=False))
+        Me.UC_MenuBar.SetControl(IsInsert, New LormeTo.Distinta_TC("", "", 1, 1))
         AddHandler UC_MenuBar.FSave, AddressOf btnOk_Click
         AddHandler UC_MenuBar.FExit, AddressOf btnCancel_Click
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
@@ -215,7 +215,7 @@ Public Class DistintaBaseWindow
         If Direction = ClsB_Base.Global.GlobalIOMode.Output Then
 
             ' Reloading rebuilds the object from KeyCod, so any unsaved rows are discarded.
-            ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False, MultiTenantAllowRead:=True, UC_ListWiewDist:=UC_ListWiewDistintaBase)
+            ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, False, True, ListViewWpf_Maga_Distinta:=UC_ListWiewDistintaBase)
 
         End If
 
@@ -232,7 +232,7 @@ Public Class DistintaBaseWindow
                 ' asked.
                 If IsInsert Then
 
-                    DBDistBase = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False)
+                    DBDistBase = New LormeTo.Distinta_TC(KeyCod, "", 1, 1)
 
                     If DBDistBase.Exist Then
                         Testo = ""
@@ -258,7 +258,7 @@ Public Class DistintaBaseWindow
 
         Dim Errore As Integer
         ' Errore stays 0 in Output mode, so a load always returns True.
-        If Direction = ClsB_Base.Global.GlobalIOMode.Input Then Errore = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, lKey:=ClsB_Base.Global.Conv(TxtCod.Text, VariantType.String))
+        If Direction = ClsB_Base.Global.GlobalIOMode.Input Then Errore = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, CodInput:=ClsB_Base.Global.Conv(TxtCod.Text, VariantType.String), SaveDetailsGen:=True)
         If Errore > 0 Then
             Me.Cursor = Nothing
             Return False
@@ -291,7 +291,7 @@ Public Class DistintaBaseWindow
         ' This picks up a key typed by the user when the window is in insert mode.
         AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Input)
 
-        ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, VerificaClientePredefinito:=False)
+        ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1)
 
         Dim Errore As Integer
         Errore = ClsObj.Elimina(KeyCod)
