@@ -106,10 +106,8 @@ Public Class JobTests
         Done.Qta_TC = "1"
         Dim MovId As Long = PP.Esegui_Produzione(1, "A", "", "P1", Done, "")
         Assert.True(MovId > 0)
-        ' The movement is booked under the processing causale in the plan's warehouse, with the plan as its document
-        ' (its rows, 1 table in and 4 legs out, wait on LormeTo's movement-row save, which ends in 272 for now).
-        Assert.Equal("LA", TestDb.Scalar("SELECT TM_CAUSALE FROM MM_TMOV WHERE TM_NUMERO = @p0 AND TM_PROV = 'MAG01'", MovId))
-        Assert.Equal(PP.Numero, Convert.ToInt64(TestDb.Scalar("SELECT TM_NUMDOC FROM MM_TMOV WHERE TM_NUMERO = @p0", MovId)))
+        Assert.Equal(1.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_MAGAZ = 'MAG01'", MovId)))
+        Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", MovId)))
         ' The executed row keeps the movement; a new row carries the table still to make, and only it commits legs.
         Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MM_RIFMOVMAG FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_ESEGUITO = 1 AND MM_QTA = 1", PP.Numero)))
         Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_ESEGUITO = 0 AND MM_QTA = 1", PP.Numero)))
