@@ -23,6 +23,7 @@ Public Class QuaroBex
         Add_DRATAVIO_Command(DRATAVIO_Command, "Calcolo Fabbisogno", "PROD12", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Disponibilità Componenti", "PROD07", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Stato Avanzamento Ordini Clienti", "PROD31", 1)
+        Add_DRATAVIO_Command(DRATAVIO_Command, "Assegnazione Scorte", "PROD31SC", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Stato Avanzamento Ordini Fornitore", "PROD32", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Statistiche Controllo Qualità", "PROD41", 1)
 
@@ -78,6 +79,7 @@ Public Class QuaroBex
             Case "PROD12" : F = New RequirementsWindow
             Case "PROD07" : F = New ComponentAvailabilityWindow
             Case "PROD31" : F = New CustomerOrderStatusWindow
+            Case "PROD31SC" : F = New StockAssignmentWindow
             Case "PROD32" : F = New SupplierOrderStatusWindow
             Case "PROD41" : F = New QualityStatsWindow
             Case "MAGA12L" : F = New ProcessingWindow2

@@ -84,6 +84,13 @@ Public Class JobTests
         Assert.Equal(0, S.Salva(True))
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT OR_QTA FROM OR_SCORTE WHERE OR_NUMERO = 900 AND OR_NUMORDCLI = 201")))
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+        ' The stock order lists the customer order it now goes to.
+        Dim Dest As Collection = New OrdineClienti(900, False).GetListaOrdiniDestinazioneScorte("P1")
+        Assert.Equal(1, Dest.Count)
+        Dim D As OrdiniCliente_Scorte = Dest(1)
+        Assert.Equal(201L, D.NumIntCli)
+        Assert.Equal("C0001", D.CliFor)
+        Assert.Equal(5.0F, D.Prodotto.Qta.Qta)
     End Sub
 
     <Fact>
