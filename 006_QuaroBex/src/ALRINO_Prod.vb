@@ -330,7 +330,7 @@ Module ALRINO_Prod
                         RsCom.SetFieldValue("OC_QTA_TC", QtaDispoTC)
                         If DistBase = True Then
                             Dim CodArt As String = Conv(RsCom.FieldValue("OC_ART"), VariantType.String)
-                            Dim MagaArt As New Maga(CodArt)
+                            Dim MagaArt As New Maga(CodArt, True)
                             ' A size/colour bill of materials takes precedence. The plain one is
                             ' used only when the article has none.
                             If MagaArt.HasDistintaBase_TC() = True Then
