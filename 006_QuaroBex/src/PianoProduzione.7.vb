@@ -22,7 +22,7 @@ Partial Public Class PianoProduzione
         If CFTerzista.Exist = False Then Return -2
 
         Dim xCodMag As String = Conv(xRiga.Art, VariantType.String)
-        Dim xMag As New Maga(xCodMag)
+        Dim xMag As New Maga(xCodMag, True)
         If xMag.Exist = False Then Return -3
         ' Return codes: 0 means mismatch, -1 already shipped, -2 subcontractor not found, -3
         ' article not found, -4 causale "A" with no bill of materials. Otherwise the new note
@@ -154,7 +154,7 @@ Partial Public Class PianoProduzione
             COLLigCR.Add(figLiv)
         Next
         PianiProduzione_Righe = COLLigCR
-        Salva()
+        Salva(True, , , , True)
 
         Return xNewDDT.Numero
     End Function
@@ -213,7 +213,7 @@ Partial Public Class PianoProduzione
             COLLigCR.Add(figLiv)
         Next
         PianiProduzione_Righe = COLLigCR
-        Salva()
+        Salva(True, , , , True)
 
         Return xNewOrdClie.Numero
     End Function
