@@ -121,6 +121,25 @@ Public Class JobTests
         Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTA) FROM MM_IMPEGNATO WHERE MM_TIPO = 'P' AND MM_NUMERO = @p0 AND MM_CODART = 'C1'", PP.Numero)))
     End Sub
 
+    <Fact>
+    Public Sub Reorder_KeepsTheMinimumStockAndBuysAtLeastTheMinimumLot()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_GIACMIN) VALUES ('C1', 'Gamba', 'PZ', 5)")
+        TestDb.Scalar("INSERT INTO MM_MOV (MM_NUMERO, MM_PROGR, MM_CAUSALE, MM_DATAMOV, MM_MAGAZ, MM_CODART, MM_QTACAR) VALUES (1, 1, 'CA', '2025-01-10', 'MAG01', 'C1', 10)")
+        TestDb.Scalar("INSERT INTO MM_IMPEGNATO (MM_TIPO, MM_NUMERO, MM_MAGAZ, MM_CODART, MM_QTA) VALUES ('P', 7, 'MAG01', 'C1', 4)")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_MAGAZ) VALUES (401, 'OF', 'MAG01')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA, DO_QTA_UNMIS1, DO_DATAPCONS) VALUES (401, 1, 'C1', 2, 2, '2025-06-01')")
+        Dim Need As New GEA_Quantita
+        Need.Qta = 6
+        Need.Qta_TC = "6"
+        ' 10 in stock, 4 committed, 2 on order leave 8; 6 needed and 5 kept back: buy 3.
+        Dim PP As New PianoProduzione
+        Assert.Equal(3.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
+        ' A minimum purchase lot of 10 raises it.
+        TestDb.Scalar("UPDATE MA_ANAG SET MA_LOTTOMIN = 10 WHERE MA_COD = 'C1'")
+        Assert.Equal(10.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
