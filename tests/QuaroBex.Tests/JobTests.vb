@@ -111,8 +111,11 @@ Public Class JobTests
         Dim Done As New GEA_Quantita
         Done.Qta = 1
         Done.Qta_TC = "1"
-        Dim MovId As Long = PP.Esegui_Produzione(1, "A", "", "P1", Done, "")
+        Gea.GBL_LOTTI = True
+        Dim MovId As Long = PP.Esegui_Produzione(1, "A", "", "P1", Done, "L1")
         Assert.True(MovId > 0)
+        ' The table made is recorded as production lot L1 of the movement.
+        Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MA_RIFMOVMAG FROM MA_LOTTI_VENDITA_T WHERE MA_IDLOTTO = 'MAG01/P1//L1' AND MA_QTA = 1")))
         Assert.Equal(1.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_MAGAZ = 'MAG01'", MovId)))
         Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", MovId)))
         ' The executed row keeps the movement; a new row carries the table still to make, and only it commits legs.

@@ -26,6 +26,7 @@ Module TestDb
         ClsB_Base.Global.APPLICATION_ISWEBSERVICE = True   ' messages go to the working monitor, not to a window
         ClsB_Base.Global.APPLICATION_DBCONNSTRING = ConnString
         ClsB_Base.DBFunct.SetTIPODB(ConnString)
+        LormeTo.Gea.GBL_LOTTI = False   ' lots only where a test turns them on
     End Sub
 
     ' Production tables, as the part's classes read and write them.
