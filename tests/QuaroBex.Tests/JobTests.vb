@@ -84,6 +84,63 @@ Public Class JobTests
         Assert.Equal(0, S.Salva(True))
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT OR_QTA FROM OR_SCORTE WHERE OR_NUMERO = 900 AND OR_NUMORDCLI = 201")))
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+        ' The stock order lists the customer order it now goes to.
+        Dim Dest As Collection = New OrdineClienti(900, False).GetListaOrdiniDestinazioneScorte("P1")
+        Assert.Equal(1, Dest.Count)
+        Dim D As OrdiniCliente_Scorte = Dest(1)
+        Assert.Equal(201L, D.NumIntCli)
+        Assert.Equal("C0001", D.CliFor)
+        Assert.Equal(5.0F, D.Prodotto.Qta.Qta)
+    End Sub
+
+    <Fact>
+    Public Sub PlanRow_ExecutedInPart_BooksTheWarehouseMovementAndKeepsTheRestPlanned()
+        Gea.GBL_MAGAZ = "MAG01"
+        Gea.GBL_CAUSALI_LAVORAZIONE = "LA"
+        TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO, TA_SCARICO) VALUES ('LA', 'Lavorazione', 1, 1)")
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ'), ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        Dim PP As New PianoProduzione
+        PP.DataMov = New Date(2025, 5, 5)
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(0, 2))
+        PP.Simula_Esegui("", True)
+        Assert.Equal(0, PP.Salva(True, , , , True))
+        ' One of the two tables made, as the plan-progress window runs it on a saved plan.
+        PP = New PianoProduzione(PP.Numero, True)
+        Dim Done As New GEA_Quantita
+        Done.Qta = 1
+        Done.Qta_TC = "1"
+        Gea.GBL_LOTTI = True
+        Dim MovId As Long = PP.Esegui_Produzione(1, "A", "", "P1", Done, "L1")
+        Assert.True(MovId > 0)
+        ' The table made is recorded as production lot L1 of the movement.
+        Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MA_RIFMOVMAG FROM MA_LOTTI_VENDITA_T WHERE MA_IDLOTTO = 'MAG01/P1//L1' AND MA_QTA = 1")))
+        Assert.Equal(1.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_MAGAZ = 'MAG01'", MovId)))
+        Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", MovId)))
+        ' The executed row keeps the movement; a new row carries the table still to make, and only it commits legs.
+        Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MM_RIFMOVMAG FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_ESEGUITO = 1 AND MM_QTA = 1", PP.Numero)))
+        Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MM_PPROD_D WHERE MM_NUMERO = @p0 AND MM_ESEGUITO = 0 AND MM_QTA = 1", PP.Numero)))
+        Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTA) FROM MM_IMPEGNATO WHERE MM_TIPO = 'P' AND MM_NUMERO = @p0 AND MM_CODART = 'C1'", PP.Numero)))
+    End Sub
+
+    <Fact>
+    Public Sub Reorder_KeepsTheMinimumStockAndBuysAtLeastTheMinimumLot()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_GIACMIN) VALUES ('C1', 'Gamba', 'PZ', 5)")
+        TestDb.Scalar("INSERT INTO MM_MOV (MM_NUMERO, MM_PROGR, MM_CAUSALE, MM_DATAMOV, MM_MAGAZ, MM_CODART, MM_QTACAR) VALUES (1, 1, 'CA', '2025-01-10', 'MAG01', 'C1', 10)")
+        TestDb.Scalar("INSERT INTO MM_IMPEGNATO (MM_TIPO, MM_NUMERO, MM_MAGAZ, MM_CODART, MM_QTA) VALUES ('P', 7, 'MAG01', 'C1', 4)")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_MAGAZ) VALUES (401, 'OF', 'MAG01')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA, DO_QTA_UNMIS1, DO_DATAPCONS) VALUES (401, 1, 'C1', 2, 2, '2025-06-01')")
+        Dim Need As New GEA_Quantita
+        Need.Qta = 6
+        Need.Qta_TC = "6"
+        ' 10 in stock, 4 committed, 2 on order leave 8; 6 needed and 5 kept back: buy 3.
+        Dim PP As New PianoProduzione
+        Assert.Equal(3.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
+        ' A minimum purchase lot of 10 raises it.
+        TestDb.Scalar("UPDATE MA_ANAG SET MA_LOTTOMIN = 10 WHERE MA_COD = 'C1'")
+        Assert.Equal(10.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
     End Sub
 
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
