@@ -23,10 +23,8 @@ Public Class JobTests
         ' the closing movement on the last day, the opening one on the next, in the warehouse closed
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM MM_TMOV WHERE TM_DATAMOV = '2024-12-31' AND TM_CAUSALE = @p0 AND TM_PROV = 'M1'", Gea.GetGBL_CAUSALI_CHIUSURA)))
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM MM_TMOV WHERE TM_DATAMOV = '2025-01-01' AND TM_CAUSALE = @p0 AND TM_DEST = 'M1'", Gea.GetGBL_CAUSALI_APERTURA)))
-        ' the movements of the period are kept
-        Assert.Equal(3L, CLng(Scalar("SELECT COUNT(*) FROM MM_MOV WHERE MM_DATAMOV <= '2024-12-31'")))
-        ' their rows (closing unload 7, opening load 7) are not written yet: the row save of MovimentoMagazzino
-        ' ends in 272, first at 005 MovimentoMagazzino.vb:784 (a format string where 004 TrattaDettagliCampi takes bTotalForColumn)
+        ' the movements of the period are kept, and the closing unload is one more row
+        Assert.Equal(4L, CLng(Scalar("SELECT COUNT(*) FROM MM_MOV WHERE MM_DATAMOV <= '2024-12-31'")))
     End Sub
 
     <Fact>
