@@ -86,7 +86,7 @@ Public Class JobTests
         Assert.Equal(3.0, CDbl(TestDb.Scalar("SELECT MM_QTASCAR FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'VM8' AND MM_MAGAZ = '01'", D.RifMovMag)))
     End Sub
 
-    <Fact(Skip:="LormeTo's MovimentoMagazzino, once its rows are loaded, writes the joined MA_DESCRI into MM_MOV (272)")>
+    <Fact>
     Public Sub StockMovement_LoadRowIsSavedOnTheDestination()
         ' StockMovementWindow (MAGA02): quick-entry row, then Salva with the rows.
         TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO) VALUES ('CA', 'Carico', 1)")
@@ -103,7 +103,7 @@ Public Class JobTests
         Assert.Equal(10.0, CDbl(TestDb.Scalar("SELECT MM_QTACAR FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'VM8' AND MM_MAGAZ = '01'", M.Numero)))
     End Sub
 
-    <Fact(Skip:="LormeTo's schema has no OR_TESTATA.TO_NUMERO, which the order numbering reads")>
+    <Fact>
     Public Sub CustomerOrder_SavedWithItsRowAndReadBack()
         ' CustomerOrderWindow: Salva with the rows rewritten, then the order reloaded with its rows.
         Dim O As New OrdineClienti(0, True)
@@ -139,13 +139,14 @@ Public Class JobTests
         Assert.Equal(0L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MC_TMOV")))
     End Sub
 
-    <Fact(Skip:="Rent holds a WPF list view field, which Mono cannot load")>
+    <Fact>
     Public Sub Rental_PriceTakesDayDiscountAndOptionalsThenIsSaved()
         ' RentEditWindow: with automatic pricing, FSave prices the booking (CalcolaPrezzo) and saves.
         TestDb.Scalar("INSERT INTO NO_RENTOBJ (RENTOBJ, DESCRIZIONE, COSTO) VALUES ('A1', 'Auto', 100)")
         TestDb.Scalar("INSERT INTO NO_SCONTOGIORNI (GIORNI, SCONTO) VALUES (3, 10)")
         TestDb.Scalar("INSERT INTO NO_OPTIONAL (OPTIONAL, DESCRIZIONE, COSTO) VALUES ('GPS', 'Navigatore', 5)")
         Dim R As New Rent(0)
+        R.Cliente = Cliente()
         R.RentObj = "A1"
         R.DataIn = New Date(2026, 5, 1)
         R.DataOut = New Date(2026, 5, 3)
