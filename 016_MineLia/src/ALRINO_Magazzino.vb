@@ -474,6 +474,7 @@ Module ALRINO_Magazzino
                             MovMagRiga.Var = Var
                             MovMagRiga.Magaz = Magaz
                             MovMagRiga.MagazCon = Magaz
+                            MovMagRiga.CostoUnitario = 0   ' the row is reused: no cost left from the previous opening
                             MovMagRiga.QtaScar = QtaScar
                             MovMagRiga.QtaCar = GEAQTA_SetQta(MovMagRiga.QtaCar, 0, "0")
                             ' Negative stock is closed with a load of the opposite sign instead of
