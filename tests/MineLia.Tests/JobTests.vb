@@ -72,6 +72,9 @@ Public Class JobTests
         Assert.True(Letto.GeneraMovMag())
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM MM_TMOV WHERE TM_NUMERO = @p0 AND TM_DATAMOV = '2024-12-31' AND TM_CAUSALE = @p1", Letto.RifMovMag, Gea.GetGBL_CAUSALI_DIFFERENZA_INVENTARIALE)))
         Assert.Equal("A1 3/0", CStr(Scalar("SELECT GROUP_CONCAT(CONCAT(MM_CODART, ' ', MM_QTACAR, '/', MM_QTASCAR)) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_MAGAZ = 'M1' AND MM_DATAMOV = '2024-12-31'", Letto.RifMovMag)))
+        ' a count already booked is not booked twice
+        Assert.False(Letto.GeneraMovMag())
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM MM_TMOV WHERE TM_CAUSALE = @p0", Gea.GetGBL_CAUSALI_DIFFERENZA_INVENTARIALE)))
     End Sub
 
 End Class
