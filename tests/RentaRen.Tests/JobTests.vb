@@ -41,6 +41,63 @@ Public Class JobTests
         Assert.Equal("1501001", New CausaleCBI("48").Controp)
     End Sub
 
+    <Fact>
+    Public Sub PaymentTerms_SavedAsTheWindowDoes_GiveMonthEndInstalmentsToDocuments()
+        Dim P As New Pagamento("")
+        P.Descrizione = "Ri.Ba. 30/60 FM" : P.Modalita = "RB"
+        P.GGScad(1) = 30 : P.GGScad(2) = 60 : P.GGPag = 75
+        Assert.Equal(0, P.Salva(False, Nothing, Nothing, "R36"))
+
+        Dim R As Pagamento = Gea.GetPagam("R36")   ' the terms as a document takes them
+        Assert.Equal(30, R.GGPag)                   ' past 59 days the pay day is the month end
+        Dim S As Collection = R.CalcolaScadenze(100, New Date(2026, 1, 15))
+        Assert.Equal(New Date(2026, 2, 28), CType(S(1), Scadenze).DataScad)
+        Assert.Equal(New Date(2026, 3, 31), CType(S(2), Scadenze).DataScad)
+    End Sub
+
+    <Fact>
+    Public Sub EuChart_NeedsACodeAndKeepsTaxonomyAndNotesInTheirColumns()
+        Dim C As New PianoCEE("")
+        C.Descri = "Crediti verso clienti" : C.TassionomiaXBRL = "itcc-ci:CreditiClienti" : C.Note = "entro l'esercizio"
+        Assert.NotEqual(0, C.Salva(False))
+        Assert.Equal(0, C.Salva(False, Nothing, Nothing, "CII1"))
+
+        Dim R As New PianoCEE("CII1")
+        Assert.True(R.IsMastro)   ' a new account is a ledger unless cleared
+        Assert.Equal("itcc-ci:CreditiClienti", Scalar("SELECT PC_NOTE FROM PC_PIANOCEE WHERE PC_CODCEE = 'CII1'"))
+        Assert.Equal("entro l'esercizio", R.Note)
+    End Sub
+
+    <Fact>
+    Public Sub Shift_TimesSavedAsTheWindowDoesAreStoredAsTimeAndText()
+        Dim T As New Turni("")
+        T.Descri = "Mattino"
+        T.Ent = #8:30:00 AM# : T.Usc = #12:45:00 PM#
+        T.Ent_S = ConvOS(T.Ent) : T.Usc_S = ConvOS(T.Usc)
+        Assert.Equal(0, T.Salva(False, Nothing, Nothing, "M1"))
+
+        Dim R As New Turni("M1")
+        Assert.Equal("08.30", R.Ent_S)
+        Assert.Equal(12, R.Usc.Hour) : Assert.Equal(45, R.Usc.Minute)
+        Assert.Equal("12.45", Scalar("SELECT TU_USC_STRING FROM TU_TURNI WHERE TU_COD = 'M1'"))
+    End Sub
+
+    <Fact>
+    Public Sub WebUser_FirstMustBeAnAdministratorAndAdminCannotBeDeleted()
+        Dim U As New WWW_Permessi("")
+        U.Nome = "Rossi" : U.Password = "x1"
+        Assert.NotEqual(0, U.Salva(False, Nothing, Nothing, "ROSSI"))   ' no administrator yet
+
+        Dim A As New WWW_Permessi("")
+        A.Nome = "Amministratore" : A.Password = "a1" : A.Profilo = "ADMIN"
+        Assert.Equal(0, A.Salva(False, Nothing, Nothing, "ADMIN"))
+        Assert.True(New WWW_Permessi("ADMIN").Admin)                      ' the ADMIN profile makes it one
+        Assert.Equal(0, U.Salva(False, Nothing, Nothing, "ROSSI"))
+
+        Call New WWW_Permessi("ADMIN").Elimina("ADMIN")
+        Assert.True(New WWW_Permessi("ADMIN").Exist)
+    End Sub
+
 End Class
 
 ''' <summary>A combo box that takes the items a filler adds (the WPF one does not run on this runtime).</summary>
