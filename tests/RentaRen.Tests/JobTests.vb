@@ -98,6 +98,26 @@ Public Class JobTests
         Assert.True(New WWW_Permessi("ADMIN").Exist)
     End Sub
 
+    <Fact>
+    Public Sub SizesAndColours_ListIsRewrittenFromTheTypedLinesAndDeleted()
+        ' as TABE02TC's OK button does: the list's rows are replaced by the lines typed, in their order
+        For Each Righe As String() In {New String() {"XL", "S", "M"}, New String() {"S", "M"}}
+            Dim T As New TaglieColori("T", "S1", True, Nothing, Nothing, False, Nothing)
+            T.TaglieColori_Righe.Clear()
+            For Each D As String In Righe
+                Dim R As New TaglieColori_Riga
+                R.Descri = D
+                T.TaglieColori_Righe.Add(R)
+            Next
+            Assert.Equal(0, T.Salva(True, Nothing, Nothing, "", True))
+        Next
+        Dim L As New TaglieColori("T", "S1", True, Nothing, Nothing, False, Nothing)
+        Assert.Equal({"S", "M"}, L.TaglieColori_Righe.Cast(Of TaglieColori_Riga).Select(Function(r) r.Descri).ToArray())
+
+        Call New TaglieColori("T", "S1", True, Nothing, Nothing, False, Nothing).Elimina("S1", Nothing, True, Nothing)
+        Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM TA_TAGLIECOLORI")))
+    End Sub
+
 End Class
 
 ''' <summary>A combo box that takes the items a filler adds (the WPF one does not run on this runtime).</summary>
