@@ -118,6 +118,20 @@ Public Class JobTests
         Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM TA_TAGLIECOLORI")))
     End Sub
 
+    <Fact>
+    Public Sub BankAccount_OpensItsBankAndBillsAccountsInTheChartOfAccounts()
+        Dim C As New ContoCorrente("")
+        C.CC.Banca = "Banca Test" : C.CC.Sportello = "Milano"
+        C.CC.Abi = "3069" : C.CC.Cab = "9400" : C.CC.NumCC = "1234"
+        Assert.Equal(0, C.Salva(False, Nothing, Nothing, "001"))
+
+        Dim R As New ContoCorrente("001")
+        Assert.Equal("03069", R.CC.Abi)
+        Assert.Equal(27, Len(R.CC.IBAN))
+        Assert.Equal("Banca Test", New Conti("1501001").Descr)
+        Assert.Equal("PORTAFOGLIO Banca Test", New Conti("1101001").Descr)
+    End Sub
+
 End Class
 
 ''' <summary>A combo box that takes the items a filler adds (the WPF one does not run on this runtime).</summary>
