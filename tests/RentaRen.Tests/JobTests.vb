@@ -132,6 +132,19 @@ Public Class JobTests
         Assert.Equal("PORTAFOGLIO Banca Test", New Conti("1101001").Descr)
     End Sub
 
+    <Fact>
+    Public Sub Currency_IsRefusedWithoutARoundingStepUpToOneAndAPositiveRate()
+        Dim V As New Valuta("")
+        V.Descrizione = "Dollaro USA"
+        For Each Caso As Single() In {New Single() {0, 1.1F}, New Single() {2, 1.1F}, New Single() {0.01F, 0}}
+            V.Arrotondamento = Caso(0) : V.Cambio = Caso(1)
+            Assert.NotEqual(0, V.Salva(False, Nothing, Nothing, "USD"))
+        Next
+        V.Arrotondamento = 0.01F : V.Cambio = 1.1F
+        Assert.Equal(0, V.Salva(False, Nothing, Nothing, "USD"))
+        Assert.Equal(1.1F, New Valuta("USD").Cambio)
+    End Sub
+
 End Class
 
 ''' <summary>A combo box that takes the items a filler adds (the WPF one does not run on this runtime).</summary>
