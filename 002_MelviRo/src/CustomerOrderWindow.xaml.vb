@@ -112,7 +112,7 @@ Partial Public Class CustomerOrderWindow
         ' The DDT section is not used on order documents.
         UC_Documenti_DatiSped1.PanelDDT.Visibility = Windows.Visibility.Collapsed
 
-        SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Magaz, "Magazzino Prelievo/Carico Merce")
+        SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Anag, "Magazzino Prelievo/Carico Merce")
         AddHandler LinkTable_Magaz.CodChanged, AddressOf MagazChanged
 
         UC_Documenti_Jolly1.SetControl(UC_Documenti_CliFor1)

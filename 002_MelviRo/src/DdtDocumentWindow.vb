@@ -68,7 +68,7 @@ Partial Public Class DdtDocumentWindow
         Gea.SetComboBox_Dipendente(Me.ComboDipendente)
         ' Changing the transport or intervention start date also overwrites the document date.
         AddHandler Me.DateTimePicker_OraInizTrasp.DateChanged, AddressOf DataOraInizTrasp_DateChanged
-        ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.Magaz, "Mag. Provenienza Merce", "", True, True, False)
+        ALRINO.SetLinkTables(Me.LinkTable_Magaz, GEA_SetLinkTable.Anag, "Mag. Provenienza Merce", "", True, True, False)
         AddHandler Me.LinkTable_Magaz.CodChanged, AddressOf MagazChanged
 
         ' Failures while clearing the effects are ignored, so they cannot stop the window from

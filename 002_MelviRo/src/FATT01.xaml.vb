@@ -106,7 +106,7 @@ Partial Public Class InvoiceWindow
         AddHandler UC_Documenti_DatiSped1.CalcolaAspettoColliPeso, AddressOf CalcolaAspettoColliPeso
         UC_Documenti_Jolly1.SetControl(UC_Documenti_CliFor1)
 
-        GarroNor.ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Magaz, "Magazzino Provenienza Merce", "", True, True, False)
+        GarroNor.ALRINO.SetLinkTables(LinkTable_Magaz, GEA_SetLinkTable.Anag, "Magazzino Provenienza Merce", "", True, True, False)
 
         SuperTextNomeFileAllegato1_XmlEFatt.SetControl(UCWPF_SuperText.TypeOfText.SimpleText, "Nome File da allegare", GlobalFileType.GlobalFileTye_XmlFattElettronica)
 

@@ -52,8 +52,8 @@ Public Class StockMovementWindow
         'gestione ComboBox 
         SetComboBox_CausaleMagaz(ComboCausale)
         ' gestione LinkTables
-        SetLinkTables(LinkTableMagazProv, GEA_SetLinkTable.Magaz, "Magazzino Provenienza")
-        SetLinkTables(LinkTableMagazDest, GEA_SetLinkTable.Magaz, "Magazzino Destinazione")
+        SetLinkTables(LinkTableMagazProv, GEA_SetLinkTable.Anag, "Magazzino Provenienza")
+        SetLinkTables(LinkTableMagazDest, GEA_SetLinkTable.Anag, "Magazzino Destinazione")
         'Setting Progetto
         SetComboBox_Progetto(ComboProgetto)
         ' Setting Controllo Numero Documento

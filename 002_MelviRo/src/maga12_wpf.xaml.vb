@@ -45,7 +45,7 @@ Partial Public Class StockMovementsWindow
 
         Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino")
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino")
         ' When the user profile restricts the visible warehouse, the code is forced and the field
         ' is locked.
         If Gea.Profili_VisualizzaSoloMagaz() <> "" Then
@@ -53,7 +53,7 @@ Partial Public Class StockMovementsWindow
             LinkTableMagaz.IsEnabled = False
         End If
         If InStr(UCase([Global].COMPANY_NAME), "OVALE") > 0 Then LinkTableMagaz.TxtCod.Text = GetGBL_MAGAZ()
-        ALRINO.SetLinkTables(LinkTableMagazProvDest, GEA_SetLinkTable.Magaz, "Provenienza/Destinazione")
+        ALRINO.SetLinkTables(LinkTableMagazProvDest, GEA_SetLinkTable.Anag, "Provenienza/Destinazione")
         ALRINO.SetLinkTables(LinkTableArticolo, GEA_SetLinkTable.Magaz)
 
         Gea.SetComboBox_Variante(ComboVariante)

@@ -41,7 +41,7 @@ Public Class InventoryWindow
         AddHandler LinkTableArticolo.PressKeyOnCod, AddressOf PressKeyOnCodArt
 
         'Set Magazzino
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino", "", False, True, True)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", "", False, True, True)
         LinkTableMagaz.TxtCod.Text = Gea.GBL_MAGAZ
 
         'Set Articolo

@@ -38,7 +38,7 @@ Public Class InventoryListWindow
         ComboBoxTipoEstr.Items.Add(Traduci("Righe"))
         ComboBoxTipoEstr.SelectedIndex = 0
 
-        SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino")
+        SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino")
 
         ' When the profile limits the user to one warehouse, the filter is set to it and locked.
         If Profili_VisualizzaSoloMagaz() <> "" Then

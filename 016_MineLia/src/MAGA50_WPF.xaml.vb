@@ -54,7 +54,7 @@ Partial Public Class InventoryManagementWindow
 
         'Link Table 
         'Magazzino
-        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino", , True, True)
+        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino", , True, True)
         ' A profile limited to one warehouse presets that warehouse and locks the field.
         If Gea.Profili_VisualizzaSoloMagaz() <> "" Then
             LinkTableMagaz.TxtCod.Text = Gea.Profili_VisualizzaSoloMagaz()

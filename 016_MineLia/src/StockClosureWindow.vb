@@ -35,7 +35,7 @@ Public Class StockClosureWindow
         ComboBoxTipoEstr.SelectedIndex = 0
 
 
-        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Solo Magazzino", "", True, True)
+        ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Solo Magazzino", "", True, True)
         ' A profile limited to one warehouse forces that code and locks the picker, so the closure
         ' cannot reach other warehouses.
         If Gea.Profili_VisualizzaSoloMagaz <> "" Then

@@ -46,7 +46,7 @@ Class ProductReorderWindow
 
         '--- Inizializza anagrafiche usate spesso
         Call ALRINO.SetLinkTables(LinkTableForn, GEA_SetLinkTable.Anag, "Fornitore Abituale")
-        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Magaz, "Magazzino")
+        Call ALRINO.SetLinkTables(LinkTableMagaz, GEA_SetLinkTable.Anag, "Magazzino")
 
         '--- Se è definito un profilo sola consultazione di mag, fissa questo
         If Gea.Profili_VisualizzaSoloMagaz <> "" Then
