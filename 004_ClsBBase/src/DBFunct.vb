@@ -249,16 +249,25 @@ Partial Public Module DBFunct
         If CN Is Nothing Then CN = ApriConnection("")
         If CN Is Nothing Then Return Nothing
         Dim DA As DbDataAdapter
+        Dim CB As DbCommandBuilder
         If TypeOf CN Is MySqlConnector.MySqlConnection Then
             DA = New MySqlConnector.MySqlDataAdapter()
+            CB = New MySqlConnector.MySqlCommandBuilder()
         ElseIf TypeOf CN Is OleDbConnection Then
             DA = New OleDbDataAdapter()
+            CB = New OleDbCommandBuilder()
         ElseIf TypeOf CN Is OdbcConnection Then
             DA = New OdbcDataAdapter()
+            CB = New OdbcCommandBuilder()
         Else
             DA = New SqlDataAdapter()
+            CB = New SqlCommandBuilder()
         End If
         DA.SelectCommand = CType(ApriCommand(SQL, CN, Nothing), DbCommand)
+        ' Update (DBMaster.UpdateDataset) writes the changed rows of a one-table SELECT by their key,
+        ' with no check of concurrent changes.
+        CB.ConflictOption = ConflictOption.OverwriteChanges
+        CB.DataAdapter = DA
         Return DA
     End Function
 

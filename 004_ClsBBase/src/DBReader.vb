@@ -40,12 +40,12 @@ Public Class DBReader
             SPPar = Parameters
             _CN = CN
             bChiudereConnessione = False
-            ' With no connection passed in, the previous connection is reused or a new one
+            ' With no connection passed in, the previous connection is reused while open, or a new one
             ' opened. Either way this reader owns it and Close will close it. A connection
             ' passed by the caller is never closed here.
             If IsNothing(_CN) Then
                 bChiudereConnessione = True
-                If IsNothing(_Old_CN) Then
+                If IsNothing(_Old_CN) OrElse Not IsOpenConnection(_Old_CN) Then
                     _CN = ApriConnection(ConnectionString)
                 Else
                     _CN = _Old_CN

@@ -151,13 +151,23 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
-    Public Sub DBMaster_ReadsTheRowsOfAQuery()
+    Public Sub DBMaster_ReadsAndUpdatesTheRowsOfAQuery()
         Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A1', 'uno'), ('A2', 'due')"))
         Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI ORDER BY AR_COD")
         Assert.Equal(2, M.MaxRows)
         Assert.True(M.Read)
         Assert.Equal("uno", M.GetFieldValue("AR_DESCRI"))
+        M.SetFieldValue("AR_DESCRI", "primo")
+        Assert.Equal(0, M.UpdateDataset())
         M.Close()
+        Assert.Equal("primo", DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = 'A1'", "AR_DESCRI"))
+
+        ' A reader opened again after Close opens its connection again
+        Dim R As New DBReader(, , "SELECT * FROM T_ARTICOLI")
+        R.Close()
+        R.Open(, , "SELECT * FROM T_ARTICOLI WHERE AR_COD = 'A2'")
+        Assert.True(R.Read)
+        R.Close()
     End Sub
 
     <Fact>
