@@ -136,7 +136,7 @@ Partial Public Module [Global]
         FromControls = Output
         ModeDB = Output
         Lettura2Oggetto = Output
-        READWRITE = Input
+        READWRITE = Output
         CtrlToDb = Output
         AGGIORNA_DA_MASCHERA_A_CLASSE = Output
         FromControlToClass = Output
@@ -171,7 +171,7 @@ Partial Public Module [Global]
         ModeInput = Input
         Oggetto2Video = Input
         DbToCtrl = Input
-        LEGGE_CONTROLLI = Output
+        LEGGE_CONTROLLI = Input
         FromClassToControl = Input
         DBtoForm = Input
         ToWpf = Input
