@@ -96,16 +96,16 @@ Partial Public Module [Global]
         ToClass = Output
         [Load] = Input
         Aggiorna = Output
-        Modify = Output
-        OV_and_CK_ToControls = Input
-        BindFromControl = Output
-        BindFromVariables = Input
+        Modify = Input
+        OV_and_CK_ToControls = Output
+        BindFromControl = Input
+        BindFromVariables = Output
         [Verify] = Output
         Bind_to_Object = Output
         Carica = Input
         Salva = Output
-        DA_CONTROLLO = Output
-        A_CONTROLLO = Input
+        DA_CONTROLLO = Input
+        A_CONTROLLO = Output
         OM_Save = Output
         IO_OUT = Output
         ControlToClass = Output
@@ -116,15 +116,15 @@ Partial Public Module [Global]
         SetFormControls = Input
         SaveFormControlsOnClass = Output
         [Fill] = Input
-        [Assign] = Input
-        IOM_INPUT = Input
+        [Assign] = Output
+        IOM_INPUT = Output
         FromDb = Input
         ReadClass = Input
         WriteClass = Output
-        IO_Output = Output
-        IO_Input = Input
+        IO_Output = Input
+        IO_Input = Output
         Leggi = Input
-        [SET] = Input
+        [SET] = Output
         BindToControl = Input
         BindToClass = Output
         ClassToForm = Input
@@ -149,7 +149,7 @@ Partial Public Module [Global]
         ControlToObj = Output
         Bind2Cls = Output
         SaveToDB_ControlliForm = Output
-        IOControlToClass = Output
+        IOControlToClass = Input
         FromControl = Output
         FromRecordToVideo = Input
         [Change] = Output
@@ -158,10 +158,10 @@ Partial Public Module [Global]
         UI_2_DB = Output
         SET_CONTROL = Input
         UControls = Input
-        BindGet = Output
-        IOM_OUTPUT = Output
+        BindGet = Input
+        IOM_OUTPUT = Input
         ToDb = Output
-        [GET] = Output
+        [GET] = Input
         ToForm = Input
         [Show] = Input
         MemoryToVideo = Input
@@ -187,13 +187,13 @@ Partial Public Module [Global]
         ObjToUC = Input
         IOMode_WRITE = Output
         FROM_CONTROL = Output
-        InOut = Input
+        InOut = Output
         IOLeggiProprieta = Input
         ReadStructure = Input
         [BIND] = Input
         GET_CONTROL = Output
         Assegna = Input
-        Associa = Input
+        Associa = Output
         IM_LOAD = Input
         UCToObj = Output
         READ_ONLY = Input
@@ -214,8 +214,8 @@ Partial Public Module [Global]
         Writing = Output
         IOMode_IO = Input
         IOMode_O = Output
-        BindFieldToControl = Input
-        BindSet = Input
+        BindFieldToControl = Output
+        BindSet = Output
         [Init] = Input
         AsKey = Output
         vtc = Input
@@ -229,7 +229,7 @@ Partial Public Module [Global]
         LoadFromFile = Input
         SaveToFile = Output
         [UI] = Input
-        KeyRead = Input
+        KeyRead = Output
         SHOWING = Input
         SAVING = Output
         Elimina = Output
@@ -237,11 +237,11 @@ Partial Public Module [Global]
         Form_to_Mem = Output
         LoadControl = Input
         SaveControl = Output
-        BindControlToField = Output
+        BindControlToField = Input
         IOFromDB2Control = Input
         IOFromControl2DB = Output
         ModeControlToVariant = Output
-        [Edit] = Output
+        [Edit] = Input
     End Enum
 
     Public Enum GlobalFileType
