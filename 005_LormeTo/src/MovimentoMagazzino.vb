@@ -816,7 +816,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
 
                 Me.TrattaDettagliCampi(TIPO, Me.ListFields_Details,
                                                 "DATAULTMOD", Me.DataUltMod, Now,
-                                     , ,
+                                     , , , ,
                                      False,
                                      True
                                      )

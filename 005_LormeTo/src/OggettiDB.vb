@@ -97,7 +97,7 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
     Protected Overrides Sub TrattaListaCampi(ByVal TIPO As TipoTrattaCampi)
 
         TrattaCampi(TIPO, ListFields, "AN_VISUAPREZZI", VISUAPREZZI, True, 15,
-                    , "Visualizza prezzi vendita", _
+                    "Visualizza prezzi vendita" & ControlChars.NewLine & _
                     "Visualizza i prezzi di vendita nelle pagine" & ControlChars.NewLine _
                     & "Disattivarlo solo per profili esterni all'azienda o che non devono poter accedere a questa informazione")
 
@@ -115,7 +115,7 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
         End If
 
         TrattaCampi(TIPO, ListFields, "AN_BLOB", Blob, "", 32000 _
-                    , , "Varie")
+                    , "Varie")
 
         ' This runs only after AN_BLOB has been handled, so the values come from the Blob just
         ' read. The key names must match those used with CopiaInBlob exactly.
@@ -271,11 +271,11 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
 
                 CurrentTableDatails = Table_Details_ProfiliUtente_Riga
 
-                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_FORMNAME", MyObject.AN_FORMNAME, "", 10, , "Nome Window" & ControlChars.NewLine & "Nome della pagina di AlriNo. " & ControlChars.NewLine & "Il mome della pagina è sempre indicata tra parentesi sulla barra delle applicazioni.")
-                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_FORMMOD", MyObject.AN_FORMMOD, "", 3, , "Modalità Window" & ControlChars.NewLine & "Modalità di definizione della pagina di AlriNo. " & ControlChars.NewLine & "Inserire solo per gestioni personalizzate solo dopo consultazione con i tecnici.")
-                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_LETTURA", MyObject.AN_LETTURA, False, 10, , "Lettura" & ControlChars.NewLine & "E' permesso l'accesso alla pagina e la lettura dei dati presenti")
-                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_SCRITTURA", MyObject.AN_SCRITTURA, False, 10, , "Scrittura" & ControlChars.NewLine & "E' consentita la modifica dei dati presenti sulla pagina")
-                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_LOG", MyObject.AN_LOG, False, 10, , "Log" & ControlChars.NewLine & "L'accesso o il tentato accesso alla pagina da parte dell'operatore traccia un log consultabile dall'amministratore")
+                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_FORMNAME", MyObject.AN_FORMNAME, "", 10, "Nome Window" & ControlChars.NewLine & "Nome della pagina di AlriNo. " & ControlChars.NewLine & "Il mome della pagina è sempre indicata tra parentesi sulla barra delle applicazioni.")
+                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_FORMMOD", MyObject.AN_FORMMOD, "", 3, "Modalità Window" & ControlChars.NewLine & "Modalità di definizione della pagina di AlriNo. " & ControlChars.NewLine & "Inserire solo per gestioni personalizzate solo dopo consultazione con i tecnici.")
+                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_LETTURA", MyObject.AN_LETTURA, False, 10, "Lettura" & ControlChars.NewLine & "E' permesso l'accesso alla pagina e la lettura dei dati presenti")
+                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_SCRITTURA", MyObject.AN_SCRITTURA, False, 10, "Scrittura" & ControlChars.NewLine & "E' consentita la modifica dei dati presenti sulla pagina")
+                TrattaDettagliCampi(TIPO, ListFields_Details, "AN_LOG", MyObject.AN_LOG, False, 10, "Log" & ControlChars.NewLine & "L'accesso o il tentato accesso alla pagina da parte dell'operatore traccia un log consultabile dall'amministratore")
 
                 CurrentObject = MyObject
 
@@ -437,7 +437,7 @@ Public Class ImballoTab : Inherits ClsB_Base.DBClass
     Protected Overrides Sub TrattaListaChiavi(ByVal TIPO As TipoTrattaCampi)
 
         TrattaCampi(TIPO, ListPrimaryKeys, "TA_COD", _Codice, "", 20, _
-                        , "Imballo", "Il codice identifica in modo univoco una registrazione" & _
+                        "Imballo" & ControlChars.NewLine & "Il codice identifica in modo univoco una registrazione" & _
                         ControlChars.NewLine & "E' obbligatorio e non sono ammesse più registrazioni con lo stesso codice")
 
         ' WindowGestione_PKey follows _Codice on every key pass.
@@ -449,10 +449,10 @@ Public Class ImballoTab : Inherits ClsB_Base.DBClass
     Protected Overrides Sub TrattaListaCampi(ByVal TIPO As TipoTrattaCampi)
 
         TrattaCampi(TIPO, ListFields, "TA_COSTOXTONN", COSTOXTONN, 0, _
-                ,  , "Costo x Tonnellata", "Il costo per Tonnellata serve a determinare l'importo da pagare per lo smaltimento dei rifiuti")
+                , "Costo x Tonnellata" & ControlChars.NewLine & "Il costo per Tonnellata serve a determinare l'importo da pagare per lo smaltimento dei rifiuti")
 
         TrattaCampi(TIPO, ListFields, "TA_CODART", CodArt, "", 18, _
-                    ,  , "Cod.Articolo", "L'articolo a cui è destinato l'imballo")
+                    "Cod.Articolo" & ControlChars.NewLine & "L'articolo a cui è destinato l'imballo")
 
     End Sub
 

@@ -167,4 +167,31 @@ Public Class EntityTests
         Assert.Equal(150.0, CType(C(2), Scadenze).ImpRata)
     End Sub
 
+    <Fact>
+    Public Sub Packaging_IsSavedAndReadBack()
+        Dim I As New ImballoTab("PAL")
+        I.COSTOXTONN = 12.5
+        I.CodArt = "PALLET"
+        Assert.Equal(0, I.Salva(True))
+        Dim R As New ImballoTab("PAL")
+        Assert.True(R.Exist)
+        Assert.Equal(12.5, R.COSTOXTONN)
+        Assert.Equal("PALLET", R.CodArt)
+    End Sub
+
+    <Fact>
+    Public Sub UserProfile_WithItsWindowRights_IsSavedAndReadBack()
+        Dim P As New ProfiliUtente("MAGAZZ")
+        P.VISUAPREZZI = False
+        Dim R As New ProfiliUtente_Riga
+        R.AN_FORMNAME = "MAGA11" : R.AN_LETTURA = True
+        P.ProfiliUtente_Rigas.Add(R)
+        Assert.Equal(0, P.Salva(True, Nothing, Nothing, "", True))
+        Dim L As New ProfiliUtente("MAGAZZ", True)
+        Assert.False(L.VISUAPREZZI)
+        Assert.Equal(1, L.ProfiliUtente_Rigas.Count)
+        Assert.Equal("MAGA11", CType(L.ProfiliUtente_Rigas(1), ProfiliUtente_Riga).AN_FORMNAME)
+        Assert.True(CType(L.ProfiliUtente_Rigas(1), ProfiliUtente_Riga).AN_LETTURA)
+    End Sub
+
 End Class
