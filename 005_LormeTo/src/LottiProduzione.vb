@@ -61,6 +61,9 @@ Public Class LottiProduzione
         If _Codice <> "" Then
             'Carica il record della tabella
             ReadTable()
+            ' A lot not yet saved gets its defaults from ReadTable: warehouse, article, variant and
+            ' lot come back from its key.
+            If Not Exist Then GetIDLotto(_Codice)
         End If
         If LoadDetails Then
             LoadDistintaBase()

@@ -194,4 +194,12 @@ Public Class EntityTests
         Assert.True(CType(L.ProfiliUtente_Rigas(1), ProfiliUtente_Riga).AN_LETTURA)
     End Sub
 
+    <Fact>
+    Public Sub ProductionLot_New_IsSavedUnderItsArticleAndLot()
+        Dim L As New LottiProduzione("MAG01", "P1", "", "L1")
+        Assert.False(L.Exist)
+        Assert.Equal(0, L.Salva(True))
+        Assert.Equal("P1", TestDb.Scalar("SELECT MA_COD FROM MA_LOTTI_VENDITA_T WHERE MA_IDLOTTO = 'MAG01/P1//L1' AND MA_LOTTO = 'L1'"))
+    End Sub
+
 End Class
