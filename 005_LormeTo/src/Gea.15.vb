@@ -313,7 +313,7 @@ Partial Public Module Gea
         SetComboBox_Table(CB, "TA_GD_BILANCE", "TA_DESCRI", "TA_COD")
     End Sub
     Public Sub SetComboBox_IMBALLO(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_IMBALLI", "TA_DESCRI", "TA_COD")
+        SetComboBox_Table(CB, "TA_IMBALLI", "TA_COD")
     End Sub
     Public Sub SetComboBox_Utente(ByVal CB As Object)
         SetComboBox_Table(CB, "AN_UTENTE", "AN_NOME", "AN_OPER")
@@ -341,7 +341,7 @@ Partial Public Module Gea
         SetComboBox_Table(CB, "TA_CANALE", "TA_DESCRI", "TA_COD")
     End Sub
     Public Sub SetComboBox_Auto_Tipo(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_AUTO_TIPO", "TA_DESCRI", "TA_COD")
+        SetComboBox_Table(CB, "TA_AUTO_TIPO", "TA_DESCRI")
     End Sub
     Public Sub SetComboBox_Reparto(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_REPARTO", "TA_DESCRI", "TA_COD")
@@ -361,8 +361,9 @@ Partial Public Module Gea
     Public Sub SetComboBox_Pagamento(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_PAGAM", "TA_DESCRI", "TA_COD")
     End Sub
+    ''' <summary>The projects still open (a closed one stays off on-screen lists, Progetti.TA_CHIUSO).</summary>
     Public Sub SetComboBox_Progetto(ByVal CB As Object)
-        SetComboBox_Table(CB, "TA_PROGETTI", "TA_DESCRI", "TA_COD")
+        SetComboBox_Table(CB, "TA_PROGETTI", "TA_DESCRI", "TA_COD", sWHERE:="WHERE TA_CHIUSO = " & CSQL(False, ConvSQL.Boolean, False))
     End Sub
     Public Sub SetComboBox_TipoCorrispettivo(ByVal CB As Object)
         SetComboBox_Table(CB, "TA_TIPOCORRISPETTIVI", "TA_DESCRI", "TA_COD")
