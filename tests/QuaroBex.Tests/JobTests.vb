@@ -25,6 +25,8 @@ Public Class JobTests
         ' The job books its warehouse movement under the processing causale, in its warehouse.
         Assert.Equal("LA", TestDb.Scalar("SELECT TM_CAUSALE FROM MM_TMOV WHERE TM_NUMERO = @p0", L.RifMovMag))
         Assert.Equal("MAG01", TestDb.Scalar("SELECT TM_PROV FROM MM_TMOV WHERE TM_NUMERO = @p0", L.RifMovMag))
+        ' Five P1 made in it.
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1'", L.RifMovMag)))
     End Sub
 
     <Fact>
@@ -141,6 +143,21 @@ Public Class JobTests
         ' A minimum purchase lot of 10 raises it.
         TestDb.Scalar("UPDATE MA_ANAG SET MA_LOTTOMIN = 10 WHERE MA_COD = 'C1'")
         Assert.Equal(10.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
+    End Sub
+
+    <Fact>
+    Public Sub Assembly_LoadsTheProductAndUnloadsItsComponents()
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ'), ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO, TA_SCARICO) VALUES ('AS', 'Assemblaggio', 1, 1)")
+        Dim Qta As New GEA_Quantita
+        Qta.Qta = 3
+        Qta.Qta_TC = "3"
+        Dim Id As Long = Gea.Produzione_CreaAssemblaggio("Assemblaggio (1' Livello)", New Date(2025, 4, 1), "MAG01", "AS", "P1", Qta, "", "", 0, "", 0, "", "", "")
+        Assert.NotEqual(0L, Id)
+        ' Three tables in, twelve legs out of the same warehouse (more rows are the premium edition's).
+        Assert.Equal(3.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_MAGAZ = 'MAG01'", Id)))
+        Assert.Equal(12.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", Id)))
     End Sub
 
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
