@@ -50,7 +50,7 @@ Public Class BradaLio
         Next
     End Sub
 
-    Private Function Execute_AddInModule_Command(ByVal Command As ClsB_Base.Global.Global_AddInModule_Command) As Boolean
+    Private Function Execute_AddInModule_Command(ByVal Command As ClsB_Base.Global.Global_AddInModule_Command, Optional ByVal Parameters As String = "") As Boolean
         If Not LormeTo.GeaPRM.IsPremiumVersion(False, True, Command.Command) Then Exit Function
         If Not LormeTo.GeaPRM.IsPremiumVersion_AddInEnabled(Execute_AddInModule_MostraMessaggio, Command.Command) Then Exit Function
         Select Case Command.Command
@@ -71,6 +71,7 @@ Public Class BradaLio
                 ClsB_Base.GlobForm.LanciaWindow(W, True)
             Case "FATT11_SH", "FATT11"
                 Dim W0 As New SalesInvoiceListWindow
+                W0.SoloProvvigioni = (Parameters = "SoloProvvigioni")
                 ClsB_Base.GlobForm.LanciaWindow(W0, True)
             Case "SCAD12_SH"
                 Dim W0 As New PaymentScheduleWindow
@@ -91,7 +92,7 @@ Public Class BradaLio
         Execute_AddInModule_MostraMessaggio = False
         Dim CurrentCommand As New ClsB_Base.Global.Global_AddInModule_Command
         CurrentCommand.Command = FormName
-        Execute_AddInModule_Command(CurrentCommand)
+        Execute_AddInModule_Command(CurrentCommand, Parameters)
         Execute_AddInModule_MostraMessaggio = True
 
         Return ""
