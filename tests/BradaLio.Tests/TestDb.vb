@@ -18,8 +18,7 @@ Module TestDb
         Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LormeTo_schema.sql"))
         Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=erp;Password=erp;AllowUserVariables=true")
             cn.Open()
-            Using cmd As New MySqlCommand("DROP DATABASE IF EXISTS erp_bradalio; CREATE DATABASE erp_bradalio; USE erp_bradalio; " & Schema &
-                                      "ALTER TABLE OR_TESTATA ADD COLUMN IF NOT EXISTS TO_NUMERO BIGINT NOT NULL DEFAULT 0;", cn)   ' the orders' key, not yet in the schema
+            Using cmd As New MySqlCommand("DROP DATABASE IF EXISTS erp_bradalio; CREATE DATABASE erp_bradalio; USE erp_bradalio; " & Schema, cn)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
