@@ -192,7 +192,7 @@ Public Class JobTests
         Assert.Equal(0.0, CDbl(TestDb.Exec("SELECT LT_IVAVERSATA FROM MC_LIQUIDAZIONE_TESTATA")), 2)
     End Sub
 
-    <Fact(Skip:="ClsB_Base.DBReader opened again after Close reuses its closed connection and reads nothing")>
+    <Fact>
     Public Sub Ventilation_SharesOfPurchasesByRateTheLastTakingTheRemainder()
         ' CONT32 "Calcola % ventilazione": purchases of 100 at 10% and 200 at 22% give 33.33 and 66.67
         Movimento(1, "20", New Date(2025, 2, 10), 100, 10, 10)
