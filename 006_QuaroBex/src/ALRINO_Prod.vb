@@ -822,7 +822,7 @@ denonew2:
                 If CvClieForAttuale <> "" Then
 
                     'CONSOLIDA ULTIMO ORDINE
-                    Call pOrdini.Salva(True)
+                    Call pOrdini.Salva(True, , , , True)
 
                 End If
 
@@ -847,7 +847,7 @@ denonew2:
         If CvClieForAttuale <> "" Then
 
             'CONSOLIDA ULTIMO ORDINE
-            Call pOrdini.Salva(True)
+            Call pOrdini.Salva(True, , , , True)
 
         End If
 

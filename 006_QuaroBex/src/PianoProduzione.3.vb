@@ -206,7 +206,7 @@ Partial Public Class PianoProduzione
             Next
 
             ' One document is saved per supplier.
-            w_OC.Salva()
+            w_OC.Salva(True, , , , True)
         Next
 
     End Sub

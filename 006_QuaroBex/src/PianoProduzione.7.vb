@@ -139,7 +139,7 @@ Partial Public Class PianoProduzione
 
         ' The note is saved before the row is flagged. If saving throws, the row stays unflagged
         ' and can be retried.
-        xNewDDT.Salva()
+        xNewDDT.Salva(True, , , , True)
 
         ' The collection is rebuilt with the same order and count, so the flagged item is the one
         ' stored in PianiProduzione_Righe before Salva.
@@ -200,7 +200,7 @@ Partial Public Class PianoProduzione
         ' The order gets a single row with the plan row's article, processing type and planned
         ' quantity.
         xNewOrdClie.AggiungiRigaOrdine(xRiga.Art, xRiga.TIPO_LAVORAZIONE, xRiga.QtaPP)
-        xNewOrdClie.Salva()
+        xNewOrdClie.Salva(True, , , , True)
 
         Dim COLLigCR As New Collection
         ClearCollection(COLLigCR)

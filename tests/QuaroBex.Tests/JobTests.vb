@@ -68,6 +68,8 @@ Public Class JobTests
         ' The plan commits 8 legs in its warehouse, and the order line shows its 2 tables in production.
         Assert.Equal(8.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTA) FROM MM_IMPEGNATO WHERE MM_TIPO = 'P' AND MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", PP.Numero)))
         Assert.Equal(2.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 101")))
+        ' The 8 legs missing are proposed to buy.
+        Assert.Equal(8.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(DO_QTA) FROM OR_DETTAGLIO INNER JOIN OR_TESTATA ON TO_NUMERO = DO_NUMERO WHERE TO_TIPO = 'P2' AND DO_ART = 'C1'")))
     End Sub
 
     <Fact>
@@ -117,7 +119,7 @@ Public Class JobTests
         Dim MovId As Long = PP.Esegui_Produzione(1, "A", "", "P1", Done, "L1")
         Assert.True(MovId > 0)
         ' The table made is recorded as production lot L1 of the movement.
-        Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MA_RIFMOVMAG FROM MA_LOTTI_VENDITA_T WHERE MA_IDLOTTO = 'MAG01/P1//L1' AND MA_QTA = 1")))
+        Assert.Equal(MovId, Convert.ToInt64(TestDb.Scalar("SELECT MA_RIFMOVMAG FROM MA_LOTTI_VENDITA_T WHERE MA_COD = 'P1' AND MA_LOTTO = 'L1' AND MA_QTA = 1")))
         Assert.Equal(1.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_MAGAZ = 'MAG01'", MovId)))
         Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", MovId)))
         ' The executed row keeps the movement; a new row carries the table still to make, and only it commits legs.
@@ -158,6 +160,21 @@ Public Class JobTests
         ' Three tables in, twelve legs out of the same warehouse (more rows are the premium edition's).
         Assert.Equal(3.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1' AND MM_MAGAZ = 'MAG01'", Id)))
         Assert.Equal(12.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1' AND MM_MAGAZ = 'MAG01'", Id)))
+    End Sub
+
+    <Fact>
+    Public Sub Requirements_FromACustomerOrder_ExplodeTheBillAndOrderTheMissingComponents()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_FORN) VALUES ('P1', 'Tavolo', 'PZ', ''), ('C1', 'Gamba', 'PZ', 'F01')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        TestDb.Scalar("INSERT INTO MM_MOV (MM_NUMERO, MM_PROGR, MM_CAUSALE, MM_DATAMOV, MM_MAGAZ, MM_CODART, MM_QTACAR) VALUES (1, 1, 'CA', '2025-01-10', 'MAG01', 'C1', 3)")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_CLIFAT, TO_DATAORD) VALUES (301, 'OR', 'C0001', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA, DO_QTA_TC, DO_DATAPCONS) VALUES (301, 1, 'P1', 2, '2', '" & Date.Today.AddDays(30).ToString("yyyy-MM-dd") & "')")
+        ' Two tables want 8 legs; 3 are in stock, so 5 are ordered from the legs' supplier.
+        ALRINO_Prod.UCWPF_SLV_CalcolaFabbisogno(Date.Today, Date.MinValue, Date.MinValue, "MAG01", True)
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(OC_QTA) FROM FC_COMMESSE WHERE OC_ART = 'C1' AND OC_RIFER LIKE 'Non presente a magazzino%'")))
+        ALRINO_Prod.CalcolaFabbisogno_GeneraOrdiniAcquisto(0)
+        Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(DO_QTA) FROM OR_DETTAGLIO INNER JOIN OR_TESTATA ON TO_NUMERO = DO_NUMERO WHERE TO_TIPO = 'OF' AND TO_CLIFAT = 'F01' AND DO_ART = 'C1'")))
     End Sub
 
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
