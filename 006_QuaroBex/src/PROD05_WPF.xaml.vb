@@ -966,7 +966,7 @@ Public Class ProductionPlanWindow2
 
             LabelEstr_SetText(UC_MenuBar.LabelEstr, "Salvataggio in corso")
 
-            Dim Esit As Integer = ClsPP.Salva()
+            Dim Esit As Integer = ClsPP.Salva(True, , , , True)
 
             ' Order lines are stamped only when Salva returns 0 and yields a plan number above
             ' zero. In both cases the grids are emptied afterwards.
