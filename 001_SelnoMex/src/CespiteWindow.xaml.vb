@@ -68,10 +68,10 @@ Public Class CespiteWindow
 
         '===========================================
 
-        AssociaControlliKey(GlobalIOMode.Output)
-        ' Output builds ClsObj. The row handlers and the menu actions all read ClsObj, so this
+        AssociaControlliKey(GlobalIOMode.Input)
+        ' Input builds ClsObj. The row handlers and the menu actions all read ClsObj, so this
         ' must run during load.
-        AssociaControlli(GlobalIOMode.Output)
+        AssociaControlli(GlobalIOMode.Input)
 
         ' When editing an existing record, the key cannot be changed.
         If IsInsert = False Then PanelKey.IsEnabled = False
@@ -262,9 +262,9 @@ Public Class CespiteWindow
 
     Public Function FSave(Optional ByVal ChiediConferma As Boolean = True) As Boolean
 
-        AssociaControlliKey(GlobalIOMode.Input)
+        AssociaControlliKey(GlobalIOMode.Output)
 
-        Return AssociaControlli(GlobalIOMode.Input, ChiediConferma)
+        Return AssociaControlli(GlobalIOMode.Output, ChiediConferma)
 
     End Function
 
@@ -272,19 +272,19 @@ Public Class CespiteWindow
 
         ' On edit, the key is never read back from the text box, so KeyCod stays as passed to the
         ' constructor.
-        If Direction = GlobalIOMode.Output Or IsInsert Then
+        If Direction = GlobalIOMode.Input Or IsInsert Then
             BindControl(Direction, KeyCod, TxtCod)
         End If
 
     End Sub
     Public Function AssociaControlli(ByVal Direction As GlobalIOMode, Optional ByVal ChiediConferma As Boolean = True) As Boolean
 
-        If Direction = GlobalIOMode.Output Then
-            ' Each Output reloads the asset from KeyCod and binds it to both row lists.
+        If Direction = GlobalIOMode.Input Then
+            ' Each Input reloads the asset from KeyCod and binds it to both row lists.
             ClsObj = New LormeTo.Cespite(KeyCod, True, , , , UC_ListWiew_Ammortamenti, UC_ListWiew_Variazioni)
         End If
 
-        If Direction = GlobalIOMode.Input Then
+        If Direction = GlobalIOMode.Output Then
             ' This separate load is used only to detect an existing record with the same key
             ' before an insert.
             Dim ReadSave As New LormeTo.Cespite(KeyCod)
@@ -348,13 +348,13 @@ Public Class CespiteWindow
 
         ' These fields are only shown. They are never bound back on save, so the save cannot
         ' change them.
-        If Direction = GlobalIOMode.Output Then
+        If Direction = GlobalIOMode.Input Then
             BindControl(Direction, ClsObj.Ammortizzato, CheckBoxAmmortizzato)
             BindControl(Direction, ClsObj.RIFMOVCONT_ACQ, TxtRifMovContAcq)
             BindControl(Direction, ClsObj.RIFMOVCONT_VEN, TxtRifMovContVen)
         End If
 
-        If Direction = GlobalIOMode.Input Then
+        If Direction = GlobalIOMode.Output Then
 
             ' A positive result means the save failed, and the dialog stays open. The key saved is
             ' the current text of TxtCod.
@@ -384,7 +384,7 @@ Public Class CespiteWindow
 
     End Function
     Public Sub EliminaRecord()
-        AssociaControlliKey(GlobalIOMode.Input)
+        AssociaControlliKey(GlobalIOMode.Output)
         ' The asset is reloaded by key without the row lists before deleting. A positive result
         ' shows the error and keeps the window open. Any other result closes it with True.
         ClsObj = New LormeTo.Cespite(KeyCod, , , , , )

@@ -19,7 +19,7 @@ Public Class CONT01CD_WPF
         ' Fill the combo first so the row's cost centre can be written into it.
         Gea.SetComboBox_DALRIVIK(ComboDALRIVIK)
 
-        AssociaControlli(GlobalIOMode.Write)
+        AssociaControlli(GlobalIOMode.Input)
 
         ComboDALRIVIK.Focus()
 
@@ -31,7 +31,7 @@ Public Class CONT01CD_WPF
 
     Private Sub btnOk_Click()
         ' Copy the controls into Riga before DialogResult closes the window.
-        AssociaControlli(GlobalIOMode.Read)
+        AssociaControlli(GlobalIOMode.Output)
         Wait(0.1)
         MyClass.DialogResult = True
     End Sub

@@ -33,8 +33,8 @@ Public Class RentManagementWindow
         Gea.SetComboBox_Categoria(ComboCategoria, "")
 
         'CARICO I CONTROLLI CON I DATI SIA NEL CASO DI INSERIMENTO SIA DI MODIFICA
-        AssociaControlliKey([Global].GlobalIOMode.Output)
-        AssociaControlli([Global].GlobalIOMode.Output)
+        AssociaControlliKey([Global].GlobalIOMode.Input)
+        AssociaControlli([Global].GlobalIOMode.Input)
 
         If Not IsInsert Then
             PanelKey.IsEnabled = False
@@ -134,8 +134,8 @@ Public Class RentManagementWindow
         ' The window is disabled during the confirmation and save, then set back to its earlier
         ' state rather than forced on.
         Me.IsEnabled = False
-        AssociaControlliKey([Global].GlobalIOMode.Input)
-        FSave = AssociaControlli([Global].GlobalIOMode.Input, ChiediConferma)
+        AssociaControlliKey([Global].GlobalIOMode.Output)
+        FSave = AssociaControlli([Global].GlobalIOMode.Output, ChiediConferma)
         'Ripristino la form
         Me.IsEnabled = Old_Enable
     End Function
@@ -143,19 +143,19 @@ Public Class RentManagementWindow
     Public Sub AssociaControlliKey(Direction As [Global].GlobalIOMode)
         ' The key is read back from the text box only when inserting. When editing, the key panel
         ' is disabled and the loaded key stays.
-        If (Direction = [Global].GlobalIOMode.Output Or IsInsert) Then
+        If (Direction = [Global].GlobalIOMode.Input Or IsInsert) Then
             BindControl(Direction, KeyCod, TxtCod)
         End If
     End Sub
 
     Public Function AssociaControlli(Direction As [Global].GlobalIOMode, Optional ChiediConferma As Boolean = True) As Boolean
-        If Direction = [Global].GlobalIOMode.Output Then
+        If Direction = [Global].GlobalIOMode.Input Then
             ' Only the output direction builds the record from the key and attaches both lists.
             ' The input direction keeps the same object, so the edited price rows are saved.
             ClsObj = New RentObj(KeyCod, True, , , , UC_ListWiew_Prezzi, UC_ListWiew_Optionals)
         End If
 
-        If Direction = [Global].GlobalIOMode.Input Then
+        If Direction = [Global].GlobalIOMode.Output Then
             'Controllo di duplicazione
             Dim xCls As New RentObj(KeyCod)
 
@@ -184,7 +184,7 @@ Public Class RentManagementWindow
         BindControl(Direction, ClsObj.Posti, TxtPosti, 0)
         BindControl(Direction, ClsObj.Note, TextNote, 1500)
 
-        If Direction = [Global].GlobalIOMode.Input Then
+        If Direction = [Global].GlobalIOMode.Output Then
             ' Salva returns an error count. Any count above zero keeps the window open.
             Dim Xnerr As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String), True)
             If Xnerr > 0 Then Return False
@@ -203,7 +203,7 @@ Public Class RentManagementWindow
 
     Public Sub EliminaRecord()
 
-        AssociaControlliKey([Global].GlobalIOMode.Input)
+        AssociaControlliKey([Global].GlobalIOMode.Output)
         ' When inserting, the key is first taken from the text box, so the code currently typed is
         ' the one deleted.
         ClsObj = New RentObj(KeyCod)

@@ -66,9 +66,9 @@ Partial Public Class CustomerOrderWindow
         Dim Listino As New GEA_Prezzi
         ' The price and the two commission boxes are bound to the entry before it is written,
         ' so it carries what the form shows.
-        BindControl(GlobalIOMode.OUT, Listino, UC_Prezzo.Prezzo, 0, "UC", "")
-        BindControl(GlobalIOMode.OUT, Listino.ProvvAg, TxtPercProvvAg, 0, "", "")
-        BindControl(GlobalIOMode.OUT, Listino.ProvvSub, TxtPercProvvSub, 0, "", "")
+        BindControl(GlobalIOMode.Output, Listino, UC_Prezzo.Prezzo, 0, "UC", "")
+        BindControl(GlobalIOMode.Output, Listino.ProvvAg, TxtPercProvvAg, 0, "", "")
+        BindControl(GlobalIOMode.Output, Listino.ProvvSub, TxtPercProvvSub, 0, "", "")
         Gea.AggiornaListino(Chiave, Listino, True)
 
 

@@ -87,8 +87,8 @@ Partial Public Module [Global]
         [Write] = Output
         [Read] = Input
         [Save] = Output
-        [OUT] = Output
-        [IN] = Input
+        [OUT] = Input
+        [IN] = Output
         Visualizza = Input
         Scrivi = Output
         Display = Input

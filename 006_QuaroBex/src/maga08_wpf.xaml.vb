@@ -42,8 +42,8 @@ Public Class DistintaBaseWindow
     End Sub
 
     Sub CaricaControlli()
-        AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Output)
-        AssociaControlli(ClsB_Base.Global.GlobalIOMode.Output)
+        AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Input)
+        AssociaControlli(ClsB_Base.Global.GlobalIOMode.Input)
     End Sub
 
     Private Sub MAGA08_WPF_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
@@ -92,7 +92,7 @@ Public Class DistintaBaseWindow
 
         Try
 
-            ' ClsObj is only created by AssociaControlli in Output mode, so row events before
+            ' ClsObj is only created by AssociaControlli in Input mode, so row events before
             ' loading are ignored.
             If ClsObj Is Nothing Then Exit Sub
 
@@ -188,9 +188,9 @@ Public Class DistintaBaseWindow
 
         IsEnabled = False
 
-        AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Input)
+        AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Output)
 
-        FSave = AssociaControlli(ClsB_Base.Global.GlobalIOMode.Input, ChiediConferma)
+        FSave = AssociaControlli(ClsB_Base.Global.GlobalIOMode.Output, ChiediConferma)
 
         IsEnabled = PrevStat
 
@@ -200,7 +200,7 @@ Public Class DistintaBaseWindow
 
         ' The key is read back from the text box only when inserting, because an existing record's
         ' key is locked.
-        If Direction = ClsB_Base.Global.GlobalIOMode.Output Or IsInsert Then
+        If Direction = ClsB_Base.Global.GlobalIOMode.Input Or IsInsert Then
 
             ClsB_Base.Global.BindControl(Direction, KeyCod, TxtCod)
 
@@ -212,14 +212,14 @@ Public Class DistintaBaseWindow
 
         Dim DBDistBase As LormeTo.Distinta_TC
 
-        If Direction = ClsB_Base.Global.GlobalIOMode.Output Then
+        If Direction = ClsB_Base.Global.GlobalIOMode.Input Then
 
             ' Reloading rebuilds the object from KeyCod, so any unsaved rows are discarded.
             ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1, False, True, ListViewWpf_Maga_Distinta:=UC_ListWiewDistintaBase)
 
         End If
 
-        If Direction = ClsB_Base.Global.GlobalIOMode.Input Then
+        If Direction = ClsB_Base.Global.GlobalIOMode.Output Then
 
             If ChiediConferma Then
 
@@ -257,8 +257,8 @@ Public Class DistintaBaseWindow
         Me.Cursor = Windows.Input.Cursors.Wait
 
         Dim Errore As Integer
-        ' Errore stays 0 in Output mode, so a load always returns True.
-        If Direction = ClsB_Base.Global.GlobalIOMode.Input Then Errore = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, CodInput:=ClsB_Base.Global.Conv(TxtCod.Text, VariantType.String), SaveDetailsGen:=True)
+        ' Errore stays 0 in Input mode, so a load always returns True.
+        If Direction = ClsB_Base.Global.GlobalIOMode.Output Then Errore = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, CodInput:=ClsB_Base.Global.Conv(TxtCod.Text, VariantType.String), SaveDetailsGen:=True)
         If Errore > 0 Then
             Me.Cursor = Nothing
             Return False
@@ -289,7 +289,7 @@ Public Class DistintaBaseWindow
     Sub EliminaRecord()
 
         ' This picks up a key typed by the user when the window is in insert mode.
-        AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Input)
+        AssociaControlliKey(ClsB_Base.Global.GlobalIOMode.Output)
 
         ClsObj = New LormeTo.Distinta_TC(KeyCod, "", 1, 1)
 

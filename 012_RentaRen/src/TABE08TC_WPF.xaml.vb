@@ -26,8 +26,8 @@ Partial Public Class TipoCorrispettiviWindow
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
-        AssociaControlliKey(GlobalIOMode.ToClass)
-        AssociaControlli(GlobalIOMode.ToClass)
+        AssociaControlliKey(GlobalIOMode.Input)
+        AssociaControlli(GlobalIOMode.Input)
 
         If IsInsert = False Then PanelKey.IsEnabled = False
 
@@ -63,13 +63,13 @@ Partial Public Class TipoCorrispettiviWindow
     Public Sub AssociaControlliKey(ByVal Direction As GlobalIOMode)
         ' Only on insert is the key read back from the form; in edit mode the key box is disabled,
         ' so KeyCod keeps the code passed in.
-        If Direction = GlobalIOMode.ToClass Or IsInsert = True Then
+        If Direction = GlobalIOMode.Input Or IsInsert = True Then
             BindControl(Direction, KeyCod, TxtCod, 2)
         End If
     End Sub
 
     Public Function AssociaControlli(ByVal Direction As GlobalIOMode, Optional ByVal ChiediConferma As Boolean = True) As Boolean
-        If Direction = GlobalIOMode.ToClass Then
+        If Direction = GlobalIOMode.Input Then
             ' ClsObj is only created when loading, so a save depends on Loaded having run first.
             ClsObj = New TipoCorrispettivo(KeyCod)
         End If

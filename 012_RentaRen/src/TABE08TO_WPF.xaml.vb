@@ -32,8 +32,8 @@ Public Class OrderTypeWindow
 
         Call Gea.SetComboBox_CausaleMagaz(ComboCausale)
 
-        Call AssociaControlliKey(GlobalIOMode.Output)
-        Call AssociaControlli(GlobalIOMode.Output, True)
+        Call AssociaControlliKey(GlobalIOMode.Input)
+        Call AssociaControlli(GlobalIOMode.Input, True)
 
         If IsInsert = False Then
             PanelKey.IsEnabled = False
@@ -64,15 +64,15 @@ Public Class OrderTypeWindow
             Return False
         End If
 
-        Call AssociaControlliKey(GlobalIOMode.Input)
-        Return AssociaControlli(GlobalIOMode.Input, ChiediConferma)
+        Call AssociaControlliKey(GlobalIOMode.Output)
+        Return AssociaControlli(GlobalIOMode.Output, ChiediConferma)
 
     End Function
 
     Sub AssociaControlliKey(ByVal Direction As GlobalIOMode)
         ' The key is read back only when inserting. In edit mode KeyCod stays fixed and the key
         ' panel is disabled.
-        If Direction = GlobalIOMode.Output Or IsInsert = True Then
+        If Direction = GlobalIOMode.Input Or IsInsert = True Then
             Call BindControl(Direction, KeyCod, TxtCod, 2, "", "")
         End If
     End Sub
@@ -80,11 +80,11 @@ Public Class OrderTypeWindow
 
     Function AssociaControlli(ByVal Direction As GlobalIOMode, Optional ByVal ChiediConferma As Boolean = True) As Boolean
 
-        If Direction = GlobalIOMode.Output Then
+        If Direction = GlobalIOMode.Input Then
 
             ClsObj = New TipoOrdine(KeyCod)
 
-        ElseIf Direction = GlobalIOMode.Input Then
+        ElseIf Direction = GlobalIOMode.Output Then
 
             ' Built only to test whether the key from the form already exists. The fields are
             ' still written into ClsObj, which was loaded on open.
@@ -112,7 +112,7 @@ Public Class OrderTypeWindow
 
         End If
 
-        ' Output must have run first, because Input writes into the ClsObj created there.
+        ' Input must have run first, because Output writes into the ClsObj created there.
         Call BindControl(Direction, ClsObj.Descri, TxtDescri, 30, "", "TA_DESCRI")
         Call BindControl(Direction, ClsObj.Serie, TxtSerie, 1, "", "TA_SERIE")
         Call BindControl(Direction, ClsObj.Modulo, TxtModulo, 10, "", "TA_MODULO")
@@ -121,7 +121,7 @@ Public Class OrderTypeWindow
         Call BindControl(Direction, ClsObj.Causale, ComboCausale, 2, "", "TA_CAUSALE")
 
 
-        If Direction = GlobalIOMode.Input Then
+        If Direction = GlobalIOMode.Output Then
             ' A result above zero means the save failed.
             Dim Risp As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(TxtCod.Text, VariantType.String, ""))
             If Risp > 0 Then
@@ -153,7 +153,7 @@ Public Class OrderTypeWindow
     Sub EliminaRecord()
         ' Reloads the object from the current key, so the record that gets deleted is the stored
         ' one.
-        Call AssociaControlliKey(GlobalIOMode.Input)
+        Call AssociaControlliKey(GlobalIOMode.Output)
         ClsObj = New TipoOrdine(KeyCod)
 
         Dim Ris% = ClsObj.Elimina(KeyCod, True, Nothing, True)
