@@ -7,6 +7,12 @@
 '   UTL_SQLCommand                             runs a command, answers the rows changed
 '   UTL_UploadFile / UTL_DownloadFile          stores / returns a file under <folder>/<SubPath>/<CompanyName>/
 '   UTL_GN5_Error / UTL_GN5_Log                appends the report to <folder>/dbservice.log
+'   UTL_EsportXML                              rows changed since FromDate of WWW_CLIENTI, or of WWW_TECOMM with their lines
+'                                              WWW_DECOMM for WWW_ECOMMERCE, as DBClass.EsportaXML writes them (zipped as ImpExp.XML if asked)
+'   UTL_ImportXML                              writes the rows of such XML (zipped if asked) into the tables it names, the lines
+'                                              of a master replaced with it; no validation by the program's classes
+'   UTL_UploadDatabase_UploadBlock / UTL_UploadDatabase  receives a database file in blocks as <folder>/<company>/<company>.MDB
+'   Utl_GetLast_WORKING_MONITOR                what the last export or import on the session's database did
 ' Its licence and premium operations always refuse (no licence, no key, no registration); any
 ' other operation answers a SOAP fault.
 ' Start: mono DbService.exe [port, default 80] [MariaDB server, default "Server=127.0.0.1;Port=3306"] [folder, default <temp>/DbService]
@@ -21,6 +27,10 @@ Public Module ServizioDB
     Private Cartella As String = Path.Combine(Path.GetTempPath(), "DbService")
     ''' <summary>Sessions: SecurKey of the LoginData given out, and the connection string it stands for.</summary>
     Private ReadOnly Sessioni As New ConcurrentDictionary(Of String, String)
+    ''' <summary>Working monitor: connection string of a database and what the last export or import on it did.</summary>
+    Private ReadOnly Monitor As New ConcurrentDictionary(Of String, String)
+    ''' <summary>Names UTL_EsportXML exports: master table, or master, lines table, lines' field and master's field that link them.</summary>
+    Private ReadOnly Esportabili As New Dictionary(Of String, String()) From {{"WWW_CLIENTI", {"WWW_CLIENTI"}}, {"WWW_ECOMMERCE", {"WWW_TECOMM", "WWW_DECOMM", "DO_NUMERO", "TO_NUMERO"}}}
 
     Public Sub Main(ByVal Args As String())
         Dim Porta As Integer = If(Args.Length > 0, CInt(Args(0)), 80)
@@ -127,6 +137,110 @@ Public Module ServizioDB
                                        String.Join(vbTab, Op.Elements.Select(Function(E) E.Value)) & vbNewLine)
                 End SyncLock
                 Return Risultato(Op, "OK")
+            Case "UTL_EsportXML"
+                ' The file the client writes and imports; a failure answers "* Service Error * " and the reason.
+                Dim B As Byte()
+                Try
+                    Dim Tabelle As String() = Nothing
+                    If Not Esportabili.TryGetValue(Arg(Op, "NomeClasse"), Tabelle) Then Throw New Exception(Arg(Op, "NomeClasse") & " is not exported by this service")
+                    Dim DS As New DataSet
+                    Using CN As New MySqlConnection(ConnDi(Op))
+                        CN.Open()
+                        Dim DA As New MySqlDataAdapter("SELECT * FROM " & Tabelle(0) & " WHERE DATAULTMOD >= @Da", CN)
+                        DA.SelectCommand.Parameters.AddWithValue("@Da", XmlConvert.ToDateTime(Arg(Op, "FromDate"), XmlDateTimeSerializationMode.Unspecified))
+                        DA.Fill(DS, Tabelle(0))
+                        If Tabelle.Length > 1 Then
+                            DA.SelectCommand.CommandText = "SELECT * FROM " & Tabelle(1) & " WHERE " & Tabelle(2) & " IN (SELECT " & Tabelle(3) & " FROM " & Tabelle(0) & " WHERE DATAULTMOD >= @Da)"
+                            DA.Fill(DS, Tabelle(1))
+                            DS.Relations.Add("R_" & Tabelle(1), DS.Tables(0).Columns(Tabelle(3)), DS.Tables(1).Columns(Tabelle(2)))
+                        End If
+                    End Using
+                    Dim MS As New MemoryStream
+                    Dim W As New XmlTextWriter(MS, Nothing) With {.Formatting = Formatting.Indented}
+                    W.WriteStartDocument(True)
+                    DS.WriteXml(W, XmlWriteMode.WriteSchema)
+                    W.Flush()
+                    B = MS.ToArray
+                    If XmlConvert.ToBoolean(Arg(Op, "bZip")) Then
+                        MS = New MemoryStream
+                        Using Z As New Compression.ZipArchive(MS, Compression.ZipArchiveMode.Create), E As Stream = Z.CreateEntry("ImpExp.XML").Open
+                            E.Write(B, 0, B.Length)
+                        End Using
+                        B = MS.ToArray
+                    End If
+                    Annota(Op, String.Join(", ", DS.Tables.Cast(Of DataTable).Select(Function(D) D.TableName & " rows: " & D.Rows.Count)))
+                Catch ex As Exception
+                    B = Text.Encoding.UTF8.GetBytes("* Service Error * " & ex.Message)
+                    Annota(Op, "* Service Error * " & ex.Message)
+                End Try
+                Return Risultato(Op, Convert.ToBase64String(B))
+            Case "UTL_ImportXML"
+                ' Rows as the client's own import saves them: a master row replaces the one of its key, and with it its lines.
+                Try
+                    Dim B As Byte() = Convert.FromBase64String(Arg(Op, "Buffer"))
+                    If XmlConvert.ToBoolean(Arg(Op, "bZip")) Then
+                        Using Z As New Compression.ZipArchive(New MemoryStream(B)), MS As New MemoryStream
+                            Z.Entries(0).Open.CopyTo(MS)
+                            B = MS.ToArray
+                        End Using
+                    End If
+                    Dim DS As New DataSet
+                    DS.ReadXml(New MemoryStream(B), XmlReadMode.ReadSchema)
+                    Using CN As New MySqlConnection(ConnDi(Op))
+                        CN.Open()
+                        Using TR As MySqlTransaction = CN.BeginTransaction
+                            For Each R As DataRelation In DS.Relations
+                                For Each Riga As DataRow In R.ParentTable.Rows
+                                    Dim C As New MySqlCommand("DELETE FROM `" & R.ChildTable.TableName.Replace("`", "``") & "` WHERE `" & R.ChildColumns(0).ColumnName.Replace("`", "``") & "` = @K", CN, TR)
+                                    C.Parameters.AddWithValue("@K", Riga(R.ParentColumns(0)))
+                                    C.ExecuteNonQuery()
+                                Next
+                            Next
+                            For Each D As DataTable In DS.Tables
+                                Dim C As New MySqlCommand("REPLACE INTO `" & D.TableName.Replace("`", "``") & "` (" & String.Join(", ", D.Columns.Cast(Of DataColumn).Select(Function(Col) "`" & Col.ColumnName.Replace("`", "``") & "`")) &
+                                                          ") VALUES (" & String.Join(", ", Enumerable.Range(0, D.Columns.Count).Select(Function(I) "@P" & I)) & ")", CN, TR)
+                                For Each Riga As DataRow In D.Rows
+                                    C.Parameters.Clear()
+                                    For I As Integer = 0 To D.Columns.Count - 1
+                                        C.Parameters.AddWithValue("@P" & I, Riga(I))
+                                    Next
+                                    C.ExecuteNonQuery()
+                                Next
+                            Next
+                            TR.Commit()
+                        End Using
+                    End Using
+                    Annota(Op, String.Join(", ", DS.Tables.Cast(Of DataTable).Select(Function(D) D.TableName & " rows: " & D.Rows.Count)))
+                    Return Risultato(Op, DS.Tables.Cast(Of DataTable).Sum(Function(D) D.Rows.Count))
+                Catch ex As Exception
+                    Annota(Op, "* Service Error * " & ex.Message)
+                    Return Risultato(Op, "* Service Error * " & ex.Message)
+                End Try
+            Case "UTL_UploadDatabase_UploadBlock"
+                ' Each block at its offset; the client goes on while the answer is "ok".
+                Try
+                    ConnDi(Op)
+                    Using F As New FileStream(DatabaseDi(Op) & ".PART", If(CInt(Arg(Op, "index")) = 0, FileMode.Create, FileMode.OpenOrCreate))
+                        Dim B As Byte() = Convert.FromBase64String(Arg(Op, "block"))
+                        F.Seek(CInt(Arg(Op, "index")), SeekOrigin.Begin)
+                        F.Write(B, 0, B.Length)
+                    End Using
+                    Return Risultato(Op, "ok")
+                Catch ex As Exception
+                    Return Risultato(Op, ex.Message)
+                End Try
+            Case "UTL_UploadDatabase"
+                ' The blocks received become the company's database file; Value "1" when done.
+                Return Servizio(Op, Function(CN)
+                                        Dim F As String = DatabaseDi(Op)
+                                        File.Delete(F)
+                                        File.Move(F & ".PART", F)
+                                        Return "1"
+                                    End Function)
+            Case "Utl_GetLast_WORKING_MONITOR"
+                Dim M As String = Nothing
+                Monitor.TryGetValue(ConnDi(Op), M)
+                Return Risultato(Op, M)
             Case "UTL_GN_VerifyPREMIUMLic", "UTL_GN_GetPremiumKey", "UTL_GN5_GetPPK"
                 ' No licence and no key are given out.
                 Return Risultato(Op, "")
@@ -177,6 +291,21 @@ Public Module ServizioDB
         Dim CS As String = Nothing
         If Not Sessioni.TryGetValue(Arg(Op.Element(T + "iLoginData"), "SecurKey"), CS) Then Throw New Exception("Not signed in")
         Return CS
+    End Function
+
+    ''' <summary>Records what an export or import did as the working monitor of the request's database.</summary>
+    Private Sub Annota(ByVal Op As XElement, ByVal Testo As String)
+        Dim CS As String = Nothing
+        If Sessioni.TryGetValue(Arg(Op.Element(T + "iLoginData"), "SecurKey"), CS) Then Monitor(CS) = Op.Name.LocalName & " " & Arg(Op, "NomeClasse") & ": " & Testo
+    End Sub
+
+    ''' <summary>Database file uploaded for the company the request names: &lt;folder&gt;/&lt;company&gt;/&lt;company&gt;.MDB.</summary>
+    Private Function DatabaseDi(ByVal Op As XElement) As String
+        Dim Azienda As String = Path.GetFileName(Arg(Op, "AziendaName"))
+        Dim F As String = Path.GetFullPath(Path.Combine(Cartella, Azienda, Azienda & ".MDB"))
+        If Not F.StartsWith(Path.GetFullPath(Cartella)) Then Throw New Exception("Path outside the service folder")
+        Directory.CreateDirectory(Path.GetDirectoryName(F))
+        Return F
     End Function
 
     ''' <summary>File of the request: &lt;folder&gt;/&lt;SubPath&gt;/&lt;company of the session&gt;/&lt;FileName&gt;.</summary>

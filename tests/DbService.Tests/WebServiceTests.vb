@@ -119,6 +119,25 @@ Public Class WebServiceTests
     End Sub
 
     <Fact>
+    Public Sub UTIL93Sync_ExportOfATableImportedIntoASecondDatabaseMovesItsRows()
+        Using CN = Apri(), C = CN.CreateCommand()
+            C.CommandText = "DROP TABLE IF EXISTS WWW_CLIENTI; CREATE TABLE WWW_CLIENTI (AN_COD VARCHAR(5) NOT NULL PRIMARY KEY, AN_RAGSOC VARCHAR(30), DATAULTMOD DATETIME); " &
+                "INSERT INTO WWW_CLIENTI VALUES ('W1', 'Verdi Snc', '2024-05-02'), ('W2', 'Neri Srl', '2009-12-31'); CREATE DATABASE IF NOT EXISTS erp_dbservice2; " &
+                "DROP TABLE IF EXISTS erp_dbservice2.WWW_CLIENTI; CREATE TABLE erp_dbservice2.WWW_CLIENTI LIKE WWW_CLIENTI"
+            C.ExecuteNonQuery()
+        End Using
+        ' As DbSyncWindow signs in and asks: the rows changed since the last sync, then the file sent to the other database.
+        Dim WS = DBFunct.GetServizioDatabase()
+        Dim XML As Byte() = WS.UTL_EsportXML(WS.Init_SetUser("erp_dbservice", "", "erp", "erp", "IT"), "WWW_CLIENTI", #1/1/2010#, False)
+        Dim Dest = WS.Init_SetUser("erp_dbservice2", "", "erp", "erp", "IT")
+        Assert.Equal("1", WS.UTL_ImportXML(Dest, "ANAG", XML, False, False))
+        Assert.Equal("UTL_ImportXML ANAG: WWW_CLIENTI rows: 1", WS.Utl_GetLast_WORKING_MONITOR(Dest))
+        Using CN = Apri(), C As New MySqlConnector.MySqlCommand("SELECT GROUP_CONCAT(AN_COD, '=', AN_RAGSOC) FROM erp_dbservice2.WWW_CLIENTI", CN)
+            Assert.Equal("W1=Verdi Snc", C.ExecuteScalar())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LicenceChecksOfTheServiceAreRefused()
         Dim WS = DBFunct.GetServizioDatabase()
         Assert.True(String.IsNullOrEmpty(WS.UTL_GN_VerifyPREMIUMLic("PROVA", "", "", "", "", "", "", "", "", APPLICATION_VERSION, Today, "GN5000001", "CHIAVE", "erp", "")))
