@@ -23,6 +23,14 @@ Public Class StartTests
         Assert.Equal(TestDb.ConnString, [Global].CN_GlobalConnectionString)
         Assert.True(DBFunct.GetTipo_IsMySqlLike())
         Assert.Equal(ConnectionState.Open, [Global].CN_GlobalConnection.State)
+
+        ' The structure check of BaseMenuWpf: the newest column New_SetMe names, then the version that
+        ' the company settings window (util01) writes on its first OK, read back against GBL_VDB.
+        LormeTo.Gea.GBL_VDB = 507
+        Assert.Equal(CInt(ErrInt.NoErr), DBFunct.ExecuteSQL("select DO_SSCC from OR_DETTAGLIO WHERE 1 = 0"))
+        DBFunct.ExecuteSQL("INSERT INTO TA_CONFIG (FIELDNAME, DESCFIELDNAME, VALORE) VALUES ('COMPANY_VDB', 'COMPANY_VDB', " & DBFunct.CSQL(LormeTo.Gea.GBL_VDB, ConvSQL.None) & ")")
+        Dim VersioneDB As Integer = [Global].Conv(LormeTo.Gea.GetDBVersion(), VariantType.Integer, "")
+        Assert.Equal(LormeTo.Gea.GBL_VDB, VersioneDB)
     End Sub
 
     <Fact>

@@ -11,7 +11,7 @@ Module TestDb
 
     Public Const ConnString As String = "DRIVER={MySQL ODBC 3.51 Driver};SERVER=127.0.0.1;PORT=3306;DATABASE=erp_alrino;USER=erp;PASSWORD=erp;OPTION=3"
 
-    ' The database from the schema file of LormeTo (the tables Gea.SetBase reads and the article save writes).
+    ' The database from the shipped schema files, in the order the README loads them.
     Public Sub NewDatabase()
         ' WPF is not on this runtime: the first reference to a method taking a WPF list view fails once
         ' while the assembly is looked for, later ones go on without it.
@@ -19,7 +19,10 @@ Module TestDb
             TouchWpfTypes()
         Catch ex As Exception
         End Try
-        Dim Schema As String = System.IO.File.ReadAllText(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LormeTo_schema.sql"))
+        Dim Schema As String = ""
+        For Each Part As String In {"LormeTo", "SelnoMex", "ObsaTor", "MineRel", "JALNOREN"}
+            Schema &= System.IO.File.ReadAllText(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Part & "_schema.sql"))
+        Next
         Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;User ID=erp;Password=erp;AllowUserVariables=true")
             cn.Open()
             Using cmd As New MySqlCommand("DROP DATABASE IF EXISTS erp_alrino; CREATE DATABASE erp_alrino; USE erp_alrino; " & Schema, cn)
