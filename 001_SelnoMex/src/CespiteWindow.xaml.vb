@@ -358,7 +358,7 @@ Public Class CespiteWindow
 
             ' A positive result means the save failed, and the dialog stays open. The key saved is
             ' the current text of TxtCod.
-            Dim Ris As Int32 = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String))
+            Dim Ris As Int32 = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String), True)
             If Ris > 0 Then
                 Return (False)
             End If

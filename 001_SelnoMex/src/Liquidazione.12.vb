@@ -229,7 +229,7 @@ Partial Public Class Liquidazione
                 ObjRigaContab.ImpDare = Arrotonda(DaVersare, GBL_ARROTONDAMENTO_EURO)
             End If
             .MovimentiContabilita_Righe.Add(ObjRigaContab)
-            .Salva(True)
+            .Salva(True, Nothing, Nothing, 0, True)
         End With
         ' The payment entry is posted only for a positive paid amount; this amount is not rounded.
         If Me.PAGAM_IVALIQ > 0 Then
@@ -265,7 +265,7 @@ Partial Public Class Liquidazione
                 ObjRigaContab.Controp = WSCONTO
                 ObjRigaContab.ImpDare = Me.PAGAM_IVALIQ
                 .MovimentiContabilita_Righe.Add(ObjRigaContab)
-                .Salva(True)
+                .Salva(True, Nothing, Nothing, 0, True)
             End With
 
         End If

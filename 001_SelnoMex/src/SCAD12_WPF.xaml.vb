@@ -1034,7 +1034,7 @@ Public Class PaymentDeadlinesWindow
                         NuovoMovContRIGA.ImpDare = a_TOT_IMPORTO - a_TOT_COMMISSIONI
                     End If
                     NuovoMovCont.MovimentiContabilita_Righe.Add(NuovoMovContRIGA)
-                    NuovoMovCont.Salva()
+                    NuovoMovCont.Salva(True, Nothing, Nothing, 0, True)
                 End If
 
                 ClsB_Base.LabelEstr_SetText(UC_MenuBar.LabelEstr, "Salvataggio in corso")

@@ -217,7 +217,7 @@ Public Class AccountEditWindow
 
         'Aggiorna il file
         If Direction = GlobalIOMode.IOM_INPUT Then
-            Dim ReturnValue As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(TxtCod.Text, VariantType.String))
+            Dim ReturnValue As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(TxtCod.Text, VariantType.String), True)
             ' Salva reports an error with a value above zero, and the window stays open.
             If ReturnValue > 0 Then
                 Return False

@@ -394,7 +394,7 @@ Class AccountingEntryWindow
     If Direction = GlobalIOMode.IN Then
       ' A positive value means validation failed; the rows at fault are highlighted and False
       ' keeps the window open with the edits intact.
-      Dim NRiga As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione)
+      Dim NRiga As Integer = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, 0, True)
       If NRiga > 0 Then
         UC_ListWiew.Righe_Evidenzia(ClsObj.Salva_ValidaClasseDettagli_ErroriRiga) ' Evidenzia gli errori sulle righe evidenziabili
         Return False

@@ -302,7 +302,7 @@ Partial Public Class JournalEntriesWindow
 
         M.MovimentiContabilita_Righe.Add(R)
 
-        Call M.Salva(True)
+        Call M.Salva(True, Nothing, Nothing, 0, True)
 
         If NUMMOVCONT > 0 Then
 

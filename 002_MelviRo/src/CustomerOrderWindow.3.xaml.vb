@@ -407,7 +407,7 @@ Partial Public Class CustomerOrderWindow
                 ' replaced by the reload below, not edited in place.
                 ObjMaga = New OrdineClienti(NewNum, True)
                 ObjMaga.ImportaRighe_DaCSV(File)
-                ObjMaga.Salva(True)
+                ObjMaga.Salva(True, Nothing, Nothing, 0, True)
 
                 Me.Cursor = Nothing
 

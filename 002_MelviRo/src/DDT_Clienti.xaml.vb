@@ -329,7 +329,7 @@ Partial Public Class DdtDocumentWindow
                 ClsObjGE.CaricaDatiDocumentoPadre("D", Conv(TxtCod.Text, VariantType.String))
                 ' Only a return value of 0 goes on to write the code and open transport
                 ' management.
-                If ClsObjGE.Salva() = 0 Then
+                If ClsObjGE.Salva(True, Nothing, Nothing, "", True) = 0 Then
                     ' The SSCC goes into the shipping field and the note is saved again so the
                     ' document keeps the generated code.
                     UC_Documenti_DatiSped1.TxtCodSSCC.Text = Conv(ClsObjGE.SSCC, VariantType.String)

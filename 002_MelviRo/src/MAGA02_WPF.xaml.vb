@@ -397,7 +397,7 @@ Public Class StockMovementWindow
         ' carico l'ordine 
         Dim tmp_Classe As New MovimentoMagazzino(KeyCorrente, True, , , , )
         tmp_Classe.ImportaRighe_DaCSV(PathFile)
-        tmp_Classe.Salva()
+        tmp_Classe.Salva(True, Nothing, Nothing, 0, True)
         Me.Cursor = Nothing
         '' Ricarico l'ordine 
         Me.KeyID = KeyCorrente

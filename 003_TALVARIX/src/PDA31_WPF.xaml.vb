@@ -636,9 +636,9 @@ Public Class GoodsReceiptWindow
                     ' together only while they sit next to each other in the received list.
                     If lastNumero <> NumOrd Then
                         If lastNumero <> 0 Then
-                            NewOR.Salva()
+                            NewOR.Salva(True, Nothing, Nothing, 0, True)
                         End If
-                        NewOR = New OrdineClienti(NumOrd)
+                        NewOR = New OrdineClienti(NumOrd, True)
                         lastNumero = NumOrd
                     End If
 
@@ -667,7 +667,7 @@ Public Class GoodsReceiptWindow
             Next
 
             If lastNumero <> 0 Then
-                NewOR.Salva()
+                NewOR.Salva(True, Nothing, Nothing, 0, True)
             End If
 
         Catch ex As System.Exception

@@ -427,7 +427,7 @@ Partial Public Class DDTClienti
 
                 ' Salva returns 0 on success. Only then is the invoice number stored; otherwise
                 ' the member keeps the number from the previous invoice.
-                If .Salva(True) = 0 Then
+                If .Salva(True, Nothing, Nothing, 0, True) = 0 Then
                     GeneraFattureDaDDT_Veloce_CreaNewFatt_UltimoNumero = .Numero
                 Else
                     Dim MiaStringa As String = ""

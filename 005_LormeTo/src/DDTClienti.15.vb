@@ -326,7 +326,7 @@ Partial Public Class DDTClienti
                     End While
                     ' Salva returning 0 means success. Only those notes are counted in j and in
                     ' the returned value.
-                    If Ddt.Salva() = 0 Then j = j + 1
+                    If Ddt.Salva(True, Nothing, Nothing, 0, True) = 0 Then j = j + 1
                     ' Skipped = lines read − saved notes − rows. With 12 lines read, 2 notes saved
                     ' and 8 rows, 2 are skipped. A note that fails to save counts its header as
                     ' skipped.

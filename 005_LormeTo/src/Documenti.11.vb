@@ -274,7 +274,7 @@ Partial Public Class Documenti
                                     ' Salvataggio row
                                     ' ******************************************************************
 
-                                    DocRow.Salva(True)
+                                    DocRow.Salva(True, Nothing, Nothing, 0, True)
 
                                     ElencoDocumenti.Add(DocRow.Numero)
 

@@ -44,7 +44,7 @@ Partial Public Class Documenti
         ' secondo movimento contab. (da for a cli)
 
         'scrittura movimento contabilita
-        MovContDaGenerare.Salva(True)
+        MovContDaGenerare.Salva(True, Nothing, Nothing, 0, True)
     End Sub
 
     ''' <summary>

@@ -118,7 +118,7 @@ Partial Public Class FatturaFornitore
             FT.FattureCliente_Righe.Add(RigaFT, Nothing, Nothing, Nothing)
         Next
 
-        FT.Salva(True)
+        FT.Salva(True, Nothing, Nothing, 0, True)
         NumeroFT = FT.Numero
 
         Return NumeroFT

@@ -525,7 +525,7 @@ Partial Public Class FatturaClienti
                     Loop
                     ' Only an invoice whose Salva returns 0 is counted. Its rows have already been
                     ' added to n_Righe either way.
-                    If TestataNew.Salva(True) = 0 Then
+                    If TestataNew.Salva(True, Nothing, Nothing, 0, True) = 0 Then
                         n_Registrazioni += 1
                     End If
                     ' The skipped count is lines consumed minus saved invoices minus added rows.

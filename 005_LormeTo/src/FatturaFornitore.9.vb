@@ -370,7 +370,7 @@ Partial Public Class FatturaFornitore
 
             ' A True result from Salva is treated as failure. It returns 212 before any VAT
             ' check.
-            If Me.Salva(iNoVerify) Then
+            If Me.Salva(iNoVerify, Nothing, Nothing, 0, True) Then
                 Return 212
             End If
 

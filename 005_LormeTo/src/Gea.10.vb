@@ -464,7 +464,7 @@ Partial Public Module Gea
 
             Mov.MovimentiContabilita_Righe.Add(MovRiga)
 
-            Mov.Salva()
+            Mov.Salva(True, Nothing, Nothing, 0, True)
 
         Catch ex As Exception
             ' The failure is logged and 0 is returned, so callers can detect that no movement was

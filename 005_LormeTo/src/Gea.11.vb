@@ -450,7 +450,7 @@ Partial Public Module Gea
                 If StatoOrd <> "" Then
                     lClsOrditmp.Stato = StatoOrd
                 End If
-                lClsOrditmp.Salva(True)
+                lClsOrditmp.Salva(True, Nothing, Nothing, 0, True)
             End If
         End If
     End Sub

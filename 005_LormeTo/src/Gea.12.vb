@@ -65,7 +65,7 @@ Partial Public Module Gea
                     '
                     'se è stato fornito il nuovo stato ordine, lo imposta
                     If StatoOrd <> "" Then .Stato = StatoOrd
-                    .Salva()
+                    .Salva(True, Nothing, Nothing, 0, True)
                 End If
             End With
         End If

@@ -346,7 +346,7 @@ Public Class RateiRisconti : Inherits DBClass
             Riga.CodPC = ContoFinanz
             Riga.ImpAvere = ImpDiff
             M.MovimentiContabilita_Righe.Add(Riga)
-            M.Salva()
+            M.Salva(True, Nothing, Nothing, 0, True)
 
             Progr = LeggiScriviTabellaProgressivi("TA_PRGEST", "MC")
             M = New MovimentoContabilita(Progr, True, Nothing, Me)
@@ -366,7 +366,7 @@ Public Class RateiRisconti : Inherits DBClass
             Riga.CodPC = ContoErogaz_o_Incasso
             Riga.ImpAvere = ImpDiff
             M.MovimentiContabilita_Righe.Add(Riga)
-            M.Salva()
+            M.Salva(True, Nothing, Nothing, 0, True)
         End If
     End Sub
 

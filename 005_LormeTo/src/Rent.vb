@@ -187,7 +187,7 @@ Public Class Rent
 
         fat.FattureCliente_Righe.Add(r)
 
-        fat.Salva()
+        fat.Salva(True, Nothing, Nothing, 0, True)
         ' Only the first invoice number is kept. RifFatt is not saved here, so the booking must be
         ' saved afterwards to keep the link.
         If RifFatt = 0 Then

@@ -232,7 +232,7 @@ Public Class DeliveryNoteWindow
 
         If Direction = GlobalIOMode.WriteClass Then
             Dim ris As Integer
-            ris = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String))
+            ris = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String), True)
             ' Salva returns a value greater than zero on failure; the menu bar is then not
             ' relinked and the save reports False.
             If ris > 0 Then Return False

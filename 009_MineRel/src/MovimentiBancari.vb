@@ -667,7 +667,7 @@ NextI:
         Riga.Num_Partita = Num_Partita
         Obj_Rec.MovimentiContabilita_Righe.Add(Riga)
 
-        Call Obj_Rec.Salva()
+        Call Obj_Rec.Salva(True, Nothing, Nothing, 0, True)
 
 
         NewMovCont = PRG

@@ -304,7 +304,7 @@ Partial Public Class InventoryManagementWindow
             Dim ris As Integer
 
 
-            ris = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String))
+            ris = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , Conv(TxtCod.Text, VariantType.String), True)
             ' Salva returns a value above zero on failure. Zero or less means the save succeeded.
             If ris > 0 Then
                 Return False

@@ -495,7 +495,7 @@ Class ProductReorderWindow
                     End If
                 End If
             Next
-            OC.Salva(True)
+            OC.Salva(True, Nothing, Nothing, 0, True)
         Next
         '---------------------------------------------
 
