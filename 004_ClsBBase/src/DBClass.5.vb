@@ -373,7 +373,12 @@ Partial Public Class DBClass
     ''' (or as saved for the class in TA_STAMPE / its XML), and the rows of RowsDetails as text lines inside the
     ''' COLL.DETAILSPACE area, in the columns of the layout NameOfPrint_DETAIL. Fields of page 0 go on every page.
     ''' </summary>
-    Public Sub Print(Optional ByVal NameOfPrint As String = "Base", Optional ByVal TableDetails As String = "", Optional ByVal RowsDetails As Collection = Nothing, Optional ByVal NOT_USED As Object = Nothing)
+    Public Sub Print(Optional ByVal NameOfPrint As String = "Base", Optional ByVal TableDetails As String = "", Optional ByVal RowsDetails As Collection = Nothing, Optional ByVal WordReplaceText As Object = Nothing)
+        ' A replacement pair asks for the #FIELD# texts of a document from a template, not for a print
+        If WordReplaceText IsNot Nothing Then
+            Get_WordCollReplaceText(WordReplaceText)
+            Exit Sub
+        End If
         Dim P As Object = Print_SetDefaultPrinter(Printer.TypePrint.Graphic)
         If P Is Nothing Then Exit Sub
 
@@ -381,6 +386,9 @@ Partial Public Class DBClass
         ClearCollection(PrintListField)
         ClearCollection(PrintListField_Detail)
         ReDim PrintListField_FieldNameOrderByPriority(0)
+        ' Header fields under the names the layouts give them: Table & ".FIELD", joined ones as TABLE.FIELD
+        Dim Ignora As Boolean = IgnoreLinkTableMaster
+        IgnoreLinkTableMaster = False
         TrattaListaChiavi(TipoTrattaCampi.PrintSetting)
         TrattaListaCampi(TipoTrattaCampi.PrintSetting)
         Dim CM As New DbClass_Module(Me.GetType.ToString, NameOfPrint)
@@ -393,9 +401,9 @@ Partial Public Class DBClass
         Next
         CM.Close()
 
-        ClearCollection(PrintCollectionValue)
         TrattaListaChiavi(TipoTrattaCampi.PrintCapture)
         TrattaListaCampi(TipoTrattaCampi.PrintCapture)
+        IgnoreLinkTableMaster = Ignora
 
         ' Rows and their column heading, fields in the order of their column (POSX_IN)
         ClearCollection(Print_DetailLine)

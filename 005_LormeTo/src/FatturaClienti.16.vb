@@ -387,8 +387,7 @@ Partial Public Class FatturaClienti
 
         Me.Valorizza()
 
-        ' The replacement object passed here is Nothing. The replacements applied below come from
-        ' WordCollReplaceText.
+        ' Print fills WordCollReplaceText, applied below, from the empty replacement pair passed here.
         MyBase.Print(sModuloStampa, Table_Details_Righe, FattureCliente_Righe, GestoreDocumentale_DocXReplaceText)
 
         ClsB_Base.Reflection.Word_DocX_ReplaceTextAndSave(sFile, WordCollReplaceText)

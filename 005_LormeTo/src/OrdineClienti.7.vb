@@ -190,7 +190,7 @@ Partial Public Class OrdineClienti : Inherits Documenti
                                 End If
                                 RigaOUT = ConvNSFormat(PrezzoScontato, 2, r.Length, True, r.ViewZero)
                             Else
-                                RigaOUT = Print_PreparaCampo(r)
+                                RigaOUT = Print_PreparaCampo(r, 0, True)
                                 '
                                 If r.FieldName = "DETAIL.DO_QTA" Then
                                     ' Quantity and price are formatted again with the configured

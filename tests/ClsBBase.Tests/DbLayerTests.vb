@@ -35,7 +35,7 @@ Public Class ArticoloProva
     End Sub
 
     Protected Overrides Sub Print_LoadModuleCollection_DefaultValue(ByVal CM As DbClass_Module, ByVal NameOfPrint As String)
-        SetPrintFieldValue("AR_DESCRI", 1, 3, 10, 4, 0, 1, 30, "Descrizione")
+        SetPrintFieldValue("T_ARTICOLI.AR_DESCRI", 1, 3, 10, 4, 0, 1, 30, "Descrizione")
         SetPrintFieldValue("COLL.DETAILSPACE", 1, 5, 19, 6.5, 0, 100, 0, "RIGHE", 0, False, "", 8, True, True, True, "", 8)
     End Sub
 
