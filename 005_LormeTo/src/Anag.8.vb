@@ -37,10 +37,10 @@ Partial Public Class Anag
 
         For Each i In ListaAnag
 
-            Dim sCodAnag As String = Conv(CampoMemoRigaColonna(i, 1, 1), VariantType.String)
+            Dim sCodAnag As String = Conv(CampoMemoRigaColonna(i, 1, 1, ";"), VariantType.String)
             ' The selected item holds the record code in its first field and the number of labels
             ' in its second.
-            Dim nNumEtic As Integer = Conv(CampoMemoRigaColonna(i, 1, 2), VariantType.Integer)
+            Dim nNumEtic As Integer = Conv(CampoMemoRigaColonna(i, 1, 2, ";"), VariantType.Integer)
             ' A zero or missing count falls back to nProgressivo, which is always 1 here, so each
             ' record prints at least one label.
             If nNumEtic = 0 Then nNumEtic = nProgressivo

@@ -492,7 +492,7 @@ Partial Public Module Gea
         Dim ris As New Collection
         ClearCollection(ris)
 
-        Dim MagPadre As New Maga(CStr(Conv(ArtPadre.Art, VariantType.String)))
+        Dim MagPadre As New Maga(CStr(Conv(ArtPadre.Art, VariantType.String)), True)
         If MagPadre.HasDistintaBase_TC() Then 'Casistiva sviluppata per fornitore
             If ArtPadre.Qta.Qta > 0 Then
                 'Calcolo le QT1 per riga/colonna

@@ -109,9 +109,9 @@ Partial Public Class Maga
             Dim NomeAlibi As String, CodBarAlibi As String
 
             ' Each row is a memo line: column 1 is the code, 2 the name, 3 the barcode.
-            DescAlibi = Conv(CampoMemoRigaColonna(Rec, 1, 1), VariantType.String)
-            NomeAlibi = Conv(CampoMemoRigaColonna(Rec, 1, 2), VariantType.String)
-            CodBarAlibi = Conv(CampoMemoRigaColonna(Rec, 1, 3), VariantType.String)
+            DescAlibi = Conv(CampoMemoRigaColonna(Rec, 1, 1, ";"), VariantType.String)
+            NomeAlibi = Conv(CampoMemoRigaColonna(Rec, 1, 2, ";"), VariantType.String)
+            CodBarAlibi = Conv(CampoMemoRigaColonna(Rec, 1, 3, ";"), VariantType.String)
 
             ' Rows without a code are skipped and do not use a slot.
             If DescAlibi = "" Then Continue For

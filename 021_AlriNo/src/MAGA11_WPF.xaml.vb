@@ -398,7 +398,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
 
             SEL = Collec.Item(1)
 
-            Dim MyCod As String = Conv(ClsB_Base.Global.CampoMemoRigaColonna(SEL, 1, 1), VariantType.String)
+            Dim MyCod As String = Conv(ClsB_Base.Global.CampoMemoRigaColonna(SEL, 1, 1, ";"), VariantType.String)
             Dim [MyClass] As New Maga(MyCod, True, True)
 
             'Stampa in directory Bartender
