@@ -202,4 +202,106 @@ Public Class EntityTests
         Assert.Equal("P1", TestDb.Scalar("SELECT MA_COD FROM MA_LOTTI_VENDITA_T WHERE MA_IDLOTTO = 'MAG01/P1//L1' AND MA_LOTTO = 'L1'"))
     End Sub
 
+    <Fact>
+    Public Sub OrderAndInvoice_PrintedToPdf_HoldCustomerRowsAndTotal()
+        ' The documents' print on their default layouts, to PDF: header, totals and the rows in their columns
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "ROSSI SRL"
+        A.Cliente = True
+        Assert.Equal(0, A.Salva(True))
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_ordine.pdf")
+        Dim O As New OrdineClienti
+        O.CambioCliForFat(A.Codice)
+        Dim R As New OrdiniCliente_Riga
+        R.SetDefault()
+        R.Prodotto.Art = "VM8" : R.Prodotto.DescrArt = "VITE M8" : R.Prodotto.Qta.Qta = 2 : R.Prodotto.Pre.Prezzo = 10 : R.Prodotto.Iva.PercIVA = 22
+        O.OrdiniCliente_Righe.Add(R)
+        O.SetPrinterOffice(New PrinterDoc With {.ViewFile = False, .FileName_PDF = Pdf}, False, Pdf)
+        O.Stampa()
+        Dim T As String = TestoPdf(Pdf)
+        Assert.Contains("ROSSI SRL", T)
+        Assert.Contains("VM8                VITE M8", T)
+        Assert.Contains("24,40", T)
+        Assert.DoesNotContain("?", T)
+        Dim F As New FatturaClienti
+        F.CambioCliForFat(A.Codice)
+        F.FattureCliente_Righe.Add(Riga(2, 10, 22))
+        F.SetPrinterOffice(New PrinterDoc With {.ViewFile = False, .FileName_PDF = Pdf}, False, Pdf)
+        F.Stampa("", True)
+        T = TestoPdf(Pdf)
+        Assert.Contains("ROSSI SRL", T)
+        Assert.Contains("Riga IVA 22", T)
+        Assert.Contains("24,40", T)
+        Assert.DoesNotContain("?", T)
+    End Sub
+
+    <Fact>
+    Public Sub Order_DocumentFromWordTemplate_HasItsFieldsReplaced()
+        ' "Documento su File MS Word (da modello)": the copy of the template is saved with the order's values
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_docx")
+        APPLICATION_DBPATH = Dir
+        APPLICATION_PATH = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+        Dim Modello As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_ordine.docx")
+        Using D = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Create(Modello, DocumentFormat.OpenXml.WordprocessingDocumentType.Document)
+            D.AddMainDocumentPart().Document = New W.Document(New W.Body(New W.Paragraph(New W.Run(New W.Text("Vs.Rif. #TO_VSRIF#")))))
+        End Using
+        Dim O As New OrdineClienti
+        O.VsRif = "ORD-77"
+        Try
+            O.GeneraFileDoc(Modello)
+        Finally
+            APPLICATION_DBPATH = "" : APPLICATION_PATH = ""
+        End Try
+        Using D = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Open(System.IO.Path.Combine(Dir, "Archivio", "DOCUMENTI", O.GetGEDNomeFile().Replace(".PDF", ".DOCX")), False)
+            Assert.Equal("Vs.Rif. ORD-77", D.MainDocumentPart.Document.Body.InnerText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OrderLine_OfAnArticleWithBillOfMaterials_ExplodesIntoItsComponents()
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI) VALUES ('KIT', 'KIT VITI'), ('V1', 'VITE'), ('D1', 'DADO')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_QTA) VALUES ('KIT', 1, 'V1', 2), ('KIT', 2, 'D1', 4)")
+        Dim O As New OrdineClienti
+        Dim R As New OrdiniCliente_Riga
+        R.SetDefault()
+        R.Prodotto.Art = "KIT" : R.Prodotto.Qta.Qta = 3
+        O.OrdiniCliente_Righe.Add(R)
+        O.EsplodiDistintaBase(New ArrayList From {"KIT"})
+        Assert.Equal(2, O.OrdiniCliente_Righe.Count)
+        Dim C1 As OrdiniCliente_Riga = O.OrdiniCliente_Righe(1)
+        Dim C2 As OrdiniCliente_Riga = O.OrdiniCliente_Righe(2)
+        Assert.Equal("V1", C1.Prodotto.Art)
+        Assert.Equal(6.0F, C1.Prodotto.Qta.Qta)
+        Assert.Equal("D1", C2.Prodotto.Art)
+        Assert.Equal(12.0F, C2.Prodotto.Qta.Qta)
+    End Sub
+
+    <Fact>
+    Public Sub CustomerList_LabelsForTwoCustomers()
+        ' ANAG11 passes each selected code as "code;" (codes shorter than the field's five characters)
+        Dim Lista As New Collection
+        For Each Nome As String In {"ROSSI SRL", "BIANCHI SPA"}
+            Dim A As New Anag
+            A.DatiAnag.RagSoc = Nome
+            A.Cliente = True
+            Assert.Equal(0, A.Salva(True, Nothing, Nothing, Left(Nome, 1)))
+            Lista.Add(Left(Nome, 1) & ";")
+        Next
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_etichette.pdf")
+        Call New Anag().StampaEtichette("S", Lista, True, Pdf, False)
+        Dim T As String = TestoPdf(Pdf)
+        Assert.Contains("ROSSI SRL", T)
+        Assert.Contains("BIANCHI SPA", T)
+    End Sub
+
+    Private Function TestoPdf(ByVal File As String) As String
+        Dim R As New iTextSharp.text.pdf.PdfReader(File)
+        Dim T As String = ""
+        For P As Integer = 1 To R.NumberOfPages
+            T &= System.Text.Encoding.GetEncoding("ISO-8859-1").GetString(R.GetPageContent(P))
+        Next
+        R.Close()
+        Return T
+    End Function
+
 End Class
