@@ -424,10 +424,12 @@ Partial Public Module DBFunct
 
 #Region "SQL literals"
     ''' <summary>
-    ''' Value as an SQL literal of the current engine. With no type, the value's own type decides.
+    ''' Value as an SQL literal of the current engine. With no type, the value's own type decides;
+    ''' a Boolean is the engine's stored true/false whatever type is asked.
     ''' bLIKE gives a string for LIKE that matches the value anywhere ('%value%').
     ''' </summary>
     Public Function CSQL(ByVal Value As Object, Optional ByVal Tipo As ConvSQL = 0, Optional ByVal bLIKE As Boolean = False) As String
+        If TypeOf Value Is Boolean Then Return ConvertSQLBoolean(Value)
         If Tipo = 0 Then
             If Value Is Nothing OrElse IsDBNull(Value) Then Return ConvertSQL(Value, "System.String", bLIKE)
             Return ConvertSQL(Value, Value.GetType.ToString, bLIKE)

@@ -881,7 +881,7 @@ Partial Public Module Gea
         End Select
         Dim Sql As String = "SELECT D.DF_QTA, D.DF_PREZZO, D.DF_IMPORTORIGA_INEURO FROM " & TabD & " D INNER JOIN " & TabT & " T ON D.DF_NUMERO = T.TF_NUMERO WHERE T.TF_DATAFAT >= @p0 AND T.TF_DATAFAT <= @p1"
         If CodArt <> "" Then Sql &= " AND D.DF_ART = @p2"
-        If CodCliFor <> "" Then Sql &= " AND T.TF_CLIFAT = @p3"
+        If CodCliFor <> "" Then Sql &= " AND T." & If(VA = "V", "TF_CLIFAT", "TF_FORN") & " = @p3"
         Statistiche_VendAcq_TotQta = 0 : Statistiche_VendAcq_TotImpo = 0
         Statistiche_VendAcq_StatPrzMedio = 0 : Statistiche_VendAcq_StatPrzMin = 0 : Statistiche_VendAcq_StatPrzMax = 0
         Dim CN As Object = ApriConnection("")

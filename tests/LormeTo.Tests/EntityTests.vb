@@ -195,6 +195,28 @@ Public Class EntityTests
     End Sub
 
     <Fact>
+    Public Sub ArticleStatistics_PurchasesFromTheSupplier()
+        ' As the article statistics window asks them: bought of article VM8 from supplier F01 in the last year
+        TestDb.Scalar("INSERT INTO FF_TFAT (TF_NUMERO, TF_FORN, TF_DATAFAT) VALUES (1, 'F01', @p0), (2, 'F02', @p0)", Today)
+        TestDb.Scalar("INSERT INTO FF_DFAT (DF_NUMERO, DF_PROGR, DF_ART, DF_QTA, DF_PREZZO, DF_IMPORTORIGA_INEURO) VALUES (1, 1, 'VM8', 4, 2.5, 10), (2, 1, 'VM8', 1, 3, 3)")
+        Gea.Statistiche_VendAcq("A", "UA", "VM8", "F01", Date.MinValue, Date.MinValue)
+        Assert.Equal(4.0F, Gea.Statistiche_VendAcq_TotQta)
+        Assert.Equal(10.0, Gea.Statistiche_VendAcq_TotImpo)
+    End Sub
+
+    <Fact>
+    Public Sub DailyReceipts_TheRegistrationFindsTheStoredReceipts()
+        ' FATT22: receipts (an invoice type flagged as takings, stored as 1) of 2 and 3 March give one
+        ' takings number a day (the entries themselves are refused without a licence)
+        TestDb.Scalar("INSERT INTO TA_TIPOFATTURA (TA_COD, TA_DESCRI, TA_CORRISPETTIVI) VALUES ('RF', 'Ricevuta fiscale', 1)")
+        TestDb.Scalar("INSERT INTO FA_TFAT (TF_NUMERO, TF_TIPO, TF_NUMERO_ES, TF_DATAFAT_ES) VALUES (1, 'RF', 1, '2026-03-02'), (2, 'RF', 2, '2026-03-03')")
+        TestDb.Scalar("INSERT INTO FA_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 1, 50, 22), (2, 1, 2, 10, 22)")
+        Dim F As New FatturaClienti
+        F.RegistraCorrispettivi(New Date(2026, 3, 1), New Date(2026, 3, 31))
+        Assert.Equal("2", Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRGEST", "ZC", 2026))
+    End Sub
+
+    <Fact>
     Public Sub ProductionLot_New_IsSavedUnderItsArticleAndLot()
         Dim L As New LottiProduzione("MAG01", "P1", "", "L1")
         Assert.False(L.Exist)
