@@ -549,18 +549,24 @@ Partial Public Module Gea
     ''' <summary>Writes one setting into TA_CONFIG (and into the loaded settings).</summary>
     Public Sub InsertTACONFIG(ByVal Nome As String, ByVal Valore As Object)
         Dim Testo As String = Conv(Valore, VariantType.String, "")
-        Dim CN As Object = ApriConnection("")
-        Try
-            Dim CMD As Object = ApriCommand("DELETE FROM TA_CONFIG WHERE FIELDNAME = @p0", CN)
-            Gea_AddParametro(CMD, "@p0", Nome)
-            CMD.ExecuteNonQuery()
-            CMD = ApriCommand("INSERT INTO TA_CONFIG (FIELDNAME, VALORE) VALUES (@p0, @p1)", CN)
-            Gea_AddParametro(CMD, "@p0", Nome)
-            Gea_AddParametro(CMD, "@p1", Testo)
-            CMD.ExecuteNonQuery()
-        Finally
-            ChiudiConnection(CN)
-        End Try
+        If WS_IsWebService() Then
+            ' The service takes the SQL text alone: the values go in it as literals.
+            ExecuteSQL("DELETE FROM TA_CONFIG WHERE FIELDNAME = " & CSQL(Nome, ConvSQL.CHAR_CV))
+            ExecuteSQL("INSERT INTO TA_CONFIG (FIELDNAME, VALORE) VALUES (" & CSQL(Nome, ConvSQL.CHAR_CV) & ", " & CSQL(Testo, ConvSQL.CHAR_CV) & ")")
+        Else
+            Dim CN As Object = ApriConnection("")
+            Try
+                Dim CMD As Object = ApriCommand("DELETE FROM TA_CONFIG WHERE FIELDNAME = @p0", CN)
+                Gea_AddParametro(CMD, "@p0", Nome)
+                CMD.ExecuteNonQuery()
+                CMD = ApriCommand("INSERT INTO TA_CONFIG (FIELDNAME, VALORE) VALUES (@p0, @p1)", CN)
+                Gea_AddParametro(CMD, "@p0", Nome)
+                Gea_AddParametro(CMD, "@p1", Testo)
+                CMD.ExecuteNonQuery()
+            Finally
+                ChiudiConnection(CN)
+            End Try
+        End If
         If Not cCONFIGDATA Is Nothing Then
             If cCONFIGDATA.Contains(Nome) Then cCONFIGDATA.Remove(Nome)
             cCONFIGDATA.Add(Testo, Nome)

@@ -97,6 +97,19 @@ Public Class WebServiceTests
     End Sub
 
     <Fact>
+    Public Sub InsertTACONFIG_WritesTheSettingThroughTheService()
+        ' Each setting Gea.SaveConfig writes (settings window, first run), replaced on a second save.
+        Using CN = Apri(), C As New MySqlConnector.MySqlCommand("DROP TABLE IF EXISTS TA_CONFIG; CREATE TABLE TA_CONFIG (FIELDNAME VARCHAR(100) NOT NULL PRIMARY KEY, VALORE TEXT)", CN)
+            C.ExecuteNonQuery()
+        End Using
+        LormeTo.Gea.InsertTACONFIG("COMPANY_CITY", "Milano")
+        LormeTo.Gea.InsertTACONFIG("COMPANY_CITY", "L'Aquila")
+        Using CN = Apri(), C As New MySqlConnector.MySqlCommand("SELECT VALORE FROM TA_CONFIG WHERE FIELDNAME = 'COMPANY_CITY'", CN)
+            Assert.Equal("L'Aquila", C.ExecuteScalar())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExecuteSQL_FailedCommandGivesItsCodeAndIsReportedToTheService()
         File.Delete(System.IO.Path.Combine(Servizio.Cartella, "dbservice.log"))
         APPLICATION_TRACEERROR_GNDBSERVICE = True
