@@ -446,7 +446,7 @@ Partial Public Module [Global]
         Dim DurataEventoInMinuti As Integer
         Dim DurataEventoInGiorni As Integer
 
-        ''' <summary>An event from its start: lasting Minuti minutes, or with none the whole day(s) (DTEND the day after the last).</summary>
+        ''' <summary>An event from its start: lasting Minuti minutes, or with none and a start without time of day the whole day(s) (DTEND the day after the last).</summary>
         Public Sub SetDefault(ByVal Data As Date, ByVal Minuti As Integer, ByVal Giorni As Integer, ByVal Titolo As String, ByVal Descrizione As String, ByVal Luogo As String)
             DateStart = Data
             DurataEventoInMinuti = Minuti
@@ -454,7 +454,7 @@ Partial Public Module [Global]
             TitoloEvento = Titolo
             DescrizioneEvento = Descrizione
             LuogoEvento = Luogo
-            GiornataIntera = (Minuti <= 0)
+            GiornataIntera = (Minuti <= 0 And Data.TimeOfDay.Ticks = 0)
             If GiornataIntera Then
                 DateEnd = Data.Date.AddDays(Math.Max(Giorni, 1))
             Else

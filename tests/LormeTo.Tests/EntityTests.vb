@@ -217,6 +217,27 @@ Public Class EntityTests
     End Sub
 
     <Fact>
+    Public Sub Customer_ContactSentToTheCalendarAtItsTime()
+        ' "Inserisci su calendario" of a customer to call at 15:00 (as a web project, so no address is asked)
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "ROSSI SRL"
+        A.ContattareIl = New Date(2026, 3, 10, 15, 0, 0)
+        ClsB_Base.Global.APPLICATION_DBPATH = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        ClsB_Base.Global.APPLICATION_ISWEBPROJECT = True
+        Try
+            Try
+                A.InserisciSuCalendario()   ' the first reach of GlobalF35 (it holds a WPF window) fails once here
+            Catch ex As TypeLoadException
+            End Try
+            A.InserisciSuCalendario()
+        Finally
+            ClsB_Base.Global.APPLICATION_ISWEBPROJECT = False
+        End Try
+        Dim Ics As String = System.IO.File.ReadAllText(System.IO.Path.Combine(ClsB_Base.Global.APPLICATION_DBPATH, "Export", "EVENTI_CLASSNET.ICS"))
+        Assert.Contains("DTSTART;TZID=Europe/Rome:20260310T150000", Ics)
+    End Sub
+
+    <Fact>
     Public Sub ProductionLot_New_IsSavedUnderItsArticleAndLot()
         Dim L As New LottiProduzione("MAG01", "P1", "", "L1")
         Assert.False(L.Exist)
