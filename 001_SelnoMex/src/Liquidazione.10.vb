@@ -77,9 +77,6 @@ Partial Public Class Liquidazione
 
             Dim Riga2 As String
 
-            ' Only indexes 1 to 7 are used; index 0 stays zero.
-            Dim TOTALI(0 To 7) As Double
-
             ' The 132-dash rule matches the width of the extra-item rows.
             Dim HR As String = "".PadLeft(132, "-"c)
             Dim Temp As String = ""
@@ -89,6 +86,9 @@ Partial Public Class Liquidazione
             ' Pass 1 prints taxable amounts and pass 2 prints VAT amounts. Both passes walk the
             ' same sorted rows, so the two tables list rates in the same order.
             For NCol = 1 To 2
+
+                ' Each table adds up its own rows. Only indexes 1 to 7 are used; index 0 stays zero.
+                Dim TOTALI(0 To 7) As Double
 
                 If NCol = 1 Then
                     PrinterRegistri.AddRow("TABELLA RIASSUNTIVA IMPONIBILI")

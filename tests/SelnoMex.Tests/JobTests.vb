@@ -157,12 +157,16 @@ Public Class JobTests
         Movimento(3, "20", New Date(2025, 3, 5), 50, 22, 11)
 
         Dim Liq As New Global.SelnoMex.Liquidazione(New Date(2025, 3, 31))
+        System.IO.File.Delete("OFFICE.pdf")
         Assert.Equal(0, Liq.Stampa_Registri(New Date(2025, 1, 1), False, False, False, True, False, 0, 0, 0, 0, 0, 0))
 
         Assert.Equal(42.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAVEN FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(11.0, CDbl(TestDb.Exec("SELECT LT_TOTIVAACQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(31.0, CDbl(TestDb.Exec("SELECT LT_IVADALIQ FROM MC_LIQUIDAZIONE_TESTATA")), 2)
         Assert.Equal(20.0, CDbl(TestDb.Exec("SELECT LI_TOTIVAVEN FROM MC_LIQUIDAZIONE WHERE LI_PERCIVA = 10")), 2)
+        ' The print (to OFFICE.pdf without a window): the totals line of the VAT table adds up the VAT
+        Dim Pdf As New iTextSharp.text.pdf.PdfReader("OFFICE.pdf")
+        Assert.Matches("IMPOSTE DEDUCIBILI\)Tj[\s\S]*?\(TOTALI +11,00 +42,00 ", System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(1)))
     End Sub
 
     Private Sub DueIncassi()
