@@ -316,8 +316,8 @@ Partial Public Class BilancioChiusure
             End If
             xmlw.WriteAttributeString("unitRef", scurr) : xmlw.WriteAttributeString("decimals", sdecimals)
 
-            ' Two decimals, matching sdecimals on the same fact.
-            xmlw.WriteString(Conv(ConvNSFormat(dVal, 2), VariantType.String))
+            ' Two decimals after a point and no thousands separator (as XBRL reads numbers), matching sdecimals on the same fact.
+            xmlw.WriteString(Conv(ConvNSFormat(dVal, 2, 0, False, True, False, True), VariantType.String))
 
             xmlw.WriteEndElement()
         Next

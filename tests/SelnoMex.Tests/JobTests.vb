@@ -44,6 +44,14 @@ Public Class JobTests
         Assert.Matches("(?m)^ACIV3;.*;" & 150.5.ToString("N2") & ";", Csv)
         Assert.Matches("(?m)^EA1;.*;" & 150.5.ToString("N2") & ";", Csv)
         Assert.Empty(System.IO.Directory.GetFiles(Dir, "*.xbrl"))
+        ' With one (in this test only) the XBRL file is written, its amounts with a decimal point
+        GeaPRM.PRM_Verificato = True : APPLICATION_FUNZIONI_PREMIUM = "ALL" : GeaPRM.PRM_DataValidita = New Date(2099, 12, 31)
+        Try
+            Bil.EstraiBilancioCEE_Estrai_Stampa("X", New Date(2025, 1, 1), New Date(2025, 12, 31), False, False, System.IO.Path.Combine(Dir, "bil_2025.csv"))
+        Finally
+            GeaPRM.PRM_Verificato = False : APPLICATION_FUNZIONI_PREMIUM = "" : GeaPRM.PRM_DataValidita = Date.MinValue
+        End Try
+        Assert.Contains("decimals=""2"">150.50<", System.IO.File.ReadAllText(System.IO.Directory.GetFiles(Dir, "*.xbrl")(0)))
     End Sub
 
     <Fact>
