@@ -163,6 +163,10 @@ Partial Public Class Documenti
                     Dim Fatt As New FatturaFornitore
                     Fatt.TipoDocumento = TipoDoc
                     Fatt.Num_Es.Data = DataDoc
+                    ' The supplier's number as the program writes one, series then number ("A123/24" gives A and 123).
+                    Dim NumFile As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(NumDoc, "^(\D*)(\d+)")
+                    Fatt.Num_Es.Serie = Left(NumFile.Groups(1).Value, 1)
+                    Fatt.Num_Es.Numero = Conv(NumFile.Groups(2).Value, VariantType.Long, "")
                     Fatt.DataReg = wDataReg
                     Fatt.VsRif = NumDoc
                     Fatt.CliForFat = CodCliFor

@@ -238,6 +238,26 @@ Public Class EntityTests
     End Sub
 
     <Fact>
+    Public Sub ReceivedEInvoice_IsStoredUnderItsNumber()
+        ' FORN11 "Importa fattura elettronica" of a supplier's invoice A123/26, behind the licence check
+        ' (set in this test only)
+        Dim Xml As String = System.IO.Path.GetTempFileName()
+        System.IO.File.WriteAllText(Xml, "<p:FatturaElettronica xmlns:p=""http://ivaservizi.agenziaentrate.gov.it/docs/xsd/fatture/v1.2""><FatturaElettronicaHeader>" &
+            "<CedentePrestatore><DatiAnagrafici><IdFiscaleIVA><IdPaese>IT</IdPaese><IdCodice>01234567897</IdCodice></IdFiscaleIVA><Anagrafica><Denominazione>VERDI SRL</Denominazione></Anagrafica></DatiAnagrafici>" &
+            "<Sede><Indirizzo>Via Roma 1</Indirizzo><CAP>20100</CAP><Comune>MILANO</Comune><Provincia>MI</Provincia></Sede></CedentePrestatore></FatturaElettronicaHeader>" &
+            "<FatturaElettronicaBody><DatiGenerali><DatiGeneraliDocumento><TipoDocumento>TD01</TipoDocumento><Divisa>EUR</Divisa><Data>2026-03-02</Data><Numero>A123/26</Numero></DatiGeneraliDocumento></DatiGenerali>" &
+            "<DatiBeniServizi><DatiRiepilogo><AliquotaIVA>22.00</AliquotaIVA><ImponibileImporto>100.00</ImponibileImporto><Imposta>22.00</Imposta></DatiRiepilogo></DatiBeniServizi></FatturaElettronicaBody></p:FatturaElettronica>")
+        GeaPRM.PRM_Verificato = True : ClsB_Base.Global.APPLICATION_FUNZIONI_PREMIUM = "ALL" : GeaPRM.PRM_DataValidita = New Date(2099, 12, 31)
+        Try
+            Assert.Equal(1, New Documenti().Importa_EFATT_DaXML(Xml, New Date(2026, 3, 5)).Count)
+        Finally
+            GeaPRM.PRM_Verificato = False : ClsB_Base.Global.APPLICATION_FUNZIONI_PREMIUM = "" : GeaPRM.PRM_DataValidita = Date.MinValue
+        End Try
+        Assert.Equal("A", TestDb.Scalar("SELECT TF_TIPO_ES FROM FF_TFAT"))
+        Assert.Equal(123L, Convert.ToInt64(TestDb.Scalar("SELECT TF_NUMERO_ES FROM FF_TFAT")))
+    End Sub
+
+    <Fact>
     Public Sub ProductionLot_New_IsSavedUnderItsArticleAndLot()
         Dim L As New LottiProduzione("MAG01", "P1", "", "L1")
         Assert.False(L.Exist)
