@@ -20,7 +20,6 @@ Public Class DRATAVIO_AlriNo
         Add_DRATAVIO_Command(DRATAVIO_Command, "Sconti", "LIST12", 2)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Promozioni", "LIST13", 2)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Quotazioni", "LIST14", 2)
-        Add_DRATAVIO_Command(DRATAVIO_Command, "Prezzi per Quantità", "LIST18", 2)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Provvigioni a Scaglioni", "LIST19", 2)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Utenti e Permessi", "MENU", 1)
         Add_DRATAVIO_Command(DRATAVIO_Command, "Utenti", "USER11", 2)
@@ -102,8 +101,6 @@ Public Class DRATAVIO_AlriNo
                 ClsB_Base.GlobForm.LanciaWindow(New PromotionListWindow, True, "")
             Case "LIST14"
                 ClsB_Base.GlobForm.LanciaWindow(New QuotazioniListWindow, True, "")
-            Case "LIST18"
-                ClsB_Base.GlobForm.LanciaWindow(New PriceBreakListWindow, True, "")
             Case "LIST19"
                 ClsB_Base.GlobForm.LanciaWindow(New CommissionTierWindow, True, "")
             Case "USER01"
