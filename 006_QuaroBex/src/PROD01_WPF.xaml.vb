@@ -114,11 +114,11 @@ Public Class ProductionPlanWindow
 
         'Carica i controlli chiave
         '=========================
-        AssociaControlliKey([Global].GlobalIOMode.OutPut)
+        AssociaControlliKey([Global].GlobalIOMode.InPut)
 
         'Carica i controlli Generali
         '===========================
-        AssociaControlli([Global].GlobalIOMode.OutPut, True)
+        AssociaControlli([Global].GlobalIOMode.InPut, True)
 
     End Sub
 
@@ -338,10 +338,10 @@ Public Class ProductionPlanWindow
         ' The window is disabled while the controls are read and saved, to block further clicks.
         ' Its earlier enabled state is restored afterwards, not forced to True.
         Me.IsEnabled = False
-        AssociaControlliKey([Global].GlobalIOMode.InPut)
+        AssociaControlliKey([Global].GlobalIOMode.OutPut)
         ' This returns False when the user declines the confirmation, because Exit Function leaves
         ' the default False, and also when Salva reports errors.
-        FSave = AssociaControlli([Global].GlobalIOMode.InPut, ChiediConferma)
+        FSave = AssociaControlli([Global].GlobalIOMode.OutPut, ChiediConferma)
         Me.IsEnabled = IsEnab
 
     End Function
@@ -349,9 +349,9 @@ Public Class ProductionPlanWindow
 
     Sub AssociaControlliKey(Direction As GlobalIOMode)
 
-        ' On output the key is always shown. On input it is read back only when inserting, so an
+        ' On load the key is always shown. On save it is read back only when inserting, so an
         ' existing plan's number is never taken from TxtCod.
-        If Direction = [Global].GlobalIOMode.OutPut Or IsInsert Then
+        If Direction = [Global].GlobalIOMode.InPut Or IsInsert Then
             BindControl(Direction, KeyID, TxtCod)
         End If
 
@@ -361,19 +361,19 @@ Public Class ProductionPlanWindow
 
         'Cenerazione Dell'oggetto Server
         '===============================
-        If Direction = [Global].GlobalIOMode.OutPut Then
-            ' On output the object is linked to the list view so the plan rows are shown.
+        If Direction = [Global].GlobalIOMode.InPut Then
+            ' On load the object is linked to the list view so the plan rows are shown.
             ClsObj = New PianoProduzione(KeyID, , , , , UC_ListWiew)
         End If
 
-        If Direction = [Global].GlobalIOMode.InPut Then
+        If Direction = [Global].GlobalIOMode.OutPut Then
             If IsInsert Then
                 ' KeyID is set to 0 so the constructor starts a new plan. The number typed by the
                 ' user is passed separately to Salva below.
                 KeyID = 0
             End If
 
-            ' On input a new object is built from KeyID, and its header values are then replaced
+            ' On save a new object is built from KeyID, and its header values are then replaced
             ' with the control values.
             ClsObj = New PianoProduzione(KeyID)
 
@@ -404,7 +404,7 @@ Public Class ProductionPlanWindow
 
         ' Eseguito, operator and last change are only shown on screen and never read back into the
         ' object.
-        If Direction = [Global].GlobalIOMode.OutPut Then
+        If Direction = [Global].GlobalIOMode.InPut Then
             BindControl(Direction, ClsObj.Eseguito, CheckBoxEseguito, , , "TM_ESEGUITO")
             BindControl(Direction, ClsObj.Operatore, TxtOperatore)
             BindControl(Direction, ClsObj.DataUltMod, DateTimeDataUltMod)
@@ -413,7 +413,7 @@ Public Class ProductionPlanWindow
 
         'Salva Informazioni - Full Options
         '================================================
-        If Direction = [Global].GlobalIOMode.InPut Then
+        If Direction = [Global].GlobalIOMode.OutPut Then
             Dim Err = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, , , [Global].Conv(TxtCod.Text, VariantType.String))
             ' Any positive result from Salva is treated as a failed save.
             If Err > 0 Then
@@ -464,7 +464,7 @@ Public Class ProductionPlanWindow
 
         'Carica Record da Eliminare
         '==========================
-        AssociaControlliKey([Global].GlobalIOMode.InPut)
+        AssociaControlliKey([Global].GlobalIOMode.OutPut)
         ' The plan is reloaded from KeyID before deleting. A positive result from Elimina shows
         ' the error and keeps the window open. Otherwise the window closes with True.
         ClsObj = New PianoProduzione(KeyID)

@@ -31,8 +31,8 @@ Partial Public Class EmployeeWindow
         ' then hide the window instead of closing it.
         Me.UC_MenuBar.DisableClose = True 'Perche Figlio
         Me.WindowStyle = WindowStyle.None 'Perche Figlio
-        AssociaControlliKey([Global].GlobalIOMode.OUTPUT)
-        AssociaControlli([Global].GlobalIOMode.OUTPUT, True)
+        AssociaControlliKey([Global].GlobalIOMode.INPUT)
+        AssociaControlli([Global].GlobalIOMode.INPUT, True)
     End Sub
     '-------------------------------------------
     Private Sub PRES01_WPF_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles Me.Closing
@@ -83,10 +83,10 @@ Partial Public Class EmployeeWindow
         '----------------------------------------------------------------
         Call Me.SuperTextFoto.SetControl(UCWPF_SuperText.TypeOfText.File, "Seleziona Logo", [Global].GlobalFileType.Image, Nothing)
         '----------------------------------------------------------------
-        Call AssociaControlliKey([Global].GlobalIOMode.OUTPUT)
+        Call AssociaControlliKey([Global].GlobalIOMode.INPUT)
         ' Runs after every combo has been filled, so the stored codes have items to match when
         ' they are shown.
-        Call AssociaControlli([Global].GlobalIOMode.OUTPUT, True)
+        Call AssociaControlli([Global].GlobalIOMode.INPUT, True)
         ' On an existing record the code cannot be edited, because in update mode the key is never
         ' read back from TxtCod.
         If Not Me.IsInsert Then Me.PanelKey.IsEnabled = False
@@ -130,8 +130,8 @@ Partial Public Class EmployeeWindow
         ' True, so an already disabled window stays disabled.
         Me.IsEnabled = False
         '-------------------
-        Call AssociaControlliKey([Global].GlobalIOMode.INPUT)
-        Ris = AssociaControlli([Global].GlobalIOMode.INPUT, ChiediConferma)
+        Call AssociaControlliKey([Global].GlobalIOMode.OUTPUT)
+        Ris = AssociaControlli([Global].GlobalIOMode.OUTPUT, ChiediConferma)
         '-------------------
         Me.IsEnabled = OldIsEnabled
         Return Ris
@@ -139,8 +139,8 @@ Partial Public Class EmployeeWindow
     Sub AssociaControlliKey(ByVal Direction As [Global].GlobalIOMode)
         Dim ClsAnagKey As New LormeTo.Dipendente(Me.KeyCod, False)
         '--Chiave ----------------------------------
-        If (Direction = [Global].GlobalIOMode.OUTPUT) Or (Me.IsInsert = True) Then
-            ' Outside insert mode an INPUT pass does nothing, so KeyCod keeps the value the window
+        If (Direction = [Global].GlobalIOMode.INPUT) Or (Me.IsInsert = True) Then
+            ' Outside insert mode an OUTPUT pass does nothing, so KeyCod keeps the value the window
             ' was opened with.
             BindControl(Direction, Me.KeyCod, Me.TxtCod, 7, "", "")
         End If
@@ -151,7 +151,7 @@ Partial Public Class EmployeeWindow
         ' A new instance on every call, so nothing carries over from an earlier load or save.
         Me.ClsAnag = New LormeTo.Dipendente(Me.KeyCod, False)
         '-------------------------------------------------------
-        If Direction = [Global].GlobalIOMode.INPUT Then
+        If Direction = [Global].GlobalIOMode.OUTPUT Then
             If ChiediConferma = True Then
                 Msg = Traduci("Si vuole salvare la registrazione ?")
                 If Me.IsInsert = True Then
@@ -242,7 +242,7 @@ Partial Public Class EmployeeWindow
         BindControl(Direction, Me.ClsAnag.MINMAXSTRANNO, Me.TxtMINMAXSTRANNO, 0, "", "AN_MINMAXSTRANNO")
         BindControl(Direction, Me.ClsAnag.MINARROTPAGSTR, Me.TxtMINARROTPAGSTR, 0, "", "AN_MINARROTPAGSTR")
         '----------------------------------------------------------------
-        If Direction = [Global].GlobalIOMode.INPUT Then
+        If Direction = [Global].GlobalIOMode.OUTPUT Then
             ' The key comes from the text typed in TxtCod. A result above zero means the save
             ' failed: the method returns False and the menu bar is not linked to this instance.
             Ris = Me.ClsAnag.Salva(Me.UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(Me.TxtCod.Text, VariantType.String, ""))
@@ -251,7 +251,7 @@ Partial Public Class EmployeeWindow
                 Exit Function
             End If
         End If
-        ' Reached after every OUTPUT pass and after each successful save, so the menu bar always
+        ' Reached after every INPUT pass and after each successful save, so the menu bar always
         ' works on the current instance.
         Call Me.UC_MenuBar.SetClsLink(Me.ClsAnag)
         AssociaControlli = True
@@ -271,7 +271,7 @@ Partial Public Class EmployeeWindow
         Dim MsgError As String
         ' Only in insert mode does this take the typed code; otherwise the key given at opening is
         ' deleted.
-        Call AssociaControlliKey([Global].GlobalIOMode.INPUT)
+        Call AssociaControlliKey([Global].GlobalIOMode.OUTPUT)
         Me.ClsAnag = New LormeTo.Dipendente(Me.KeyCod, False)
         Ris = Me.ClsAnag.Elimina(Me.KeyCod, Nothing, True, Nothing)
         ' A result above zero means the delete failed and the window stays open. The message is

@@ -28,8 +28,8 @@ Class WorkCenterWindow
         AddHandler UC_MenuBar.FDelete, AddressOf EliminaRecord
         AddHandler UC_MenuBar.FPrint, AddressOf FPrint
 
-        AssociaControlliKey([Global].GlobalIOMode.OutPut)
-        AssociaControlli([Global].GlobalIOMode.OutPut, True)
+        AssociaControlliKey([Global].GlobalIOMode.InPut)
+        AssociaControlli([Global].GlobalIOMode.InPut, True)
 
         If IsInsert = False Then
             PanelKey.IsEnabled = False
@@ -64,14 +64,14 @@ Class WorkCenterWindow
 
         ' Bind the key before the other fields, because the existence check below builds a DALRIVIK
         ' from KeyCod.
-        AssociaControlliKey([Global].GlobalIOMode.InPut)
-        Return AssociaControlli([Global].GlobalIOMode.InPut, ChiediConferma)
+        AssociaControlliKey([Global].GlobalIOMode.OutPut)
+        Return AssociaControlli([Global].GlobalIOMode.OutPut, ChiediConferma)
     End Function
 
     Public Sub AssociaControlliKey(ByVal Direction As [Global].GlobalIOMode)
-        ' On edit the key is not read back on input, so the record keeps the key it was opened
+        ' On edit the key is not read back on save, so the record keeps the key it was opened
         ' with.
-        If Direction = [Global].GlobalIOMode.OutPut Or IsInsert = True Then
+        If Direction = [Global].GlobalIOMode.InPut Or IsInsert = True Then
             BindControl(Direction, KeyCod, TxtCod, 5, "", "")
         End If
     End Sub
@@ -80,13 +80,13 @@ Class WorkCenterWindow
         Dim W_MsgTxt As String
         Dim W_Result As Integer
 
-        If Direction = [Global].GlobalIOMode.OutPut Then
-            ' ClsObj is created only on output, so an input pass relies on the output pass in
+        If Direction = [Global].GlobalIOMode.InPut Then
+            ' ClsObj is created only on load, so a save pass relies on the load pass in
             ' Loaded having run first.
             ClsObj = New DALRIVIK(KeyCod)
         End If
 
-        If Direction = [Global].GlobalIOMode.InPut Then
+        If Direction = [Global].GlobalIOMode.OutPut Then
             Dim ClsObj1 As DALRIVIK
             ClsObj1 = New DALRIVIK(KeyCod)
 
@@ -117,7 +117,7 @@ Class WorkCenterWindow
         BindControl(Direction, ClsObj.Descri, TxtDescri, 30, "", "AN_DESCRI")
         BindControl(Direction, ClsObj.CostoMinuto, TxtCostoMinuto, 0, "", "AN_COSTOMINUTO")
 
-        If Direction = [Global].GlobalIOMode.InPut Then
+        If Direction = [Global].GlobalIOMode.OutPut Then
             ' A result above zero means the save failed, and the window stays open.
             W_Result = ClsObj.Salva(UC_MenuBar.SaltaControlliValidazione, Nothing, Nothing, Conv(TxtCod.Text, VariantType.String, ""))
             If W_Result > 0 Then
@@ -149,7 +149,7 @@ Class WorkCenterWindow
     Sub EliminaRecord()
         Dim W_Result As Integer
 
-        AssociaControlliKey([Global].GlobalIOMode.InPut)
+        AssociaControlliKey([Global].GlobalIOMode.OutPut)
         ' A fresh DALRIVIK is built from the key just bound, so the delete targets that code.
         ClsObj = New DALRIVIK(KeyCod)
         W_Result = ClsObj.Elimina(KeyCod, True, Nothing, True)

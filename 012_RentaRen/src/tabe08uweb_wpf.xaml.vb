@@ -39,8 +39,8 @@ Partial Public Class ServiceUserWindow
 
         Call SetComboBox_Profilo_UserWeb(ComboProfilo)
 
-        Call AssociaControlliKey(GlobalIOMode.In)
-        Call AssociaControlli(GlobalIOMode.In)
+        Call AssociaControlliKey(GlobalIOMode.Out)
+        Call AssociaControlli(GlobalIOMode.Out)
 
         ' When editing, the code is fixed because it is the record key.
         If Me.IsInsert = False Then
@@ -116,7 +116,7 @@ Partial Public Class ServiceUserWindow
                 [Global].APPLICATION_DBCONNSTRING = TmpConnString
 
                 XMLConfSet_Index = -1
-                SetGlobalVarList(GlobalIOMode.Out)
+                SetGlobalVarList(GlobalIOMode.In)
                 Call XMLSerialize(Cartella & "\" & "CONFIG.XML")
 
                 [Global].APPLICATION_DBCONNSTRING = AttuaConnString
@@ -165,8 +165,8 @@ Partial Public Class ServiceUserWindow
 
         End If
 
-        Call AssociaControlliKey(GlobalIOMode.Out)
-        FSave = AssociaControlli(GlobalIOMode.Out, ChiediConferma)
+        Call AssociaControlliKey(GlobalIOMode.In)
+        FSave = AssociaControlli(GlobalIOMode.In, ChiediConferma)
 
     End Function
 
@@ -174,7 +174,7 @@ Partial Public Class ServiceUserWindow
 
         ' The key is read back only in insert mode, because the key panel is disabled when
         ' editing.
-        If Direction = GlobalIOMode.In Or IsInsert = True Then
+        If Direction = GlobalIOMode.Out Or IsInsert = True Then
 
             Call BindControl(Direction, Me.KeyCod, TxtCod, 50)
 
@@ -191,15 +191,15 @@ Partial Public Class ServiceUserWindow
         Dim AttuaUser As String
         Dim AttuaPassword As String
 
-        If Direction = GlobalIOMode.In Then
+        If Direction = GlobalIOMode.Out Then
 
-            ' ClsObj is loaded only on input. On output BindControl writes into that same object
+            ' ClsObj is loaded only when the window opens. On save BindControl writes into that same object
             ' before Salva. Obj below is used only for the existence check.
             ClsObj = New WWW_Permessi(Me.KeyCod)
 
         End If
 
-        If Direction = GlobalIOMode.Out Then
+        If Direction = GlobalIOMode.In Then
 
             Dim Obj As WWW_Permessi
 
@@ -246,7 +246,7 @@ Partial Public Class ServiceUserWindow
         Call BindControl(Direction, ClsObj.Admin, CheckBoxAdmin, , , "AN_ADMIN")
         Call BindControl(Direction, ClsObj.Profilo, ComboProfilo, 10, , "AN_PROFILO")
 
-        If Direction = GlobalIOMode.Out Then
+        If Direction = GlobalIOMode.In Then
 
             ' Save under the code typed on screen. Any Errore above zero returns False, so the
             ' window stays open.
@@ -262,7 +262,7 @@ Partial Public Class ServiceUserWindow
 
         'Verifica se é stata modificata la Password e, se si, lo memorizza nella opportuna stringa di connessione qualore
         'si è in presenza di una Connessione a servizio
-        If Direction = GlobalIOMode.Out Then
+        If Direction = GlobalIOMode.In Then
 
             If IsCloudConnection() = True Then
 
@@ -335,7 +335,7 @@ Partial Public Class ServiceUserWindow
         Dim Errore As Integer
 
         ' In insert mode this takes the key from the text box before deleting.
-        Call AssociaControlliKey(GlobalIOMode.Out)
+        Call AssociaControlliKey(GlobalIOMode.In)
 
         ClsObj = New WWW_Permessi(Me.KeyCod)
 

@@ -42,9 +42,9 @@ Public Class MAGASTAT
                 ' Index 0 is bound as stock on hand, 1 as loaded and 2 as unloaded. The range
                 ' starts on the day after GBL_DATACH_MAGAZ.
                 giac = .GetGiacenza(Gea.GBL_DATACH_MAGAZ.Date.AddDays(1), #12/31/2100#, "*", "")
-                BindControl(GlobalIOMode.OutPut, giac(0), LabelGiac, 0, "", "")
-                BindControl(GlobalIOMode.OutPut, giac(1), LabelQtaCar, 0, "", "")
-                BindControl(GlobalIOMode.OutPut, giac(2), LabelQtaScar, 0, "", "")
+                BindControl(GlobalIOMode.Input, giac(0), LabelGiac, 0, "", "")
+                BindControl(GlobalIOMode.Input, giac(1), LabelQtaCar, 0, "", "")
+                BindControl(GlobalIOMode.Input, giac(2), LabelQtaScar, 0, "", "")
 
                 LabelGiac.Foreground = Media.Brushes.Green
                 If giac(0) < 0 Then LabelGiac.Foreground = Media.Brushes.Red
@@ -98,9 +98,9 @@ Public Class MAGASTAT
             ' The return value is ignored. This call only fills the Statistiche_VendAcq_*
             ' properties read below, so it must run before the labels are bound.
             Gea.Statistiche_VendAcq("V", "UA", ClsObj.Codice, "", Date.MinValue, Date.MinValue)
-            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotImpo, LabelVendImpo, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotQta, LabelVendQta, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_StatPrzMedio, LabelVendPrMedio, 0, "", "")
+            BindControl(GlobalIOMode.Input, Gea.Statistiche_VendAcq_TotImpo, LabelVendImpo, 0, "", "")
+            BindControl(GlobalIOMode.Input, Gea.Statistiche_VendAcq_TotQta, LabelVendQta, 0, "", "")
+            BindControl(GlobalIOMode.Input, Gea.Statistiche_VendAcq_StatPrzMedio, LabelVendPrMedio, 0, "", "")
             LabelVendPrMin.Text = ""
             ' Min and Max are shown only when they are greater than zero. Otherwise the label
             ' stays empty.
@@ -123,9 +123,9 @@ Public Class MAGASTAT
             ' This call overwrites the same properties the sales block read, so the sales labels
             ' must be bound before it.
             Gea.Statistiche_VendAcq("A", "UA", ClsObj.Codice, "", Date.MinValue, Date.MinValue)
-            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotImpo, LabelAcqImpo, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_TotQta, LabelAcqQta, 0, "", "")
-            BindControl(GlobalIOMode.OutPut, Gea.Statistiche_VendAcq_StatPrzMedio, LabelAcqPrMedio, 0, "", "")
+            BindControl(GlobalIOMode.Input, Gea.Statistiche_VendAcq_TotImpo, LabelAcqImpo, 0, "", "")
+            BindControl(GlobalIOMode.Input, Gea.Statistiche_VendAcq_TotQta, LabelAcqQta, 0, "", "")
+            BindControl(GlobalIOMode.Input, Gea.Statistiche_VendAcq_StatPrzMedio, LabelAcqPrMedio, 0, "", "")
             LabelAcqPrMin.Text = ""
             If Gea.Statistiche_VendAcq_StatPrzMin > 0 Then LabelAcqPrMin.Text = "Min. " + Conv(Gea.Statistiche_VendAcq_StatPrzMin, VariantType.String, "")
             LabelAcqPrMax.Text = ""

@@ -50,9 +50,9 @@ Public Class QuotationWindow
     End Sub
 
     Private Sub LIST04_WPF_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyClass.Loaded
-        AssociaControlliKey([Global].GlobalIOMode.GET_CONTROL)
+        AssociaControlliKey([Global].GlobalIOMode.SET_CONTROL)
 
-        AssociaControlli([Global].GlobalIOMode.GET_CONTROL)
+        AssociaControlli([Global].GlobalIOMode.SET_CONTROL)
     End Sub
 
     Public Sub ModKey()
@@ -65,7 +65,7 @@ Public Class QuotationWindow
         Dim ClsMg As New Quotazioni(KeyCod, KeyData)
         ' In edit mode the key is only shown, never read back, because PanelKey is disabled and
         ' the key cannot change.
-        If Direction = [Global].GlobalIOMode.GET_CONTROL Or IsInsert = True Then
+        If Direction = [Global].GlobalIOMode.SET_CONTROL Or IsInsert = True Then
             BindControl(Direction, KeyCod, LinkTableArt, 18, , "Codice Articolo della materia prima")
             BindControl(Direction, KeyData, UC_DI_DataQuot, 0, , "Data di validità della quotazione")
         End If
@@ -78,7 +78,7 @@ Public Class QuotationWindow
     Public Function AssociaControlli(ByVal Direction As [Global].GlobalIOMode) As Boolean
         Dim ClsMg As New Quotazioni(KeyCod, KeyData)
         Dim LL As String
-        If Direction = [Global].GlobalIOMode.SET_CONTROL Then
+        If Direction = [Global].GlobalIOMode.GET_CONTROL Then
             LL = Traduci("Si vuole salvare la registrazione ?")
             If IsInsert = True Then
                 ' On insert, an existing record with the same key swaps the save prompt for an
@@ -98,7 +98,7 @@ Public Class QuotationWindow
 
         BindControl(Direction, ClsMg.Quotazione, TextValore, 0, , "TA_QUOTAZIONE")
 
-        If Direction = [Global].GlobalIOMode.SET_CONTROL Then
+        If Direction = [Global].GlobalIOMode.GET_CONTROL Then
 
             Dim Tmp As Integer
             Tmp = ClsMg.Salva(UC_MenuBar.SaltaControlliValidazione)
@@ -119,7 +119,7 @@ Public Class QuotationWindow
 
 #Region " Elimina Record "
     Public Sub EliminaRecord()
-        AssociaControlliKey([Global].GlobalIOMode.SET_CONTROL)
+        AssociaControlliKey([Global].GlobalIOMode.GET_CONTROL)
         Dim ClsMg As New Quotazioni(KeyCod, KeyData)
         Dim Tmp As Integer
         Tmp = ClsMg.Elimina()
@@ -150,9 +150,9 @@ Public Class QuotationWindow
     Private Sub btnOk_Click()
         ' The key is bound first so that AssociaControlli builds its Quotazioni record from the
         ' key as it stands after binding.
-        AssociaControlliKey([Global].GlobalIOMode.SET_CONTROL)
+        AssociaControlliKey([Global].GlobalIOMode.GET_CONTROL)
         Dim TmpOk As Boolean
-        TmpOk = AssociaControlli([Global].GlobalIOMode.SET_CONTROL)
+        TmpOk = AssociaControlli([Global].GlobalIOMode.GET_CONTROL)
         If TmpOk = False Then
             Exit Sub
         End If
