@@ -195,6 +195,69 @@ Public Class EntityTests
     End Sub
 
     <Fact>
+    Public Sub ArticleStatistics_PurchasesFromTheSupplier()
+        ' As the article statistics window asks them: bought of article VM8 from supplier F01 in the last year
+        TestDb.Scalar("INSERT INTO FF_TFAT (TF_NUMERO, TF_FORN, TF_DATAFAT) VALUES (1, 'F01', @p0), (2, 'F02', @p0)", Today)
+        TestDb.Scalar("INSERT INTO FF_DFAT (DF_NUMERO, DF_PROGR, DF_ART, DF_QTA, DF_PREZZO, DF_IMPORTORIGA_INEURO) VALUES (1, 1, 'VM8', 4, 2.5, 10), (2, 1, 'VM8', 1, 3, 3)")
+        Gea.Statistiche_VendAcq("A", "UA", "VM8", "F01", Date.MinValue, Date.MinValue)
+        Assert.Equal(4.0F, Gea.Statistiche_VendAcq_TotQta)
+        Assert.Equal(10.0, Gea.Statistiche_VendAcq_TotImpo)
+    End Sub
+
+    <Fact>
+    Public Sub DailyReceipts_TheRegistrationFindsTheStoredReceipts()
+        ' FATT22: receipts (an invoice type flagged as takings, stored as 1) of 2 and 3 March give one
+        ' takings number a day (the entries themselves are refused without a licence)
+        TestDb.Scalar("INSERT INTO TA_TIPOFATTURA (TA_COD, TA_DESCRI, TA_CORRISPETTIVI) VALUES ('RF', 'Ricevuta fiscale', 1)")
+        TestDb.Scalar("INSERT INTO FA_TFAT (TF_NUMERO, TF_TIPO, TF_NUMERO_ES, TF_DATAFAT_ES) VALUES (1, 'RF', 1, '2026-03-02'), (2, 'RF', 2, '2026-03-03')")
+        TestDb.Scalar("INSERT INTO FA_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 1, 50, 22), (2, 1, 2, 10, 22)")
+        Dim F As New FatturaClienti
+        F.RegistraCorrispettivi(New Date(2026, 3, 1), New Date(2026, 3, 31))
+        Assert.Equal("2", Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRGEST", "ZC", 2026))
+    End Sub
+
+    <Fact>
+    Public Sub Customer_ContactSentToTheCalendarAtItsTime()
+        ' "Inserisci su calendario" of a customer to call at 15:00 (as a web project, so no address is asked)
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "ROSSI SRL"
+        A.ContattareIl = New Date(2026, 3, 10, 15, 0, 0)
+        ClsB_Base.Global.APPLICATION_DBPATH = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        ClsB_Base.Global.APPLICATION_ISWEBPROJECT = True
+        Try
+            Try
+                A.InserisciSuCalendario()   ' the first reach of GlobalF35 (it holds a WPF window) fails once here
+            Catch ex As TypeLoadException
+            End Try
+            A.InserisciSuCalendario()
+        Finally
+            ClsB_Base.Global.APPLICATION_ISWEBPROJECT = False
+        End Try
+        Dim Ics As String = System.IO.File.ReadAllText(System.IO.Path.Combine(ClsB_Base.Global.APPLICATION_DBPATH, "Export", "EVENTI_CLASSNET.ICS"))
+        Assert.Contains("DTSTART;TZID=Europe/Rome:20260310T150000", Ics)
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedEInvoice_IsStoredUnderItsNumber()
+        ' FORN11 "Importa fattura elettronica" of a supplier's invoice A123/26, behind the licence check
+        ' (set in this test only)
+        Dim Xml As String = System.IO.Path.GetTempFileName()
+        System.IO.File.WriteAllText(Xml, "<p:FatturaElettronica xmlns:p=""http://ivaservizi.agenziaentrate.gov.it/docs/xsd/fatture/v1.2""><FatturaElettronicaHeader>" &
+            "<CedentePrestatore><DatiAnagrafici><IdFiscaleIVA><IdPaese>IT</IdPaese><IdCodice>01234567897</IdCodice></IdFiscaleIVA><Anagrafica><Denominazione>VERDI SRL</Denominazione></Anagrafica></DatiAnagrafici>" &
+            "<Sede><Indirizzo>Via Roma 1</Indirizzo><CAP>20100</CAP><Comune>MILANO</Comune><Provincia>MI</Provincia></Sede></CedentePrestatore></FatturaElettronicaHeader>" &
+            "<FatturaElettronicaBody><DatiGenerali><DatiGeneraliDocumento><TipoDocumento>TD01</TipoDocumento><Divisa>EUR</Divisa><Data>2026-03-02</Data><Numero>A123/26</Numero></DatiGeneraliDocumento></DatiGenerali>" &
+            "<DatiBeniServizi><DatiRiepilogo><AliquotaIVA>22.00</AliquotaIVA><ImponibileImporto>100.00</ImponibileImporto><Imposta>22.00</Imposta></DatiRiepilogo></DatiBeniServizi></FatturaElettronicaBody></p:FatturaElettronica>")
+        GeaPRM.PRM_Verificato = True : ClsB_Base.Global.APPLICATION_FUNZIONI_PREMIUM = "ALL" : GeaPRM.PRM_DataValidita = New Date(2099, 12, 31)
+        Try
+            Assert.Equal(1, New Documenti().Importa_EFATT_DaXML(Xml, New Date(2026, 3, 5)).Count)
+        Finally
+            GeaPRM.PRM_Verificato = False : ClsB_Base.Global.APPLICATION_FUNZIONI_PREMIUM = "" : GeaPRM.PRM_DataValidita = Date.MinValue
+        End Try
+        Assert.Equal("A", TestDb.Scalar("SELECT TF_TIPO_ES FROM FF_TFAT"))
+        Assert.Equal(123L, Convert.ToInt64(TestDb.Scalar("SELECT TF_NUMERO_ES FROM FF_TFAT")))
+    End Sub
+
+    <Fact>
     Public Sub ProductionLot_New_IsSavedUnderItsArticleAndLot()
         Dim L As New LottiProduzione("MAG01", "P1", "", "L1")
         Assert.False(L.Exist)
