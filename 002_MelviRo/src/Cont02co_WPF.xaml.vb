@@ -228,7 +228,7 @@ Partial Public Class CorrispettiviWindow
         LinkTableCodPC.TxtCod.Text = Gea.GetGBL_CONTOCORRISPETTIVI
 
         wrk = ""
-        BindControl(Global.ClsB_Base.GlobalIOMode.Read_Only, wrk, ComboTipoCorr, 20)
+        BindControl(Global.ClsB_Base.GlobalIOMode.Output, wrk, ComboTipoCorr, 20)
         If Conv(wrk, VariantType.String) <> "" Then
             Try
                 ' If the lookup fails, the defaults set above stay.

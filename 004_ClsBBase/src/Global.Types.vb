@@ -240,7 +240,7 @@ Partial Public Module [Global]
         BindControlToField = Input
         IOFromDB2Control = Input
         IOFromControl2DB = Output
-        ModeControlToVariant = Output
+        ModeControlToVariant = Input
         [Edit] = Input
     End Enum
 
