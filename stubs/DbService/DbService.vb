@@ -251,7 +251,7 @@ Public Module ServizioDB
         End Select
     End Function
 
-    ''' <summary>Opens the database to check the sign-in; the LoginData answered carries the session key, or the reason in ReturnMessage.</summary>
+    ''' <summary>Opens the database to check the sign-in; the LoginData answered carries the session key and the user, or the reason in ReturnMessage.</summary>
     Private Function Accedi(ByVal Op As XElement, ByVal ConnString As String, ByVal Azienda As String) As XElement
         Dim Chiave As String = "", Msg As String = ""
         Try
@@ -266,7 +266,7 @@ Public Module ServizioDB
         ' Members in the order of the LoginData data contract; UserIsAdmin is required.
         Dim LD As New XElement(T + (Op.Name.LocalName & "Result"))
         For Each V In {({"SecurKey", Chiave}), ({"CompanyName", Azienda}), ({"PathDatabase", Arg(Op, "iPath")}), ({"Application_DBName", Azienda}),
-                       ({"UserName", Arg(Op, "iUser")}), ({"UserIsAdmin", "false"}), ({"Culture", Arg(Op, "iCulture")}), ({"ReturnMessage", Msg})}
+                       ({"UserName", If(Chiave <> "", Arg(Op, "iUser"), "")}), ({"UserIsAdmin", "false"}), ({"Culture", Arg(Op, "iCulture")}), ({"ReturnMessage", Msg})}
             If V(1) <> "" Or V(0) = "UserIsAdmin" Then LD.Add(New XElement(T + V(0), V(1)))
         Next
         Return LD
