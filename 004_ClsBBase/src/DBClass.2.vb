@@ -351,6 +351,9 @@ Partial Public Class DBClass
         If PrimaryKey_AutoIncr = False Then
             Dim FSC As Cls_FieldSQLCommand
             For Each FSC In PrimaryKeyValues
+                ' MariaDB/MySQL take column names in backticks (a qualified T.F as `T`.`F`), so reserved
+                ' words such as LINES pass.
+                If DBFunct.GetTipo_IsMySqlLike Then FSC.FieldName = "`" & FSC.FieldName.Replace(".", "`.`") & "`"
                 If FSC.FieldSQLValue = "''" Then
                     FSC.FieldSQLValue = "' '"
                 End If
@@ -362,6 +365,7 @@ Partial Public Class DBClass
 
         Dim Cont As Integer = 0
         For Each FSC As Cls_FieldSQLCommand In FieldValues
+            If DBFunct.GetTipo_IsMySqlLike Then FSC.FieldName = "`" & FSC.FieldName.Replace(".", "`.`") & "`"
             If FSC.FieldSQLValue = "''" Then
                 FSC.FieldSQLValue = "' '"
             End If

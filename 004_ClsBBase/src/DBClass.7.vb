@@ -140,8 +140,9 @@ Partial Public Class DBClass
                                         End Select
 
                                         ' Names are bracket-quoted and any "]" is doubled, so
-                                        ' "a]b" becomes "[a]]b]".
-                                        NomeCampo &= "[" & NomeCampoChiave.Replace("]", "]]") & "], "
+                                        ' "a]b" becomes "[a]]b]"; the engines that refuse brackets
+                                        ' get the bare name, as DBMaster writes them.
+                                        If DBFunct.GetTipo_IsMySqlLike Or DBFunct.GetTipo_IsPostGRELike Or DBFunct.GetTipo_IsOracleLike Then NomeCampo &= NomeCampoChiave & ", " Else NomeCampo &= "[" & NomeCampoChiave.Replace("]", "]]") & "], "
                                         ValIns &= valins2 & ", "
                                     End If
                                 Next
@@ -187,9 +188,11 @@ Partial Public Class DBClass
     End Function
 
     ''' <summary>
-    ''' A dotted name is quoted part by part, so "dbo.Ordini" becomes "[dbo].[Ordini]".
+    ''' A dotted name is quoted part by part, so "dbo.Ordini" becomes "[dbo].[Ordini]". The engines
+    ''' that refuse brackets get the name as it is.
     ''' </summary>
     Private Shared Function QuotaNomeTabellaSQL(ByVal Nome As String) As String
+        If DBFunct.GetTipo_IsMySqlLike Or DBFunct.GetTipo_IsPostGRELike Or DBFunct.GetTipo_IsOracleLike Then Return Nome
         Dim Parti() As String = Nome.Split("."c)
         For j As Integer = 0 To Parti.Length - 1
             Parti(j) = "[" & Parti(j).Replace("]", "]]") & "]"

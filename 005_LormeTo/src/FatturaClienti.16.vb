@@ -143,7 +143,7 @@ Partial Public Class FatturaClienti
                     ' cost was accumulated and rows are grouped by article, because only then is
                     ' Stat_Cod an article code.
                     If Stat_TotAcq = 0 And GroupBy = Traduci("Articolo") Then
-                        Dim obj As New Maga(Stat_Cod)
+                        Dim obj As New Maga(Stat_Cod, True)
                         ValUnit = obj.GetValore(GEA_TipoValorizzazione.CostoCorrente, DaData, AData, "", "", 1, 0, Gea.ArrotondamentoPrezzi)
                         ValTot += ValUnit * Stat_TotQta
                         ' Stat_TotAcq is updated too, so the margin below uses the estimated cost.

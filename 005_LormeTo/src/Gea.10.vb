@@ -424,7 +424,7 @@ Partial Public Module Gea
                 If wDett_NumDocRif.Numero <> 0 Then
                     MovRiga.NumDoc.Serie = CStr(Conv(wDett_NumDocRif.Serie, VariantType.String))
                     MovRiga.NumDoc.Numero = CInt(Conv(wDett_NumDocRif.Numero, VariantType.Long))
-                    MovRiga.NumDoc.Data = CDate(Conv(wDett_NumDocRif.Data, VariantType.Long))
+                    MovRiga.NumDoc.Data = CDate(Conv(wDett_NumDocRif.Data, VariantType.Date))
                     ' A reference that converts to number 0 is given a fixed date.
                     If MovRiga.NumDoc.Numero = 0 Then
                         MovRiga.NumDoc.Data = #1/1/2000#

@@ -31,7 +31,7 @@ Partial Public Module Gea
 
         For Each lCls_DocRiga As Documenti_Riga In iProdotti
 
-            Dim lClsMaga As New Maga(ClsB_Base.Conv(lCls_DocRiga.Art, VariantType.String))
+            Dim lClsMaga As New Maga(ClsB_Base.Conv(lCls_DocRiga.Art, VariantType.String), True)
             ' The size/colour bill takes precedence. The plain bill is used only when the article
             ' has no size/colour bill.
             If lClsMaga.HasDistintaBase_TC Then

@@ -202,15 +202,15 @@ Partial Public Class Maga
 
 
             ' Columns 1..9 map in order to the arguments of StampaSchedaAssLav.
-            iCodar = Conv(CampoMemoRigaColonna(Rec, 1, 1), VariantType.String)
-            Q1 = Conv(CampoMemoRigaColonna(Rec, 1, 2), VariantType.Single)
-            Vv = Conv(CampoMemoRigaColonna(Rec, 1, 3), VariantType.String)
-            L = Conv(CampoMemoRigaColonna(Rec, 1, 4), VariantType.String)
-            AParam = Conv(CampoMemoRigaColonna(Rec, 1, 5), VariantType.String)
-            G1 = Conv(CampoMemoRigaColonna(Rec, 1, 6), VariantType.Date)
-            G2 = Conv(CampoMemoRigaColonna(Rec, 1, 7), VariantType.Date)
-            P = Conv(CampoMemoRigaColonna(Rec, 1, 8), VariantType.String)
-            A_Assulta = Conv(CampoMemoRigaColonna(Rec, 1, 9), VariantType.Long)
+            iCodar = Conv(CampoMemoRigaColonna(Rec, 1, 1, ";"), VariantType.String)
+            Q1 = Conv(CampoMemoRigaColonna(Rec, 1, 2, ";"), VariantType.Single)
+            Vv = Conv(CampoMemoRigaColonna(Rec, 1, 3, ";"), VariantType.String)
+            L = Conv(CampoMemoRigaColonna(Rec, 1, 4, ";"), VariantType.String)
+            AParam = Conv(CampoMemoRigaColonna(Rec, 1, 5, ";"), VariantType.String)
+            G1 = Conv(CampoMemoRigaColonna(Rec, 1, 6, ";"), VariantType.Date)
+            G2 = Conv(CampoMemoRigaColonna(Rec, 1, 7, ";"), VariantType.Date)
+            P = Conv(CampoMemoRigaColonna(Rec, 1, 8, ";"), VariantType.String)
+            A_Assulta = Conv(CampoMemoRigaColonna(Rec, 1, 9, ";"), VariantType.Long)
 
             Dim M0 As Maga = Me
             ' The code is compared case-insensitively. When it matches, this object is reused as

@@ -1037,10 +1037,10 @@ Public Class Provvigioni
                             HoldColl = ConvSMultilineMaxChr(HoldColl, Ele.Length, True)
                             A = RigaCampoMemo(HoldColl, 1)
                         Else
-                            A = Print_PreparaCampo(Ele, , , 2)
+                            A = Print_PreparaCampo(Ele, , True, 2)
 
                             If Ele.FieldName = "DETAIL.DO_QTA" Then
-                                A = Print_PreparaCampo(Ele, , , GetGBL_DECIMALI_QTA())
+                                A = Print_PreparaCampo(Ele, , True, GetGBL_DECIMALI_QTA())
                             ElseIf Ele.FieldName = "DETAIL.PREZZOSCONTATO" Then
                                 Dim ARROT As Single = GBL_ARROTONDAMENTO_EURO
                                 Dim IMP As Double = 0

@@ -24,23 +24,23 @@ Partial Public Class PianoProduzione
 
     Protected Overrides Sub Print_LoadModuleCollection_Detail_DefaultValue(ByVal CM As ClsB_Base.DbClass_Module, ByVal NameOfPrint As String)
 
-        SetPrintFieldValue("DETAIL.MM_CAUSALE_LAVORAZIONE", 1, 0, 0, 0, 0, 1, 4, "Tipo")
-        SetPrintFieldValue("DETAIL.MM_TIPO_LAVORAZIONE", 2, 0, 0, 0, 0, 1, 4, "Lavorazione")
+        SetPrintFieldValue("DETAIL.MM_CAUSALE_LAVORAZIONE", 1, 0, 0, 0, 0, 1, 4, "Tipo", IsTableDetail:=True)
+        SetPrintFieldValue("DETAIL.MM_TIPO_LAVORAZIONE", 2, 0, 0, 0, 0, 1, 4, "Lavorazione", IsTableDetail:=True)
 
-        SetPrintFieldValue("DETAIL.MM_CODART", 3, 0, 0, 0, 0, 1, 18, "Cod.Articolo")
-        SetPrintFieldValue("DETAIL.MA_DESCRI", 4, 0, 0, 0, 0, 1, 25, "Descrizione")
-        SetPrintFieldValue("DETAIL.MM_VAR", 0, 0, 0, 0, 0, 1, 4, "Var.")
+        SetPrintFieldValue("DETAIL.MM_CODART", 3, 0, 0, 0, 0, 1, 18, "Cod.Articolo", IsTableDetail:=True)
+        SetPrintFieldValue("DETAIL.MA_DESCRI", 4, 0, 0, 0, 0, 1, 25, "Descrizione", IsTableDetail:=True)
+        SetPrintFieldValue("DETAIL.MM_VAR", 0, 0, 0, 0, 0, 1, 4, "Var.", IsTableDetail:=True)
 
-        SetPrintFieldValue("DETAIL.MM_UNMIS", 5, 0, 0, 0, 0, 1, 3, "U.M")
-        SetPrintFieldValue("DETAIL.MM_QTA", 6, 0, 0, 0, 0, 1, 6, "Quant.")
+        SetPrintFieldValue("DETAIL.MM_UNMIS", 5, 0, 0, 0, 0, 1, 3, "U.M", IsTableDetail:=True)
+        SetPrintFieldValue("DETAIL.MM_QTA", 6, 0, 0, 0, 0, 1, 6, "Quant.", IsTableDetail:=True)
 
-        SetPrintFieldValue("DETAIL.MM_PRIORITA", 7, 0, 0, 0, 0, 1, 5, "Priorità")
-        SetPrintFieldValue("DETAIL.MM_DALRIVIK", 8, 0, 0, 0, 0, 1, 5, "DALRIVIK")
-        SetPrintFieldValue("DETAIL.MM_TERZISTA", 9, 0, 0, 0, 0, 1, 5, "Terzista")
+        SetPrintFieldValue("DETAIL.MM_PRIORITA", 7, 0, 0, 0, 0, 1, 5, "Priorità", IsTableDetail:=True)
+        SetPrintFieldValue("DETAIL.MM_DALRIVIK", 8, 0, 0, 0, 0, 1, 5, "DALRIVIK", IsTableDetail:=True)
+        SetPrintFieldValue("DETAIL.MM_TERZISTA", 9, 0, 0, 0, 0, 1, 5, "Terzista", IsTableDetail:=True)
 
-        SetPrintFieldValue("DETAIL.MM_DDT_TERZISTA", 10, 0, 0, 0, 0, 1, 10, "Invio Lavorazione")
+        SetPrintFieldValue("DETAIL.MM_DDT_TERZISTA", 10, 0, 0, 0, 0, 1, 10, "Invio Lavorazione", IsTableDetail:=True)
 
-        SetPrintFieldValue("DETAIL.MM_ESEGUITO", 11, 0, 0, 0, 0, 1, 10, "Eseguito")
+        SetPrintFieldValue("DETAIL.MM_ESEGUITO", 11, 0, 0, 0, 0, 1, 10, "Eseguito", IsTableDetail:=True)
 
 
     End Sub

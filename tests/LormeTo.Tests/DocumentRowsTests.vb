@@ -100,4 +100,46 @@ Public Class DocumentRowsTests
         Assert.Equal(100.0, Convert.ToDouble(TestDb.Scalar("SELECT DF_PREZZO FROM FF_DFAT WHERE DF_NUMERO = @p0", F.Numero)))
     End Sub
 
+    <Fact>
+    Public Sub AssemblyFromStockMovement_LoadsTheProductAndUnloadsItsComponents()
+        ' MAGA02 "Crea Movimento di Assemblaggio Primo Livello" of a movement of 4 P1 (bill C1 x2, C2 x3)
+        BehindTheLicenceCheck()
+        Gea.GBL_CAUSALI_LAVORAZIONE = "LA"
+        TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO, TA_SCARICO) VALUES ('LA', 'Lavorazione', 1, 1)")
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI) VALUES ('P1', 'TAVOLO'), ('C1', 'GAMBA'), ('C2', 'PIANO')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_QTA) VALUES ('P1', 1, 'C1', 2), ('P1', 2, 'C2', 3)")
+        Dim M As New MovimentoMagazzino
+        M.NumDoc.Data = New Date(2026, 3, 2)
+        M.MagazProv = "MAG01"
+        Dim R As New MovimentiMagazzino_Riga
+        R.SetDefault()
+        R.Art = "P1" : R.QtaCar.Qta = 4
+        M.MovimentiMagazzino_Righe.Add(R)
+        Dim N As Long = M.CreaAssemblaggioLivello1()
+        Assert.NotEqual(0L, N)
+        Assert.Equal(4.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'P1'", N)))
+        Assert.Equal(8.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C1'", N)))
+        Assert.Equal(12.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTASCAR) FROM MM_MOV WHERE MM_NUMERO = @p0 AND MM_CODART = 'C2'", N)))
+    End Sub
+
+    <Fact>
+    Public Sub OrderExportedAndImportedAsXml_KeepsBothLines()
+        ' UTIL91 "Importa Ordini" of a file written by the export, into a database without the order
+        BehindTheLicenceCheck()
+        Dim O As New OrdineClienti
+        O.CambioCliForFat(Cliente())
+        For i As Integer = 1 To 2
+            Dim R As New OrdiniCliente_Riga
+            R.SetDefault()
+            R.Prodotto.DescrArt = "Riga " & i : R.Prodotto.Qta.Qta = i
+            O.OrdiniCliente_Righe.Add(R)
+        Next
+        Assert.Equal(0, O.Salva(True, Nothing, Nothing, 0, True))
+        Dim Xml As String = System.IO.Path.GetTempFileName() & ".XML"
+        Assert.Equal(1, O.EsportaXML(Xml, "WHERE TO_NUMERO = " & O.Numero))
+        TestDb.Scalar("DELETE FROM OR_DETTAGLIO; DELETE FROM OR_TESTATA")
+        Assert.Equal(1, New OrdineClienti().ImportaXML(Xml, Nothing, False, False))
+        Assert.Equal(3.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(DO_QTA) FROM OR_DETTAGLIO WHERE DO_DESCRART LIKE 'Riga %'")))
+    End Sub
+
 End Class

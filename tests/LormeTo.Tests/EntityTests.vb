@@ -357,6 +357,35 @@ Public Class EntityTests
         Assert.Contains("BIANCHI SPA", T)
     End Sub
 
+    <Fact>
+    Public Sub CommissionStatement_PrintedToPdf_ShowsItsRowValues()
+        ' FATT13 "Stampa" of an agent's settlement with one invoice line
+        TestDb.Scalar("INSERT INTO FA_TPROVV (TF_NUMERO, TF_AGENTE) VALUES (1, 'A1')")
+        TestDb.Scalar("INSERT INTO FA_DPROVV (DF_NUMERO, DF_PROGR, DF_ART, DF_DESCRART, DF_QTA, DF_PREZZO, DF_IMPPROVVAG) VALUES (1, 1, 'ART1', 'VITE M8', 2, 600, 60)")
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_provvigioni.pdf")
+        Dim P As New Provvigioni(1, True)
+        P.SetPrinterOffice(New PrinterDoc With {.ViewFile = False, .FileName_PDF = Pdf}, False, Pdf)
+        P.Stampa()
+        Dim T As String = TestoPdf(Pdf)
+        Assert.Contains("ART1", T)
+        Assert.Contains("VITE M8", T)
+        Assert.Contains("1.200,00", T)
+        Assert.DoesNotContain("?DETAIL", T)
+    End Sub
+
+    <Fact>
+    Public Sub PrintLayoutRow_IsSavedAndReadBack()
+        ' TABE09DT: a field of a print layout, its LINES written by INSERT and then by UPDATE
+        Dim S As New TabellaStampe
+        S.LINES = 3
+        Assert.Equal(0, S.Salva(True, Nothing, Nothing, "LormeTo.OrdineClienti", "Base", "OR_TESTATA.TO_NOTE"))
+        S = New TabellaStampe("LormeTo.OrdineClienti", "Base", "OR_TESTATA.TO_NOTE")
+        Assert.Equal(3, S.LINES)
+        S.LINES = 4
+        Assert.Equal(0, S.Salva(True))
+        Assert.Equal(4, New TabellaStampe("LormeTo.OrdineClienti", "Base", "OR_TESTATA.TO_NOTE").LINES)
+    End Sub
+
     Private Function TestoPdf(ByVal File As String) As String
         Dim R As New iTextSharp.text.pdf.PdfReader(File)
         Dim T As String = ""

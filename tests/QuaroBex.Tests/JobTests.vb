@@ -177,6 +177,25 @@ Public Class JobTests
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(DO_QTA) FROM OR_DETTAGLIO INNER JOIN OR_TESTATA ON TO_NUMERO = DO_NUMERO WHERE TO_TIPO = 'OF' AND TO_CLIFAT = 'F01' AND DO_ART = 'C1'")))
     End Sub
 
+    <Fact>
+    Public Sub Plan_PrintedToPdf_ShowsItsRows()
+        ' PROD01 "Stampa" of a plan with one row
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ')")
+        TestDb.Scalar("INSERT INTO MM_PPROD_T (TM_NUMERO, TM_DATA, TM_DESCRI) VALUES (1, '2025-05-05', 'Piano maggio')")
+        TestDb.Scalar("INSERT INTO MM_PPROD_D (MM_NUMERO, MM_PROGR, MM_CODART, MM_UNMIS, MM_QTA) VALUES (1, 1, 'P1', 'PZ', 2)")
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "quarobex_piano.pdf")
+        Dim PP As New PianoProduzione(1, True)
+        PP.SetPrinterOffice(New PrinterDoc With {.ViewFile = False, .FileName_PDF = Pdf}, False, Pdf)
+        PP.Stampa()
+        Dim R As New iTextSharp.text.pdf.PdfReader(Pdf)
+        Dim T As String = System.Text.Encoding.GetEncoding("ISO-8859-1").GetString(R.GetPageContent(1))
+        R.Close()
+        Assert.Contains("Piano maggio", T)
+        ' The row: article and quantity (the joined description is the window's, which loads the row list).
+        Assert.Contains("P1", T)
+        Assert.Contains("2,00", T)
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
