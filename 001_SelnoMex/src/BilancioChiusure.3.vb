@@ -76,6 +76,7 @@ Partial Public Class BilancioChiusure
                             Perc = 0
                             sSql_PerDALRIVIK = "SELECT * FROM PC_CONTIXCDC WHERE PC_COD = " & CSQL(CodicePC, ConvSQL.Text_) & _
                                                       " AND PC_CDL = " & CSQL(DALRIVIK, ConvSQL.Text_)
+                            rs2.Close()
                             rs2 = New DBReader(Nothing, Nothing, sSql_PerDALRIVIK)
                             If rs2.Read Then
                                 Perc = Conv(rs2.FieldValue("PC_PERC") / 100, VariantType.Single)
