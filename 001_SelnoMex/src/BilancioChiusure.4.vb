@@ -112,6 +112,7 @@ Partial Public Class BilancioChiusure
                             ' run stops here. Rows already added stay, but the closing total rows
                             ' are never added.
                             If mid <> Window.ProcessNumber Then
+                                Rs.Close()
                                 Exit Sub
                             End If
                         End If
