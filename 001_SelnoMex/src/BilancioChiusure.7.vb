@@ -296,6 +296,10 @@ Partial Public Class BilancioChiusure
                         End If
                     End If
                 Catch ex As Exception
+                    DBR1.Close()
+                    Call ProgressBar_SetValue(ProgressBar, 0, False)
+                    Messaggio(ex.Message)
+                    Exit Sub
                 End Try
                 '------------------------------------------------------------------------
                 'TESTATA RIGA RESTANTI
@@ -338,12 +342,14 @@ Partial Public Class BilancioChiusure
             End If
             '=============================================================================
         Next
-        ' Print errors are swallowed. The progress bar is still reset and the print run still
-        ' logged afterwards.
+        ' Print errors reset the progress bar and are shown, and the print run is not logged.
         Try
             Call Me.Stampa_DbClassEseguiStampa(Printer, False, True, False, True)
         Catch ex As Exception
             Dim Fake As String = ""
+            Call ProgressBar_SetValue(ProgressBar, 0, False)
+            Messaggio(ex.Message)
+            Exit Sub
         End Try
         '--------------------------------------------------
         'progressBar
