@@ -227,6 +227,7 @@ Partial Public Class BilancioChiusure
 
                 ' 65 + "| " + 65 gives 132 chars, the width of the dash rule.
                 Printer.AddRow(sLeft1 & "| " & sLeft2)
+                StaBil_RIGA = StaBil_RIGA + 1
 
             Loop
 
