@@ -100,7 +100,7 @@ Public Partial Class GeneralJournalWindow
             Giornale.Stampa_LibroGiornale(DateTimeDaDataComp.DateValue, DateTimeADataComp.DateValue, Conv(TxtProgrRiga.Text, VariantType.Integer), Conv(TxtProgrDare.Text, VariantType.Double), Conv(TxtProgrAvere.Text, VariantType.Double), Conv(TxtProgrPag.Text, VariantType.Integer), Conv(TxtRighePerPagina.Text, VariantType.Integer), Conv(ChkProva.IsChecked, VariantType.Boolean), False)
 
         Catch ex As Exception
-
+            [Global].Messaggio(ex.Message)
         End Try
     End Sub
 
