@@ -74,9 +74,10 @@ Public Class VatSummaryWindow
             ' passed to the print call.
             Dim objLiq As New Liquidazione(DateTimeADataLiq.DateValue.Date, True, Nothing, Nothing)
             Call objLiq.Stampa_RiepilogoLiq(DateTimeDaDataLiq.DateValue, DateTimeADataLiq.DateValue, False)
-            Me.Cursor = Nothing
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
+        Finally
+            Me.Cursor = Nothing
         End Try
     End Sub
 
