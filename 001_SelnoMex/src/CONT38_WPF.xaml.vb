@@ -35,7 +35,7 @@ Partial Public Class SpesometroWindow
     Public Sub SetLIQIVA()
         ' Loaded reapplies TE_INDEX after filling the list, so a value set before the window loads
         ' is kept.
-        TE_INDEX = 2
+        TE_INDEX = 0
         ComboBoxTipoEstr.SelectedIndex = TE_INDEX
     End Sub
 
@@ -360,8 +360,7 @@ Partial Public Class SpesometroWindow
             Panel2013.Visibility = Windows.Visibility.Hidden
         End If
 
-        ' The string is written day first.
-        DaData = Conv("01/" & Mese & "/" & Anno, VariantType.Date, "")
+        DaData = New Date(Anno, Mese, 1)
         AData = UltimoDelMese(Mese, Anno)
 
         Select Case Anno
