@@ -208,7 +208,7 @@ Partial Public Class RateiRiscontiWindow
     '-------------------------------------
     Public Function FPrint() As Boolean
         '-------------------------------------
-        If Not FSave(ChiediConferma:=False) Then Exit Function
+        If Not FSave(ChiediConferma:=IsInsert) Then Exit Function
         '-------------------------------------
         ClsObj.Print("Base", "", Nothing, Nothing)
         '-------------------------------------
