@@ -116,9 +116,7 @@ Public Class CespiteWindow
                     If Conv(Riga, VariantType.Integer, "") > ClsObj.Ammortamentis.Count Then
                         ClsObj.Ammortamenti_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Ammortamenti_Current)
                         ModificaEseguita = False
-                    End If
-
-                    If Funct = ClsB_Base.Global.GlobalManagementFunction.Modifica Then
+                    ElseIf Funct = ClsB_Base.Global.GlobalManagementFunction.Modifica Then
                         ClsObj.Ammortamenti_Current = ClsObj.Ammortamentis.Item(Conv(Riga, VariantType.Integer, ""))
                     End If
 
@@ -159,7 +157,7 @@ Public Class CespiteWindow
             ClsObj.RefreshListView_Ammortamenti(, False)
 
         Catch ex As Exception
-
+            GlobalF35.Wpf_MessageBox(ex.Message)
         End Try
 
     End Sub
@@ -195,9 +193,7 @@ Public Class CespiteWindow
                     If Conv(Riga, VariantType.Integer, "") > ClsObj.Variazionis.Count Then
                         ClsObj.Variazioni_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Variazioni_Current)
                         ModificaEseguita = False
-                    End If
-
-                    If Funct = ClsB_Base.Global.GlobalManagementFunction.Modifica Then
+                    ElseIf Funct = ClsB_Base.Global.GlobalManagementFunction.Modifica Then
                         ClsObj.Variazioni_Current = ClsObj.Variazionis.Item(Conv(Riga, VariantType.Integer, ""))
                     End If
 
@@ -233,7 +229,7 @@ Public Class CespiteWindow
             ClsObj.RefreshListView_Variazioni(, False)
 
         Catch ex As Exception
-
+            GlobalF35.Wpf_MessageBox(ex.Message)
         End Try
 
     End Sub
@@ -374,8 +370,9 @@ Public Class CespiteWindow
     End Function
     Public Function FPrint() As Boolean
 
-        ' Printing always saves first without asking. Nothing is printed if the save fails.
-        If Me.FSave(False) Then
+        ' Printing always saves first, asking only in insert mode, where the code may already
+        ' exist. Nothing is printed if the save fails.
+        If Me.FSave(IsInsert) Then
             ClsObj.Print("Base")
             Return (True)
         Else
