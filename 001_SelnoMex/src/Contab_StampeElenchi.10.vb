@@ -66,11 +66,12 @@ Partial Public Class Contab_StampeElenchi
       SQLStr += " AND (DM_DATAREG BETWEEN " & CSQL(DaData, ConvSQL.Data)
       SQLStr += " AND " & CSQL(AData, ConvSQL.Data) & ")"
 
-      ' The LEFT JOIN can return one posting line several times. The check at Ripetizione drops
-      ' only a line identical to the one just before.
-      SQLStr += " ORDER BY DM_DATAREG, DM_NUMERO"
+      ' The LEFT JOIN can return one posting line several times. The ordering keeps those copies
+      ' together, and the check at Ripetizione drops only a line identical to the one just before.
+      SQLStr += " ORDER BY DM_DATAREG, DM_NUMERO, DM_PROGR"
       'non mettiamo il proceduti di ricalcolo perche' faremo tutto a mano
       DBCnt = New ClsB_Base.DBReader(, , SQLStr, , , True)
+      Try
       Do While DBCnt.Read
         ' Keeps the form responsive during long reads; not done in a web project.
         If Not ClsB_Base.[Global].IsWebProject() Then Application.DoEvents()
@@ -241,8 +242,10 @@ Partial Public Class Contab_StampeElenchi
         End If
 
       Loop
-      DBCnt.Close()
-      DBCnt = Nothing
+      Finally
+        DBCnt.Close()
+        DBCnt = Nothing
+      End Try
     Catch Ex As Exception
       ClsB_Base.[Global].ErroreGestito(NomePagina, "Stampa Prima Nota Per DALRIVIK", 6,
                           "Errore di impostazione stampa")
