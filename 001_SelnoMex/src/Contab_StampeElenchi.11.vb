@@ -75,6 +75,8 @@ Partial Public Class Contab_StampeElenchi
             ' The range filter is added only when at least one bound is non-empty. With both
             ' empty, every account with movements is printed.
             Select Case True
+                Case DaCod <> "" And ACod = ""
+                    AWhere += " AND DM_CODPC >= " & CSQL(Conv(DaCod, VariantType.String, ""), ClsB_Base.ConvSQL.TypeString, False)
                 Case DaCod <> "" Or ACod <> ""
                     AWhere += " AND DM_CODPC BETWEEN " & CSQL(Conv(DaCod, VariantType.String, ""), ClsB_Base.ConvSQL.TypeString, False)
                     AWhere += " AND " & CSQL(Conv(ACod, VariantType.String, ""), ClsB_Base.ConvSQL.TypeString, False)
