@@ -18,13 +18,13 @@ Partial Public Class Contab_StampeElenchi
         If objPrinter Is Nothing Then Exit Sub
 
         objPrinter.PDoc.DocumentName = "Stampa Certificato Ritenute Acconto"
+        Dim DTR As DBReader = Nothing
         Try
 
             Dim RagSocPred As String
             RagSocPred = ""
             Dim EleFatt As String
             EleFatt = ""
-            Dim DTR As DBReader
             DTR = New DBReader(Nothing, Nothing, SELEZ, False, Nothing, True)
             While DTR.Read() = True
                 ' A row that throws is dropped, and reading goes on with the next row.
@@ -37,7 +37,7 @@ Partial Public Class Contab_StampeElenchi
                     ' used instead. For example, 1/1/1900 falls back to TF_DATAFAT.
                     If DaDTPAG < #1/1/2000# Then DaDTPAG = Conv(DTR.FieldValue("TF_DATAFAT"), VariantType.Date, "")
                     TF_DATAFAT = DaDTPAG.AddMonths(1)
-                    TF_DATAFAT = "15/" & Month(TF_DATAFAT) & "/" & Year(TF_DATAFAT)
+                    TF_DATAFAT = New Date(TF_DATAFAT.Year, TF_DATAFAT.Month, 15)
                     Dim DTDOCU As Date
                     DTDOCU = Conv(DTR.FieldValue("TF_DATAFAT_ES"), VariantType.Date, "")
                     Dim NumDOCU As String
@@ -90,6 +90,10 @@ Partial Public Class Contab_StampeElenchi
             End If
 
         Catch ex As Exception
+            Dim E As New Errore
+            E.ManagedInternalError("", "Stampa Certificato Rit.Acconto", 1, "Fallita Stampa Certificato Ritenute Acconto, consultare il file di log per maggior informazioni", Nothing, False)
+        Finally
+            If DTR IsNot Nothing Then DTR.Close()
         End Try
     End Sub
 
