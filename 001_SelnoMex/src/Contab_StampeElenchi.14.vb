@@ -88,7 +88,7 @@ Partial Public Class Contab_StampeElenchi
             sQrySel += " AND " & CSQL(ADataReg, ConvSQL.Data) & ")"
             ' Ordering by account lets totals build up for one account and be written out when the
             ' account code changes.
-            sQrySel += " ORDER BY DM_CODPC, DM_DATAREG, DM_NUMERO "
+            sQrySel += " ORDER BY DM_CODPC, DM_DATAREG, DM_NUMERO, DM_PROGR "
 
             Dim sContoPrec As String = ""
 
@@ -115,6 +115,7 @@ Partial Public Class Contab_StampeElenchi
                 Try
                     If Not Window Is Nothing Then
                         If nProcessId <> Window.ProcessNumber Then
+                            rsCDCxMov.Close()
                             Exit Sub
                         End If
                     End If
@@ -379,15 +380,15 @@ Partial Public Class Contab_StampeElenchi
 
                             Riga.Item("CFIS") = Conv(AnaR.CodFiscale, VariantType.String)
 
-                            Riga.Item("TotDare") = Conv(nTotDare, VariantType.Single)
+                            Riga.Item("TotDare") = Conv(nTotDare, VariantType.Double)
 
-                            Riga.Item("TotAvere") = Conv(nTotAvere, VariantType.Single)
+                            Riga.Item("TotAvere") = Conv(nTotAvere, VariantType.Double)
 
-                            Riga.Item("Saldo") = Conv(nSaldo, VariantType.Single)
+                            Riga.Item("Saldo") = Conv(nSaldo, VariantType.Double)
 
-                            Riga.Item("TotImpon") = Conv(nTotImpon, VariantType.Single)
+                            Riga.Item("TotImpon") = Conv(nTotImpon, VariantType.Double)
 
-                            Riga.Item("TotIVA") = Conv(nTotIvaI, VariantType.Single)
+                            Riga.Item("TotIVA") = Conv(nTotIvaI, VariantType.Double)
 
                             ListView1.table.Rows.Add(Riga)
 
