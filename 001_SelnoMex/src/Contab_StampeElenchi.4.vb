@@ -204,11 +204,13 @@ Partial Public Class Contab_StampeElenchi
         RigaTot &= ConvNSFormat(TotaleSp2, 2, 15, True, True) & " "
         Sp.AddRow(RigaTot)
 
-        ' Print errors are ignored, so the totals stay set and the log entry is still written.
+        ' Print errors are reported and no log entry is written; the totals stay set.
         Try
             If AncheStampa Then Stampa_DbClassEseguiStampa(Sp, PDF, True)
         Catch ex As Exception
             Dim X As String = ""
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+            Exit Sub
         End Try
 
         ' The log entry is created even when AncheStampa is False.
