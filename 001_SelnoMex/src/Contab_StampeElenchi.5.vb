@@ -195,10 +195,12 @@ Partial Public Class Contab_StampeElenchi : Inherits DBClass
         'STAMPA
         '*****************************
         Try
-            ' Printing errors are swallowed, so the log entry below is still created.
+            ' Printing errors are shown, and no log entry is created for them.
             If AncheStampa Then Me.Stampa_DbClassEseguiStampa(AbsPrintData, PDF)
         Catch ex As Exception
             Dim Tmp As String = ""
+            Messaggio(ex.Message)
+            Exit Sub
         End Try
 
         Dim LOG As New ClsB_Base.Log("Stampa Pagamenti Fatture con IVA Per Cassa", ClsB_Base.Log.LogType.LTInfo, , #1/1/1900#)
