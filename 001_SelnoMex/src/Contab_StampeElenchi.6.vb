@@ -397,6 +397,8 @@ Partial Public Class Contab_StampeElenchi
             Call Stampa_DbClassEseguiStampa(q, PDF, True)
         Catch ex As Exception
             Dim strErrore As String = ""
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Title)
+            Exit Sub
         End Try
         '
         Dim LogStampa As New Log(Title, Log.LogType.LTInfo, "", #1899-12-30#)
