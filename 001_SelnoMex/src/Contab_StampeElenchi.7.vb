@@ -88,6 +88,7 @@ Partial Public Class Contab_StampeElenchi
         ' Kept in fields because the header routine reads the period from them on every page.
         StaFattIvaSosp_DaData = DaData
         StaFattIvaSosp_AData = AData
+        StaFattIvaSosp_Pag = 0
 
         ' Titolo del Report
         Dim Titolo As String = "Riepilogo delle Fatture con Split Payment"
@@ -357,6 +358,8 @@ Partial Public Class Contab_StampeElenchi
             End If
         Catch ex As Exception
             Dim dbg As String = ""
+            Messaggio(ex.Message)
+            Exit Sub
         End Try
 
         Attivita = New ClsB_Base.Log(Titolo, ClsB_Base.Log.LogType.LTInfo, "", #1/1/1900#, "")
