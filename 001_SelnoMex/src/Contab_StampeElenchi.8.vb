@@ -79,7 +79,9 @@ Partial Public Class Contab_StampeElenchi
             Return SaveStr
 
         Catch ex As Exception
-            ' Any error returns an empty string, the same result as a range with no rows.
+            ' Any error is shown, so it is not mistaken for a range with no rows, and returns an
+            ' empty string.
+            Messaggio(ex.Message)
             Return ""
         End Try
     End Function
