@@ -22,6 +22,7 @@ Partial Public Class Contab_StampeElenchi
         Dim DataUltimoPrinc As Date = Nothing
         Dim PrecedenteNumerate As String = ""
         Dim PrecedenteProtocolli As Long = 0
+        Dim ErroreStampa As Boolean = False
 
         'se ProgrPag = -1 allora cerca nella tabella TA_PRCONT il prg pagina del libro giornale
         If ProgrPag = -1 Then
@@ -91,6 +92,7 @@ Partial Public Class Contab_StampeElenchi
             SSQL &= " ORDER BY TM_DATAREG, TM_TIPOPROT, TM_NUMPROT, DM_NUMERO, DM_PROGR"
 
             Dim DbRead As New DBReader(Nothing, Nothing, SSQL, False, Nothing, True)
+            Try
             While DbRead.Read()
                 ' Checked before each row, so the heading is repeated at the top of the new page
                 ' before the row is added.
@@ -194,8 +196,9 @@ Partial Public Class Contab_StampeElenchi
                     StaLib_RigheStampate = StaLib_RigheStampate + 1
                 End If
             End While
-
-            DbRead.Close()
+            Finally
+                DbRead.Close()
+            End Try
             DbRead = Nothing
 
             Prt.AddRow("".PadLeft(132, "-"))
@@ -211,8 +214,9 @@ Partial Public Class Contab_StampeElenchi
             Prt.AddRow(line)
 
         Catch ex As Exception
-            ' After this error the partial document is still printed. In a final run, the totals
-            ' accumulated so far are still saved.
+            ' After this error the partial document is still printed. In a final run, nothing
+            ' is saved.
+            ErroreStampa = True
             ErroreGestito(NomePagina, "Stampa Libro Giornale", 6, "Errore di impostazione stampa", Nothing)
         End Try
 
@@ -220,7 +224,7 @@ Partial Public Class Contab_StampeElenchi
         Stampa_DbClassEseguiStampa(Prt, PDF, True, False, True)
 
         ' A trial run only prints: no counters, flags or dates are written.
-        If Not StaLib_Prova Then
+        If Not StaLib_Prova AndAlso Not ErroreStampa Then
             If DataUltimoPrinc <> Nothing Then
                 'salvo gli ultimi progressivi solo se siamo fuori dalla prova stampa
                 ProgrDare = Arrotonda(ProgrDare, GBL_ARROTONDAMENTO_EURO, False)
