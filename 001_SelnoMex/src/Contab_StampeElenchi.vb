@@ -356,6 +356,7 @@ Partial Public Class Contab_StampeElenchi
             End If
         Catch ex As Exception
             Dim RR As String = ""
+            Messaggio(ex.Message)
         End Try
 
         Dim LOCAL_Log As New ClsB_Base.Log("Stampa Incassi Fatture con IVA Per Cassa", ClsB_Base.Log.LogType.LTInfo, "", #1/1/1900#)
