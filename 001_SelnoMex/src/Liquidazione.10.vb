@@ -109,6 +109,7 @@ Partial Public Class Liquidazione
                 Riga2 &= ClsB_Base.Global.ConvSSFixedLength(" Acquisti Extra", 15, False)
                 Riga2 &= ClsB_Base.Global.ConvSSFixedLength("     Rev.Charge", 15, False)
                 Riga2 &= ClsB_Base.Global.ConvSSFixedLength("  Corrispettivi", 15, False)
+                Riga2 &= ClsB_Base.Global.ConvSSFixedLength("  Vendite Intra", 15, False)
 
                 Temp = Riga2
                 PrinterRegistri.AddRow(Temp)
@@ -146,10 +147,8 @@ Partial Public Class Liquidazione
                         End If
                     End If
 
-                    ' A row is skipped when its seven values add up to zero. Values that cancel
-                    ' out, such as +100 and -100 in different columns, also hide the row, and they
-                    ' stay out of the totals.
-                    If VValoriRiga(1) + VValoriRiga(2) + VValoriRiga(3) + VValoriRiga(4) + VValoriRiga(5) + VValoriRiga(6) + VValoriRiga(7) = 0 Then
+                    ' A row is skipped when all seven of its values are zero.
+                    If VValoriRiga(1) = 0 And VValoriRiga(2) = 0 And VValoriRiga(3) = 0 And VValoriRiga(4) = 0 And VValoriRiga(5) = 0 And VValoriRiga(6) = 0 And VValoriRiga(7) = 0 Then
                     Else
                         'Ci sono importi da stampare stampo
                         IVAAttuale1 = GetDescrizioneIVA(ClsB_Base.Global.Conv(RigaAttuale.ESENZ, VariantType.String, ""), RigaAttuale.PERCINDED)
@@ -168,13 +167,13 @@ Partial Public Class Liquidazione
                                     ApportoAttuale = RigaAttuale.TOTIMPONACQ
 
                                     ' A non-zero ACCONTO on the row is shown as is. Otherwise the
-                                    ' amount is computed from the class-level TOTIMPON, not from
-                                    ' the row's own amounts. For example, TOTIMPON 1000, PERCIVA
+                                    ' amount is computed from the row's own TOTIMPONACQ. For
+                                    ' example, TOTIMPONACQ 1000, PERCIVA
                                     ' 22 and PERCINDED 60 give 1000 × 22/100 × 60/100 = 132.00.
                                     If RigaAttuale.ACCONTO <> 0 Then
                                         ApportoDeducibile = RigaAttuale.ACCONTO
                                     Else
-                                        ApportoDeducibile = TOTIMPON * RigaAttuale.PERCIVA / 100 * RigaAttuale.PERCINDED / 100
+                                        ApportoDeducibile = ApportoAttuale * RigaAttuale.PERCIVA / 100 * RigaAttuale.PERCINDED / 100
 
                                     End If
                                 Catch ex As Exception
@@ -197,6 +196,7 @@ Partial Public Class Liquidazione
                         Riga2 &= ClsB_Base.Global.ConvNSFormat(VValoriRiga(4), 2, 15, True, True, False, False)
                         Riga2 &= ClsB_Base.Global.ConvNSFormat(VValoriRiga(5), 2, 15, True, True, False, False)
                         Riga2 &= ClsB_Base.Global.ConvNSFormat(VValoriRiga(6), 2, 15, True, True, False, False)
+                        Riga2 &= ClsB_Base.Global.ConvNSFormat(VValoriRiga(7), 2, 15, True, True, False, False)
 
                         PrinterRegistri.AddRow(Riga2)
 
@@ -227,6 +227,7 @@ Partial Public Class Liquidazione
                 Riga2 &= ClsB_Base.Global.ConvNSFormat(TOTALI(5), 2, 15, True, True, False, False)
 
                 Riga2 &= ClsB_Base.Global.ConvNSFormat(TOTALI(6), 2, 15, True, True, False, False)
+                Riga2 &= ClsB_Base.Global.ConvNSFormat(TOTALI(7), 2, 15, True, True, False, False)
 
                 PrinterRegistri.AddRow(Riga2)
 
