@@ -251,6 +251,7 @@ Partial Public Class Liquidazione
                         CursoreDett.Close()
                         CursoreDett = Nothing
                     Catch ex As Exception
+                        ArrayLOG.Add("Si è verificato un errore sulla verifica delle esenzioni della liquidazione del " + Conv(DataLiqEff, vbString, "") + " : imponibili non ridotti")
                     End Try
 
                     '-----------------------------------------------------------------------------------------------------------------------------------------------------
