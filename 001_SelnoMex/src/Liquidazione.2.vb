@@ -152,7 +152,7 @@ Partial Public Class Liquidazione
         Salva_Start(NoVerify, DBM, LabelValidate)
         ' As in Elimina, the detail error is added to DBCLASS_ULTERR rather than replacing it, so
         ' an earlier error is not lost.
-        If SaveDetails Then Me.DBCLASS_ULTERR = SommaErrore(Me.DBCLASS_ULTERR, Me.SaveLiquidazione_Righe(DataLiq))
+        If SaveDetails Then Me.DBCLASS_ULTERR = SommaErrore(Me.DBCLASS_ULTERR, Me.SaveLiquidazione_Righe(_DataLiq))
         Return Salva_Stop(Me.DBCLASS_ULTERR)
     End Function
 
