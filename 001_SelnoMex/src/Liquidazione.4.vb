@@ -186,12 +186,12 @@ Partial Public Class Liquidazione
             ' riepilogo
             StampaRegistro_Riepilogo()
 
-            ' The outer Catch swallows every error, so if an earlier step throws, the settlement
+            ' The outer Catch logs every error, so if an earlier step throws, the settlement
             ' is not recorded.
             RegistraLiquidazione()
 
         Catch ex As Exception
-
+            ErroreGestito("Liquidazione", "Stampa_Registro_VentilazioneIVA", 1, "Stampa Registro Ventilazione IVA non riuscita: " & ex.Message)
         End Try
 
     End Sub
