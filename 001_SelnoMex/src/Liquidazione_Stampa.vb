@@ -257,6 +257,7 @@ Partial Public Class Liquidazione
 
                                         Dim CFrFatt As ClsB_Base.DBReader
                                         CFrFatt = New ClsB_Base.DBReader(Nothing, Nothing, NumeroFatturaSQL)
+                                        Try
                                         If CFrFatt.Read Then
                                             Dim NumeroFatt As Long = 0
                                             NumeroFatt = Conv(CFrFatt.FieldValue("TF_NUMERO"), VariantType.Long)
@@ -277,8 +278,10 @@ Partial Public Class Liquidazione
                                             Dare = Dare - ImponExcludeFromReverseCharge
                                             Avere = Avere - IVAExcludeFromReverseCharge
                                         End If
+                                        Finally
                                         CFrFatt.Close()
                                         CFrFatt = Nothing
+                                        End Try
                                     End If
                                 End If
                             End If
@@ -319,11 +322,13 @@ Partial Public Class Liquidazione
                     '########## CALCOLO TOTALI X LIQUID PER ALIQ IVA #######
                     '#######################################################
                     Dim IVA_KEY As String = ""
-                    ' The key is a plain concatenation with no separator, so different fields can
-                    ' give the same text. For example, rate 2 with percentage 20 and rate 22 with
-                    ' percentage 0 both give "220" and share one total.
-                    IVA_KEY = IVA_KEY & Conv(MovRighe_RigaLetta.Fa_PercIVA, VariantType.String)
-                    IVA_KEY = IVA_KEY & Conv(RiferimentoDetraibilita, VariantType.String)
+                    ' The rate and the percentage are followed by a "|" separator, so rate 2 with
+                    ' percentage 20 and rate 22 with percentage 0 get separate totals. The
+                    ' exemption and the grouping code are joined as before: a row with only one
+                    ' of the two shares the total of a row with only the other, as both are
+                    ' stored under that one code.
+                    IVA_KEY = IVA_KEY & Conv(MovRighe_RigaLetta.Fa_PercIVA, VariantType.String) & "|"
+                    IVA_KEY = IVA_KEY & Conv(RiferimentoDetraibilita, VariantType.String) & "|"
                     IVA_KEY = IVA_KEY & Conv(MovRighe_RigaLetta.Fa_Esenz, VariantType.String)
                     IVA_KEY = IVA_KEY & Conv(MovRighe_RigaLetta.Fa_RaggrIVA, VariantType.String)
 
