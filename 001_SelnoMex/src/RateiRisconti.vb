@@ -189,6 +189,7 @@ Public Class RateiRisconti
             Next
             Dim l As New Log("Caricata ListView Ratei/Risconti. Oggetto " & Me.GetType.ToString, Log.LogType.LTInfo, "", #1/1/1900#, "")
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
     Public Function ImportoAnno(DataChiusura As Date) As Double
@@ -249,7 +250,7 @@ Public Class RateiRisconti
             Call ClearCollection(MC.MovimentiContabilita_Righe)
             Riga.SetDefault() : Riga.CodPC = ContoDareMov : Riga.ImpDare = RestoImponibile : MC.MovimentiContabilita_Righe.Add(Riga)
             Riga.SetDefault() : Riga.CodPC = ContoAvereMov : Riga.ImpAvere = RestoImponibile : MC.MovimentiContabilita_Righe.Add(Riga)
-            MC.Salva(True, Nothing, Nothing, 0, True)
+            If MC.Salva(True, Nothing, Nothing, 0, True) <> 0 Then Exit Sub
             'Movimento Anno Prossimo
             MCID = CInt(Gea.LeggiScriviTabellaProgressivi("TA_PRGEST", "MC", True, 0, 0))
             MC = New MovimentoContabilita(MCID, True, Nothing, Me, False, Nothing, Nothing)
