@@ -164,9 +164,9 @@ Public Class IvaCassaWindow
                     ElemArray.PercIVA = Conv(CampoMemoRigaColonna(V, I, 3, ";"), VariantType.Single, "")
                     ElemArray.PercINDED = Conv(CampoMemoRigaColonna(V, I, 4, ";"), VariantType.Single, "")
                     ElemArray.Esenz = Conv(CampoMemoRigaColonna(V, I, 5, ";"), VariantType.String, "")
-                    ' Only rows with a positive taxable amount are kept. Rows that fail to convert
+                    ' Only rows with a non-zero taxable amount are kept. Rows that fail to convert
                     ' are skipped by the empty Catch.
-                    If ElemArray.Impon > 0 Then
+                    If ElemArray.Impon <> 0 Then
                         Entries.Add(ElemArray)
                     End If
                 Catch ex As Exception
