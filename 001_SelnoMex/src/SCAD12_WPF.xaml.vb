@@ -709,6 +709,7 @@ Public Class PaymentDeadlinesWindow
 
             End If
         Catch ex As Exception
+            Me.Cursor = Nothing
             Messaggio("Errore nella chiamata a ImportaDaCSV_ChiudiScadAttive")
         End Try
 
@@ -960,7 +961,7 @@ Public Class PaymentDeadlinesWindow
                                     End If
                                     If Me.ComboTipo.Text <> "PASSIVE" Then
                                         If GetGBL_OPZIONEEFFETTI() = 1 Then
-                                            If NewModalita = "RB" Or NewModalita = "TR" Or Modalita_RBATT = "RI" Then
+                                            If NewModalita = "RB" Or NewModalita = "TR" Or NewModalita = "RI" Then
                                                 CodPC = GBL_CONTOEFFETTIDAPRES
                                             End If
                                         End If
@@ -1010,6 +1011,7 @@ Public Class PaymentDeadlinesWindow
                         End If
 
                     Catch ex As Exception
+                        Throw
                     End Try
 
                 Next
@@ -1058,6 +1060,9 @@ Public Class PaymentDeadlinesWindow
             End If
 
         Catch ex As Exception
+            Me.Cursor = Nothing
+            Dim ErrGen As New Errore()
+            ErrGen.UnExpectedError(Global.ClsB_Base.ErrInt.Generic, Traduci("Operazione fallita", Global.ClsB_Base.GlobalLanguage.Language_IT), ex)
         End Try
 
         ClsB_Base.LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
