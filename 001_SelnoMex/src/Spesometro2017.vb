@@ -24,13 +24,15 @@ Module Spesometro2017
       Dim SQL As String = ""
 
       ' Both lists start with ";" and get each code followed by ";", giving the form ";A;B;". If
-      ' reading TA_TIPOFATTURA fails, the error is swallowed and the lists stay ";". In that case
+      ' reading TA_TIPOFATTURA fails, the error is added to the error list and the lists stay ";". In that case
       ' only credit notes and forced-inclusion invoices pass the filters below.
       Dim wTFATTURACONT_Da_GBL_PAR As String = ";"
       Dim CurTipo_Value As String
       Dim wTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR As String = ";"
+      Dim ListaErrori As New ArrayList()
+      Dim myDBR As ClsB_Base.DBReader = Nothing
       Try
-         Dim myDBR As New ClsB_Base.DBReader()
+         myDBR = New ClsB_Base.DBReader()
          myDBR.Open("", Nothing, "SELECT * FROM TA_TIPOFATTURA")
          While myDBR.Read()
             CurTipo_Value = ClsB_Base.Global.Conv(myDBR.FieldValue("TA_COD"), VariantType.String)
@@ -44,9 +46,9 @@ Module Spesometro2017
          myDBR.Close()
          myDBR = Nothing
       Catch ex As Exception
+         ListaErrori.Add("Si è verificato un errore nella lettura dei tipi fattura: " + ex.Message)
+         If myDBR IsNot Nothing Then myDBR.Close()
       End Try
-
-      Dim ListaErrori As New ArrayList()
 
       SP2017_TotImpon_DTE = 0 : SP2017_TotIVA_DTE = 0
 
@@ -116,13 +118,13 @@ Module Spesometro2017
 
 
                Dim wOKTFATTURACONT_Da_GBL_PAR As Boolean = False
-               ' An empty type code makes InStr return 1, so an empty code counts as accounted.
+               ' An empty type code counts as accounted.
                ' The corrispettivi check below excludes empty codes explicitly.
-               If InStr(wTFATTURACONT_Da_GBL_PAR, CurTipo_Value) > 0 Then wOKTFATTURACONT_Da_GBL_PAR = True
+               If CurTipo_Value = "" Or InStr(wTFATTURACONT_Da_GBL_PAR, ";" & CurTipo_Value & ";") > 0 Then wOKTFATTURACONT_Da_GBL_PAR = True
 
                Dim wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR As Boolean = False
                If ClsB_Base.Global.Conv(CurTipo_Value, VariantType.String) <> "" Then
-                  If InStr(wTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR, CurTipo_Value) > 0 Then wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR = True
+                  If InStr(wTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR, ";" & CurTipo_Value & ";") > 0 Then wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR = True
                End If
                Dim wOKNOTACREDITO As Boolean = False
 
@@ -330,11 +332,11 @@ Module Spesometro2017
                wFatturaForzataNonPassaDaSpesometro = ClsB_Base.Global.Conv(r.FieldValue("TF_SPESOMETRO_TOGLI_SEMPRE"), VariantType.Boolean)
 
                Dim wOKTFATTURACONT_Da_GBL_PAR1 As Boolean = False
-               If InStr(wTFATTURACONT_Da_GBL_PAR, w_TIPO1) > 0 Then wOKTFATTURACONT_Da_GBL_PAR1 = True
+               If w_TIPO1 = "" Or InStr(wTFATTURACONT_Da_GBL_PAR, ";" & w_TIPO1 & ";") > 0 Then wOKTFATTURACONT_Da_GBL_PAR1 = True
 
                Dim wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR1 As Boolean = False
                If ClsB_Base.Global.Conv(w_TIPO1, VariantType.String) <> "" Then
-                  If InStr(wTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR, w_TIPO1) > 0 Then wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR1 = True
+                  If InStr(wTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR, ";" & w_TIPO1 & ";") > 0 Then wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR1 = True
                End If
 
 
@@ -650,8 +652,7 @@ Module Spesometro2017
       myXmlTextWriter.WriteElementString("IdFile", IdFileDaAnnullare)
       myXmlTextWriter.WriteEndElement() 'ANN
 
-      myXmlTextWriter.Flush()
-      myXmlTextWriter.Close()
+      Spesometro_2017_Coda(myXmlTextWriter, "")
 
       Return 0
    End Function
