@@ -15,7 +15,8 @@ Partial Public Class VatRegistersWindow
     Dim OldDataLiq As Date = #1/1/1900#
     ''' <summary>
     ''' While False, the three Calcola* methods return at once. DataLiq_DateChanged clears it while
-    ''' the dates are being set and sets it again only after the carried-forward values are loaded.
+    ''' the dates are being set and sets it again once the carried-forward values are loaded, or
+    ''' once loading them fails.
     ''' </summary>
     Dim VerificareIvaSosp As Boolean = True
     Dim wNoteProgr As String = ""
@@ -332,9 +333,11 @@ Partial Public Class VatRegistersWindow
             End If
 
         Catch ex As Exception
+            VerificareIvaSosp = True
+            Messaggio(ex.Message, "", True, False, False)
         End Try
 
-        ' This is reached after a swallowed exception too, so the window is never left disabled.
+        ' This is reached after a reported exception too, so the window is never left disabled.
         Me.IsEnabled = True
     End Sub
 
