@@ -332,6 +332,12 @@ Public Class ScadenzaWindow
             Exit Sub
         End If
 
+        Dim IDFattInserito As Long
+        If Not Long.TryParse(NuovoCodFatt, IDFattInserito) Then
+            Messaggio("Inserire un Rif.ID valido")
+            Exit Sub
+        End If
+
         Dim objFatt As Object
 
         If KeyScad.Tipo = GEA_TipoScadenze.Passive Then
