@@ -130,7 +130,7 @@ Public Class BomComponentWindow
             End If
         Next
         '-----------------------------
-        If ClsMaga.DistintaBases.Count > 0 Then
+        If ClsMaga.DistintaBases.Count > 0 OrElse ClsMaga.Exist Then
             ClsMaga.Salva(True, Nothing, Nothing, "", True, False)
         End If
 
