@@ -106,8 +106,7 @@ Public Class AccountEditWindow
                     If Conv(Riga, VariantType.Integer) > ClsObj.RipXCDCs.Count Then
                         ClsObj.RipXCDC_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.RipXCDC_Current)
                         FlagRiesciInsert = False
-                    End If
-                    If Funct = GlobalManagementFunction.GMF_SELECTION Then
+                    ElseIf Funct = GlobalManagementFunction.GMF_SELECTION Then
                         ClsObj.RipXCDC_Current = ClsObj.RipXCDCs.Item(Conv(Riga, VariantType.Integer))
                     End If
 
@@ -139,7 +138,8 @@ Public Class AccountEditWindow
             ClsObj.RefreshListView_RipXCDC(True)
 
         Catch ex As Exception
-
+            Me.Opacity = 1
+            Wpf_MessageBox(ex.Message)
         End Try
     End Sub
 
@@ -232,8 +232,8 @@ Public Class AccountEditWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Printing saves first without asking, and prints only if that save succeeds.
-        If FSave(False) Then
+        ' Printing saves first, asking only in insert mode, and prints only if that save succeeds.
+        If FSave(IsInsert) Then
             ClsObj.Print()
             Return True
         Else
