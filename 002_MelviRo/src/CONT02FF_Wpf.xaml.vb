@@ -210,7 +210,11 @@ Class SupplierInvoiceWindow
 
     Private Sub BtnSelez_Up_Click(sender As Object, e As System.Windows.RoutedEventArgs)
 
+        Dim nPrima As Integer = EleIVA.Count
         Me.InserAliq()
+        If EleIVA.Count = nPrima Then
+            Exit Sub
+        End If
 
         ' The summary is rebuilt from the whole collection every time, then the entry fields are
         ' cleared for the next line.
@@ -275,7 +279,8 @@ Class SupplierInvoiceWindow
                 oAliq.IVA.Esenz = Gea.GetGBL_ESENZ_OMAGGI
             Else
                 'Devo calcolare l'IVA se non c'è ?
-                _perciva = [Global].Arrotonda(_TOTIvc / _TOTimp, 1)
+                _perciva = [Global].Arrotonda(_TOTIvc / _TOTimp * 100, 1)
+                oAliq.IVA.PercIVA = _perciva
             End If
         End If
 
