@@ -136,7 +136,7 @@ Public Class DalrivikDistributionWindow
 			Dim cDataString As String = Conv(Mid(ValoreVideoString, 1, 8), VariantType.String, "")
 			Dim cDalriVikString As String = Conv(Mid(ValoreVideoString, 11, 5), VariantType.String, "")
 			Try
-				DalrivikCollection.Remove(cDataString & cDalriVikString)
+				DalrivikCollection.Remove(cDataString & Trim(cDalriVikString))
 				CaricaListBox()
 			Catch ex As Exception
 
@@ -174,7 +174,7 @@ Public Class DalrivikDistributionWindow
 
 			ClsB_Base.Form.SetComboBox_Value(Me.ComboDALRIVIK, cDalriVikString)
 
-			ImpoDALRIVIK = DalrivikCollection(cDataString & cDalriVikString)
+			ImpoDALRIVIK = DalrivikCollection(cDataString & Trim(cDalriVikString))
 
 			DateTimeCompetenza.DateValue = ConvAAAAMMGG_D(cDataString)
 			TextImpo.Text = ConvNSFormat(ImpoDALRIVIK.Impo, 2, 10, True, True, False, False)
