@@ -195,7 +195,7 @@ Class AccountingEntryWindow
 
             End If
 
-            If Funct = GlobalManagementFunction.Modifica Then
+            If Funct = GlobalManagementFunction.Modifica AndAlso GestFattureClienteForceNew = True Then
               ClsObj.MovimentiContabilita_Riga_Current = ClsObj.MovimentiContabilita_Righe([Global].Conv(Riga, VariantType.Integer))
             End If
             ' The window is dimmed while the line dialog is open; every path out of this block
@@ -234,7 +234,8 @@ Class AccountingEntryWindow
       End If
 
     Catch ex As Exception
-
+      Me.Opacity = 1
+      [Global].Messaggio(ex.Message)
 
     End Try
 
