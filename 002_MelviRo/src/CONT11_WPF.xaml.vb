@@ -114,6 +114,7 @@ Partial Public Class ChartOfAccountsWindow
         If FileName <> "" Then
             ClsCnt = New Conti("", Nothing, False, Nothing, Nothing)
             ClsCnt.EsportaXML(FileName, ComponiSELEZ, True)
+            ClsCnt.Dispose()
         End If
     End Sub
 
@@ -131,6 +132,7 @@ Partial Public Class ChartOfAccountsWindow
         If FileName <> "" Then
             ClsCnt = New PianoCEE("")
             ClsCnt.EsportaXML(FileName, "", True)
+            ClsCnt.Dispose()
         End If
     End Sub
 
