@@ -362,7 +362,7 @@ Partial Public Class JournalEntriesWindow
             Call GestioneRecord(NUM, False)
 
         Catch ex As Exception
-
+            [Global].Messaggio(ex.Message)
         End Try
 
 
