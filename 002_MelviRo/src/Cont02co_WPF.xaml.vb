@@ -149,8 +149,12 @@ Partial Public Class CorrispettiviWindow
         Dim Aliq As GEA_ALIQUOTA
         Dim Key As Object
 
-        ' The fields below are cleared whether or not a line was added.
+        ' The fields below are cleared only when a line was added.
+        Dim nPrima As Integer = VatEntries.Count
         InserAliq()
+        If VatEntries.Count = nPrima Then
+            Exit Sub
+        End If
 
         LabelLista.Text = ""
         For Each Key In VatEntries
@@ -211,7 +215,8 @@ Partial Public Class CorrispettiviWindow
             If Impos = 0 Then
                 Aliq.IVA.Esenz = Gea.GetGBL_ESENZ_OMAGGI
             Else
-                Perciva = Arrotonda(Impos / Impon, 1)
+                Perciva = Arrotonda(Impos / Impon * 100, 1)
+                Aliq.IVA.PercIVA = Perciva
             End If
         End If
         VatEntries.Add(Aliq)
