@@ -88,6 +88,10 @@ Partial Public Class CustomerOrderWindow
             Dim tmpKeyID As Long = ClsObj.Numero
             If FSave(False) Then
 
+                If tmpKeyID = 0 Then
+                    tmpKeyID = ClsObj.Numero
+                End If
+
                 Me.Cursor = Cursors.Wait
 
                 Dim NewNum As Long = ClsObj.GeneraDDTDaOrdine()
@@ -124,6 +128,10 @@ Partial Public Class CustomerOrderWindow
             ' to it, so CaricaControlli reloads this order rather than the new invoice.
             Dim tmpKeyID As Long = ClsObj.Numero
             If FSave(False) Then
+
+                If tmpKeyID = 0 Then
+                    tmpKeyID = ClsObj.Numero
+                End If
 
                 Me.Cursor = Cursors.Wait
                 Dim NewNum As Long = ClsObj.GeneraFattureDaOrdine()
@@ -353,6 +361,7 @@ Partial Public Class CustomerOrderWindow
                     ClsEticPacchi.AddRiga(ClsRigaOrd.Prodotto, ClsRigaOrd.Prodotto.Lotto, ClsObj.Numero, Now.Date)
                 Next
             Catch ex As Exception
+                Me.Cursor = Nothing
                 Messaggio("L'operazione non può essere eseguita solo sulle righe visualizzate. Togliendo la selezione delle righe sarà possibile eseguire l'operazione richiesta su tutte le righe.", "", True, False, False)
                 Exit Sub
             End Try
