@@ -56,8 +56,8 @@ Partial Public Class CustomerOrderWindow
                 Select Case Funct
                     Case [Global].GlobalManagementFunction.Insert, [Global].GlobalManagementFunction.Modify
                         ' An index past the last row means a new row, so the editor starts from
-                        ' default values instead of an existing line. For example, Riga "3" with 3
-                        ' rows goes this way.
+                        ' default values instead of an existing line. Riga counts from 1, so for
+                        ' example Riga "4" with 3 rows goes this way.
                         If Conv(Riga, VariantType.Integer, "") > Me.ClsObj.OrdiniCliente_Righe.Count Then
                             Me.ClsObj.OrdiniCliente_Riga_Current = Me.ClsObj.LoadListView_RowManagement_SetDefault(Me.ClsObj.OrdiniCliente_Riga_Current)
                             RIGHE_STARTINSERT = False
@@ -66,7 +66,7 @@ Partial Public Class CustomerOrderWindow
 
                         ' For Insert on an existing index, the editor works on that row's object
                         ' from the list.
-                        If Funct = [Global].GlobalManagementFunction.Insert Then
+                        If Funct = [Global].GlobalManagementFunction.Insert AndAlso RIGHE_STARTINSERT Then
                             Me.ClsObj.OrdiniCliente_Riga_Current = Me.ClsObj.OrdiniCliente_Righe.Item(Conv(Riga, VariantType.Integer, ""))
 
                         End If
@@ -124,6 +124,8 @@ Partial Public Class CustomerOrderWindow
             End If
 
         Catch ex As Exception
+            Me.Opacity = 1.0
+            System.Windows.MessageBox.Show(ex.Message)
 
         End Try
 
