@@ -37,7 +37,7 @@ Partial Public Class CustomerOrderWindow
             Dim wCodArt As String = ""
             Dim wDescrArt As String = ""
             Dim wQta As Single = 0
-            Dim wDesc As String = Conv(UC_NumDoc.TxtSerie, vbString, "") + " " + Conv(UC_NumDoc.TxtNumero.Text, vbString, "")
+            Dim wDesc As String = Conv(UC_NumDoc.TxtSerie.Text, vbString, "") + " " + Conv(UC_NumDoc.TxtNumero.Text, vbString, "")
             Dim wDataDoc As Date = CDate(Conv(UC_NumDoc.DateDataDoc.DateValue, vbDate, ""))
             Dim wVsRif As String = Conv(TxtVsRif.Text, vbString, "")
             ' Falls back to the shipping date when the row's own delivery date cannot be read.
