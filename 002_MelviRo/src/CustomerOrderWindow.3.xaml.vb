@@ -305,6 +305,8 @@ Partial Public Class CustomerOrderWindow
                     End If
                 Catch ex As Exception
                     Dim errore As String = "SS"
+                    Me.Cursor = Nothing
+                    Messaggio(ex.Message)
                 End Try
 
             End If
@@ -453,7 +455,7 @@ Partial Public Class CustomerOrderWindow
             Exit Sub
         End If
 
-        ' Any error ends the import without a message. Rows added before the error stay in the
+        ' Any error ends the import with a message. Rows added before the error stay in the
         ' list and are still shown by the refresh below.
         Try
 
@@ -529,7 +531,8 @@ Partial Public Class CustomerOrderWindow
 
             ObjXLS.Close()
         Catch ex As Exception
-
+            If ObjXLS IsNot Nothing Then ObjXLS.Close()
+            Messaggio(ex.Message)
         End Try
 
         ClsObj.RefreshListView_Righe(True, True)
