@@ -27,9 +27,10 @@ Public Class DocumentLineEntryWindow
 
     ''' <summary>
     ''' Running total shown in LabelTotale. Every successful CatturaCodice call adds its amount to
-    ''' it.
+    ''' it, replacing the amount already added for the entry in progress.
     ''' </summary>
     Dim ImpoTot As Double = 0
+    Dim ImpoRigaCorrente As Double = 0
 
     ''' <summary>
     ''' Keeps the original colour so that a found item can undo the red set by "Articolo non
@@ -157,11 +158,13 @@ Public Class DocumentLineEntryWindow
                 ' is committed.
                 If DDT.Salva(True, Nothing, Nothing, 0, True, True) > 0 Then
                     Messaggio(msgErrore, "", True, False, False)
+                    Me.Cursor = Nothing
                     Exit Sub
                 End If
             Case GEA_TipoDocumento.FatturaClienti
                 If Fat.Salva(True, Nothing, Nothing, 0, True, 0, True) > 0 Then
                     Messaggio(msgErrore, "", True, False, False)
+                    Me.Cursor = Nothing
                     Exit Sub
                 End If
         End Select
@@ -207,6 +210,7 @@ Public Class DocumentLineEntryWindow
         TxtCod.Text = ""
         TxtQta.Text = "1"
         TxtLotto.Text = ""
+        ImpoRigaCorrente = 0
         TxtCod.Focus()
     End Sub
 
@@ -245,7 +249,8 @@ Public Class DocumentLineEntryWindow
             If mRiga.Pre.Sc3 <> 0 Then LabelPrezzo.Text = LabelPrezzo.Text + ", " + Conv(mRiga.Pre.Sc3, VariantType.String, "") + " % "
 
             mRiga.Importo = Gea.CalcolaImporto(mRiga.Pre, mRiga.Qta.Qta, 0.01)
-            ImpoTot += mRiga.Importo
+            ImpoTot += mRiga.Importo - ImpoRigaCorrente
+            ImpoRigaCorrente = mRiga.Importo
 
             LabelTotale.Text = "Totale : " + Conv(ImpoTot, VariantType.String, "")
         End If
