@@ -238,6 +238,13 @@ Partial Public Class MaintenanceFeesWindow
                     DoEvents()
                     Dim PK As New Assistenza_Chiave
                     PK = GetPKAssistenza(DRV)
+                    If GetPK_COlOK = False Then
+                        Messaggio(Traduci("Selezionare le colonne necessarie da 'Lista Valori da Visualizzare' per potere eseguire questa funzione tra cui") & Chr(13) & Chr(10) _
+                                  & Traduci("Cliente, Articolo, Variante e Data Inizio"))
+                        Me.Cursor = Nothing
+                        LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+                        Exit Sub
+                    End If
                     Dim ASS As New Assistenza(PK)
                     ScadenzaDes = "Scadenza Assistenza codice " & Conv(PK.CliFor, VariantType.String) & " del " & Conv(PK.DataFatturazione, VariantType.String)
                     LabelEstr_SetText(UC_MenuBar.LabelEstr, ScadenzaDes)
@@ -469,6 +476,12 @@ Partial Public Class MaintenanceFeesWindow
                 End Try
                 Dim PK As New Assistenza_Chiave
                 PK = GetPKAssistenza(DRV)
+                If GetPK_COlOK = False Then
+                    Messaggio(Traduci("Selezionare le colonne necessarie da 'Lista Valori da Visualizzare' per potere eseguire questa funzione tra cui") & Chr(13) & Chr(10) _
+                              & Traduci("Cliente, Articolo, Variante e Data Inizio"))
+                    LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+                    Exit Sub
+                End If
                 LabelEstr_SetText(UC_MenuBar.LabelEstr, "Codice : " & Conv(PK.CliFor, VariantType.String) & " " & Conv(PK.DataFatturazione, VariantType.String))
                 Dim ASS As New Assistenza(PK)
                 PRE += (PRE * Conv(TxtRicarico.Text, VariantType.Single)) / 100
