@@ -212,7 +212,7 @@ Partial Public Class DdtListWindow
             Me.GestioneRecord(Numero, False)
 
         Catch ex As Exception
-
+            [Global].Messaggio([Global].Traduci("Operazione fallita", [Global].GlobalLanguage.NomeFunzione) & " : " & ex.Message)
         End Try
     End Sub
     Sub GestioneRecord(ByVal Numero As Long, ByVal IsInsert As Boolean)
@@ -613,6 +613,8 @@ Partial Public Class DdtListWindow
             End If
 
         Catch ex As Exception
+            Call [Global].LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+            Me.Cursor = Nothing
             [Global].Messaggio([Global].Traduci("Operazione fallita", [Global].GlobalLanguage.NomeFunzione) & " : " & Doc_Errore)
         End Try
 
