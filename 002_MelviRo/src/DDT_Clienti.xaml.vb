@@ -340,7 +340,8 @@ Partial Public Class DdtDocumentWindow
             End If
             DataGridEvent_Enabled = True
         Catch ex As Exception
-
+            DataGridEvent_Enabled = True
+            Messaggio(ex.Message)
         End Try
     End Sub
 #End Region
