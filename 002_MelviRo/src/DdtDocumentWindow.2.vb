@@ -407,6 +407,7 @@ Partial Public Class DdtDocumentWindow
 
             Catch ex As Exception
 
+                Me.Cursor = Nothing
                 ClsB_Base.Global.Messaggio("L'operazione non può essere eseguita solo sulle righe visualizzate. Togliendo la selezione delle righe sarà possibile eseguire l'operazione richiesta su tutte le righe.", "", True, False, False)
                 Exit Sub
 
@@ -455,6 +456,8 @@ Partial Public Class DdtDocumentWindow
 
             Catch ex As Exception
                 Dim Err As String = "SS"
+                Me.Cursor = Nothing
+                ClsB_Base.Global.Messaggio(ex.Message, "", True, False, False)
             End Try
 
         End If
