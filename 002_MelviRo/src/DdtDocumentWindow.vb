@@ -223,8 +223,8 @@ Partial Public Class DdtDocumentWindow
         '******************************************************************************
         Try
 
-            ' If no document object is loaded, nothing happens. Any exception below is swallowed,
-            ' and the list is then left as it was.
+            ' If no document object is loaded, nothing happens. Any exception below is reported
+            ' and not rethrown, and the list is then left as it was.
             If ClsObj Is Nothing = False Then
 
                 If Funct = GlobalManagementFunction.ADDNEW Then
@@ -269,8 +269,7 @@ Partial Public Class DdtDocumentWindow
                         If Conv(Riga, VariantType.Integer, "") > ClsObj.DDTCliente_Righe.Count Then
                             ClsObj.DDTCliente_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.DDTCliente_Riga_Current)
                             bTornaIndietro = False
-                        End If
-                        If Funct = GlobalManagementFunction.SELECTION Then
+                        ElseIf Funct = GlobalManagementFunction.SELECTION Then
                             ClsObj.DDTCliente_Riga_Current = ClsObj.DDTCliente_Righe.Item(Conv(Riga, VariantType.Integer, ""))
                         End If
 
@@ -323,6 +322,8 @@ Partial Public Class DdtDocumentWindow
             End If
 
         Catch ex As Exception
+            Me.Opacity = 1
+            MessageBox.Show(ex.Message, Me.Title, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Sub
 
