@@ -264,8 +264,8 @@ Partial Public Class InvoiceWindow
     ''' <summary>
     ''' Riga carries the row number as text and is converted to Integer where it is used. Only New
     ''' and Select open the row popup; every other function goes straight to
-    ''' Load_WpfListView_RowManagement. Any exception is swallowed and the list is left as far as it
-    ''' got.
+    ''' Load_WpfListView_RowManagement. Any exception is shown to the user, the window opacity is
+    ''' restored and the list is left as far as it got.
     ''' </summary>
     Public Sub ListView_Row_KeyManagement(ByVal Funct As GlobalManagementFunction, ByVal Riga As String)
         Try
@@ -313,9 +313,7 @@ Partial Public Class InvoiceWindow
                     If Conv(Riga, VariantType.Integer) > ClsObj.FattureCliente_Righe.Count Then
                         ClsObj.FattureCliente_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.FattureCliente_Riga_Current)
                         wSelect = False
-                    End If
-
-                    If Funct = GlobalManagementFunction.Management_Select Then
+                    ElseIf Funct = GlobalManagementFunction.Management_Select Then
                         ClsObj.FattureCliente_Riga_Current = ClsObj.FattureCliente_Righe(Conv(Riga, VariantType.Integer))
                     End If
 
@@ -371,6 +369,8 @@ Partial Public Class InvoiceWindow
                 ValorizzaTotaliFattura()
             End If
         Catch ex As Exception
+            Me.Opacity = 1
+            Messaggio(ex.Message, "", True, False, False)
         End Try
     End Sub
 
