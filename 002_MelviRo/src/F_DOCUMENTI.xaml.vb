@@ -53,6 +53,8 @@ Partial Public Class InvoiceWindow
                         End If
                     Catch ex As Exception
                         SS = "SS"
+                        Me.Cursor = Nothing
+                        Call [Global].Messaggio(ex.Message, "", True, False, False)
                     End Try
                 End If
                 DataGridEvent_Enabled = True
