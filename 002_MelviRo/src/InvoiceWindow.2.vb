@@ -232,6 +232,8 @@ Partial Public Class InvoiceWindow
             DataGridEvent_Enabled = True
 
         Catch ex As Exception
+            DataGridEvent_Enabled = True
+            Messaggio(ex.Message, "", True, False, False)
         End Try
     End Sub
 
@@ -336,6 +338,7 @@ Partial Public Class InvoiceWindow
                     EtiPacchi.AddRiga(r.Prodotto, r.Prodotto.Lotto, ClsObj.Numero, Now.Date)
                 Next
             Catch ex As Exception
+                Me.Cursor = Nothing
                 Messaggio("L'operazione non può essere eseguita solo sulle righe visualizzate. Togliendo la selezione delle righe sarà possibile eseguire l'operazione richiesta su tutte le righe.", "", True, False, False)
                 Exit Sub
             End Try
@@ -393,6 +396,7 @@ Partial Public Class InvoiceWindow
             End If
 
         Catch ex As Exception
+            Messaggio(ex.Message, "", True, False, False)
         End Try
 
         ' The cursor is reset outside the Try, so it is restored even when the explosion throws.
