@@ -207,7 +207,7 @@ Partial Public Class InvoiceWindow
         ' Users without write permission get a message instead of reaching the write path.
         If Not IsFormPermit(Name) Then
             ClsB_Base.Global.Messaggio("Non si posseggono i permessi in scrittura")
-            Return True
+            Return False
         End If
         ' The window is disabled while saving to block input during the write. The previous state
         ' is restored rather than forced back to True, so a window that was already disabled stays
