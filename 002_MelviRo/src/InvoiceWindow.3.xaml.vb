@@ -59,6 +59,7 @@ Partial Public Class InvoiceWindow
             Dim XLS As New MsOffice_OOXML(PathTemp, False)
 
             Dim r As Integer = 0
+            Dim RigheNonImportate As String = ""
             ' Rows are read from 1 upward. Column 1 holds the article, column 3 the number of
             ' packages and column 4 the quantity in kg.
             Do
@@ -126,10 +127,12 @@ Partial Public Class InvoiceWindow
                     End If
 
                 Catch ex As Exception
-
+                    RigheNonImportate &= " " & Conv(r, VariantType.String, "") & " (" & ex.Message & ")"
                 End Try
 
             Loop
+
+            If RigheNonImportate <> "" Then Messaggio("Righe non importate:" & RigheNonImportate, "", True, False, False)
 
             ' This stays 0 when row 3 has no package quantity.
             ClsObj.NColli = Conv(NumColli, VariantType.Single, "")
@@ -144,7 +147,7 @@ Partial Public Class InvoiceWindow
             XLS.Close(False)
 
         Catch ex As Exception
-
+            Messaggio(ex.Message, "", True, False, False)
         End Try
 
         ' The refresh runs even after a failure, so rows added before it are shown and totalled.
@@ -188,6 +191,7 @@ Partial Public Class InvoiceWindow
         Me.Cursor = Cursors.Wait
 
         If FSave(False) = True Then
+            If Num = 0 Then Num = ClsObj.Numero
             ClsObj.RicaricaPrezzi(PercRicarca, False)
             ClsObj.Salva(True, Nothing, Nothing, 0, True, 0, True)
             KeyID = CStr(Num)
@@ -331,6 +335,7 @@ Partial Public Class InvoiceWindow
                         If DDTcle.Exist = True Then
 
                             Dim TxtLog As String = "DDT n." & Conv(DDTcle.Num_Es.Numero, VariantType.String, "") & " del " & Conv(DDTcle.Num_Es.Data, VariantType.String, "") & " : "
+                            Dim DDTAggiunto As Boolean = False
 
                             ' A DDT dated after the invoice, or with different payment terms, is
                             ' reported and not added.
@@ -340,11 +345,12 @@ Partial Public Class InvoiceWindow
                                 Messaggio(TxtLog & "Il pagamento del DDT è diverso da quello della fattura", False, True, False, False)
                             Else
                                 FatturaCle.AggiungiDDT(DDTcle, SoloRiferimento)
+                                DDTAggiunto = True
                             End If
 
-                            ' For compaction, the lines of each existing selected DDT are
+                            ' For compaction, the lines of each added DDT are
                             ' collected.
-                            If RiferECompattazione = True Then
+                            If RiferECompattazione = True AndAlso DDTAggiunto = True Then
                                 For Each DDTriga As DDTCliente_Riga In DDTcle.DDTCliente_Righe
                                     VectIndexDetailSel.Add(DDTriga)
                                 Next
