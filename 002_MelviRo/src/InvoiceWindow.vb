@@ -370,6 +370,7 @@ Partial Public Class InvoiceWindow
 
         Catch ex As Exception
             Dim PR As String = "SS"
+            Genera = False
         End Try
 
         If Genera Then
