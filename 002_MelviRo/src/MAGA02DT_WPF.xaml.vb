@@ -242,7 +242,7 @@ Public Class MAGA02DT_WPF
             TextMatricole.Text = TestoGenerato
 
         Catch ex As Exception
-
+            Messaggio(ex.Message, "", True, False, False)
         End Try
 
     End Sub
