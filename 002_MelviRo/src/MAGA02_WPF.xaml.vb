@@ -144,7 +144,7 @@ Public Class StockMovementWindow
                             ClsObj.MovimentiMagazzino_Riga_Current = Me.ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.MovimentiMagazzino_Riga_Current)
                             ChiudiRigaFromSelect = False
                         End If
-                        If Funct = GlobalManagementFunction.Selection Then
+                        If Funct = GlobalManagementFunction.Selection AndAlso Conv(Riga, VariantType.Integer) <= ClsObj.MovimentiMagazzino_Righe.Count Then
                             ClsObj.MovimentiMagazzino_Riga_Current = ClsObj.MovimentiMagazzino_Righe(Conv(Riga, VariantType.Integer))
                         End If
                         Me.Opacity = 0.5
@@ -179,6 +179,8 @@ Public Class StockMovementWindow
                 ClsObj.RefreshListView_Righe()
             End If
         Catch ex As Exception
+            Me.Opacity = 1
+            Messaggio(ex.Message)
 
         End Try
     End Sub
