@@ -84,12 +84,12 @@ Partial Public Class OrderListWindow
 
     Me.PanelDettagli.Visibility = Windows.Visibility.Hidden
 
-    Me.DateTimeDaDataDoc.DateValue = [Global].Conv("01/" & Month ( Now . AddMonths ( -3 ) ) & "/" & Year ( Now . AddMonths ( -3 ) ), VariantType.Date, "")
+    Me.DateTimeDaDataDoc.DateValue = New Date(Year(Now.AddMonths(-3)), Month(Now.AddMonths(-3)), 1)
     If GetGBL_VARIANTI() Then
       Me.DateTimeDaDataDoc.DateValue = Conv(Now.AddYears(-1), VariantType.Date, "")
     End If
     If InStr(UCase([Global].COMPANY_NAME), "CARGOLINE") > 0 Or InStr(UCase([Global].COMPANY_NAME), "CARGO'LINE") > 0 Then
-      Me.DateTimeDaDataDoc.DateValue = Conv("01/" & Month ( Now . AddMonths ( -1 ) ) & "/" & Year ( Now . AddMonths ( -1 ) ), VariantType.Date, "")
+      Me.DateTimeDaDataDoc.DateValue = New Date(Year(Now.AddMonths(-1)), Month(Now.AddMonths(-1)), 1)
     End If
     If UCase ( Mid ( [Global].GetCOMPANY_NAME ( ) , 1 , 14 ) ) = "LUCA FANTASINI" Then
       Me.DateTimeDaDataDoc.DateValue = CDate ( Conv ( "01/01/" & Year ( Now ) , VariantType.Date, "" ) )
@@ -212,6 +212,7 @@ Partial Public Class OrderListWindow
       GestioneRecord ( Numero , False )
 
     Catch ex As Exception
+      [Global].Messaggio( [Global] . Traduci("Operazione fallita", [Global].GlobalLanguage.Italiano, True, True, False) & " : " & ex.Message, "", True, False, False )
     End Try
 
   End Sub
@@ -941,6 +942,7 @@ Partial Public Class OrderListWindow
           Dim DBReader As DBReader = New DBReader ( Nothing , Nothing , sSel , False , Nothing , True )
           If DBReader . Read ( ) Then
             [Global] . Messaggio ( "L'ordine " & NumeroOrdineLetto & " è già presente." & vbCr & vbLf & "Operazione non consentita" , "" , True , False , False )
+            DBReader . Close ( )
             Me . Cursor = Nothing
             Exit Sub
           End If
@@ -1038,7 +1040,7 @@ Partial Public Class OrderListWindow
 
           'Se Tempi-Lavoro è stato letto dopo , allora lo legge all'inizio
           Try
-            For NrTmp As Integer = NumR + 1 To UBound ( FileInput )
+            For NrTmp As Integer = NumR To UBound ( FileInput )
               Dim Riga3 As String = FileInput ( NrTmp )
               Dim CodRecord3 As String = Conv ( Mid ( Riga3 , 53 , 2 ) , VariantType . String , "" )
               If CodRecord3 = "50" Then
@@ -1124,8 +1126,10 @@ Partial Public Class OrderListWindow
             [Global] . Messaggio ( "Manca Cod. articolo sulla riga " & CStr ( NumR ) & ")" & vbCr & vbLf & "Operazione non consentita" , "" , True , False , False )
           End If
 
-          Ordine = CliFor
-          IDNumero = obj . Numero
+          If obj Is Nothing = False Then
+            Ordine = CliFor
+            IDNumero = obj . Numero
+          End If
 
         End If
 
