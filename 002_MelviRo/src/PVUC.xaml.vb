@@ -53,12 +53,13 @@ Partial Public Class DdtDocumentWindow
                 Dim Cassette As Integer = 0
                 Dim dbxls As New IxleTro.MsOffice_OOXML(FileItem)
                 Dim Rw As Integer = 0
+                Dim RigheNonImportate As String = ""
                 Do
 
                     Try
                         ' The row counter advances before anything can throw. Because each row's
-                        ' exception is swallowed by the inner Try, a bad row is skipped and the
-                        ' loop still moves on.
+                        ' exception is caught by the inner Try, a bad row is skipped, listed in the
+                        ' message after the loop, and the loop still moves on.
                         Rw += 1
                         Dim CodArt As String = ClsB_Base.Global.Conv(dbxls.Excel_GetCellValue(Rw, 1), VariantType.String, "")
                         ' A blank article code stops the loop only after row 10. Blank rows in the
@@ -116,9 +117,11 @@ Partial Public Class DdtDocumentWindow
                         End If
 
                     Catch ex As Exception
+                        RigheNonImportate &= " " & ClsB_Base.Global.Conv(Rw, VariantType.String, "") & " (" & ex.Message & ")"
                     End Try
 
                 Loop
+                If RigheNonImportate <> "" Then ClsB_Base.Global.Messaggio("Righe non importate:" & RigheNonImportate)
                 ' The parcel total comes only from row 3, not from a sum of the lines. If row 3 is
                 ' blank it is 0.
                 ClsObj.NColli = ClsB_Base.Global.Conv(Colli, VariantType.Single)
@@ -131,6 +134,7 @@ Partial Public Class DdtDocumentWindow
                 End If
                 dbxls.Close()
             Catch ex As Exception
+                ClsB_Base.Global.Messaggio(ex.Message)
             End Try
 
             ' The refresh runs even if the import failed part way, so the lines added before the
@@ -201,6 +205,7 @@ Partial Public Class DdtDocumentWindow
             ' The document is saved before export because the exporter reloads it by its code and
             ' reads the stored data, not the window.
             If FSave(False) Then
+                If Val(ID) = 0 Then ID = CStr(ClsObj.Numero)
                 MyBase.Cursor = Input.Cursors.Wait
                 Dim ClsDoc As New LormeTo.DDTClienti(ID)
                 ClsDoc.EsportaDettagliSuExcel(FileItem, ID)
@@ -462,6 +467,7 @@ Partial Public Class DdtDocumentWindow
             End If
 
         Catch ex As Exception
+            ClsB_Base.Global.Messaggio(ex.Message)
         End Try
         ' This runs after the outer Try, so the wait cursor is cleared even when the explosion
         ' throws.
