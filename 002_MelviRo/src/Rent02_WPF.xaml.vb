@@ -80,7 +80,7 @@ Public Class RentManagementWindow
                         isModify = False
                     End If
 
-                    If Funct = [Global].GlobalManagementFunction.Update Then ClsObj.Prezzi_Current = ClsObj.Prezzis(Conv(Riga, VariantType.Integer))
+                    If isModify Then ClsObj.Prezzi_Current = ClsObj.Prezzis(Conv(Riga, VariantType.Integer))
 
                     ' The window is dimmed while the price dialog is modal, and both exit paths
                     ' set the opacity back to 1.
@@ -114,6 +114,8 @@ Public Class RentManagementWindow
                 ClsObj.RefreshListView_Prezzi(True)
             End If
         Catch ex As Exception
+            Me.Opacity = 1
+            Wpf_MessageBox(ex.Message, Title, System.Windows.Forms.MessageBoxButtons.OK, Windows.MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
     End Sub
 
@@ -194,8 +196,8 @@ Public Class RentManagementWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' Printing saves first without asking, and prints only if the save succeeds.
-        If FSave(False) Then
+        ' Printing saves first, asking only in insert mode, and prints only if the save succeeds.
+        If FSave(IsInsert) Then
             ClsObj.Print()
             Return True
         End If
