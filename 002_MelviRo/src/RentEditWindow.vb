@@ -288,6 +288,7 @@ Public Class RentEditWindow
         Try
             CalcolaPrezzo(True)
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
     End Sub
 
