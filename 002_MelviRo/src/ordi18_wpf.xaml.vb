@@ -232,7 +232,7 @@ Partial Public Class OrdersListWindow
 
         Dim COD As String
         COD = LinkTableArticolo.TxtCod.Text
-        If COD <> "" Then
+        If COD <> "" AndAlso ComboBoxTipoEstr.SelectedItem = Traduci("Righe") Then
             ' DO_ART is a row column. Its control is shown only in 'Righe' mode.
             Selez &= " AND DO_ART = " & CSQL(COD, ConvSQL.Testo)
             Tipo_Estrazione += ", Cod.Prodotto " & Conv(COD, VariantType.String)
@@ -357,6 +357,7 @@ Partial Public Class OrdersListWindow
 
             Me.Cursor = Windows.Input.Cursors.Wait
 
+            Try
             For Each DRV In UC_ListWiew.ListView1.SelectedItems
 
                 ClsB_Base.Form.DoEvents()
@@ -376,12 +377,13 @@ Partial Public Class OrdersListWindow
                 Call DOC.Stampa()
 
             Next
-
+            Finally
             Call LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
             Me.Cursor = Nothing
 
             ' rimetto la stampante precedente
             Call DBO.Stampa_DbClassEseguiStampa(defPrinter, False, True)
+            End Try
         Catch ex As Exception
             ' OutStatus names the request being handled when the failure happened, since it is
             ' rebuilt for each row.
@@ -485,6 +487,8 @@ Partial Public Class OrdersListWindow
 
 
         Catch ex As Exception
+            Call LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+            Me.Cursor = Nothing
             Call Messaggio(Traduci("Operazione fallita") & " : " & OutStatus)
         End Try
 
