@@ -82,9 +82,9 @@ Public Class DdtWindow
         ClsAnag = New Anag(PK, True, Nothing, Nothing, Nothing, "", Nothing, Nothing)
         ElencoIndAlt = ClsAnag.IndAlts
 
+        ComboDest.Visibility = Visibility.Hidden
+        ComboDest.Items.Clear()
         If ClsAnag.Exist Then
-            ComboDest.Visibility = Visibility.Hidden
-            ComboDest.Items.Clear()
 
             'Carica Combo con l'anagrafica
             ComboDest.Items.Add("")
@@ -357,6 +357,10 @@ Public Class DdtWindow
                 ClsObj.Stampa(GetModuloStampa(), False)
                 Me.Cursor = Nothing
 
+            Else
+                Me.Cursor = Nothing
+                Messaggio("Errore durante il salvataggio del documento", "", True, False, False)
+                Exit Sub
             End If
 
             Me.Cursor = Nothing
