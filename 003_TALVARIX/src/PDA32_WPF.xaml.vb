@@ -136,7 +136,7 @@ Public Class LabelPrintWindow
             Me.Cursor = Cursors.Wait
             Try
                 Dim coll As New Collection
-                For Each WrowView As DataRowView In UC_ListWiew_Ricevuti.table.Rows
+                For Each WrowView As DataRow In UC_ListWiew_Ricevuti.table.Rows
                     ' This lets the window process pending events while the rows are read.
                     Form.DoEvents()
                     Dim w_CODART As String = [Global].Conv(WrowView("CODART"), VariantType.String)
@@ -156,6 +156,9 @@ Public Class LabelPrintWindow
                 gm.StampaEtichette("", coll, False)
 
             Catch ex As Exception
+                Me.Cursor = Nothing
+                GlobalF35.Wpf_MessageBox(ex.Message)
+                Exit Sub
             End Try
             Me.Cursor = Nothing
 
