@@ -150,16 +150,18 @@ Public Class CollectionManagerWpf
                                     ' CaricaListeDefault lists a field as selected when Width >=
                                     ' 0, so 0 keeps it selected the next time the dialog opens.
                                     FldDG.Width = 0 'Visto che è inserito lo posso visualizzare!!
+                                    FldDG.ComputeTotalString = Nothing
                                     Dim i0 As Integer
                                     For i0 = 0 To Me.ListBoxTotal.Items.Count - 1
-                                        If Me.ListBoxTotal.Items(i0) = Descrizione Then
+                                        If Me.ListBoxTotal.Items(i0) = Descrizione AndAlso CheckBoxTotal.IsChecked.GetValueOrDefault() Then
                                             FldDG.ComputeTotalString = FldDG.FieldName
                                         End If
                                     Next
                                     Dim i3 As Integer
                                     For i3 = 0 To Me.ListBoxGroupBy.Items.Count - 1
-                                        If Me.ListBoxGroupBy.Items(i3) = Descrizione Then
+                                        If Me.ListBoxGroupBy.Items(i3) = Descrizione AndAlso CheckBoxTotal.IsChecked.GetValueOrDefault() Then
                                             CollAllOutTotal_Groupby.Add(FldDG, FldDG.TabName & "." & FldDG.FieldName)
+                                            Exit For
                                         End If
                                     Next
                                     ' CollAllOut already holds the "?" and "#ID" fields from
@@ -185,6 +187,12 @@ Public Class CollectionManagerWpf
                     CollAllOutTotal_Groupby.Add(NewField, "COUNT")
                 End If
 
+                For Each FldDG0 As FieldDataGrid In CollAll
+                    If Not CollAllOut.Contains(FldDG0.TabName & "." & FldDG0.FieldName) Then
+                        If FldDG0.Width >= 0 Then FldDG0.Width = -1
+                        CollAllOut.Add(FldDG0, FldDG0.TabName & "." & FldDG0.FieldName)
+                    End If
+                Next
                 CollAll = CollAllOut
                 Select Case Me.TypeColl
                     Case "M"
@@ -222,7 +230,7 @@ Public Class CollectionManagerWpf
                 ClsBiz.LoadGridViewOnly_SortColumn = Nothing
             End If
 
-            If Me.ListBoxTotal.Items.Count = 0 Then
+            If Me.ListBoxTotal.Items.Count = 0 OrElse Not CheckBoxTotal.IsChecked.GetValueOrDefault() Then
                 ClsBiz.LoadGridViewOnly_Total = Nothing
             Else
                 ReDim ClsBiz.LoadGridViewOnly_Total(ListBoxTotal.Items.Count - 1)
@@ -238,7 +246,7 @@ Public Class CollectionManagerWpf
                 Next
             End If
 
-            If Me.ListBoxGroupBy.Items.Count = 0 Then
+            If Me.ListBoxGroupBy.Items.Count = 0 OrElse Not CheckBoxTotal.IsChecked.GetValueOrDefault() Then
                 ClsBiz.LoadGridViewOnly_GroupBy = Nothing
             Else
                 ReDim ClsBiz.LoadGridViewOnly_GroupBy(ListBoxGroupBy.Items.Count - 1)
@@ -349,6 +357,7 @@ Public Class CollectionManagerWpf
             ' description that appears three times is listed twice.
             Dim ElencoDoppioni As New ArrayList
             ElencoDoppioni.Clear()
+            Me.LabelWarning.Text = ""
             Dim nCampo As Integer
             For nCampo = 0 To UBound(ClsBiz.ListaCampi_Desc)
                 Me.ListBoxAll.Items.Add(ClsBiz.ListaCampi_Desc(nCampo).Description)
@@ -415,6 +424,9 @@ Public Class CollectionManagerWpf
         Catch ex As Exception
 
         End Try
+        If Me.ListBoxAll.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         Me.ListBoxSelez.Items.Add(Me.ListBoxAll.SelectedItem)
     End Sub
 
