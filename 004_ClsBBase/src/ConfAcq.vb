@@ -115,7 +115,7 @@ Public Class ConfAcq
                         End If
                     End If
                 End If
-                If WT_ConfAcq(Ck).FunzSpeciali <> "" Then
+                If WT_ConfAcq(Ck).Linea = Ci AndAlso WT_ConfAcq(Ck).FunzSpeciali <> "" Then
                     ' The first four characters pick the operation and its argument starts at
                     ' column 6, e.g. "NDIV 100" turns "1250" into 12.5.
                     Select Case Left(WT_ConfAcq(Ck).FunzSpeciali, 4)
