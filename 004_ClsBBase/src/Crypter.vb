@@ -91,7 +91,7 @@ Public Class Crypter
     Public Function Encrypt(ByVal Source As String) As String
         Try
             Dim toEncrypt() As Byte
-            Dim encoding As ASCIIEncoding = New ASCIIEncoding()
+            Dim encoding As UTF8Encoding = New UTF8Encoding()
             toEncrypt = encoding.GetBytes(Source)
             Dim outputStream As MemoryStream = New MemoryStream()
             Dim csEncrypt As CryptoStream = New CryptoStream(outputStream, __CryptoSvc.CreateEncryptor(__CryptoSvc.Key, __CryptoSvc.IV), CryptoStreamMode.Write)
@@ -114,12 +114,17 @@ Public Class Crypter
 
             Dim toDecrypt() As Byte = Convert.FromBase64String(EncSource)
 
-            Dim ms As MemoryStream = New MemoryStream(toDecrypt, 0, toDecrypt.Length)
-            Dim csDecrypt As CryptoStream = New CryptoStream(ms, __CryptoSvc.CreateDecryptor(__CryptoSvc.Key, __CryptoSvc.IV), CryptoStreamMode.Read)
+            Using ms As MemoryStream = New MemoryStream(toDecrypt, 0, toDecrypt.Length)
+                Using decryptor As ICryptoTransform = __CryptoSvc.CreateDecryptor(__CryptoSvc.Key, __CryptoSvc.IV)
+                    Using csDecrypt As CryptoStream = New CryptoStream(ms, decryptor, CryptoStreamMode.Read)
 
-            Dim sr As StreamReader = New StreamReader(csDecrypt)
+                        Using sr As StreamReader = New StreamReader(csDecrypt)
 
-            Return sr.ReadToEnd
+                            Return sr.ReadToEnd
+                        End Using
+                    End Using
+                End Using
+            End Using
 
         Catch e As Exception
             Dim s1 As String = EncSource
