@@ -162,7 +162,10 @@ Partial Public Class DBClass
             Dim LogLettura As New Log("Lettura " & DescrizioneOggettoDBClass & Messaggio & ". Oggetto " & Me.GetType.ToString, Log.LogType.LTInfo, "", #1/1/1900#, "")
 
             GBL_WORKING_MONITOR += "  DbClass.ReadTable finished" & vbCrLf
+            Return True
         Catch ex As Exception
+            GBL_WORKING_MONITOR += "  DbClass.ReadTable error " & ex.Message & vbCrLf
+            Return False
         End Try
     End Function
 
@@ -229,6 +232,7 @@ Partial Public Class DBClass
         Elimina_Start()
         DBCLASS_ULTERR = Elimina_Esegui(DBCLASS_ULTERR)
         DBCLASS_ULTERR = Elimina_Stop(DBCLASS_ULTERR)
+        Return DBCLASS_ULTERR
     End Function
 
     Protected Sub Elimina_Start(Optional ByVal LabelValidate As Object = Nothing)
@@ -531,6 +535,13 @@ Partial Public Class DBClass
                         Return False
                     End If
                 End If
+
+                Dim ReadAccessIdentity As New DBReader(DBC_Command, DBC_CN, "SELECT @@IDENTITY as PROGRESSIVO", False, Nothing, True)
+                If ReadAccessIdentity.Read = True Then
+                    AutoIncrementNo = Conv(ReadAccessIdentity.FieldValue("PROGRESSIVO"), VariantType.Long, "")
+                End If
+                ReadAccessIdentity.Close()
+                ReadAccessIdentity = Nothing
             Else
                 Dim ReadAutoIncrementNo As DBReader
 
@@ -540,17 +551,26 @@ Partial Public Class DBClass
 
                 SELECT_Sql += InsertString
 
-                SELECT_Sql += " SELECT @@IDENTITY as PROGRESSIVO SET NOCOUNT OFF"
+                SELECT_Sql += " SELECT SCOPE_IDENTITY() as PROGRESSIVO SET NOCOUNT OFF"
 
                 ReadAutoIncrementNo = New DBReader(DBC_Command, DBC_CN, SELECT_Sql, False, Nothing, True)
                 If ReadAutoIncrementNo.Read = True Then
                     AutoIncrementNo = Conv(ReadAutoIncrementNo.FieldValue("PROGRESSIVO"), VariantType.Long, "")
+                Else
+                    ReadAutoIncrementNo.Close()
+                    ReadAutoIncrementNo = Nothing
+                    Return False
                 End If
                 ReadAutoIncrementNo.Close()
                 ReadAutoIncrementNo = Nothing
 
             End If
 
+            LastCommand = SQLCommandType.TypeInsert
+
+            If DBM IsNot Nothing Then
+                DBM.LastRecordInsert = UltimoRecordGestito
+            End If
         End If
 
 
