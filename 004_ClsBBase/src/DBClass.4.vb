@@ -176,10 +176,10 @@ Partial Public Class DBClass
 
                 strGroupBy = " GROUP BY "
                 ' GROUP BY gets the raw names, while the SELECT gets them with the alias that
-                ' LoadGridWpf_AggiungiASaNomeCampo adds for other tables.
+                ' LoadGridWpf_AggiungiASaNomeCampo (or its _Dettagli form) adds for other tables.
                 For Each tmpCampo As String In LoadGridViewOnly_GroupBy
                     strGroupBy = strGroupBy & tmpCampo & ", "
-                    Dim tmpNomeCampo As String = LoadGridWpf_AggiungiASaNomeCampo(tmpCampo)
+                    Dim tmpNomeCampo As String = If(StruttDetail Is Nothing, LoadGridWpf_AggiungiASaNomeCampo(tmpCampo), LoadGridWpf_AggiungiASaNomeCampo_Dettagli(tmpCampo))
                     cn = cn & tmpNomeCampo & ", "
                 Next
 
@@ -222,7 +222,11 @@ Partial Public Class DBClass
                 ' Both lists end in ", ". The last two characters are cut off.
                 cn = Mid(cn, 1, Len(cn) - 2)
                 strGroupBy = Mid(strGroupBy, 1, Len(strGroupBy) - 2)
-                cn = cn & " " & ComponiFromJoin() & " " & tmpsWhereClause & " " & strGroupBy & " " & strORDERBY
+                If StruttDetail Is Nothing Then
+                    cn = cn & " " & ComponiFromJoin() & " " & tmpsWhereClause & " " & strGroupBy & " " & strORDERBY
+                Else
+                    cn = cn & " " & ComponiFromJoin_Details(StruttDetail) & " " & tmpsWhereClause & " " & strGroupBy & " " & strORDERBY
+                End If
             End If
         End If
         ' FINE gestione campi totali
