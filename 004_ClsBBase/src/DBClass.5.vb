@@ -39,6 +39,7 @@ Partial Public Class DBClass
             Case "LVI", "LVR", "LVC"
                 myLoadGrid_ListView = LoadGrid_Control
         End Select
+        Dim Visibile As Integer = 0
         Try
 
 
@@ -47,7 +48,6 @@ Partial Public Class DBClass
             ' field.
             If Description = "" Then Exit Sub
             Dim d = Description
-            Dim Visibile As Integer = 0
             If Description = "" Then d = "<" + FIELDNAME + ">"
             If Description = "?" Then Visibile = -1
             If Description = "#ID" Then Visibile = -1
@@ -184,6 +184,9 @@ Partial Public Class DBClass
             End If
         Catch ex As Exception
             Dim pippo As String = ""
+            ' A row value that cannot be read still gets an empty sub-item, so later values stay
+            ' under their columns.
+            If (TIPO = "LVR" Or TIPO = "LVC") And Visibile <> -1 Then LoadGrid_ListViewItem.SubItems.Add("")
         End Try
     End Sub
     Protected Function ComponiFromJoin_TestLinkTable_Master(ByVal PrecStringa As String, ByVal NuovaTabJoin As String, ByVal ClausolaOn As String) As String
@@ -231,6 +234,7 @@ Partial Public Class DBClass
             SaveDataGridManager = DGM.WriteMaster(RiconosciCampiChiave())
         Catch ex As Exception
             Dim Ciao As String = ""
+            Throw
         End Try
     End Function
     Private Function SaveDataSet(ByVal DS As DataSet) As Integer
