@@ -15,6 +15,7 @@ Partial Public Class DBClass
 
         GBL_WORKING_MONITOR &= "DbClass.ImportaXML Start Process" & vbNewLine
 
+        Dim Validate_Salva As Boolean = Me.Validate
         If NoVerify Then
             Me.Validate = False
         Else
@@ -49,6 +50,7 @@ Partial Public Class DBClass
                         ' through the class's own save path. Rows of any other table are detail
                         ' rows and are written with a direct INSERT.
                         If Me.DataRow_Salva.Table.TableName = Me.Table Or DTT.DS.Tables.Count = 1 Then
+                            totProc += 1
                             Dim bDeleteDetails As Boolean = False
                             ' Details are flagged for deletion only when the file also carries
                             ' detail tables.
@@ -70,7 +72,6 @@ Partial Public Class DBClass
                             If Me.DBCLASS_ULTERR = 0 Then
                                 tot = tot + 1
                             End If
-                            totProc += 1
                             LabelEstr_SetText(LabelCounter, "Importate : " & tot & ", Saltate : " & (totProc - tot) & " (Tot." & DTT.MaxRows & ")")
                         Else
                             Try
@@ -163,6 +164,7 @@ Partial Public Class DBClass
                             LabelEstr_SetText(LabelCounter, "Importazione Dettagli (Tot." & DTT.MaxRows & ")")
                         End If
                     Catch ex As Exception
+                        Dim LgErr As New Log(Me.GetType.ToString & ": " & ex.Message)
                     End Try
                     DTT.MoveNextRow()
                 End While
@@ -183,6 +185,7 @@ Partial Public Class DBClass
 
         End Try
         Me.SetIgnoreLinkTableMaster(IgnoreLinkTableMaster_Salva)
+        Me.Validate = Validate_Salva
         LabelEstr_SetText(LabelCounter, "")
         Return tot
     End Function
@@ -362,6 +365,7 @@ Partial Public Class DBClass
                 ' The parent must expose SetListView. If it does not, loading stops here.
                 m.SetListView(DBCLASSMANAG)
             Catch ex As Exception
+                ListView1.Visible = True
                 Exit Sub
             End Try
 
