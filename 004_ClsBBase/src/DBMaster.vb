@@ -188,6 +188,7 @@ Partial Public Class DBMaster
             Dim err As New Errore
 
             err.ManagedInternalError("", Me.GetType.ToString, ErrInt.SaveDB, "Query failed : " & _QueryString & vbCrLf & vbCrLf & ex.Message)
+            If DS.Tables.Count = 0 Then DS.Tables.Add()
         End Try
 
         NewQS_Posiziona()
@@ -544,6 +545,7 @@ Partial Public Class DBMaster
     Private Sub ShowRowControlField()
 
         If DS.Tables(IT).Rows.Count < 1 Then Exit Sub
+        If DS.Tables(IT).Rows(IR).RowState = DataRowState.Deleted Then Exit Sub
         For Each FC As FieldControl In _FieldControls
 
             ShowRowControlField_SingleField(FC, DS.Tables(IT).Rows(IR).Item(FC.FieldName))
@@ -838,7 +840,7 @@ Partial Public Class DBMaster
             Dim RowMas, ColMas As Integer
             If Not ColPK Is Nothing Then
                 Select Case UBound(ColPK)
-                    Case 0 To 1
+                    Case Is < 0
                         ColPK = Nothing
                 End Select
             End If
@@ -1103,7 +1105,6 @@ Partial Public Class DBMaster
                             '      CANCELLAZIONE RECORD
                             ' ========================================================================
                             ArrayComandiSQL(UBound(ArrayComandiSQL)) = whereStrFLU
-                            DS.Tables(IT).Rows(RowMas - 1).RejectChanges()
 
                     End Select
                 End If
@@ -1354,7 +1355,7 @@ Partial Public Class DBMaster
             Dim rUPD As New DBReader(Nothing, _CN, "SELECT * FROM " & _TableName & " " & whereStrFLU, False, Nothing, True)
             If rUPD.Read Then
                 bTrovato = True
-                If rUPD.Read Then Return no_err_11
+                If rUPD.Read Then rUPD.Close() : rUPD = Nothing : Return no_err_11
             End If
             rUPD.Close() : rUPD = Nothing
 
@@ -1515,6 +1516,7 @@ Partial Public Class DBMaster
                             ' Ci sono stati errori dopo !
                             err.ManagedInternalError("", Me.GetType.ToString, ErrInt.SaveDB, MsgLocate, Nothing, False)
                         End If
+                        Throw New Exception(MsgLocate)
 
                     End If
                 End If
