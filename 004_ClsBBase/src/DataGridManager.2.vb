@@ -26,7 +26,7 @@ Partial Public Class DataGridManager
         '-->STAMPA CORPO TABELLA 
         PG.AddRow(TestataStr, Printer.TypeOfRow.Header)
         ' Indexed by visible column starting at 1; element 0 is not used.
-        Dim TotColo_Parz(100) As Double, TotColo_Totale(100) As Double
+        Dim TotColo_Parz(100) As Double, TotColo_Totale(100) As Double, TotColo_InizioRiga(100) As Double
         'TotColo_Parz : Totali parziali per colonna 
         'TotColo_Totale : Totali generali per colonna
         For I = 1 To 100
@@ -38,6 +38,7 @@ Partial Public Class DataGridManager
         MAX_righe = CalcolaMaxRighe()
         For RIGA = 0 To MAX_righe - 1
             TestataStr = " "
+            Array.Copy(TotColo_Parz, TotColo_InizioRiga, TotColo_Parz.Length)
             Dim FieldDG As FieldDataGrid = Nothing
             COLONNA = 0
             For Each FieldDG In Visible_FieldsDataGrid
@@ -105,9 +106,9 @@ Partial Public Class DataGridManager
                 If FieldName_ColoSubTotal = FN Then
                     If ValoreLastSubTotale <> SVal And ValoreLastSubTotale <> "???" Then
                         'STAMPA SUBTOTALE 
-                        Print_SubTotal(TotColo_Parz, PG)
+                        Print_SubTotal(TotColo_InizioRiga, PG)
                         For I = 1 To 100
-                            TotColo_Parz(I) = 0
+                            TotColo_Parz(I) = TotColo_Parz(I) - TotColo_InizioRiga(I)
                         Next
                     End If
                     ValoreLastSubTotale = SVal
@@ -218,7 +219,13 @@ Partial Public Class DataGridManager
                     StampaSubTotalecol = Conv(TotColo_Parziali(COLONNA), VariantType.String, "")
                 End If
                 SVALTOT = Conv(StampaSubTotalecol, VariantType.String, "")
-                Dim Tipo As String = _DBM.DS.Tables(_DBM.IT).Columns(FieldDG.FieldName).DataType.ToString()
+                Dim Tipo As String
+                Try
+                    Tipo = _DBM.DS.Tables(_DBM.IT).Columns(FieldDG.FieldName).DataType.ToString()
+                Catch Ex As Exception
+                    Tipo = "System.String"
+                    If TotColo_Parziali(COLONNA) > 0 Then Tipo = "System.Double"
+                End Try
                 Num_car_tot = FieldDG.Width
                 Select Case Tipo
                     Case "System.Single"
@@ -261,7 +268,7 @@ Partial Public Class DataGridManager
         Dim HD As String, HW As String
         Dim S As String = " "
         Try
-            For I = 0 To _DG.Columns.Count
+            For I = 0 To _DG.Columns.Count - 1
                 HD = _DG.Columns(I).Name 'Codice
                 HW = _DG.Columns(I).HeaderText 'Descrizione
                 Dim Num_car As Integer 'n° di caratteri presi dal datagrid
