@@ -24,7 +24,7 @@ Partial Public Class DataGridManager
 
         If ClsLink Is Nothing Then ClsLink = ClsDbClass
 
-        If Not ClsLink Is Nothing Then
+        If Not ClsLink Is Nothing AndAlso RIGA >= 0 Then
 
             Dim TMP As String = MasterTable
             ClsLink.CurrentTableDatails = TMP
