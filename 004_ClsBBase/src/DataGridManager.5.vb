@@ -3,13 +3,13 @@ Partial Public Class DataGridManager
     'LET DATAGRID GET / SET VALUE FROM / TO DB
     Public Function GetCellValue(Optional ByVal Row As Integer = -1, Optional ByVal Col As Integer = -1) As String
         ' -1 means the current cell. Any read error returns "".
-        If Row = -1 Then
-            Row = _DG.CurrentCell.RowIndex
-        End If
-        If Col = -1 Then
-            Col = _DG.CurrentCell.ColumnIndex
-        End If
         Try
+            If Row = -1 Then
+                Row = _DG.CurrentCell.RowIndex
+            End If
+            If Col = -1 Then
+                Col = _DG.CurrentCell.ColumnIndex
+            End If
             Return CStr(_DG.Rows(Row).Cells(Col).Value)
         Catch EG As Exception
             Return ""
