@@ -147,7 +147,13 @@ Partial Public Class DataGridManager
         End Try
 
         'RICARICA IL DATAGRID
-        VisuaGriglia()
+        Try
+            VisuaGriglia()
+        Catch
+            _DG.Visible = True
+            _DG.SelectionMode = Lock
+            Throw
+        End Try
         'RIPOSIZIONA ALTEZZA E LARGHEZZA POSIZIONE E COLONNE DEL DATAGRID 
         For I = 0 To UBound(lngH)
             Try
@@ -410,10 +416,12 @@ Partial Public Class DataGridManager
                 Dim CampoOrder As String
                 CampoOrder = TempStr
                 IndexFrom = InStr(UCase(CampoOrder), "COUNT(*)") 'SE TROVA QUESTA STRINGA LA ELIMINA
-                If IndexFrom > 0 Then
+                If IndexFrom > 2 Then
                     ' Drops COUNT(*), the two characters before it and everything after it: " A,
                     ' COUNT(*) AS ..." gives " A".
                     CampoOrder = Mid(CampoOrder, 1, IndexFrom - 3)
+                ElseIf IndexFrom > 0 Then
+                    CampoOrder = Mid(CampoOrder, InStr(IndexFrom, CampoOrder, ",") + 1)
                 End If
                 ' e.g. "SELECT DISTINCT  A, B FROM T ORDER BY  A, B". Any earlier ORDER BY is
                 ' replaced by the select list.
@@ -720,9 +728,9 @@ Partial Public Class DataGridManager
             Next
             'Tolgo l'ultima ", "
             StrQuery = StrQuery.Substring(0, StrQuery.Length - 2)
-            ' The search is case-sensitive. Text before "FROM" is dropped; with no "FROM" the
+            ' The search ignores case. Text before "FROM" is dropped; with no "FROM" the
             ' prefix is added, so "T1 JOIN T2 ON ..." becomes "FROM T1 JOIN T2 ON ...".
-            Dim PosFrom As Integer = InStr(sFrom, "FROM")
+            Dim PosFrom As Integer = InStr(UCase(sFrom), "FROM")
             If PosFrom > 0 Then
                 sFrom = Mid(sFrom, PosFrom)
             Else
@@ -1099,7 +1107,8 @@ Partial Public Class DataGridManager
                 Next
             Next
         Catch ex As Exception
-
+            Dim EJ As New Errore
+            EJ.ManagedInternalError("", Me.GetType.ToString, 99, ex.Message, Nothing, False)
         End Try
 
     End Sub
