@@ -101,6 +101,7 @@ Public Class DocRtfPdf
 
         Catch ex As Exception
             GBL_WORKING_MONITOR &= "      DocRtfPdf.New_Document Error " & ex.Message & vbCrLf
+            Throw
         End Try
     End Sub
     Public Sub New_Set_writer(ByVal DocType As TypeDoc, ByVal OS As System.IO.Stream)
@@ -163,7 +164,7 @@ Public Class DocRtfPdf
                         Case TypeDoc.Pdf : Page.Response.ContentType = "application/pdf"
                         Case TypeDoc.Rtf : Page.Response.ContentType = "application/rtf"
                     End Select
-                    Page.Response.BinaryWrite(MS.GetBuffer())
+                    Page.Response.BinaryWrite(MS.ToArray())
                     Page.Response.End()
                 End If
             End If
@@ -216,7 +217,7 @@ Public Class DocRtfPdf
 
         ' Fonts above 10 points push the baseline down by a stepped amount in cm. Size 16 adds 0.4
         ' cm (about 11 points) and size 28 or more adds 0.7 cm.
-        If FontSize > 10 Then
+        If FontSize > 10 AndAlso PosY <> -1 Then
             Dim wInc As Single = 0
             If FontSize >= 28 Then
                 wInc = wInc + 0.7
@@ -312,7 +313,7 @@ Public Class DocRtfPdf
             Dim wV As Integer = ConvHexToDec(Mid(wColor, 3, 2))
             Dim wG As Integer = ConvHexToDec(Mid(wColor, 5, 2))
             canvas.SetRGBColorStroke(wR, wV, wG)
-            canvas.SetRGBColorStrokeF(wR, wV, wG)
+            canvas.SetRGBColorStrokeF(wR / 255.0F, wV / 255.0F, wG / 255.0F)
             Dim wXX As Single = 0
             For wXX = wX1 To wX2
                 canvas.SetLineWidth(1)
@@ -374,7 +375,7 @@ Public Class DocRtfPdf
                     Dim wV As Integer = ConvHexToDec(Mid(wColor, 3, 2))
                     Dim wG As Integer = ConvHexToDec(Mid(wColor, 5, 2))
                     canvas.SetRGBColorStroke(wR, wV, wG)
-                    canvas.SetRGBColorStrokeF(wR, wV, wG)
+                    canvas.SetRGBColorStrokeF(wR / 255.0F, wV / 255.0F, wG / 255.0F)
                 End If
                 canvas.Stroke()
 
@@ -458,6 +459,7 @@ Public Class DocRtfPdf
             Case HeaderOrFooter.Footer
                 Documento.Footer = Hf
         End Select
+        AddHeaderFooter = True
 
 
     End Function
