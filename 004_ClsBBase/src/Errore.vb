@@ -149,9 +149,10 @@ Public Class Errore
                     Try
                         Dim httpWithVars As String = "Inform.aspx?ApplName=" & APPLICATION_NAME
                         httpWithVars = httpWithVars & "&err=" & ErrorInt.ToString
-                        httpWithVars = httpWithVars & "&msg=" & HttpContext.Current.Server.HtmlEncode(OutMsgErrStr)
-                        httpWithVars = HttpContext.Current.Server.HtmlEncode(httpWithVars)
-                        HttpContext.Current.Response.Redirect(httpWithVars)
+                        httpWithVars = httpWithVars & "&msg=" & HttpContext.Current.Server.UrlEncode(OutMsgErrStr)
+                        httpWithVars = HttpContext.Current.Server.UrlPathEncode(httpWithVars)
+                        HttpContext.Current.Response.Redirect(httpWithVars, False)
+                        HttpContext.Current.ApplicationInstance.CompleteRequest()
                     Catch
                     End Try
                 Else
@@ -356,7 +357,7 @@ Public Class Errore
                 If MyWebReqObj.UrlReferrer IsNot Nothing Then
                     StrAdditionalInfo += "Referer: " & MyWebReqObj.UrlReferrer.ToString + vbCrLf
                 End If
-                StrAdditionalInfo += "Browser: " & MyWebReqObj.UserAgent.ToString + vbCrLf
+                StrAdditionalInfo += "Browser: " & MyWebReqObj.UserAgent & vbCrLf
                 StrAdditionalInfo += "IP: " & MyWebReqObj.UserHostAddress.ToString + vbCrLf
 
                 ' In web requests the unhandled exception is taken from the server, not from the
