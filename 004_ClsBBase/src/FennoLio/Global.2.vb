@@ -191,7 +191,7 @@ Partial Public Module [Global]
     Private Sub BindControl_TextBox_CopyVarToControl(ByRef Variable As Object, ByRef Control As System.Windows.Forms.TextBox, Optional ByVal MaxLength As Integer = 0, Optional ByVal Param As String = "")
         Try
             Dim sVarType As String
-            sVarType = Variable.GetType.ToString
+            If Variable IsNot Nothing Then sVarType = Variable.GetType.ToString
             ' A MaxLength of 0 keeps the text box's existing limit.
             If MaxLength > 0 Then Control.MaxLength = MaxLength
             Control.Text = Conv(Variable, VariantType.String, "")
