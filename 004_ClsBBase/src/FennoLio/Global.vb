@@ -61,12 +61,12 @@ Partial Public Module [Global]
                         [Control].Text = TextTrovato
                         Dim i As Integer
                         ' Setting Text did not take, so items are scanned instead. Each item is
-                        ' upper-cased and cut to the length of TextTrovato, but TextTrovato is not
-                        ' upper-cased. There is no Exit For, so the last matching item wins: "AB"
+                        ' upper-cased and cut to the length of TextTrovato, and compared with the
+                        ' upper-cased TextTrovato. There is no Exit For, so the last matching item wins: "AB"
                         ' against "abc" and "ABD" picks "ABD".
                         If Conv([Control].Text, VariantType.String, "") <> Conv(TextTrovato, VariantType.String, "") Then
                             For i = 1 To .Items.Count
-                                If Mid(UCase(Conv(.Items(i - 1), VariantType.String, "")), 1, Len(TextTrovato)) = TextTrovato Then
+                                If Mid(UCase(Conv(.Items(i - 1), VariantType.String, "")), 1, Len(TextTrovato)) = UCase(TextTrovato) Then
                                     [Control].Text = .Items(i - 1)
                                 End If
                             Next
@@ -97,7 +97,7 @@ Partial Public Module [Global]
                         ' last match wins.
                         If Conv([Control].Text, VariantType.String, "") <> Conv(TextTrovato, VariantType.String, "") Then
                             For i = 1 To .Items.Count
-                                If Mid(UCase(Conv(.Items(i - 1), VariantType.String, "")), 1, Len(TextTrovato)) = TextTrovato Then
+                                If Mid(UCase(Conv(.Items(i - 1), VariantType.String, "")), 1, Len(TextTrovato)) = UCase(TextTrovato) Then
                                     [Control].Text = .Items(i - 1)
                                 End If
                             Next
@@ -280,7 +280,7 @@ Partial Public Module [Global]
                         If Conv(item.Value, VariantType.String, "") = Conv(v, VariantType.String, "") Then
                             item.Selected = True
                         Else
-                            If Mid(Conv(item.Value, VariantType.String, ""), 1, MaxLength) = Mid(Conv(v, VariantType.String, ""), 1, MaxLength) Then
+                            If MaxLength > 0 AndAlso Mid(Conv(item.Value, VariantType.String, ""), 1, MaxLength) = Mid(Conv(v, VariantType.String, ""), 1, MaxLength) Then
                                 item.Selected = True
                             Else : item.Selected = False
                             End If
