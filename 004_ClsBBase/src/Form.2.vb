@@ -288,10 +288,10 @@ Partial Public Module Form
                     End If
                 Case "ASP.Informazioni_ascx"
                     If Tipo = UserControl_Type.WEB_Informazioni Then
-                        ' The parent must be a Panel or the cast fails. The border is changed for
+                        ' Only a parent Panel gets its border changed. The border is changed for
                         ' every Informazioni control scanned, whether or not its ID matches.
-                        Dim MyCC As Panel = MyControl.Parent
-                        MyCC.BorderStyle = Web.UI.WebControls.BorderStyle.Outset
+                        Dim MyCC As Panel = TryCast(MyControl.Parent, Panel)
+                        If MyCC IsNot Nothing Then MyCC.BorderStyle = Web.UI.WebControls.BorderStyle.Outset
                         If MyControl.ID = ObjectName Then Return MyControl
                     End If
                 Case "ASP.CodDescr_ascx"
@@ -365,15 +365,17 @@ Partial Public Module Form
         With HttpContext.Current.Response
             ' OpenOrCreate creates an empty file if the name is missing. An empty file gives a
             ' zero-length buffer and an empty response.
+            Dim OwnStream As Boolean = S Is Nothing
             If S Is Nothing Then S = New FileStream(FileName, FileMode.OpenOrCreate)
-            ' The type is always taken from the last three characters, for example "report.pdf"
+            ' The type is taken from the file extension without the dot, for example "report.pdf"
             ' gives "pdf".
-            If ExtensionTypeStream = "" And FileName <> "" Then ExtensionTypeStream = Right(FileName, 3)
+            If ExtensionTypeStream = "" And FileName <> "" Then ExtensionTypeStream = Mid(Path.GetExtension(FileName), 2)
             .ClearHeaders()
             .ClearContent()
             .ContentType = WebGetContentType(ExtensionTypeStream)
             Dim buffer(S.Length - 1) As Byte
             S.Read(buffer, 0, S.Length)
+            If OwnStream Then S.Close()
             .BinaryWrite(buffer)
             ' End stops the request, so nothing from the page is sent after the file.
             .End()
@@ -387,11 +389,11 @@ Partial Public Module Form
             .ClearContent()
             .ContentType = WebGetContentType(Tipo)
             If OpenInNewWindow Then
-                Dim NF As String = GetCurrentServer.MapPath("~") & "STAMPA.PDF"
+                Dim NF As String = GetCurrentServer.MapPath("~") & Guid.NewGuid().ToString("N") & "STAMPA.PDF"
                 IO.IOWriteBinaryFile(NF, buffer, False)
                 ' The attachment disposition makes the browser download the content instead of
                 ' showing it inline.
-                .AppendHeader("Content-Disposition", "attachment;filename=" & NF)
+                .AppendHeader("Content-Disposition", "attachment;filename=" & "STAMPA.PDF")
                 IO.IOKill(NF, True, False)
             End If
             .BinaryWrite(buffer)
