@@ -12,7 +12,7 @@ Partial Public Module Form
     Public Function WebGetContentType(ByVal ExtensionTypeStream As String) As String
 
         Try
-            Select Case UCase(ExtensionTypeStream)
+            Select Case UCase(If(Left(ExtensionTypeStream, 1) = ".", Mid(ExtensionTypeStream, 2), ExtensionTypeStream))
                 Case "DOC", "RTF"
                     WebGetContentType = "application/msword"
                 Case "XLS"
@@ -34,7 +34,9 @@ Partial Public Module Form
                     ' A key without a "Content Type" value gives application/octet-stream; a
                     ' missing key makes OpenSubKey return Nothing, and the resulting exception
                     ' lands in the Catch.
-                    WebGetContentType = CStr(Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(KeyName).GetValue("Content Type", "application/octet-stream"))
+                    Using RegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(KeyName)
+                        WebGetContentType = CStr(RegKey.GetValue("Content Type", "application/octet-stream"))
+                    End Using
 
             End Select
             'Gestione SubSkey
