@@ -31,9 +31,9 @@ Partial Public Module Form
         End Try
 
         'WEB/WPF/WINFORM
-        sKEY = TABNAME & sWHERE
-        ' The key joins TABNAME and sWHERE, so the same table with another filter is loaded and
-        ' saved apart.
+        sKEY = TABNAME & sWHERE & "|" & TABFIELD & "|" & TABCODFIELD & "|" & MAXCAR
+        ' The key joins TABNAME, sWHERE, the fields and MAXCAR, so the same table with another
+        ' filter, fields or length limit is loaded and saved apart.
         Try
             If IsWebProject() Then
                 'WEB
@@ -128,9 +128,9 @@ Partial Public Module Form
             'carico prima l'array
             If InStr(TABFIELD, ";") > 0 Then
                 K = TABFIELD
-                ' With "NAME;CITY;ZIP" the query uses NAME, vFLD(1)="CITY" and vFLD(2)="ZIP", and
-                ' the shown text becomes "Rossi Milano 20100". Slot 0 is unused, so there is room
-                ' for 99 extra fields.
+                ' With "NAME;CITY;ZIP" TABFIELD becomes NAME, vFLD(1)="CITY" and vFLD(2)="ZIP", the
+                ' query reads all three, and the shown text becomes "Rossi Milano 20100". Slot 0 is
+                ' unused, so there is room for 99 extra fields.
                 TABFIELD = CampoMemoRigaColonna(K, 1, 1, ";")
                 For I = 1 To UBound(vFLD)
                     vFLD(I) = CampoMemoRigaColonna(K, 1, I + 1, ";")
@@ -182,7 +182,13 @@ Partial Public Module Form
                     'INDIVIDUO COSA CERCARE
                     'NEL CASO DI TABFIELD CON PIU' CAMPI SCONPONPENDO LA STRINGA
                     vTMP = TABFIELD
-                    If TABCODFIELD <> "" Then
+                    For I = 1 To UBound(vFLD)
+                        If vFLD(I) = "" Then
+                            Exit For
+                        End If
+                        vTMP = vTMP & ", " & vFLD(I)
+                    Next
+                    If TABCODFIELD <> "" And GROUPBY = False Then
                         vTMP = vTMP & ", " & TABCODFIELD
                     End If
 
@@ -195,9 +201,9 @@ Partial Public Module Form
 
                     End If
                     If GROUPBY = True Then
-                        ' Grouping selects only TABFIELD, so each text appears once and the code
+                        ' Grouping selects only the shown fields, so each text appears once and the code
                         ' column is not read.
-                        K = "select " & TABFIELD & " from " & TABNAME & " " & sWHERE & " group by " & TABFIELD & " "
+                        K = "select " & vTMP & " from " & TABNAME & " " & sWHERE & " group by " & vTMP & " "
                     End If
 
                     ' An empty ORDERBY sorts by the shown field.
@@ -214,6 +220,7 @@ Partial Public Module Form
                 End If
 
                 DB = New DBReader(Nothing, CN, K, LinkIsStoredProcedure, LinkStoredParameters, bTracciaErrori)
+                Try
 
                 Do While DB.Read
                     If Conv(DB.FieldValue(TABFIELD), VariantType.String, "") <> "" Then
@@ -232,14 +239,14 @@ Partial Public Module Form
                             TXT = Mid(TXT, 1, MAXCAR)
                         End If
                         VAL = TXT
-                        If TABCODFIELD <> "" And CMB_HasEmpty = True Then
+                        If TABCODFIELD <> "" And CMB_HasEmpty = True And GROUPBY = False Then
                             VAL = VAL + " {'" + Conv(DB.FieldValue(TABCODFIELD), VariantType.String, "") + "'}"
                         End If
 
                         Dim bAggiungi As Boolean = True
                         Dim CL As ListBox_FBItem
-                        ' Without a code field the shown text also serves as the value.
-                        If TABCODFIELD <> "" Then
+                        ' Without a code field, or when grouping, the shown text also serves as the value.
+                        If TABCODFIELD <> "" And GROUPBY = False Then
                             CL.Value = DB.FieldValue(TABCODFIELD)
                         Else
                             CL.Value = TXT
@@ -277,7 +284,9 @@ Partial Public Module Form
                     End If
 
                 Loop
+                Finally
                 DB.Close()
+                End Try
                 DB = Nothing
                 '*********************************
             Else
