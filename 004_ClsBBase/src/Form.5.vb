@@ -52,7 +52,7 @@ Partial Public Module Form
                 ' text begins with it; the loop keeps going, so the last match wins.
                 If Conv(CB.Text, VariantType.String) <> Conv(ORI, VariantType.String) Then
                     For i = 1 To tmpCB.Items.Count
-                        If Microsoft.VisualBasic.Mid(UCase(Conv(tmpCB.Items(i - 1), VariantType.String)), 1, Microsoft.VisualBasic.Len(ORI)) = ORI Then
+                        If Microsoft.VisualBasic.Mid(UCase(Conv(tmpCB.Items(i - 1), VariantType.String)), 1, Microsoft.VisualBasic.Len(ORI)) = UCase(ORI) Then
                             CB.Text = tmpCB.Items(i - 1)
                         End If
                     Next
@@ -321,12 +321,12 @@ Partial Public Module Form
         ' when no message is passed.
         If MsgRichConf = "" And Conv(CT.ID, VariantType.String).ToUpper = "BTNDEL" Then MsgRichConf = Traduci("Si vuole eliminare la registrazione ?")
         ' Encoded because the message goes inside a single-quoted JavaScript string.
-        MsgRichConf = HTML_MyEncode_ForJavaScript(MsgRichConf)
+        MsgRichConf = HTML_MyEncode_ForJavaScript(Traduci(MsgRichConf))
 
         If MsgRichConf <> "" Then
 
             If CT.ValidationGroup = "" Then
-                CT.Attributes.Add("onclick", "return confirm('" & Traduci(MsgRichConf) & "');")
+                CT.Attributes.Add("onclick", "return confirm('" & MsgRichConf & "');")
             Else
 
                 Dim AppoggioButton As System.Text.StringBuilder = New System.Text.StringBuilder()
@@ -337,7 +337,7 @@ Partial Public Module Form
                 AppoggioButton.Append("   return false;" & vbCrLf)
                 AppoggioButton.Append(" } " & vbCrLf)
                 AppoggioButton.Append(" else { " & vbCrLf)
-                AppoggioButton.Append("   return confirm('" & Traduci(MsgRichConf) & "');" & vbCrLf)
+                AppoggioButton.Append("   return confirm('" & MsgRichConf & "');" & vbCrLf)
                 AppoggioButton.Append(" } " & vbCrLf)
                 CT.Attributes.Add("onclick", AppoggioButton.ToString())
 
