@@ -73,7 +73,7 @@ Partial Public Module Form
       Case ""
       Case Else
         ' confirm returns false on Cancel, and returning it from onclick stops the postback.
-        CT.Attributes.Add("onclick", "return confirm('" & Traduci(MsgRichConf) & "');")
+        CT.Attributes.Add("onclick", "return confirm('" & HTML_MyEncode_ForJavaScript(Traduci(MsgRichConf)) & "');")
     End Select
   End Sub
 
@@ -96,7 +96,7 @@ Partial Public Module Form
     If MsgRichConf = "" And Conv(CT.ID).ToUpper = "BTNDEL" Then MsgRichConf = Traduci("Si vuole eliminare la registrazione ?")
     ' The message is encoded here because it is placed inside a single-quoted JavaScript string
     ' below.
-    MsgRichConf = HTML_MyEncode_ForJavaScript(MsgRichConf)
+    MsgRichConf = HTML_MyEncode_ForJavaScript(Traduci(MsgRichConf))
 
     Select Case MsgRichConf
       Case ""
@@ -104,7 +104,7 @@ Partial Public Module Form
         'Messaggio che deve essere simulato solo se sono stati superati i controlli
         'Prima si simula la validazione su tutto il form e poi si simula il messaggio richiesto
         If CT.ValidationGroup = "" Then
-          CT.Attributes.Add("onclick", "return confirm('" & Traduci(MsgRichConf) & "');")
+          CT.Attributes.Add("onclick", "return confirm('" & MsgRichConf & "');")
         Else
           S = New StringBuilder
           S.Append(" if(Page_ClientValidate() == false){" & vbCrLf)
@@ -112,7 +112,7 @@ Partial Public Module Form
           S.Append("   return false;" & vbCrLf)
           S.Append(" } " & vbCrLf)
           S.Append(" else { " & vbCrLf)
-          S.Append("   return confirm('" & Traduci(MsgRichConf) & "');" & vbCrLf)
+          S.Append("   return confirm('" & MsgRichConf & "');" & vbCrLf)
           S.Append(" } " & vbCrLf)
           CT.Attributes.Add("onclick", S.ToString)
         End If
@@ -220,7 +220,7 @@ Partial Public Module Form
         F.Log = FPU.Log
         FP.Remove(I)
         FP.Add(F)
-        Exit For
+        Exit Sub
       End If
     Next
     ' The entry added here always holds uppercase names.
@@ -328,7 +328,7 @@ Partial Public Module Form
 
 
         'NON CAPISCO PERCHE' IL 2° GIRO FUNZIONA SENZA CONSIDERARE ESATTAMENTE I VALORI DE STAR
-        If (IdxStar = 1 And UCase(F.FormName) = UCase(FormName)) Or (IdxStar = 2 And ON_STAR) Then 'La stessa form
+        If ((IdxStar = 1 And UCase(F.FormName) = UCase(FormName)) Or (IdxStar = 2 And ON_STAR)) And UCase(F.FormMod) = UCase(FormMod) Then 'La stessa form
           Select Case VerType
             Case FormPermit_Verify.AllowEnter
               AllowEnter = F.AllowEnter
