@@ -375,8 +375,8 @@ Partial Public Module Form
             '
             If Not Treeview1 Is Nothing Then
                 Dim aa As String = TestoMenu
-                TestoMenu = TestoMenu.Replace("&", "")
-                ParentTn = Treeview1.Nodes.Add(TestoMenu)
+                aa = aa.Replace("&", "")
+                ParentTn = Treeview1.Nodes.Add(aa)
                 Treeview1.BackColor = GBL_COLOR_PANELB
                 Treeview1.ForeColor = VENDOR_COLOR_FC
                 Treeview1.BorderStyle = BorderStyle.None
