@@ -106,11 +106,10 @@ Public Class FtpCommand
 			' Clearing the proxy makes the request connect directly, since uploads cannot go
 			' through an HTTP proxy.
 			ftpRequest.Proxy = Nothing
-			requestStream = ftpRequest.GetRequestStream()
-
 			' A missing file raises FileNotFoundException, which is an IOException and is
 			' caught below.
 			fileStream = File.Open(fileName, FileMode.Open)
+			requestStream = ftpRequest.GetRequestStream()
 			Dim buffer As Byte() = New Byte(1024) {}
 			While True
 				Dim bytesRead As Integer = fileStream.Read(buffer, 0, buffer.Length)
@@ -234,6 +233,9 @@ Public Class FtpCommand
 		Catch ex As IOException
 			ScriviErrore(ex)
 		Finally
+			If Not ftpResponse Is Nothing Then
+				ftpResponse.Close()
+			End If
 		End Try
 		Return Esito
 	End Function
@@ -248,6 +250,7 @@ Public Class FtpCommand
 		Dim O As New FtpCommand(Credentials.UserName, Credentials.Password)
 		Dim Lista As String = O.List(downloadUrl & DirName)
 		Dim NRow As Integer = NRigheCampoMemo(Lista)
+		If O.ftpResponse Is Nothing Then NRow = 0
 		' Every entry is removed first because RemoveDirectory only succeeds on an empty
 		' folder.
 		For k As Integer = 1 To NRow
@@ -288,6 +291,9 @@ Public Class FtpCommand
 		Catch ex As IOException
 			ScriviErrore(ex)
 		Finally
+			If Not ftpResponse Is Nothing Then
+				ftpResponse.Close()
+			End If
 		End Try
 		Return Esito
 	End Function
