@@ -44,7 +44,8 @@ Public Module GlobForm
             ' then blocks in MDIBase.ShowDialog. Later calls attach to the existing container and
             ' return right after Show.
             If MDIBase Is Nothing Then
-                MDIBase = New Object()
+                MDIBase = New System.Windows.Forms.Form()
+                MDIBase.IsMdiContainer = True
                 MDIBase.Text = APPLICATION_NAME
                 MustMax = True
             End If
@@ -612,7 +613,8 @@ Public Module GlobForm
             Next
 
             ' dirNode is added after its subfolders are filled. Files added below still show,
-            ' because the collection holds the node itself.
+            ' because the collection holds the node itself. With LoadOrigin False the files go
+            ' straight into iNodes.
             If LoadOrigin Then iNodes.Add(dirNode)
 
             'Carica i files
@@ -621,7 +623,7 @@ Public Module GlobForm
             For Each fi As System.IO.FileInfo In StartFiles
                 ite = fi.Name
                 Dim filenode As New TreeNode(ite)
-                dirNode.Nodes.Add(filenode)
+                If LoadOrigin Then dirNode.Nodes.Add(filenode) Else iNodes.Add(filenode)
             Next
 
 
@@ -641,8 +643,7 @@ Public Module GlobForm
     ''' <remarks></remarks>
     Function GetCheckedFilesFromTreeView(ByVal Path As String, ByVal iNodes As TreeNodeCollection, ByVal aList As ArrayList) As Boolean
 
-        ' The result is left in aList. No Return is executed, so the function value is always
-        ' False.
+        ' The result is left in aList. The function value is True once the nodes are walked.
         Dim iNode As TreeNode
 
         ' Every node is recursed, checked or not, so a checked file under an unchecked folder is
@@ -654,6 +655,7 @@ Public Module GlobForm
             If iNode.Checked = True Then aList.Add(curPath)
             GetCheckedFilesFromTreeView(curPath, iNode.Nodes, aList)
         Next
+        Return True
 
 
     End Function
