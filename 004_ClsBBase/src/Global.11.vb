@@ -51,6 +51,7 @@ Partial Public Module [Global]
         Catch ex As Exception
             Dim RicavaErrore As New Errore
             RicavaErrore.UnExpectedError(ErrInt.Comm_SMSNotSend, MsgOK, , True)
+            Return False
         End Try
         Return True
     End Function
@@ -81,7 +82,7 @@ Partial Public Module [Global]
             Err = SMSService.Send
             InvioSMSconMobyt = Err
         Catch ex As Exception
-            InvioSMSconMobyt = ""
+            InvioSMSconMobyt = "KO " & ex.Message
         End Try
     End Function
     '****************************************************************************
@@ -143,6 +144,7 @@ Partial Public Module [Global]
         Catch ex As Exception
             Dim RicavaErrore As New Errore
             RicavaErrore.UnExpectedError(ErrInt.Comm_MailNotSend, Traduci("Errore sulla funzione di invio fax"), , True)
+            Return False
         End Try
 
         Return True
@@ -236,9 +238,9 @@ Partial Public Module [Global]
             '
             ic.Append("SEQUENCE:0" & vbNewLine)
             ic.Append("STATUS:CONFIRMED" & vbNewLine)
-            ic.Append("SUMMARY:" & EventoInMemoria.TitoloEvento & vbNewLine)
-            ic.Append("DESCRIPTION:" & EventoInMemoria.DescrizioneEvento & vbNewLine)
-            ic.Append("LOCATION:" & EventoInMemoria.LuogoEvento & vbNewLine)
+            ic.Append("SUMMARY:" & If(EventoInMemoria.TitoloEvento, "").Replace("\", "\\").Replace(";", "\;").Replace(",", "\,").Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n") & vbNewLine)
+            ic.Append("DESCRIPTION:" & If(EventoInMemoria.DescrizioneEvento, "").Replace("\", "\\").Replace(";", "\;").Replace(",", "\,").Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n") & vbNewLine)
+            ic.Append("LOCATION:" & If(EventoInMemoria.LuogoEvento, "").Replace("\", "\\").Replace(";", "\;").Replace(",", "\,").Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n") & vbNewLine)
             ' A new UID on every call makes each send add new events in the receiving calendar
             ' rather than update earlier ones.
             ic.Append("UID:" & Guid.NewGuid.ToString & vbNewLine)
@@ -378,6 +380,7 @@ Partial Public Module [Global]
         Dim separatori() As String = {"", "mila", "milioni", "miliardi"}
         'Qualora l'importo fosse zero
         If importo = 0 Then Return unita(0)
+        importo = Math.Abs(importo)
         ' Otteniamo gli importi con due cifre decimali
         Dim importoStringa As String = importo.ToString("F2")
         ' Sostituiamo la virgola con il punto per sicurezza
@@ -428,7 +431,11 @@ Partial Public Module [Global]
                                 Dim parzialeDecine As Integer = decineUnita \ 10
                                 Dim parzialeUnita As Integer = decineUnita Mod 10
                                 ' Scriviamo quindi la decina
-                                parziale &= ventine(parzialeDecine - 2)
+                                If parzialeUnita = 1 Or parzialeUnita = 8 Then
+                                    parziale &= Left(ventine(parzialeDecine - 2), Len(ventine(parzialeDecine - 2)) - 1)
+                                Else
+                                    parziale &= ventine(parzialeDecine - 2)
+                                End If
                                 ' Controlliamo ora se vi sia anche una unità residua 
                                 If parzialeUnita > 0 Then
                                     parziale &= unita(parzialeUnita)
@@ -477,7 +484,11 @@ Partial Public Module [Global]
                     Else
                         Dim parzialeDecine As Integer = iParteDecimale \ 10
                         Dim parzialeUnita As Integer = iParteDecimale Mod 10
-                        risultato &= ventine(parzialeDecine - 2)
+                        If parzialeUnita = 1 Or parzialeUnita = 8 Then
+                            risultato &= Left(ventine(parzialeDecine - 2), Len(ventine(parzialeDecine - 2)) - 1)
+                        Else
+                            risultato &= ventine(parzialeDecine - 2)
+                        End If
                         If parzialeUnita > 0 Then
                             risultato &= unita(parzialeUnita)
                         End If
