@@ -563,7 +563,7 @@ Partial Public Module [Global]
                     End If
                 End If
 
-                If PosInit > 0 Then
+                If PosInit > 0 And i >= PosInit Then
                     If PosFin = 0 Then
                         If UCase(Mid(OriginalString, i, Len(StrBetweenEnd))) = UCase(StrBetweenEnd) Then
                             PosFin = i - 1
@@ -573,16 +573,16 @@ Partial Public Module [Global]
             Next
         Else
             For i = Len(OriginalString) To 1 Step -1
-                If PosInit = 0 Then
-                    If UCase(Mid(OriginalString, i, Len(StrBetweenInit))) = UCase(StrBetweenInit) Then
-                        PosInit = i + Len(StrBetweenInit)
+                If PosFin = 0 Then
+                    If UCase(Mid(OriginalString, i, Len(StrBetweenEnd))) = UCase(StrBetweenEnd) Then
+                        PosFin = i - 1
                     End If
                 End If
 
-                If PosInit > 0 Then
-                    If PosFin = 0 Then
-                        If UCase(Mid(OriginalString, i, Len(StrBetweenEnd))) = UCase(StrBetweenEnd) Then
-                            PosFin = i - 1
+                If PosFin > 0 And i + Len(StrBetweenInit) <= PosFin + 1 Then
+                    If PosInit = 0 Then
+                        If UCase(Mid(OriginalString, i, Len(StrBetweenInit))) = UCase(StrBetweenInit) Then
+                            PosInit = i + Len(StrBetweenInit)
                         End If
                     End If
                 End If
