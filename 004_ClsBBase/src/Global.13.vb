@@ -82,14 +82,14 @@ Partial Public Module [Global]
             Ema = CStr(Conv(CampoMemoRigaColonna(Lista1, 1, n, ";"), vbString, ""))
             If ControllaEmail(Ema) = False Then Ema = ""
             If Ema <> "" Then
-                ' When the result is still empty, the first valid address goes in without the PEC
-                ' check, even with bScartaIndPEC set.
+                ' When the result is still empty, the first valid address goes in, unless it is a
+                ' PEC address and bScartaIndPEC is set.
                 If MergeIndirizziEMail = "" Then
-                    MergeIndirizziEMail = Ema
+                    If Not (bScartaIndPEC AndAlso ControllaEmail_IsPEC(Ema)) Then MergeIndirizziEMail = Ema
                 Else
-                    ' The duplicate test is a substring search on the whole merged string, so an
-                    ' address contained inside one already present is also skipped.
-                    If InStr(MergeIndirizziEMail, Ema) > 0 Then
+                    ' The duplicate test compares whole addresses between ";" separators, so an
+                    ' address contained inside one already present is still added.
+                    If InStr(Replace(";" & MergeIndirizziEMail & ";", " ", ""), ";" & Ema & ";") > 0 Then
                         'do not insert same mail address
                     Else
                         If bScartaIndPEC Then
@@ -266,7 +266,7 @@ Partial Public Module [Global]
                 Return GlobalLanguage.Italian
             Case "F", "FRA", "FR", "FRANCAIS", "FRANÇAIS", "FRANCH"
                 Return GlobalLanguage.Franch
-            Case "D", "DEU", "DEUTSCH", "GERMAN"
+            Case "D", "DEU", "DE", "DEUTSCH", "GERMAN"
                 Return GlobalLanguage.German
             Case "S", "ESP", "SP", "ES", "ESPANOL", "ESPAÑOL", "SPANISH"
                 Return GlobalLanguage.Spanish
