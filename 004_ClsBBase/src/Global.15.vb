@@ -221,11 +221,15 @@ Partial Public Module [Global]
                     Dim RegSoftware64bis As Microsoft.Win32.RegistryKey
                     ' An empty machine name opens the local machine's hive; the subkey is opened
                     ' read-only.
-                    RegSoftware64bis = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, "").OpenSubKey(SubKey)
+                    Using RegBase As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, "")
+                        RegSoftware64bis = RegBase.OpenSubKey(SubKey)
+                        Using RegSoftware64bis
 
-                    ' DirectCast throws for a non-string value, leaving RegValue Nothing so the
-                    ' default is returned.
-                    RegValue = DirectCast(RegSoftware64bis.GetValue(OptionName, ""), String)
+                            ' DirectCast throws for a non-string value, leaving RegValue Nothing so the
+                            ' default is returned.
+                            RegValue = DirectCast(RegSoftware64bis.GetValue(OptionName, ""), String)
+                        End Using
+                    End Using
 
                 End If
             Catch ex2 As Exception
@@ -355,11 +359,13 @@ Partial Public Module [Global]
     ''' <param name="URI">costruisce una webrequest passando dei parametri</param>
     Public Function Http_GetURI(ByVal URI As String) As String
         Dim webReq As WebRequest = WebRequest.Create(URI)
-        Dim webRes As WebResponse = webReq.GetResponse()
-        Dim strRes As StreamReader = New StreamReader(webRes.GetResponseStream)
-        ' HTTP error statuses raise WebException from GetResponse instead of returning text; the
-        ' body is trimmed of surrounding whitespace.
-        Return strRes.ReadToEnd.Trim
+        Using webRes As WebResponse = webReq.GetResponse()
+            Using strRes As StreamReader = New StreamReader(webRes.GetResponseStream)
+                ' HTTP error statuses raise WebException from GetResponse instead of returning text; the
+                ' body is trimmed of surrounding whitespace.
+                Return strRes.ReadToEnd.Trim
+            End Using
+        End Using
     End Function
     ''' <summary>
     ''' Carica una pagina internet passando alcuni parametri
@@ -379,13 +385,15 @@ Partial Public Module [Global]
         ' The request stream must be closed before GetResponse sends the request.
         reqStream.Close()
 
-        Dim webRes As WebResponse = webReq.GetResponse()
-        If webRes Is Nothing Then
-            Return Nothing
-        End If
+        Using webRes As WebResponse = webReq.GetResponse()
+            If webRes Is Nothing Then
+                Return Nothing
+            End If
 
-        Dim strRes As StreamReader = New StreamReader(webRes.GetResponseStream)
-        Return strRes.ReadToEnd.Trim
+            Using strRes As StreamReader = New StreamReader(webRes.GetResponseStream)
+                Return strRes.ReadToEnd.Trim
+            End Using
+        End Using
     End Function
 
     ''' <summary>
@@ -408,13 +416,15 @@ Partial Public Module [Global]
         reqStream.Write(formData, 0, formData.Length)
         reqStream.Close()
 
-        Dim webRes As WebResponse = webReq.GetResponse()
-        If webRes Is Nothing Then
-            Return Nothing
-        End If
+        Using webRes As WebResponse = webReq.GetResponse()
+            If webRes Is Nothing Then
+                Return Nothing
+            End If
 
-        Dim strRes As StreamReader = New StreamReader(webRes.GetResponseStream)
-        Return strRes.ReadToEnd.Trim
+            Using strRes As StreamReader = New StreamReader(webRes.GetResponseStream)
+                Return strRes.ReadToEnd.Trim
+            End Using
+        End Using
     End Function
 
     ''' <summary>
@@ -458,7 +468,9 @@ Partial Public Module [Global]
     Public Function ConvFileToByteArray(ByVal NomeFile As String) As Byte()
         Dim FSFile As System.IO.FileStream
         FSFile = IO.IOGetStream(NomeFile, IOMode.Input, False)
-        Return ConvStreamToByteArray(FSFile)
+        Using FSFile
+            Return ConvStreamToByteArray(FSFile)
+        End Using
     End Function
     Public Function ConvMemoryStreamToByteArray(ByVal FS As MemoryStream) As Byte()
         Return FS.ToArray
@@ -655,11 +667,11 @@ Partial Public Module [Global]
 
         Try
 
-            ' Only the first table is written.
+            ' The first table is written unless TableName selects another.
             ii = 0
 
             If TableName <> "" Then
-                Conv(TableName, VariantType.Integer, "")
+                ii = If(Ds.Tables.Contains(TableName), Ds.Tables.IndexOf(TableName), CInt(Conv(TableName, VariantType.Integer, "")))
 
             End If
 
