@@ -481,7 +481,7 @@ Partial Module [Global]
             Dim whoisData As New StringBuilder()
             ' Whois uses TCP port 43: one query line is sent, then lines are read until the server
             ' closes the connection.
-            Dim tcpClinet As New TcpClient(whoisServer, 43)
+            Using tcpClinet As New TcpClient(whoisServer, 43)
             Dim netStream As NetworkStream = tcpClinet.GetStream()
             Dim bufStream As New BufferedStream(netStream)
             Dim sWriter As New StreamWriter(bufStream)
@@ -505,6 +505,7 @@ Partial Module [Global]
                 End If
             End If
             Return whoisData.ToString
+            End Using
         Catch ex As Exception
             Return ""
         End Try
@@ -578,8 +579,9 @@ Partial Module [Global]
             '* Tento il cambio AUTOMATICO DEL FORMATO delle immagini
             '* Importante per le immagini RohACADTD0001_1.jpg.gif (una specie di contenitore?)
             Dim ImmS As Image = Nothing
-            Dim memStream As New MemoryStream(ImmagineProdotto)
+            Using memStream As New MemoryStream(ImmagineProdotto)
             ImmS = Image.FromStream(memStream)
+            Using ImmS
             If OutCm Then
                 ' Dividing by 37.8 gives centimetres, e.g. 378 px becomes 10.0.
                 GetImageDimensionFromByteArray_Width = Arrotonda(((ImmS.Width / 37.8)), 0.1F, False)
@@ -589,6 +591,8 @@ Partial Module [Global]
                 GetImageDimensionFromByteArray_Height = Arrotonda(CDbl(ImmS.Height), 1.0F, False)
             End If
             Return True
+            End Using
+            End Using
         Catch ex As Exception
             Return False
         End Try
@@ -659,14 +663,15 @@ Partial Module [Global]
                         time_server = "time.nist.gov"
                 End Select
 
-                Dim tcpClientTime As New TcpClient
+                Using tcpClientTime As New TcpClient
                 tcpClientTime.SendTimeout = 2 * 1000
                 tcpClientTime.ReceiveTimeout = 2 * 1000
 
-                ' Port 13 is the daytime protocol. If the connection has not completed, EndConnect
-                ' throws, and the Catch moves on to the next server.
+                ' Port 13 is the daytime protocol. If the connection has not completed in two seconds,
+                ' a timeout is raised, and the Catch moves on to the next server.
                 Dim _asyncResult As IAsyncResult = tcpClientTime.BeginConnect(time_server, 13, Nothing, Nothing)
                 Dim success As Boolean = _asyncResult.AsyncWaitHandle.WaitOne(2 * 1000)
+                If Not success Then Throw New TimeoutException()
                 tcpClientTime.EndConnect(_asyncResult)
 
                 Dim reader As New StreamReader(tcpClientTime.GetStream())
@@ -707,6 +712,7 @@ Partial Module [Global]
 
                     End If
                 End If
+                End Using
             Catch ex As Exception
                 Dim Commento As String = ""
                 '* time server non available? Prova con un'altro
