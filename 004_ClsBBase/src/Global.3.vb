@@ -96,6 +96,8 @@ Partial Public Module [Global]
                 Arrotonda_GetValRound = 0.00000001
             Case 9
                 Arrotonda_GetValRound = 0.000000001
+            Case 0
+                Arrotonda_GetValRound = 1
             Case Else
                 Arrotonda_GetValRound = 0.0000000001
         End Select
