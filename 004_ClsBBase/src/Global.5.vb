@@ -139,7 +139,11 @@ Partial Public Module [Global]
             End Try
         Else
             HttpContext.Current.Session("DbConnectionString") = CONNSTR
-            HttpContext.Current.Session("GBLPERS_CULTURE") = HttpContext.Current.Request.UserLanguages(0)
+            If HttpContext.Current.Request.UserLanguages IsNot Nothing AndAlso HttpContext.Current.Request.UserLanguages.Length > 0 Then
+                HttpContext.Current.Session("GBLPERS_CULTURE") = HttpContext.Current.Request.UserLanguages(0)
+            Else
+                HttpContext.Current.Session("GBLPERS_CULTURE") = System.Globalization.CultureInfo.CurrentCulture.ToString
+            End If
         End If
 
 
@@ -149,13 +153,13 @@ Partial Public Module [Global]
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' PARTE DEDICATA ALLA GESTIONE DELL'UTENTE DI WINDOWS 
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+            GBLUSER_NAME = GetMyIdentity_UserName()
+
             Dim Myuid As System.Security.Principal.WindowsIdentity
             Myuid = System.Security.Principal.WindowsIdentity.GetCurrent()
             If IsWebProject() Then
                 Myuid = HttpContext.Current.User.Identity
             End If
-
-            GBLUSER_NAME = GetMyIdentity_UserName()
 
             ' GBLUSER_ADMIN is only ever cleared here, for guest accounts; it is never set to
             ' True.
@@ -316,7 +320,7 @@ Partial Public Module [Global]
                             ' sentinel 2/1/1900 is used.
                             DtaReturn = Value
                         Catch ex As Exception
-                            DtaReturn = CDate("02/01/1900")
+                            DtaReturn = #1/2/1900#
                         End Try
                         '*******************************************************************************************
                         '02 02 04 SE IL SEPARATORE PER LA FORMATTAZIONE DELLA DATA E' IL PUNTO , E' STATO IMPOSTATO IL SEPARATORE 
@@ -345,7 +349,7 @@ Partial Public Module [Global]
                                 End If
                             End If
                         Catch ex As Exception
-                            DtaReturn = CDate("03/01/1900")
+                            DtaReturn = #1/3/1900#
                         End Try
                         '**********************************************************************
                         'CONVERSIONE DELI VALORI PROVENIENTI DAL MOTORE SQL
@@ -367,7 +371,7 @@ Partial Public Module [Global]
                             End If
                         Catch ex As Exception
                             ' If that second attempt throws, the sentinel 4/1/1900 is returned.
-                            DtaReturn = CDate("04/01/1900")
+                            DtaReturn = #1/4/1900#
                         End Try
                         Return DtaReturn
                     Catch
@@ -468,7 +472,7 @@ Partial Public Module [Global]
             'Converto in una stringa
             Dim StringaNum As String = Conv(Value, VariantType.String)
             'Cerco la virgola decimale
-            Dim Pos As Integer = InStr(StringaNum, ",")
+            Dim Pos As Integer = InStr(StringaNum, CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             If Pos > 0 Then
                 'Cerco il primo range di 4 9 consecutivi o 4 0 consecutivi
                 Dim Pos2 As Integer = InStr(Pos, StringaNum, "9999")
