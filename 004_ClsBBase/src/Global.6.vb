@@ -85,7 +85,7 @@ Partial Public Module [Global]
         Dim Temp As String
 
         Temp = ""
-        For x = 0 To UBound(b) - 1
+        For x = 0 To UBound(b)
             Temp = Temp & StrConv(CStr(b(x)), VbStrConv.None)
         Next
         ConvByteArraySChr = Temp
@@ -100,7 +100,7 @@ Partial Public Module [Global]
         Dim ValN As Integer
 
         Temp = ""
-        For x = 0 To UBound(b) - 1
+        For x = 0 To UBound(b)
             ValN = CInt(StrConv(CStr(b(x)), VbStrConv.None))
             ' Bytes equal to 0 add no character, so padding nulls vanish from the result.
             If ValN > 0 Then
@@ -650,7 +650,7 @@ Partial Public Module [Global]
 
         Dim ApplicazioneDaEseguire As New Process
         ApplicazioneDaEseguire.StartInfo.FileName = strNomeFile
-        ApplicazioneDaEseguire.StartInfo.Verb = "Printto"
+        ApplicazioneDaEseguire.StartInfo.Verb = "Print"
         ApplicazioneDaEseguire.StartInfo.UseShellExecute = True
 
         ApplicazioneDaEseguire.Start()
@@ -665,6 +665,7 @@ Partial Public Module [Global]
             ApplicazioneDaEseguire.Kill()
         End If
 
+        ApplicazioneDaEseguire.Dispose()
         Return True
     End Function
     '
