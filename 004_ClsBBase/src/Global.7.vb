@@ -112,7 +112,7 @@ Partial Public Module [Global]
             Dim MyUrl As String = "https://translate.googleapis.com/translate_a/single?client=gtx&sl="
             MyUrl &= SourceLang
             MyUrl &= "&tl=" & TargetLang
-            MyUrl &= "&dt=t&q=" & Text2Translate
+            MyUrl &= "&dt=t&q=" & Uri.EscapeDataString(Text2Translate)
             Dim WC As New WebClient
             WC.Headers.Add("user-agent", "Mozilla/5.0 (Windows NT 6.1) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/41.0.2228.0 Safari/537.36")
             ' The temporary file has a fixed name, so concurrent calls share it.
@@ -177,6 +177,7 @@ Partial Public Module [Global]
                 ' "Rif.Int." before "Rif.", "Fatt.Cl." before "Fatt.", "Provv." before "Prov.".
                 MyVal = MyVal.Replace("Num.", "Numero ")
                 MyVal = MyVal.Replace("Ult.", "Ultima ")
+                MyVal = MyVal.Replace("Cod.Mag.", "Codice Magazzino ")
                 MyVal = MyVal.Replace("Cod.", "Codice ")
                 MyVal = MyVal.Replace("Descr.", "Descrizione ")
                 MyVal = MyVal.Replace("Rif.Int.", "ID ")
@@ -263,8 +264,8 @@ Partial Public Module [Global]
         ' Any exception ends the loop and returns the sum of the digits read so far.
         Try
             Dim i As Integer = 0
-            Dim lngPower As Integer = 1
-            Dim operazione As Integer = 0
+            Dim lngPower As Long = 1
+            Dim operazione As Long = 0
             ' Digits are read from the right, each weighted by a power of 16, so "1F" gives 15 +
             ' 1*16 = 31. Only upper-case A-F are matched here.
             For i = Len(HexValue) To 1 Step -1
