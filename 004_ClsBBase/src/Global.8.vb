@@ -113,7 +113,7 @@ Partial Public Module [Global]
                                         S_TelMobile &= SCar
                                         ' Drops a leading "+39". For example, "+39 02 1234567"
                                         ' becomes "021234567" after spaces are removed.
-                                        If S_TelMobile = "+39" Then S_TelMobile = ""
+                                        If Trim(S_TelMobile) = "+39" Then S_TelMobile = ""
                                     Case Else
                                         Exit Do
                                 End Select
@@ -131,7 +131,7 @@ Partial Public Module [Global]
                                 Select Case SCar
                                     Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", " ", "+", "-", "/"
                                         S_Fax &= SCar
-                                        If S_Fax = "+39" Then S_Fax = ""
+                                        If Trim(S_Fax) = "+39" Then S_Fax = ""
                                     Case Else
                                         Exit Do
                                 End Select
@@ -398,7 +398,7 @@ Partial Public Module [Global]
         Try
 
             ' A failed connect or read lands in the Catch, and the function returns "".
-            Dim objTcpClient As New System.Net.Sockets.TcpClient(strHost, ServerPort)
+            Using objTcpClient As New System.Net.Sockets.TcpClient(strHost, ServerPort)
 
             Dim strNewLine As String = vbCrLf
             Dim strResponse As String
@@ -444,6 +444,7 @@ Partial Public Module [Global]
             bytSend = ConvSByteArray("QUIT" & strNewLine)
             objTcpStream.Write(bytSend, 0, bytSend.Length)
             objTcpClient.Close()
+            End Using
 
         Catch ex As Exception
             Dim a As String = ""
