@@ -99,6 +99,9 @@ Partial Module [Global]
         'Entro una stringa contenente un codice e 
         'torno TRUE o FALSE se l'ultimo carattere è il CIN corretto
 
+        If Len(Cod) = 0 Then
+            Return False
+        End If
         If ControllaMyCod_GetCIN(Mid(Cod, 1, Len(Cod) - 1)) = Right(Cod, 1) Then
             ControllaMyCod = True
         Else
@@ -302,9 +305,11 @@ Partial Module [Global]
         Dim RetMsg As String = Msg
         RetMsg = RetMsg.Replace(" ", "%20")
         RetMsg = RetMsg.Replace(vbCrLf, "%0d%0a")
-        ' Only spaces, CRLF pairs and "%%" are rewritten. A lone "%", "&" or "=" passes through
-        ' unchanged.
+        ' Spaces, CRLF pairs, "%%", "&" and "=" are rewritten. A lone "%" passes through
+        ' unchanged, so a body encoded once by the caller comes out the same when encoded again.
         RetMsg = RetMsg.Replace("%%", "%25")
+        RetMsg = RetMsg.Replace("&", "%26")
+        RetMsg = RetMsg.Replace("=", "%3D")
         Return RetMsg
 
     End Function
@@ -322,9 +327,10 @@ Partial Module [Global]
         '<br> -- Serve a mandare a basso riga su un campo HTML
 
         Dim RetMsg As String = Msg
-        ' Only CRLF pairs and single quotes are changed, so the result suits a single-quoted
-        ' literal.
+        ' Only line breaks and single quotes are changed, so the result suits a single-quoted
+        ' literal. Backslashes pass through, as callers put in escapes such as \n.
         RetMsg = RetMsg.Replace(vbCrLf, "\n")
+        RetMsg = RetMsg.Replace(vbLf, "\n")
         RetMsg = RetMsg.Replace("'", "\'") 'DEVI METTERE \ perchè ' è un caratteretto di inizio e fine stringa
         Return RetMsg
 
@@ -478,10 +484,10 @@ Partial Module [Global]
         ' Element 0 is reserved for the log.
         Dim Messaggiorit(0) As String
 
+        Dim client As New System.Net.Sockets.TcpClient
         Try
             Dim NS As System.Net.Sockets.NetworkStream = Nothing
             Dim Risposta As String
-            Dim client As New System.Net.Sockets.TcpClient
             Dim c As String()
             Dim Numero As String
             Dim i As Integer
@@ -509,6 +515,8 @@ Partial Module [Global]
                 Ritorno = Ritorno & Risposta & vbCrLf
                 Risposta = ReadMail_SendCommand(client, NS, "QUIT" & vbCrLf)
                 client.Close()
+                Messaggiorit(0) = Conv(Ritorno, VariantType.String, "")
+                Return Messaggiorit
             Else
                 Ritorno = Ritorno & "Utente correttamente collegato" & vbCrLf & vbCrLf
             End If
@@ -552,6 +560,9 @@ Partial Module [Global]
             client.Close()
 
         Catch ex As Exception
+            Ritorno = Ritorno & "Si è verificato un errore!" & vbCrLf & ex.Message & vbCrLf
+        Finally
+            client.Close()
         End Try
         ' This sits after the Try, so the log is returned even when an exception cuts the session
         ' short.
