@@ -1471,7 +1471,7 @@ Public Module GlobalF35
                 sender.Text = S2
                 ' The caret moves back by one on the assumption that the key just typed was the
                 ' only character removed.
-                sender.Select(position - 1, 0)
+                sender.Select(Math.Max(0, position - 1), 0)
             End If
         End If
     End Sub
@@ -1631,7 +1631,7 @@ Public Module GlobalF35
                                 Dim Err As String = ""
                             End Try
                         Next
-                        AGGIUNTO = False
+                        If Level = 1 Then AGGIUNTO = False
                     End If
 
                     Dim TextBlock As New TextBlock()
@@ -1680,7 +1680,7 @@ Public Module GlobalF35
             Next
 
             ' This covers the case the loop's own closing step missed, such as a final entry
-            ' skipped as NotAllowed. It runs only if a MENU was opened since the last level drop.
+            ' skipped as NotAllowed. It runs only if a MENU was opened since the last drop to level 1.
             If AGGIUNTO Then
                 If LastLevel > 1 Then
                     Dim LVP As Integer
@@ -2010,6 +2010,9 @@ Public Module GlobalF35
 
         Dim fileCount As Integer = 0
         Dim file As Integer = 0
+        Dim sourceReader As iTextSharp.text.pdf.PdfReader = Nothing
+        Dim doc As iTextSharp.text.Document = Nothing
+        Dim outStream As System.IO.FileStream = Nothing
 
         Try
             fileCount = pdfFiles.Length
@@ -2017,16 +2020,17 @@ Public Module GlobalF35
             If (fileCount > 1) Then ' There are at least 2 files to merge.
                 ' Create the reader for the first file.
                 Dim fileName As String = pdfFiles(file)
-                Dim sourceReader As iTextSharp.text.pdf.PdfReader = New iTextSharp.text.pdf.PdfReader(fileName)
+                sourceReader = New iTextSharp.text.pdf.PdfReader(fileName)
                 Dim pageCountingSourceFile As Integer = sourceReader.NumberOfPages
 
                 ' Create a document (size of 1st page of 1st file is document size).
-                Dim doc As iTextSharp.text.Document = New iTextSharp.text.Document( _
+                doc = New iTextSharp.text.Document( _
                     sourceReader.GetPageSizeWithRotation(1), 18.0F, 18.0F, 18.0F, 18.0F)
 
                 ' Create a writer (to write the document to disk).
+                outStream = New System.IO.FileStream(outputFileName, System.IO.FileMode.Create)
                 Dim pdfWriter As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance( _
-                    doc, New System.IO.FileStream(outputFileName, System.IO.FileMode.Create))
+                    doc, outStream)
 
                 ' Open the document.
                 doc.Open()
@@ -2078,6 +2082,9 @@ Public Module GlobalF35
                         fileName = pdfFiles(file)
                         ' The next reader is opened only after the current file's pages are all
                         ' written; the inner loop reads sourceReader throughout.
+                        pdfWriter.FreeReader(sourceReader)
+                        sourceReader.Close()
+                        sourceReader = Nothing
                         sourceReader = New iTextSharp.text.pdf.PdfReader(fileName)
                         pageCountingSourceFile = sourceReader.NumberOfPages
                     End If
@@ -2090,6 +2097,15 @@ Public Module GlobalF35
             End If
         Catch ex As Exception
             Return False
+        Finally
+            If doc IsNot Nothing AndAlso doc.IsOpen() Then
+                Try
+                    doc.Close()
+                Catch ex As Exception
+                End Try
+            End If
+            If sourceReader IsNot Nothing Then sourceReader.Close()
+            If outStream IsNot Nothing Then outStream.Close()
         End Try
         Return Ritorno
     End Function
