@@ -2,6 +2,7 @@ Imports System.Drawing
 Imports System.Drawing.Imaging
 
 Public Module Grafica
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As System.IntPtr) As Boolean
     ' ==================================================================================================================
     '   NOME:           Image_Compression
     '   DESCRIZIONE:    Comprime, ridimensiona (e converte se fornito nome di output) un'immagine
@@ -41,6 +42,7 @@ Public Module Grafica
         ' apre immagine
         Dim mySourceBm As System.Drawing.Bitmap = Nothing
         Dim mySourceImage As System.Drawing.Image = Nothing
+        Dim myInputStream As System.IO.FileStream = Nothing
         Try
             ' Without a resize, the Bitmap is built straight from the file path, and GDI+ keeps
             ' the file open until the bitmap is disposed.
@@ -49,10 +51,9 @@ Public Module Grafica
             Else
                 If IO.IOExist(FileInput) Then
                     StreamInput = IO.IOGetStream(FileInput, IOMode.Input, False)
+                    myInputStream = StreamInput
 
                     mySourceImage = System.Drawing.Image.FromStream(StreamInput)
-
-                    StreamInput.Close()
                 Else
                     ' When FileInput does not exist, StreamInput must be an open image stream. If
                     ' it is Nothing, FromStream throws and 101 is returned.
@@ -69,6 +70,7 @@ Public Module Grafica
                 End If
             End If
         Catch
+            If Not myInputStream Is Nothing Then myInputStream.Close()
             Return 101
         End Try
 
@@ -105,20 +107,21 @@ Public Module Grafica
             ' output su stream se richiesto
             If Not IsNothing(StreamOutput) Then
                 ' The stream is written only when the caller passes a non-Nothing StreamOutput.
-                ' That object is replaced by a new stream opened on the fixed file
-                ' APPLICATION_PATH\TEMP, which every call overwrites.
-                Dim StreamFile As String = APPLICATION_PATH & "\TEMP"
+                ' That object is replaced by a new stream opened on a temporary file under
+                ' APPLICATION_PATH, unique to this call and deleted when the stream is closed.
+                Dim StreamFile As String = APPLICATION_PATH & "\TEMP" & System.Guid.NewGuid().ToString("N")
                 IO.IOKill(StreamFile, True, False)
                 mySourceBm.Save(StreamFile, cmpEncoders, cmpParam)
-                StreamOutput = IO.IOGetStream(StreamFile, IOMode.Input, False)
+                StreamOutput = New System.IO.FileStream(StreamFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read, 4096, System.IO.FileOptions.DeleteOnClose)
             End If
-
-            If Not mySourceBm Is Nothing Then mySourceBm.Dispose()
-            If Not mySourceImage Is Nothing Then mySourceImage.Dispose()
 
             Image_Compression = 0
         Catch
             Return 102
+        Finally
+            If Not mySourceBm Is Nothing Then mySourceBm.Dispose()
+            If Not mySourceImage Is Nothing Then mySourceImage.Dispose()
+            If Not myInputStream Is Nothing Then myInputStream.Close()
         End Try
     End Function
     ' ==================================================================================================================
@@ -138,11 +141,14 @@ Public Module Grafica
         myImage = New Bitmap(FileImageInput)
         Dim myIcon As New System.IntPtr
         myIcon = myImage.GetHicon
+        myImage.Dispose()
         Dim newIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(myIcon)
         Dim fs As New System.IO.FileStream(FileIconOutput, System.IO.FileMode.Create)
         newIcon.Save(fs)
         fs.Flush()
         fs.Close()
+        newIcon.Dispose()
+        DestroyIcon(myIcon)
     End Function
 
 
