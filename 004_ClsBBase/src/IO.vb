@@ -150,6 +150,7 @@ Re_Igs:
             Try
                 oXML = x.Deserialize(oS)
             Catch ecc As Exception
+                oS.Close()
                 Dim sMsgerr1 As String = "Global.XMLDeserialize : Fallita Deserialize " & FileName
                 '**********************************
                 Dim oErrore As New Errore
@@ -175,15 +176,17 @@ Re_Igs:
             oXML = XMLConfSet_Array
         End If
         '********************
+        Dim oS As FileStream = Nothing
         Try
             ' Output mode truncates the file and creates the folder if needed.
-            Dim oS As FileStream = IOGetStream(FileName, IOMode.Output)
+            oS = IOGetStream(FileName, IOMode.Output)
             If oS Is Nothing Then Exit Sub
             '************
             Dim y As New System.Xml.Serialization.XmlSerializer(oXML.GetType)
             y.Serialize(oS, oXML)
             oS.Close()
         Catch ex As Exception
+            If oS IsNot Nothing Then oS.Close()
             ' Failure is both logged and shown to the user.
             Dim sMsgerr2 As String = "Impostazioni non salvate. Verificare i permessi di scrittura su " & FileName
             '**********************************
@@ -291,7 +294,7 @@ Re_Igs:
                     Else
                         Dim sMsg As String
                         sMsg = Traduci("Stanno per essere eliminati i files") & " " & FileName & vbCrLf
-                        If SpostaNelCestino Then
+                        If Not SpostaNelCestino Then
                             sMsg = sMsg & Traduci("Dopo la cancellazione non saranno disponibili neppure nel Cestino di Windows") & vbCrLf
                         End If
                         sMsg = sMsg & Traduci("Si vuole procedere ?") & vbCrLf
@@ -369,7 +372,7 @@ Re_Igs:
         Do
             If Nome = "" Then Exit Do
             '*******
-            nuovofile = Folder & "\" & Nome & vbCrLf
+            nuovofile = Folder & "\" & Nome
             If ElencoFile IsNot Nothing Then
                 Dim vbound As Integer = UBound(ElencoFile) + 1
                 ReDim Preserve ElencoFile(vbound)
@@ -510,11 +513,14 @@ Re_Igs:
             Dim oBinwrite As New BinaryWriter(oImage)
             Do
                 Try
-                    ' Any exception from ReadByte ends the copy, the end of the stream included.
+                    ' The end of the stream ends the copy; other errors close the file and fail it.
                     Dim inByte As Byte = oBinRead.ReadByte
                     oBinwrite.Write(inByte)
-                Catch ecc As Exception
+                Catch ecc As EndOfStreamException
                     Exit Do
+                Catch
+                    oBinwrite.Close()
+                    Throw
                 End Try
             Loop
             '*****************
@@ -651,13 +657,13 @@ Re_Igs:
             IOFileCopy(FileName, FileNameSave)
         End If
         '*****************
+        Dim bw As BinaryWriter = Nothing
         Try
             Dim x, y As Long
             Dim Stringa1(2) As String
             Stringa1(0) = "[oledb]"
             Stringa1(1) = "; Everything after this line is an OLE DB initstring"
             Stringa1(2) = ConnectionString
-            Dim bw As BinaryWriter
             bw = New BinaryWriter(File.Open(FileName, FileMode.Create))
             '  Writing to file
             Dim UnicodeSpec0, UnicodeSpec1(0), UnicodeSpec2(0), UnicodeSpec3(0), UnicodeSpec4(0) As Byte
@@ -687,6 +693,7 @@ Re_Igs:
             Next
             bw.Close()
         Catch
+            If bw IsNot Nothing Then bw.Close()
             If IOExist(FileNameSave) = True Then
                 IOFileCopy(FileNameSave, FileName)
             End If
@@ -715,7 +722,7 @@ Re_Igs:
     End Function
     Public Function IOWriteTextFile(ByVal FileName As String, ByVal Arr As ArrayList, Optional ByVal bAPPEND As Boolean = False, Optional ByVal CreateFileOnBrowser As Boolean = False) As Integer
         Dim V1() As String = ConvArrayList2Array(Arr)
-        IOWriteTextFile(FileName, V1, bAPPEND, CreateFileOnBrowser)
+        Return IOWriteTextFile(FileName, V1, bAPPEND, CreateFileOnBrowser)
     End Function
     Public Function IOWriteTextFile(ByVal FileName As String, ByVal Arr() As String, Optional ByVal bAPPEND As Boolean = False, Optional ByVal CreateFileOnBrowser As Boolean = False) As Integer
         Try
@@ -1035,7 +1042,7 @@ Re_Igs:
                     Dim filesystem As System.IO.FileSystemInfo
                     Dim filesystems() As System.IO.FileSystemInfo = odi.GetFileSystemInfos(Pattern)
                     For Each filesystem In filesystems
-                        If filesystem.Attributes <> System.IO.FileAttributes.Directory Then
+                        If (filesystem.Attributes And System.IO.FileAttributes.Directory) <> System.IO.FileAttributes.Directory Then
                             ReDim Preserve Lista(cnt)
                             Lista(cnt) = filesystem.FullName
                             cnt = cnt + 1
@@ -1335,7 +1342,7 @@ Re_Igs:
         Dim contentType As String = "application/octet-stream"
         ' The content type is read from the registry entry for the extension, with octet-stream
         ' when none is found.
-        If reg IsNot Nothing Then contentType = reg.GetValue("Content Type", "application/octet-stream")
+        If reg IsNot Nothing Then contentType = reg.GetValue("Content Type", "application/octet-stream") : reg.Close()
         Response.ContentType = contentType
         If AsAttachment Then
             Response.AppendHeader("Content-Disposition", String.Format("Attachment; filename=""{0}""", file.Name))
