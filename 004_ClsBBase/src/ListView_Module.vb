@@ -43,6 +43,8 @@ Public Class ListView_Module
             oXML.CreateColumn("Length", Type.GetType("System.Int16"))
         Catch ex As Exception
             Buff = ""
+            Dim ErC As New Errore
+            ErC.ManagedInternalError("", Me.GetType.ToString, 1, "Impossibile caricare il file " & FileName & vbCrLf & vbCrLf & ex.Message)
         End Try
 
     End Sub
