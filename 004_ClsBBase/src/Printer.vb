@@ -281,8 +281,8 @@ Public Class Printer
         Call AddImage(FileName, X, Y, X_End, Y_End, Percent)
     End Sub
     Public Sub AddImage(ByVal FileName As String, ByVal X As Single, ByVal Y As Single, Optional ByVal X_End As Single = 0, Optional ByVal Y_End As Single = 0, Optional ByVal Percent As Single = 100)
-        ' The empty text entry queued first draws nothing but takes one slot of the per-page
-        ' element limit; AddImageFromByteArray, AddLine and AddRect do the same.
+        ' The empty text entry queued first draws nothing; AddImageFromByteArray, AddLine and
+        ' AddRect queue one too.
         Call AddText("", 0, 0)
         FileName = IO_GetFileName_AppPath(FileName)
         Call AddText(Me.PrefissoImage & FileName, X, Y, X_End, Y_End, , Percent)
@@ -437,7 +437,7 @@ Public Class Printer
         If Not Pre_View Is Nothing Then
             ' ASK prompts only outside web projects; there the APPLICATION_PRINTPREVIEW default
             ' stays. Any other value is taken as a Boolean.
-            If Pre_View = "ASK" Then
+            If TypeOf Pre_View Is String AndAlso CStr(Pre_View) = "ASK" Then
                 If IsWebProject() = False Then
                     If Wpf_MessageBox(Traduci("Visualizzare l'anteprima ?", GlobalLanguage.Unknown, True, True, False), "Selezione Stampa", MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question, CType(256, System.Windows.MessageBoxResult), False, False) = DialogResult.Yes Then
                         M_Preview = True
@@ -480,6 +480,9 @@ Public Class Printer
                     M_ppvd.WindowState = FormWindowState.Maximized
                     Dim l As Graphics
                     l = M_ppvd.CreateGraphics
+                    l.Dispose()
+                    M_ppvd.Dispose()
+                    PrintOk = False
                 Else
                     Dim M_ppvd As PrintPreviewDialog = New PrintPreviewDialog()
                     M_ppvd.Document = Me._PDoc
@@ -488,6 +491,8 @@ Public Class Printer
                     M_ppvd.ShowDialog()
                     Dim l As Graphics
                     l = M_ppvd.CreateGraphics
+                    l.Dispose()
+                    M_ppvd.Dispose()
                 End If
             Else
                 GBL_WORKING_MONITOR = GBL_WORKING_MONITOR & "    Printer.PrintDoc Print is not a prewiew. Asking Printer (If WebService you must Set the printer as PDF)" & vbCrLf
@@ -531,11 +536,13 @@ Public Class Printer
         GBL_WORKING_MONITOR = GBL_WORKING_MONITOR & "    Printer._PDoc_Printpage Adding a page" & vbCrLf
 
         If Me.TypeOfPrint = TypePrint.Text Then
-            ' Only text mode restarts numbering, and only when a pass begins, so a preview
-            ' followed by a print both number from 1.
+            ' Numbering restarts only when a pass begins, so a preview followed by a print
+            ' both number from 1.
             If Me.w_ContRows = 0 Then
                 PageNumber = 0
             End If
+        ElseIf Me.w_ContRows = 0 Then
+            PageNumber = 0
         End If
         PageNumber += 1
 
@@ -672,7 +679,8 @@ Public Class Printer
                 'PRINT Body
                 Me.w_ContRows += 1
                 ' The counter is advanced before the check, so when rows run out it ends one past
-                ' Count; the end-of-document test after drawing relies on that.
+                ' Count; the end-of-document test after drawing treats that, or Count itself, as
+                ' the end.
                 If Me.w_ContRows > Me.wc_Rows.Count Then
                     Exit Do
                 End If
@@ -693,12 +701,11 @@ Public Class Printer
             Loop
         Else
             'GRAPH
-            Do While lineCount < yPos
+            Do
                 'Ricavo riga da stampare
                 Me.w_ContRows += 1
-                ' Here lineCount counts queued elements, not lines. Every element fills one of the
-                ' yPos slots, including the empty entries the Add methods queue, so a page ends
-                ' after yPos elements wherever they are placed, and the rest go to the next page.
+                ' Here lineCount counts queued elements, not lines. A page ends only at a page
+                ' break or when the entries run out, however many elements it holds.
                 If Me.w_ContRows > Me.wc_GraphRows.Count Then
                     Exit Do
                 End If
@@ -745,16 +752,21 @@ Public Class Printer
                     ElseIf Left(GPr.Text, Len(Me.PrefissoImage)) = Me.PrefissoImage Then
                         Dim M_File As String = Mid(GPr.Text, Len(Me.PrefissoImage) + 1)
                         ' A missing image file is skipped without a message. With no end point the
-                        ' image keeps its own size; otherwise it is stretched to the box between
-                        ' the two corners.
+                        ' image keeps its own size scaled by the stored percent; otherwise it is
+                        ' stretched to the box between the two corners.
                         If Not (IOExist(M_File) = False) Then
                             Dim l_Source As System.Drawing.Image
                             l_Source = System.Drawing.Image.FromFile(M_File)
                             If GPr.X_End = 0 And GPr.Y_End = 0 Then
-                                e.Graphics.DrawImage(l_Source, GPr.X * 10, GPr.Y * 10)
+                                If GPr.FontSize > 0 And GPr.FontSize <> 100 Then
+                                    e.Graphics.DrawImage(l_Source, GPr.X * 10, GPr.Y * 10, CSng(l_Source.Width / l_Source.HorizontalResolution * 25.4 * GPr.FontSize / 100), CSng(l_Source.Height / l_Source.VerticalResolution * 25.4 * GPr.FontSize / 100))
+                                Else
+                                    e.Graphics.DrawImage(l_Source, GPr.X * 10, GPr.Y * 10)
+                                End If
                             Else
                                 e.Graphics.DrawImage(l_Source, GPr.X * 10, GPr.Y * 10, (GPr.X_End - GPr.X) * 10, (GPr.Y_End - GPr.Y) * 10)
                             End If
+                            l_Source.Dispose()
                         End If
                     ElseIf Left(GPr.Text, Len(Me.PrefissoPDFSfondo)) = Me.PrefissoPDFSfondo Then
                         Try
@@ -768,6 +780,8 @@ Public Class Printer
                             Else
                                 e.Graphics.DrawImage(l_Source, GPr.X * 10, GPr.Y * 10, (GPr.X_End - GPr.X) * 10, (GPr.Y_End - GPr.Y) * 10)
                             End If
+                            l_Source.Dispose()
+                            tmpStream.Dispose()
                         Catch ex As Exception
                         End Try
                     ElseIf Left(GPr.Text, Len(Me.PrefissoLine)) = Me.PrefissoLine Then
@@ -874,12 +888,12 @@ Public Class Printer
         End If
 
 
-        ' Printing ends only once the counter has passed the last entry; resetting it lets the
+        ' Printing ends once the counter has reached the last entry; resetting it lets the
         ' same document be printed again, for instance from the preview.
-        If Me.TypeOfPrint = TypePrint.Text And Me.w_ContRows > Me.wc_Rows.Count Then
+        If Me.TypeOfPrint = TypePrint.Text And Me.w_ContRows >= Me.wc_Rows.Count Then
             e.HasMorePages = False
             Me.w_ContRows = 0
-        ElseIf Me.TypeOfPrint = TypePrint.Graphic And Me.w_ContRows > Me.wc_GraphRows.Count Then
+        ElseIf Me.TypeOfPrint = TypePrint.Graphic And Me.w_ContRows >= Me.wc_GraphRows.Count Then
             e.HasMorePages = False
             Me.w_ContRows = 0
         Else
@@ -894,6 +908,7 @@ Public Class Printer
             Dim X As Integer = 2 'Aumento di x volte la risoluzione
             GraphApro = New Bitmap(e.PageBounds.Width * X, e.PageBounds.Height * X, e.Graphics)
             GraphApro.SetResolution(X * 100, X * 100)
+            GraphApro.Dispose()
             '///////////////////////////////////////////////////////////////////////////////////
         End If
     End Sub
@@ -917,7 +932,7 @@ Public Class Printer
                     Y = 275
                 End If
                 If Me.PaperSize_Height > 0 Then
-                    Y = Me.PaperSize_Height - 0.3
+                    Y = (Me.PaperSize_Height - 0.3) * 10
                 End If
 
                 Dim M_Font As System.Drawing.Font
@@ -1494,7 +1509,7 @@ Public Class Printer
                         End If
                         ElementLivello -= 1
                     Case System.Xml.XmlNodeType.Text
-                        M_Valore = String.Format(xmlR.Value)
+                        M_Valore = xmlR.Value
                         Select Case UCase(ElementName)
                             Case "NOMEFILE"
                                 DocStruct.NomeFile = Conv(M_Valore, VariantType.String, "")
