@@ -109,7 +109,7 @@ Public Module Reflection
                         Case "-"
                             VariazioneLibera = Arrotonda(VariazioneLibera - Conv(Stringa2, VariantType.Decimal, ""))
                         Case "*"
-                            VariazioneLibera = Arrotonda(VariazioneLibera * Conv(QT2, VariantType.Decimal, ""))
+                            VariazioneLibera = Arrotonda(VariazioneLibera * Conv(Stringa2, VariantType.Decimal, ""))
                         Case "SOLOPOSITIVI"
                             If VariazioneLibera < 0 Then VariazioneLibera = 0
                     End Select
@@ -157,8 +157,12 @@ Public Module Reflection
             MsOffice_OOXML.OpenFile(NomeFile, True)
             MsOffice_OOXML.Word_ReplaceTextAndSave(CollReplaceText)
         Catch ex As Exception
-            ' Errors while opening or replacing are swallowed, and Close still runs afterwards.
+            ' Errors while opening or replacing are logged and reported, and Close still runs afterwards.
             Dim ris As String = ""
+            Dim err As New Errore
+            err.UnExpectedError(ErrInt.Stream_Nowrite, "", Nothing, True, False)
+
+            Messaggio(Traduci("La comunicazione (Reflection) con la libreria è avvenuta in modo non corretto", GlobalLanguage.Unknown, True, True, False) & vbNewLine & "Word_DocX_ReplaceTextAndSave", "", True, False, False)
         End Try
 
         MsOffice_OOXML.Close(False)
