@@ -158,6 +158,10 @@ Public Class Sms_Mobyt
             retVal = "KO Parametro URLgw mancante."
             Return retVal
         End If
+        If isTest = True AndAlso (URLtest Is Nothing OrElse URLtest.Trim.Length = 0) Then
+            retVal = "KO Parametro URLtest mancante."
+            Return retVal
+        End If
 
         Dim request As New StringBuilder()
 
@@ -204,13 +208,15 @@ Public Class Sms_Mobyt
         os.Close()
 
         ' Read response if exists
-        Dim resp As WebResponse = req.GetResponse()
-        If resp Is Nothing Then
-            Return Nothing
-        End If
-        Dim sr As System.IO.StreamReader = New System.IO.StreamReader(resp.GetResponseStream())
-        Dim risultato As String = sr.ReadToEnd().Trim()
-        Return risultato
+        Using resp As WebResponse = req.GetResponse()
+            If resp Is Nothing Then
+                Return Nothing
+            End If
+            Using sr As System.IO.StreamReader = New System.IO.StreamReader(resp.GetResponseStream())
+                Dim risultato As String = sr.ReadToEnd().Trim()
+                Return risultato
+            End Using
+        End Using
     End Function
     ''' <summary>
     ''' Builds "key=value" pairs separated by "&amp;", for example "operation=TEXT&amp;qty=a". Only
