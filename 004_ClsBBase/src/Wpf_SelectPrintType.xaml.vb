@@ -73,7 +73,9 @@ Public Class Wpf_SelectPrintType
             Case Key.S
                 BTNPRINT_Click(Me, Nothing)
             Case Key.P
-                btnPRINTPDF_Click(Me, Nothing)
+                If btnPRINTPDF.Visibility = Windows.Visibility.Visible Then
+                    btnPRINTPDF_Click(Me, Nothing)
+                End If
         End Select
     End Sub
 
