@@ -32,6 +32,10 @@ Public Class Wpf_Signature
     Public Sub TestInput()
     End Sub
 
+    Private Sub Wpf_Signature_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        RemoveHandler System.Windows.Input.Touch.FrameReported, New TouchFrameEventHandler(AddressOf Touch_FrameReported)
+    End Sub
+
     Private Sub btnSI_Click(sender As Object, e As RoutedEventArgs)
         DoEvents()
         btnSI.Visibility = Windows.Visibility.Hidden
