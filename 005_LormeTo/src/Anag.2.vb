@@ -380,6 +380,7 @@ Partial Public Class Anag
             Privacy_Trattamento = Conv(CopiaDaBlob("Prv_T"), VariantType.Boolean, "")
             Privacy_ComunicazioneTerzi = Conv(CopiaDaBlob("Prv_C"), VariantType.Boolean, "")
             Privacy_Marketing = Conv(CopiaDaBlob("Prv_M"), VariantType.Boolean, "")
+            Privacy_Altro = Conv(CopiaDaBlob("Prv_A"), VariantType.Boolean, "")
 
         End If
 
