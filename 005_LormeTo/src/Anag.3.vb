@@ -400,7 +400,7 @@ Partial Public Class Anag
                 Dim AppoSedeOp As String
                 AppoSedeOp = Conv(IndAlt_Current.CodSedeOp, VariantType.String, "")
                 If Conv(AppoSedeOp, VariantType.String) <> "" Then
-                    If InStr(ElencoIndAlt, AppoSedeOp & ";") > 0 Then
+                    If InStr(";" & ElencoIndAlt, ";" & AppoSedeOp & ";") > 0 Then
                         ErroreValidazione(Traduci("Indirizzi Alternativi : Codice Sede Operativa Doppio") & " - " & Conv(AppoSedeOp, VariantType.String, ""))
                     End If
                     ElencoIndAlt = ElencoIndAlt + Conv(IndAlt_Current.CodSedeOp, VariantType.String, "") + ";"
