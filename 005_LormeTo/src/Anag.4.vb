@@ -38,7 +38,7 @@ Partial Public Class Anag
             CR.Close()
             CR = Nothing
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -73,7 +73,7 @@ Partial Public Class Anag
             CR.Close()
             CR = Nothing
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -115,7 +115,7 @@ Partial Public Class Anag
             CR.Close()
             CR = Nothing
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -212,7 +212,7 @@ Partial Public Class Anag
 
                 TrattaDettagliCampi(TIPO, Me.ListFields_Details, "AN_GG_CHIUSURA", CO.GG_Chiusura, , 20, "Giorni Chiusura")
                 TrattaDettagliCampi(TIPO, Me.ListFields_Details, "AN_ORARIO_DALLE", CO.Orario_Dalle, "09.00", 5, "Orario Dalle")
-                TrattaDettagliCampi(TIPO, Me.ListFields_Details, "AN_ORARIO_ALLE", CO.Orario_Alle, "19.00", 5, "Orario Dalle")
+                TrattaDettagliCampi(TIPO, Me.ListFields_Details, "AN_ORARIO_ALLE", CO.Orario_Alle, "19.00", 5, "Orario Alle")
 
                 ' Hands back through ByRef the object created above when the caller passed
                 ' Nothing.
