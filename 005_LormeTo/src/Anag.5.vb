@@ -125,9 +125,9 @@ Partial Public Class Anag
             Dim IndiSL As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 46, ";"), VariantType.String, "")
             Dim ZipSL As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 47, ";"), VariantType.String, "")
             Dim ZipAddZeroSL As String = ClsB_Base.Global.ConvNSConZero(Conv(ZipSL, VariantType.Long, ""), 5)
-            ' The SL postal code takes the padded main postal code when the main code's numeric
-            ' value equals the padded SL value.
-            If Conv(Zip, VariantType.Long, "") = Conv(ZipAddZeroSL, VariantType.Long, "") Then ZipSL = ZipAddZero
+            ' A numeric SL postal code is zero-padded the same way as the main postal code; an
+            ' empty or foreign one stays as read.
+            If IsNumeric(ZipSL) AndAlso Conv(ZipSL, VariantType.Long, "") = Conv(ZipAddZeroSL, VariantType.Long, "") Then ZipSL = ZipAddZeroSL
             Dim ComSL As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 48, ";"), VariantType.String, "")
             Dim ProvSL As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 49, ";"), VariantType.String, "")
             Dim NazSL As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 50, ";"), VariantType.String, "")
