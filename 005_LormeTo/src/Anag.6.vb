@@ -12,7 +12,7 @@ Partial Public Class Anag
         PlafUlt = Me.PlafondArt8C
         dblUti = 0
 
-        ' Any error while reading keeps whatever was summed so far, and the remainder is still
+        ' Any error while reading is passed on to the caller, and no remainder is
         ' returned.
         Try
             ' The current year is used only when both dates are omitted; a single omitted date
@@ -30,17 +30,20 @@ Partial Public Class Anag
             conSQL = conSQL & " And TF_ESENZ = " & CSQL(Gea.GetGBL_ESENZ_ART8C(), ConvSQL.Testo, False)
             conSQL = conSQL & " And TF_DATAFAT_ES BETWEEN " & CSQL(Conv(DataIn, VariantType.Date, ""), ConvSQL.Data, False) & " And " & CSQL(Conv(DataFin, VariantType.Date, ""), ConvSQL.Data, False)
             rsuWrk.Open("", Nothing, conSQL, False, Nothing)
-            Do While rsuWrk.Read
-                dbl = Conv(rsuWrk.FieldValue("TF_IMPONLIRE"), VariantType.Double, "")
-                ' A zero TF_IMPONLIRE falls back to TF_IMPONVAL for that invoice.
-                If dbl = 0 Then dbl = Conv(rsuWrk.FieldValue("TF_IMPONVAL"), VariantType.Double, "")
-                dblUti = dblUti + dbl
-            Loop
-            rsuWrk.Close()
+            Try
+                Do While rsuWrk.Read
+                    dbl = Conv(rsuWrk.FieldValue("TF_IMPONLIRE"), VariantType.Double, "")
+                    ' A zero TF_IMPONLIRE falls back to TF_IMPONVAL for that invoice.
+                    If dbl = 0 Then dbl = Conv(rsuWrk.FieldValue("TF_IMPONVAL"), VariantType.Double, "")
+                    dblUti = dblUti + dbl
+                Loop
+            Finally
+                rsuWrk.Close()
+            End Try
             rsuWrk = Nothing
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         ' Example: allowance 10000, invoiced 12500 gives 0.
