@@ -138,6 +138,7 @@ Partial Public Class Anag
             ' Contracts are selected by customer only. The period, DaData to aData, and the
             ' site wCodSedeOp are not applied to this section.
             If EstrContrAss Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT * "
                     wQuery += "FROM BO_ASSISTENZA "
@@ -157,7 +158,7 @@ Partial Public Class Anag
                     wQuery += " ORDER BY AS_DATAINIZIO"
 
                     Dim ContRif As Long = 0
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         ' For contracts the reference number is the customer code itself, so
                         ' every contract of the same customer gets the same value.
@@ -275,11 +276,11 @@ Partial Public Class Anag
                             DT.Rows.Add(newRow)
                         End If
                     Loop
-                    ' The reader is closed here only when the loop ends normally.
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Contratti Assistenza Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 #End Region '----------------------------------------
@@ -288,10 +289,11 @@ Partial Public Class Anag
             ' The section runs if either flag is set. The detail flag alone still produces one
             ' row per document.
             If EstrOrdini Or EstrOrdiniDtl Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT * "
                     wQuery = "SELECT TO_NUMERO, TO_DATAORD, TO_CLIFAT, TO_RAGSOC, TO_VSRIF, TO_TIPO, TO_NUMERO_ES, TO_TIPOEXT_ES,  "
-                    wQuery += " DO_ART, DO_DESCRART, DO_QTA, DO_QTA_TC, DO_PREZZO, DO_SC1, DO_SC2, DO_SC3 "
+                    wQuery += " DO_ART, DO_DESCRART, DO_QTA, DO_QTA_TC, DO_QTACONS, DO_PREZZO, DO_SC1, DO_SC2, DO_SC3 "
                     wQuery += "FROM OR_DETTAGLIO INNER JOIN OR_TESTATA ON OR_DETTAGLIO.DO_NUMERO = OR_TESTATA.TO_NUMERO "
                     wQuery += " WHERE OR_TESTATA.TO_CLIFAT = " & CSQL(Me._Codice)
                     ' BETWEEN includes both ends. The end date is moved 23 hours forward so
@@ -326,7 +328,7 @@ Partial Public Class Anag
 
                     Dim ContRif As Long = 0
                     Dim CLDettaglio As String = ""
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wRefNumber As Long = Conv(rec.FieldValue("TO_NUMERO"), VariantType.Long)
                         Dim wData As Date = CDate(Conv(rec.FieldValue("TO_DATAORD"), VariantType.Date))
@@ -438,13 +440,15 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Ordini Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 #End Region '----------------------------------------
 
 #Region " DDT "
             If EstrDDT Or EstrDDTDtl Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT TB_NUMERO, TB_DATABOL_ES, TB_CLIFAT, TB_RAGSOC, TB_TIPO_ES, TB_NUMERO_ES, TB_TIPOEXT_ES,  "
                     wQuery += " DB_ART, DB_DESCRART, DB_QTA, DB_QTA_TC, DB_PREZZO, DB_SC1, DB_SC2, DB_SC3 "
@@ -470,7 +474,7 @@ Partial Public Class Anag
 
                     Dim ContRif As Long = 0
                     Dim CLDettaglio As String = ""
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wTipo As String = Conv(rec.FieldValue("TB_TIPO_ES"), VariantType.String)
                         Dim wRefNumber As Long = Conv(rec.FieldValue("TB_NUMERO"), VariantType.Long)
@@ -574,13 +578,15 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento DDT Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 #End Region '----------------------------------------
 
 #Region " Fatture "
             If EstrFatt Or EstrFattDtl Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT TF_NUMERO, TF_DATAFAT_ES, TF_CLIFAT, TF_RAGSOC, TF_TIPO, TF_TIPO_ES, TF_NUMERO_ES, TF_TIPOEXT_ES, TF_IMPONVAL, "
                     wQuery += " DF_ART, DF_DESCRART, DF_QTA, DF_QTA_TC, DF_PREZZO, DF_SC1, DF_SC2, DF_SC3 "
@@ -606,7 +612,7 @@ Partial Public Class Anag
 
                     Dim ContRif As Long = 0
                     Dim CLDettaglio As String = ""
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wRefNumber As Long = Conv(rec.FieldValue("TF_NUMERO"), VariantType.Long)
                         Dim wData As Date = CDate(Conv(rec.FieldValue("TF_DATAFAT_ES"), VariantType.Date))
@@ -698,7 +704,8 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Fatture Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 #End Region '----------------------------------------
@@ -707,6 +714,7 @@ Partial Public Class Anag
             ' Contacts are filtered by customer and period only. The article, serial number
             ' and site filters do not apply here.
             If EstrContatti Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT * "
                     wQuery += "FROM CRM_CONTATTI "
@@ -715,7 +723,7 @@ Partial Public Class Anag
                     wQuery += " AND " & CSQL(Conv(aData.AddHours(23), VariantType.Date), ConvSQL.Data) & ") "
 
                     Dim ContRif As Long = 0
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wRefNumber As String = Conv(rec.FieldValue("CRM_CODCLI"), VariantType.String)
                         Dim wData As Date = CDate(Conv(rec.FieldValue("CRM_DATA"), VariantType.Date))
@@ -780,7 +788,8 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Contatti CRM Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 
@@ -790,6 +799,7 @@ Partial Public Class Anag
             ' Calls are filtered by customer, period, article and serial number, but not by
             ' site.
             If EstrChiamate Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT * "
                     wQuery += "FROM CRM_ASSISTENZA "
@@ -804,7 +814,7 @@ Partial Public Class Anag
                     End If
 
                     Dim ContRif As Long = 0
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wRefNumber As String = Conv(rec.FieldValue("CRM_CODCLI"), VariantType.String)
                         Dim wData As Date = CDate(Conv(rec.FieldValue("CRM_DATAORA_IN"), VariantType.Date))
@@ -867,7 +877,8 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Chiamate CRM Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 
@@ -875,6 +886,7 @@ Partial Public Class Anag
 
 #Region " Difetti CRM "
             If EstrDifetti Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT * "
                     wQuery += "FROM CRM_DIFETTI "
@@ -891,7 +903,7 @@ Partial Public Class Anag
                     End If
 
                     Dim ContRif As Long = 0
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wRefNumber As String = Conv(rec.FieldValue("CA_CODICE"), VariantType.String)
                         Dim wData As Date = CDate(Conv(rec.FieldValue("CA_DATA_SEGN"), VariantType.Date))
@@ -955,13 +967,15 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Difetti CRM Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 #End Region '----------------------------------------
 
 #Region " Riparazioni/Lavorazioni CRM "
             If EstrRiparazioni Then
+                Dim rec As DBReader = Nothing
                 Try
                     wQuery = "SELECT * "
                     wQuery += "FROM CRM_LAVORAZIONI "
@@ -978,7 +992,7 @@ Partial Public Class Anag
                     End If
 
                     Dim ContRif As Long = 0
-                    Dim rec As New DBReader(Nothing, Nothing, wQuery)
+                    rec = New DBReader(Nothing, Nothing, wQuery)
                     Do While rec.Read
                         Dim wRefNumber As String = Conv(rec.FieldValue("CRM_CODCLI"), VariantType.String)
                         Dim wData As Date = CDate(Conv(rec.FieldValue("CRM_DATAORA_IN"), VariantType.Date))
@@ -1041,7 +1055,8 @@ Partial Public Class Anag
                     rec.Close()
                     rec = Nothing
                 Catch ex As Exception
-
+                    Dim wLogErr As New Log("Errore caricamento Riparazioni CRM Scheda Cliente: " & ex.Message, LogType.UserEvent, "")
+                    If Not rec Is Nothing Then rec.Close()
                 End Try
             End If
 #End Region '----------------------------------------
