@@ -108,8 +108,8 @@ Partial Public Class Anag
 
 
     Public Sub InserisciSuCalendario()
-        Dim Descr As String = Traduci("Contattare") + Conv(Me.DatiAnag.RagSoc, VariantType.String)
-        Dim Luogo As String = Conv(Me.DatiAnag.Indi, VariantType.String) + Conv(Me.DatiAnag.Indi2, VariantType.String) + " - " + Conv(Me.DatiAnag.Com, VariantType.String)
+        Dim Descr As String = Traduci("Contattare") + " " + Conv(Me.DatiAnag.RagSoc, VariantType.String)
+        Dim Luogo As String = Conv(Me.DatiAnag.Indi, VariantType.String) + " " + Conv(Me.DatiAnag.Indi2, VariantType.String) + " - " + Conv(Me.DatiAnag.Com, VariantType.String)
         Dim Email As String = GetCOMPANY_EMAIL()
         Dim DataEvento As Date = Me.ContattareIl
 
