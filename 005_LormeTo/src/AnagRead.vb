@@ -57,12 +57,12 @@ Public Class AnagRead
                 ' loading, and the remaining fields keep their defaults.
                 Exist = True
                 ' A field is read when LISTACAMPI is "*" or contains its column name anywhere in
-                ' the text.
+                ' the text; AN_RAGSOC2 and AN_INDI2 do not count as AN_RAGSOC and AN_INDI.
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_CLIENTE") > 0 Then Cliente = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_CLIENTE"), VariantType.Boolean, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_FORNITORE") > 0 Then Fornitore = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_FORNITORE"), VariantType.Boolean, "")
-                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_RAGSOC") > 0 Then DatiAnag.RagSoc = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_RAGSOC"), VariantType.String, "")
+                If LISTACAMPI = "*" Or InStr(Replace(LISTACAMPI, "AN_RAGSOC2", ""), "AN_RAGSOC") > 0 Then DatiAnag.RagSoc = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_RAGSOC"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_RAGSOC2") > 0 Then DatiAnag.RagSoc2 = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_RAGSOC2"), VariantType.String, "")
-                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_INDI") > 0 Then DatiAnag.Indi = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_INDI"), VariantType.String, "")
+                If LISTACAMPI = "*" Or InStr(Replace(LISTACAMPI, "AN_INDI2", ""), "AN_INDI") > 0 Then DatiAnag.Indi = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_INDI"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_INDI2") > 0 Then DatiAnag.Indi2 = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_INDI2"), VariantType.String, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_CAP") > 0 Then DatiAnag.CAP = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_CAP"), VariantType.Long, "")
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "AN_ZIP") > 0 Then DatiAnag.Zip = ClsB_Base.Global.Conv(drAnagra.FieldValue("AN_ZIP"), VariantType.String, "")
