@@ -249,7 +249,7 @@ Public Class Assistenza
 
     ''' <summary>
     ''' Builds the invoice line for one renewal period from this contract. Any exception stops the
-    ''' build, and the row filled so far is still returned.
+    ''' build, and the row filled so far is still returned with quantity, price and VAT.
     ''' </summary>
     Public Function CreaRigaFatturazione() As Documenti_Riga
 
@@ -364,6 +364,10 @@ Public Class Assistenza
             rPAssist.Iva = Me.Iva
 
         Catch ex As Exception
+
+            rPAssist.Qta = Me.Qta
+            rPAssist.Pre = Me.Pre
+            rPAssist.Iva = Me.Iva
 
         End Try
 
