@@ -202,9 +202,9 @@ Public Class Automobili
             Else
                 DATAProxRevisione = DATAUltRevisione.AddYears(tmpTipoV.ANNI_ALTRE_REVISIONI)
                 ' Rebuilds the date from the last revision's day with the new month and year, e.g.
-                ' last 15/3/2020 with ANNI_ALTRE_REVISIONI 2 gives 15/3/2022. The text is
-                ' day/month/year, so Conv must read it in that order.
-                DATAProxRevisione = Conv(DATAUltRevisione.Day & "/" & Month(DATAProxRevisione) & "/" & Year(DATAProxRevisione), VariantType.Date)
+                ' last 15/3/2020 with ANNI_ALTRE_REVISIONI 2 gives 15/3/2022. The day is capped at
+                ' the length of the month, so 29/2 becomes 28/2 in a non-leap year.
+                DATAProxRevisione = DateSerial(Year(DATAProxRevisione), Month(DATAProxRevisione), Math.Min(DATAUltRevisione.Day, Date.DaysInMonth(Year(DATAProxRevisione), Month(DATAProxRevisione))))
             End If
             ' A new due date needs a new reminder, so the sent flag is cleared.
             AvvisatoProxRevisione = False
@@ -220,7 +220,7 @@ Public Class Automobili
                     DATAProxBollinoBlu = DATA_IMMATR.AddYears(tmpTipoV.ANNI_PRIMA_BOLLINOBLU)
                 Else
                     DATAProxBollinoBlu = DATAUltBollinoBlu.AddYears(tmpTipoV.ANNI_ALTRE_BOLLINOBLU)
-                    DATAProxBollinoBlu = Conv(DATAUltBollinoBlu.Day & "/" & Month(DATAProxBollinoBlu) & "/" & Year(DATAProxBollinoBlu), VariantType.Date)
+                    DATAProxBollinoBlu = DateSerial(Year(DATAProxBollinoBlu), Month(DATAProxBollinoBlu), Math.Min(DATAUltBollinoBlu.Day, Date.DaysInMonth(Year(DATAProxBollinoBlu), Month(DATAProxBollinoBlu))))
                 End If
                 AvvisatoProxBollinoBlu = False
             End If
@@ -236,7 +236,7 @@ Public Class Automobili
                     DATAProxTachigrafo = DATA_IMMATR.AddYears(tmpTipoV.ANNI_PRIMA_TACHIGRAFO)
                 Else
                     DATAProxTachigrafo = DATAUltTachigrafo.AddYears(tmpTipoV.ANNI_ALTRE_TACHIGRAFO)
-                    DATAProxTachigrafo = Conv(DATAUltTachigrafo.Day & "/" & Month(DATAProxTachigrafo) & "/" & Year(DATAProxTachigrafo), VariantType.Date)
+                    DATAProxTachigrafo = DateSerial(Year(DATAProxTachigrafo), Month(DATAProxTachigrafo), Math.Min(DATAUltTachigrafo.Day, Date.DaysInMonth(Year(DATAProxTachigrafo), Month(DATAProxTachigrafo))))
                 End If
                 AvvisatoProxTachigrafo = False
             End If
