@@ -460,11 +460,11 @@ Public Class Esenzione
         If DeleteDetails Then
         End If
 
-        'CHIAMATA FUNZIONE AGGIORNAMENTO LISTA CLASSI
-        AggiornaGetClsList(False)
-
         'Chiamata alla Delete Base della Classe Dbclass per l'eliminazione fisica del Record
         Elimina = Elimina_Stop(DBCLASS_ULTERR)
+
+        'CHIAMATA FUNZIONE AGGIORNAMENTO LISTA CLASSI
+        If Elimina = 0 Then AggiornaGetClsList(False)
 
     End Function
 
@@ -477,11 +477,11 @@ Public Class Esenzione
         '
         Salva_Start(NoVerify, DBM, LabelValidate)
 
-        'CHIAMATA FUNZIONE AGGIORNAMENTO LISTA CLASSI
-        AggiornaGetClsList(True)
-
         'Chiamata alla Save Base della Classe Dbclass per il Salvataggio del Record Master
         Salva = Salva_Stop(DBCLASS_ULTERR)
+
+        'CHIAMATA FUNZIONE AGGIORNAMENTO LISTA CLASSI
+        If Salva = 0 Then AggiornaGetClsList(True)
 
     End Function
 
