@@ -199,17 +199,21 @@ Public Class CRM_Equipment
             End If
             SQL = SQL & " ORDER BY CRM_MATRICOLA"
             Dim Reader As New ClsB_Base.DBReader(Nothing, Nothing, SQL, False, Nothing, True)
-            Dim I As Long = 0
-            Do While Reader.Read()
-                Dim Matricola As String = Conv(Reader.FieldValue("CRM_MATRICOLA"), VariantType.String)
-                Try
-                    List.Add(Matricola)
-                Catch ex As Exception
-                End Try
-            Loop
-            Reader.Close()
+            Try
+                Dim I As Long = 0
+                Do While Reader.Read()
+                    Dim Matricola As String = Conv(Reader.FieldValue("CRM_MATRICOLA"), VariantType.String)
+                    Try
+                        List.Add(Matricola)
+                    Catch ex As Exception
+                    End Try
+                Loop
+            Finally
+                Reader.Close()
+            End Try
             Reader = Nothing
         Catch ex As Exception
+            Throw
         End Try
 
         ' The list is sorted again here with the .NET string comparer, so the final order follows
