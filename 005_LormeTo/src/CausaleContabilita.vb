@@ -129,6 +129,13 @@ Public Class CausaleContabilita
             End If
         End If
 
+        If ClsB_Base.Global.Conv(Me.ContoIVA, VariantType.String, "") <> "" Then
+            Dim obj1 As New Conti(Me.ContoIVA, Nothing, False, Nothing, Nothing)
+            If obj1.Exist = False Then
+                Me.ErroreValidazione("Conto IVA Inesistente", "")
+            End If
+        End If
+
         'Se non è andato tutto bene sollevo errore
         If Me.ValidateOnError = True Then
             Return 3
