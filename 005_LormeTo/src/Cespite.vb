@@ -795,10 +795,11 @@ Public Class Cespite
         WTD_TOTAMM = 0
         WTD_VALDAAMM = 0
         WTD_VALOREBENE = 0
+        WTC_OLDCAT = ""
 
+        Dim myReader As New DBReader()
         Try
 
-            Dim myReader As New DBReader()
             myReader.Open("", Nothing, "SELECT * FROM CE_CESPITI " + WhereClause)
 
             While myReader.Read
@@ -1005,6 +1006,7 @@ Public Class Cespite
 
         Catch ex As Exception
             Dim curerr As New Errore()
+            If myReader Is Nothing = False Then myReader.Close()
             curerr.ManagedInternalError("", "StampaRegistro", 1, "Fallita Stampa Registro Cespiti", Nothing, False)
         End Try
         Me.Stampa_DbClassEseguiStampa(Printer)
@@ -1248,7 +1250,7 @@ Public Class Cespite
         While myReader.Read
             Dim CodCespite As String = Conv(myReader.FieldValue("CE_COD"), VariantType.String)
 
-            Dim Cespite As New Cespite(CodCespite)
+            Dim Cespite As New Cespite(CodCespite, True)
 
             DoEvents()
 
