@@ -428,6 +428,7 @@ Public Class Conti
             MyRdr.Close()
             MyRdr = Nothing
         Catch ex As Exception
+            Throw
 
         End Try
 
