@@ -200,6 +200,9 @@ Partial Public Class DDTClienti
                 DBB = Nothing
             End If
 
+            Dim FCL As FatturaClienti = Nothing
+            Dim DBFID As Assistenza = Nothing
+
             Try
 
                 Dim Codcli As String
@@ -222,7 +225,6 @@ Partial Public Class DDTClienti
                 ", Assistenza per:" + [Global].Conv(Descri, VariantType.String) + "(" + [Global].Conv(CodArt, VariantType.String) + ")" + _
                 ", Cod.Cliente:" + [Global].Conv(Codcli, VariantType.String) + ", Errore: "
 
-                Dim FCL As FatturaClienti
                 FCL = Nothing
                 Dim Key As Assistenza_Chiave
 
@@ -231,7 +233,6 @@ Partial Public Class DDTClienti
                 Key.CodArt = CodArt
                 Key.Descri = Descri
                 Key.Var = Var
-                Dim DBFID As Assistenza = Nothing
                 DBFID = New Assistenza(Key, DBB)
 
 
@@ -499,8 +500,10 @@ Partial Public Class DDTClienti
                 End If
 
                 DBFID.Close()
+                DBFID = Nothing
                 If FCL IsNot Nothing Then
                     FCL.Close()
+                    FCL = Nothing
                 End If
 
                 If SetTransaction = True Then
@@ -512,6 +515,13 @@ Partial Public Class DDTClienti
                 ' ErrFattubis.
                 Dim E As New Errore
                 Call E.UnExpectedError(ErrInt.DbObjectNotAvailable, ErrFattu & "canone assistenza non fatturato.", Nothing)
+
+                If DBFID IsNot Nothing Then
+                    DBFID.Close()
+                End If
+                If FCL IsNot Nothing Then
+                    FCL.Close()
+                End If
 
                 If SetTransaction = True Then
                     DBB.Rollback()
