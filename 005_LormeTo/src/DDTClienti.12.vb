@@ -266,6 +266,7 @@ Partial Public Class DDTClienti
                                                    Optional ByVal FileLogDDT As String = "", Optional ByVal SetTransaction As Boolean = True) As String
 
         Dim FatturaTerminataConErrori As Boolean
+        Dim FatturaNonSalvata As Boolean = False
 
         FatturaTerminataConErrori = False
 
@@ -434,12 +435,13 @@ Partial Public Class DDTClienti
                     MiaStringa = NumDocTitle & " : " & ClsB_Base.Global.Traduci("Non è stata generata la fattura")
                     Dim MyLog As New ClsB_Base.Log(MiaStringa, ClsB_Base.Log.LogType.Errore, FileLogDDT)
                     FatturaTerminataConErrori = True
+                    FatturaNonSalvata = True
                 End If
 
                 ' Notes are marked as billed only after the save. With a transaction, any error
                 ' rolls back the whole invoice and leaves every note of the group unbilled.
-                ' Without one, the notes are marked anyway and the log asks for the missing lines
-                ' to be added.
+                ' Without one, the notes are marked anyway when the invoice was saved, and the log
+                ' asks for the missing lines to be added.
                 If Not FatturaTerminataConErrori Then
                     For Each NInte_DDT In ElencoPK_DDT
                         GeneraFatture_MarcaDDTComeFatturato(NInte_DDT)
@@ -455,15 +457,18 @@ Partial Public Class DDTClienti
                         miaStringaLog = "Le fatture sono state generate ugualmente ma occorre integrare le righe dei DDT oggetto di notifca precedente."
 
                         Dim MyLog As New ClsB_Base.Log(miaStringaLog, ClsB_Base.Log.LogType.Errore, FileLogDDT)
-                        For Each NInte_DDT In ElencoPK_DDT
-                            GeneraFatture_MarcaDDTComeFatturato(NInte_DDT)
-                        Next
+                        If Not FatturaNonSalvata Then
+                            For Each NInte_DDT In ElencoPK_DDT
+                                GeneraFatture_MarcaDDTComeFatturato(NInte_DDT)
+                            Next
+                        End If
                     End If
                 End If
             End With
         Catch ex As Exception
             Dim Err As New ClsB_Base.Errore
             Err.UnExpectedError(ErrInt.ERR_DDTGIARICHIESTO_FATTURATO, NumDocTitle & " : DDT non fatturato.")
+            FatturaTerminataConErrori = True
 
             If SetTransaction Then
                 DBPar.Rollback()
