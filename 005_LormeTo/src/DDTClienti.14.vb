@@ -65,12 +65,15 @@ Partial Public Class DDTClienti
 			w_NewPK = Conv(rsChk.FieldValue("TB_NUMERO"), VariantType.Long, "")
 			DataRow_Salva("TB_NUMERO") = w_NewPK
 
-			' The found note's lines are deleted so the imported lines do not add to them.
+			' The found note's lines are deleted so the imported lines do not add to them. If the
+			' delete fails, the note is not imported.
 			If bDeleteDetails Then
 				Try
-					ExecuteSQL_MultipleRows({"DELETE FROM " & Table_Details_Righe & " WHERE DB_NUMERO = " & CSQL(w_NewPK, ConvSQL.SQLLong, False)}, Nothing, "", Nothing, True, False)
+					If ExecuteSQL_MultipleRows({"DELETE FROM " & Table_Details_Righe & " WHERE DB_NUMERO = " & CSQL(w_NewPK, ConvSQL.SQLLong, False)}, Nothing, "", Nothing, True, False) <> ErrInt.NoErr Then Throw New Exception("Righe DDT " & w_NewPK & " non eliminate")
 				Catch ex As Exception
 					Dim prova As String = ""
+					rsChk.Close()
+					Throw
 				End Try
 			End If
 
@@ -111,7 +114,7 @@ Partial Public Class DDTClienti
 				myOggi.Salva(True, Nothing, Nothing, 0, True, True)
 			Next
 		Catch ex As Exception
-
+			Throw
 		End Try
 	End Sub
 
@@ -358,7 +361,7 @@ Partial Public Class DDTClienti
 								DDTCliente_Righe.Add(DDTRiga)
 							End If
 
-						Else
+						ElseIf RigaOrdCli.QtaRim.Qta > 0 Then
 							Dim ArtAnag As Maga
 							ArtAnag = New Maga(RigaOrdCli.Prodotto.Art, False, False, Nothing, Nothing, Nothing, "", Nothing, Nothing)
 							' A line whose article has RIGHEACORPO, or the first line of the
