@@ -66,8 +66,8 @@ Partial Public Class DDTClienti
             ' The article range is added when either bound is set, and it is appended after
             ' Wh.
             If CDa <> "" Or CAl <> "" Then
-                WhArt += " AND DB_ART BETWEEN " + CSQL(Conv(CDa, VariantType.String), ConvSQL.STRING, False)
-                WhArt += " AND " + CSQL(Conv(CAl, VariantType.String), ConvSQL.STRING, False)
+                WhArt += " AND DB_ART >= " + CSQL(Conv(CDa, VariantType.String), ConvSQL.STRING, False)
+                If CAl <> "" Then WhArt += " AND DB_ART <= " + CSQL(Conv(CAl, VariantType.String), ConvSQL.STRING, False)
             End If
 
             '--------------------
@@ -237,7 +237,7 @@ Partial Public Class DDTClienti
     End Function
 
     Public Function Crea_E_DDT_Peppol_Numeri(Value As Double, Optional nDec As Integer = 2) As String
-        Dim Dt As String = Conv(Conv(Value, VariantType.Double), VariantType.String)
+        Dim Dt As String = Conv(Conv(Math.Round(Value, nDec, MidpointRounding.AwayFromZero), VariantType.Double), VariantType.String)
         ' Any comma in the converted text becomes a dot, so 1234,5 becomes "1234.5".
         Dt = Dt.Replace(",", ".")
         Return Dt
