@@ -160,6 +160,7 @@ Prosegui:
 
         End If
 
+        Try
         writer.Formatting = System.Xml.Formatting.Indented
 
         ' False writes standalone="no" in the XML declaration.
@@ -602,7 +603,7 @@ Prosegui:
 
         ' peso
         writer.WriteStartElement("cbc:GrossWeightMeasure")
-        writer.WriteAttributeString("schemeID", "KGM")
+        writer.WriteAttributeString("unitCode", "KGM")
         writer.WriteString(Crea_E_DDT_Peppol_Numeri(Peso, 2))
         writer.WriteEndElement()
 
@@ -888,12 +889,14 @@ Prosegui:
                         ' was built.
                         Dim XTipo As String = ClsB_Base.Global.CampoMemoRigaColonna(QSTRCAR, 1, 1, ";")
                         Dim XValore As String = ClsB_Base.Global.CampoMemoRigaColonna(QSTRCAR, 1, 2, ";")
+                        Dim XGtin As Boolean = (UCase(Trim(Conv(XTipo, VariantType.String))) = "EAN" OrElse UCase(Trim(Conv(XTipo, VariantType.String))) = "GTIN") AndAlso Trim(Conv(XValore, VariantType.String)) <> ""
 
                         If Conv(XTipo, VariantType.String) = "" Then XTipo = "AltroTipo"
-                        ' Example: stored "EAN;" gives tipo "EAN" and an empty valore, so the ID
-                        ' written is the article code itself.
+                        ' Example: stored "EAN;" gives tipo "EAN" and an empty valore, so no
+                        ' standard item ID is written.
                         If Conv(XValore, VariantType.String) = "" Then XValore = IDART
 
+                        If XGtin Then
                         RegioneRiferimento = True
                         writer.WriteStartElement("cac:StandardItemIdentification")
                         RegioneRiferimento = True
@@ -905,6 +908,7 @@ Prosegui:
 
 
                         writer.WriteEndElement()
+                        End If
 
                     End If
 
@@ -955,7 +959,9 @@ Prosegui:
         ' incomplete.
         writer.Flush()
 
+        Finally
         writer.Close()
+        End Try
 
         '-----------------------------------------------------------------------------
         Dim BYTELocalMemoryStream As Byte() = ConvMemoryStreamToByteArray(LocalMemoryStream)
