@@ -32,9 +32,8 @@ Partial Public Class Contab_StampeElenchi
 			dataDATASCAD = Conv(DRow("W_DATAPAG"), VariantType.Date, "")
 			dataDATASCAD = dataDATASCAD.AddMonths(1)
 			' The default due date is the 15th of the month after payment, so a payment on
-			' 28/03 falls due 15/04. The text is day/month/year, so CDate relies on the
-			' current culture reading dates day first.
-			dataDATASCAD = CDate("15/" & Month(dataDATASCAD) & "/" & Year(dataDATASCAD))
+			' 28/03 falls due 15/04.
+			dataDATASCAD = New Date(dataDATASCAD.Year, dataDATASCAD.Month, 15)
 			Try
 				' When the withholding is zero, the due date becomes the 20th of the second
 				' month after the quarter ends. Q1 goes to 20/05, Q2 to 20/08, Q3 to 20/11 and
@@ -50,7 +49,7 @@ Partial Public Class Contab_StampeElenchi
 						Case 3, 6, 9, 12
 							dataDATASCAD = dataDATASCAD.AddMonths(2)
 					End Select
-					dataDATASCAD = CDate("20/" & Month(dataDATASCAD) & "/" & Year(dataDATASCAD))
+					dataDATASCAD = New Date(dataDATASCAD.Year, dataDATASCAD.Month, 20)
 				End If
 			Catch ex As Exception
 				' Non faccio nulla
