@@ -177,6 +177,39 @@ Public Class JobTests
         Assert.Matches("IMPOSTE DEDUCIBILI\)Tj[\s\S]*?\(TOTALI +11,00 +42,00 ", System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(1)))
     End Sub
 
+    <Fact>
+    Public Sub AccountCards_FromAStartingCodeWithNoEndPrintTheAccountsFromIt()
+        ' CONT13 "Schede Contabili": only the starting account filled in
+        DueIncassi()
+        System.IO.File.Delete("OFFICE.pdf")
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        St.Stampa_Schede("500100001", "", New Date(2025, 1, 1), New Date(2025, 12, 31), False, False)
+
+        Dim Testo As String = System.Text.Encoding.GetEncoding(1252).GetString(New iTextSharp.text.pdf.PdfReader("OFFICE.pdf").GetPageContent(1))
+        Assert.Contains("500100001", Testo)
+        Assert.DoesNotContain("010100001", Testo)
+    End Sub
+
+    <Fact>
+    Public Sub Balance_SideBySidePrintRepeatsTheHeadingOnANewPage()
+        ' CONT14 "Stampa" with "Sezioni contrapposte": 100 asset accounts do not fit on one page
+        For N As Integer = 1 To 100
+            Dim Cod As String = "0101" & N.ToString("00000")
+            TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES (@p0, @p1, 1)", Cod, "Conto " & N)
+            TestDb.Exec("INSERT INTO MC_BILANCIO (BI_CODPC, BI_IMPDARE) VALUES (@p0, 10)", Cod)
+        Next
+        System.IO.File.Delete("OFFICE.pdf")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Bil.EstraiBilancio_Stampa(New Date(2025, 1, 1), New Date(2025, 12, 31), "", "", False, False, True)
+
+        Dim Pdf As New iTextSharp.text.pdf.PdfReader("OFFICE.pdf")
+        Dim Testate As Integer = 0
+        For P As Integer = 1 To Pdf.NumberOfPages
+            Testate += System.Text.RegularExpressions.Regex.Matches(System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(P)), "Stato Patrimoniale\)").Count
+        Next
+        Assert.Equal(2, Testate)
+    End Sub
+
     Private Sub DueIncassi()
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
