@@ -271,12 +271,14 @@ Partial Public Class Contab_StampeElenchi
         End Try
 
         Try
-            ' Errors raised while printing are ignored.
+            ' Errors raised while printing are shown, and no log entry is built for them.
             If AncheStampa Then Stampa_DbClassEseguiStampa(PrintReport_Obj, PDF, True, False, True)
         Catch ex As Exception
             Dim ErrMessage As String = ""
+            Messaggio(ex.Message)
+            Exit Sub
         End Try
-        ' A log entry is built on every call, even when nothing was printed.
+        ' A log entry is built on every other call, even when nothing was printed.
         Dim LogStampa As New Log("Stampa Incassi Fatture con IVA Per Cassa", Log.LogType.LTInfo, "", #1/1/1900#, "")
     End Sub
 
