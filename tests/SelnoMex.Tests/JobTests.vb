@@ -99,6 +99,22 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub VatCommunication_TypeCodeInsideAnotherCodeKeepsItsOwnSetting()
+        ' CONT38 "Spesometro": an invoice of type F, accounted; the corrispettivi type FC holds the
+        ' letter F but is another type, so the invoice stays in the XML
+        TestDb.Exec("INSERT INTO TA_TIPOFATTURA (TA_COD, TA_DESCRI, TA_MOVCONT, TA_CORRISPETTIVI) VALUES ('F', 'Fattura', 1, 0), ('FC', 'Fattura corrispettivi', 1, 1)")
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP, AN_PIVA, AN_NAZ) VALUES ('C0001', 'ROSSI SRL', '20100', '01234567890', 'ITA')")
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_TIPO, TF_CLIFAT, TF_NUMERO_ES, TF_DATAFAT_ES) VALUES (1, 'F', 'C0001', 5, '2018-03-10')")
+        TestDb.Exec("INSERT INTO FA_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 2, 50, 22)")
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_spesometro")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+
+        Assert.Equal(0, Global.SelnoMex.Spesometro2017.Spesometro_2017(Dir, New Date(2018, 1, 1), New Date(2018, 3, 31), "RSSMRA80A01H501U", "1", 1000, True, False, Nothing))
+
+        Assert.Contains("<ImponibileImporto>100.00</ImponibileImporto>", System.IO.File.ReadAllText(System.IO.Directory.GetFiles(Dir, "*.XML")(0)))
+    End Sub
+
+    <Fact>
     Public Sub PaymentSchedule_SelectedInstalmentsPaidAtTheGivenDate()
         ' SCAD12 (its collections import closes instalments this way): the open instalment paid on 20/03/2025
         TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP) VALUES ('C0001', 'ROSSI SRL', '20100')")
