@@ -151,6 +151,25 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub Print_XmlLayoutKeepsTextWithBraces()
+        ' A layout file whose text holds braces is loaded and printed with that text as written
+        Dim Xml As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_layout.xml")
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_layout.pdf")
+        File.WriteAllText(Xml, "<STAMPA><DOCUMENTO><NOMEFILE>" & Pdf & "</NOMEFILE><TIPOFILE>PDF</TIPOFILE>" &
+                               "<RIGA><TIPO>T</TIPO><TEXT>Sconto {5%}</TEXT><X>2</X><Y>3</Y></RIGA></DOCUMENTO></STAMPA>")
+        If File.Exists(Pdf) Then File.Delete(Pdf)
+        Dim P As New PrinterProva With {.ViewFile = False}
+        APPLICATION_ISWEBSERVICE = True   ' a failed load reports without a window
+        Try
+            P.XMLLoad(Xml)
+        Finally
+            APPLICATION_ISWEBSERVICE = False
+        End Try
+        Assert.Contains("Sconto {5%}", P.Testi())
+        Assert.True(File.Exists(Pdf))
+    End Sub
+
+    <Fact>
     Public Sub DBMaster_ReadsAndUpdatesTheRowsOfAQuery()
         Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A1', 'uno'), ('A2', 'due')"))
         Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI ORDER BY AR_COD")
