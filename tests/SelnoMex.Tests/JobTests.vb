@@ -226,6 +226,21 @@ Public Class JobTests
         Assert.Equal(2, Testate)
     End Sub
 
+    <Fact>
+    Public Sub VatSettlement_RateWithAmountsThatCancelOutIsStillInTheSummary()
+        ' A sale of 100 at 22% and a purchase credit note of -100 at 22%: the rate's row and the
+        ' totals of the summary table carry both amounts
+        Movimento(1, "10", New Date(2025, 2, 10), 100, 22, 22)
+        Movimento(2, "20", New Date(2025, 3, 5), -100, 22, -22)
+
+        Dim Liq As New Global.SelnoMex.Liquidazione(New Date(2025, 3, 31))
+        System.IO.File.Delete("OFFICE.pdf")
+        Assert.Equal(0, Liq.Stampa_Registri(New Date(2025, 1, 1), False, False, False, True, False, 0, 0, 0, 0, 0, 0))
+
+        Dim Pdf As New iTextSharp.text.pdf.PdfReader("OFFICE.pdf")
+        Assert.Matches("RIASSUNTIVA IMPONIBILI\)Tj[\s\S]*?\(TOTALI +-100,00 +100,00 ", System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(1)))
+    End Sub
+
     Private Sub DueIncassi()
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
