@@ -50,6 +50,10 @@ Public Class ArticoloProva
         Return Salva_Stop(DBCLASS_ULTERR)
     End Function
 
+    Public Function Cancella() As Integer
+        Return Elimina()
+    End Function
+
     Public Function SalvaRighe(ByVal Righe As Collection) As Integer
         Dim Chiavi As New Collection
         Chiavi.Add(New Cls_ListFields With {.FieldName = "RG_COD", .FieldObject = _Cod})
@@ -190,6 +194,30 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub Elimina_ReportsADeleteTheDatabaseRefuses()
+        Assert.Equal(0, New ArticoloProva().Salva("U1"))
+        DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
+        DBFunct.ExecuteSQL("CREATE TABLE T_USI (US_COD VARCHAR(20), FOREIGN KEY (US_COD) REFERENCES T_ARTICOLI (AR_COD))")
+        Try
+            Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_USI VALUES ('U1')"))
+            ' An article still in use cannot be deleted, and the delete says so
+            Assert.NotEqual(0, New ArticoloProva("U1").Cancella())
+            Assert.Equal("U1", DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = 'U1'", "AR_COD"))
+        Finally
+            DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DBMaster_QueryThatFails_GivesNoRows()
+        ' A filter on a column the table lacks: the error is reported and the data is empty
+        Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI WHERE AR_NESSUNO = 1")
+        Assert.Equal(0, M.MaxRows)
+        Assert.False(M.Read)
+        M.Close()
+    End Sub
+
+    <Fact>
     Public Sub ExecuteSQL_FailingQuery_ReturnsItsCodeAndLogsIt()
         Dim Righe As Integer
         Assert.Equal(CInt(ErrInt.DbSelectFailed), DBFunct.ExecuteSQL("SELECT * FROM T_NESSUNA", Nothing, "Lettura prova", Nothing, True, False, Righe))
@@ -262,5 +290,26 @@ Public Class CrypterTests
             Assert.Equal("Password=erp;", New Crypter("chiave segreta", Modo).Decrypt(E))
             Assert.NotEqual("Password=erp;", New Crypter("altra chiave", Modo).Decrypt(E))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub Crypter_KeepsAccentedLetters()
+        Dim C As New Crypter("chiave segreta")
+        Assert.Equal("Società Perù", C.Decrypt(C.Encrypt("Società Perù")))
+    End Sub
+End Class
+
+Public Class ConfAcqTests
+    <Fact>
+    Public Sub Leggi_AppliesEachFunctionOnceInARecordOfTwoLines()
+        Dim Campi(3) As GBL_ConfAcq
+        Campi(1).NOMECAMPO = "ARTICOLO" : Campi(1).Linea = 1 : Campi(1).DaPos = 1 : Campi(1).NCar = 4 : Campi(1).FunzSpeciali = "PREF A-"
+        Campi(2).NOMECAMPO = "QTA" : Campi(2).Linea = 1 : Campi(2).DaPos = 6 : Campi(2).NCar = 4 : Campi(2).FunzSpeciali = "NDIV 100"
+        Campi(3).NOMECAMPO = "NOTE" : Campi(3).Linea = 2 : Campi(3).DaPos = 1 : Campi(3).NCar = 5 : Campi(3).FunzSpeciali = "SUFF !"
+        Dim C As New ConfAcq
+        C.Leggi("1234 1250" & vbCrLf & "fragi", 2, Campi)
+        Assert.Equal("A-1234", Campi(1).VALORE)
+        Assert.Equal(12.5, CDbl(Campi(2).VALORE))
+        Assert.Equal("fragi!", Campi(3).VALORE)
     End Sub
 End Class
