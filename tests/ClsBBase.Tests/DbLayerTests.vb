@@ -313,3 +313,27 @@ Public Class ConfAcqTests
         Assert.Equal("fragi!", Campi(3).VALORE)
     End Sub
 End Class
+
+Public Class GlobalTests
+    <Fact>
+    Public Sub ConvertiImportoInLettere_WritesTheAmountOfADocument()
+        Assert.Equal("ventuno", [Global].ConvertiImportoInLettere(21D))
+        Assert.Equal("centotrentotto/50", [Global].ConvertiImportoInLettere(138.5D))
+        Assert.Equal("uno e ventotto centesimi", [Global].ConvertiImportoInLettere(1.28D, False))
+        ' A credit note
+        Assert.Equal("dodici/50", [Global].ConvertiImportoInLettere(-12.5D))
+    End Sub
+
+    <Fact>
+    Public Sub MergeIndirizziEMail_KeepsEveryDistinctAddress()
+        Assert.Equal("mario.info@rossi.it;info@rossi.it", [Global].MergeIndirizziEMail("info@rossi.it", "mario.info@rossi.it"))
+        Assert.Equal("mario.info@rossi.it", [Global].MergeIndirizziEMail("mario.info@rossi.it", "mario.info@rossi.it"))
+        Assert.Equal("info@rossi.it", [Global].MergeIndirizziEMail("rossi@pec.it;info@rossi.it", "", True))
+    End Sub
+
+    <Fact>
+    Public Sub GetStringBetween_ReadsBetweenEqualMarksAndFromTheEnd()
+        Assert.Equal("Rossi", [Global].GetStringBetween("Cliente ""Rossi"" Srl", """", """"))
+        Assert.Equal("b@x.it", [Global].GetStringBetween("<a@x.it>, <b@x.it>", "<", ">", True))
+    End Sub
+End Class
