@@ -337,3 +337,29 @@ Public Class GlobalTests
         Assert.Equal("b@x.it", [Global].GetStringBetween("<a@x.it>, <b@x.it>", "<", ">", True))
     End Sub
 End Class
+
+Public Class GlobalTests
+    <Fact>
+    Public Sub ByteArrays_KeepTheirLastByte()
+        Assert.Equal("QUIT", ConvByteArrayStr(ConvSByteArray("QUIT")))
+        Assert.Equal("2112", ConvByteArraySChr(New Byte() {2, 1, 1, 2}))
+    End Sub
+
+    <Fact>
+    Public Sub Numbers_RoundToNoDecimalsAndReadEightHexDigits()
+        Assert.Equal(3.0, Arrotonda_FromNDecimali(2.6, 0))
+        Assert.Equal(2147483648L, ConvHexToDec("80000000"))
+    End Sub
+
+    <Fact>
+    Public Sub IO_ListsFilesOnlyAndReportsAWriteThatFails()
+        Dim Cartella As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_lista")
+        If Directory.Exists(Cartella) Then Directory.Delete(Cartella, True)
+        Dim Nascosta As DirectoryInfo = Directory.CreateDirectory(System.IO.Path.Combine(Cartella, ".nascosta"))
+        Nascosta.Attributes = Nascosta.Attributes Or FileAttributes.Hidden
+        File.WriteAllText(System.IO.Path.Combine(Cartella, "a.txt"), "a")
+        Assert.Equal({System.IO.Path.Combine(Cartella, "a.txt")}, IOGetFileList(Cartella))
+        ' A list that cannot be written, here under a file taken for a folder, reports the failure
+        Assert.Equal(903, IOWriteTextFile(System.IO.Path.Combine(Cartella, "a.txt", "b.txt"), New ArrayList From {"riga"}))
+    End Sub
+End Class
