@@ -24,6 +24,16 @@ Public Class EntityTests
     End Sub
 
     <Fact>
+    Public Sub Customer_OtherPrivacyConsent_IsReadBack()
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "ROSSI SRL"
+        A.Cliente = True
+        A.Privacy_Altro = True
+        Assert.Equal(0, A.Salva(True))
+        Assert.True(New Anag(A.Codice).Privacy_Altro)
+    End Sub
+
+    <Fact>
     Public Sub FixedAsset_FirstYearDepreciationIsHalved()
         Dim C As New Cespite
         C.AnnoIns = 2024
@@ -126,6 +136,32 @@ Public Class EntityTests
         Elenco.Add(D.Numero)
         Assert.Equal("ERROR", D.GeneraFattureDaDDT_Veloce_CreaNewFatt(Elenco, "", New Date(2026, 3, 31), System.IO.Path.GetTempFileName(), True))
         Assert.Equal(0L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM FA_TFAT")))
+        Assert.False(New DDTClienti(D.Numero).Fatturata)
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryNote_InvoicingWithoutTransaction_FailedInvoiceLeavesTheNoteOpen()
+        ' As above, without a transaction: the invoice is not saved, so the note must stay to bill
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "BIANCHI SPA"
+        A.Cliente = True
+        Assert.Equal(0, A.Salva(True))
+        Dim D As New DDTClienti
+        D.CliForFat = A.Codice
+        D.Num_Es.Data = New Date(2026, 3, 2)
+        D.DocumentoStampato = True
+        D.DaFatturare = True
+        Dim R As New DDTCliente_Riga
+        R.SetDefault()
+        R.Prodotto.DescrArt = "Consegna"
+        R.Prodotto.Qta.Qta = 3
+        R.Prodotto.Pre.Prezzo = 10
+        R.Prodotto.Iva.PercIVA = 22
+        D.DDTCliente_Righe.Add(R)
+        Assert.Equal(0, D.Salva(True, Nothing, Nothing, 0, True))
+        Dim Elenco As New Collection
+        Elenco.Add(D.Numero)
+        Assert.Equal("ERROR", D.GeneraFattureDaDDT_Veloce_CreaNewFatt(Elenco, "", New Date(2026, 3, 31), System.IO.Path.GetTempFileName(), False))
         Assert.False(New DDTClienti(D.Numero).Fatturata)
     End Sub
 
