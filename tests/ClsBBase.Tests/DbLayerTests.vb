@@ -336,9 +336,7 @@ Public Class GlobalTests
         Assert.Equal("Rossi", [Global].GetStringBetween("Cliente ""Rossi"" Srl", """", """"))
         Assert.Equal("b@x.it", [Global].GetStringBetween("<a@x.it>, <b@x.it>", "<", ">", True))
     End Sub
-End Class
 
-Public Class GlobalTests
     <Fact>
     Public Sub ByteArrays_KeepTheirLastByte()
         Assert.Equal("QUIT", ConvByteArrayStr(ConvSByteArray("QUIT")))
