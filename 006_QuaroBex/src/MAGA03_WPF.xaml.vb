@@ -142,10 +142,7 @@ Public Class ProcessingWindow
                     If Conv(Riga, VariantType.Integer) > ClsObj.Lavorazioni_Righe.Count Then
                         ClsObj.Lavorazioni_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Lavorazioni_Riga_Current)
                         CallSub = False
-                    End If
-
-
-                    If Funct = GlobalManagementFunction.Modify Then
+                    ElseIf Funct = GlobalManagementFunction.Modify Then
                         ClsObj.Lavorazioni_Riga_Current = ClsObj.Lavorazioni_Righe(Conv(Riga, VariantType.Integer))
                     End If
 
