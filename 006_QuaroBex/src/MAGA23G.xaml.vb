@@ -138,9 +138,7 @@ Public Class ProductionLotWindow
             If Conv(Riga, VariantType.Integer, "") > ClsObj.DistintaBases.Count Then
               ClsObj.DistintaBase_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.DistintaBase_Current)
               ConfirmAbort = False
-            End If
-
-            If Funct = GlobalManagementFunction.EditCurrentRow Then
+            ElseIf Funct = GlobalManagementFunction.EditCurrentRow Then
               ClsObj.DistintaBase_Current = ClsObj.DistintaBases(Conv(Riga, VariantType.Integer, ""))
             End If
 
