@@ -195,7 +195,7 @@ Public Class ProductionPlanWindow
 
                     'Trasferisce sulla riga appena trovata o impostata
                     '-------------------------------------------------
-                    If Funct = GlobalManagementFunction.Update Then
+                    If Funct = GlobalManagementFunction.Update AndAlso [Global].Conv(Riga, VariantType.Integer) <= ClsObj.PianiProduzione_Righe.Count Then
                         ' Update edits the row found at position Riga in PianiProduzione_Righe.
                         ClsObj.PianiProduzione_Riga_Current = ClsObj.PianiProduzione_Righe([Global].Conv(Riga, VariantType.Integer))
                     End If
