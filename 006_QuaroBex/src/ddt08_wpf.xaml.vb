@@ -102,8 +102,7 @@ Public Class DeliveryNoteWindow
                 If Conv(Riga, VariantType.Integer) > ClsObj.Imballi_Righe.Count Then
                     ClsObj.Imballi_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Imballi_Riga_Current)
                     gestInv = False
-                End If
-                If Funct = ClsB_Base.Global.GlobalManagementFunction.Edit Then
+                ElseIf Funct = ClsB_Base.Global.GlobalManagementFunction.Edit Then
                     ClsObj.Imballi_Riga_Current = ClsObj.Imballi_Righe(Conv(Riga, VariantType.Integer))
                 End If
                 ' The window is dimmed while the modal row dialog is open, and opacity is restored
