@@ -116,9 +116,7 @@ Public Class DistintaBaseWindow
                     If ClsB_Base.Global.Conv(Riga, VariantType.Integer) > ClsObj.DistBase_Gens.Count Then
                         ClsObj.DistBase_Gen_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.DistBase_Gen_Current)
                         Recur = False
-                    End If
-
-                    If Funct = ClsB_Base.Global.GlobalManagementFunction.EditRow Then
+                    ElseIf Funct = ClsB_Base.Global.GlobalManagementFunction.EditRow Then
                         ClsObj.DistBase_Gen_Current = ClsObj.DistBase_Gens(ClsB_Base.Global.Conv(Riga, VariantType.Integer))
                     End If
 
@@ -274,9 +272,9 @@ Public Class DistintaBaseWindow
 
     Function FPrint() As Boolean
 
-        ' Printing first saves without a prompt; if the save fails, nothing is printed and False
-        ' is returned.
-        If FSave(False) Then
+        ' Printing first saves, with a prompt only in insert mode; if the save fails, nothing is
+        ' printed and False is returned.
+        If FSave(IsInsert) Then
 
             ClsObj.Print("Base")
 
