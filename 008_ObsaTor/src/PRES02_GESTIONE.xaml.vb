@@ -114,9 +114,7 @@ Partial Public Class PresenzeWindow
                         ClsObj.Cartellino_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Cartellino_Current)
 
                         OpenForm = False
-                    End If
-
-                    If Funct = GlobalManagementFunction.Selection_Click_NRiga Then
+                    ElseIf Funct = GlobalManagementFunction.Selection_Click_NRiga Then
                         ' A click on an existing row edits that row object from the
                         ' collection.
                         ClsObj.Cartellino_Current = ClsObj.Cartellino_Righe.Item(Conv(Riga, VariantType.Integer, ""))
@@ -192,9 +190,7 @@ Partial Public Class PresenzeWindow
                         ClsObj.TempiLav_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.TempiLav_Current)
 
                         OpenForm = False
-                    End If
-
-                    If Funct = GlobalManagementFunction.Selection_Click_NRiga Then
+                    ElseIf Funct = GlobalManagementFunction.Selection_Click_NRiga Then
                         ClsObj.TempiLav_Current = ClsObj.TempiLav_Righe.Item(Conv(Riga, VariantType.Integer, ""))
                     End If
 
@@ -256,9 +252,7 @@ Partial Public Class PresenzeWindow
                         ClsObj.Assenze_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Assenze_Current)
 
                         OpenForm = False
-                    End If
-
-                    If Funct = GlobalManagementFunction.Selection_Click_NRiga Then
+                    ElseIf Funct = GlobalManagementFunction.Selection_Click_NRiga Then
                         ClsObj.Assenze_Current = ClsObj.Assenze_Righe.Item(Conv(Riga, VariantType.Integer, ""))
                     End If
 
@@ -320,9 +314,7 @@ Partial Public Class PresenzeWindow
                         ClsObj.Compens_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Compens_Current)
 
                         OpenForm = False
-                    End If
-
-                    If Funct = GlobalManagementFunction.Selection_Click_NRiga Then
+                    ElseIf Funct = GlobalManagementFunction.Selection_Click_NRiga Then
                         ClsObj.Compens_Current = ClsObj.Compens_Righe.Item(Conv(Riga, VariantType.Integer, ""))
                     End If
 
