@@ -160,9 +160,7 @@ Public Class DeliveryNoteWindow
                         If Conv(Riga, VariantType.Integer, "") > ClsObj.Imballi_Righe.Count Then
                             ClsObj.Imballi_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Imballi_Riga_Current)
                             ChiediElimina = False
-                        End If
-
-                        If Funct = GlobalManagementFunction.GetDataFromRow Then
+                        ElseIf Funct = GlobalManagementFunction.GetDataFromRow Then
                             ' PASSO DALLA LISTA IL SOTTOELEMENTO SELEZIONATO
                             ClsObj.Imballi_Riga_Current = ClsObj.Imballi_Righe.Item(Conv(Riga, VariantType.Integer, ""))
                         End If
