@@ -193,8 +193,7 @@ Public Class CommissionHistoryWindow
                     If Conv(Riga, VariantType.Integer, "") > ClsObj.Provvigioni_Righe.Count Then
                         ClsObj.Provvigioni_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Provvigioni_Riga_Current)
                         ReturnFunct = False
-                    End If
-                    If Funct = GlobalManagementFunction.SET Then
+                    ElseIf Funct = GlobalManagementFunction.SET Then
                         ClsObj.Provvigioni_Riga_Current = ClsObj.Provvigioni_Righe(Conv(Riga, VariantType.Integer, ""))
                     End If
 
