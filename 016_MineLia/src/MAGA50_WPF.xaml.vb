@@ -134,9 +134,7 @@ Partial Public Class InventoryManagementWindow
                         ClsObj.Inventario_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Inventario_Riga_Current)
                         AddInserimentoAttivo = False
 
-                    End If
-
-                    If Funct = GlobalManagementFunction.Fill Then
+                    ElseIf Funct = GlobalManagementFunction.Fill Then
                         ClsObj.Inventario_Riga_Current = ClsObj.Inventario_Rigas.Item(Conv(Riga, VariantType.Integer))
 
                     End If
@@ -317,8 +315,8 @@ Partial Public Class InventoryManagementWindow
 #Region "PRINT"
     Function FPrint() As Boolean
 
-        ' Printing saves first without asking. Nothing is printed if the save fails.
-        If FSave(False) Then
+        ' Printing saves first, asking only in insert mode. Nothing is printed if the save fails.
+        If FSave(IsInsert) Then
             ClsObj.Print()
             Return True
         End If
