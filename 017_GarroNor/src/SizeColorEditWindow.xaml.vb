@@ -90,7 +90,7 @@ Partial Public Class SizeColorEditWindow
 
                     ' A click loads the existing row by its number; ToNew keeps the defaulted row
                     ' set above.
-                    If Funct <> ClsB_Base.Global.GlobalManagementFunction.ToNew Then ClsObj.TaglieColori_Riga_Current = ClsObj.TaglieColori_Righe.Item(ClsB_Base.Global.Conv(Riga, VariantType.Integer))
+                    If Funct <> ClsB_Base.Global.GlobalManagementFunction.ToNew AndAlso ClsB_Base.Global.Conv(Riga, VariantType.Integer) <= ClsObj.TaglieColori_Righe.Count Then ClsObj.TaglieColori_Riga_Current = ClsObj.TaglieColori_Righe.Item(ClsB_Base.Global.Conv(Riga, VariantType.Integer))
 
 
                     ' The owner is dimmed while the modal detail dialog is open and restored to
