@@ -251,9 +251,7 @@ Public Class PurchaseInvoiceWindow
                         If ClsB_Base.Global.Conv(Riga, VariantType.Integer) > Me.ClsObj.FattureFornitore_Righe.Count Then
                             Me.ClsObj.FattureFornitore_Riga_Current = Me.ClsObj.LoadListView_RowManagement_SetDefault(Me.ClsObj.FattureFornitore_Riga_Current)
                             v_V = False
-                        End If
-
-                        If Funct = ClsB_Base.Global.GlobalManagementFunction.Open Then
+                        ElseIf Funct = ClsB_Base.Global.GlobalManagementFunction.Open Then
 
                             Me.ClsObj.FattureFornitore_Riga_Current = Me.ClsObj.FattureFornitore_Righe.Item(ClsB_Base.Global.Conv(Riga, VariantType.Integer))
 
