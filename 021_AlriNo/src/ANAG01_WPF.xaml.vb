@@ -261,7 +261,7 @@ Partial Public Class AnagraficaWindow2
                     End If
 
                     '*** Nuovo inserimento o modifica
-                    If Funct = GlobalManagementFunction.KEY_UPDATE Then ClsObj.Marketing_Current = ClsObj.Marketings(Conv(Riga, VariantType.Integer))
+                    If Funct = GlobalManagementFunction.KEY_UPDATE AndAlso Conv(Riga, VariantType.Integer) <= ClsObj.Marketings.Count Then ClsObj.Marketing_Current = ClsObj.Marketings(Conv(Riga, VariantType.Integer))
 
                     '*** Elaborazione del dettaglio
                     Opacity = 0.5
@@ -343,7 +343,7 @@ Partial Public Class AnagraficaWindow2
                     End If
 
                     '*** Nuovo inserimento o modifica
-                    If Funct = GlobalManagementFunction.KEY_UPDATE Then ClsObj.IndAlt_Current = ClsObj.IndAlts(Conv(Riga, VariantType.Integer))
+                    If Funct = GlobalManagementFunction.KEY_UPDATE AndAlso Conv(Riga, VariantType.Integer) <= ClsObj.IndAlts.Count Then ClsObj.IndAlt_Current = ClsObj.IndAlts(Conv(Riga, VariantType.Integer))
 
                     '*** Elaborazione del dettaglio
                     Opacity = 0.5
