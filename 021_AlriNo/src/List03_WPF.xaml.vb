@@ -93,9 +93,7 @@ Public Class PromotionWindow
                         If [Global].Conv(Riga, VariantType.Integer, "") > ClsObj.Promozioni_Rigas.Count Then
                             ClsObj.Promozioni_Riga_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.Promozioni_Riga_Current)
                             SoloModificaRowManagement = False
-                        End If
-
-                        If Funct = [Global].GlobalManagementFunction.Change Then
+                        ElseIf Funct = [Global].GlobalManagementFunction.Change Then
                             ClsObj.Promozioni_Riga_Current = ClsObj.Promozioni_Rigas([Global].Conv(Riga, VariantType.Integer, ""))
                         End If
 
@@ -188,8 +186,8 @@ Public Class PromotionWindow
 
         If Direction = [Global].GlobalIOMode.Change Then
             Dim ClsTst As LormeTo.Promozioni = New LormeTo.Promozioni(KeyCod, False, Nothing, Nothing)
-            ' When ChiediConferma is False, as for printing, both the save prompt and the
-            ' overwrite warning are skipped.
+            ' When ChiediConferma is False, as for printing outside insert mode, both the save
+            ' prompt and the overwrite warning are skipped.
             If ChiediConferma Then
                 Dim Msg As String = [Global].Traduci("Si vuole salvare la registrazione ?", [Global].GlobalLanguage.l98, True, True, False)
                 If IsInsert Then
@@ -247,9 +245,9 @@ Public Class PromotionWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' The record is saved without asking before printing, and printing happens only if that
-        ' save succeeds.
-        If FSave(False) Then
+        ' The record is saved before printing, asking only in insert mode, and printing happens
+        ' only if that save succeeds.
+        If FSave(IsInsert) Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         End If
