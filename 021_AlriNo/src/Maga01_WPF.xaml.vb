@@ -252,8 +252,7 @@ Partial Public Class ArticleEditWindow
                         If Conv(Riga, VariantType.Integer, "") > ClsObj.DistintaBases.Count Then ' provo a premere in un rigo vuoto
                             ClsObj.DistintaBase_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.DistintaBase_Current)
                             FunctGetReadToComplete = False
-                        End If
-                        If Funct = GlobalManagementFunction.Edit Then
+                        ElseIf Funct = GlobalManagementFunction.Edit Then
                             ClsObj.DistintaBase_Current = ClsObj.DistintaBases(Conv(Riga, VariantType.Integer, ""))
                         End If
 
@@ -330,8 +329,7 @@ Partial Public Class ArticleEditWindow
                         If Conv(Riga, VariantType.Integer, "") > ClsObj.CicliLavoraziones.Count Then ' provo a premere in un rigo vuoto
                             ClsObj.CicliLavorazione_Current = ClsObj.LoadListView_RowManagement_SetDefault(ClsObj.CicliLavorazione_Current)
                             FunctGetReadToComplete = False
-                        End If
-                        If Funct = GlobalManagementFunction.Edit Then
+                        ElseIf Funct = GlobalManagementFunction.Edit Then
                             ClsObj.CicliLavorazione_Current = ClsObj.CicliLavoraziones(Conv(Riga, VariantType.Integer, ""))
                         End If
 
