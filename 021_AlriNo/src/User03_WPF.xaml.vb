@@ -158,7 +158,7 @@ Partial Public Class ProfileManagementWindow
             ChiudiPopup = False
           End If
 
-          If Funct = GlobalManagementFunction.Edit Then ClsObj.ProfiliUtente_Riga_Current = ClsObj.ProfiliUtente_Rigas(Conv(Riga, VariantType.Integer))
+          If Funct = GlobalManagementFunction.Edit AndAlso Conv(Riga, VariantType.Integer) <= ClsObj.ProfiliUtente_Rigas.Count Then ClsObj.ProfiliUtente_Riga_Current = ClsObj.ProfiliUtente_Rigas(Conv(Riga, VariantType.Integer))
 
           ' The window is dimmed while the modal row editor is open.
           Me.Opacity = 0.5
@@ -321,9 +321,9 @@ Partial Public Class ProfileManagementWindow
 
   Function FPrint() As Boolean
 
-    ' The profile is saved silently first, so the print shows the current edits. If the save
-    ' fails, nothing is printed and the function returns False.
-    If Me.FSave(False) Then
+    ' The profile is saved first (silently outside insert mode), so the print shows the current
+    ' edits. If the save fails, nothing is printed and the function returns False.
+    If Me.FSave(IsInsert) Then
 
       ClsObj.Print("Base", )
 
