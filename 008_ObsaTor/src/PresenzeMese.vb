@@ -826,8 +826,8 @@ Public Class PresenzeMese
             strSQL = "DELETE FROM CA_ERRORI WHERE ER_CODDIP = " & CSQL(_Codice, ConvSQL.SQLText)
 
             ' Error records from the 1st of ADATA's month up to ADATA are deleted, so the checks
-            ' below can recreate them. The start date is built as day/month/year text.
-            strSQL = strSQL & " And ER_DATA BETWEEN " & CSQL(Conv("01/" & Month(ADATA) & "/" & Year(ADATA), VariantType.Date), ConvSQL.Data)
+            ' below can recreate them.
+            strSQL = strSQL & " And ER_DATA BETWEEN " & CSQL(New Date(Year(ADATA), Month(ADATA), 1), ConvSQL.Data)
             strSQL = strSQL & " And " & CSQL(ADATA, ConvSQL.Data)
 
             ExecuteSQL(strSQL, Nothing, "", DBC_CN, False, False, 0, -1, False, Nothing, "", True, False)
