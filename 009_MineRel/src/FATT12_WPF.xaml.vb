@@ -74,7 +74,7 @@ Partial Public Class AgentCommissionWindow
         ' The default period is the whole calendar month that contains the date 14 days ago. On 10
         ' March it is 1 February to the end of February, and on 20 March it is 1 March to 31
         ' March.
-        DateTimeDaDataDoc.DateValue = ClsB_Base.Global.Conv("01/" & CStr((Now.AddDays(-14)).Month) & "/" & CStr((Now.AddDays(-14)).Year), VariantType.Date, "")
+        DateTimeDaDataDoc.DateValue = New Date((Now.AddDays(-14)).Year, (Now.AddDays(-14)).Month, 1)
         DateTimeADataDoc.DateValue = ClsB_Base.Global.UltimoDelMese((Now.AddDays(-14)).Month, (Now.AddDays(-14)).Year)
 
         UC_ListWiew.Visibility = Windows.Visibility.Hidden
