@@ -38,9 +38,9 @@ Partial Public Class RegistriWindow
             Anno = Anno - 1
             Mese = 12
         End If
-        ' The first day is built as day/month/year text. The last day comes from UltimoDelMese, so
-        ' month lengths and leap years are not worked out here.
-        Dadalla = Conv("01/" & Mese & "/" & Anno, VariantType.Empty, "")
+        ' The last day comes from UltimoDelMese, so month lengths and leap years are not worked out
+        ' here.
+        Dadalla = New Date(Anno, Mese, 1)
         Aallamm = UltimoDelMese(Mese, Anno)
 
         DateTimeDaDataMov.DateValue = Conv(Dadalla, VariantType.Date, "")
