@@ -39,7 +39,7 @@ Partial Public Class CommunicationsWindow
 
     Gea.SetComboBox_CanaleTX(Me.ComboBoxCanale)
 
-    Me.DateTimeDaData.DateValue = Conv("01/" & Month(Now) & "/" & Year(Now), VariantType.Date)
+    Me.DateTimeDaData.DateValue = New Date(Year(Now), Month(Now), 1)
     Me.DateTimeAData.DateValue = Conv(UltimoDelMese(Month(Now), Year(Now)), VariantType.Date)
 
     Me.SuperTextComandoSQL.SetControl(UCWPF_SuperText.TypeOfText.ComandoSQL, , , New Comunicazioni(New Comunicazioni_Chiave))
