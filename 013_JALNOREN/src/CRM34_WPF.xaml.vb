@@ -37,7 +37,7 @@ Public Class EquipmentControlWindow
         ALRINO.SetLinkTables(Me.LinkTableCliFor, GEA_SetLinkTable.Anag, "Cliente")
 
 
-        DateTimeDaDataControllo.DateValue = Conv("01/" & Month(Now()) & "/" & Year(Now()), VariantType.Date)
+        DateTimeDaDataControllo.DateValue = New Date(Year(Now()), Month(Now()), 1)
         DateTimeADataControllo.DateValue = Conv(UltimoDelMese(Month(Now()), Year(Now())), VariantType.Date)
 
         RBTutti.IsChecked = True
