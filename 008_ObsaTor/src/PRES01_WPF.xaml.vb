@@ -258,9 +258,9 @@ Partial Public Class EmployeeWindow
     End Function
     '-------------------------------------------------
     Function FPrint() As Boolean
-        ' Saves without asking first; if the save fails nothing is printed and the result stays
-        ' False.
-        If Me.FSave(False) = True Then
+        ' Saves first, asking only in insert mode; if the save fails nothing is printed and the
+        ' result stays False.
+        If Me.FSave(Me.IsInsert) = True Then
             Call Me.ClsAnag.Print("Base", "", Nothing, Nothing)
             FPrint = True
         End If
