@@ -131,7 +131,7 @@ Public Class ClockEditWindow
 
 #Region "FPrint"
     Public Function FPrint() As Boolean
-        If FSave(False) = True Then
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             FPrint = True
         Else
