@@ -149,8 +149,8 @@ Public Class ShiftSequenceWindow
     End Function
     Function FPrint() As Boolean
 
-        ' Printing saves first without asking and prints only if the save succeeded.
-        If Me.FSave(False) Then
+        ' Printing saves first, asking only in insert mode, and prints only if the save succeeded.
+        If Me.FSave(Me.IsInsert) Then
             Me.ClsObj.Print()
             Return True
         Else
