@@ -218,8 +218,8 @@ Class CurriculumWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Prints without asking for confirmation, and only if the save succeeded.
-        If Me.FSave(False) Then
+        ' Prints only if the save succeeded; the save asks for confirmation only in insert mode.
+        If Me.FSave(Me.IsInsert) Then
             ClsAnag.Print("Base", "", Nothing, Nothing)
             Return True
         Else
