@@ -118,8 +118,8 @@ Partial Public Class PackagingEditWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Printing first saves without asking, and prints only if that save succeeds.
-        If FSave(False) = True Then
+        ' Printing first saves, asking only in insert mode, and prints only if that save succeeds.
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
