@@ -166,7 +166,7 @@ Class PianoCeeEditWindow
 
     Public Function FPrint() As Boolean
         'Apro la form dei parametri di stampa
-        If FSave(False) = True Then
+        If FSave(IsInsert) = True Then
             ClsObj.Print()
             Return True
         Else
