@@ -179,9 +179,9 @@ E' obbligatorio e non sono ammesse più registrazioni con lo stesso codice"
 
     Public Function FPrint() As Boolean
 
-        ' Saves without asking first, so the print matches what is on screen. If the save fails,
-        ' the function returns the default False.
-        If FSave(False) Then
+        ' Saves first, asking only in insert mode, so the print matches what is on screen. If the
+        ' save fails, the function returns the default False.
+        If FSave(IsInsert) Then
 
             ClsObj.Print("Base")
 
