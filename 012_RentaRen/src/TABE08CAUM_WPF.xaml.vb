@@ -147,9 +147,9 @@ Partial Public Class CausaleMagazzinoWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Printing saves first, without asking. If the save fails, nothing is printed and False is
-        ' returned.
-        If FSave(False) = True Then
+        ' Printing saves first, asking only in insert mode. If the save fails, nothing is printed
+        ' and False is returned.
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base")
             Return True
         Else
