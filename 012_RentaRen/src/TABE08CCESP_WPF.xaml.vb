@@ -93,7 +93,7 @@ Partial Public Class FixedAssetCategoryForm
                 xMsg = Traduci("Si vuole salvare la registrazione ?", [Global].GlobalLanguage.Corrente, True, True, False)
                 If Me.IsInsert = True Then
                     ' The overwrite warning appears only in insert mode and only when confirmation
-                    ' is requested. FPrint saves without either.
+                    ' is requested. FPrint asks for confirmation only in insert mode.
                     If tmpObj.Exist = True Then
                         xMsg = "" : xMsg &= Traduci("Attenzione !!", [Global].GlobalLanguage.Corrente, True, True, False) & " " & Traduci("Esiste già una registrazione con lo stesso codice o chiave", [Global].GlobalLanguage.Corrente, True, True, False) & " : " & Conv(KeyCod, VariantType.String, "") & vbCrLf
                         xMsg &= Traduci("Si vuole sovrascrivere ?", [Global].GlobalLanguage.Corrente, True, True, False)
@@ -130,9 +130,9 @@ Partial Public Class FixedAssetCategoryForm
 
 #Region " FUNZIONI CONTROLLO RECORD "
     Public Function FPrint() As Boolean
-        If FSave(False) = True Then
-            ' Printing happens only after a silent save succeeds, so the printout matches the
-            ' stored record.
+        If FSave(IsInsert) = True Then
+            ' Printing happens only after a save succeeds (silent outside insert mode), so the
+            ' printout matches the stored record.
             Call ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
