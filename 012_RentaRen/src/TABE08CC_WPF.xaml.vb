@@ -81,7 +81,7 @@ Partial Public Class BankAccountWindow
             ' FSave binds the key first, so this existence check sees the key as it stands after
             ' that binding.
             Dim ClsSave As New ContoCorrente(KeyCod)
-            ' FPrint passes False, which skips both the confirmation and the overwrite warning.
+            ' FPrint passes False outside insert mode, which skips the confirmation.
             If (ChiediConferma) Then
                 Sql = [Global].Traduci("Si vuole salvare la registrazione ?")
                 If (IsInsert) Then
@@ -124,8 +124,9 @@ Partial Public Class BankAccountWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' Printing always saves first, without asking. If the save fails, nothing is printed.
-        If (FSave(False)) Then
+        ' Printing always saves first, asking only in insert mode. If the save fails, nothing is
+        ' printed.
+        If (FSave(IsInsert)) Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             FPrint = True
         Else
