@@ -133,9 +133,9 @@ Class WorkCenterWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Saves without asking first; if the save fails, nothing is printed and the function
-        ' returns False by default.
-        If FSave(False) Then
+        ' Saves first, asking only in insert mode; if the save fails, nothing is printed and the
+        ' function returns False by default.
+        If FSave(IsInsert) Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
