@@ -137,9 +137,9 @@ Partial Public Class ExemptionEditWindow
 
 	'***************************************************************************
 	Function FPrint() As Boolean
-		' Printing saves without asking for confirmation and prints only if the save succeeds;
-		' otherwise the function returns False.
-		If FSave(False) = True Then
+		' Printing saves, asking for confirmation only in insert mode, and prints only if the
+		' save succeeds; otherwise the function returns False.
+		If FSave(IsInsert) = True Then
 			ClsObj.Print("Base")
 			Return True
         End If
