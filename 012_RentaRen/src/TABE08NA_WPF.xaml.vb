@@ -151,9 +151,9 @@ Partial Public Class NationEditWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Printing saves first without asking. If the save fails, nothing is printed and the
-        ' function returns False by default.
-        If FSave(False) = True Then
+        ' Printing saves first, asking only in insert mode. If the save fails, nothing is printed
+        ' and the function returns False by default.
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
