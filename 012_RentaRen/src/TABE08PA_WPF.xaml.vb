@@ -145,9 +145,9 @@ Public Class PaymentEntryWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' The record is saved without a confirmation prompt before printing. Nothing is printed if
-        ' the save fails.
-        If FSave(False) = True Then
+        ' The record is saved before printing, with a confirmation prompt only in insert mode.
+        ' Nothing is printed if the save fails.
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
