@@ -107,8 +107,9 @@ Partial Public Class TipoCorrispettiviWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' Saves without asking; a failed save falls through and returns the default False.
-        If FSave(False) = False Then
+        ' Saves, asking only in insert mode; a failed save falls through and returns the default
+        ' False.
+        If FSave(IsInsert) = False Then
         Else
             ClsObj.Print("Base")
             Return True
