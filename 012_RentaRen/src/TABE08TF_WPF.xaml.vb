@@ -152,9 +152,9 @@ Public Class InvoiceTypeEditWindow
         Return True
     End Function
     Public Function FPrint() As Boolean
-        ' Saves without asking first, so the printed record matches the window; if the save fails,
-        ' nothing is printed and False is returned.
-        If Me.FSave(False) Then
+        ' Saves first, asking only in insert mode, so the printed record matches the window; if the
+        ' save fails, nothing is printed and False is returned.
+        If Me.FSave(IsInsert) Then
             CType(ClsObj, DBClass).Print("Base", "", Nothing, Nothing)
             Return True
         Else
