@@ -136,9 +136,9 @@ Public Class OrderTypeWindow
 
     Function FPrint() As Boolean
 
-        ' Saves without asking first, so the print matches the screen. If the save fails, nothing
-        ' is printed and the result stays False.
-        If FSave(False) = True Then
+        ' Saves first, asking only in insert mode, so the print matches the screen. If the save
+        ' fails, nothing is printed and the result stays False.
+        If FSave(IsInsert) = True Then
 
             ClsObj.Print("Base", "", Nothing, Nothing)
             FPrint = True
