@@ -142,9 +142,9 @@ Public Class VehicleTypeWindow
     End Function
 
     Function FPrint() As Boolean
-        ' Printing saves first without asking, and if the save fails the function returns False by
-        ' default.
-        If FSave(False) Then
+        ' Printing saves first, asking only in insert mode, and if the save fails the function
+        ' returns False by default.
+        If FSave(IsInsert) Then
             ClsObj.Print("Base")
             Return True
         End If
