@@ -143,8 +143,8 @@ Public Class TableRecordEditWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' Printing first saves without asking, so the print matches the stored record.
-        If FSave(False) Then
+        ' Printing first saves, asking only in insert mode, so the print matches the stored record.
+        If FSave(IsInsert) Then
             ClsObj.Print("Base", "", Nothing, Nothing)
         Else
             Return False
