@@ -139,7 +139,7 @@ Partial Public Class OptionalEditWindow
 
     Public Function FPrint() As Boolean
 
-        If FSave(ChiediConferma:=False) = True Then
+        If FSave(ChiediConferma:=IsInsert) = True Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
