@@ -197,9 +197,9 @@ Partial Public Class ProjectWindow
 #Region " Stampa "
     Public Function FPrint() As Boolean
 
-        ' Saves without asking, so no overwrite warning is shown, and prints only if the save
-        ' succeeded.
-        If FSave(False) = True Then
+        ' Saves asking only in insert mode, where an existing code gets the overwrite warning, and
+        ' prints only if the save succeeded.
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             Return True
         Else
