@@ -133,9 +133,9 @@ Public Class ShiftWindow
     End Function
 
     Function FPrint() As Boolean
-        ' The record is saved without a prompt first, so the print reflects what is stored; a
-        ' failed save skips printing and returns False.
-        If FSave(False) = True Then
+        ' The record is saved first, with a prompt only in insert mode, so the print reflects what
+        ' is stored; a failed save skips printing and returns False.
+        If FSave(IsInsert) = True Then
             ClsObj.Print("Base")
             Return True
         Else
