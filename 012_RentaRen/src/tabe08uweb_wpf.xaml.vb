@@ -317,8 +317,8 @@ Partial Public Class ServiceUserWindow
 
     Public Function FPrint() As Boolean
 
-        ' Printing first saves without asking and prints only if the save succeeded.
-        If FSave(False) = True Then
+        ' Printing first saves, asking only in insert mode, and prints only if the save succeeded.
+        If FSave(IsInsert) = True Then
 
             Call ClsObj.Print("Base")
 
