@@ -136,9 +136,9 @@ Public Class CurrencyWindow
     End Function
 
     Public Function FPrint() As Boolean
-        ' Printing saves first without asking; if the save fails nothing is printed and the
-        ' function returns False by default.
-        If Me.FSave(False) = True Then
+        ' Printing saves first, asking only in insert mode; if the save fails nothing is printed
+        ' and the function returns False by default.
+        If Me.FSave(Me.IsInsert) = True Then
             Me.ClsObj.Print("Base")
             Return True
         Else
