@@ -288,9 +288,9 @@ Partial Public Class ContactWindow
 
     Public Function FPrint() As Boolean
 
-        ' Print saves first without asking, because it prints the ClsObj left by that save. If
-        ' the save fails, FPrint returns False and nothing prints.
-        If FSave(False) Then
+        ' Print saves first (asking only in insert mode), because it prints the ClsObj left by
+        ' that save. If the save fails, FPrint returns False and nothing prints.
+        If FSave(IsInsert) Then
             Call ClsObj.Print("Base", "", Nothing, Nothing)
             FPrint = True
         Else
