@@ -337,9 +337,9 @@ Public Class RepairTicketWindow
         ' Any answer other than Yes leaves the method without saving or printing.
         If ClsB_Base.GlobalF35.Wpf_MessageBox(Tmp, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) <> System.Windows.Forms.DialogResult.Yes Then Exit Function
 
-        ' The ticket is saved without asking before printing, so the receipt reflects what is on
-        ' screen; a failed save prints nothing.
-        If Me.FSave(False) = False Then Exit Function       ' Se non salva esco
+        ' The ticket is saved before printing, asking only in insert mode, so the receipt reflects
+        ' what is on screen; a failed save prints nothing.
+        If Me.FSave(IsInsert) = False Then Exit Function       ' Se non salva esco
 
         Me.Cursor = System.Windows.Input.Cursors.Wait
         ClsObj.Print("Base", "", Nothing, Nothing)
