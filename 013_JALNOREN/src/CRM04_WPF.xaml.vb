@@ -385,9 +385,9 @@ Partial Public Class EquipmentWindow
 
     Public Function FPrint() As Boolean
 
-        ' The save runs without asking for confirmation, and printing happens only if it succeeds.
-        ' Otherwise the function returns the default False.
-        If FSave(False) = True Then
+        ' The save asks for confirmation only in insert mode, and printing happens only if it
+        ' succeeds. Otherwise the function returns the default False.
+        If FSave(IsInsert) = True Then
 
             ClsObj.Print("Base", "", Nothing, Nothing)
 
