@@ -266,8 +266,8 @@ Public Class DefectManagementWindow
 
     Public Function FPrint() As Boolean
 
-        ' Prints without asking for confirmation, and only if the save succeeds.
-        If FSave(False) = True Then
+        ' Prints only if the save succeeds; the save asks for confirmation only in insert mode.
+        If FSave(IsInsert) = True Then
 
             Call ClsObj.Print("Base", "", Nothing, Nothing)
 
