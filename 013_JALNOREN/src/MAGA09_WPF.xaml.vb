@@ -126,7 +126,8 @@ Partial Public Class VehicleForm
             'Se Insert o Update ricarico oggetto perchè codice e Data modificano la chiave primaria
             Dim ClsKey As Automobili
             ClsKey = New Automobili(KeyCod)
-            ' With ChiediConferma False, as used by printing, no question is asked.
+            ' With ChiediConferma False, as used by printing outside insert mode, no question is
+            ' asked.
             If ChiediConferma = True Then
                 TestoErrore = Traduci("Si vuole salvare la registrazione ?")
                 ' On insert over an existing plate, the plain confirmation becomes an overwrite
@@ -211,9 +212,9 @@ Partial Public Class VehicleForm
         Dim RetErr As String
         Dim P As LormeTo.Automobili
 
-        ' The record is saved without asking before printing, so the printout matches the screen.
-        ' If the save fails, nothing is printed and the function returns False by default.
-        If FSave(False) = True Then
+        ' The record is saved before printing, asking only in insert mode, so the printout matches
+        ' the screen. If the save fails, nothing is printed and the function returns False.
+        If FSave(IsInsert) = True Then
             ClsObj.Print()
             Return True
         Else
