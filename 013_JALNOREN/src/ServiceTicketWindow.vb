@@ -252,7 +252,7 @@ Partial Public Class ServiceTicketWindow
 
     Public Function FPrint() As Boolean
         '*** Per Stampare Devo prima salvare
-        If FSave(False) = True Then
+        If FSave(IsInsert) = True Then
             Call ClsObj.Print("Base", "", Nothing, Nothing)
             FPrint = True
         Else
