@@ -182,9 +182,9 @@ Partial Public Class PrintSettingsForm
     Function FPrint() As Boolean
         Dim bret As Boolean
 
-        ' Saving without asking means the printout reflects the stored record. If the save fails,
-        ' nothing is printed and False is returned.
-        If FSave(False) Then
+        ' Saving first (asking only in insert mode) means the printout reflects the stored record.
+        ' If the save fails, nothing is printed and False is returned.
+        If FSave(IsInsert) Then
             ClsObj.Print("Base", "", Nothing, Nothing)
             bret = True
         Else
