@@ -10,7 +10,7 @@ Partial Public Class AnagraficaWindow2
     Public Function FPrint() As Boolean
         ' Printing works on the saved record, so it runs only after a successful save;
         ' otherwise FPrint keeps its default False.
-        If FSave(False) = True Then
+        If FSave(IsInsert) = True Then
             Me.ClsObj.Print("Base", "", Nothing, Nothing)
             FPrint = True
         Else
