@@ -20,7 +20,7 @@ Partial Public Class ArticleEditWindow
     Public Function FPrint() As Boolean
         ' Printing happens only after a successful save, so the printout matches the stored
         ' data. The function returns False when the save fails.
-        If Me.FSave(False) Then
+        If Me.FSave(IsInsert) Then
 
             ClsObj.Print("Base")
 
@@ -457,7 +457,7 @@ Partial Public Class ArticleEditWindow
     ''' Tipo is "AL", "L", "A" or "I", as passed by the four print handlers above.
     ''' </summary>
     Sub StampaSchedaLav(Tipo As String)
-        If Me.FSave(False) Then
+        If Me.FSave(IsInsert) Then
             Dim PrimaRiga As String = ""
 
             PrimaRiga &= Conv(ClsObj.Codice, VariantType.String) & ";"
