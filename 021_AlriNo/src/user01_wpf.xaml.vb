@@ -151,7 +151,7 @@ Partial Public Class UserEditWindow
 
 
     Public Function FPrint() As Boolean
-        If FSave(False) Then
+        If FSave(IsInsert) Then
             ClsObj.Print()
             Return True
         End If
