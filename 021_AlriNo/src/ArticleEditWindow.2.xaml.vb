@@ -10,7 +10,7 @@ Partial Public Class ArticleEditWindow
 
         ' The record is saved first because the components are read through a new Maga built from
         ' the code, not from the window's object. If the save fails, nothing is printed.
-        If FSave(False) = False Then Exit Sub  'SALVA RECORD
+        If FSave(IsInsert) = False Then Exit Sub  'SALVA RECORD
 
         Dim Coll As New Collection
         Call ClearCollection(Coll)
