@@ -50,6 +50,10 @@ Public Class ArticoloProva
         Return Salva_Stop(DBCLASS_ULTERR)
     End Function
 
+    Public Function Cancella() As Integer
+        Return Elimina()
+    End Function
+
     Public Function SalvaRighe(ByVal Righe As Collection) As Integer
         Dim Chiavi As New Collection
         Chiavi.Add(New Cls_ListFields With {.FieldName = "RG_COD", .FieldObject = _Cod})
@@ -151,6 +155,25 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub Print_XmlLayoutKeepsTextWithBraces()
+        ' A layout file whose text holds braces is loaded and printed with that text as written
+        Dim Xml As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_layout.xml")
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_layout.pdf")
+        File.WriteAllText(Xml, "<STAMPA><DOCUMENTO><NOMEFILE>" & Pdf & "</NOMEFILE><TIPOFILE>PDF</TIPOFILE>" &
+                               "<RIGA><TIPO>T</TIPO><TEXT>Sconto {5%}</TEXT><X>2</X><Y>3</Y></RIGA></DOCUMENTO></STAMPA>")
+        If File.Exists(Pdf) Then File.Delete(Pdf)
+        Dim P As New PrinterProva With {.ViewFile = False}
+        APPLICATION_ISWEBSERVICE = True   ' a failed load reports without a window
+        Try
+            P.XMLLoad(Xml)
+        Finally
+            APPLICATION_ISWEBSERVICE = False
+        End Try
+        Assert.Contains("Sconto {5%}", P.Testi())
+        Assert.True(File.Exists(Pdf))
+    End Sub
+
+    <Fact>
     Public Sub DBMaster_ReadsAndUpdatesTheRowsOfAQuery()
         Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A1', 'uno'), ('A2', 'due')"))
         Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI ORDER BY AR_COD")
@@ -168,6 +191,30 @@ Public Class DbLayerTests
         R.Open(, , "SELECT * FROM T_ARTICOLI WHERE AR_COD = 'A2'")
         Assert.True(R.Read)
         R.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Elimina_ReportsADeleteTheDatabaseRefuses()
+        Assert.Equal(0, New ArticoloProva().Salva("U1"))
+        DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
+        DBFunct.ExecuteSQL("CREATE TABLE T_USI (US_COD VARCHAR(20), FOREIGN KEY (US_COD) REFERENCES T_ARTICOLI (AR_COD))")
+        Try
+            Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_USI VALUES ('U1')"))
+            ' An article still in use cannot be deleted, and the delete says so
+            Assert.NotEqual(0, New ArticoloProva("U1").Cancella())
+            Assert.Equal("U1", DBFunct.LeggiTabella("T_ARTICOLI", "WHERE AR_COD = 'U1'", "AR_COD"))
+        Finally
+            DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DBMaster_QueryThatFails_GivesNoRows()
+        ' A filter on a column the table lacks: the error is reported and the data is empty
+        Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI WHERE AR_NESSUNO = 1")
+        Assert.Equal(0, M.MaxRows)
+        Assert.False(M.Read)
+        M.Close()
     End Sub
 
     <Fact>
@@ -243,5 +290,74 @@ Public Class CrypterTests
             Assert.Equal("Password=erp;", New Crypter("chiave segreta", Modo).Decrypt(E))
             Assert.NotEqual("Password=erp;", New Crypter("altra chiave", Modo).Decrypt(E))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub Crypter_KeepsAccentedLetters()
+        Dim C As New Crypter("chiave segreta")
+        Assert.Equal("Società Perù", C.Decrypt(C.Encrypt("Società Perù")))
+    End Sub
+End Class
+
+Public Class ConfAcqTests
+    <Fact>
+    Public Sub Leggi_AppliesEachFunctionOnceInARecordOfTwoLines()
+        Dim Campi(3) As GBL_ConfAcq
+        Campi(1).NOMECAMPO = "ARTICOLO" : Campi(1).Linea = 1 : Campi(1).DaPos = 1 : Campi(1).NCar = 4 : Campi(1).FunzSpeciali = "PREF A-"
+        Campi(2).NOMECAMPO = "QTA" : Campi(2).Linea = 1 : Campi(2).DaPos = 6 : Campi(2).NCar = 4 : Campi(2).FunzSpeciali = "NDIV 100"
+        Campi(3).NOMECAMPO = "NOTE" : Campi(3).Linea = 2 : Campi(3).DaPos = 1 : Campi(3).NCar = 5 : Campi(3).FunzSpeciali = "SUFF !"
+        Dim C As New ConfAcq
+        C.Leggi("1234 1250" & vbCrLf & "fragi", 2, Campi)
+        Assert.Equal("A-1234", Campi(1).VALORE)
+        Assert.Equal(12.5, CDbl(Campi(2).VALORE))
+        Assert.Equal("fragi!", Campi(3).VALORE)
+    End Sub
+End Class
+
+Public Class GlobalTests
+    <Fact>
+    Public Sub ConvertiImportoInLettere_WritesTheAmountOfADocument()
+        Assert.Equal("ventuno", [Global].ConvertiImportoInLettere(21D))
+        Assert.Equal("centotrentotto/50", [Global].ConvertiImportoInLettere(138.5D))
+        Assert.Equal("uno e ventotto centesimi", [Global].ConvertiImportoInLettere(1.28D, False))
+        ' A credit note
+        Assert.Equal("dodici/50", [Global].ConvertiImportoInLettere(-12.5D))
+    End Sub
+
+    <Fact>
+    Public Sub MergeIndirizziEMail_KeepsEveryDistinctAddress()
+        Assert.Equal("mario.info@rossi.it;info@rossi.it", [Global].MergeIndirizziEMail("info@rossi.it", "mario.info@rossi.it"))
+        Assert.Equal("mario.info@rossi.it", [Global].MergeIndirizziEMail("mario.info@rossi.it", "mario.info@rossi.it"))
+        Assert.Equal("info@rossi.it", [Global].MergeIndirizziEMail("rossi@pec.it;info@rossi.it", "", True))
+    End Sub
+
+    <Fact>
+    Public Sub GetStringBetween_ReadsBetweenEqualMarksAndFromTheEnd()
+        Assert.Equal("Rossi", [Global].GetStringBetween("Cliente ""Rossi"" Srl", """", """"))
+        Assert.Equal("b@x.it", [Global].GetStringBetween("<a@x.it>, <b@x.it>", "<", ">", True))
+    End Sub
+
+    <Fact>
+    Public Sub ByteArrays_KeepTheirLastByte()
+        Assert.Equal("QUIT", ConvByteArrayStr(ConvSByteArray("QUIT")))
+        Assert.Equal("2112", ConvByteArraySChr(New Byte() {2, 1, 1, 2}))
+    End Sub
+
+    <Fact>
+    Public Sub Numbers_RoundToNoDecimalsAndReadEightHexDigits()
+        Assert.Equal(3.0, Arrotonda_FromNDecimali(2.6, 0))
+        Assert.Equal(2147483648L, ConvHexToDec("80000000"))
+    End Sub
+
+    <Fact>
+    Public Sub IO_ListsFilesOnlyAndReportsAWriteThatFails()
+        Dim Cartella As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_lista")
+        If Directory.Exists(Cartella) Then Directory.Delete(Cartella, True)
+        Dim Nascosta As DirectoryInfo = Directory.CreateDirectory(System.IO.Path.Combine(Cartella, ".nascosta"))
+        Nascosta.Attributes = Nascosta.Attributes Or FileAttributes.Hidden
+        File.WriteAllText(System.IO.Path.Combine(Cartella, "a.txt"), "a")
+        Assert.Equal({System.IO.Path.Combine(Cartella, "a.txt")}, IOGetFileList(Cartella))
+        ' A list that cannot be written, here under a file taken for a folder, reports the failure
+        Assert.Equal(903, IOWriteTextFile(System.IO.Path.Combine(Cartella, "a.txt", "b.txt"), New ArrayList From {"riga"}))
     End Sub
 End Class

@@ -99,6 +99,22 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub VatCommunication_TypeCodeInsideAnotherCodeKeepsItsOwnSetting()
+        ' CONT38 "Spesometro": an invoice of type F, accounted; the corrispettivi type FC holds the
+        ' letter F but is another type, so the invoice stays in the XML
+        TestDb.Exec("INSERT INTO TA_TIPOFATTURA (TA_COD, TA_DESCRI, TA_MOVCONT, TA_CORRISPETTIVI) VALUES ('F', 'Fattura', 1, 0), ('FC', 'Fattura corrispettivi', 1, 1)")
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP, AN_PIVA, AN_NAZ) VALUES ('C0001', 'ROSSI SRL', '20100', '01234567890', 'ITA')")
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_TIPO, TF_CLIFAT, TF_NUMERO_ES, TF_DATAFAT_ES) VALUES (1, 'F', 'C0001', 5, '2018-03-10')")
+        TestDb.Exec("INSERT INTO FA_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 2, 50, 22)")
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_spesometro")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+
+        Assert.Equal(0, Global.SelnoMex.Spesometro2017.Spesometro_2017(Dir, New Date(2018, 1, 1), New Date(2018, 3, 31), "RSSMRA80A01H501U", "1", 1000, True, False, Nothing))
+
+        Assert.Contains("<ImponibileImporto>100.00</ImponibileImporto>", System.IO.File.ReadAllText(System.IO.Directory.GetFiles(Dir, "*.XML")(0)))
+    End Sub
+
+    <Fact>
     Public Sub PaymentSchedule_SelectedInstalmentsPaidAtTheGivenDate()
         ' SCAD12 (its collections import closes instalments this way): the open instalment paid on 20/03/2025
         TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP) VALUES ('C0001', 'ROSSI SRL', '20100')")
@@ -175,6 +191,54 @@ Public Class JobTests
         ' The print (to OFFICE.pdf without a window): the totals line of the VAT table adds up the VAT
         Dim Pdf As New iTextSharp.text.pdf.PdfReader("OFFICE.pdf")
         Assert.Matches("IMPOSTE DEDUCIBILI\)Tj[\s\S]*?\(TOTALI +11,00 +42,00 ", System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(1)))
+    End Sub
+
+    <Fact>
+    Public Sub AccountCards_FromAStartingCodeWithNoEndPrintTheAccountsFromIt()
+        ' CONT13 "Schede Contabili": only the starting account filled in
+        DueIncassi()
+        System.IO.File.Delete("OFFICE.pdf")
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        St.Stampa_Schede("500100001", "", New Date(2025, 1, 1), New Date(2025, 12, 31), False, False)
+
+        Dim Testo As String = System.Text.Encoding.GetEncoding(1252).GetString(New iTextSharp.text.pdf.PdfReader("OFFICE.pdf").GetPageContent(1))
+        Assert.Contains("500100001", Testo)
+        Assert.DoesNotContain("010100001", Testo)
+    End Sub
+
+    <Fact>
+    Public Sub Balance_SideBySidePrintRepeatsTheHeadingOnANewPage()
+        ' CONT14 "Stampa" with "Sezioni contrapposte": 100 asset accounts do not fit on one page
+        For N As Integer = 1 To 100
+            Dim Cod As String = "0101" & N.ToString("00000")
+            TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES (@p0, @p1, 1)", Cod, "Conto " & N)
+            TestDb.Exec("INSERT INTO MC_BILANCIO (BI_CODPC, BI_IMPDARE) VALUES (@p0, 10)", Cod)
+        Next
+        System.IO.File.Delete("OFFICE.pdf")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Bil.EstraiBilancio_Stampa(New Date(2025, 1, 1), New Date(2025, 12, 31), "", "", False, False, True)
+
+        Dim Pdf As New iTextSharp.text.pdf.PdfReader("OFFICE.pdf")
+        Dim Testate As Integer = 0
+        For P As Integer = 1 To Pdf.NumberOfPages
+            Testate += System.Text.RegularExpressions.Regex.Matches(System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(P)), "Stato Patrimoniale\)").Count
+        Next
+        Assert.Equal(2, Testate)
+    End Sub
+
+    <Fact>
+    Public Sub VatSettlement_RateWithAmountsThatCancelOutIsStillInTheSummary()
+        ' A sale of 100 at 22% and a purchase credit note of -100 at 22%: the rate's row and the
+        ' totals of the summary table carry both amounts
+        Movimento(1, "10", New Date(2025, 2, 10), 100, 22, 22)
+        Movimento(2, "20", New Date(2025, 3, 5), -100, 22, -22)
+
+        Dim Liq As New Global.SelnoMex.Liquidazione(New Date(2025, 3, 31))
+        System.IO.File.Delete("OFFICE.pdf")
+        Assert.Equal(0, Liq.Stampa_Registri(New Date(2025, 1, 1), False, False, False, True, False, 0, 0, 0, 0, 0, 0))
+
+        Dim Pdf As New iTextSharp.text.pdf.PdfReader("OFFICE.pdf")
+        Assert.Matches("RIASSUNTIVA IMPONIBILI\)Tj[\s\S]*?\(TOTALI +-100,00 +100,00 ", System.Text.Encoding.GetEncoding(1252).GetString(Pdf.GetPageContent(1)))
     End Sub
 
     Private Sub DueIncassi()
