@@ -98,7 +98,7 @@ Partial Public Class DDTClienti
                 Reader = Nothing
             End If
         Catch ex As Exception
-
+            MyBase.ErroreValidazione(ex.Message, "")
         End Try
         ' Each ErroreValidazione call above is checked here through ValidateOnError, so all
         ' failing checks are collected before 3 is returned instead of 0.
@@ -363,7 +363,7 @@ Partial Public Class DDTClienti
                         DDTCliente_Righe.Add(DDTCliente_Riga_Item)
                     Next
                 Catch ex As Exception
-
+                    Throw
                 End Try
             End If
 
