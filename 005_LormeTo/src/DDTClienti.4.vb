@@ -52,7 +52,7 @@ Partial Public Class DDTClienti
                 DDTCliente_Righe.Add(ClsTmpRigaDDT)
 
                 'MAGAZ: SCARICAMENTO QTA dal Magazzino per NO Distinta Base
-                ClsMagaFiglio.IsSottoScorta(QtaCons.Qta, QtaCons.Qta_TC, "", Magaz, True, True)
+                ClsMagaFiglio.IsSottoScorta(ClsTmpRigaDDT.Prodotto.Qta.Qta, ClsTmpRigaDDT.Prodotto.Qta.Qta_TC, "", Magaz, True, True)
             End If
         Next
     End Sub
@@ -304,7 +304,7 @@ Partial Public Class DDTClienti
 
             'CANCELLO MOV MAG
             Dim ClsMovMag As New MovimentoMagazzino(RifMovMag, True, Nothing, Me, Nothing, Nothing)
-            ClsMovMag.Elimina(RifMovMag, Nothing, True, Nothing)
+            Return ClsMovMag.Elimina(RifMovMag, Nothing, True, Nothing)
         End If
     End Function
 
