@@ -48,13 +48,14 @@ Partial Public Class DDTClienti
 
         ' The recipient code is used as both invoice and delivery customer, with "_____" when it
         ' is empty.
-        Dim varCodice As String = [Global].Conv(ClsAnag_Ext.CodDestinatarioFatturaPA)
+        Dim varCodice As String = ""
+        If ClsAnag_Ext IsNot Nothing Then varCodice = [Global].Conv(ClsAnag_Ext.CodDestinatarioFatturaPA)
         If varCodice = "" Then varCodice = "_____"
         Me.CliForFat = varCodice
         Me.CliForDest = varCodice
         Me.CambioCliForFat(varCodice, False)
         Me.CambioCliForDest(varCodice)
-        Me.DatiAnagSped = ClsAnag_Ext.DatiAnag
+        If ClsAnag_Ext IsNot Nothing Then Me.DatiAnagSped = ClsAnag_Ext.DatiAnag
 
         Gea.W_ClsAnag = ClsAnag_Ext
         Gea.W_CODAnag = varCodice
@@ -195,7 +196,7 @@ Partial Public Class DDTClienti
                         ' GBL_GED is switched off so the nested print skips this archive branch
                         ' and cannot recurse again. It is then set back to True, the only value
                         ' that reaches this point.
-                        Me.Stampa()
+                        Me.Stampa(TipoStampa, StampaDiProva)
                         Gea.GBL_GED = True
 
                         PrinterOffice_FileName = obj_bkpPrinterOffice_filename
