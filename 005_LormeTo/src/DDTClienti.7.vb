@@ -12,7 +12,7 @@ Partial Public Class DDTClienti
       Dim GC1 As String = ConvSSFixedLength(GC, LName, False)
       Dim NC2 As String = ConvSSFixedLength(NC1, LName, False)
       ' String.Replace throws on an empty search string.
-      If Conv(GC1, VariantType.String, "") <> "" Then
+      If Conv(GC, VariantType.String, "") <> "" Then
         Print_DetailHeader = Print_DetailHeader.Replace(GC1, NC2)
       End If
     End If
