@@ -311,7 +311,7 @@ Partial Public Class DDTClienti
                                 ' columns.
                                 If Not AnagDest.PRBOLLA Then
                                     Select Case cDETAIL.FieldName
-                                        Case "DETAIL.DB_PREZZO", "DETAIL.DB_SC1", "DETAIL.DB_SC2", "DETAIL.DB_SC3", "DETAIL.DB_PERCIVA", "DETAIL.DB_ESENZ", "DETAIL.DB_IMPORTORIGA", "DETAIL.DB_IMPORTORIGAINEURO"
+                                        Case "DETAIL.DB_PREZZO", "DETAIL.DB_SC1", "DETAIL.DB_SC2", "DETAIL.DB_SC3", "DETAIL.DB_PERCIVA", "DETAIL.DB_ESENZ", "DETAIL.DB_IMPORTORIGA", "DETAIL.DB_IMPORTORIGAINEURO", "DETAIL.PREZZOSCONTATO"
                                             'Non devono esserci visibili
                                             valstr = ""
                                     End Select
@@ -397,7 +397,7 @@ Partial Public Class DDTClienti
                         If Not Gea.VisualizzaPrezziVendita Or sStampaSenzaPrezzi Then
                             Select Case cDETAIL.FieldName
                                 Case "DETAIL.DB_PREZZO", "DETAIL.DB_SC1", "DETAIL.DB_SC2", "DETAIL.DB_SC3" _
-                                     , "DETAIL.DB_IMPORTORIGA", "DETAIL.DB_IMPORTORIGAINEURO"
+                                     , "DETAIL.DB_IMPORTORIGA", "DETAIL.DB_IMPORTORIGAINEURO", "DETAIL.PREZZOSCONTATO"
                                     'Non devono esserci visibili
                                     valstr = "******************"
                             End Select
