@@ -193,6 +193,7 @@ Public Class DistintaCBI
             sw = New XmlTextWriter(NomeFile, Encoding.UTF8)
         End If
 
+        Try
         sw.Formatting = Formatting.Indented
 
         sw.WriteStartDocument()
@@ -204,8 +205,8 @@ Public Class DistintaCBI
         sw.WriteStartElement("GrpHdr") ' <!-- HEADER DEL MESSAGGIO -->
         '<MsgId>FCD_20131217_1056_A</MsgId> 
         sw.WriteElementString("MsgId", ID)  ' <!-- Identificativo del messaggio (b.2) = NomeFile senza Estensione -->
-        ' The offset is the literal "+01:00", not taken from the clock.
-        Dim wOra As String = ConvD_AAAA_MM_GG(Now, "-") & "T" & Format(Now, "HH:mm:ss+01:00")
+        ' The offset is taken from the local clock.
+        Dim wOra As String = ConvD_AAAA_MM_GG(Now, "-") & "T" & Format(Now, "HH:mm:sszzz")
         sw.WriteElementString("CreDtTm", wOra) ' <!-- Creation Date/Time (b.3) = ex (2014-11-27T02:30:46+03:00) -->
         sw.WriteElementString("NbOfTxs", Conv(TotDispo, VariantType.String)) ' <!-- Number of operations (b.7) = da impostare con il numero totale delle disposizioni --> 
         sw.WriteElementString("CtrlSum", ConvNSFormat(TotImpo, 2, 0, False, True)) ' <!-- Total of amounts (b.8) = da impostare alla somma dell’importo monetario (tag <InstdAmt>) delle disposizioni --> 
@@ -310,7 +311,7 @@ Public Class DistintaCBI
             Dim rDataMandato As String = ConvD_AAAA_MM_GG(inRecord.SEPA_DataMandato, "-")
             sw.WriteElementString("DtOfSgntr", rDataMandato) ' <!-- Data Stipula Mandato -->
             ' Si dichiara inoltre che il Codice Id Univoco Mandato non puo essere riutilizzato da altre aziende Ente di Supplenza o creditore 
-            sw.WriteElementString("AmdmntInd", False) ' <!-- Indicatore di modifica = false--> 
+            sw.WriteElementString("AmdmntInd", "false") ' <!-- Indicatore di modifica = false--> 
 
             sw.WriteEndElement() ' fine MndtRltdInf
             sw.WriteEndElement() ' fine DrctDbtTx
@@ -345,11 +346,11 @@ Public Class DistintaCBI
 
             sw.WriteStartElement("RmtInf") ' <!-- Informazioni di rendicontazione --> 
             Dim wCausale As String = inRecord.Causale
-            ' Foreign IBANs get an English reference in which every "del" is replaced. For
+            ' Foreign IBANs get an English reference in which every word "del" is replaced. For
             ' example, "Rif.Doc.N. 12 del 5" becomes "Invoice N. 12  -  5".
             If UCase(Left(inRecord.IBAN, 2)) <> "IT" Then
                 wCausale = wCausale.Replace("Rif.Doc.N.", "Invoice N.")
-                wCausale = wCausale.Replace("del", " - ")
+                wCausale = System.Text.RegularExpressions.Regex.Replace(wCausale, "\bdel\b", " - ")
             End If
             sw.WriteElementString("Ustrd", wCausale) ' <!-- Invoice nr da DispoAddebitoDiretto.ProBillNumber - inRecord.SEPA_IdMandato -->
 
@@ -363,7 +364,9 @@ Public Class DistintaCBI
         sw.WriteEndElement() '  chiusura elemento principale
 
         sw.Flush()
-        sw.Close()
+        Finally
+            sw.Close()
+        End Try
 
 
         '*************************************************************************************************************************
@@ -436,6 +439,7 @@ Public Class DistintaCBI
             sw = New XmlTextWriter(NomeFile, Encoding.UTF8)
         End If
 
+        Try
         sw.Formatting = Formatting.Indented
 
         sw.WriteStartDocument()
@@ -453,7 +457,7 @@ Public Class DistintaCBI
         sw.WriteAttributeString("xmlns", "urn:CBI:xsd:CBIPaymentRequest.00.04.00")
         '<MsgId>FCD_20131217_1056_A</MsgId> 
         sw.WriteElementString("MsgId", ID)  ' <!-- Identificativo del messaggio (b.2) = NomeFile senza Estensione -->
-        Dim wOra As String = ConvD_AAAA_MM_GG(Now, "-") & "T" & Format(Now, "HH:mm:ss+01:00")
+        Dim wOra As String = ConvD_AAAA_MM_GG(Now, "-") & "T" & Format(Now, "HH:mm:sszzz")
         sw.WriteElementString("CreDtTm", wOra) ' <!-- Creation Date/Time (b.3) = ex (2014-11-27T02:30:46+03:00) -->
         sw.WriteElementString("NbOfTxs", Conv(TotDispo, VariantType.String)) ' <!-- Number of operations (b.7) = da impostare con il numero totale delle disposizioni --> 
         sw.WriteElementString("CtrlSum", ConvNSFormat(TotImpo, 2, 0, False, True)) ' <!-- Total of amounts (b.8) = da impostare alla somma dell’importo monetario (tag <InstdAmt>) delle disposizioni --> 
@@ -616,7 +620,7 @@ Public Class DistintaCBI
             Dim wCausale As String = inRecord.Causale
             If UCase(Left(inRecord.IBAN, 2)) <> "IT" Then
                 wCausale = wCausale.Replace("Rif.Doc.N.", "Invoice N.")
-                wCausale = wCausale.Replace("del", " - ")
+                wCausale = System.Text.RegularExpressions.Regex.Replace(wCausale, "\bdel\b", " - ")
             End If
             sw.WriteElementString("Ustrd", wCausale) ' <!-- Invoice nr da DispoAddebitoDiretto.ProBillNumber - inRecord.SEPA_IdMandato -->
 
@@ -633,7 +637,9 @@ Public Class DistintaCBI
         sw.WriteEndElement() '  chiusura elemento principale
 
         sw.Flush()
-        sw.Close()
+        Finally
+            sw.Close()
+        End Try
 
         '*************************************************************************************************************************
         '*************************************************************************************************************************
@@ -1169,12 +1175,12 @@ Public Class DistintaCBI
         o = e
 
         Dim i As Integer = 0
-        ' The loop starts at 1, so the header at index 0 is written as built.
-        For i = 1 To UBound(c)
+        ' The loop starts at 0, so the header at index 0 is converted too.
+        For i = 0 To UBound(c)
             c(i) = ConvUnicodeToAscii(c(i))
         Next
 
-        ' Any failure while writing is caught and ignored; no error reaches the caller.
+        ' Any failure while writing is caught and reported.
         Try
             If Not IsWebProject() Then
                 Call IOWriteTextFile(NomeFile, c)
@@ -1194,6 +1200,8 @@ Public Class DistintaCBI
                 Call IOWriteTextFile(NomeFile, c, False, True)
             End If
         Catch ex As Exception
+            Dim wErrore As New ClsB_Base.Errore
+            Call wErrore.UnExpectedError(ClsB_Base.ErrInt.Err, "Fallita scrittura file CBI ", Nothing, True, False)
         End Try
 
     End Sub
