@@ -26,12 +26,14 @@ Public Class Distinta_TC
         ' bill of materials in MA_DISTINTA; otherwise rows are written to MA_DISTINTA_TC under the
         ' parent code, one set per size/colour index pair.
         If GetGBL_TAGLIECOLORI_COD1044() Then
+            If Len(Codice) > 10 Then Exit Sub
             ' The range is strict on both ends, so rows of the parent code itself are not deleted;
-            ' only codes sorting after Codice and before Codice followed by "zzzzzzzz" go.
+            ' only codes sorting after Codice padded to 10 characters and before that padded code
+            ' followed by "zzzzzzzz" go.
             strWhere = " WHERE " & _
                        "(" & _
-                       "MA_COD > " & CSQL(Codice) & " AND " & _
-                       "MA_COD < " & CSQL(Codice & "zzzzzzzz") & _
+                       "MA_COD > " & CSQL(ConvSSFixedLength(Codice, 10)) & " AND " & _
+                       "MA_COD < " & CSQL(ConvSSFixedLength(Codice, 10) & "zzzzzzzz") & _
                        ") "
             strSQL = "DELETE FROM MA_DISTINTA " & strWhere
             DBFunct.ExecuteSQL(strSQL, DBC_Command, "", DBC_CN)
