@@ -17,6 +17,7 @@ Partial Public Class Documenti
         PrinterOffice.PDoc.DocumentName = Traduci("Stampa Lista di Prelievo", GlobalLanguage.ITA, True, True, False)
 
         Dim ClsLog As Log
+        Dim ErrStampa As Exception = Nothing
         Try
 
             Dim NewListaArticoli As New Collection
@@ -147,8 +148,9 @@ Partial Public Class Documenti
 
         Catch ex As Exception
             ' Any error ends the row loop. The pages built so far are still printed and the log is
-            ' still written.
+            ' still written, then the error is shown.
             Dim AA As String = ""
+            ErrStampa = ex
         End Try
 
         ' Closes the last page before the print runs.
@@ -157,6 +159,8 @@ Partial Public Class Documenti
         Stampa_DbClassEseguiStampa(PrinterOffice, False, True, False, True)
 
         ClsLog = New Log("Lista Di Prelievo", 5, "", #1/1/1900#, "")
+
+        If ErrStampa IsNot Nothing Then Messaggio("Lista di Prelievo incompleta" & vbCrLf & ErrStampa.Message)
 
     End Sub
 
