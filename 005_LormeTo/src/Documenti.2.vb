@@ -141,6 +141,7 @@ Partial Public Class Documenti
             End If
         End If
 
+        Return True
     End Function
 
 
