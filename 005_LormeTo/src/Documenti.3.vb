@@ -62,6 +62,7 @@ Partial Public Class Documenti
                 End If
 
                 'scorro la collezione
+                sELENCOSCADENZE = ""
                 For Each cploopScadVarTmp As Documenti_Scadenza In Documenti_Scadenze
                     'a) ricalcolo le scadenze con il mio importo_aggiornati e le scadenze date...aggiungendole alla collezione in CollScadenze
                     cploopScadVar = cploopScadVarTmp
