@@ -330,6 +330,7 @@ Partial Public Class Documenti
                                                 IVAxCassa_Note = IVAxCassa_Note + Conv(0, VariantType.String) + ";"
 
                                                 ImportoDaImpon = ImportoDaImpon - Cls_Impon
+                                                ImportoDaImpost = ImportoDaImpost - Cls_Impost
 
                                                 ClsScad.IVAxCassa_Note = ClsScad.IVAxCassa_Note + IVAxCassa_Note + vbNewLine
                                                 ' Every note line written for an earlier instalment
