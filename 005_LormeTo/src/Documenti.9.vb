@@ -111,6 +111,7 @@ Partial Public Class Documenti : Inherits DBClass
                             ' window, so this one stops without adding rows and without writing
                             ' the log.
                             If ProcessNumber <> Window.ProcessNumber Then 'comparo processnumber per sapere se finestra è cambiata
+                                RlPrj.Close()
                                 Exit Sub
                             End If
                         End If
@@ -155,6 +156,7 @@ Partial Public Class Documenti : Inherits DBClass
                     Try
                         If Window IsNot Nothing Then 'find conducted window for validate loading
                             If ProcessNumber <> Window.ProcessNumber Then 'comparo processnumber per sapere se finestra è cambiata
+                                RlPrj.Close()
                                 Exit Sub
                             End If
                         End If
@@ -252,7 +254,7 @@ Partial Public Class Documenti : Inherits DBClass
         Dim Mat(DifM + 1) As String 'con ulteriore 1 x aggiungere codice progetto x descrizione
         'Setta condito vuoto
         For i = 0 To UBound(Mat)
-            Mat(UBound(Mat)) = "0;0"   '0 = ricavi, 1 = costi
+            Mat(i) = "0;0"   '0 = ricavi, 1 = costi
         Next
         'Read valore e ri setto valore nel mese passato
         Mat(UBound(Mat)) = wPrj
@@ -342,15 +344,15 @@ Partial Public Class Documenti : Inherits DBClass
             If SignBA IsNot Nothing Then
                 wCon = SignBA.Count
             End If
-            ' A new signature is written only when its length differs from the one held, or when
-            ' iScriviSempre is set; a held Nothing counts as length 0.
-            If Not iBA.Count = wCon Or iScriviSempre Then
+            ' A new signature is written only when its bytes differ from the one held, or when
+            ' iScriviSempre is set; a held Nothing counts as empty.
+            If Not iBA.SequenceEqual(If(SignBA, New Byte() {})) Or iScriviSempre Then
                 'scrive il dj 
                 Dim SignDB As New Firme
                 SignDB.Save(Signature_Type, W_Numero, TipoFirma, iBA)
             End If
             ' The held array takes the new bytes even when nothing was written, so a later call
-            ' with the same length skips the write.
+            ' with the same bytes skips the write.
             SignBA = iBA
         End If
     End Sub
