@@ -255,10 +255,9 @@ Partial Public Class Documenti
 			W_An = New AnagRead(Me.CliForFat, "*")
 			If Not W_An.Exist Then
 				ErroreValidazione(Traduci("Anagrafica non riconosciuta", GlobalLanguage.Lingua_Utente, True, True, False) & " : Cod." & CliForFat, "")
+				' The method returns here only when the second lookup also misses the record.
+				Exit Sub
 			End If
-			' The method returns here whether or not the second lookup finds the record. So the
-			' destination defaulting and checks below run only when the first lookup succeeds.
-			Exit Sub
 		End If
 		' An empty destination defaults to the billing party for customers and to the company
 		' warehouse code for suppliers.
@@ -471,9 +470,9 @@ Partial Public Class Documenti
 			' The shared list references are cleared after every save.
 			Gea.W_ClsList = Nothing
 			Gea.W_PKList = Nothing
-			' Returns 0 even if Salva reported an error, which is left only in DBCLASS_ULTERR. An
+			' Returns the error reported by Salva, which is also kept in DBCLASS_ULTERR. An
 			' exception returns 213.
-			Return (0)
+			Return (DBCLASS_ULTERR)
 		Catch ex As Exception
 			Return 213
 		End Try
