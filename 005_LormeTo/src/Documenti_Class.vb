@@ -829,6 +829,8 @@ Partial Public Class Documenti
         End Try
 
 
+        Dim wCentPrec As Double = W.Impos - (W.Impos_Calcolata + W.Impos_Forzata)
+
         W.PercIVA = PercIVA
         W.PercInded = PercInded
 
@@ -888,10 +890,10 @@ Partial Public Class Documenti
         ' Impon and Impos are rebuilt from the computed and forced parts on each call rather than
         ' incremented. Lines with forced tax add their given tax and are never taxed at the rate.
         W.Impon = W.Impon_Calcolata + W.Impon_Forzata
-        W.Impos = W.Impos_Calcolata + W.Impos_Forzata
+        W.Impos = W.Impos_Calcolata + W.Impos_Forzata + wCentPrec
 
-        ' The extra cent goes onto the Impos rebuilt just above. Only the flag of the latest call
-        ' into this bucket counts, and a cent added by an earlier call is not kept.
+        ' The extra cent goes onto the Impos rebuilt just above. Each flagged call into this
+        ' bucket adds its cent, and a cent added by an earlier call is kept.
         If wImposRiga_Add1Cent = True Then
             W.Impos = W.Impos + 0.01
         End If
