@@ -46,6 +46,7 @@ Public Structure Documenti_Riga
         Pre.SetDefault()
         Importo = 0
         Importo_InEuro = 0
+        ImpProvv_Segnalatore = 0
         Iva.Esenz = ""
         Iva.PercIVA = 0
         Iva.PercINDED = 0
