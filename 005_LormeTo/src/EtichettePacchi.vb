@@ -560,7 +560,7 @@ Public Class EtichettePacchi
             Dim MyTopMargin As Single : MyTopMargin = 0
 
             '1 RIGA : Destinazione
-            Dim TestoIndirizzo As String : TestoIndirizzo = AnagCli.DatiAnag.IndirizzoPerBuste()
+            Dim TestoIndirizzo As String : TestoIndirizzo = CodCli_DatiAnag.IndirizzoPerBuste()
             PrinterOffice.AddRect(0.9, 1, 12, 2.6)
             PrinterOffice.AddText("Destinazione Merce", 1, 1.1, , , "Arial", 6)
             PrinterOffice.AddText(RigaCampoMemo(TestoIndirizzo, 1) & " " & RigaCampoMemo(TestoIndirizzo, 2), 1, 1.4, , , "Arial", 12, True)
