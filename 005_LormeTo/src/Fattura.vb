@@ -173,8 +173,8 @@ Partial Public Class FatturaFornitore
             For Each Riga As FattureFornitore_Riga In Me.FattureFornitore_Righe
                 Dim Prodotto = Riga.Prodotto
 
-                ' If one line throws, that line is dropped from the grid and the loop goes on with
-                ' the next line.
+                ' If one line throws, that line is shown in the grid marked "?" with the error text,
+                ' and the loop goes on with the next line.
                 Try
                     '--- Inizialmente imposto le varibili principali che mi servono con il relativo valore preso dalla Riga
                     Dim CodArt As String = Conv(Prodotto.Art, VariantType.String)
@@ -327,7 +327,15 @@ Partial Public Class FatturaFornitore
                     End If
 
                 Catch ex As Exception
-
+                    If ListView1 IsNot Nothing Then
+                        Dim ErrRow As DataRow = ListView1.table.NewRow
+                        ErrRow("CodComp") = Conv(Prodotto.Art, VariantType.String)
+                        ErrRow("Comp") = Conv(Prodotto.DescrArt, VariantType.String)
+                        ErrRow("Var") = Conv(Prodotto.Var, VariantType.String)
+                        ErrRow("VerificaCon") = ex.Message
+                        ErrRow("Errore") = "?"
+                        ListView1.table.Rows.Add(ErrRow)
+                    End If
                 End Try
 
             Next
