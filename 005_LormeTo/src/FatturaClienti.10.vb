@@ -145,6 +145,7 @@ Partial Public Class FatturaClienti
 
                                         Dim CampoStampato As String = ""
 
+                                        Try
                                         Select Case RPT.FieldName
                                             Case "DETAIL.DF_DESCRART"
                                                 RIGA_DESCRIZIONE = ""
@@ -273,7 +274,7 @@ Partial Public Class FatturaClienti
                                                     CampoStampato = ""
                                                 End If
                                             Case "DETAIL.IMPCONAIUNIT"
-                                                If Conv(RIGA.Prodotto.Art, VariantType.String) <> "" Then
+                                                If Conv(RIGA.Prodotto.Art, VariantType.String) <> "" AndAlso Conv(RIGA.Prodotto.Qta.Qta, VariantType.Double) <> 0 Then
                                                     ' The unit charge is the row total divided by the
                                                     ' quantity, rounded to cents. For example, 1.00 over
                                                     ' 3 gives 0.33.
@@ -380,6 +381,8 @@ Partial Public Class FatturaClienti
 
                                                 End Select
                                         End Select
+                                        Catch ex As Exception
+                                        End Try
 
                                         ' Each field is padded or cut to its width and stored at
                                         ' its own position.
