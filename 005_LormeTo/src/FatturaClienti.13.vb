@@ -161,6 +161,8 @@ Partial Public Class FatturaClienti
                             If errore <> 0 Then
 
                                 Dim RigaFail As String = ""
+                                Dati.Close()
+                                Return errore
 
                             End If
                         End If
@@ -174,7 +176,11 @@ Partial Public Class FatturaClienti
                         If NumDoc > 0 Then
                             Dim Doc2 As New FatturaClienti(NumDoc, False, Nothing, Me, False, Nothing, Nothing, Nothing)
                             Doc2.Fatturata = False
-                            Doc2.Salva(True, Nothing, Nothing, 0, False, 0, True)
+                            Dim errore As Integer = Doc2.Salva(True, Nothing, Nothing, 0, False, 0, True)
+                            If errore <> 0 Then
+                                Dati.Close()
+                                Return errore
+                            End If
                         End If
 
                 End Select
@@ -508,6 +514,7 @@ Partial Public Class FatturaClienti
         Stringa &= ConvSSFixedLength(Traduci("Contrib.CONAI", GlobalLanguage.Glb_Lng_Warning, True, True, False), 13, False)
         DbClass.AddRow(Stringa, Printer.TypeOfRow.Database)
 
+        Dim DBR As DBReader = Nothing
         Try
             Dim DBComponiJoin As String
 
@@ -547,7 +554,7 @@ Partial Public Class FatturaClienti
             Dim CollAttributesDoc As New Collection
             ClearCollection(CollAttributesDoc)
 
-            Dim DBR As New DBReader(Nothing, Nothing, Sql, False, Nothing, True)
+            DBR = New DBReader(Nothing, Nothing, Sql, False, Nothing, True)
             While DBR.Read
 
                 If IsWebProject() = False Then
@@ -595,6 +602,7 @@ Partial Public Class FatturaClienti
             StampaRiepConai_Totali(DbClass)
 
         Catch ex As Exception
+            If DBR IsNot Nothing Then DBR.Close()
             ErroreGestito(NomePagina, "Stampa Riepilogo Contributi Conai", 6, "Errore di impostazione stampa", Nothing)
         End Try
 
