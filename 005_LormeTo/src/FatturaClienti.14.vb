@@ -284,7 +284,10 @@ Partial Public Class FatturaClienti
 
                     Try
                         If Not Window Is Nothing Then
-                            If ProcCount <> Window.ProcessNumber Then Return False
+                            If ProcCount <> Window.ProcessNumber Then
+                                DBR.Close()
+                                Return False
+                            End If
                         End If
                     Catch ex As Exception
 
