@@ -275,6 +275,7 @@ Partial Public Class FatturaClienti
                     If Window IsNot Nothing Then
                         Try
                             If InternalCounter <> Window.ProcessNumber Then
+                                myCursor.Close()
                                 Exit Sub
                             End If
                         Catch ex As Exception
@@ -363,7 +364,7 @@ Partial Public Class FatturaClienti
                             Dim CodArticolo As String = [Global].Conv(myCursor.FieldValue("DF_ART"), VariantType.String)
                             Dim MyMaga As New Maga(CodArticolo)
 
-                            Dim CostoAcq As Double = MyMaga.GetValore(GEA_TipoValorizzazione.CostoCorrente, DaData, AData, , , Qta, , Gea.ArrotondamentoPrezzi)
+                            Dim CostoAcq As Double = MyMaga.GetValore(P_VALORE_TIPO, DaData, AData, , , Qta, , Gea.ArrotondamentoPrezzi)
                             Stat_TotAcq += (CostoAcq)
 
                         Catch ex As Exception
@@ -426,7 +427,8 @@ Partial Public Class FatturaClienti
             UCWPF_SLV_Statistiche_Vendite_AggiungiRiga(UC_ListWiew, DT, DaData, AData, GroupBy, P_VALORIZZA_RIGA, StatPerQta, RiepilogoCommerciale, RiepilogoPerMese)
 
         Catch ex As Exception
-
+            ErroreGestito(NomePagina, "Statistiche Vendite", 0, ex.Message, Nothing)
+            Exit Sub
         End Try
 
         Dim aLog As New Log("Caricata ListView Statistiche.", LogType.Info)
