@@ -213,7 +213,7 @@ Partial Public Class FatturaClienti
             End If
 
             ' Rows are added only after every column is set. An exception earlier, such as a
-            ' missing column, is swallowed by the outer Catch and adds no row at all.
+            ' missing column, is passed on to the caller by the outer Catch and adds no row at all.
             If UC_ListWiew IsNot Nothing Then
                 UC_ListWiew.table.Rows.Add(RowList)
             End If
@@ -223,7 +223,7 @@ Partial Public Class FatturaClienti
 
 
         Catch ex As Exception
-            Dim s As String = ""
+            Throw
         End Try
 
     End Sub
@@ -332,13 +332,20 @@ Partial Public Class FatturaClienti
         '***** Salva su DB TUTTI i Record importati da file
         '-----------------------------------------------------------------------
         Try
-            ' Each document is reloaded by its new number before saving. An exception ends the
-            ' loop, so the remaining documents are not saved.
+            ' Each document is reloaded by its new number before saving. A failing document does
+            ' not stop the loop; the first error is raised after the others are saved.
+            Dim PrimoErrore As Exception = Nothing
             For Each Num As Long In ImportaXML_collNewPK
-                Dim o As New FatturaClienti(Num)
-                o.Salva()
+                Try
+                    Dim o As New FatturaClienti(Num)
+                    o.Salva()
+                Catch exDoc As Exception
+                    If PrimoErrore Is Nothing Then PrimoErrore = exDoc
+                End Try
             Next
+            If PrimoErrore IsNot Nothing Then Throw PrimoErrore
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
