@@ -404,7 +404,7 @@ Partial Public Class FatturaClienti
                     End If
 
                     TrasferisciBollaInFattura_LetturaBolla.Close()
-                    TrasferisciBollaInFattura_Fattura.Close()
+                    If TrasferisciBollaInFattura_Fattura IsNot Nothing Then TrasferisciBollaInFattura_Fattura.Close()
 
                     ' Each receipt is committed on its own. A failure rolls back only that
                     ' receipt, and processing continues with the next row.
