@@ -70,7 +70,7 @@ Partial Public Class FatturaClienti
 			End While
 
 		Catch ex As Exception
-
+			ErroreGestito(NomePagina, "Elenco Corrispettivi", 0, ex.Message, Nothing)
 		End Try
 
 
@@ -206,13 +206,13 @@ Partial Public Class FatturaClienti
                             Me.FPA_CodiceCIG = Mid(w, 5)
                         End If
                         Dim nCUP As Integer
-                        nCUP = InStr(UCase(Ord.VsRif), "CUP")
+                        nCUP = InStr(UCase(Ord.VsRif), "CUP:")
                         If nCUP > 0 Then
                             Dim w As String
                             w = ClsB_Base.Global.GetWord(Ord.VsRif, nCUP)
                             Me.FPA_OrdAcq_Num = Me.FPA_OrdAcq_Num.Replace(w, "")
-                            ' This also drops four characters, although only "CUP" is searched, so
-                            ' the value is taken as written after a "CUP:" prefix.
+                            ' This also drops the four-character "CUP:" prefix, so the value is
+                            ' taken as written after it.
                             Me.FPA_CodiceCUP = Mid(w, 5)
                         End If
 
