@@ -43,8 +43,8 @@ Partial Public Class FatturaClienti
         Dim NumProtIni As Long = 0
         Dim NumProtFin As Long = 0
 
-        ' An error on any day ends the loop for the remaining days. The summary below is still
-        ' logged with the numbers reached so far, and shows "0-0" when no day had data.
+        ' An error on any day ends the loop for the remaining days and is shown to the user.
+        ' The summary below is logged only when every day completes, and shows "0-0" when no day had data.
         Try
             'per ogni data di registrazione è necessario un unico cliente fittizio e n note credito se necessario(raggruppando per protocollo) 
             Dim ind As Integer = 0
@@ -71,6 +71,7 @@ Partial Public Class FatturaClienti
                 Dim ord As String = [SELECT] + WhereClause
                 Dim DBRd As New DBReader(Nothing, Nothing, ord, False, Nothing, True)
 
+                Try
                 Do Until DBRd.Read = False
 
                     Dim NumeroFattura As Long = Conv(DBRd.FieldValue("TF_NUMERO"), VariantType.Long)
@@ -80,7 +81,7 @@ Partial Public Class FatturaClienti
                         ' "A0000123". Only the first character is later read as the series, and
                         ' Mid(...,2) turns it back into 123.
                         Dim NumfatturaCorr As String = Conv(DBRd.FieldValue("TF_TIPO_ES"), VariantType.String) + ConvNSConZero(Conv(DBRd.FieldValue("TF_NUMERO_ES"), VariantType.Long), 7)
-                        If NumfatturaCorr <> "0" Then
+                        If Conv(DBRd.FieldValue("TF_NUMERO_ES"), VariantType.Long) <> 0 Then
                             If RicevPrec <> "" Then
                                 ' ControllaRange se è uno nuovo aggiungiamolo a quelli esistenti 
                                 If Mid(NumfatturaCorr, 1, 1) <> Mid(RicevPrec, 1, 1) Then
@@ -202,9 +203,10 @@ Partial Public Class FatturaClienti
                     Next
 
                 Loop
-
+                Finally
                 DBRd.Close()
                 DBRd = Nothing
+                End Try
 
                 If Ricevute <> "" Then
                     ' termino l'ultimo controllo come per ogni fattura in fase di assegnazione stringa rice fisc.
@@ -275,7 +277,8 @@ Partial Public Class FatturaClienti
             End While
 
         Catch ex As Exception
-
+            ErroreGestito(NomePagina, "Registrazione Corrispettivi", 0, ex.Message, Nothing)
+            Exit Sub
         End Try
 
         Dim Msg As String = "Registrati i Corrispettivi dal " & DataIn & " al " & DataOut & ". (Num.Prot. " & NumProtIni & "-" & NumProtFin & ")"
