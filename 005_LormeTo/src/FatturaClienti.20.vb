@@ -38,7 +38,7 @@ Partial Public Class FatturaClienti
         UC_ListWiew.AddColumn("DiffProvv", 110, "Diff.Provv.", GetType(Double), True, , , , GBL_FORMAT_DOUBLE_S, True)
         ' Width 0 keeps the invoice reference in the table without showing it.
         UC_ListWiew.AddColumn("Fat_RifNum", 0, "Rif.Fat.", GetType(Long), True)
-        UC_ListWiew.AddColumn("Fat_Numero", 80, "Fattura", GetType(Long), True)
+        UC_ListWiew.AddColumn("Fat_Numero", 80, "Fattura", GetType(String), True)
         UC_ListWiew.AddColumn("Fat_Data", 100, "Data Fat.", GetType(Date), True)
         UC_ListWiew.AddColumn("CodCli", 70, "Cod.Cl.", GetType(String), True)
         UC_ListWiew.AddColumn("DescCli", 150, "Cliente", GetType(String), True)
@@ -157,7 +157,7 @@ Partial Public Class FatturaClienti
                     ' Difference = due minus paid, rounded; for example 120.00 - 80.00 = 40.00.
                     Rig("DiffProvv") = Arrotonda(Conv(ImpScad_a - ImpPagatoScad_a, VariantType.Double))
                     Rig("Fat_RifNum") = Conv(RifFatt_a, VariantType.Long)
-                    Rig("Fat_Numero") = Conv(NumFatt_a, VariantType.Long)
+                    Rig("Fat_Numero") = Conv(NumFatt_a, VariantType.String)
                     Rig("Fat_Data") = Conv(DataFatt_a, VariantType.Date)
                     Rig("CodCli") = Conv(CodCli_a, VariantType.String)
                     Rig("DescCli") = Conv(DescCli_a, VariantType.String)
