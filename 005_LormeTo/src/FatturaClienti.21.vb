@@ -84,8 +84,13 @@ Partial Public Class FatturaClienti
         While Dr.Read()
             Num += 1
             Dim NumOrdineImportato As Long = ClsB_Base.Global.Conv(Dr.FieldValue("TO_NUMERO"), VariantType.Long, "")
-            ' An error on one order skips the rest of that order. Rows already added to the
-            ' invoice stay, and the next order is still read.
+            ' An error on one order skips the rest of that order. Rows already added for it are
+            ' removed, its costs are restored, it is listed in the warnings and the next order is
+            ' still read.
+            Dim NumRigheFattura As Integer = FattureCliente_Righe.Count
+            Dim SpImb_Prec As Double = SpImb
+            Dim SpTrasp_Prec As Double = SpTrasp
+            Dim SpMontaggio_Prec As Double = SpMontaggio
             Try
                 '17.11.11 correzione errore di importazione cliente che non salvava correttamente
                 Dim Ordine_Cliente As OrdineClienti = New OrdineClienti(NumOrdineImportato, True, Nothing, Nothing, Nothing, Nothing)
@@ -307,6 +312,11 @@ Partial Public Class FatturaClienti
 
                 End If
             Catch EX As Exception
+                While FattureCliente_Righe.Count > NumRigheFattura
+                    FattureCliente_Righe.Remove(FattureCliente_Righe.Count)
+                End While
+                SpImb = SpImb_Prec : SpTrasp = SpTrasp_Prec : SpMontaggio = SpMontaggio_Prec
+                ImportazioneOrdini_Warning &= "Ord.n." & ClsB_Base.Global.Conv(NumOrdineImportato, VariantType.String, "") & " : non importato - " & EX.Message & vbCrLf
             End Try
         End While : Dr.Close() : Dr = Nothing
 
