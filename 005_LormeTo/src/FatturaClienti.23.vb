@@ -36,24 +36,27 @@ Partial Public Class FatturaClienti
             Me.IgnoreLinkTableMaster = nPrevValue
             Dim mydbMaster As DBMaster
             mydbMaster = New DBMaster(Nothing, Nothing, cSQL & cWhereOut, False, Nothing, True)
+            Try
 
+                MyBase.LoadListFields(False)
+                Dim vHeader As Collection
+                vHeader = MyBase.LoadGrid_DataSetString_GetHeader(mydbMaster.DS)
 
-            MyBase.LoadListFields(False)
-            Dim vHeader As Collection
-            vHeader = MyBase.LoadGrid_DataSetString_GetHeader(mydbMaster.DS)
+                vHeader.Remove("TF_CLIFAT")
 
-            vHeader.Remove("TF_CLIFAT")
-
-            vHeader.Add("Codice", "TF_CLIFAT", Nothing, Nothing)
-            vHeader.Add("Cliente", "AN_RAGSOC", Nothing, Nothing)
-            vHeader.Add("Totale", "SALDOTOTFAT", Nothing, Nothing)
-            vHeader.Add("Pagato", "SCAD_PAGATO", Nothing, Nothing)
-            vHeader.Add("Da Pagare", "SCAD_DAPAGARE", Nothing, Nothing)
-            vHeader.Add("Prossima Rata", "SCAD_PROSSIMASCAD", Nothing, Nothing)
-            WWW_Fatture = ConvDataSetToString(mydbMaster.DS, vHeader, "")
-            mydbMaster.Close()
-            mydbMaster = Nothing
+                vHeader.Add("Codice", "TF_CLIFAT", Nothing, Nothing)
+                vHeader.Add("Cliente", "AN_RAGSOC", Nothing, Nothing)
+                vHeader.Add("Totale", "SALDOTOTFAT", Nothing, Nothing)
+                vHeader.Add("Pagato", "SCAD_PAGATO", Nothing, Nothing)
+                vHeader.Add("Da Pagare", "SCAD_DAPAGARE", Nothing, Nothing)
+                vHeader.Add("Prossima Rata", "SCAD_PROSSIMASCAD", Nothing, Nothing)
+                WWW_Fatture = ConvDataSetToString(mydbMaster.DS, vHeader, "")
+            Finally
+                mydbMaster.Close()
+                mydbMaster = Nothing
+            End Try
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
@@ -210,6 +213,8 @@ Partial Public Class FatturaClienti
             Catch ex As Exception
                 Dim xEr As String
                 xEr = ""
+                xEr = ex.Message
+                Messaggio("Errore nella rifatturazione commissioni: " & xEr, "", True, False, False)
             End Try
 
         End While
