@@ -33,7 +33,7 @@ Partial Public Class FatturaClienti
 
         ' Only warns and does not stop generation. The XML is still produced with code "0000000"
         ' and, if present, the PEC.
-        If Len(CodDest) <> 6 Then
+        If Len(CodDest) <> 6 And Len(CodDest) <> 7 Then
             If [Global].Conv(ClsAg.EmailFattCli, vbString) = "" Or [Global].ControllaEmail(ClsAg.EmailFattCli) = False Then
                 Dim Desc As String = ""
                 Desc = Desc & [Global].Traduci("Codice id E-Fatture o indirizzo PEC non presenti o non validi. Se si tratta di privato indicare id '0000000' in anagrafica.") & " (cod.cliente " & Me.CliForFat & ")"
@@ -136,6 +136,7 @@ Partial Public Class FatturaClienti
         End If
 
 
+        Try
         xmlW.Formatting = System.Xml.Formatting.Indented
         xmlW.WriteStartDocument(False)
 
@@ -827,6 +828,7 @@ Partial Public Class FatturaClienti
                 Dim Riga As Integer = 0
 
                 For Each cofr As FattureCliente_Riga In Me.FattureCliente_Righe
+                    If Mid(UCase([Global].Conv(cofr.Prodotto.Matr, vbString)), 1, 5) = "CONCP" Then Continue For
                     Riga = Riga + 1
                     ' Only rows linked to a delivery note and not to a fiscal receipt count here.
                     ' Without grouping, each row gets its own DatiDDT, except notes of the
@@ -1503,6 +1505,11 @@ Partial Public Class FatturaClienti
 
             xmlW.WriteEndElement()
         End If
+
+        Catch
+            xmlW.Close()
+            Throw
+        End Try
 
         ' The writer is closed before the bytes are read. In file mode the memory stream stays
         ' empty and the bytes come from NomeFile.
