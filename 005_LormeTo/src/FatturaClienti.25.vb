@@ -501,10 +501,12 @@ Partial Public Class FatturaClienti
 
         Catch ex As Exception
 
+            wNomeFileXML = ""
+
         End Try
 
-        ' The path is returned whether or not the steps above completed, because the Catch block
-        ' ends silently. Callers need to check that the file exists.
+        ' The path is returned only when the steps above completed; if any step fails, the Catch
+        ' block clears it and an empty string is returned.
         Return wNomeFileXML
 
     End Function
