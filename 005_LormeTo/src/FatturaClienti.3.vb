@@ -240,7 +240,7 @@ Partial Public Class FatturaClienti
                 ' Rounds to the configured decimals, then formats both the rounded and the raw
                 ' value with one extra digit, so any excess decimal shows as a difference.
                 ' Example: 2 price decimals, price 1.234 gives "1.230" against "1.234" and fails.
-                xDec1 = [Global].Arrotonda(Conv(W_FattCliRiga.Prodotto.Qta.Qta, VariantType.Single), [Global].Arrotonda_GetValRound(Gea.GetGBL_DECIMALI_QTA()), False)
+                xDec1 = [Global].Arrotonda(Conv(W_FattCliRiga.Prodotto.Qta.Qta, VariantType.Double), [Global].Arrotonda_GetValRound(Gea.GetGBL_DECIMALI_QTA()), False)
                 xStr1 = [Global].ConvNSFormat(xDec1, Gea.GetGBL_DECIMALI_QTA + 1, 0, True, True, False, False)
                 xStr2 = [Global].ConvNSFormat(W_FattCliRiga.Prodotto.Qta.Qta, Gea.GetGBL_DECIMALI_QTA + 1, 0, True, True, False, False)
                 If xStr1 <> xStr2 Then
