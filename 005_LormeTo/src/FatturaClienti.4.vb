@@ -303,7 +303,6 @@ Partial Public Class FatturaClienti
             WRiga.NonStampaPrezzo = False
             WRiga.RifRicFisc = 0
             WRiga.NumOrd = RigaDDT.NumOrd
-            WRiga.Dipendente = ""
             WRiga.RifBol.Tipo = DDT.Num_Es.Serie
             WRiga.RifBol.Num = DDT.Num_Es.Numero
             WRiga.RifBol.TipoBolExt = DDT.Num_Es.Ext
@@ -422,8 +421,8 @@ Partial Public Class FatturaClienti
 
                 wRaggruppa = False
                 ' Each row joins the first earlier row with the same article, variant, unit,
-                ' price, discounts and employee. Description is not compared, so rows without an
-                ' article code merge whenever these fields match.
+                ' price, discounts and employee. Rows without an article code must also have the
+                ' same description.
                 For k = 1 To wCollRiga.Count
 
                     wRigaTrovata = wCollRiga(k)
@@ -433,6 +432,7 @@ Partial Public Class FatturaClienti
 
                     ' Controllo condizioni per poter raggruppare
                     If Conv(wRigaLetta.Prodotto.Art, VariantType.String, "") <> Conv(wRigaTrovata.Prodotto.Art, VariantType.String, "") Then wCanRaggruppa = False
+                    If Conv(wRigaLetta.Prodotto.Art, VariantType.String, "") = "" AndAlso Conv(wRigaLetta.Prodotto.DescrArt, VariantType.String, "") <> Conv(wRigaTrovata.Prodotto.DescrArt, VariantType.String, "") Then wCanRaggruppa = False
                     If Conv(wRigaLetta.Prodotto.Var, VariantType.String, "") <> Conv(wRigaTrovata.Prodotto.Var, VariantType.String, "") Then wCanRaggruppa = False
                     If Conv(wRigaLetta.Prodotto.Qta.UnMis, VariantType.String, "") <> Conv(wRigaTrovata.Prodotto.Qta.UnMis, VariantType.String, "") Then wCanRaggruppa = False
                     If Conv(wRigaLetta.Prodotto.Pre.Prezzo, VariantType.Double, "") <> Conv(wRigaTrovata.Prodotto.Pre.Prezzo, VariantType.Double, "") Then wCanRaggruppa = False
