@@ -159,18 +159,19 @@ Partial Public Class FatturaClienti
         Else
             Exit Function
         End If
+        Dim ErrElimina As Integer = 0
         ' A zero reference means there is no linked movement to delete.
         If Conv(RifMovCont, vbLong) <> 0 Then
             Dim M As New MovimentoContabilita(RifMovCont, False, , Me)
-            M.Elimina(RifMovCont, False, True, , True)
+            ErrElimina = SommaErrore(ErrElimina, M.Elimina(RifMovCont, False, True, , True))
         End If
         If Conv(RifMovCont2, vbLong) <> 0 Then
             Dim M2 As New MovimentoContabilita(RifMovCont2, False, , Me)
-            M2.Elimina(RifMovCont2, False, True, , True)
+            ErrElimina = SommaErrore(ErrElimina, M2.Elimina(RifMovCont2, False, True, , True))
         End If
         If Conv(RifMovMag, vbLong) <> 0 Then
             Dim Mag As New MovimentoMagazzino(RifMovMag, False, , Me)
-            Mag.Elimina(RifMovMag, , True)
+            ErrElimina = SommaErrore(ErrElimina, Mag.Elimina(RifMovMag, , True))
         End If
         Dim CollScadenze As New Scadenzario(Nothing, Me)
         CollScadenze.EliminaScadenzeFattura(W_Tipo, W_Numero)
@@ -178,6 +179,7 @@ Partial Public Class FatturaClienti
             Dim D As New GED_Documenti(Me.GetGEDKey(""), Me)
             D.Elimina(Me.GetGEDKey(""), False)
         End If
+        Return ErrElimina
     End Function
 
 #End Region
