@@ -436,7 +436,7 @@ Partial Public Class FatturaClienti
 
                             ' Valore dell'IVA
 
-                            Dim ValIVA As Double = TotImpos - TotCodiciEsenzioni
+                            Dim ValIVA As Double = TotImpos
 
                             ValIVA = ConvertiValutaEuro(ValIVA, Valuta)
                             ValIVA = Arrotonda(ValIVA, GBL_ARROTONDAMENTO_EURO, False)
