@@ -164,7 +164,8 @@ Partial Public Class FatturaClienti
     Public Sub StampaPDF_OnTheFly(Optional ByVal ClsAnag_Ext As Anag = Nothing)
         Dim CodAnag As String
 
-        CodAnag = Conv(ClsAnag_Ext.CodDestinatarioFatturaPA, VariantType.String)
+        CodAnag = ""
+        If ClsAnag_Ext IsNot Nothing Then CodAnag = Conv(ClsAnag_Ext.CodDestinatarioFatturaPA, VariantType.String)
         ' An empty recipient code is replaced by "_____", and that placeholder is used for both
         ' the invoicing and the delivery party.
         If CodAnag = "" Then CodAnag = "_____"
@@ -172,7 +173,7 @@ Partial Public Class FatturaClienti
         CliForDest = CodAnag
         Call CambioCliForFat(CodAnag)
         Call CambioCliForDest(CodAnag)
-        DatiAnagSped = ClsAnag_Ext.DatiAnag
+        If ClsAnag_Ext IsNot Nothing Then DatiAnagSped = ClsAnag_Ext.DatiAnag
         Gea.W_ClsAnag = ClsAnag_Ext
         Gea.W_CODAnag = CodAnag
 
