@@ -47,13 +47,13 @@ Partial Public Class FatturaClienti
                 SetPrintFieldValue(PrintField_Expression, 11, 0.2F, 19.5F, 3.5F, 0, 10, 80, "Spett.le", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, False, False, False, "Arial", 8, False, True, "", "", 1)
 
                 PrintField_Expression = Table & ".TF_TIPO_ES(1)"
-                SetPrintFieldValue(PrintField_Expression, 5, 9, 7.8F, 9.8F, 0, 1, 0, "Num.Doc.", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, True, True, False, "Arial", 8, False, True, "", "", 1)
+                SetPrintFieldValue(PrintField_Expression, 5, 4, 7.8F, 4.8F, 0, 1, 0, "Num.Doc.", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, True, True, False, "Arial", 8, False, True, "", "", 1)
 
                 PrintField_Expression = Table & ".TF_NUMERO_ES(1)"
-                SetPrintFieldValue(PrintField_Expression, 5.4F, 9, 6.8F, 9.8F, 0, 1, 0, "", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, False, True, False, "Arial", 8, False, True, "", "", 1)
+                SetPrintFieldValue(PrintField_Expression, 5.4F, 4, 6.8F, 4.8F, 0, 1, 0, "", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, False, True, False, "Arial", 8, False, True, "", "", 1)
 
                 PrintField_Expression = Table & ".TF_TIPOEXT_ES(1)"
-                SetPrintFieldValue(PrintField_Expression, 5.4F, 9.3F, 7.8F, 10.1F, 0, 1, 0, "", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, False, True, False, "Arial", 8, False, True, "", "", 1)
+                SetPrintFieldValue(PrintField_Expression, 5.4F, 4.3F, 7.8F, 5.1F, 0, 1, 0, "", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, False, True, False, "Arial", 8, False, True, "", "", 1)
 
                 PrintField_Expression = Table & ".TF_DATAFAT_ES"
                 SetPrintFieldValue(PrintField_Expression, 8, 4, 10.3F, 4.8F, 0, 1, 0, "Data Doc.", ClsB_Base.DbClass_Module_Struct_Type.PrintFieldText, True, "Arial", 0, False, False, False, "Arial", 8, False, True, "", "", 1)
