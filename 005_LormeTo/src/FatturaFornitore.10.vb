@@ -71,10 +71,10 @@ Partial Public Class FatturaFornitore
                UC_ListWiew.AddColumn("PERC_OK", 70, "% OK", GetType(Single))
                UC_ListWiew.AddColumn("PERC_SCARTI", 70, "% Scartata", GetType(Single))
 
-			' Errors while reading rows are swallowed here and never reach the log below.
+			' Errors while reading rows reach the log below; the reader is closed in any case.
+			Dim DBRd As New DBReader
 			Try
 
-				Dim DBRd As New DBReader
 				DBRd.Open("", Nothing, sSQL, False)
 
                    While DBRd.Read()
@@ -118,9 +118,9 @@ Partial Public Class FatturaFornitore
                        UC_ListWiew.table.Rows.Add(R)
                    End While
 
+			Finally
 				DBRd.Close()
 				DBRd = Nothing
-			Catch Err As Exception
 			End Try
 
 		Catch Err As Exception
