@@ -14,8 +14,8 @@ Partial Public Class FatturaFornitore
 	''' invoice, and the D lines after it become its rows. Returns the number of invoices saved.
 	''' </summary>
 	Public Function ImportaDaCSV(FileCSV As String, Optional LabelCounter As Object = Nothing) As Integer
-		' Every Exit Function below returns this 0, even when invoices were already saved; only
-		' the normal end returns TRigheReg.
+		' Every Exit Function below returns this 0; the normal end and an unknown document type
+		' return TRigheReg.
 		ImportaDaCSV = Nothing
 		If Not IOExist(FileCSV) Then Exit Function
 
@@ -120,7 +120,7 @@ Partial Public Class FatturaFornitore
 						oTipo = GetTipoFat(TipoDoc)
 						If Not oTipo.Exist Then
 							Messaggio("Il tipo documento " & TipoDoc & " non esiste" & vbCrLf & "Il processo è stato interrotto", "", True, False, False)
-							Exit Function
+							Return TRigheReg
 						End If
 					End If
 
@@ -137,7 +137,7 @@ Partial Public Class FatturaFornitore
 					Prov = Conv(CampoMemoRigaColonna(SingRiga, 1, 12), VariantType.String)
 					PartitaIVA = Conv(CampoMemoRigaColonna(SingRiga, 1, 13), VariantType.String)
 					If PartitaIVA <> "" Then
-						If Len(PartitaIVA) < 11 Then
+						If Len(PartitaIVA) < 11 AndAlso IsNumeric(PartitaIVA) Then
 							PartitaIVA = ConvNSConZero(Conv(PartitaIVA, VariantType.Long), 11)
 						End If
 					End If
