@@ -447,7 +447,7 @@ Partial Public Class FatturaFornitore
                 If Not NumDocCorrente = NumDoc Then
                     ' NumDocCorrente 0 means no order is loaded yet, so there is nothing to save.
                     If NumDocCorrente <> 0 Then
-                        FatturaForn.Salva(True, Nothing, Nothing, 0, True)
+                        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, FatturaForn.Salva(True, Nothing, Nothing, 0, True))
                     End If
                     FatturaForn = New OrdineClienti(NumDoc, True, Nothing, DBC_Front, Nothing, Nothing)
                     NumDocCorrente = NumDoc
@@ -463,8 +463,9 @@ Partial Public Class FatturaFornitore
                     If NumRiga = ProgrDoc Then
                         If Conv(Riga_Prod.Prodotto.Art, VariantType.String, "") = Conv(Articolo.CodArt, VariantType.String, "") Then
                             If Conv(Riga_Prod.Prodotto.Var, VariantType.String, "") = Conv(Articolo.Var, VariantType.String, "") Then
-                                Riga_Prod.QtaCons = Gea.GEAQTA_Somma(Riga_Prod.QtaCons, QtaCons)
-                                AggiungiRigaDaRigaOrdine(FatturaForn, Riga_Prod, QtaCons)
+                                If AggiungiRigaDaRigaOrdine(FatturaForn, Riga_Prod, QtaCons) = ErrInt.NoErr Then
+                                    Riga_Prod.QtaCons = Gea.GEAQTA_Somma(Riga_Prod.QtaCons, QtaCons)
+                                End If
                             End If
                         End If
                     End If
@@ -478,7 +479,7 @@ Partial Public Class FatturaFornitore
             Next Articolo
 
             If NumDocCorrente <> 0 Then
-                FatturaForn.Salva(True, Nothing, Nothing, 0, True)
+                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, FatturaForn.Salva(True, Nothing, Nothing, 0, True))
             End If
 
         Catch ex As Exception
@@ -487,9 +488,9 @@ Partial Public Class FatturaFornitore
             MyErr.UnExpectedError(1, "Importazione Ordini fallita", Nothing, True, False)
         End Try
 
-        ' This invoice is saved even when the loop failed. DBCLASS_ULTERR then decides between
-        ' rollback and commit.
-        Salva(True, Nothing, Nothing, 0, True)
+        ' This invoice is saved even when the loop failed. Salva starts again from 0, so the errors
+        ' met above are joined with its own; DBCLASS_ULTERR then decides between rollback and commit.
+        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, Salva(True, Nothing, Nothing, 0, True))
 
         If DBCLASS_ULTERR > 0 Then
             DBC_Front.Rollback()
@@ -622,10 +623,11 @@ Partial Public Class FatturaFornitore
             Dim NumFatt As Long
             NumFatt = Conv(DBReader.FieldValue("TF_NUMERO"), VariantType.Long, "")
 
-            ' An exception skips the rest of this DDT. Rows already added stay, and the next DDT
-            ' is still processed.
+            ' An exception skips this DDT without adding its rows, and the next DDT is still
+            ' processed.
             Try
                 Dim DDT As New FatturaFornitore(NumFatt, True, Nothing, Nothing, False, Nothing, Nothing, Nothing)
+                Dim RigheDDT As New Collection
 
                 ' Each row keeps a link to its DDT through the internal number and the external
                 ' series, number and date.
@@ -636,13 +638,17 @@ Partial Public Class FatturaFornitore
                     Riga_Ddt.RifBol.Num = DDT.Num_Es.Numero
                     Riga_Ddt.RifBol.Data = DDT.Num_Es.Data
 
-                    FattureFornitore_Righe.Add(Riga_Ddt)
+                    RigheDDT.Add(Riga_Ddt)
                 Next Riga_Ddt
 
                 ' Marking the DDT invoiced removes it from the TF_FATTURATA = False selection on
                 ' later imports.
                 DDT.Fatturata = True
                 DDT.Salva(True, Nothing, Nothing, 0, False)
+
+                For Each Riga_Ddt In RigheDDT
+                    FattureFornitore_Righe.Add(Riga_Ddt)
+                Next Riga_Ddt
 
             Catch
             End Try
