@@ -514,6 +514,7 @@ Partial Public Class FatturaFornitore
                             Dim RapA As Single = Gea.GetMaga_CoeffConv(Conv(RMov.Art), Conv(RMov.QtaCar.UnMis))
                             If RapA <> 1 Then
                                 RMov.QtaCar = GEAQTA_Moltiplica(FVR.Prodotto.Qta, RapA)
+                                RMov.CostoUnitario = Arrotonda(CostoUnitarioValuta / RapA, Gea.GBL_ARROTONDAMENTO_EURO)
                                 RMov.QtaCar.UnMis = Conv(Gea.GetMaga_CoeffConv_UnMis1_Out)
                             End If
                             MovM.MovimentiMagazzino_Righe.Add(RMov)
