@@ -31,8 +31,8 @@ Partial Public Class FatturaFornitore
             Next
             If Imp > 0 Then
                 Dim wPercIVA As Single = Gea.GetGBL_IVAORD()
-                If wIVAVer.PercIVA <> 0 And riga.Prodotto.Iva.PercIVA <> 0 Then
-                    wPercIVA = riga.Prodotto.Iva.PercIVA
+                If wIVAVer.PercIVA <> 0 Then
+                    wPercIVA = CSng(Conv(wIVAVer.PercIVA, VariantType.Single))
                 ElseIf Conv(wIVAVer.Esenz, VariantType.String) <> "" Then
                     wPercIVA = 0
                     Dim ESENZ As Esenzione = Gea.GetEsenz(CStr(Conv(wIVAVer.Esenz, VariantType.String)))
@@ -141,18 +141,18 @@ Partial Public Class FatturaFornitore
         ' A reference of zero means no linked accounting entry, so nothing is deleted.
         If Conv(Me.RifMovCont, VariantType.Long) <> 0 Then
             Dim Mov As New MovimentoContabilita(Me.RifMovCont, False, Nothing, Me, Nothing, Nothing, Nothing)
-            Mov.Elimina(Me.RifMovCont, NoVerify, True, Nothing, True)
+            DeleteLinkMov = SommaErrore(DeleteLinkMov, Mov.Elimina(Me.RifMovCont, NoVerify, True, Nothing, True))
         End If
 
         If Conv(Me.RifMovMag, VariantType.Long) <> 0 Then
             Dim MovimentoMagazzino As New MovimentoMagazzino(Me.RifMovMag, False, Nothing, Me, Nothing, Nothing)
-            MovimentoMagazzino.Elimina(Me.RifMovMag, Nothing, True, Nothing)
+            DeleteLinkMov = SommaErrore(DeleteLinkMov, MovimentoMagazzino.Elimina(Me.RifMovMag, Nothing, True, Nothing))
         End If
 
         If GetGBL_GED() Then
             ' The GED key comes from the file name in NomeFileCliFor.
             Dim Documento As New GED_Documenti(Me.GetGEDKey(IOFileProperty_Name(Me.NomeFileCliFor)), Me)
-            Documento.Elimina(Me.GetGEDKey(IOFileProperty_Name(Me.NomeFileCliFor)), False)
+            DeleteLinkMov = SommaErrore(DeleteLinkMov, Documento.Elimina(Me.GetGEDKey(IOFileProperty_Name(Me.NomeFileCliFor)), False))
         End If
 
     End Function
