@@ -33,9 +33,9 @@ Partial Public Class FatturaFornitore
             End If
         End If
 
-        ' An exception in any step stops the remaining fields for this call and is not passed to
-        ' the caller. The field order therefore decides which fields get processed before a
-        ' failure.
+        ' An exception in any step stops the remaining fields for this call; it is reported, not
+        ' passed to the caller. The field order therefore decides which fields get processed
+        ' before a failure.
         Try
 
             Select Case ValueType
@@ -284,6 +284,7 @@ Partial Public Class FatturaFornitore
             End Select
 
         Catch ex As Exception
+            ErroreGestito(NomePagina, "TrattaDettagliListaCampi", Err.Number, ex.Message, Nothing)
         End Try
 
     End Sub
