@@ -302,6 +302,7 @@ Partial Public Class FatturaFornitore
 
             Dim DbRd As New DBReader(Nothing, Nothing, StrSql, False, Nothing, True)
 
+            Try
             While DbRd.Read()
                 Try
                     ' DoEvents keeps the form responsive while rows are read. It also lets the
@@ -468,7 +469,9 @@ Partial Public Class FatturaFornitore
                     Dim Tmp As String = ""
                 End Try
             End While
-            DbRd.Close()
+            Finally
+                DbRd.Close()
+            End Try
             DbRd = Nothing
 
             ' GroupBy now holds the translated label even when "M1" or "M2" was passed.
