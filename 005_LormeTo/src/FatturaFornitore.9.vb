@@ -106,7 +106,7 @@ Partial Public Class FatturaFornitore
                     Form.DoEvents()
                     If Window IsNot Nothing Then
                         Try
-                            If InternalCounter <> Window.ProcessNumber Then Exit Sub
+                            If InternalCounter <> Window.ProcessNumber Then myCursor.Close() : Exit Sub
                         Catch ex As Exception
                         End Try
                     End If
@@ -197,7 +197,7 @@ Partial Public Class FatturaFornitore
                 If StatPerQta Then
                     row("ULTANNO") = [Global].Arrotonda([Global].Conv(Stat_Qta(1), VariantType.Single))
                     row("ULTMESE") = [Global].Arrotonda([Global].Conv(Stat_Qta(2), VariantType.Single))
-                    row("ANNOPREC") = [Global].Conv(Stat_Qta(3), VariantType.Single)
+                    row("ANNOPREC") = [Global].Arrotonda([Global].Conv(Stat_Qta(3), VariantType.Single))
                     row("ULTMESE_ANNOPREC") = [Global].Arrotonda([Global].Conv(Stat_Qta(4), VariantType.Single))
                     row("MESESUCC_ANNOPREC") = [Global].Arrotonda([Global].Conv(Stat_Qta(5), VariantType.Single))
                 Else
@@ -499,13 +499,20 @@ Partial Public Class FatturaFornitore
 
     Protected Overrides Sub ImportaXML_PK_SalvaTuttiIRecord()
         Try
-            ' Each imported invoice is reloaded and saved again. The first failure ends the
-            ' loop for the remaining ones.
+            ' Each imported invoice is reloaded and saved again. A failing invoice does not stop
+            ' the loop; the first error is raised after the others are saved.
+            Dim PrimoErrore As Exception = Nothing
             For Each MyID As Long In Me.ImportaXML_collNewPK
-                Dim iCli As New FatturaFornitore(MyID, True)
-                iCli.Salva(True)
+                Try
+                    Dim iCli As New FatturaFornitore(MyID, True)
+                    iCli.Salva(True)
+                Catch exDoc As Exception
+                    If PrimoErrore Is Nothing Then PrimoErrore = exDoc
+                End Try
             Next
+            If PrimoErrore IsNot Nothing Then Throw PrimoErrore
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
