@@ -36,6 +36,7 @@ Public Class Firme
             sSQL &= " WHERE TA_TABELLA = " & DBFunct.CSQL(iTABELLA, ConvSQL.Value)
             sSQL &= " AND TA_NUMERO = " & DBFunct.CSQL(iNUMERO, ConvSQL.Numeric)
             dtrFirme = New DBReader(Nothing, Nothing, sSQL, False, Nothing)
+            Try
             ' Only rows typed COMP, COND or DEST are used. A type with no row keeps the caller's
             ' array, and if a type appears twice the last row read wins.
             While dtrFirme.Read
@@ -51,7 +52,9 @@ Public Class Firme
                     SignBA_DEST = iSignBA
                 End If
             End While
-            dtrFirme.Close()
+            Finally
+                dtrFirme.Close()
+            End Try
             dtrFirme = Nothing
         Catch ex As Exception
 
@@ -88,6 +91,7 @@ Public Class Firme
             sWHERE &= " AND TA_TIPO = " & DBFunct.CSQL((iTIPO), ConvSQL.Value)
             sSQL = "SELECT * FROM TA_FIRME " & sWHERE
             dtrFirme = New DBReader(Nothing, Nothing, sSQL, False, Nothing)
+            Try
             ' With no matching row a new one is inserted. Otherwise the UPDATE reuses the same
             ' WHERE text, so both paths act on the same key.
             If dtrFirme.Read = False Then
@@ -104,7 +108,9 @@ Public Class Firme
                 DBFunct.ExecuteSQL(sSQL_DoUp, Nothing, "Fallita Update Firma")
 
             End If
-            dtrFirme.Close()
+            Finally
+                dtrFirme.Close()
+            End Try
             dtrFirme = Nothing
         Catch ex As Exception
 
