@@ -126,11 +126,13 @@ Public Class GED_Documenti
     ''' </summary>
     Public Function Elimina(ByVal Key As GED_Documenti_Chiave, Optional ByVal DeleteFile As Boolean = False) As Integer
         _Chiave = Key
-        If MyBase.Elimina = 0 Then
+        Dim Ret As Integer = MyBase.Elimina
+        If Ret = 0 Then
             If DeleteFile Then
                 Call IOKill(GetFileName)
             End If
         End If
+        Return Ret
     End Function
 #End Region
 
