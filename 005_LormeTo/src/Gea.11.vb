@@ -293,6 +293,7 @@ Partial Public Module Gea
                                 End If
                                 ClsMovMagRig.QtaCar = GEAQTA_SetQta(ClsMovMagRig.QtaCar, 0)
                                 ClsMovMagRig.QtaScar = GEAQTA_SetQta(ClsMovMagRig.QtaScar, iQta * QtaProd.Qta, GEAQTA_Moltiplica(QtaProd, iQta).Qta_TC)
+                                ClsMovMagRig.Lotto = ""
                                 ClsMovMag.MovimentiMagazzino_Righe.Add(ClsMovMagRig)
                             Next
                         End If
@@ -382,10 +383,9 @@ Partial Public Module Gea
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
-        ' Exceptions are swallowed. The caller gets 0 if the failure happens before the first
-        ' save, otherwise the number of that movement.
+        ' Exceptions are passed on to the caller.
         Produzione_CreaAssemblaggio = PRODUZIONE_CreaAssemblaggio_ID
     End Function
     ''' <summary>
@@ -543,7 +543,7 @@ Partial Public Module Gea
             Produzione_CreaLavorazione_ModificaOrdine(RifOrdFor, ClsB_Base.Conv(StatoOrdFor, VariantType.String), False, "", CodProd, QtaProd.Qta, QtaProd.Qta_TC, lPronto)
 
         Catch ex As Exception
-
+            Throw
         End Try
         ' The conversion is outside the Try. A movement number above the Integer range raises an
         ' overflow here instead of being swallowed.
