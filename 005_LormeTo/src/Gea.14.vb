@@ -70,8 +70,9 @@ Partial Public Module Gea
         ' Index 0 stays empty and statements are appended from index 1.
         Dim LOG(0) As String
 
+        Dim cn As Object = Nothing
         Try
-            Dim cn As Object = ApriConnection(ConnectionString)
+            cn = ApriConnection(ConnectionString)
 
             '****************************************************************************
             '*************       GESTIONE STRUTTURA DATABASE        *********************
@@ -300,6 +301,7 @@ Partial Public Module Gea
                         '**************************************
                         Dim SqlIndice As String = ""
                         Dim RTableINDEX As String = ""
+                        Dim NOME_INDICE As String = ""
                         NumColonne = 0
                         Dim RIndex As DataRow = Nothing
                         For Each RIndex In INDICI.Rows
@@ -322,6 +324,7 @@ Partial Public Module Gea
                                     End If
                                     SqlIndice = "CREATE INDEX " + RIndex("INDEX_NAME") + " on " + NOME_TABELLA + " (" + NOME_CAMPO
                                     RTableINDEX = ""
+                                    NOME_INDICE = RIndex("INDEX_NAME")
                                     ' Primary keys are handled per engine: a named
                                     ' PK_<table>_<index> clustered constraint, a unique index, or
                                     ' WITH PRIMARY appended at flush.
@@ -364,9 +367,8 @@ Partial Public Module Gea
                                 ReDim Preserve LOG(Ubd)
                                 LOG(Ubd) = SqlIndice
                             Else
-                                ' RIndex here is the last row the loop visited, which is not
-                                ' necessarily a row of the index that just failed.
-                                If RIndex("INDEX_NAME") = "OC_INDICE" Then
+                                ' NOME_INDICE holds the name of the index that just failed.
+                                If NOME_INDICE = "OC_INDICE" Then
                                     Messaggio("Verificare se presente OC_INDICE sulle tabelle FC_COMMESSE e FC_DISPONIBILITA", "", True, False, False)
                                 End If
                             End If
@@ -549,6 +551,7 @@ Partial Public Module Gea
             Next
 
             ChiudiConnection(cn)
+            cn = Nothing
 
             ' The success message is shown only when no company name was passed.
             If Conv(NOMEAZIENDA, VariantType.String, "") = "" Then
@@ -558,6 +561,7 @@ Partial Public Module Gea
             ' connection.
             Boh = True
         Catch ex As Exception
+            If cn IsNot Nothing Then ChiudiConnection(cn)
             Messaggio("Operazione fallita", "", True, False, False)
         End Try
 
