@@ -129,13 +129,14 @@ Partial Module Gea
         ' "?" marks the list as not yet loaded. Any other value, including "", is returned without
         ' touching the database.
         If GBL_LISTINIIVATI = "?" Then
+            Dim DbReader As ClsB_Base.DBReader = Nothing
             Try
-                ' This is cleared before the query, so a failed read leaves an empty list rather
-                ' than "?". The query is then not tried again on later calls.
+                ' This is cleared before the query. A failed read puts "?" back, so the query is
+                ' tried again on later calls.
                 GBL_LISTINIIVATI = ""
                 ' This selects only the price lists whose VAT-inclusive flag is set. The True
                 ' value goes through DBFunct.CSQL rather than being written into the SQL text.
-                Dim DbReader As New ClsB_Base.DBReader(Nothing, Nothing, "select TA_LISTINO from TA_LISTINI_IVATI " &
+                DbReader = New ClsB_Base.DBReader(Nothing, Nothing, "select TA_LISTINO from TA_LISTINI_IVATI " &
                                                            " WHERE TA_LISTINOIVATO = " & ClsB_Base.DBFunct.CSQL(True, ConvSQL.Create, False), False, Nothing, True)
                 Do While DbReader.Read
                     ' Each code is converted to an integer before it is appended, so the list
@@ -145,11 +146,13 @@ Partial Module Gea
                     ' "1;3;". When no row matches, the list stays "".
                     GBL_LISTINIIVATI = GBL_LISTINIIVATI & iTipo & ";"
                 Loop
-                ' Close is reached only when the loop finishes. An exception mid-loop is swallowed
-                ' by the empty Catch, and the codes appended so far are kept.
+                ' Close is reached here only when the loop finishes. An exception mid-loop is
+                ' handled by the Catch, which closes the reader and discards the partial list.
                 DbReader.Close()
                 DbReader = Nothing
             Catch ex As Exception
+                GBL_LISTINIIVATI = "?"
+                If DbReader IsNot Nothing Then DbReader.Close()
             End Try
         End If
         ' The list is returned through GetGBL like the other settings, once the lazy fill above
