@@ -104,29 +104,32 @@ Partial Public Module Gea
             j = True
         End If
 
+        Dim lDbRead As DBReader = Nothing
         Try
             'Elenco Note di accredito
             If GBL_ELENCO_TIPI_NOTECREDITO = "" Then
                 ' Reads only the codes whose credit-note flag equals the numeric SQL form of True.
-                Dim lDbRead As DBReader = New DBReader(Nothing, Nothing, "select TA_COD from TA_TIPOFATTURA  WHERE TA_NOTACREDITO = " & CSQL(True, ConvSQL.Numerico, False), False, Nothing, True)
+                lDbRead = New DBReader(Nothing, Nothing, "select TA_COD from TA_TIPOFATTURA  WHERE TA_NOTACREDITO = " & CSQL(True, ConvSQL.Numerico, False), False, Nothing, True)
                 While lDbRead.Read
                     ' Each code is followed by ";", so rows "NC" and "NCE" give "NC;NCE;". If
-                    ' reading stops partway, the codes appended so far stay cached.
+                    ' reading stops partway, the list is cleared so the next call reloads it.
                     GBL_ELENCO_TIPI_NOTECREDITO = GBL_ELENCO_TIPI_NOTECREDITO + Conv(lDbRead.FieldValue("TA_COD"), VariantType.String, "") + ";"
                 End While
                 lDbRead.Close()
                 lDbRead = Nothing
             End If
 
-            ' Searching for the type plus ";" means "NC" is not found only by being the start of
-            ' "NCE;".
-            If InStr(GBL_ELENCO_TIPI_NOTECREDITO, Tipo & ";") > 0 Then
+            ' Searching for ";" plus the type plus ";" means "NC" is not found only by being the
+            ' start or the end of another code.
+            If InStr(";" & GBL_ELENCO_TIPI_NOTECREDITO, ";" & Tipo & ";") > 0 Then
                 j = True
             End If
 
 
         Catch ex As Exception
-
+            GBL_ELENCO_TIPI_NOTECREDITO = ""
+        Finally
+            If lDbRead IsNot Nothing Then lDbRead.Close()
         End Try
 
         Return j
@@ -140,9 +143,10 @@ Partial Public Module Gea
         ' "?" marks the list as not loaded. It is cleared to "" before the query, so a failed or
         ' empty load is not retried.
         If GBL_LISTINIIVATI = "?" Then
+            Dim lDbRead As DBReader = Nothing
             Try
                 GBL_LISTINIIVATI = ""
-                Dim lDbRead As DBReader = New DBReader(Nothing, Nothing, "select TA_LISTINO from TA_LISTINI_IVATI  WHERE TA_LISTINOIVATO = " & CSQL(True, ConvSQL.Numerico, False), False, Nothing, True)
+                lDbRead = New DBReader(Nothing, Nothing, "select TA_LISTINO from TA_LISTINI_IVATI  WHERE TA_LISTINOIVATO = " & CSQL(True, ConvSQL.Numerico, False), False, Nothing, True)
                 Dim lVal As Integer
                 While lDbRead.Read
                     ' Each price-list number is converted to Integer before joining, so rows 1 and
@@ -154,6 +158,8 @@ Partial Public Module Gea
                 lDbRead = Nothing
             Catch ex As Exception
 
+            Finally
+                If lDbRead IsNot Nothing Then lDbRead.Close()
             End Try
         End If
         Return GetGBL(GBL_LISTINIIVATI, "GBL_LISTINIIVATI")
