@@ -214,6 +214,7 @@ Partial Public Module Gea
             mTmpTarga = CampoMemoRigaColonna(mRiga, 1, 3, ";")
             If mTmpTarga = "" Then
                 Dim xXxx As String = "errore sul caricamento della lista"
+                Continue For
             End If
 
             ' Rows without their own description use the keyword as the activity description.
