@@ -527,7 +527,7 @@ Public Class ImballoSSCC
                 TrattaDettagliCampi(TIPO, ListFields_Details, _
                     "DI_QTA_TC", Row.Prodotto.Qta.Qta_TC, "", 32000, "?")
                 If TIPO = DBClass.TipoTrattaCampi.SelectAll Then
-                    CurrentWPF_ListView.AddQty_TC("DI_ART", "DI_QTA", "DI_QTA_TC")
+                    CurrentWPF_ListView.AddQty_TC("DI_CODART", "DI_QTA", "DI_QTA_TC")
                 End If
                 '
                 TrattaDettagliCampi(TIPO, ListFields_Details, _
@@ -792,7 +792,7 @@ Public Class ImballoSSCC
                 If NumDocPrec <> NumDoc Then
                     '
                     If NumDocPrec <> 0 Then
-                        TestataOrdine.Salva(True, Nothing, Nothing, 0, True)
+                        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, TestataOrdine.Salva(True, Nothing, Nothing, 0, True))
                     End If
                     '
                     TestataOrdine = New OrdineClienti(NumDoc, True, Nothing, DBTRANS, Nothing)
@@ -832,7 +832,7 @@ Public Class ImballoSSCC
             Next
             '
             If NumDocPrec <> 0 Then
-                TestataOrdine.Salva(True, Nothing, Nothing, 0, True)
+                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, TestataOrdine.Salva(True, Nothing, Nothing, 0, True))
             End If
             '
         Catch ex As Exception
@@ -843,7 +843,8 @@ Public Class ImballoSSCC
             errore.UnExpectedError(ClsB_Base.ErrInt.UnExpectedError, "Importazione Ordini fallita")
         End Try
         '
-        Salva(True, Nothing, Nothing, "", True)
+        ' Salva starts again from 0, so the errors met above are joined with its own.
+        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, Salva(True, Nothing, Nothing, "", True))
         '
         If DBCLASS_ULTERR > 0 Then
             ' Error codes accumulated in DBCLASS_ULTERR, including those from saving the rows,
