@@ -322,11 +322,13 @@ Public Class Inventario
                 End Try
             End If
         Catch ex As Exception
-
+            ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino"))
+            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+            Return False
         End Try
-        ' True is returned even when building or saving the movement fails. Those failures show
-        ' only through error 212 in DBCLASS_ULTERR. False comes only from the existing-movement
-        ' check above.
+        ' True is returned even when creating or saving the movement itself fails. Those failures
+        ' show only through error 212 in DBCLASS_ULTERR. False comes from the existing-movement
+        ' check above or from an error while collecting the lines or reading departments.
         Return True
     End Function
     Private Function GeneraMovMag_GetGiac(ByVal CodArt As String, ByVal Var As String) As GEA_Quantita
