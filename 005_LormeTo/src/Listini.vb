@@ -24,6 +24,7 @@ Public Class Listino_PrezziXQta
 
         rec.Open("", , cmdSQL)
 
+        Try
         Do While rec.Read()
             ePrezzo.Qta = Conv(rec.FieldValue("LS_DAQTA"), VariantType.Single)
             ePrezzo.Prezzo.Prezzo = Conv(rec.FieldValue("LS_PREZZO"), VariantType.Double)
@@ -35,7 +36,9 @@ Public Class Listino_PrezziXQta
             ' next row is harmless.
             cPrezzi.Add(ePrezzo, ePrezzo.Qta)
         Loop
+        Finally
         rec.Close()
+        End Try
         rec = Nothing
     End Sub
 
@@ -44,8 +47,8 @@ Public Class Listino_PrezziXQta
         Dim cmdSQL As String
         Try
             ' The whole list for this key is deleted and then rewritten from cPrezzi, so an empty
-            ' cPrezzi only deletes. A failed delete returns 214. Exceptions here are swallowed and
-            ' the inserts still run.
+            ' cPrezzi only deletes. A failed delete returns 214, and so does an exception raised by
+            ' the delete, so no inserts run.
             cmdSQL = "DELETE FROM LS_LIST_PRZXQTA "
             cmdSQL &= ClausolaWhere()
             myErr = ExecuteSQL(cmdSQL)
@@ -53,7 +56,7 @@ Public Class Listino_PrezziXQta
                 Return 214
             End If
         Catch ex As Exception
-
+            Return 214
         End Try
 
         Dim myPrezzo As Listino_PrezziXQta_Struct
@@ -134,6 +137,7 @@ Public Class Listino_ProvvXSconti
 
         rec.Open("", , cmdSQL)
 
+        Try
         Do While rec.Read()
             ePrezzo.Sconto = Conv(rec.FieldValue("LS_DASCONTO"), VariantType.Single)
             ePrezzo.ProvvAg = Conv(rec.FieldValue("LS_PROVVAG"), VariantType.Single)
@@ -141,7 +145,9 @@ Public Class Listino_ProvvXSconti
             ' The discount threshold is the key, so duplicate LS_DASCONTO values make Add throw.
             cPrezzi.Add(ePrezzo, ePrezzo.Sconto)
         Loop
+        Finally
         rec.Close()
+        End Try
         rec = Nothing
     End Sub
 
@@ -156,7 +162,7 @@ Public Class Listino_ProvvXSconti
                 Return 214
             End If
         Catch ex As Exception
-
+            Return 214
         End Try
 
         Dim myPrezzo As Listino_ProvvXSconti_Struct
