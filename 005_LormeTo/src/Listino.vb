@@ -561,7 +561,7 @@ Public Class Listino
         MyBase.Salva_Start(NoVerify, DBM, LabelValidate)
 
         DBCLASS_ULTERR = MyBase.Salva_Stop(DBCLASS_ULTERR)
-        If Me._Chiave.Tipo = GEA_TipoListino.Acquisti _
+        If DBCLASS_ULTERR = 0 And Me._Chiave.Tipo = GEA_TipoListino.Acquisti _
                   And Me._Chiave.Valuta = Gea.GetGBL_EURO Then
             Dim CodFornitore As String = Conv(Me._Chiave.CliFor, VariantType.String, "")
             If CodFornitore <> "" Then
@@ -886,6 +886,7 @@ Public Class Listino
         P.AddRow(Cmd, Printer.TypeOfRow.TitleColumn)
 
         Dim StampaTestiSuImp As Boolean = True
+        Dim ser As DBReader = Nothing
         Try
             Dim Str As String = WTabella
             Str = DBCreaJoin(Str, "MA_ANAG", WTabella & ".LS_CODART = MA_ANAG.MA_COD")
@@ -895,7 +896,7 @@ Public Class Listino
             WHERE = WHERE & Str
             WHERE = WHERE & W_WHERE
 
-            Dim ser As New DBReader(Nothing, , WHERE)
+            ser = New DBReader(Nothing, , WHERE)
             Do While ser.Read()
                 If Not ClsB_Base.Global.IsWebProject Then Call System.Windows.Forms.Application.DoEvents() 'In WebProject visualizza SPLASH WAIT SCREEN
 
@@ -1019,6 +1020,7 @@ Public Class Listino
             ser.Close()
             ser = Nothing
         Catch ex As Exception
+            If ser IsNot Nothing Then ser.Close()
             Call ErroreGestito(NomePagina, TitolodaStampa, 1, "Errore di impostazione stampa", Nothing)
         End Try
 
