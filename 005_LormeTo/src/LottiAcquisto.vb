@@ -608,7 +608,7 @@ Public Class LottiAcquisto
         ' least the quantity still unused, Magaz is set to that destination code. Example: Qta 100
         ' and used 70 give DiffQta 30. A final run of 20 and 15 to one code totals 35, so Magaz
         ' takes that code, and a later save writes it to MA_MAGAZ.
-        If QtaNonAssociata >= DiffQta Then Magaz = CliForLast
+        If QtaNonAssociata > 0 AndAlso QtaNonAssociata >= DiffQta Then Magaz = CliForLast
 
         Return CalcolaQtaUsata
     End Function
