@@ -912,7 +912,7 @@ Public Class LottiProduzione
         Dim rigaFileVer As String = "" : Dim sql As String = ""
 
         Dim Rip As Integer = 0
-        For Rip = 1 To 2
+        For Rip = 1 To If(bAncheFatture, 2, 1)
             Try
                 Dim FromTABLE As String = "BO_DETTAGLIO"
                 FromTABLE = DBCreaJoin(FromTABLE, "MA_LOTTI_VENDITA_T", "BO_DETTAGLIO.DB_ART = MA_LOTTI_VENDITA_T.MA_COD and BO_DETTAGLIO.DB_VAR = MA_LOTTI_VENDITA_T.MA_VAR and BO_DETTAGLIO.DB_LOTTO1 = MA_LOTTI_VENDITA_T.MA_LOTTO")
@@ -922,7 +922,7 @@ Public Class LottiProduzione
                 sql = "SELECT DB_ART, DB_VAR, DB_LOTTO1, MA_LOTTI_VENDITA_T.MA_IDLOTTO, MA_LOTTI_ACQUISTO.MA_CODFORN " & FromTABLE
 
                 'conndition
-                Dim WHERE As String = " WHERE BO_DETTAGLIO.DATAULTMOD BETWEEN " & CSQL(Conv(DaData, VariantType.Date, ""), ConvSQL.Data) & " AND " & CSQL(Conv(AData.AddHours(23), VariantType.Date, ""), ConvSQL.Data)
+                Dim WHERE As String = " WHERE BO_DETTAGLIO.DATAULTMOD >= " & CSQL(Conv(DaData, VariantType.Date, ""), ConvSQL.Data) & " AND BO_DETTAGLIO.DATAULTMOD < " & CSQL(Conv(AData.Date.AddDays(1), VariantType.Date, ""), ConvSQL.Data)
                 WHERE &= " AND DB_LOTTO1 > " & CSQL("")
 
                 sql &= WHERE
@@ -981,6 +981,13 @@ Public Class LottiProduzione
                 Loop : Reader.Close() : Reader = Nothing
 
             Catch ex As Exception
+                If Reader IsNot Nothing Then
+                    Try
+                        Reader.Close()
+                    Catch
+                    End Try
+                    Reader = Nothing
+                End If
                 ' An error in one pass adds this line, and the other pass still runs.
                 rigaFileVer = "  Verifica non Disponibile "
                 _ArrDOC.Add(rigaFileVer)
