@@ -34,7 +34,7 @@ Partial Public Class Maga
         ' Repeats until the answer is S, P, Q or X, or a name that
         ' StampaEtichette_NomeEtichSpecifiche accepts (the 'Yn' models). An empty answer cancels
         ' the whole print.
-        Do While iTipoStampa <> "S" And iTipoStampa <> "P" And iTipoStampa <> "Q" And iTipoStampa <> "X"
+        Do While iTipoStampa <> "S" And iTipoStampa <> "P" And iTipoStampa <> "Q" And iTipoStampa <> "X" And StampaEtichette_NomeEtichSpecifiche(iTipoStampa) = ""
             ' With no user to prompt, the standard label is forced.
             If IsWebProject() Or IsWebProject() Then
                 iTipoStampa = "S"
@@ -86,7 +86,10 @@ Partial Public Class Maga
         End Select
 
         PrinterOffice = Stampa_DbClassSetPrinter(ClsB_Base.Printer.TypePrint.Etichette, PDF, PDF_FileName, PDF_ViewFile)
-        If PrinterOffice Is Nothing Then Exit Sub
+        If PrinterOffice Is Nothing Then
+            GBL_BARCODE_ALTEZZABARRE = iSaveAlt
+            Exit Sub
+        End If
 
         PrinterOffice.PDoc.DocumentName = "Stampa Etichette"
 
@@ -229,7 +232,7 @@ Partial Public Class Maga
         PRZETIC_DIVISA = Gea.GetGBL_EURO
         If iDIVISA <> "" Then PRZETIC_DIVISA = iDIVISA
 
-        ' An error skips the remaining copies of this item without any message. The other items
+        ' An error skips the remaining copies of this item and shows the error. The other items
         ' still print.
         Try
             Dim i As Integer
@@ -254,6 +257,7 @@ Partial Public Class Maga
             Next
 
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
     End Sub
 #End Region
