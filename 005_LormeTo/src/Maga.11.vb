@@ -40,7 +40,7 @@ Partial Public Class Maga
         'creazione ARRAY BYTE QRCODE separata dalla stampa
         ArrayQRCodeByte = QRCode_CreaFileNote(PrezzoVendita_INPUT, iDIVISA)
 
-        ' A failure on any copy ends the loop with no message. Labels already added stay in the
+        ' A failure on any copy ends the loop and shows the error. Labels already added stay in the
         ' document.
         Try
             'NETIC = numero etichette impostate a video (1+)
@@ -78,7 +78,7 @@ Partial Public Class Maga
             Next
 
         Catch ex As Exception
-
+            Messaggio(ex.Message)
         End Try
 
     End Sub
