@@ -229,9 +229,9 @@ Partial Public Class Maga
                 Printer.AddText(Global.ClsB_Base.Traduci("Totali"), 19, CommentoMenuY + 0.5, 0, 0, "Arial", 8, False, False, Nothing, Nothing)
 
                 For Each CicloLavorazione In CicliLavoraziones
-                    ' Each cycle takes 1.5 and the box ends at 23.8. The threshold is 22 so a row
+                    ' Each cycle takes 1.5 and the box ends at 23.8. The threshold is 21.1 so a row
                     ' plus its barcode never crosses the box bottom.
-                    If CommentoMenuY > 22 Then
+                    If CommentoMenuY > 21.1 Then
                         StampaSchedaAssLav_SaltoPagina(Printer)
                         CommentoMenuY = 8.5
                     End If
