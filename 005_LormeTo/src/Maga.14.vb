@@ -75,7 +75,7 @@ Partial Public Class Maga
 
         Try
             ' Verifica se è un path WEB o LOCALE
-            If Mid(UCase(wFileDaRestituire), 1, 5) <> "HTTP:" Then
+            If Mid(UCase(wFileDaRestituire), 1, 5) <> "HTTP:" And Mid(UCase(wFileDaRestituire), 1, 6) <> "HTTPS:" Then
                 wArrayByte = [Global].ConvFileToByteArray(wFileDaRestituire)
             Else
                 Dim myWebClient As New System.Net.WebClient
@@ -156,6 +156,7 @@ Partial Public Class Maga
         w &= " AND MM_MAGAZ = " & DBFunct.CSQL(Magaz, ConvSQL.Stringa, False)
 
         Dim rd As New DBReader(Nothing, Nothing, "", False, Nothing, True)
+        Try
         rd.Open("", Nothing, w, False, Nothing)
         Do While rd.Read
 
@@ -176,7 +177,9 @@ Partial Public Class Maga
 
         Loop
 
-        rd.Close()
+        Finally
+            rd.Close()
+        End Try
         rd = Nothing
 
         ' Estrae Quantita' Impegnate da ordini
