@@ -109,10 +109,11 @@ Partial Public Class Maga
     End If
 
     Dim l_log As Log
+    Dim mydb As DBReader = Nothing
 
 
     Try
-      Dim mydb As New DBReader(Nothing, Nothing, ssql, False, Nothing, True)
+      mydb = New DBReader(Nothing, Nothing, ssql, False, Nothing, True)
       Dim _CodComp As String
       Dim _QTA As Double, _Valore As Double
       Dim _CostoUnitario As Double
@@ -171,6 +172,8 @@ Partial Public Class Maga
       mydb = Nothing
     Catch ex As Exception
 
+    Finally
+      If Not mydb Is Nothing Then mydb.Close()
     End Try
 
     ' The log entry is written whether or not loading succeeded, since exceptions above are
@@ -201,9 +204,10 @@ Partial Public Class Maga
     ListView1.AddColumn("Posiz", 110, "Posizione Disegno", GetType(String), True, "", Nothing, Nothing, "", True)
 
     Dim l_log As Log
+    Dim mydb As DBReader = Nothing
 
     Try
-      Dim mydb As New DBReader(Nothing, Nothing, ssql, False, Nothing, True)
+      mydb = New DBReader(Nothing, Nothing, ssql, False, Nothing, True)
       Dim _CodPadre As String
       Dim _QTA As Double
 
@@ -231,7 +235,10 @@ Partial Public Class Maga
       mydb.Close()
       mydb = Nothing
     Catch ex As Exception
-
+      Messaggio(ex.Message)
+      Exit Sub
+    Finally
+      If Not mydb Is Nothing Then mydb.Close()
     End Try
 
     l_log = New Log("Caricata Distinta Base. Oggetto " & Me.GetType.ToString, Log.LogType.MODIFICA_IN_ANAGRAFICA, "", #1/1/1900#, "")
@@ -269,9 +276,10 @@ Partial Public Class Maga
     End If
 
     Dim l_log As Log
+    Dim mydb As DBReader = Nothing
 
     Try
-      Dim mydb As New DBReader(Nothing, Nothing, ssql, False, Nothing, True)
+      mydb = New DBReader(Nothing, Nothing, ssql, False, Nothing, True)
       Dim _CodComp As String
       Dim _QTA As Double, _Valore As Double
       Dim _CostoUnitario As Double
@@ -316,6 +324,8 @@ Partial Public Class Maga
       mydb = Nothing
     Catch ex As Exception
 
+    Finally
+      If Not mydb Is Nothing Then mydb.Close()
     End Try
 
     l_log = New Log("Caricata Distinta Base. Oggetto " & Me.GetType.ToString, Log.LogType.MODIFICA_IN_ANAGRAFICA, "", #1/1/1900#, "")
