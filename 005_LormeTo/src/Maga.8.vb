@@ -82,9 +82,10 @@ Partial Public Class Maga
         UC_ListWiew.AddColumn("CODFORN", 50, "Cod.Fornitore", GetType(String), True, "", Nothing, Nothing, "", True)
         UC_ListWiew.AddColumn("DESCRFORN", 120, "Fornitore", GetType(String), True, "", Nothing, Nothing, "", True)
         UC_ListWiew.AddColumn("FORNITORI", 280, "Altri Fornitori", GetType(String), True, "", Nothing, Nothing, "", True)
+        Dim Rs As DBReader = Nothing
         Try
             Dim Righe As Integer = 0
-            Dim Rs As New DBReader(Nothing, Nothing, sSQLGroup, False, Nothing, True)
+            Rs = New DBReader(Nothing, Nothing, sSQLGroup, False, Nothing, True)
             While Rs.Read
                 ' Lets the UI process events during the load, which is also how a new request can
                 ' change ProcessNumber.
@@ -206,6 +207,11 @@ Partial Public Class Maga
             Rs.Close()
             Rs = Nothing
         Catch ex As Exception
+        Finally
+            Try
+                If Rs IsNot Nothing Then Rs.Close()
+            Catch ex As Exception
+            End Try
         End Try
         ' Reached only when the loop ends normally. The cancel exits return earlier and write no
         ' log.
@@ -298,7 +304,7 @@ Partial Public Class Maga
         End If
 
         Dim ret As Long = 0
-        Dim Righe As Integer = -1
+        Dim Righe As Integer = 0
         Dim rs As New DBReader(Nothing, Nothing, "", False, Nothing, True)
         ' WhereClause follows the table name directly, so it must carry its own WHERE keyword or
         ' be empty.
@@ -319,6 +325,7 @@ Partial Public Class Maga
             ' called.
             If ret <> 0 Then
                 Messaggio("Export fallito articolo con codice " & CodArt, "", True, False, False)
+                rs.Close()
                 Exit Sub
             End If
             Righe = Righe + 1
