@@ -220,7 +220,7 @@ Partial Public Class Maga
 
             Dim WIva As Single = Me.IVA
             If Me.Esenz <> "" Then
-                Me.IVA = 0
+                WIva = 0
             End If
 
             Dim PrVenditaNetto As GEA_Prezzi = Gea.ListiniIvati_ScorporaIva(PrezzoVendita, "", 1, WIva)
