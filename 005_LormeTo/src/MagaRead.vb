@@ -91,8 +91,7 @@ Public Class MagaRead
             If SRs.Read = True Then
                 Exist = True
                 ' Column selection is a substring test on LISTACAMPI, not an exact name match. For
-                ' example, listing MA_JOLLY10 also satisfies the MA_JOLLY1 test, and MA_DESCRIGB
-                ' satisfies MA_DESCRI.
+                ' example, listing MA_DESCRIGB satisfies MA_DESCRI.
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, NomeCampoDesc) > 0 Then
                     Descri = Conv(SRs.FieldValue(NomeCampoDesc), VariantType.String)
                     Try
@@ -132,7 +131,7 @@ Public Class MagaRead
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_GD_LISTINOVENDITA_NONMODIF") > 0 Then ListinoNonModif = Conv(SRs.FieldValue("MA_GD_LISTINOVENDITA_NONMODIF"), VariantType.Boolean)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_GG_SCAD") > 0 Then GG_SCAD = Conv(SRs.FieldValue("MA_GG_SCAD"), VariantType.Single)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_GG_PRODUZIONE") > 0 Then GG_PRODUZIONE = Conv(SRs.FieldValue("MA_GG_PRODUZIONE"), VariantType.Single)
-                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_TIPO") > 0 Then TipoArt = Conv(SRs.FieldValue("MA_TIPO"), VariantType.String)
+                If LISTACAMPI = "*" Or InStr(Replace(LISTACAMPI, "MA_TIPOIMBALLO", ""), "MA_TIPO") > 0 Then TipoArt = Conv(SRs.FieldValue("MA_TIPO"), VariantType.String)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_FAMIGLIA") > 0 Then Famiglia = Conv(SRs.FieldValue("MA_FAMIGLIA"), VariantType.String)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_CATEG") > 0 Then Categ = Conv(SRs.FieldValue("MA_CATEG"), VariantType.String)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_LISTA_COD_ALT") > 0 Then LISTA_CodiciSostituzione = Conv(SRs.FieldValue("MA_LISTA_COD_ALT"), VariantType.String)
@@ -143,7 +142,7 @@ Public Class MagaRead
                     GG_APPROVVIGIONAMENTO = Conv(CopiaDaBlobLocale(BlobContent, "GG_Approvvigionamento"), VariantType.Integer)
                     GG_EVASIONE = Conv(CopiaDaBlobLocale(BlobContent, "GG_Evasione"), VariantType.Integer)
                 End If
-                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_IMPCOBAT") > 0 Then ImportoConaiCobat = Conv(SRs.FieldValue("MA_IMPCOBAT"), VariantType.Single)
+                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_IMPCOBAT") > 0 Then ImportoConaiCobat = Conv(SRs.FieldValue("MA_IMPCOBAT"), VariantType.Double)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_TIPOIMBALLO") > 0 Then TipoImballo = Conv(SRs.FieldValue("MA_TIPOIMBALLO"), VariantType.String)
 
                 ' The ten Jolly fields are blanked whenever a row exists, so unselected ones read
@@ -158,7 +157,7 @@ Public Class MagaRead
                 Jolly.J8 = ""
                 Jolly.J9 = ""
                 Jolly.J10 = ""
-                If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_JOLLY1") > 0 Then Jolly.J1 = Conv(SRs.FieldValue("MA_JOLLY1"), VariantType.String)
+                If LISTACAMPI = "*" Or InStr(Replace(LISTACAMPI, "MA_JOLLY10", ""), "MA_JOLLY1") > 0 Then Jolly.J1 = Conv(SRs.FieldValue("MA_JOLLY1"), VariantType.String)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_JOLLY2") > 0 Then Jolly.J2 = Conv(SRs.FieldValue("MA_JOLLY2"), VariantType.String)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_JOLLY3") > 0 Then Jolly.J3 = Conv(SRs.FieldValue("MA_JOLLY3"), VariantType.String)
                 If LISTACAMPI = "*" Or InStr(LISTACAMPI, "MA_JOLLY4") > 0 Then Jolly.J4 = Conv(SRs.FieldValue("MA_JOLLY4"), VariantType.String)
