@@ -215,7 +215,7 @@ Public Class MagazzinoVerticale
 
             Select Case TipoEstrazione
 
-                Case "???"
+                Case "MOVIMAT", "MODULA"
                     Dim WFileName As String = ConnMV + "\ARTICOLI.IMP"
 
                     If IOExist(WFileName) = True Then
@@ -384,7 +384,7 @@ Public Class MagazzinoVerticale
 
             Select Case TipoEstrazione
 
-                Case "???"
+                Case "MOVIMAT", "MODULA"
                     '  Creo il progressivo
                     Dim NumSered As String
                     NumSered = LeggiScriviTabellaProgressivi("TA_PRGEST", "MW", True, 0, 0)
