@@ -74,7 +74,7 @@ Public Class MovimentoContabilita
     Private Chiusura_DATA_AP As DateTime = Now      'Data Registrazione Riapertura
     Private Chiusura_DATA_CH As DateTime = Now      'Data Registrazione Chiusura
     ''' <summary>
-    ''' Counts only entry writes that raised an exception.
+    ''' Counts entry writes that raised an exception or returned an error.
     ''' </summary>
     Private Chiusura_REGSALTATE As Integer = 0      'Numero di scritture nel periodo che non hanno generato movimenti
 
@@ -428,6 +428,7 @@ Public Class MovimentoContabilita
     '***************************************************************
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
 
+        Dim PrimaScrittura As Boolean = (W_Numero = 0)
         '************************
         '* RECUPERO NUMERO D'ORDINE
         '* E SETTA CHIAVE
@@ -491,7 +492,7 @@ Public Class MovimentoContabilita
 
         'Alla prima scrittura imposto questa come data default
         'Mi permette, in caso di valori molto differenti, di valorizzare tutte le date successive con una valore coerente
-        DataEffReg = Now
+        If PrimaScrittura Then DataEffReg = Now
         'Gestione della DataUltMod
         DataUltMod = Now()
 
@@ -1572,7 +1573,7 @@ Public Class MovimentoContabilita
 
             End If
 
-            ' If any entry write raised an exception, the closing date is not moved and 1 is
+            ' If any entry write failed, the closing date is not moved and 1 is
             ' returned. Entries already written are not removed here.
             If Chiusura_REGSALTATE > 0 Then
                 ErroreGestito("", "Chiusura Contabile Periodo", 212, "Fallita chiusura contabile di " & Chiusura_REGSALTATE & " conti.")
@@ -1669,7 +1670,9 @@ Public Class MovimentoContabilita
             ' administrator lock dates still apply, so DATA_CH and DATA_AP must fall after both.
             oMC.SALTA_BLOCCO_MOVCONT_STAMPATI = True ' Vuole forzare in chiusura 
 
-            oMC.Salva(True, Nothing, Nothing, 0, True)
+            If oMC.Salva(True, Nothing, Nothing, 0, True) > 0 Then
+                Chiusura_REGSALTATE += 1
+            End If
 
         Catch ex As Exception
             ErroreImprevisto(212, "Fallita Scrittura del Codice " & CONTO & " (Causale " & Causale & ")")
