@@ -1121,7 +1121,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
                 ' saved when NumDoc changes and once more after the loop.
                 If ProgrOrd <> NumDoc Then
                     If ProgrOrd <> 0 Then
-                        Ordine.Salva(True, , , , True)
+                        Me.DBCLASS_ULTERR = [Global].SommaErrore(Me.DBCLASS_ULTERR, Ordine.Salva(True, , , , True))
                     End If
                     Ordine = New OrdineClienti(NumDoc, True, , DbTrans)
                     ProgrOrd = NumDoc
@@ -1152,7 +1152,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
             Next RigaDaOrdine
             ' Chiusura
             If ProgrOrd <> 0 Then
-                Ordine.Salva(True, , , , True)
+                Me.DBCLASS_ULTERR = [Global].SommaErrore(Me.DBCLASS_ULTERR, Ordine.Salva(True, , , , True))
             End If
         Catch ex As Exception
             ' Any exception during the import sets 213, so the transaction is rolled back below.
@@ -1162,8 +1162,11 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
         End Try
 
         ' The movement is saved inside the same transaction even after an error. A rollback
-        ' discards it together with the orders.
+        ' discards it together with the orders. Salva starts DBCLASS_ULTERR again from 0, so the
+        ' orders' error is kept aside and added back.
+        Dim ErrOrdini As Integer = Me.DBCLASS_ULTERR
         Me.Salva(True, , , , True)
+        Me.DBCLASS_ULTERR = [Global].SommaErrore(ErrOrdini, Me.DBCLASS_ULTERR)
 
         If Me.DBCLASS_ULTERR > 0 Then
             DbTrans.Rollback()
