@@ -194,7 +194,7 @@ Partial Public Class OrdineClienti
                     '########################
                     DoEvents()
                     Try
-                        If Window IsNot Nothing Then If Counter <> Window.ProcessNumber Then Return False
+                        If Window IsNot Nothing Then If Counter <> Window.ProcessNumber Then DataDB.Close() : Return False
                     Catch ex As Exception
 
                     End Try
