@@ -228,6 +228,7 @@ Partial Public Class OrdineClienti
             End If
 
             Dim R As New ClsB_Base.DBReader(, , Comando)
+            Try
 
             ''' Aggiorno la Table
             While R.Read
@@ -332,8 +333,10 @@ Partial Public Class OrdineClienti
                 Catch ex As Exception
                 End Try
             End While
-            R.Close()
-            R = Nothing
+            Finally
+                R.Close()
+                R = Nothing
+            End Try
 
             UCWPF_SLV_Statistiche_OrdiniCl_AggiungiRiga(UC_ListWiew, DT, StatPerQta, RiepilogoCommerciale, RiepilogoPerMese)
 
