@@ -13,7 +13,8 @@ Partial Public Class OrdineClienti
             If Stat_Cod = "" Then Exit Sub
             ' Example: an amount of 100 over a quantity of 3 gives 33.333..., which Arrotonda
             ' rounds with the 0.01 argument.
-            Dim PrUnitario As Double = Arrotonda(Stat_Impo(0) / Stat_TotQta, 0.01)
+            Dim PrUnitario As Double = 0
+            If Stat_TotQta <> 0 Then PrUnitario = Arrotonda(Stat_Impo(0) / Stat_TotQta, 0.01)
 
             Dim CurrentRow As DataRow = Nothing
             If Not UC_ListWiew Is Nothing Then
@@ -27,7 +28,7 @@ Partial Public Class OrdineClienti
                     If StatPerQta Then
                         CurrentRow.Item("ULTANNO") = Arrotonda(Conv(Stat_Qta(1), VariantType.Single))
                         CurrentRow.Item("ULTMESE") = Arrotonda(Conv(Stat_Qta(2), VariantType.Single))
-                        CurrentRow.Item("ANNOPREC") = Conv(Stat_Qta(3), VariantType.Single)
+                        CurrentRow.Item("ANNOPREC") = Arrotonda(Conv(Stat_Qta(3), VariantType.Single))
                         CurrentRow.Item("ULTMESE_ANNOPREC") = Arrotonda(Conv(Stat_Qta(4), VariantType.Single))
                         CurrentRow.Item("MESESUCC_ANNOPREC") = Arrotonda(Conv(Stat_Qta(5), VariantType.Single))
 
@@ -328,15 +329,22 @@ Partial Public Class OrdineClienti
     End Sub
 
     Protected Overrides Sub ImportaXML_PK_SalvaTuttiIRecord()
+        Dim PrimoErrore As Exception = Nothing
         Try
             ' Enumerating the Collection yields the new keys, so every imported or reused
             ' order is reloaded and saved once.
             For Each CodElemento As Long In ImportaXML_collNewPK
-                Dim C As OrdineClienti = New OrdineClienti(CodElemento, True)
-                C.Salva(True, , , , True)
+                Try
+                    Dim C As OrdineClienti = New OrdineClienti(CodElemento, True)
+                    C.Salva(True, , , , True)
+                Catch ex As Exception
+                    If PrimoErrore Is Nothing Then PrimoErrore = ex
+                End Try
             Next
         Catch ex As Exception
+            If PrimoErrore Is Nothing Then PrimoErrore = ex
         End Try
+        If PrimoErrore IsNot Nothing Then Throw PrimoErrore
     End Sub
 
 End Class
