@@ -40,7 +40,7 @@ Partial Public Class OrdineClienti
                     Dim MemOrdini As New Collection
                     Global.ClsB_Base.Global.ClearCollection(MemOrdini)
                     For Each rDrTestata As DataRow In ds.Tables(0).Rows
-                        Dim cITO_VSRIF As String = rDrTestata.Item("TO_VSRIF")
+                        Dim cITO_VSRIF As String = Conv(rDrTestata.Item("TO_VSRIF"), VariantType.String, "")
                         If Mid(cITO_VSRIF, 1, 2) = "EC" Then
                             Dim cITO_VSRIF2 As String = Mid(cITO_VSRIF, 3)
                             MemOrdini.Add(cITO_VSRIF2, cITO_VSRIF2)
@@ -112,6 +112,7 @@ Partial Public Class OrdineClienti
             Db = Nothing
 
         Catch ex As Exception
+            Throw
         End Try
         Return cReturn
     End Function
