@@ -4,8 +4,8 @@ Imports ClsB_Base.IO
 Partial Public Class OrdineClienti
     Inherits Documenti
     ''' <summary>
-    ''' Every Exit Function returns 0, even after orders have been saved, because the result is only
-    ''' assigned at the end.
+    ''' Apart from the unknown order type stop, every Exit Function returns 0, because the result is
+    ''' otherwise only assigned at the end.
     ''' </summary>
     Public Function ImportaDaCSV(ByVal FileCSV As String, Optional ByVal LabelCounter As Object = Nothing) As Integer
         ' A missing file returns 0.
@@ -39,7 +39,8 @@ Partial Public Class OrdineClienti
                         If Not ObjType_TipoOrd.Exist Then
                             Messaggio("Il tipo documento " & TipoDoc & " non esiste" & vbCrLf & "Il processo è stato interrotto", , True)
                             ' An unknown type stops the whole import. Orders saved before this
-                            ' point stay saved.
+                            ' point stay saved and are counted in the result.
+                            ImportaDaCSV = i
                             Exit Function
                         End If
                     End If
