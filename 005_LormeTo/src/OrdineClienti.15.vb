@@ -46,7 +46,7 @@ Partial Public Class OrdineClienti
                 SQL = DBCreaJoin(SQL, "MA_ANAG", "OR_DETTAGLIO.DO_ART = MA_ANAG.MA_COD")
             End If
             '*_
-            SQL = "SELECT OR_TESTATA.TO_TIPO, OR_TESTATA.TO_CLIFAT, OR_TESTATA.TO_DATAORD, OR_TESTATA.TO_TIPO_ES, OR_TESTATA.TO_NUMERO_ES, OR_TESTATA.TO_CLISPED, OR_TESTATA.TO_AN_JOLLY1, AN_ANAG.AN_RAGSOC, OR_DETTAGLIO.* " &
+            SQL = "SELECT OR_TESTATA.TO_TIPO, OR_TESTATA.TO_CLIFAT, OR_TESTATA.TO_DATAORD, OR_TESTATA.TO_DATACONS, OR_TESTATA.TO_TIPO_ES, OR_TESTATA.TO_NUMERO_ES, OR_TESTATA.TO_CLISPED, OR_TESTATA.TO_AN_JOLLY1, AN_ANAG.AN_RAGSOC, OR_DETTAGLIO.* " &
                   " FROM " & SQL & " " & SELEZWHERE
             If SoloTipoOrdine <> "" Then
                 SQL = SQL & " AND OR_TESTATA.TO_TIPO = " & CSQL(SoloTipoOrdine, ConvSQL.dbSQL_Text, False)
@@ -164,6 +164,7 @@ Partial Public Class OrdineClienti
                     End If
                 Catch ex As Exception
                     Dim xxx As String = ""
+                    Dim MyLogRiga As New Log("Stampa Ordini Per Taglie: riga ordine non stampata. " & ex.Message, Log.LogType.Info, "", #1/1/1900#, "")
                 End Try
             Loop
             MyReaderOR.Close()
