@@ -157,10 +157,12 @@ Partial Public Class OrdineClienti
             RDT = Nothing
 
         Catch ex As Exception
-
+            Dim wErrore As New Errore : wErrore.ManagedInternalError("", Me.GetType.ToString, 212, ex.Message, Nothing, False)
+            Exit Sub
         End Try
 
-        ' The log entry is written even when the query fails, because it is outside the Try.
+        ' The log entry is written only when loading completes: a query failure is shown and ends
+        ' the load.
         Dim L As New Log("Caricata Disponibilità in Giacenza. Oggetto " & Me.GetType.ToString, Log.LogType.TRACE, "", #1/1/1900#, "")
 
     End Sub
