@@ -110,8 +110,8 @@ Partial Public Class OrdineClienti
                         Riga = Riga & Conv(R.DataPCons, VariantType.String, "") & ";"
                         Dim bLeggiSoloQtaXTaglie As Boolean
                         bLeggiSoloQtaXTaglie = True
-                        ' A failure in here leaves the row with only the columns appended so far,
-                        ' and the row is still added.
+                        ' A failure in here is passed on, so the whole row is dropped instead of
+                        ' being added with only some of its columns.
                         Try
                             Dim tmpQta_Da_Consegnare As GEA_Quantita
                             Dim QtaXTaglieArt() As Single
@@ -186,6 +186,7 @@ Partial Public Class OrdineClienti
                             Next
 
                         Catch ex As Exception
+                            Throw
                         End Try
                     Else
 
