@@ -114,7 +114,8 @@ Partial Public Class OrdineClienti
 
 
     Public Sub StampaPDF_OnTheFly(Optional ClsAnag_Ext As Anag = Nothing)
-        Dim wCliForDest As String = Conv(ClsAnag_Ext.CodDestinatarioFatturaPA, VariantType.String)
+        Dim wCliForDest As String = ""
+        If ClsAnag_Ext IsNot Nothing Then wCliForDest = Conv(ClsAnag_Ext.CodDestinatarioFatturaPA, VariantType.String)
         ' An empty recipient code becomes "_____" so that invoice and delivery party are never
         ' blank.
         If wCliForDest = "" Then wCliForDest = "_____"
@@ -122,7 +123,7 @@ Partial Public Class OrdineClienti
         CliForDest = wCliForDest
         CambioCliForFat(wCliForDest)
         CambioCliForDest(wCliForDest)
-        DatiAnagSped = ClsAnag_Ext.DatiAnag 'Valorizzazione dati destinatario
+        If ClsAnag_Ext IsNot Nothing Then DatiAnagSped = ClsAnag_Ext.DatiAnag 'Valorizzazione dati destinatario
         W_ClsAnag = ClsAnag_Ext
         W_CODAnag = wCliForDest
         Valorizza()
@@ -181,7 +182,7 @@ Partial Public Class OrdineClienti
                         ' off meanwhile so that call does not archive again or recurse, and the
                         ' printer settings are put back afterwards.
                         GBL_GED = False
-                        Stampa()
+                        Stampa(TipoStampa, wStampaSenzaPrezzi)
                         GBL_GED = True
                         PrinterOffice_FileName = sFileNameTmp
                         PrinterOffice = PrinterOffice_Temp
@@ -265,10 +266,10 @@ Partial Public Class OrdineClienti
     End Sub
 
     Public Function Produzione_QtaAdd(ByVal CodArt As String, ByVal Var As String, ByVal Qta As GEA_Quantita) As Integer
-        Produzione_QtaAddDelete(CodArt, Var, Qta, True)
+        Return Produzione_QtaAddDelete(CodArt, Var, Qta, True)
     End Function
     Public Function Produzione_QtaDel(ByVal CodArt As String, ByVal Var As String, ByVal Qta As GEA_Quantita) As Integer
-        Produzione_QtaAddDelete(CodArt, Var, Qta, False)
+        Return Produzione_QtaAddDelete(CodArt, Var, Qta, False)
     End Function
     ''' <summary>
     ''' Qta is spread over the matching lines in order. Adding caps each line at ordered minus
