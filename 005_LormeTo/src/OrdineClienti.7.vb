@@ -210,7 +210,7 @@ Partial Public Class OrdineClienti : Inherits Documenti
                             (IsCliente() = False And Gea.VisualizzaPrezziAcquisto = False) Or
                             (sStampaSenzaPrezzi = True) Then
                             Select Case r.FieldName
-                                Case "DETAIL.DO_PREZZO", "DETAIL.DO_SC1", "DETAIL.DO_SC2", "DETAIL.DO_SC3", "DETAIL.IMPORTO"
+                                Case "DETAIL.DO_PREZZO", "DETAIL.DO_SC1", "DETAIL.DO_SC2", "DETAIL.DO_SC3", "DETAIL.IMPORTO", "DETAIL.PREZZOSCONTATO", "DETAIL.DO_IMPORTORIGA", "DETAIL.DO_IMPORTORIGAINEURO"
                                     RigaOUT = "******************"
                                 Case Else
                             End Select
