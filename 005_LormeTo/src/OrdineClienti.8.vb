@@ -289,7 +289,7 @@ Partial Public Class OrdineClienti
 
             NumCol = NumCol + 1
             sNameOfPrint = "DETAIL.DO_PERCIVA"
-            SetPrintFieldValue(sNameOfPrint, 0, 0, 0, 0, 0, 1, 5, "IVA", , True, "Arial", 0, True, True, False, "Arial", 8, True, False, "", "", 1)
+            SetPrintFieldValue(sNameOfPrint, NumCol, 0, 0, 0, 0, 1, 5, "IVA", , True, "Arial", 0, True, True, False, "Arial", 8, True, False, "", "", 1)
 
         End If
 
