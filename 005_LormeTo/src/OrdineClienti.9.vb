@@ -169,8 +169,9 @@ Partial Public Class OrdineClienti
 
         ' *** Per ogni articolo legge i dati per l'elenco e crea una riga per la listview
         ' ------------------------------------------------------------------------------
+        Dim DBRd As ClsB_Base.DBReader = Nothing
         Try
-            Dim DBRd As New ClsB_Base.DBReader(Nothing, Nothing, sqlQuery, False, Nothing, True)
+            DBRd = New ClsB_Base.DBReader(Nothing, Nothing, sqlQuery, False, Nothing, True)
             While (DBRd.Read)
                 Dim CODForn As String = Conv(DBRd.FieldValue("TO_CLIFAT"), VariantType.String, "")
                 Dim DESForn As String = Conv(DBRd.FieldValue("AN_RAGSOC"), VariantType.String, "")
@@ -218,10 +219,9 @@ Partial Public Class OrdineClienti
                         Processo = Traduci("Consegnata", GlobalLanguage.Corrente, True, True, False) ' Quantità consegnata 
                     Else
                         Processo = Traduci("Da Consegnare", GlobalLanguage.Corrente, True, True, False)
-                        ' DtCons is compared with the current date and time. A delivery date with
-                        ' no time part is already earlier than Now during that same day, so a line
-                        ' due today shows as late.
-                        If DtCons < Now Then
+                        ' DtCons is compared with the current date without its time part, so a line
+                        ' due today is not late until the following day.
+                        If DtCons < Today Then
                             Processo = Traduci("Ritardo Consegna", GlobalLanguage.Corrente, True, True, False)
                         End If
                     End If
@@ -292,6 +292,12 @@ Partial Public Class OrdineClienti
             DBRd.Close()
             DBRd = Nothing
         Catch ex As System.Exception
+            Dim lgErr As New ClsB_Base.Log("Errore caricamento ListView Stato Avanzamento Ordine. Oggetto " & Me.GetType.ToString & ": " & ex.Message, LogType.Generico, "", #1/1/1900#, "")
+            Exit Sub
+        Finally
+            If DBRd IsNot Nothing Then
+                DBRd.Close()
+            End If
         End Try
 
         Dim lg As New ClsB_Base.Log("Caricata ListView Stato Avanzamento Ordine. Oggetto " & Me.GetType.ToString, LogType.Generico, "", #1/1/1900#, "")
