@@ -103,11 +103,11 @@ Partial Public Class OrdineClienti
                     Case Gea.GetGBL_TIPOORDINE_PROPOSTAORDINEACQUISTO(), Gea.GetGBL_TIPOORDINE_PROPOSTAORDINEVENDITA()
                         'non aggiorno
                     Case Else
-                        ' This UPDATE is not limited to the order being read: every row in the
-                        ' table whose external number is 0 or NULL gets its internal number as
-                        ' external number, with blank series codes.
+                        ' This UPDATE is limited to the order being read: when its external
+                        ' number is 0 or NULL it gets its internal number as external number,
+                        ' with blank series codes.
                         Dim STRTMP As String = "UPDATE " & Me.Table & " SET TO_NUMERO_ES = TO_NUMERO, TO_TIPO_ES = ' ', TO_TIPOEXT_ES = ' ' "
-                        STRTMP &= " WHERE TO_NUMERO_ES = 0 OR TO_NUMERO_ES IS NULL"
+                        STRTMP &= " WHERE (TO_NUMERO_ES = 0 OR TO_NUMERO_ES IS NULL) AND TO_NUMERO = " & CSQL(W_Numero)
                         Call DBFunct.ExecuteSQL(STRTMP, Nothing, "")
                         ' reread
                         Call Me.ReadTable()
