@@ -280,7 +280,10 @@ Partial Public Class OrdineClienti
                     MyDbReader = Nothing
 
                 Catch ex As Exception
-
+                    ' Without the quantities reserved by other orders the ready quantity would be
+                    ' overstated: the error is shown and the rows are left as they were.
+                    Dim wErrore As New Errore : wErrore.ManagedInternalError("", Me.GetType.ToString, 212, ex.Message, Nothing, False)
+                    Exit Sub
                 End Try
                 ColMAterialiACalcolati.Add(QtaPronta, K)
             End If
