@@ -34,7 +34,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
         ' The cut keeps the space before TEL, so "ACME TEL. 02" becomes "ACME ".
         Dim i As Integer = InStr(UCase(WRagsoc), " TEL. ")
         If i > 0 Then WRagsoc = Mid(WRagsoc, 1, i)
-        If Conv(WcodFis, VariantType.Long, "") = 0 And Conv(WPartitaIVA, VariantType.Long, "") = 0 Then
+        If (Trim(WcodFis) = "" Or (IsNumeric(WcodFis) AndAlso Conv(WcodFis, VariantType.Long, "") = 0)) And (Trim(WPartitaIVA) = "" Or (IsNumeric(WPartitaIVA) AndAlso Conv(WPartitaIVA, VariantType.Long, "") = 0)) Then
             WcodFis = ""
             WPartitaIVA = ""
         End If
