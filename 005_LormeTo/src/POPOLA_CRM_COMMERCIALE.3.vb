@@ -62,11 +62,12 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
 
                         Dim SaldoST As String = Conv(CampoMemoRigaColonna(LineaCorrente, 1, 10, ";"), VariantType.String, "")
                         SaldoST = SOSTSTRINGA(SaldoST, "_", "", True)
+                        Dim PrefissoGEA As Boolean = (UCase(Mid(SaldoST, 1, 4)) = "GEA.")
                         SaldoST = SOSTSTRINGA(SaldoST, ".", "", True)
                         If Conv(SaldoST, VariantType.String, "") = "" Then SaldoST = "GZ"
                         ' After the underscores and dots are removed, "gn x" becomes "UGN",
                         ' "ab_c.def" becomes "ABCDE", and an empty column becomes "GZ".
-                        If UCase(Mid(SaldoST, 1, 3)) = "GN " Or UCase(Mid(SaldoST, 1, 4)) = "GEA." Then
+                        If UCase(Mid(SaldoST, 1, 3)) = "GN " Or PrefissoGEA Then
                             UserOrigine = "UGN"
                         Else
                             UserOrigine = UCase(Mid(SaldoST, 1, 5))
@@ -230,6 +231,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                 End Try
             Next
         Catch ex As Exception
+            Messaggio("Errore su" & MyFile, "", True, False, False)
         End Try
     End Sub
 #End Region
