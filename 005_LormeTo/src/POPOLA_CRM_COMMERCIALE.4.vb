@@ -112,7 +112,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                         If Conv(CliFor_GN5, VariantType.String) = "" Then CliFor_GN5 = "GZ"
 
 
-                        If UCase(Mid(CliFor_GN5, 1, 3)) = "GN " Or UCase(Mid(CliFor_GN5, 1, 4)) = "BRINEBEX." Then
+                        If UCase(Mid(CliFor_GN5, 1, 3)) = "GN " Or UCase(Mid(CliFor_GN5, 1, 8)) = "BRINEBEX" Then
                             CodCliefor_GN3 = "UGN"
                         Else
                             CodCliefor_GN3 = UCase(Mid(CliFor_GN5, 1, 5))
@@ -255,6 +255,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                 End Try
             Next NumRiga
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
 
         ' Verificare *NEW* 
@@ -347,7 +348,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                         End If
                     Next
 
-                    Dim CONTATTO1 As String = Conv(Conv(MyAnag.Referente, VariantType.String) + " " + Conv(MyAnag.Referente, VariantType.String), VariantType.String)
+                    Dim CONTATTO1 As String = Conv(MyAnag.Referente, VariantType.String)
                     Dim SKYPE As String = Conv(MyAnag.Skype, VariantType.String) ' Converti in NS
                     Dim SITOWEB As String = Conv(MyAnag.DatiAnag.Web, VariantType.String) ' Converti in NS
 
@@ -389,6 +390,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
             End While
             MyReader.Close() : MyReader = Nothing
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
     End Sub
 
