@@ -51,6 +51,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
             rec = Nothing
 
         Next
+        connGA.Close()
 
     End Sub
     ''' <summary>
@@ -171,7 +172,7 @@ TIPO_ATT, REP, DataDiOggiMeno7, CELL, "", True)
             Next
 
         Catch EX As Exception
-
+            Messaggio("Errore su " + MyFile + ": " + EX.Message)
         End Try
 
     End Sub
@@ -280,7 +281,7 @@ TIPO_ATT, REP, DataDiOggiMeno7, CELL, "", True)
             Next
 
         Catch EX As Exception
-
+            Messaggio("Errore su " + MyFile + ": " + EX.Message)
         End Try
     End Sub
 
@@ -402,14 +403,14 @@ TIPO_ATT, REP, DataDiOggiMeno7, CELL, "", True)
             Next
 
         Catch EX As Exception
-
+            Messaggio("Errore su " + MyFile + ": " + EX.Message)
         End Try
 
     End Sub
     ''' <summary>
     ''' The copy from ELAZI_DB runs outside the Try, so a failure there reaches the caller and no
     ''' row is imported. After that, a failing row is reported through Messaggio with its NOME and
-    ''' the loop goes on. A failure in reading the file ends the import with no message.
+    ''' the loop goes on. A failure in reading the file ends the import and is reported through Messaggio.
     ''' </summary>
     Public Sub POPOLA_CRM_COMMERCIALE_GetFromCsv(ByVal MyFile As String)
         'file sorgente R_DEMO_BANDA_LARGA.csv
@@ -587,7 +588,7 @@ TIPO_ATT, REP, DataDiOggiMeno7, CELL, "", True)
             Next
 
         Catch EX As Exception
-
+            Messaggio("Errore su " + MyFile + ": " + EX.Message)
         End Try
 
     End Sub
