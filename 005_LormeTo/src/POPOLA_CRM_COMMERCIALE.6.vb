@@ -106,7 +106,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                     End If
 
                     If varCnt1 = varMyLine Then
-                        If Mid(rowStr, 1, 6) <> "Web : " Then
+                        If Mid(rowStr, 1, 6) <> "Web : " AndAlso InStr(rowStr, "@") > 0 AndAlso InStr(rowStr, " : ") = 0 Then
                             varEmail = varEmail & ";" & Trim(rowStr)
                         End If
                     End If
