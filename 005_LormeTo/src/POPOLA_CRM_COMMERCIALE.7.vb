@@ -12,6 +12,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
         Dim Ris2 As New Collection
         ClearCollection(Ris2)
         Dim cn As Object = DBFunct.ApriConnection(ELAZI_CS())
+        Try
 
         Dim ListaFil() As String
         Dim NomeFile As String
@@ -351,6 +352,9 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
         ' trailing backslash in NomeCart puts it inside the folder instead.
         Dim NomeNuovoFile As String = NomeCart & "_" & Anno & ".csv"
         IO.IOWriteTextFile(NomeNuovoFile, CSV, False, False)
+        Finally
+            If TypeOf cn Is IDisposable Then DirectCast(cn, IDisposable).Dispose()
+        End Try
 
     End Sub
 
