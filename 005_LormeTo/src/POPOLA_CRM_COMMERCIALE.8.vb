@@ -108,6 +108,9 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
 
             '*** CHIUDO LE LISTE
         Catch ex As Exception
+        Finally
+            Dim CNDisp As IDisposable = TryCast(CN, IDisposable)
+            If CNDisp IsNot Nothing Then CNDisp.Dispose()
         End Try
     End Sub
 
