@@ -229,9 +229,6 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
     ''' </summary>
     Public Sub ELAZI_GetEmailDoppie_SuPiuFileTXT(MyDir As String)
 
-        Dim cn As Object
-        cn = DBFunct.ApriConnection(ELAZI_CS)
-
         Dim File2Gen = MyDir & "\LISTA_EMAIL_DOPPIE.TXT"
 
         Dim objArryFile As New System.Collections.ArrayList
@@ -299,8 +296,8 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                         End If
                     End If
 
-                    ' An error on one line is ignored and the scan moves on. The outer Try does
-                    ' the same for a whole file.
+                    ' An error on one line is ignored and the scan moves on. A file that cannot
+                    ' be read is noted in the report by the outer Try.
                     Try
                         If Email <> "" Then
 
@@ -320,7 +317,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                 Next
 
             Catch ex As Exception
-
+                objArryFile.Add("ERRORE LETTURA: " & ex.Message)
             End Try
         Next
 
@@ -410,7 +407,7 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
             IOWriteTextFile(NomeFileORIG, objArryFile_nopec, True, False)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -476,14 +473,17 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
                         If MyCell <> "" Then
                             Dim bLOAD As Boolean = True
                             Dim objReader As New DBReader(Nothing, Nothing, "", False, Nothing, True)
-                            objReader.Open("", cn, "SELECT * FROM CRM_COMMERCIALE where PartitaIVA Like " & DBFunct.ConvertSQL(MyCell, "System.String", True), False, Nothing)
-                            If objReader.Read = True Then
-                                ' When a row already exists, the line is marked and nothing is
-                                ' inserted.
-                                TXT = TXT & " ---> " & "MATCHED "
-                                bLOAD = False
-                            End If
-                            objReader.Close()
+                            Try
+                                objReader.Open("", cn, "SELECT * FROM CRM_COMMERCIALE where PartitaIVA Like " & DBFunct.ConvertSQL(MyCell, "System.String", True), False, Nothing)
+                                If objReader.Read = True Then
+                                    ' When a row already exists, the line is marked and nothing is
+                                    ' inserted.
+                                    TXT = TXT & " ---> " & "MATCHED "
+                                    bLOAD = False
+                                End If
+                            Finally
+                                objReader.Close()
+                            End Try
                             objReader = Nothing
                             '
                             If bLOAD = True Then
@@ -529,7 +529,9 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
 
             IOWriteTextFile(File2Gen, objArryFile, False, False)
         Catch ex As Exception
-
+            Throw
+        Finally
+            DBFunct.ChiudiConnection(cn)
         End Try
 
     End Sub
