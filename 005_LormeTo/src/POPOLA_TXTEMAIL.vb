@@ -99,6 +99,7 @@ Public Module POPOLA_TXTEMAIL
                 Next
             Next
         Catch ex As Exception
+            Throw
         End Try
 
         Try
@@ -114,6 +115,7 @@ Public Module POPOLA_TXTEMAIL
                 Next
             Next
         Catch ex As Exception
+            Throw
         End Try
 
         Dim sortedColl As New ArrayList
