@@ -298,6 +298,7 @@ Public Class Pagamento
                     End If
                     ' NR counts the instalments produced in this loop.
                     NR += 1
+                    v(NR) = v(xApp3)
                 End If
             Next
             '----------------------------------------------------------------------------------------------------------------------
