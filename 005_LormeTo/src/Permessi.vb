@@ -147,10 +147,10 @@ Inherits DBClass
 
 		If Admin Then
 			Messaggio("L'utente amministratore non può essere eliminato", "", True, False, False)
-			Exit Function
+			Return 3
 		End If
 
-		Call MyBase.Elimina()
+		Return MyBase.Elimina()
 
 	End Function
 
