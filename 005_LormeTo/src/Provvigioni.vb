@@ -334,17 +334,14 @@ Public Class Provvigioni
                 W_SCADENZARIO.BANCAAPP = W_CCIBAN
                 W_SCADENZARIO.Presentato = False
                 W_SCADENZARIO.Operatore = Operatore
-                DBCLASS_ULTERR = W_SCADENZARIO.Salva()
+                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, W_SCADENZARIO.Salva())
 
             End If
 
 
         Catch ex As Exception
-            ' Any exception in this block is caught, and the message is only raised when an error
-            ' code is already set.
-            If DBCLASS_ULTERR > 0 Then
-                ErroreValidazione("Scadenze non salvate. Il database può essere danneggiato.")
-            End If
+            ' Any exception in this block is caught, and the message is always raised.
+            ErroreValidazione("Scadenze non salvate. Il database può essere danneggiato.")
         End Try
 
         Return Salva_Stop(DBCLASS_ULTERR)
@@ -665,8 +662,8 @@ Public Class Provvigioni
 
         Me.SetPrintFieldValue(Table & ".TF_DATAPROVV", 10, 1, 12.8, 1.8, 0, 1, 15, "Dt.Liq.Provv.", 0, True, , , True, True, , , 8, False, True)
 
-        Me.SetPrintFieldValue(Table & ".TF_DATAFINE_PERIODO", 13, 1, 19.5, 1.8, 0, 1, 11, "Periodo dal", 0, True, , , True, True, , , 8, False, True)
-        Me.SetPrintFieldValue(Table & ".TF_DATAINIZIO_PERIODO", 16, 1, 19.5, 1.8, 0, 1, 0, "al", 0, True, , , False, True, , , 8, False, True)
+        Me.SetPrintFieldValue(Table & ".TF_DATAINIZIO_PERIODO", 13, 1, 19.5, 1.8, 0, 1, 11, "Periodo dal", 0, True, , , True, True, , , 8, False, True)
+        Me.SetPrintFieldValue(Table & ".TF_DATAFINE_PERIODO", 16, 1, 19.5, 1.8, 0, 1, 0, "al", 0, True, , , False, True, , , 8, False, True)
 
         Me.SetPrintFieldValue("COLL.DETAILSPACE", 1, 2, 19.5, 24.8, 0, 100, 0, "RIGHE", 0, False, "", 7, True, True, True, "", 7, False, True)
 
@@ -952,8 +949,9 @@ Public Class Provvigioni
 
         ' SaveDetails is True and NumInp is 0, so a new number is assigned and the lines are
         ' written under it.
-        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, CLSPROVV.Salva(, , , , True))
-        If DBCLASS_ULTERR > 0 Then
+        Dim ErrProvv As Integer = CLSPROVV.Salva(, , , , True)
+        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrProvv)
+        If ErrProvv > 0 Then
             ErroreValidazione("Provvigioni Agente " + Conv(CodAg, VariantType.String) + " non Archiviate. Il database può essere danneggiato.")
         End If
     End Sub
@@ -1039,7 +1037,7 @@ Public Class Provvigioni
                         Else
                             A = Print_PreparaCampo(Ele, , True, 2)
 
-                            If Ele.FieldName = "DETAIL.DO_QTA" Then
+                            If Ele.FieldName = "DETAIL.DF_QTA" Then
                                 A = Print_PreparaCampo(Ele, , True, GetGBL_DECIMALI_QTA())
                             ElseIf Ele.FieldName = "DETAIL.PREZZOSCONTATO" Then
                                 Dim ARROT As Single = GBL_ARROTONDAMENTO_EURO
