@@ -205,9 +205,9 @@ Public Class RentObj
         Salva_Start(NoVerify, DBM, LabelValidate)
 
         If SaveDetails Then
-            ' The price rows take RENTOBJ from Codice as it stands after Salva_Start. An empty
-            ' CodInput leaves the current code in place.
-            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, SavePrezzi(CodInput))
+            ' The price rows take RENTOBJ from Codice as it stands after Salva_Start. No
+            ' code is passed here, so the current one stays in place.
+            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, SavePrezzi())
         End If
 
         DBCLASS_ULTERR = Salva_Stop(DBCLASS_ULTERR)
