@@ -360,7 +360,9 @@ Public Class Rent
                 cmdStr = cmdStr & " AND (DATAIN BETWEEN " & CSQL(Conv(DataIn, VariantType.Date), ConvSQL.Data, False) _
                                          & " AND " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False)
                 cmdStr = cmdStr & " OR DATAOUT BETWEEN " & CSQL(Conv(DataIn, VariantType.Date), ConvSQL.Data, False) _
-                                         & " AND " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False) & ")"
+                                         & " AND " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False)
+                cmdStr = cmdStr & " OR (DATAIN < " & CSQL(Conv(DataIn, VariantType.Date), ConvSQL.Data, False) _
+                                         & " AND DATAOUT > " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False) & "))"
 
                 Dim I As Integer
                 Dim w_xxx As Integer = 0
@@ -440,6 +442,7 @@ Public Class Rent
             rd = Nothing
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
 
         Dim wLog As Log = New Log("Caricata ListView Stato Avanzamento Ordine. Oggetto " & Me.GetType.ToString, Log.LogType.DEBUG_OPERAZIONI_INTERNE)
@@ -538,7 +541,9 @@ Public Class Rent
                 cmdStr = cmdStr & " AND (DATAIN BETWEEN " & CSQL(Conv(DataIn, VariantType.Date), ConvSQL.Data, False) _
                                         & " AND " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False)
                 cmdStr = cmdStr & " OR DATAOUT BETWEEN " & CSQL(Conv(DataIn, VariantType.Date), ConvSQL.Data, False) _
-                                        & " AND " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False) & ")"
+                                        & " AND " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False)
+                cmdStr = cmdStr & " OR (DATAIN < " & CSQL(Conv(DataIn, VariantType.Date), ConvSQL.Data, False) _
+                                        & " AND DATAOUT > " & CSQL(Conv(DataOut, VariantType.Date), ConvSQL.Data, False) & "))"
 
                 Dim I As Integer
                 Dim w_xxx As Integer = 0
@@ -630,6 +635,7 @@ Public Class Rent
             rd = Nothing
 
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
 
 
