@@ -137,7 +137,7 @@ Partial Public Class Scadenzario
 
             Try
                 ' A Double used as a condition is True for any nonzero value. With ImportoPagato
-                ' at 0, an entry that is already linked is left as it is instead of being rebuilt.
+                ' at 0, an entry that is already linked is deleted and the link is cleared.
                 If Me.ImportoPagato Then
                     Dim Key As GEA_Numero_Esterno
 
@@ -351,6 +351,11 @@ Partial Public Class Scadenzario
                     Mov.Salva(True, Nothing, Nothing, 0, True)
 
 
+                Else
+                    '-- pagamento azzerato: elimina il movimento legato al pagamento
+                    Dim MovDel As MovimentoContabilita = New MovimentoContabilita(Me.RifMovCont, True, Nothing, Me)
+                    MovDel.Elimina(Me.RifMovCont, False, True, Nothing, True)
+                    Me.RifMovCont = 0
                 End If
 
             Catch ex As Exception
