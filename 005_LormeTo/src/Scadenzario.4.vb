@@ -92,6 +92,9 @@ Partial Public Class Scadenzario
                 RegistraInsoluto = 3 ', "Ho la possibilita' di Registrare: l'Insoluto dopo che ho ricevuto notifica che il Ri.Ba. non andato a buon fine. Ma la scadenza indica ancora che hai un s"
                 Exit Function
             Else
+                ' RegistraInsoluto_ScriviRecord reads WC_DataRegIns for its dates, so it is set
+                ' before the call.
+                Me.WC_DataRegIns = DataRegIns
                 'Rifaccio esattamente la scadenza
                 IDRifInsoluto = RegistraInsoluto_ScriviRecord()
 
@@ -99,9 +102,6 @@ Partial Public Class Scadenzario
                 ' Only the first 46 characters are kept before the insoluto reference is appended.
                 s = Conv(Mid(s, 1, 46)) + " Segue Insoluto (ID#" + CStr(IDRifInsoluto) + ")"
                 Me.DescriPagam = s
-                ' RegistraInsoluto_ScriviRecord above reads WC_DataRegIns for its dates, and it
-                ' runs before this assignment.
-                Me.WC_DataRegIns = DataRegIns
                 lErr = Me.Salva(True)
 
             End If
@@ -336,9 +336,10 @@ Partial Public Class Scadenzario
 
             SaldoCC = Conv(SaldoIniziale, VariantType.Double)
 
+            Dim oRDr As DBReader = Nothing
             Try
 
-                Dim oColCC As New Collection, oRDr As DBReader
+                Dim oColCC As New Collection
                 ClearCollection(oColCC)
                 oRDr = New DBReader()
                 oRDr.Open("", , cStrSQL, , )
@@ -399,7 +400,7 @@ Partial Public Class Scadenzario
                         UscitaVal = Arrotonda(Conv(cTmpImporto, VariantType.Double), GBL_ARROTONDAMENTO_EURO)
                         UscitaEURO = UscitaVal
                     End If
-                    If InStr(Me.DescriPagam, "SEGUE INSOLUTO") > 0 Then
+                    If InStr(cTmpDescrPagam, "Segue Insoluto") > 0 Then
                         EntrataVal = 0
                         EntrataEURO = 0
                     End If
@@ -454,6 +455,7 @@ Partial Public Class Scadenzario
                 oRDr.Close()
                 oRDr = Nothing
             Catch ex As Exception
+                If oRDr IsNot Nothing Then oRDr.Close()
             End Try
         Catch ex As Exception
         End Try
