@@ -81,7 +81,6 @@ Partial Public Class Scadenzario
                     If AS1 Then
                         ' Only assigned items reduce the budget; items that already hold an
                         ' account do not.
-                        ImpoRes = ImpoRes - Scad.Importo
                         Scad.ContoCorrente = Conv(ContoAssegnazione, VariantType.String, "")
                         ' A non-zero fee already set is kept.
                         If Scad.Commissioni = 0 Then
@@ -89,10 +88,13 @@ Partial Public Class Scadenzario
                         End If
 
                         Scad.Salva()
+                        ImpoRes = ImpoRes - Scad.Importo
 
                     End If
                 Catch ex As Exception
-
+                    Dim wErrore As New Errore
+                    wErrore.ManagedInternalError("", "Effetti_AssegnaCC", ErrInt.DbCommandFailed, _
+                                                 "Fallita assegnazione effetto al conto corrente")
                 End Try
 
             End If
