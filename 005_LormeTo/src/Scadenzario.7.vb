@@ -72,7 +72,7 @@ Partial Public Class Scadenzario
 
                 Dim wScadenzario As New Scadenzario(wSched)
                 If wScadenzario.Exist Then
-                    Dim wMod As String = Modalita
+                    Dim wMod As String = iModalita
                     If Conv(wMod, VariantType.String) = "" Then wMod = wScadenzario.Modalita
                     wScadenzario.ImportoPagato = wScadenzario.Importo
                     wScadenzario.DataEffPag = wDataEffPag
@@ -110,7 +110,7 @@ Partial Public Class Scadenzario
                     Try
                         Registrazione_Riga.NumDoc.Serie = Conv(wSched.TipoDoc, VariantType.String)
                         Registrazione_Riga.NumDoc.Numero = Conv(wSched.NumDoc, VariantType.Long)
-                        Registrazione_Riga.NumDoc.Data = Conv(wSched.DataDoc, VariantType.Long)
+                        Registrazione_Riga.NumDoc.Data = Conv(wSched.DataDoc, VariantType.Date)
                         If Registrazione_Riga.NumDoc.Numero = 0 Then Registrazione_Riga.NumDoc.Data = #1/1/2000#
                     Catch ex As Exception
                     End Try
@@ -237,6 +237,10 @@ Partial Public Class Scadenzario
             Stampa_DbClassEseguiStampa(PRT, PDF, True)
         Catch ex As Exception
             Dim ErrStr As String = ""
+            Dim wErrore As New Errore
+            wErrore.ManagedInternalError("", "StampaPerCliente", ErrInt.Generic, _
+                                         "Fallita stampa scadenze per clienti")
+            Exit Sub
         End Try
 
         Dim PRTLog As New Log("Stampa Scadenze Per Clienti", Log.LogType.Stampa)
