@@ -225,7 +225,7 @@ Partial Public Class Scadenzario
     Public Function Get_QS_SCADUTA() As String
         ' Default expression, kept when the back end is neither Access-like nor SQL Server-like or
         ' when building the overdue test throws.
-        Dim W_SCADUTA As String = CastUguaglianzaBoolean("(SC_PRESENTATO = " & CSQL(True, ConvSQL.Booleano, False) & " )") & " As W_SCADUTA"
+        Dim W_SCADUTA As String = CastUguaglianzaBoolean("(SC_PAGATO = " & CSQL(False, ConvSQL.Booleano, False) & " AND SC_DATASCAD < " & CSQL(Now.Date, ConvSQL.Data, False) & " )") & " As W_SCADUTA"
 
         Try
             If GetTipo_IsAccessLike() Or GetTipo_IsSQLServerLike() Then
