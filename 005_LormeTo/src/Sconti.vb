@@ -205,9 +205,10 @@ Public Class Sconti
         MyFamiglia = m.Famiglia
         MyCateg = m.Categ
 
+        Dim Rec As ClsB_Base.DBReader = Nothing
+
         Try
             Dim dbc As New GEA_Prezzi
-            Dim Rec As ClsB_Base.DBReader
             Dim StringSql As String = ""
 
             StringSql = "SELECT * FROM " & Me.Table & " WHERE 0 = 0"
@@ -250,6 +251,10 @@ Public Class Sconti
             Return dbc
 
         Catch ex As Exception
+            If Rec IsNot Nothing Then
+                Rec.Close()
+                Rec = Nothing
+            End If
             Return Nothing
         End Try
 
