@@ -260,7 +260,10 @@ Public Class WWW_ECommerce
         ' Only after the customer order is saved. The header is then saved without details
         ' (SaveDetails False), so the web lines are not written again.
         Confermato = True
-        Salva(True,,,, False)
+        If Salva(True,,,, False) Then
+            Confermato = False
+            Return -5
+        End If
 
         Return 0
     End Function
@@ -789,7 +792,7 @@ Public Class WWW_ECommerce
                         ' are masked whichever branch filled them.
                         If Gea.VisualizzaPrezziVendita = False Then
                             Select Case MyNewDetail.FieldName
-                                Case "DETAIL.DO_PREZZO", "DETAIL.DO_SC1", "DETAIL.DO_SC2", "DETAIL.DO_SC3", "DETAIL.IMPORTO"
+                                Case "DETAIL.DO_PREZZO", "DETAIL.DO_SC1", "DETAIL.DO_SC2", "DETAIL.DO_SC3", "DETAIL.IMPORTO", "DETAIL.PREZZOSCONTATO"
                                     ContenutoCampoS = "******************"
                                 Case Else
                             End Select
