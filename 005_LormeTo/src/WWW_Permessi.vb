@@ -79,9 +79,9 @@ Partial Public Class WWW_Permessi
         _Oper = CodInput
         If Oper = "ADMIN" Then
             ClsB_Base.Global.Messaggio("L'utente 'ADMIN' non può essere eliminato", "", True, False, False)
-            Exit Function
+            Return 3
         End If
-        MyBase.Elimina()
+        Return MyBase.Elimina()
     End Function
     ReadOnly Property Oper() As String
         Get
