@@ -75,10 +75,10 @@ Module ALRINO_Prod
                     '-----------------------------------------------
                     Sql = "INSERT INTO FC_DISPONIBILITA (DC_PROGRRIGA, DC_DATADISP,DC_NUMERO,DC_ART,DC_VAR,DC_QTA,DC_QTA_TC,DC_QTAINIZ,DC_QTAINIZ_TC,DC_NOTE) VALUES ("
                     Sql = Sql & CSQL(ProgrRiga, ConvSQL.Lungo) & ", "
-                    ' Stock rows are dated today with DC_NUMERO 0, and that zero is what labels an
+                    ' Stock rows are dated DataEstr with DC_NUMERO 0, and that zero is what labels an
                     ' allocation "Disponibile a magazzino". DC_QTAINIZ keeps the starting amount
                     ' while DC_QTA is consumed.
-                    Sql = Sql & CSQL(Now.Date, ConvSQL.Data) & ", "
+                    Sql = Sql & CSQL(DataEstr, ConvSQL.Data) & ", "
                     Sql = Sql & "0, "
                     Sql = Sql & CSQL(Rsx.FieldValue("MM_CODART"), ConvSQL.Stringa) & ", "
                     Sql = Sql & CSQL(Rsx.FieldValue("MM_VAR"), ConvSQL.Stringa) & ", "
