@@ -179,6 +179,14 @@ Public Class ProductionLotWindow
       End If
 
     Catch ex As System.Exception
+      Me.Opacity = 1
+      Wpf_MessageBox(ex.Message, Title, Windows.Forms.MessageBoxButtons.OK, MessageBoxImage.Error)
+      Try
+        If Not (ClsObj Is Nothing) Then
+          ClsObj.RefreshListView_Righe(True, False) 'Carica la GRID
+        End If
+      Catch
+      End Try
 
     End Try
 
