@@ -26,6 +26,8 @@ Public Class ProductionPlanWindow2
 
     Private ClsPP As PianoProduzione
 
+    Private RigheSimulate As New List(Of KeyValuePair(Of Long, Integer))
+
     Private TipoGestione As String = ""
 
 #Region " Finestra - Load - Close "
@@ -223,9 +225,9 @@ Public Class ProductionPlanWindow2
     Sub FExit()
         ' =====================================================================================
 
-        If UC_ListWiew_DaProdurre.table.Rows.Count = 0 Or UC_ListWiew_DaOrdinare.table.Rows.Count = 0 Then Exit Sub
+        If UC_ListWiew_DaProdurre.table.Rows.Count = 0 And UC_ListWiew_DaOrdinare.table.Rows.Count = 0 Then Exit Sub
 
-        ' The prompt appears only when both result grids hold rows. If either grid is empty, the
+        ' The prompt appears when either result grid holds rows. If both grids are empty, the
         ' window closes without asking.
         Dim Rc As Windows.Forms.DialogResult = GlobalF35.Wpf_MessageBox("Si vuole uscire senza salvare ?", Title, Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, Windows.Forms.MessageBoxDefaultButton.Button2)
         If Rc = Windows.Forms.DialogResult.Yes Then
@@ -525,6 +527,7 @@ Public Class ProductionPlanWindow2
             End If
 
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
 
     End Sub
@@ -706,6 +709,7 @@ Public Class ProductionPlanWindow2
             ' Each simulation builds a new PianoProduzione, so the save always uses the most
             ' recent run.
             ClsPP = New PianoProduzione
+            RigheSimulate.Clear()
 
             ClsPP.Simula_SetUp()
 
@@ -759,6 +763,7 @@ Public Class ProductionPlanWindow2
                     RParams.GGProd = 0
 
                     ClsPP.Simula_AggiungiArtDaProdurre(RParams)
+                    RigheSimulate.Add(New KeyValuePair(Of Long, Integer)(RParams.RifOrd, CInt(Conv(Riga("PK_PROGR"), VariantType.Integer))))
 
                     '------------ Verifica che il terzista assembli sempre gli stessi articoli
 
@@ -978,34 +983,31 @@ Public Class ProductionPlanWindow2
 
                     '------------ Battute d'ordine secondo la griglia
 
-                    Dim Riga As DataRowView
-                    ' The lines stamped are the ones ticked in the grid at save time, read from
-                    ' the same SELCOL column the simulation used.
-                    For Each Riga In UC_ListWiew.ListView1.Items
+                    Dim Riga As KeyValuePair(Of Long, Integer)
+                    ' The lines stamped are the ones that were ticked when the saved plan was
+                    ' simulated.
+                    For Each Riga In RigheSimulate
 
                         ClsB_Base.Form.DoEvents()
 
-                        If Conv(Riga("SELCOL"), VariantType.Boolean) = True Then
+                        Dim NINT As Long = Riga.Key
+                        Dim Prog As Integer = Riga.Value
 
-                            Dim NINT As Long = Conv(Riga("PK_NUMERO"), VariantType.Long)
-                            Dim Prog As Integer = Conv(Riga("PK_PROGR"), VariantType.Integer)
+                        Dim Sql As String = ""
+                        Sql = Sql & "UPDATE OR_DETTAGLIO "
+                        ' Once DO_RIFPIANOPROD is set, the line no longer matches the
+                        ' 0-or-NULL filter of the order query, so it drops out of the list on
+                        ' the reload below.
+                        Sql = Sql & " SET DO_RIFPIANOPROD = " & DBFunct.CSQL(PPNUMERO, ConvSQL.NumLong)
+                        Sql = Sql & " WHERE DO_NUMERO = " & DBFunct.CSQL(NINT, ConvSQL.Numero)
+                        Sql = Sql & " AND DO_PROGR = " & DBFunct.CSQL(Prog, ConvSQL.Intero)
 
-                            Dim Sql As String = ""
-                            Sql = Sql & "UPDATE OR_DETTAGLIO "
-                            ' Once DO_RIFPIANOPROD is set, the line no longer matches the
-                            ' 0-or-NULL filter of the order query, so it drops out of the list on
-                            ' the reload below.
-                            Sql = Sql & " SET DO_RIFPIANOPROD = " & DBFunct.CSQL(PPNUMERO, ConvSQL.NumLong)
-                            Sql = Sql & " WHERE DO_NUMERO = " & DBFunct.CSQL(NINT, ConvSQL.Numero)
-                            Sql = Sql & " AND DO_PROGR = " & DBFunct.CSQL(Prog, ConvSQL.Intero)
+                        ' A non-zero result is reported for that line only and the loop
+                        ' carries on, so a save can leave some lines stamped and others not.
+                        Dim Esito As Long = ExecuteSQL(Sql)
+                        If Esito <> 0 Then Messaggio("Non aggiornato il rif.Piano Prod. sulla riga ordine con " & vbCrLf &
+                                                     "N.Int. " & NINT & " / Riga " & Prog)
 
-                            ' A non-zero result is reported for that line only and the loop
-                            ' carries on, so a save can leave some lines stamped and others not.
-                            Dim Esito As Long = ExecuteSQL(Sql)
-                            If Esito <> 0 Then Messaggio("Non aggiornato il rif.Piano Prod. sulla riga ordine con " & vbCrLf &
-                                                         "N.Int. " & NINT & " / Riga " & Prog)
-
-                        End If  '---- Fine Leggi Riga
                     Next  '---- Fine Ciclo Leggi Righe da Usare
 
                 End If
