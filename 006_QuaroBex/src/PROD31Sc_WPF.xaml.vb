@@ -150,6 +150,7 @@ Public Class StockAssignmentWindow
             Next
 
         Catch ex As Exception
+            Messaggio(ex.Message, "", True, False)
         End Try
     End Sub
 
@@ -198,7 +199,7 @@ Public Class StockAssignmentWindow
             Call CreaListaDestinazioneScorte(DRV)
             LabelAssegnati.Text = ""
         Catch ex As Exception
-            Messaggio("Selezionare la riga da gestire", "", True, False)
+            Messaggio(ex.Message, "", True, False)
             Exit Sub
         End Try
     End Sub
@@ -231,6 +232,7 @@ Public Class StockAssignmentWindow
             Call CreaListaDestinazioneScorte(DRV)
             LabelAssegnati.Text = ""
         Catch ex As Exception
+            Messaggio(ex.Message, "", True, False)
         End Try
 
     End Sub
