@@ -106,12 +106,12 @@ Partial Public Class PianoProduzione
 
         End If
 
-        ' On-order quantity is taken from the main warehouse only, whatever warehouse choice was
-        ' passed.
+        ' On-order quantity is taken from the main warehouse, or from all warehouses when an
+        ' empty warehouse code is passed.
         Dim wOrdin As GEA_Quantita = wArtAnag.GetOrdinato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), Gea.GetGBL_MAGAZ, #12/31/2100#)
         Select Case TipoMagazDaAnalizzarePerApprov
             Case "" 'tutti
-                wArtAnag.GetOrdinato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), "", #12/31/2100#)
+                wOrdin = wArtAnag.GetOrdinato_GEAQTA(Conv(wvalor.Var, VariantType.String, ""), "", #12/31/2100#)
         End Select
 
 
