@@ -44,13 +44,14 @@ Partial Public Class PianoProduzione
             UC_ListWiew.AddColumn("INORDFOR", 70, "In Ordine Fornitori", GetType(Single), True)
             UC_ListWiew.AddRowDataTrigger("MANCACOMP", "", Windows.Media.Colors.Red)
 
+            Dim rs As DBReader = Nothing
             Try
                 Dim coll As New Collection
                 ClearCollection(coll)
                 Dim coll2 As New Collection
                 ClearCollection(coll2)
 
-                Dim rs As New DBReader
+                rs = New DBReader
                 rs.Open("", Nothing, SQLQry)
                 Do While rs.Read()
                     Dim CODARTTRAV As String = Conv(rs.FieldValue("MM_CODART"), VariantType.String, "")
@@ -92,7 +93,8 @@ Partial Public Class PianoProduzione
                         coll.Add(RIMCOMP, iCODCOMP)
                         coll2.Add(INORDFOR, iCODCOMP)
                     Catch ex As Exception
-
+                        RIMCOMP = Conv(GIACCOMP - REQQTACOMP, VariantType.Single, "")
+                        Dim logComp As New Log("Errore lettura giacenza componente " & iCODCOMP & ". Oggetto " & Me.GetType().ToString & ": " & ex.Message)
                     End Try
 
                     riga = UC_ListWiew.table.NewRow
@@ -120,7 +122,9 @@ Partial Public Class PianoProduzione
                 rs.Close()
                 rs = Nothing
             Catch ex As Exception
-
+                Dim logEntry As New Log("Errore caricamento ListView Stato Avanzamento Piano Produzione. Oggetto " & Me.GetType().ToString & ": " & ex.Message)
+            Finally
+                If rs IsNot Nothing Then rs.Close()
             End Try
         Catch ex As Exception
             Dim logEntry As New Log("Caricata ListView Stato Avanzamento Piano Produzione. Oggetto " & Me.GetType().ToString)
