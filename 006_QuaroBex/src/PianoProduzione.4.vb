@@ -105,10 +105,10 @@ Partial Class PianoProduzione
 
 #Region "Codice Autogenerato EsportaXml_SetRelation PianiProduzione_Riga"
     ''' <summary>
-    ''' Links the header and the rows in the exported DataSet through MM_NUMERO on both sides.
+    ''' Links the header and the rows in the exported DataSet through TM_NUMERO on the header and MM_NUMERO on the rows.
     ''' </summary>
     Protected Overrides Sub EsportaXML_SetRelation(ByVal DS As DataSet)
-        EsportaXML_SetRelation_TabDetail(DS, Table_Details_Righe, "MM_NUMERO", "MM_NUMERO")
+        EsportaXML_SetRelation_TabDetail(DS, Table_Details_Righe, "MM_NUMERO", "TM_NUMERO")
     End Sub
 #End Region
 
