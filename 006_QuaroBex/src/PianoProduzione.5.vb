@@ -127,10 +127,11 @@ Partial Public Class PianoProduzione
             UC_ListWiew.AddColumn("PERC_OK", 70, "% OK", GetType(System.Single), True)
             UC_ListWiew.AddColumn("PERC_SCARTI", 70, "% Scartata", GetType(System.Single), True)
 
+            Dim mReader As DBReader = Nothing
             Try
 
 
-                Dim mReader As New DBReader
+                mReader = New DBReader
                 mReader.Open("", Nothing, MySQL, False)
 
                 Do While mReader.Read
@@ -217,6 +218,9 @@ Partial Public Class PianoProduzione
 
 
             Catch ex As Exception
+                Dim ObjLog As New Log("Errore caricamento ListView Statistiche CQ. Oggetto " & Me.GetType.ToString & ": " & ex.Message)
+            Finally
+                If mReader IsNot Nothing Then mReader.Close()
             End Try
 
 
