@@ -103,10 +103,11 @@ Partial Public Class PianoProduzione
             If Conv(xRiga.Var, VariantType.String) = "" Then
                 xNewRigaDoc.Art = Conv(xMag.Cicli_Deriv_Cod, VariantType.String)
                 xNewRigaDoc.Var = Conv(xMag.Cicli_Deriv_Var, VariantType.String)
-                Dim TipoLav As String = Conv(xMag.CicliLavoraziones(xMag.CicliLavoraziones.Count).Variante, VariantType.String)
+                Dim TipoLav As String = ""
+                If xMag.CicliLavoraziones.Count > 0 Then TipoLav = Conv(xMag.CicliLavoraziones(xMag.CicliLavoraziones.Count).Variante, VariantType.String)
                 ' If the row's processing type equals the variant of the last cycle, the derived
                 ' article ships with no variant.
-                If Conv(xRiga.TIPO_LAVORAZIONE, VariantType.String) = Conv(TipoLav, VariantType.String) Then xNewRigaDoc.Var = ""
+                If xMag.CicliLavoraziones.Count > 0 AndAlso Conv(xRiga.TIPO_LAVORAZIONE, VariantType.String) = Conv(TipoLav, VariantType.String) Then xNewRigaDoc.Var = ""
 
                 If Conv(xNewRigaDoc.Art, VariantType.String) <> "" Then
                     Dim xMagComp As New MagaRead(xMag.Cicli_Deriv_Cod)
