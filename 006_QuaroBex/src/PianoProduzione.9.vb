@@ -55,7 +55,7 @@ Partial Public Class PianoProduzione
         ' This is a shortfall when the need exceeds stock minus committed minus minimum stock.
         ' With need 10, stock 30, committed 15 and minimum 10, the test is 10 > 5, so there is a
         ' shortfall.
-        If Conv(QtaDaProd.Qta, VariantType.Single, "") > Conv(mDISPONIBILE.Qta, VariantType.Single, "") - Conv(oMAGA.GIACMIN, VariantType.Single, "") Then
+        If Conv(QtaDaProd.Qta, VariantType.Single, "") > Conv(mDISPONIBILE.Qta, VariantType.Single, "") - Conv(oMAGA.GIACMIN.Qta, VariantType.Single, "") Then
             ' Or and And evaluate every operand. An item is exploded only if it has either kind of
             ' bill of materials and is flagged for explosion.
             If (oMAGA.HasDistintaBase() Or oMAGA.HasDistintaBase_TC) And oMAGA.PPROD_ESPLODERE Then
