@@ -457,6 +457,7 @@ Partial Public Class PianoProduzione
             End If 'If PianiProduzione_Righe.Count > 0 Then
 
         Catch ex As Exception
+            BErroreSuInsertImpegnato = True
         End Try
 
     End Sub
