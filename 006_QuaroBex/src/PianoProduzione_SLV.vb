@@ -66,10 +66,11 @@ Partial Public Class PianoProduzione
 
 
             Dim NoDrowWarning As Boolean = True
-            ' An error while reading ends the loop here without reaching the outer log. Rows
-            ' already added stay in the table.
+            ' An error while reading ends the loop here and is logged. Rows already added stay in
+            ' the table.
+            Dim Reader As DBReader = Nothing
             Try
-                Dim Reader As DBReader = New DBReader()
+                Reader = New DBReader()
                 Reader.Open("", Nothing, SQL)
                 While Reader.Read()
                     RifRiga = UC_ListWiew.table.NewRow()
@@ -132,6 +133,12 @@ Partial Public Class PianoProduzione
                 Reader.Close()
                 Reader = Nothing
             Catch ex As Exception
+                Dim LogErr As ClsB_Base.Log = New ClsB_Base.Log("Errore lettura righe Piano Produzione: " & ex.Message & ". Oggetto " & Me.GetType.ToString, ClsB_Base.Log.LogType.LTError)
+            Finally
+                If Reader IsNot Nothing Then
+                    Reader.Close()
+                    Reader = Nothing
+                End If
             End Try
         Catch ex As Exception
             ' This log is reached only when setting up the columns or triggers fails.
