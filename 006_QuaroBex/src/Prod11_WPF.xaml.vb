@@ -77,7 +77,7 @@ Public Class PlanProductionWindow
                 ID = Conv(DRV("TM_NUMERO"), VariantType.Long)
             Catch ex As Exception
                 Messaggio("Selezionare la colonna #ID da 'Lista Valori da Visualizzare' per potere eseguire questa funzione ")
-                Exit For
+                Exit Sub
             End Try
             Dim Piano As New PianoProduzione(ID, True)
             Piano.CreaCSV()
@@ -117,6 +117,7 @@ Public Class PlanProductionWindow
             End If
             GestioneRecord(ID, False)
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
     End Sub
 
