@@ -13,6 +13,7 @@ Imports Global_Base = ClsB_Base.[Global]
 Partial Public Class RequirementsWindow
 
     Private Tipo_Estrazione As String = ""
+    Private MenuImpegnatoAggiunto As Boolean = False
 
     Sub New()
 
@@ -146,10 +147,13 @@ Partial Public Class RequirementsWindow
         Call ALRINO_Prod.UCWPF_SLV_CalcolaFabbisogno2ListView(Me.UC_ListWiew, Global_Base.Conv(Me.txtNumero.Text, VariantType.Long))
 
         '...inserimento del menu per visualizzare l'impegnato da OC
-        M1 = New MenuItem
-        M1.Header = Global_Base.Traduci("Visualizza Impegnato da Ordini Clienti / Ordinato Fornitori")
-        AddHandler M1.Click, Sub() Call VisuaImpegnato()
-        UC_ListWiew.AddContextMenu(M1)
+        If Not MenuImpegnatoAggiunto Then
+            M1 = New MenuItem
+            M1.Header = Global_Base.Traduci("Visualizza Impegnato da Ordini Clienti / Ordinato Fornitori")
+            AddHandler M1.Click, Sub() Call VisuaImpegnato()
+            UC_ListWiew.AddContextMenu(M1)
+            MenuImpegnatoAggiunto = True
+        End If
 
     End Sub
 
@@ -169,8 +173,8 @@ Partial Public Class RequirementsWindow
 
         Try
 
-            ' If no row is selected, lObjRow is Nothing and the next line throws. The empty Catch
-            ' then ends the method without any message.
+            ' If no row is selected, lObjRow is Nothing and the next line throws. The Catch
+            ' then shows the error message.
             lObjRow = Me.UC_ListWiew.ListView1.SelectedItem
             lObjOC_ART = Global_Base.Conv(lObjRow.Item("OC_ART"), VariantType.String)
 
@@ -200,7 +204,7 @@ Partial Public Class RequirementsWindow
             Call Global_Base.Messaggio(lObjGeaMsg)
 
         Catch ex As Exception
-
+            Call Global_Base.Messaggio(ex.Message)
         End Try
 
     End Sub
