@@ -129,7 +129,7 @@ Partial Public Class ProductionPlanWindow3
         Dim xResult As Integer = 0
         Dim TmpMsg As String = Traduci("Preparare l'ordine per il Terzista ?")
         If GlobalF35.Wpf_MessageBox(TmpMsg, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.Yes Then
-            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 Form.DoEvents()
                 Numero = Conv(DRV.Item("MM_NUMERO"), VariantType.Long)
                 Progr = Conv(DRV.Item("MM_PROGR"), VariantType.Integer)
@@ -184,7 +184,7 @@ Partial Public Class ProductionPlanWindow3
         Dim xResult As Integer = 0
         Dim TmpMsg As String = Traduci("Preparare il DdT per il Terzista ?")
         If GlobalF35.Wpf_MessageBox(TmpMsg, Me.Title, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.Yes Then
-            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 Form.DoEvents()
                 Numero = Conv(DRV.Item("MM_NUMERO"), VariantType.Long)
                 Progr = Conv(DRV.Item("MM_PROGR"), VariantType.Integer)
@@ -238,7 +238,7 @@ Partial Public Class ProductionPlanWindow3
 
         Dim CodArt As String = ""
         Dim DRV As DataRowView
-        For Each DRV In UC_ListWiew.ListView1.SelectedItems
+        For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
             Form.DoEvents()
             CodArt = Conv(DRV.Item("MM_CODART"), VariantType.String)
             Me.Cursor = Cursors.Wait
@@ -264,7 +264,7 @@ Partial Public Class ProductionPlanWindow3
 
         Dim Numero As Long = 0
 
-        For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems
+        For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
             Form.DoEvents()
             Numero = Conv(DRV.Item("MM_NUMERO"), VariantType.Long)
 
@@ -298,7 +298,7 @@ Partial Public Class ProductionPlanWindow3
 
             Dim LottoGen As String = "???"
 
-            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 Form.DoEvents()
                 Numero = Conv(DRV.Item("MM_NUMERO"), VariantType.Long)
                 Progr = Conv(DRV.Item("MM_PROGR"), VariantType.Integer)
@@ -426,7 +426,7 @@ Partial Public Class ProductionPlanWindow3
 
             Dim LottoGen As String = "???"
 
-            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 Form.DoEvents()
                 Numero = Conv(DRV.Item("MM_NUMERO"), VariantType.Long)
                 Progr = Conv(DRV.Item("MM_PROGR"), VariantType.Integer)
@@ -542,7 +542,7 @@ Partial Public Class ProductionPlanWindow3
             Dim Numero As Long = 0
             Dim Progr As Long = 0
             Dim DRV As DataRowView
-            For Each DRV In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 Form.DoEvents()
                 Numero = Conv(DRV("MM_NUMERO"), VariantType.Long)
                 Progr = Conv(DRV("MM_PROGR"), VariantType.Integer)
@@ -550,6 +550,7 @@ Partial Public Class ProductionPlanWindow3
 
             Next
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
 
     End Sub
@@ -589,7 +590,8 @@ Partial Public Class ProductionPlanWindow3
 
 
         Catch ex As Exception
-
+            Me.Cursor = Nothing
+            Messaggio(ex.Message)
         End Try
         Me.Cursor = Nothing
         Me.Opacity = 1
