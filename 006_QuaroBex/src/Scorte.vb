@@ -153,7 +153,10 @@ Public Class Scorte
         ' An existing record is deleted first, taking its quantity off the order's production
         ' figures, so that the new quantity added below is not counted on top of it.
         If Me.Exist Then
+            Dim QtaNuova As GEA_Quantita = Me.Qta
+            Me.Qta = New Scorte(Me._Chiave, Me).Qta
             Elimina()
+            Me.Qta = QtaNuova
             ' If the delete failed, stop here so the new quantity is never added to the order.
             If DBCLASS_ULTERR > 0 Then
                 Return DBClassErrore(DBCLASS_ULTERR)
