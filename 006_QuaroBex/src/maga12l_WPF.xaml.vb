@@ -74,15 +74,22 @@ Public Class ProcessingWindow2
         End If
     End Sub
     Public Sub LV_Selection_Click(ByVal DRV As DataRowView)
+        Dim Macchina As String = ""
+        Dim CodArt As String = ""
+        Dim DataMov As Date
         Try
-            Dim Macchina As String = CStr(Conv(DRV.Item("TM_MACCHINA"), VariantType.Char, ""))
-            Dim CodArt As String = CStr(Conv(DRV.Item("TM_CODART"), VariantType.Char, ""))
-            Dim DataMov As Date = CDate(Conv(DRV.Item("TM_DATAMOV"), VariantType.Date, ""))
-            Call GestioneRecord(Macchina, CodArt, DataMov, False)
+            Macchina = CStr(Conv(DRV.Item("TM_MACCHINA"), VariantType.Char, ""))
+            CodArt = CStr(Conv(DRV.Item("TM_CODART"), VariantType.Char, ""))
+            DataMov = CDate(Conv(DRV.Item("TM_DATAMOV"), VariantType.Date, ""))
 
         Catch ex As Exception
             Call Messaggio(Traduci("Selezionare le colonne necessarie da 'Lista Valori da Visualizzare' per potere eseguire questa funzione tra cui", GlobalLanguage.Default, True, True, False) & ControlChars.NewLine & Traduci("la macchina, il codice articolo e la data", GlobalLanguage.Default, True, True, False), "", True, False, False)
             Exit Sub
+        End Try
+        Try
+            Call GestioneRecord(Macchina, CodArt, DataMov, False)
+        Catch ex As Exception
+            Call Messaggio(ex.Message, "", True, False, False)
         End Try
     End Sub
     Public Sub GestioneRecord(ByVal Macchina As String, ByVal CodArt As String, ByVal DataMov As Date, ByVal IsInsert As Boolean)
