@@ -447,7 +447,9 @@ Partial Public Class ProductionAssemblyWindow
         End If
       End If
     Catch ex As Exception
-
+      LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+      Me.Cursor = Nothing
+      Messaggio(ex.Message)
     End Try
   End Sub
   '----------------------------------------------------------------------
