@@ -352,6 +352,7 @@ Public Class PurchaseLotWindow
                 Me.LinkTableMagaz.TxtCod.Text = OBJ.Magaz
             End If
         Catch ex As Exception
+            ClsB_Base.GlobalF35.Wpf_MessageBox(ex.Message, Me.Title, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
     End Sub
 
