@@ -230,6 +230,8 @@ Partial Public Class LottiProduzioneWindow
 
         End If
 
+        Me.UC_ListWiew.Visibility = Windows.Visibility.Visible
+
         If Me.UC_ListWiew.ListView1.Items.Count < 1 Then Return
 
         Dim DRV As System.Data.DataRowView = CType(Me.UC_ListWiew.ListView1.Items(0), System.Data.DataRowView)
