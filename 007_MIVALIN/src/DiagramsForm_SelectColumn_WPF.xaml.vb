@@ -157,5 +157,6 @@ Partial Public Class DiagramsForm_SelectColumn_WPF
         For i = 0 To ListBoxAll.Items.Count - 1
             ListBoxSelez.Items.Add(ListBoxAll.Items(i))
         Next
+        VerificaRigheSelezionate()
     End Sub
 End Class
