@@ -107,6 +107,8 @@ Module Cartellini
             Gdb.Close()
             Gdb = Nothing
         Catch ex As Exception
+            If Gdb IsNot Nothing Then Gdb.Close()
+            Gdb = Nothing
             Dim oErr As New Errore()
             oErr.ManagedInternalError(, "Cartellini.OperazioniMultiple", 1, Traduci("Operazione fallita"))
         End Try
