@@ -112,8 +112,8 @@ Public Class Curricula : Inherits DBClass
         End If
     End Sub
     Public Function GetCompetenze() As String()
-        ' Skills use indexes 1 to 10 only. RTN(0) is left Nothing, and an eleventh " - " separator
-        ' would index past the array.
+        ' Skills start at index 1 and the array grows past 10 when more are stored. RTN(0) is
+        ' left Nothing.
         Dim RTN(10) As String
         Dim I As Integer = 0
         Dim A As Integer
@@ -130,6 +130,7 @@ Public Class Curricula : Inherits DBClass
             If B = 0 Then B = Len(Competenze) + 1
             If A = 0 Then Exit Do
             I += 1
+            If I > UBound(RTN) Then ReDim Preserve RTN(I)
             ' Each skill is the text between one " - " and the next. Example: " - Java - SQL"
             ' gives A=1, B=8, RTN(1)=Mid(4, 4)="Java", then A=8, B=14, RTN(2)="SQL".
             RTN(I) = Conv(Mid(Competenze, A + 3, B - (A + 3)), VariantType.String, "")
@@ -227,6 +228,7 @@ Public Class Curricula : Inherits DBClass
             ' Interviews still stored under "*INS*" are purged and an empty list returned, so they
             ' never attach to an unsaved card.
             If _Codice = "*INS*" Then
+                REC.Close()
                 ExecuteSQL("DELETE FROM CV_COLLOQUI WHERE CODCAND = '*INS*'")
                 Return RTN
             End If
@@ -261,6 +263,7 @@ Public Class Curricula : Inherits DBClass
             ' If any statement throws, the function ends without a Return and yields False.
             Return True
         Catch ex As Exception
+            Messaggio(ex.Message)
 
         End Try
     End Function
@@ -272,6 +275,7 @@ Public Class Curricula : Inherits DBClass
             ' returns True.
             Return True
         Catch ex As Exception
+            Messaggio(ex.Message)
 
         End Try
     End Function
