@@ -119,7 +119,7 @@ Public Class AttendanceDayDialog
             '
             Try
                 'Turno
-                ClsB_Base.Global.BindControl(Direction, Riga.TurnoForz_Desc, ComboTurnoForz.SelectedValue.ToString, 0, "", "")
+                ClsB_Base.Global.BindControl(Direction, Riga.TurnoForz_Desc, Convert.ToString(ComboTurnoForz.SelectedValue), 0, "", "")
                 ClsB_Base.Global.BindControl(Direction, Riga.Turno_Desc, ComboTurno.SelectedValue.ToString, 0, "", "")
             Catch ex As Exception
             End Try
