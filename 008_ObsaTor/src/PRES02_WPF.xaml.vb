@@ -180,6 +180,7 @@ Class AttendanceWindow
     End Sub
 
     Sub FGo(Optional LoadCollectionManager As Boolean = True, Optional ReloadDataSetOnly As Boolean = False)
+        ClsObj = Nothing
         If Conv(LinkTableDipe.TxtCod.Text, VariantType.String) = "" Then
             Messaggio(W_MSG_SELEZ_COLL)
             Exit Sub
@@ -190,8 +191,8 @@ Class AttendanceWindow
             Dim CLS As New Dipendente(Conv(LinkTableDipe.TxtCod.Text, VariantType.String))
             If CLS.Exist Then
                 If CLS.DALRIVIK <> Gea.Profili_VisualizzaSoloDALRIVIK Then
-                    ' On this exit and the others above, ClsObj keeps whatever card was loaded
-                    ' before.
+                    ' On this exit and the others above, ClsObj is left empty, so no earlier
+                    ' card is kept.
                     Messaggio("Operazione non consentita in questo contesto")
                     Exit Sub
                 End If
@@ -259,6 +260,8 @@ Class AttendanceWindow
             Me.Cursor = Nothing
 
         Catch ex As Exception
+            Me.Cursor = Nothing
+            Wpf_MessageBox(ex.Message)
         End Try
     End Sub
 
@@ -326,9 +329,10 @@ Class AttendanceWindow
         Try
             NCartellino = UC_ListView_Cartellino.ListView1.SelectedIndex + 1
             ' No selection gives 0 here, so the dialog opens on today's day number of the selected
-            ' month.
+            ' month, capped at that month's last day.
             If NCartellino = 0 Then
                 NCartellino = Now.Day
+                NCartellino = Math.Min(NCartellino, Date.DaysInMonth(Conv(TextAnno.Text, VariantType.Integer), Conv(GetNumeroMese(ComboMese.Text), VariantType.Integer)))
             End If
 
         Catch ex As Exception
