@@ -66,6 +66,7 @@ Public Class CollaboratorListWindow
             End If
             Call GestioneRecord(Cod, False)
         Catch ex2 As Exception
+            Call Messaggio(ex2.Message)
 
         End Try
     End Sub
