@@ -32,7 +32,7 @@ Public Class PayrollExportWindow
         TextBoxAnno.Text = Year(Now.AddMonths(-1))
 
         LabelNote.Text = ""
-        If Conv(SuperTextFileTimbrature.TextBase, VariantType.String, "") = "" Then
+        If Conv(Registry_Read(Registry.CurrentUser, "software\" & APPLICATION_NAME, "PRES19_FilePaghe", Nothing), VariantType.String, "") = "" Then
             Dim aw As String = ""
 
             aw += "L'esportazione dei totali mensili dipende dal modello e dalla configurazione del software di gestione paghe." & vbCrLf
