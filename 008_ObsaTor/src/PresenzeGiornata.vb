@@ -189,6 +189,11 @@ Public Class PresenzeGiornata
             PresG_Compens_LV = ListViewWpf_PresG_Compens
             RefreshListView_Compens(False, False)
         End If
+
+        If ListViewWpf_PresG_TempiPian IsNot Nothing Then
+            PresG_TempiPian_LV = ListViewWpf_PresG_TempiPian
+            RefreshListView_TempiPian(False, False)
+        End If
     End Sub
 
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
