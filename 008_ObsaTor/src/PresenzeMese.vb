@@ -169,10 +169,10 @@ Public Class PresenzeMese
                             Case Else
                                 Try
                                     Dim Tmp As String = ""
-                                    ' Other codes are appended as "code;minutes;" with no line
-                                    ' break between entries.
+                                    ' Other codes are appended as "code;minutes;" lines, one
+                                    ' entry per line.
                                     Tmp = ConvSSFixedLength(GI_ASSENZA, 4) & ";" & Conv(GI_MMASS, VariantType.String) & ";"
-                                    ALTRE_ASSENZE += Tmp
+                                    ALTRE_ASSENZE += Tmp & vbCrLf
                                 Catch ex As Exception
                                     Dim xxx As String = ""
                                 End Try
@@ -261,9 +261,8 @@ Public Class PresenzeMese
             '------------------------------------------------------------------------------
             For i As Integer = 1 To 7
                 ' The minutes-per-day divisor comes from the first day with scheduled minutes in
-                ' the seven days after today, not from the month being computed. The result can
-                ' therefore change with the run date.
-                OreMaxLav = ClsDipe.MinutiDaFare(Now.AddDays(i))
+                ' the first seven days of the month being computed.
+                OreMaxLav = ClsDipe.MinutiDaFare(New Date(Anno, Mese, 1).AddDays(i - 1))
                 If OreMaxLav > 0 Then
                     Exit For
                 End If
@@ -379,6 +378,7 @@ Public Class PresenzeMese
                 Dim PresenzeGiorno As PresenzeGiornata
                 If bRicalcoloAutomatico Then
                     PresenzeGiorno = SalvaPresenzeGiornata(kk)
+                    If PresenzeGiorno Is Nothing Then PresenzeGiorno = New PresenzeGiornata(_Codice, DataIn)
                 Else
                     PresenzeGiorno = New PresenzeGiornata(_Codice, DataIn)
                 End If
@@ -501,7 +501,8 @@ Public Class PresenzeMese
             Next
 
         Catch ex As Exception
-            Dim Xxx As String = ""
+            Dim Errore As New Errore
+            Errore.ManagedInternalError("", Me.GetType.ToString, 99, "Stampa Cartellino Incompleta (" & _Codice & " " & Me.Mese & "/" & Me.Anno & ")")
         End Try
 
         Try
@@ -636,6 +637,7 @@ Public Class PresenzeMese
                     Dim Yas As Single = 0
 
                     Yas = 22.5
+                    Dim bIntestazioneAss As Boolean = False
                     Dim NR As Integer = NRigheCampoMemo(AssMemo)
                     For KkAss As Integer = 1 To NR
 
@@ -646,9 +648,10 @@ Public Class PresenzeMese
                             Dim ClsAss As LormeTo.Assenze = LormeTo.Gea.GetAssenze(Assenza)
                             Dim Assdescri As String = ClsAss.Descri
 
-                            If KkAss = 1 Then
+                            If Not bIntestazioneAss Then
                                 Riga = "Ore assenze nel mese"
                                 Stampante.AddText(Riga, 11, Yas, , , , 8)
+                                bIntestazioneAss = True
                             End If
                             Yas += 0.5
                             Riga = ConvSSFixedLength(Assenza & " " & Assdescri, 23) & " : " & ConvMinutiS(AssMin)
@@ -1832,11 +1835,11 @@ Public Class PresenzeMese
                 Next
             End If
             If VisuaAssenze Then
-                ListView1.Columns.Add("Codice Assenza" & I, 50, System.Windows.Forms.HorizontalAlignment.Left)
-                ListView1.Columns.Add("Assenza" & I, 50, System.Windows.Forms.HorizontalAlignment.Left)
+                ListView1.Columns.Add("Codice Assenza", 50, System.Windows.Forms.HorizontalAlignment.Left)
+                ListView1.Columns.Add("Assenza", 50, System.Windows.Forms.HorizontalAlignment.Left)
             End If
             If VisuaCompensazioni Then
-                ListView1.Columns.Add("Compensazioni" & I, 50, System.Windows.Forms.HorizontalAlignment.Left)
+                ListView1.Columns.Add("Compensazioni", 50, System.Windows.Forms.HorizontalAlignment.Left)
             End If
             ListView1.Items.Clear()
 
@@ -2480,6 +2483,7 @@ Public Class PresenzeMese
                     ' An unknown type returns at the first row, and no file is written.
                     Case Else
                         Dim tmp = "Tipo Flusso non gestito"
+                        DBR.Close()
                         Return tmp
 
                 End Select
@@ -2493,12 +2497,12 @@ Public Class PresenzeMese
             DBR = Nothing
 
             ' The file is written only after all records are built.
-            ClsB_Base.IO.IOWriteTextFile(FileName, ColToRTF, False, False)
+            If ClsB_Base.IO.IOWriteTextFile(FileName, ColToRTF, False, False) <> 0 Then Return "Errore nella scrittura del file " & FileName
 
             ProgressBar_SetValue(ProgressBar1, 0, False)
 
         Catch ex As Exception
-            Dim Xxx As String = ""
+            Return ex.Message
 
         End Try
 
