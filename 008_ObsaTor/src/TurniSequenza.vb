@@ -38,7 +38,7 @@ Public Class TurniSequenza
       WindowGestione_DLL = "ObsaTor.dll"
       WindowGestione_Nome = "TABE08SEQ_WPF"
 
-      WindowGestione_SoloCampiInGriglia = {"TU_COD", "TU_PROGR", "TU_DESCRI", "TU_ORARIO1", "TU_ORARIO2", "TU_ORARIO3", "TU_DESCRI"}
+      WindowGestione_SoloCampiInGriglia = {"TU_COD", "TU_PROGR", "TU_DESCRI", "TU_ORARIO1", "TU_ORARIO2", "TU_ORARIO3", "TU_NOTE"}
       WindowGestione_OrderByGriglia = "TU_COD,TU_PROGR"
     End If
 
