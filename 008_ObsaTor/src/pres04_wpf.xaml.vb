@@ -2,6 +2,8 @@ Imports System.Windows
 Imports System.Windows.Input
 Public Class ShiftPlanningWindow
     Dim ClsSeq As TurniSequenza = Nothing
+    Dim DaDataGo As Date
+    Dim ADataGo As Date
 
     Public Sub New()
         '-------------------------------------------------------------------------------------------------
@@ -93,7 +95,9 @@ Public Class ShiftPlanningWindow
         End Try
 
         Me.Cursor = Cursors.Wait
-        ClsSeq.UCWPF_SLV_PianificaTurni(UC_ListWiew, Nothing, CodDALRIVIK, DateTimeDaData.DateValue.Date, DateTimeAData.DateValue.Date, Nothing)
+        DaDataGo = DateTimeDaData.DateValue.Date
+        ADataGo = DateTimeAData.DateValue.Date
+        ClsSeq.UCWPF_SLV_PianificaTurni(UC_ListWiew, Nothing, CodDALRIVIK, DaDataGo, ADataGo, Nothing)
         UC_ListWiew.Visibility = Visibility.Visible
         Me.Cursor = Nothing
     End Sub
@@ -136,7 +140,7 @@ Public Class ShiftPlanningWindow
         If ClsSeq Is Nothing Then Call Global.ClsB_Base.Global.Messaggio("Selezionare il codice sequenza", "", True, False, False) : Exit Sub
 
         ' Only the start date is checked, so ranges that begin today are allowed.
-        If Conv(DateTimeDaData.DateValue.Date, VariantType.Date, "") < Conv(Now.Date, VariantType.Date, "") Then Call Global.ClsB_Base.Global.Messaggio("La pianificazione non può essere retroattiva", "", True, False, False) : Exit Sub
+        If Conv(DaDataGo, VariantType.Date, "") < Conv(Now.Date, VariantType.Date, "") Then Call Global.ClsB_Base.Global.Messaggio("La pianificazione non può essere retroattiva", "", True, False, False) : Exit Sub
 
         Dim CodDipe As String = ""
         Try
@@ -151,8 +155,8 @@ Public Class ShiftPlanningWindow
         '---------------------------------------------------------------------------------
         'Calcolo differenza tra date per vedere quanti turni e giorni dovrà riempire
         '---------------------------------------------------------------------------------
-        Dim Diff As Long = ClsB_Base.Global.Date_DiffGiorni(CDate(Conv(DateTimeDaData.DateValue.Date, VariantType.Date, "")),
-                                                            CDate(Conv(DateTimeAData.DateValue.Date, VariantType.Date, "")))
+        Dim Diff As Long = ClsB_Base.Global.Date_DiffGiorni(CDate(Conv(DaDataGo, VariantType.Date, "")),
+                                                            CDate(Conv(ADataGo, VariantType.Date, "")))
         ' The upper bound is Diff, so cGio holds Diff + 1 slots (0 to Diff), one per day of the
         ' range. Slot C - 2 in the fill loop matches day column C of the row.
         Dim cGio(Diff) As String
@@ -163,7 +167,7 @@ Public Class ShiftPlanningWindow
         '----------------------------------------------------------------------------
         If GG_InizS = "?" Then
             Dim txt As String
-            txt = "Inserire il numero del giorno di attività da svolgere il " & Conv(DateTimeDaData.DateValue.Date, VariantType.String, "") & vbCrLf
+            txt = "Inserire il numero del giorno di attività da svolgere il " & Conv(DaDataGo, VariantType.String, "") & vbCrLf
             txt += "La sequenza ruota su " & Conv(ClsSeq.GGRotazione, VariantType.String, "") & " giorni pertanto deve essere inserito un numero da 1 a " & Conv(ClsSeq.GGRotazione, VariantType.String, "") & vbCrLf
             txt += "Inserire 'R' se il collaboratore è a riposo o se non gli si vuole assegnare alcun turno" & vbCrLf
             txt += vbCrLf
@@ -232,7 +236,7 @@ Public Class ShiftPlanningWindow
             '
             '   Chiama la procedura che effettua tutti i salvataggi del flusso PRESENZE
             '------------------------------------------------------------------------------------------------
-            Cartellini.SalvaTurniPianificati(CodDipe, CDate(Conv(DateTimeDaData.DateValue.Date, VariantType.Date, "")), CDate(Conv(DateTimeAData.DateValue.Date, VariantType.Date, "")), cGio, ChkForzaTimbrature.IsChecked.Value)
+            Cartellini.SalvaTurniPianificati(CodDipe, CDate(Conv(DaDataGo, VariantType.Date, "")), CDate(Conv(ADataGo, VariantType.Date, "")), cGio, ChkForzaTimbrature.IsChecked.Value)
         End If
 
     End Sub
