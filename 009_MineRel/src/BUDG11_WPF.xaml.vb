@@ -150,7 +150,7 @@ Partial Public Class BudgetProjectsWindow
         If Centro_Di_Costo <> "" Then
             COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DALRIVIK = " & DBFunct.CSQL(Centro_Di_Costo, ConvSQL.Stringa, False)
         End If
-        RetSel = ComboDipendente.Text
+        RetSel = Form.GetComboBox_Value(ComboDipendente, True)
         If RetSel <> "" Then
             COMANDO_SELEZIONE = COMANDO_SELEZIONE & " AND BU_DIPENDENTE = " & DBFunct.CSQL(RetSel, ConvSQL.Stringa, False)
         End If
@@ -185,6 +185,7 @@ Partial Public Class BudgetProjectsWindow
         Else
             MyRegConto.LoadGridWpf(Me.UC_ListWiew, COMANDO_SELEZIONE, SoloCampi, LoadCollectionManager, False, Nothing, "")
         End If
+        UC_ListWiew.Visibility = Windows.Visibility.Visible
         If UC_ListWiew.ListView1.Items.Count > 0 Then
             Dim first As System.Data.DataRowView = UC_ListWiew.ListView1.Items(0)
             If Not VerificaPresenzaCampiChiave(first) Then
