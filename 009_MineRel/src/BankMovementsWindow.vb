@@ -40,7 +40,7 @@ Partial Public Class BankMovementsWindow
         Catch ex As Exception
         End Try
 
-        DateTimeDaDataEstr.DateValue = Conv("01/" & Now.AddMonths(-3).Month & "/" & Now.AddMonths(-6).Year, VariantType.Date, "")
+        DateTimeDaDataEstr.DateValue = New Date(Now.AddMonths(-3).Year, Now.AddMonths(-3).Month, 1)
         DateTimeADataEstr.DateValue = Now().Date()
 
         CreaBarraMenu()
@@ -308,7 +308,7 @@ Partial Public Class BankMovementsWindow
                 End Select
 
                 Dim wDRV1 As DataRowView
-                For Each wDRV1 In UC_ListWiew.ListView1.SelectedItems
+                For Each wDRV1 In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                     ' DoEvents lets the progress label repaint during the loop. Input is also
                     ' processed while the rows are worked through.
@@ -416,6 +416,7 @@ Partial Public Class BankMovementsWindow
                         End If
 
                     Catch ex As Exception
+                        Messaggio("Errore durante l'elaborazione di " & wDes & " : " & ex.Message, "", True, False, False)
                     End Try
                 Next
                 LabelEstr_SetText(UC_MenuBar.LabelEstr, "", True)
