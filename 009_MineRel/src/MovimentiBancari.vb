@@ -190,7 +190,7 @@ Public Class MovimentiBancari
                     '*** Blocco eseguibile (se richiesto) esternamente
                     Try
                         If Not (Window Is Nothing) Then
-                            If iProcessNumber <> Window.ProcessNumber Then Exit Sub
+                            If iProcessNumber <> Window.ProcessNumber Then DBRead.Close() : Exit Sub
                         End If
                     Catch ex As Exception
                     End Try
