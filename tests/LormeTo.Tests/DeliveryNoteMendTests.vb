@@ -16,4 +16,17 @@ Public Class DeliveryNoteMendTests
         Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM MA_DISTINTA WHERE MA_COD = 'ABCD'")))
     End Sub
 
+    <Fact>
+    Public Sub SepaDirectDebitFile_AmendmentFlagIsAnXmlBoolean()
+        ' "Genera file SEPA" of one collection on an Italian account
+        ClsB_Base.Global.APPLICATION_DBPATH = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        Dim D As New DistintaCBI("RI")
+        D.IBANMittente = "IT60X0542811101000000123456"
+        D.AggiungiDisposizione(New Date(2026, 4, 30), 122, "IT02A0301503200000003517230", "", "EUR", "BANCA", "ROSSI SRL", "", "VIA ROMA 1", "",
+                               "Rif.Doc.N. 12 del 02/03/2026", "01234567897", "C0001", "20100", "MILANO", "MI", "IT", "M12", New Date(2026, 1, 2))
+        D.GeneraFileIncassiSEPA()
+        Dim Xml As String = System.IO.File.ReadAllText(System.IO.Directory.GetFiles(System.IO.Path.Combine(ClsB_Base.Global.APPLICATION_DBPATH, "Export"), "SEPA_*")(0))
+        Assert.Contains("<AmdmntInd>false</AmdmntInd>", Xml)
+    End Sub
+
 End Class
