@@ -29,4 +29,22 @@ Public Class DeliveryNoteMendTests
         Assert.Contains("<AmdmntInd>false</AmdmntInd>", Xml)
     End Sub
 
+    <Fact>
+    Public Sub Invoice_CentAddedOnALineStaysWhenALaterLineHasTheSameRate()
+        ' Two lines of 10.00 at 22%, the first one with "+1 cent" on its VAT
+        Dim F As New FatturaClienti
+        For i As Integer = 1 To 2
+            Dim R As New FattureCliente_Riga
+            R.SetDefault()
+            R.Prodotto.DescrArt = "Riga " & i
+            R.Prodotto.Qta.Qta = 1
+            R.Prodotto.Pre.Prezzo = 10
+            R.Prodotto.Iva.PercIVA = 22
+            R.Prodotto.TotaleIVA_Add1Cent = (i = 1)
+            F.FattureCliente_Righe.Add(R)
+        Next
+        F.Valorizza()
+        Assert.Equal(4.41, Math.Round(F.GetTotImpos(), 2))
+    End Sub
+
 End Class
