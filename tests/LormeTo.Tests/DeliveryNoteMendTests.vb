@@ -47,4 +47,19 @@ Public Class DeliveryNoteMendTests
         Assert.Equal(4.41, Math.Round(F.GetTotImpos(), 2))
     End Sub
 
+    <Fact>
+    Public Sub AgreedPayment_InstalmentTextIsNotRepeatedWhenWorkedOutAgain()
+        ' Payment "as agreed with the customer" with one instalment given by hand; the invoice save works the schedule out twice
+        Dim D As New DDTClienti
+        D.Pagam = Gea.GBL_PAGAM_COMECONVENUTO
+        D.Num_Es.Data = New Date(2026, 3, 2)
+        Dim S As New Documenti_Scadenza
+        S.ScadRata = New Date(2026, 4, 30)
+        S.ImpRata = 122
+        D.Documenti_Scadenze.Add(S)
+        D.CaricaCollScadenze(0.1)
+        D.CaricaCollScadenze(0)
+        Assert.Equal(1, D.GetElencoScadenze().Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Length)
+    End Sub
+
 End Class
