@@ -24,4 +24,19 @@ Public Class CustomerInvoiceMendTests
         Assert.Equal("Consegna al piano", CType(F.FattureCliente_Righe(2), FattureCliente_Riga).Prodotto.DescrArt)
     End Sub
 
+    <Fact>
+    Public Sub RowFromDeliveryNote_KeepsTheNoteEmployee()
+        Dim D As New DDTClienti
+        D.Dipendente = "MARIO"
+        D.Iva.PercIVA = 22
+        Dim R As New DDTCliente_Riga
+        R.SetDefault()
+        R.Prodotto.DescrArt = "Consegna"
+        R.Prodotto.Qta.Qta = 1
+        R.Prodotto.Pre.Prezzo = 10
+        Dim F As New FatturaClienti
+        Assert.Equal(0L, F.AggiungiRigaDaRigaDDT(D, R))
+        Assert.Equal("MARIO", CType(F.FattureCliente_Righe(1), FattureCliente_Riga).Dipendente)
+    End Sub
+
 End Class
