@@ -59,9 +59,9 @@ Partial Public Class Anag
             Dim Prov As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 6, ";"), VariantType.String, "")
             Dim PartitaIVA As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 7, ";"), VariantType.String, "")
             If PartitaIVA <> "" Then
-                ' VAT numbers shorter than 11 characters are zero-padded to 11, e.g. "1234567890"
-                ' becomes "01234567890". Longer values are kept as given.
-                If Len(PartitaIVA) < 11 Then PartitaIVA = ClsB_Base.Global.ConvNSConZero(Conv(PartitaIVA, VariantType.Long, ""), 11)
+                ' Numeric VAT numbers shorter than 11 characters are zero-padded to 11, e.g.
+                ' "1234567890" becomes "01234567890". Longer or foreign values are kept as given.
+                If Len(PartitaIVA) < 11 AndAlso IsNumeric(PartitaIVA) Then PartitaIVA = ClsB_Base.Global.ConvNSConZero(Conv(PartitaIVA, VariantType.Long, ""), 11)
             End If
             Dim CodFiscale As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 8, ";"), VariantType.String, "")
             Dim Telefono As String = Conv(CampoMemoRigaColonna(RigaTXT, 1, 9, ";"), VariantType.String, "")
