@@ -17,6 +17,19 @@ Public Class PurchaseInvoiceMendTests
         Assert.Equal(22.0, F.EscludiDaReverseCharge_GetValue(Gruppo))
     End Sub
 
+    <Fact>
+    Public Sub CreditNoteTypes_AreNotFoundAtTheEndOfAnotherCode()
+        ' "NC" is a credit note; "C" (receipts) is not, though "NC" ends with it
+        TestDb.Scalar("INSERT INTO TA_TIPOFATTURA (TA_COD, TA_DESCRI, TA_NOTACREDITO) VALUES ('NC', 'Nota di credito', 1), ('C', 'Corrispettivi', 0)")
+        Gea.GBL_ELENCO_TIPI_NOTECREDITO = ""
+        Try
+            Assert.True(Gea.IsNotaDiCredito("NC"))
+            Assert.False(Gea.IsNotaDiCredito("C"))
+        Finally
+            Gea.GBL_ELENCO_TIPI_NOTECREDITO = ""
+        End Try
+    End Sub
+
     Private Function Riga(ByVal Importo As Double, ByVal PercIVA As Single, ByVal Escludi As Boolean) As FattureFornitore_Riga
         Dim R As New FattureFornitore_Riga
         R.SetDefault()
