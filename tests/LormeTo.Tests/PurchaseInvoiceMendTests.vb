@@ -30,6 +30,35 @@ Public Class PurchaseInvoiceMendTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DeliveryNoteInBoxes_LoadsThePiecesAtTheCostOfOnePiece()
+        ' 5 boxes of 12 screws at 50 a box: 60 pieces at 4.17 each
+        Dim A As New Anag
+        A.DatiAnag.RagSoc = "VERDI SRL"
+        A.Fornitore = True
+        Assert.Equal(0, A.Salva(True))
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_UNMIS2, MA_COEFFCONV) VALUES ('VITI12', 'Viti', 'PZ', 'CF', 12)")
+        TestDb.Scalar("INSERT INTO TA_CAUSALE (TA_COD, TA_DESCRI, TA_CARICO) VALUES ('CA', 'Carico', 1)")
+        Dim F As New FatturaFornitore
+        F.TipoDocumento = Gea.GetGBL_TIPOFATTURA_DDTFORN()
+        F.CliForFat = A.Codice
+        F.Num_Es.Numero = 12
+        F.Num_Es.Data = New Date(2026, 3, 2)
+        F.Magaz = "MAG01"
+        F.Causale = "CA"
+        Dim R As New FattureFornitore_Riga
+        R.SetDefault()
+        R.Prodotto.Art = "VITI12"
+        R.Prodotto.Qta.Qta = 5
+        R.Prodotto.Qta.UnMis = "CF"
+        R.Prodotto.Pre.Prezzo = 50
+        R.Prodotto.Importo = 250
+        F.FattureFornitore_Righe.Add(R)
+        Assert.Equal(0, F.Salva(True, Nothing, Nothing, 0, True))
+        Assert.Equal(60.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(MM_QTACAR) FROM MM_MOV WHERE MM_CODART = 'VITI12'")))
+        Assert.Equal(4.17, Convert.ToDouble(TestDb.Scalar("SELECT MAX(MM_COSTO) FROM MM_MOV WHERE MM_CODART = 'VITI12'")), 4)
+    End Sub
+
     Private Function Riga(ByVal Importo As Double, ByVal PercIVA As Single, ByVal Escludi As Boolean) As FattureFornitore_Riga
         Dim R As New FattureFornitore_Riga
         R.SetDefault()
