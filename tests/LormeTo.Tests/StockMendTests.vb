@@ -30,4 +30,11 @@ Public Class StockMendTests
         Assert.Equal(8.0, New Maga("VM8").Costo)
     End Sub
 
+    <Fact>
+    Public Sub SoldLotsCheck_TakesRowsChangedLateOnTheLastDay()
+        TestDb.Scalar("INSERT INTO BO_DETTAGLIO (DB_NUMERO, DB_PROGR, DB_ART, DB_LOTTO1, DATAULTMOD) VALUES (1, 1, 'VM8', 'L9', '2024-03-01 23:30:00')")
+        Dim Righe As ArrayList = New LottiProduzione().VerificaLottiVenduti(New Date(2024, 3, 1), New Date(2024, 3, 1), False)
+        Assert.Contains(Righe.ToArray(), Function(R) CStr(R).StartsWith("DDT - Lotto: L9"))
+    End Sub
+
 End Class
