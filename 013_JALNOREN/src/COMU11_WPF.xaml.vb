@@ -167,7 +167,7 @@ Partial Public Class CommunicationsWindow
     If TmpCampo <> "" Then Where = Where & " AND LG_CLIFOR = " & CSQL(TmpCampo)
 
     Where = Where & " AND LG_DATACOM BETWEEN " & CSQL(Conv(DateTimeDaData.DateValue, VariantType.Date), ConvSQL.DATA)
-    Where = Where & " AND " & CSQL(Conv(DateTimeAData.DateValue.AddHours(23), VariantType.Date), ConvSQL.DATA)
+    Where = Where & " AND " & CSQL(Conv(DateTimeAData.DateValue.AddDays(1).AddSeconds(-1), VariantType.Date), ConvSQL.DATA)
 
     TmpCampo = Conv(SuperTextComandoSQL.TextBase, VariantType.String)
     If TmpCampo <> "" Then Where = Where & " AND (" & TmpCampo & ")"
