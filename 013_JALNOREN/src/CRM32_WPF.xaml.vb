@@ -177,7 +177,7 @@ Public Class CrmTicketWindow
 
         '-- Gestione Intervallo Date.
         Str = Str & " AND CRM_DATAORA_IN BETWEEN " & CSQL(Conv(DateTimeDaDataOrdine.DateValue, VariantType.Date, ""), ConvSQL.Data, False)
-        Str = Str & " AND " & CSQL(Conv(DateTimeADataOrdine.DateValue.AddHours(23), VariantType.Date, ""), ConvSQL.Data, False)
+        Str = Str & " AND " & CSQL(Conv(DateTimeADataOrdine.DateValue.AddDays(1).AddSeconds(-1), VariantType.Date, ""), ConvSQL.Data, False)
 
         '-- Gestione Ricontattare e Da Ricontattare.
         If RBDaCont.IsChecked = True Then
