@@ -169,7 +169,7 @@ Partial Public Class CrmContactWindow
         If wrk <> "" Then SELEZ = SELEZ & " AND CRM_DIPENDENTE = " & CSQL(wrk, ConvSQL.Stringa, False)
 
         SELEZ = SELEZ & " AND CRM_DATAORA_IN BETWEEN " & CSQL(Conv(DateTimeDaDataOrdine.DateValue, Microsoft.VisualBasic.VariantType.Date, ""), ConvSQL.Data, False)
-        SELEZ = SELEZ & " AND " & CSQL(Conv(DateTimeADataOrdine.DateValue.AddHours(23), Microsoft.VisualBasic.VariantType.Date, ""), ConvSQL.Data, False)
+        SELEZ = SELEZ & " AND " & CSQL(Conv(DateTimeADataOrdine.DateValue.AddDays(1).AddSeconds(-1), Microsoft.VisualBasic.VariantType.Date, ""), ConvSQL.Data, False)
 
         wrk = ComboStato.Text
         If wrk <> "" Then SELEZ = SELEZ & " AND CRM_STATO = " & CSQL(wrk, ConvSQL.Stringa, False)
