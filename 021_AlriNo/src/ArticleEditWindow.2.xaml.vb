@@ -141,9 +141,9 @@ Partial Public Class ArticleEditWindow
     Public Sub Immagine_Mostra(ByVal sender As Object, ByVal e As System.EventArgs)
 
         Dim NF As String = ClsObj.GetNomeFile_Immagini
-        ' Only names starting with "HTTP:" skip the existence check. Any other name, including
-        ' "https:", is checked as a local file.
-        If Mid(UCase(NF), 1, 5) <> "HTTP:" Then
+        ' Only names starting with "HTTP:" or "HTTPS:" skip the existence check. Any other name is
+        ' checked as a local file.
+        If Mid(UCase(NF), 1, 5) <> "HTTP:" And Mid(UCase(NF), 1, 6) <> "HTTPS:" Then
             If ClsB_Base.IO.IOExist(NF) = False Then
                 Messaggio(NF & " : " & ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.L_Base) & vbCrLf & ClsB_Base.Global.Traduci(WMsgFileNotFound, ClsB_Base.Global.GlobalLanguage.L_Base))
                 Exit Sub
