@@ -117,11 +117,10 @@ Partial Public Class FatturaClienti
                         TipoDocumento = Mid(UCase(TipoRiga), 2, 2)
                         Dim TTipoFat As TipoFatture = Gea.GetTipoFat(TipoDocumento)
                         ' An unknown type stops the whole import, not just this line. Invoices
-                        ' saved before this point stay saved, and the function returns the 0 set
-                        ' above because the count is returned only at the end.
+                        ' saved before this point stay saved and are counted in the result.
                         If TTipoFat.Exist = False Then
                             Messaggio("Il tipo documento " + TipoDocumento + " non esiste" + vbNewLine + "Il processo è stato interrotto", "", True, False, False)
-                            Exit Function
+                            Return n_Registrazioni
                         End If
                     End If
 
