@@ -2,9 +2,9 @@ Partial Public Class DDTClienti
     Inherits Documenti
 
     ''' <summary>
-    ''' Returns the number of notes saved successfully. A missing file, an unknown causale or a "No"
-    ''' at either confirmation returns 0 through Exit Function, even when earlier notes are already
-    ''' saved.
+    ''' Returns the number of notes saved successfully. A missing file or a "No" at either
+    ''' confirmation returns 0 through Exit Function, even when earlier notes are already saved; an
+    ''' unknown causale returns the notes saved before it.
     ''' </summary>
     Public Function ImportaDaCSV(ByVal FileCSV As String, Optional ByVal LabelCounter As Object = Nothing) As Integer
         If Not ClsB_Base.IO.IOExist(FileCSV) Then Exit Function
@@ -44,7 +44,7 @@ Partial Public Class DDTClienti
                         Dim C As CausaleMagazzino = Gea.GetCausaleMagazzino(CausaleTesta)
                         If Not C.Exist Then
                             ClsB_Base.Messaggio("La causale " & CausaleTesta & " non esiste" & vbCrLf & "Il processo è stato interrotto")
-                            Exit Function
+                            Return j
                         End If
                     End If
                     Dim DataDoc As Date = ClsB_Base.Conv(ClsB_Base.CampoMemoRigaColonna(Testata, 1, 2, ";"), VariantType.Date)
