@@ -15,4 +15,15 @@ Public Class CustomerOrderMendTests
         Assert.Equal(0L, Convert.ToInt64(TestDb.Scalar("SELECT TO_NUMERO_ES FROM OR_TESTATA WHERE TO_NUMERO = 2")))
     End Sub
 
+    <Fact>
+    Public Sub PaymentTerm_WithAnEmptyMiddleSlot_LastInstalmentKeepsItsDate()
+        ' 30 and 60 days, the second slot left at 0
+        Dim P As New Pagamento
+        P.GGScad(1) = 30 : P.GGScad(2) = 0 : P.GGScad(3) = 60
+        Dim S As Collection = P.CalcolaScadenze(100, New Date(2024, 1, 15))
+        Assert.Equal(2, S.Count)
+        Assert.Equal(New Date(2024, 2, 15), CType(S(1), Scadenze).DataScad)
+        Assert.Equal(New Date(2024, 3, 15), CType(S(2), Scadenze).DataScad)
+    End Sub
+
 End Class
