@@ -26,4 +26,12 @@ Public Class CustomerOrderMendTests
         Assert.Equal(New Date(2024, 3, 15), CType(S(2), Scadenze).DataScad)
     End Sub
 
+    <Fact>
+    Public Sub User_AdministratorDelete_IsRefusedAndReportedAsAnError()
+        ' USER01's delete: a result of 0 closes the window as if the user were gone
+        TestDb.Scalar("INSERT INTO AN_UTENTE (AN_OPER, AN_ADMIN) VALUES ('ADMIN', 1), ('ROSSI', 0)")
+        Assert.NotEqual(0, New Permessi("ADMIN").Elimina("ADMIN"))
+        Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM AN_UTENTE WHERE AN_OPER = 'ADMIN'")))
+    End Sub
+
 End Class
