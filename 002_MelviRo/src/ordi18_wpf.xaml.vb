@@ -460,7 +460,7 @@ Partial Public Class OrdersListWindow
                     Dim STRLOG As String
                     STRLOG = "Ordine # " & DOC.Numero & " di " & DOC.DatiAnagSped.RagSoc & " (Cod." & DOC.CliForFat & "). "
 
-                    ' Only results -1 to -4 are logged. Any other value adds no log line.
+                    ' Only results -1 to -5 are logged. Any other value adds no log line.
                     Dim Esito As Integer = DOC.ConfermaOrdine()
 
                     Select Case Esito
@@ -476,6 +476,9 @@ Partial Public Class OrdersListWindow
                         Case -4
                             ReDim Preserve Log(UBound(Log) + 1)
                             Log(UBound(Log)) = STRLOG & "Ordine già importato."
+                        Case -5
+                            ReDim Preserve Log(UBound(Log) + 1)
+                            Log(UBound(Log)) = STRLOG & "Ordine inserito, richiesta web non confermata."
                     End Select
 
                 Next
