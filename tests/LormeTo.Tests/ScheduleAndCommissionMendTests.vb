@@ -20,4 +20,13 @@ Public Class ScheduleAndCommissionMendTests
         Assert.Equal(80.0, Convert.ToDouble(TestDb.Scalar("SELECT PREZZO FROM NO_LISTINO WHERE RENTOBJ = @p0", O.Codice)))
     End Sub
 
+    <Fact>
+    Public Sub Instalment_UnpaidPastDueNotPresented_IsListedAsOverdue()
+        TestDb.Scalar("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_NUMDOC, SC_IMPORTO, SC_PAGATO, SC_PRESENTATO) VALUES ('0', 'C1', '2024-06-30', 5, 610, 0, 0)")
+        Dim R As New DBReader(Nothing, Nothing, "SELECT " & New Scadenzario().Get_QS_SCADUTA() & " FROM SC_SCADENZIARIO WHERE SC_NUMDOC = 5")
+        Assert.True(R.Read())
+        Assert.True(Conv(R.FieldValue("W_SCADUTA"), VariantType.Boolean))
+        R.Close()
+    End Sub
+
 End Class
