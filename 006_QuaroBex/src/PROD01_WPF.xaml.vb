@@ -262,7 +262,8 @@ Public Class ProductionPlanWindow
 
 
         Catch ex As Exception
-
+            Me.Opacity = 1
+            Wpf_MessageBox(ex.Message)
         End Try
 
     End Sub
@@ -418,6 +419,10 @@ Public Class ProductionPlanWindow
             ' Any positive result from Salva is treated as a failed save.
             If Err > 0 Then
                 Return False
+            End If
+            If IsInsert Then
+                KeyID = ClsObj.Numero
+                IsInsert = False
             End If
         End If
 
