@@ -183,6 +183,8 @@ Public Class ProcessingWindow
 
 
         Catch ex As Exception
+            Me.Opacity = 1
+            Wpf_MessageBox(ex.Message, Me.Title, System.Windows.Forms.MessageBoxButtons.OK, MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1)
         End Try
 
     End Sub
@@ -209,8 +211,14 @@ Public Class ProcessingWindow
 
         If Direction = GlobalIOMode.Display Or Me.IsInsert Then
             ' Rebuilt from the key before saving in insert mode, so Exist below reflects the key
-            ' just typed. When editing, the object loaded on display is kept.
+            ' just typed. When editing, the object loaded on display is kept. The rows entered in
+            ' the list are carried over to the rebuilt object.
+            Dim RigheInserite = If(Direction <> GlobalIOMode.Display AndAlso ClsObj IsNot Nothing, ClsObj.Lavorazioni_Righe, Nothing)
             ClsObj = New Lavorazioni(Macchina, CodArt, DataMov, True, Nothing, Nothing, False, UC_ListWiewRighe)
+            If RigheInserite IsNot Nothing Then
+                ClsObj.Lavorazioni_Righe = RigheInserite
+                ClsObj.RefreshListView_Righe(True)
+            End If
         End If
 
 
