@@ -135,6 +135,8 @@ Public Class DeliveryNoteWindow
             If Aggiornato = True Then ClsObj.Imballi_Righe = ClsObj.Load_WpfListView_RowManagement(ClsB_Base.Global.GlobalManagementFunction.ValidateEQuit, Riga, ClsObj.Imballi_Righe, ClsObj.Imballi_Riga_Current)
             ClsObj.RefreshListView_Righe()
         Catch ex As Exception
+            Opacity = 1
+            Messaggio(ex.Message)
 
         End Try
     End Sub
@@ -300,7 +302,7 @@ Public Class DeliveryNoteWindow
         ClsEtic.NumDoc_Es = ClsObj.NumDoc
         ClsEtic.DataDoc = ClsObj.NumDoc.Data
         ' The SSCC on the label is this record's key.
-        ClsEtic.SSCC = KeyID
+        ClsEtic.SSCC = ClsObj.SSCC
 
         For Each Riga As LormeTo.Imballi_Riga In ClsObj.Imballi_Righe
             Dim DocRiga As New LormeTo.Documenti_Riga
