@@ -162,6 +162,8 @@ Public Class DistintaBaseWindow
 
         Catch ex As Exception
 
+            Opacity = 1
+            ClsB_Base.Global.Messaggio(ex.Message)
             Exit Sub
 
         End Try
