@@ -19,4 +19,20 @@ Public Class ProductionMendTests
         Assert.Equal(5.0, Convert.ToDouble(TestDb.Scalar("SELECT SUM(OC_QTA) FROM FC_COMMESSE WHERE OC_ART = 'C1' AND OC_RIFER LIKE 'Non presente a magazzino%'")))
     End Sub
 
+    <Fact>
+    Public Sub StockAllocation_LoweredOnItsRecord_LowersTheLaunchedQuantityOfTheOrderLine()
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ')")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_CLIFAT, TO_DATAORD) VALUES (201, 'OR', 'C0001', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA) VALUES (201, 1, 'P1', 10)")
+        Dim K As New Scorte_Chiave With {.NumInt = 900, .CodArt = "P1", .Var = "", .CliFor = "C0001", .NumIntCli = 201}
+        Dim S As New Scorte(K)
+        S.Qta = Gea.GEAQTA_SetQta(S.Qta, 3, "3")
+        Assert.Equal(0, S.Salva(True))
+        ' The record changed from 3 to 1: the order line now has 1 launched, not 3.
+        S = New Scorte(K)
+        S.Qta = Gea.GEAQTA_SetQta(S.Qta, 1, "1")
+        Assert.Equal(0, S.Salva(True))
+        Assert.Equal(1.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
+    End Sub
+
 End Class
