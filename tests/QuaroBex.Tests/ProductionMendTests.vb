@@ -35,4 +35,34 @@ Public Class ProductionMendTests
         Assert.Equal(1.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 201")))
     End Sub
 
+    <Fact>
+    Public Sub Plan_ComponentThatWouldFallBelowItsMinimumStock_IsProposedToBuy()
+        ' 10 legs in stock, 5 to be kept; two tables take 8, so 3 are to buy.
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1, MA_FORN, MA_GIACMIN) VALUES ('P1', 'Tavolo', 'PZ', '', 0), ('C1', 'Gamba', 'PZ', 'F01', 5)")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        TestDb.Scalar("INSERT INTO MM_MOV (MM_NUMERO, MM_PROGR, MM_CAUSALE, MM_DATAMOV, MM_MAGAZ, MM_CODART, MM_QTACAR) VALUES (1, 1, 'CA', '2025-01-10', 'MAG01', 'C1', 10)")
+        Dim PP As New PianoProduzione
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(OrderRow(101, 2))
+        PP.Simula_Esegui("", False)
+        Dim Buy As Single = 0
+        For Each R As PianiProduzione_Simula_RigaDaOrdinare In PP.PianiProduzione_Simula_RigheDaOrdinare
+            If R.Art = "C1" Then Buy += R.QtaDaAcq.Qta
+        Next
+        Assert.Equal(3.0F, Buy)
+    End Sub
+
+    Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
+        Dim R As New PianiProduzione_Simula_RigaOrdCli
+        R.Art = "P1"
+        R.Var = ""
+        R.QtaDaProdurre.Qta = Qta
+        R.QtaDaProdurre.Qta_TC = CStr(Qta)
+        R.QtaDaProdurre.UnMis = "PZ"
+        R.QtaGiaInLav.Qta_TC = "0"
+        R.RifOrd = RifOrd
+        R.DataScad = New Date(2025, 6, 30)
+        Return R
+    End Function
+
 End Class
