@@ -52,6 +52,20 @@ Public Class ProductionMendTests
         Assert.Equal(3.0F, Buy)
     End Sub
 
+    <Fact>
+    Public Sub Reorder_ForAllWarehouses_CountsWhatIsOnOrderInEachOfThem()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_MAGAZ) VALUES (401, 'OF', 'MAG02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA, DO_QTA_UNMIS1, DO_DATAPCONS) VALUES (401, 1, 'C1', 4, 4, '2025-06-01')")
+        Dim Need As New GEA_Quantita
+        Need.Qta = 6
+        Need.Qta_TC = "6"
+        ' Nothing in stock, 4 on order in the second warehouse: 2 to buy.
+        Dim PP As New PianoProduzione
+        Assert.Equal(2.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
