@@ -66,6 +66,20 @@ Public Class ProductionMendTests
         Assert.Equal(2.0F, PP.Simula_CalcolaQtaDaOrdinare_VerificaDispo("C1", "", Need, "", False).QtaDaAcq.Qta)
     End Sub
 
+    <Fact>
+    Public Sub Plan_ExportedToXml_CarriesTheRowsOfTheChosenPlan()
+        TestDb.Scalar("INSERT INTO MM_PPROD_T (TM_NUMERO, TM_DATA, TM_DESCRI) VALUES (1, '2025-05-05', 'Piano maggio'), (2, '2025-05-06', 'Piano giugno')")
+        TestDb.Scalar("INSERT INTO MM_PPROD_D (MM_NUMERO, MM_PROGR, MM_CODART, MM_UNMIS, MM_QTA) VALUES (1, 1, 'P1', 'PZ', 2), (2, 1, 'P2', 'PZ', 3)")
+        Dim Xml As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "quarobex_piano.xml")
+        Assert.Equal(1, New PianoProduzione().EsportaXML(Xml, "WHERE TM_NUMERO = 1"))
+        Dim DS As New System.Data.DataSet
+        DS.ReadXml(Xml)
+        Dim Righe As System.Data.DataTable = DS.Tables("MM_PPROD_D")
+        Assert.Equal(1, Righe.Rows.Count)
+        Assert.Equal("P1", Righe.Rows(0)("MM_CODART"))
+        Assert.NotNull(Righe.ParentRelations("R_MM_PPROD_D"))
+    End Sub
+
     Private Function OrderRow(ByVal RifOrd As Long, ByVal Qta As Single) As PianiProduzione_Simula_RigaOrdCli
         Dim R As New PianiProduzione_Simula_RigaOrdCli
         R.Art = "P1"
