@@ -484,7 +484,7 @@ Public Class DeliveryNoteWindow
         AnagEtich.NumDoc_Es = ClsObj.NumDoc
         AnagEtich.DataDoc = ClsObj.NumDoc.Data
 
-        AnagEtich.SSCC = KeyID
+        AnagEtich.SSCC = ClsObj.SSCC
 
         ' ARRICCHISCO CON I DATI DEL PRODOTTO
         Dim i As LormeTo.Imballi_Riga
