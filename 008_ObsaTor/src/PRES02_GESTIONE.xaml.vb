@@ -157,6 +157,8 @@ Partial Public Class PresenzeWindow
             ClsObj.RefreshListView_Cartellino(True, False)
 
         Catch ex As Exception
+            Me.Opacity = 1
+            GlobalF35.Wpf_MessageBox(ex.Message, Title, System.Windows.Forms.MessageBoxButtons.OK, Windows.MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
     End Sub
 
@@ -219,6 +221,8 @@ Partial Public Class PresenzeWindow
             ClsObj.RefreshListView_TempiLav(True, False)
 
         Catch ex As Exception
+            Me.Opacity = 1
+            GlobalF35.Wpf_MessageBox(ex.Message, Title, System.Windows.Forms.MessageBoxButtons.OK, Windows.MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
     End Sub
 
@@ -281,6 +285,8 @@ Partial Public Class PresenzeWindow
             ClsObj.RefreshListView_Assenze(True, False)
 
         Catch ex As Exception
+            Me.Opacity = 1
+            GlobalF35.Wpf_MessageBox(ex.Message, Title, System.Windows.Forms.MessageBoxButtons.OK, Windows.MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
     End Sub
 
@@ -343,6 +349,8 @@ Partial Public Class PresenzeWindow
             ClsObj.RefreshListView_Compens(True, False)
 
         Catch ex As Exception
+            Me.Opacity = 1
+            GlobalF35.Wpf_MessageBox(ex.Message, Title, System.Windows.Forms.MessageBoxButtons.OK, Windows.MessageBoxImage.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
     End Sub
 
