@@ -1,0 +1,20 @@
+''' <summary>
+''' Cases for the attendance mends of issue 31, through the month card, on the MariaDB test database.
+''' </summary>
+<Collection("db")>
+Public Class AttendanceMendTests
+
+    <Fact>
+    Public Sub Month_LeaveDaysDividedByTheMinutesOfThatMonth()
+        NewDatabase()
+        AddEmployee("A1", "0001234")
+        ' Half time through 2020 only: 240 minutes a day in March 2020, 480 today.
+        Exec("UPDATE CA_ANAG SET AN_PARTTIME1 = 0.5, AN_PARTTIME1_DAL = '2020-01-01', AN_PARTTIME1_AL = '2020-12-31' WHERE AN_COD = 'A1'")
+        Exec("INSERT INTO ST_GIOASS (GI_CODDIP, GI_ANNO, GI_MESE, GI_ASSENZA, GI_MMASS) VALUES ('A1', 2020, 3, 'FE', 960)")
+
+        Dim M As New PresenzeMese("A1", 2020, 3)
+
+        Assert.Equal(4.0F, M.GGFerieFatteNellAnno)
+    End Sub
+
+End Class
