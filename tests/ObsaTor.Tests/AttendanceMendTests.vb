@@ -17,4 +17,18 @@ Public Class AttendanceMendTests
         Assert.Equal(4.0F, M.GGFerieFatteNellAnno)
     End Sub
 
+    <Fact>
+    Public Sub Month_OtherAbsencesReadOnePerLine()
+        NewDatabase()
+        AddEmployee("A1", "0001234")
+        Exec("INSERT INTO ST_GIORNATE (GI_CODDIP, GI_ANNO, GI_MESE) VALUES ('A1', 2020, 3)")
+        Exec("INSERT INTO ST_GIOASS (GI_CODDIP, GI_ANNO, GI_MESE, GI_ASSENZA, GI_MMASS) VALUES ('A1', 2020, 3, 'XA', 60)")
+        Exec("INSERT INTO ST_GIOASS (GI_CODDIP, GI_ANNO, GI_MESE, GI_ASSENZA, GI_MMASS) VALUES ('A1', 2020, 3, 'XB', 30)")
+
+        Dim M As New PresenzeMese("A1", 2020, 3)
+
+        Assert.Equal(2, ClsB_Base.Global.NRigheCampoMemo(M.ALTRE_ASSENZE))
+        Assert.Equal("XB", Trim(ClsB_Base.Global.CampoMemoRigaColonna(M.ALTRE_ASSENZE, 2, 1, ";")))
+    End Sub
+
 End Class
