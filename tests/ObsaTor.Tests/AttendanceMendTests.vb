@@ -31,4 +31,18 @@ Public Class AttendanceMendTests
         Assert.Equal("XB", Trim(ClsB_Base.Global.CampoMemoRigaColonna(M.ALTRE_ASSENZE, 2, 1, ";")))
     End Sub
 
+    <Fact>
+    Public Sub PayrollExport_FileNotWrittenIsReported()
+        NewDatabase()
+        AddEmployee("A1", "0001234")
+        Exec("INSERT INTO ST_GIORNATE (GI_CODDIP, GI_ANNO, GI_MESE) VALUES ('A1', 2020, 3)")
+        ' The name chosen is a folder, so no file can be written there.
+        Dim Cartella As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "paghe_" & Guid.NewGuid.ToString("N"))
+        System.IO.Directory.CreateDirectory(Cartella)
+
+        Dim Esito As String = New PresenzeMese("", 0, 0).EsportaSWPaghe(Cartella, "STD", 2020, 3)
+
+        Assert.NotEqual("", Esito)
+    End Sub
+
 End Class
