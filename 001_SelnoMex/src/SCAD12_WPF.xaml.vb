@@ -872,7 +872,7 @@ Public Class PaymentDeadlinesWindow
                 Dim CasOKSingolo As Boolean = True
                 Dim NumRiga As Integer = 0
 
-                For Each DRV In UC_ListWiew.ListView1.SelectedItems
+                For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                     Try
 
