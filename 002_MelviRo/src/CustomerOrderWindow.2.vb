@@ -231,7 +231,7 @@ Partial Public Class CustomerOrderWindow
                 Dim mvProdotto As System.Data.DataRowView = UC_ListWiewRighe.ListView1.SelectedItem
                 ' The selection is read before the confirmation and may hold the same code more
                 ' than once. Errors while reading are swallowed, so the list can be partial.
-                For Each mvProdotto In UC_ListWiewRighe.ListView1.SelectedItems
+                For Each mvProdotto In UC_ListWiewRighe.ListView1.SelectedItems.Cast(Of Object)().ToList()
                     DoEvents()
                     Dim TmpCodArt As String = Conv(mvProdotto("DO_ART"), VariantType.String, "")
                     TmpListArticoli.Add(TmpCodArt)
