@@ -234,7 +234,7 @@ Partial Public Class MaintenanceFeesWindow
             SRIS &= Traduci("Si vuole procedere ?") & Chr(13) & Chr(10)
             If Wpf_MessageBox(SRIS, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question) = Forms.DialogResult.Yes Then
                 Me.Cursor = Cursors.Wait
-                For Each DRV As DataRowView In Me.UC_ListWiew.ListView1.SelectedItems
+                For Each DRV As DataRowView In Me.UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                     DoEvents()
                     Dim PK As New Assistenza_Chiave
                     PK = GetPKAssistenza(DRV)
@@ -459,7 +459,7 @@ Partial Public Class MaintenanceFeesWindow
         SRIS &= Traduci("Ad esse sarà applicato un ricarico del") & " " & Conv(TxtRicarico.Text, VariantType.String) & "%" & Chr(13) & Chr(10)
         SRIS &= Traduci("Si vuole procedere ?") & Chr(13) & Chr(10)
         If Wpf_MessageBox(SRIS, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question) = Forms.DialogResult.Yes Then
-            For Each DRV As DataRowView In Me.UC_ListWiew.ListView1.SelectedItems
+            For Each DRV As DataRowView In Me.UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 DoEvents()
                 Dim PRE As Double = 0
                 Dim SC1 As Single = 0
