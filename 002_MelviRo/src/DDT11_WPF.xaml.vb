@@ -567,7 +567,7 @@ Partial Public Class DdtListWindow
 
             Me.Cursor = Cursors.Wait
 
-            For Each DRV In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 ' DoEvents lets the progress label repaint between documents.
                 Call Form.DoEvents()
 
