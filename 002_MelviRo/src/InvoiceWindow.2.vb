@@ -362,7 +362,7 @@ Partial Public Class InvoiceWindow
                 Try
                     Dim MyRow As System.Data.DataRowView = DirectCast(UC_ListWiewRighe.ListView1.SelectedItem, System.Data.DataRowView)
 
-                    For Each it As System.Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems
+                    For Each it As System.Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems.Cast(Of Object)().ToList()
                         MyRow = it
                         ClsB_Base.Form.DoEvents()
 
