@@ -660,7 +660,7 @@ Partial Public Class OrderListWindow
 
         Me . Cursor = Cursors . Wait
 
-        For Each drv In UC_ListWiew.ListView1.SelectedItems
+        For Each drv In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
           Form . DoEvents ( )
 
