@@ -430,7 +430,7 @@ Partial Public Class DdtDocumentWindow
             Try
                 ' Article codes are collected before confirmation and may repeat when several
                 ' selected rows share a code.
-                For Each Item As System.Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems
+                For Each Item As System.Data.DataRowView In UC_ListWiewRighe.ListView1.SelectedItems.Cast(Of Object)().ToList()
                     ' Lets the window process pending messages while the selection is read.
                     ClsB_Base.Form.DoEvents()
                     Dim RowCodArt As String = ClsB_Base.Global.Conv(Item.Item("DB_ART"), VariantType.String, "")
