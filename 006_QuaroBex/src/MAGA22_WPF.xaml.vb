@@ -102,7 +102,7 @@ Partial Public Class PurchaseLotWindow2
             If CLS.GlobalF35.Wpf_MessageBox(Msg, Header:=Me.Title) = System.Windows.Forms.DialogResult.Yes Then
                 Me.Cursor = Cursors.Wait
 
-                For Each DRV In UC_ListWiew.ListView1.SelectedItems
+                For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                     ClsB_Base.Form.DoEvents()
                     PK_Lotto = New LottiAcquisto_Chiave
                     PK_Lotto = GetPKLotto(DRV)
