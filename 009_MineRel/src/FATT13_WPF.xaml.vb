@@ -259,7 +259,7 @@ Partial Public Class StoricoProvvigioniWindow
         Try
             Cursor = Cursors.Wait
 
-            For Each DRV In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 Call Form.DoEvents()
 
                 Dim Numero2 As Long = [Global].Conv(DRV!TF_NUMERO, VariantType.Long, "")
