@@ -388,7 +388,7 @@ Public Class VehicleListWindow
 
                 Me.Cursor = Cursors.Wait
 
-                For Each RigaDRV As System.Data.DataRowView In UC_ListWiew.ListView1.SelectedItems
+                For Each RigaDRV As System.Data.DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                     DoEvents()
 
