@@ -275,7 +275,7 @@ Partial Public Class SalesInvoiceListWindow
         Try
             Me.Cursor = Input.Cursors.Wait
 
-            For Each MyRv In Me.UC_ListWiew.ListView1.SelectedItems
+            For Each MyRv In Me.UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                 Form.DoEvents()
 
