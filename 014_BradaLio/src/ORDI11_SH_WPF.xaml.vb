@@ -227,7 +227,7 @@ Public Class OrderListWindow
 
             Me.Cursor = System.Windows.Input.Cursors.Wait()
 
-            For Each Vis As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each Vis As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                 ' Lets the window repaint and update the progress label during the loop.
                 Form.DoEvents()
