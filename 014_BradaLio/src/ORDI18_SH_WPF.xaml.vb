@@ -256,7 +256,7 @@ Partial Public Class OrderRequestListWindow
         Dim numero As String = ""
         Try
             Me.Cursor = Cursors.Wait
-            For Each DataRowView2 As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each DataRowView2 As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 ' Lets the window repaint and show the progress label while the loop runs.
                 Form.DoEvents()
 
