@@ -584,7 +584,7 @@ Public Class StockValuationWindow
 
             Dim ContaMovAggCosto As Long = 0
 
-            For Each RowView As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each RowView As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                 DoEvents()
 
