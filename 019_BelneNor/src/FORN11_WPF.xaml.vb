@@ -650,7 +650,7 @@ Class PurchaseInvoiceListWindow
             Dim DRV As DataRowView
             ' Documents are saved one at a time. A failure stops the loop there, leaving earlier
             ' documents already saved and later ones untouched.
-            For Each DRV In UC_ListWiew.ListView1.SelectedItems
+            For Each DRV In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
 
                 Form.DoEvents()
 
