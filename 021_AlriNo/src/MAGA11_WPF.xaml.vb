@@ -342,7 +342,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
         Me.Cursor = Cursors.Wait
 
         Dim Collec As New Collection
-        For Each DRV As System.Data.DataRowView In UC_ListWiew.ListView1.SelectedItems
+        For Each DRV As System.Data.DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
             DoEvents()
 
             Dim COD = ""
