@@ -85,7 +85,7 @@ Partial Public Class UserManagementWindow
         Msg3 &= Traduci("Si vuole procedere ?") & vbCrLf
 
         If Wpf_MessageBox(Msg3, Title, System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.MessageBoxImage.Question) = System.Windows.Forms.DialogResult.Yes Then
-            For Each ROWV0 As DataRowView In UC_ListWiew.ListView1.SelectedItems
+            For Each ROWV0 As DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
                 DoEvents()
                 Dim UserName0 As String = Conv(ROWV0.Item("AN_OPER"), VariantType.String, "")
                 If UserName0 <> "" Then
