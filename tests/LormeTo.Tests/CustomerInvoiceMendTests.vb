@@ -39,4 +39,15 @@ Public Class CustomerInvoiceMendTests
         Assert.Equal("MARIO", CType(F.FattureCliente_Righe(1), FattureCliente_Riga).Dipendente)
     End Sub
 
+    <Fact>
+    Public Sub OrderPrintOnTheFly_WithoutCustomerRecord_Prints()
+        ' The customer record is optional: without it the order prints for the placeholder "_____"
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_ordine_alvolo.pdf")
+        If System.IO.File.Exists(Pdf) Then System.IO.File.Delete(Pdf)
+        Dim O As New OrdineClienti
+        O.SetPrinterOffice(New PrinterDoc With {.ViewFile = False, .FileName_PDF = Pdf}, False, Pdf)
+        O.StampaPDF_OnTheFly()
+        Assert.True(System.IO.File.Exists(Pdf))
+    End Sub
+
 End Class
