@@ -478,6 +478,7 @@ Public Class Budget
                 ' taxable amount only.
                 Dim QSSE As String = "SELECT * FROM OR_TESTATA " & QSWHR
                 Dim RRSE As DBReader = New DBReader(Nothing, Nothing, QSSE, False, Nothing, True)
+                Try
                 Do While RRSE.Read
 
                     Dim RowX As DataRow = ListView1.table.NewRow
@@ -503,7 +504,9 @@ Public Class Budget
                     ListView1.table.Rows.Add(RowX)
 
                 Loop
-                RRSE.Close()
+                Finally
+                    RRSE.Close()
+                End Try
                 RRSE = Nothing
             End If
 
@@ -528,7 +531,7 @@ Public Class Budget
         Try
 
             'FATTURE
-            Dim QS_FA As String = "SELECT sum(TF_IMPONLIRE) as TOTRICAVOEURO, sum(TF_IMPONVAL * TA_CAMBIO)" & " as TOTRICAVO" & " FROM FA_TFAT"
+            Dim QS_FA As String = "SELECT TF_IMPONLIRE as TOTRICAVOEURO, (TF_IMPONVAL * TA_CAMBIO)" & " as TOTRICAVO" & " FROM FA_TFAT"
             QS_FA = QS_FA & " INNER JOIN TA_VALUTA ON FA_TFAT.TF_VALUTA = TA_VALUTA.TA_COD"
 
             Dim QSWHR As String = ""
@@ -554,10 +557,9 @@ Public Class Budget
             'LOOP FATTURE
             Dim RR_Att_Off As DBReader = New DBReader(Nothing, Nothing, QS_Att_Off, False, Nothing, True)
             Do While RR_Att_Off.Read
-                ' The choice is made once on the summed totals, not per invoice. If any invoice
-                ' has TF_IMPONLIRE, only that sum counts. For example, invoices of 100
-                ' (TF_IMPONLIRE 100) and 50 (TF_IMPONLIRE 0, rate 1) give 100, not 150. The
-                ' converted sum is used only when all TF_IMPONLIRE add up to 0.
+                ' The choice is made per invoice. An invoice with TF_IMPONLIRE counts that amount,
+                ' one without it counts TF_IMPONVAL * TA_CAMBIO. For example, invoices of 100
+                ' (TF_IMPONLIRE 100) and 50 (TF_IMPONLIRE 0, rate 1) give 150.
                 If Conv(RR_Att_Off.FieldValue("TOTRICAVOEURO"), VariantType.Double) <> 0 Then
                     Risultato += Conv(RR_Att_Off.FieldValue("TOTRICAVOEURO"), VariantType.Double)
                 Else
@@ -605,6 +607,7 @@ Public Class Budget
 
 
         Catch Generic As Exception
+            Messaggio(Generic.Message)
         End Try
 
         Return Risultato
@@ -625,7 +628,7 @@ Public Class Budget
             Dim FF As String = "FF_TFAT"
             FF = DBCreaJoin(FF, "TA_VALUTA", "FF_TFAT.TF_VALUTA = TA_VALUTA.TA_COD")
             FF = DBCreaJoin(FF, "TA_TIPOFATTURA", "FF_TFAT.TF_TIPO = TA_TIPOFATTURA.TA_COD")
-            Dim QS_FF As String = "SELECT sum(TF_IMPONLIRE) as TOTCOSTOEURO, sum(TF_IMPONVAL * TA_CAMBIO)" & " as TOTCOSTO" & " FROM " & FF
+            Dim QS_FF As String = "SELECT TF_IMPONLIRE as TOTCOSTOEURO, (TF_IMPONVAL * TA_CAMBIO)" & " as TOTCOSTO" & " FROM " & FF
 
             Dim QSWHR As String = ""
 
@@ -654,8 +657,8 @@ Public Class Budget
             'LOOP DOCUMENTI COSTO
             Dim RR_Att_Off As DBReader = New DBReader(Nothing, Nothing, QS_Att_Off, False, Nothing, True)
             Do While RR_Att_Off.Read
-                ' The same rule applies as for revenue: a nonzero sum of TF_IMPONLIRE wins over
-                ' the converted TF_IMPONVAL * TA_CAMBIO sum for the whole range.
+                ' The same rule applies as for revenue: per invoice, a nonzero TF_IMPONLIRE wins
+                ' over the converted TF_IMPONVAL * TA_CAMBIO.
                 If Conv(RR_Att_Off.FieldValue("TOTCOSTOEURO"), VariantType.Double) <> 0 Then
                     Risultato += Conv(RR_Att_Off.FieldValue("TOTCOSTOEURO"), VariantType.Double)
                 Else
@@ -726,13 +729,14 @@ Public Class Budget
                 RRSE = Nothing
                 ' With a grid passed, the returned total is replaced by this per-row sum. Each
                 ' invoice uses TF_IMPONLIRE when positive, the taxable amount itself when in euro,
-                ' and ConvertiValutaEuro otherwise. Without a grid, the aggregate from the first
+                ' and ConvertiValutaEuro otherwise. Without a grid, the total from the first
                 ' query is returned instead, so the two paths can give different totals.
                 Risultato = RisultatoEuro
 
             End If
 
         Catch Generic As Exception
+            Messaggio(Generic.Message)
         End Try
 
         Return Risultato
