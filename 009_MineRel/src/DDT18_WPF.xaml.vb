@@ -129,6 +129,7 @@ Partial Public Class ShipmentReceiptsWindow
             GestioneRecord(IDRecord, False, TipoOrdine)
 
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
 
     End Sub
@@ -145,6 +146,7 @@ Partial Public Class ShipmentReceiptsWindow
     Public Function ComponiSELEZ(Optional ByVal RAGGRUPPA As Boolean = False) As String
 
         ComponiSELEZ = "WHERE 0 = 0"
+        Tipo_Estrazione = ""
 
         If ComboTipoTrasporto.Text = "ACQUISTI" Then
             ComponiSELEZ = ComponiSELEZ & " AND TI_TIPO = " & CSQL(GEA_TipoListino.Acquisti, ConvSQL.Intero, False)
@@ -162,9 +164,10 @@ Partial Public Class ShipmentReceiptsWindow
         If CheckIgnoraFiltroDate.IsChecked = False Then
             ComponiSELEZ = ComponiSELEZ & " AND TI_DATACONS BETWEEN " & CSQL(Conv(DateTimeDaDataDoc.DateValue, VariantType.Date), ConvSQL.Data, False)
             ComponiSELEZ = ComponiSELEZ & " AND " & CSQL(Conv(DateTimeADataDoc.DateValue, VariantType.Date), ConvSQL.Data, False)
+            Dim DescrStato As String = Tipo_Estrazione
             Tipo_Estrazione = ""
             Tipo_Estrazione = Tipo_Estrazione + "dal " + Conv(DateTimeDaDataDoc.DateValue, VariantType.String)
-            Tipo_Estrazione = Tipo_Estrazione + " al " + Conv(DateTimeADataDoc.DateValue, VariantType.String)
+            Tipo_Estrazione = Tipo_Estrazione + " al " + Conv(DateTimeADataDoc.DateValue, VariantType.String) + DescrStato
         End If
 
         Dim CodCliente As String = LinkTable_CliForFatt.TxtCod.Text
