@@ -164,6 +164,8 @@ Partial Public Class InvoiceRowWindow
     End Sub
 
     Private Sub ComboVariante_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboVariante.SelectionChanged
+        ' Selection changes raised while the row is being loaded do not read the price list.
+        If PrezzoModificato_EventEnabled = False Then Exit Sub
         Dim Str As String = ""
         ' SelectedValue can be Nothing when no variant is chosen. The exception is swallowed and
         ' Str stays empty.
