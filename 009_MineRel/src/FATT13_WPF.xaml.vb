@@ -121,6 +121,7 @@ Partial Public Class StoricoProvvigioniWindow
 
             GestioneRecord(Numero, False)
         Catch ex As Exception
+            Call [Global].Messaggio([Global].Traduci("Operazione fallita", [Global].GlobalLanguage.Corrente, True, True, False) + " : " + ex.Message, "", True, False, False)
         End Try
     End Sub
     Public Sub GestioneRecord(Numero As Long, IsInsert As Boolean)
@@ -285,6 +286,8 @@ Partial Public Class StoricoProvvigioniWindow
 
             Cursor = Nothing
         Catch ex As Exception
+            Call [Global].LabelEstr_SetText(UC_MenuBar.LabelEstr, "", True)
+            Cursor = Nothing
             Call [Global].Messaggio([Global].Traduci("Operazione fallita", [Global].GlobalLanguage.Corrente, True, True, False) + " : " + TmpNome, "", True, False, False)
         End Try
 
