@@ -84,6 +84,11 @@ Class DocumentManagerWindow
     Sub MostraDoc()
         Dim DRV As System.Data.DataRowView
 
+        If UC_ListWiew.ListView1.SelectedIndex < 0 Then
+            [Global].Messaggio("Selezionare la riga da gestire",, True)
+            Exit Sub
+        End If
+
         DRV = UC_ListWiew.ListView1.SelectedItem
         Dim LottoKey As GED_Documenti_Chiave = GetPKLotto(DRV)
 
