@@ -126,7 +126,7 @@ Public Class CashFlowWindow
 
         Dim DDDoc As Date = Conv(DateTimeDaDataFat.DateValue, VariantType.Date, "")
         Dim DADoc As Date = Conv(DateTimeADataFat.DateValue, VariantType.Date, "")
-        If DDAttuale.Year > 2000 Or DAAttuale.Year < 2100 Then
+        If DDDoc.Year > 2000 Or DADoc.Year < 2100 Then
             ComponiSELEZ = ComponiSELEZ & " AND SC_DATADOC BETWEEN " & DBFunct.CSQL(DDDoc, ConvSQL.Data, False) & " AND " & DBFunct.CSQL(DADoc, ConvSQL.Data, False)
         End If
 
