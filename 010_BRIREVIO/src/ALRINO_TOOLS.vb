@@ -16,6 +16,7 @@ Module ALRINO_TOOLS
   ''' is True, it also writes one XML file per table with its rows.
   ''' </summary>
   Public Sub UDB_Export(Optional ByVal AncheDati As Boolean = False, Optional ByVal Label As Object = Nothing, Optional ByVal ConnectionString As String = "")
+    Dim cn1 As System.Data.OleDb.OleDbConnection = Nothing
     Try
       If ConnectionString = "" Then ConnectionString = FindBasicConnectionString()
       ' The string is converted with True for the export. The basic string is set again with False
@@ -23,7 +24,7 @@ Module ALRINO_TOOLS
       ConnectionString = ConvConnString(ConnectionString, True)
       SetTIPODB(ConnectionString)
       '
-      Dim cn1 As New System.Data.OleDb.OleDbConnection(ConnectionString)
+      cn1 = New System.Data.OleDb.OleDbConnection(ConnectionString)
       cn1.Open()
       '
       'LISTA TABELLE DB DEFAULT
@@ -85,7 +86,14 @@ Module ALRINO_TOOLS
       '
       Messaggio("Operazione eseguita correttamente")
     Catch ex As Exception
-      Messaggio("Esportazione Impossibile." & vbNewLine & _
+      If cn1 IsNot Nothing Then cn1.Close()
+      Try
+        ConnectionString = FindBasicConnectionString()
+        ConnectionString = ConvConnString(ConnectionString, False)
+        SetTIPODB(ConnectionString)
+      Catch ex2 As Exception
+      End Try
+      Messaggio("Esportazione Impossibile." & vbNewLine & ex.Message & vbNewLine & _
                 "L'esportazione è possibile solo da un database SQLServer o Access in configurazione locale." & vbNewLine & _
                 "L'esportazione non è consentita per database remoti connessi attraverso AlriNo DbService.")
     End Try
@@ -505,8 +513,9 @@ Module ALRINO_TOOLS
     Dim arrSQLLOG(0) As String
     arrSQLLOG(0) = "**** Elenco modifiche struttura non riuscite ****"
     '
+    Dim cmdB As Object = Nothing
     Try
-      Dim cmdB As Object = ApriConnection(ConnectionString)
+      cmdB = ApriConnection(ConnectionString)
       Dim LETTURA_XML_TABELLE As New System.Data.DataTable()
       LETTURA_XML_TABELLE.ReadXml(ListTableName) 'LISTA TABELLE DB DEFAULT
       For Each RigaTabella As DataRow In LETTURA_XML_TABELLE.Rows
@@ -738,6 +747,7 @@ Module ALRINO_TOOLS
       End If
       RESULT = True
     Catch ex As Exception
+      If cmdB IsNot Nothing Then ChiudiConnection(cmdB)
       Messaggio("Operazione fallita")
     End Try
     '
