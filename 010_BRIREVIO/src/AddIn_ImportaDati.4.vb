@@ -24,6 +24,7 @@ Partial Public Module AddIn_ImportaDati
             Connection &= Nome
             Connection &= ";"
             Dim DB As System.Data.OleDb.OleDbConnection = ApriConnection_NotGNDB(Connection)
+            Try
             If DB IsNot Nothing Then
 
                 Dim Ret As Integer
@@ -40,8 +41,7 @@ Partial Public Module AddIn_ImportaDati
                 Do While DBReader.Read
                     Dim Codice As String
                     ' The source code goes through CLng, so a non-numeric Codice throws. Nothing
-                    ' here catches that, so the whole import stops and the connection is not
-                    ' closed.
+                    ' here catches that, so the whole import stops.
                     Codice = "0" & ConvNSConZero(CLng(Conv(DBReader.FieldValue("Codice"), VariantType.String)), 4)
                     Dim Anag As New Anag(Codice)
                     Anag.Cliente = True
@@ -132,9 +132,9 @@ Partial Public Module AddIn_ImportaDati
                     Anag.Note = Conv(DBReader.FieldValue("Note"), VariantType.String)
                     Anag.Note = Anag.Note + vbCrLf + Conv(DBReader.FieldValue("Referente"), VariantType.String)
                     Anag.LISTPREF = True
-                    ' The default "10" is set on Pagam, but a matched payment description is
-                    ' written to Pagam_F, so Pagam keeps "10".
-                    Anag.Pagam = "10"
+                    ' The default "10" is set on Pagam_F, and a matched payment description
+                    ' replaces it.
+                    Anag.Pagam_F = "10"
                     Dim CodPag As String
                     CodPag = Conv(DBReader.FieldValue("Cod_Pag"), VariantType.String)
                     Dim DBReaderPag As New DBReader
@@ -216,7 +216,8 @@ Partial Public Module AddIn_ImportaDati
                         Maga.PrezzoAcquisto.Sc2 = Conv(DBReaderListA.FieldValue("Sconto2"), VariantType.Single)
                         ' The supplier comes from Cod_forn on the item row, with the "1" prefix
                         ' used for imported suppliers.
-                        Maga.Forn = "1" & ConvNSConZero(CLng(Conv(DBReader.FieldValue("Cod_forn"), VariantType.String)), 4)
+                        CodForn = Trim(Conv(DBReader.FieldValue("Cod_forn"), VariantType.String))
+                        If CodForn <> "" Then Maga.Forn = "1" & ConvNSConZero(CLng(CodForn), 4)
                         Dim Prezzo As Double
                         Dim Sconto1 As Single
                         Dim Costo As Double
@@ -293,7 +294,9 @@ Partial Public Module AddIn_ImportaDati
                 Messaggio(StrMess)
             End If
             ' The connection is closed on both the success path and the failure path.
+            Finally
             If DB IsNot Nothing Then DB.Close()
+            End Try
         Else
             Messaggio("File non trovato")
         End If
