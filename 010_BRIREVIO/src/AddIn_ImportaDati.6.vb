@@ -31,7 +31,7 @@ Partial Public Module AddIn_ImportaDati
         If CNCube IsNot Nothing Then
             Contatore = 0
             REC = New DBReader(Nothing, CNCube, "", False, Nothing, True)
-            REC.Open("", CNCube, "SELECT * FROM ANAA0000 where 0 = 1", False, Nothing)
+            REC.Open("", CNCube, "SELECT * FROM ANAA0000", False, Nothing)
             'Mette Tutti i Clienti dalla ANAA0000 to Anag
             While REC.Read
                 ' Sets the database type from the program's own connection string on every row,
@@ -104,7 +104,7 @@ Partial Public Module AddIn_ImportaDati
             ' ARTF0000 is joined twice. Rows with TipoMastro 'C' give the sale price, and the
             ' alias pf with 'F' gives the purchase price. Left joins keep articles that have
             ' neither, and those get null price fields.
-            REC.Open("", CNCube, "SELECT ARTA0000.*, ARTF0000.*, pf.* FROM ARTA0000 left join ARTF0000 on ARTA0000.articolo = ARTF0000.articolo and TipoMastro = 'C' left join ARTF0000 as pf on ARTA0000.articolo = pf.articolo and pf.TipoMastro = 'F' order by ARTA0000.Articolo", False, Nothing)
+            REC.Open("", CNCube, "SELECT ARTA0000.*, ARTF0000.UltimoPrezzoCF as VenPrezzoCF, ARTF0000.UltimoSconto1CF as VenSconto1CF, ARTF0000.UltimoSconto2CF as VenSconto2CF, ARTF0000.UltimoSconto3CF as VenSconto3CF, pf.UltimoPrezzoCF as AcqPrezzoCF, pf.UltimoSconto1CF as AcqSconto1CF, pf.UltimoSconto2CF as AcqSconto2CF, pf.UltimoSconto3CF as AcqSconto3CF FROM ARTA0000 left join ARTF0000 on ARTA0000.articolo = ARTF0000.articolo and ARTF0000.TipoMastro = 'C' left join ARTF0000 as pf on ARTA0000.articolo = pf.articolo and pf.TipoMastro = 'F' order by ARTA0000.Articolo", False, Nothing)
             '~ Mette Tutti gli Articoli
             While REC.Read
                 Dim CodArt As String = ClsB_Base.Global.Conv(REC.FieldValue("Articolo"), VariantType.String, "")
@@ -121,20 +121,20 @@ Partial Public Module AddIn_ImportaDati
                 MagArt.TipoArt = CatMerc
                 MagArt.UnMis1 = ClsB_Base.Global.Conv(REC.FieldValue("UmMagazzino"), VariantType.String, "")
 
-                ' Qualified names pick the price from the correct join, since both joins return
+                ' Aliased names pick the price from the correct join, since both joins return
                 ' the same column names.
-                MagArt.PrezzoVendita.Prezzo = ClsB_Base.Global.Conv(REC.FieldValue("ARTF0000.UltimoPrezzoCF"), VariantType.Double, "")
-                MagArt.PrezzoAcquisto.Prezzo = ClsB_Base.Global.Conv(REC.FieldValue("pf.UltimoPrezzoCF"), VariantType.Double, "")
+                MagArt.PrezzoVendita.Prezzo = ClsB_Base.Global.Conv(REC.FieldValue("VenPrezzoCF"), VariantType.Double, "")
+                MagArt.PrezzoAcquisto.Prezzo = ClsB_Base.Global.Conv(REC.FieldValue("AcqPrezzoCF"), VariantType.Double, "")
 
                 ' Discounts change sign on import, so a source discount of 10 is stored as -10.
                 ' The purchase discounts below follow the same rule.
-                MagArt.PrezzoVendita.Sc1 = ClsB_Base.Global.Conv(REC.FieldValue("ARTF0000.UltimoSconto1CF"), VariantType.Single, "") * -1
-                MagArt.PrezzoVendita.Sc2 = ClsB_Base.Global.Conv(REC.FieldValue("ARTF0000.UltimoSconto2CF"), VariantType.Single, "") * -1
-                MagArt.PrezzoVendita.Sc3 = ClsB_Base.Global.Conv(REC.FieldValue("ARTF0000.UltimoSconto3CF"), VariantType.Single, "") * -1
+                MagArt.PrezzoVendita.Sc1 = ClsB_Base.Global.Conv(REC.FieldValue("VenSconto1CF"), VariantType.Single, "") * -1
+                MagArt.PrezzoVendita.Sc2 = ClsB_Base.Global.Conv(REC.FieldValue("VenSconto2CF"), VariantType.Single, "") * -1
+                MagArt.PrezzoVendita.Sc3 = ClsB_Base.Global.Conv(REC.FieldValue("VenSconto3CF"), VariantType.Single, "") * -1
 
-                MagArt.PrezzoAcquisto.Sc1 = ClsB_Base.Global.Conv(REC.FieldValue("pf.UltimoSconto1CF"), VariantType.Single, "") * -1
-                MagArt.PrezzoAcquisto.Sc2 = ClsB_Base.Global.Conv(REC.FieldValue("pf.UltimoSconto2CF"), VariantType.Single, "") * -1
-                MagArt.PrezzoAcquisto.Sc3 = ClsB_Base.Global.Conv(REC.FieldValue("pf.UltimoSconto3CF"), VariantType.Single, "") * -1
+                MagArt.PrezzoAcquisto.Sc1 = ClsB_Base.Global.Conv(REC.FieldValue("AcqSconto1CF"), VariantType.Single, "") * -1
+                MagArt.PrezzoAcquisto.Sc2 = ClsB_Base.Global.Conv(REC.FieldValue("AcqSconto2CF"), VariantType.Single, "") * -1
+                MagArt.PrezzoAcquisto.Sc3 = ClsB_Base.Global.Conv(REC.FieldValue("AcqSconto3CF"), VariantType.Single, "") * -1
 
                 ' A supplier is assigned only when there is a nonzero purchase price.
                 If MagArt.PrezzoAcquisto.Prezzo <> 0 Then
