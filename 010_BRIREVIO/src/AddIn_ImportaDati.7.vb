@@ -18,7 +18,7 @@ Partial Public Module AddIn_ImportaDati
                                           Optional ByVal DaNum As Long = 0, _
                                           Optional ByVal ANum As Long = 99999999, _
                                           Optional ByVal LabelEstr As Object = Nothing) As Boolean
-        Dim RS As DBReader
+        Dim RS As DBReader = Nothing
         Dim Fatture As New ArrayList
 
         Fatture.Clear()
@@ -308,6 +308,10 @@ Partial Public Module AddIn_ImportaDati
 
             Return True
         Catch ex As Exception
+            If RS IsNot Nothing Then
+                RS.Close()
+                RS = Nothing
+            End If
 
             Dim Er As New Errore
             Er.UnExpectedError(ErrInt.Generic, Traduci("Operazione fallita", GlobalLanguage.LG_ITA), ex)
