@@ -20,7 +20,8 @@ Partial Public Module AddIn_ImportaDati
         Dim StrConn As String
         Dim Msg As String
         Dim DBNewPath As String
-        Dim Rec As DBReader
+        Dim Rec As DBReader = Nothing
+        Dim AnagRicerca As Anag = Nothing
         Dim NumRec As Integer
         Msg = ""
         Msg &= Traduci("Verranno Importati Clienti,Fornitori e Articoli da database Promek.") & vbNewLine
@@ -33,6 +34,7 @@ Partial Public Module AddIn_ImportaDati
             StrConn = "Provider=Microsoft.Jet.OleDb.4.0;Data Source="
             StrConn &= DBNewPath & ";"
             ConnImport = CType(ClsB_Base.DBFunct.ApriConnection_NotGNDB(StrConn), OleDb.OleDbConnection)
+            Try
             ' A connection that could not be opened is reported as an unrecognised format, and the
             ' message explains how to convert the file with Access 2000.
             If ConnImport IsNot Nothing Then
@@ -116,7 +118,7 @@ Partial Public Module AddIn_ImportaDati
                 Dim ArtQtaMovCar As GEA_Quantita
                 Dim Maga As Maga
                 ' One search object serves every article lookup and is closed once after the loop.
-                Dim AnagRicerca As New Anag("")
+                AnagRicerca = New Anag("")
                 Rec = New DBReader
                 Rec.Open("", ConnImport, "SELECT * FROM ART_MAG", False)
                 Do While Rec.Read
@@ -165,6 +167,7 @@ Partial Public Module AddIn_ImportaDati
                 Rec.Close()
                 Rec = Nothing
                 DirectCast(AnagRicerca, DBClass).Close()
+                AnagRicerca = Nothing
 
             Else
                 Msg = ""
@@ -176,7 +179,11 @@ Partial Public Module AddIn_ImportaDati
                 Msg &= "- Da questa funzione selezionare il database appena creato." & vbNewLine
                 Messaggio(Msg)
             End If
-            If ConnImport IsNot Nothing Then ConnImport.Close()
+            Finally
+                If Rec IsNot Nothing Then Rec.Close()
+                If AnagRicerca IsNot Nothing Then DirectCast(AnagRicerca, DBClass).Close()
+                If ConnImport IsNot Nothing Then ConnImport.Close()
+            End Try
 
         Else
             Messaggio("Database non trovato")
