@@ -181,7 +181,9 @@ Partial Public Class Tabe98Window
             Dim M As String
             Dim ListaFile() As String
 
+            Dim TestoComando As String = TxtComandoSQL.Text
             ComboTipoSel.Items.Clear()
+            TxtComandoSQL.Text = TestoComando
             ListaFile = IOGetFileList(APPLICATION_PATH, "TABE98_*.xml")
             If ListaFile Is Nothing Then Exit Sub
             For i = 0 To UBound(ListaFile)
