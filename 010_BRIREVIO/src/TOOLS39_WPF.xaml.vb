@@ -97,9 +97,11 @@ Partial Public Class InvoiceExportWindow
         Catch ex As Exception
         End Try
 
-        ' Runs after all saved values are loaded so the layout's panels are applied last. It also
-        ' sets the invoice file box back to the default name for the selected layout.
+        ' Runs after all saved values are loaded so the layout's panels are applied last. The
+        ' invoice file box keeps the name loaded above.
+        Dim SavedFileName As String = SuperTextFileName.TextBase
         ComboBoxTipoEstr_SelectionChanged(Me, Nothing)
+        SuperTextFileName.TextBase = SavedFileName
         '****************************
         AddHandler UC_MenuBar.FGo, AddressOf RunExport
     End Sub
@@ -193,6 +195,8 @@ Partial Public Class InvoiceExportWindow
             End If
 
         Catch ex As Exception
+            Me.Cursor = Nothing
+            ClsB_Base.GlobalF35.Wpf_MessageBox(ex.Message, "Esportazione", Windows.Forms.MessageBoxButtons.OK, MessageBoxImage.Error, Windows.Forms.MessageBoxDefaultButton.Button1, False, False)
         End Try
 
     End Sub
