@@ -206,20 +206,26 @@ Partial Public Class RemoveOldRecordsWindow
         Me.Cursor = System.Windows.Input.Cursors.Wait
 
         If whereTDetail <> "" Then
-            ' A failed count is swallowed and leaves the count at 0. A table with count 0 is never
-            ' deleted, so a count error blocks its delete rather than letting it run blind.
+            ' A failed detail count stops the operation, so the headers are not deleted while their
+            ' details remain. A table with count 0 is never deleted.
             Try
                 StringaSQL = "SELECT COUNT(*) AS TOTROWS FROM " & tableDetail & " " & whereTDetail
                 Dim dbTrigger As New DBReader(Nothing, Nothing, StringaSQL, False, Nothing, True)
 
                 If dbTrigger.Read Then
                     QtaDet = CInt(Conv(dbTrigger.FieldValue("TOTROWS"), VariantType.String, ""))
+                Else
+                    dbTrigger.Close()
+                    Throw New Exception(StringaSQL)
                 End If
                 dbTrigger.Close()
                 dbTrigger = Nothing
 
 
             Catch ex As Exception
+                Messaggio("Non Eseguito comando " & StringaSQL, "", True, False, False)
+                Me.Cursor = Nothing
+                Exit Sub
             End Try
         End If
 
