@@ -581,7 +581,13 @@ Public Class DbSyncWindow
             IOWriteTextFile(FileLog, aL_strLog)
             ExecuteWinCmd(FileLog, "")
 
+            Dim ErroriPresenti As Boolean = False
+            For Each riga As Object In aL_strLog
+                If Mid(CStr(riga), 1, 7) = "**Error" Then ErroriPresenti = True
+            Next
+
             Dim msg_ok As String = Traduci("Operazione eseguita correttamente") & vbCrLf
+            If ErroriPresenti Then msg_ok = Traduci("Operazione fallita") & vbCrLf
             If CheckSaltaControlliValidazione.IsChecked = True Then
 
             Else
@@ -707,6 +713,7 @@ Public Class DbSyncWindow
                     ServizioDatabase.Endpoint.Binding = binding
                 End If
             Catch ex As Exception
+                If UrlWebService <> "" Then Return False
             End Try
 
             LoginDataService = New ClsB_Base.ServiceReference1.LoginData
@@ -805,6 +812,7 @@ Public Class DbSyncWindow
                     Dim AnswerMsg As String = ServizioDatabase.UTL_UploadDatabase_UploadBlock(LoginDataService, NomeAzienda, buff, MyByteArray)
                     If AnswerMsg <> "ok" Then
                         Messaggio(AnswerMsg)
+                        ProgressBar_SetValue(UC_MenuBar.ProgressBar1, 0, False)
                         Exit Sub
                     End If
                     buff = buff + 100000
