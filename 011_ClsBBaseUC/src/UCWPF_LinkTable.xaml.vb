@@ -58,6 +58,9 @@ Partial Public Class UCWPF_LinkTable
         LabelDesc.Text = DescriptionField
         cExternalWhere = ExternalWhere
 
+        ' These two buttons start hidden. Only a successful MA_ANAG lookup shows them again.
+        BtnAltreInfo.Visibility = Windows.Visibility.Hidden
+        BtnAlternative.Visibility = Windows.Visibility.Hidden
         Txt_Cod.Text = DefaultCodeValue
         ' Assigning the same text as before raises no TextChanged, so the lookup is forced here.
         ' When the text does change, the lookup runs twice.
@@ -101,9 +104,6 @@ Partial Public Class UCWPF_LinkTable
             BtnPrevious.Visibility = Windows.Visibility.Hidden
             BtnNext.Visibility = Windows.Visibility.Hidden
         End If
-        ' These two buttons start hidden. Only a successful MA_ANAG lookup shows them again.
-        BtnAltreInfo.Visibility = Windows.Visibility.Hidden
-        BtnAlternative.Visibility = Windows.Visibility.Hidden
     End Sub
 
     ''' <summary>
