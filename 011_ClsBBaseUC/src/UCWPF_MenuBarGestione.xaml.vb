@@ -153,7 +153,7 @@ Public Class UCWPF_MenuBarGestione
             menuStampe.Items.Add(Wpf_SetMenuItem("Anteprima di Stampa", AddressOf BtnPrintPreview_Click, "PRINTPREVIEW.png", , AddressOf BtnPrintPreview_Click, MyWnd, "Ctrl-F9"))
             menuStampe.Items.Add(Wpf_SetMenuItem("Stampa", AddressOf BtnPrint_Click, "PRINT.png", , AddressOf BtnPrint_Click, MyWnd, "F9"))
             menuStampe.Items.Add(Wpf_SetMenuItem("Stampa PDF", AddressOf BtnPrintPDF_Click, "PDF.png"))
-            menuStampe.Items.Add(Wpf_SetMenuItem("Invia Email", AddressOf BtnPrintEmail_Click, "mail.png"))
+            menuStampe.Items.Add(Wpf_SetMenuItem(Title2, AddressOf BtnPrintEmail_Click, "mail.png"))
             'AS401
             ''PRINT_FAX senza limite
             If APPLICATION_FAX_PRODUCT <> "" Then
@@ -186,7 +186,7 @@ Public Class UCWPF_MenuBarGestione
         menuComandi.Items.Add(Wpf_SetMenuItem(ClsB_Base.ToDoList.GBL_MSG_TODOLIST, Sub() ToDoList_Visua(), "TODO.png"))
         menuComandi.Items.Add(Wpf_SetMenuItem("Guida", AddressOf BtnHelp_Click, "help.png", , AddressOf BtnHelp_Click, MyWnd, "F1"))
         menuComandi.Items.Add(New Separator)
-        menuComandi.Items.Add(Wpf_SetMenuItem("Uscita", AddressOf BtnExit_Click, "exit.png", , AddressOf BtnExit_Click, MyWnd, "ESC"))
+        menuComandi.Items.Add(Wpf_SetMenuItem("Uscita", AddressOf BtnExit_Click, "exit.png", , AddressOf BtnExit_ESC_Click, MyWnd, "ESC"))
         MenuPrinc.Items.Add(menuComandi)
 
         If HideOptions = False Then
@@ -313,7 +313,7 @@ Public Class UCWPF_MenuBarGestione
                         Try
                             ' Setting DialogResult throws when the window was not opened as a
                             ' dialog, so that error is ignored and closing still proceeds.
-                            Wnd.DialogResult = False
+                            If Me.DisableClose = False Then Wnd.DialogResult = False
                         Catch ex As Exception
                         End Try
                         Try
@@ -585,13 +585,13 @@ Public Class UCWPF_MenuBarGestione
                 Exit Function
             End If
 
-            ' Strips spaces, slashes and dashes before the prompt, e.g. "02 / 123-45" becomes
-            ' "0212345". The same value is embedded in the file name.
+            Print_Special.FaxNumber = Wpf_InputBox("Inserire il numero di fax del destinatario", GetWindowTitle(Me), Print_Special.FaxNumber)
+
+            ' Strips spaces, slashes and dashes from the number entered at the prompt, e.g.
+            ' "02 / 123-45" becomes "0212345". The same value is embedded in the file name.
             Print_Special.FaxNumber = Print_Special.FaxNumber.Replace(" ", "")
             Print_Special.FaxNumber = Print_Special.FaxNumber.Replace("/", "")
             Print_Special.FaxNumber = Print_Special.FaxNumber.Replace("-", "")
-
-            Print_Special.FaxNumber = Wpf_InputBox("Inserire il numero di fax del destinatario", GetWindowTitle(Me), Print_Special.FaxNumber)
             If Print_Special.FaxNumber <> "" Then
                 ' File name is folder\<window title>_<date>_<number>.PDF. The fax server picks it
                 ' up from the shared folder.
@@ -651,7 +651,7 @@ Public Class UCWPF_MenuBarGestione
         End Try
 
         If Print_Special.EMailAddress = Nothing Then
-            Print_Special.FaxNumber = ""
+            If Print_Special.FaxNumber = Nothing Then Print_Special.FaxNumber = ""
             Print_Special.EMailAddress = ""
 
             Print_Special.CliFor = ""
@@ -740,10 +740,11 @@ Public Class UCWPF_MenuBarGestione
 
                 Wait(1)
             Loop
-            APPLICATION_PRINTEROFFICE = Nothing
-            APPLICATION_PRINTEROFFICE_FILENAME = ""
         Catch ex As Exception
             Messaggio("La stampa non è stata eseguita")
+        Finally
+            APPLICATION_PRINTEROFFICE = Nothing
+            APPLICATION_PRINTEROFFICE_FILENAME = ""
         End Try
 
         Return Funz_Stampa
