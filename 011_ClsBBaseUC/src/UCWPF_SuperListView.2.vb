@@ -89,21 +89,33 @@ Partial Public Class UCWPF_SuperListView
                 BufferGraf(0, colonne + 1) = col.Header
                 colonne = colonne + 1
             Loop
+            Carica_cNumeroColonna()
             righe = 0
             Do While righe <= rNum - 1
                 Dim toSkip As Boolean = True
                 If toSkip Then
                     colonne = 0
                     For colonne = 0 To cNum - 1
-                        ' Grid column n is paired with table column n here, so both must be in the
-                        ' same order.
-                        Dim tmpFrom As String = Conv(table.Rows(righe).Item(colonne), VariantType.String, "")
-                        If IsNumeric(table.Rows(righe).Item(colonne)) Then
+                        ' Grid column n is read from the table column mapped to its header; a
+                        ' column with no mapped table column is charted as empty text.
+                        Dim numColTab As Integer = -1
+                        Try
+                            numColTab = _cNumeroColonna.Item(Wpfgv.Columns(colonne).Header)
+                        Catch ex As Exception
+
+                        End Try
+                        If numColTab < 0 Then
+                            BufferGraf(righe + 1, colonne + 1) = ""
+                            ColonneOK(colonne + 1) = False
+                            Continue For
+                        End If
+                        Dim tmpFrom As String = Conv(table.Rows(righe).Item(numColTab), VariantType.String, "")
+                        If IsNumeric(table.Rows(righe).Item(numColTab)) Then
                             ' Numeric values are rounded by Arrotonda and stored as strings in the
                             ' buffer.
-                            Dim DblTemp As Double = Arrotonda(Conv(table.Rows(righe).Item(colonne), VariantType.Double, ""))
+                            Dim DblTemp As Double = Arrotonda(Conv(table.Rows(righe).Item(numColTab), VariantType.Double, ""))
                             BufferGraf(righe + 1, colonne + 1) = DblTemp
-                            If Not ColonneOK(colonne + 1) Then
+                            If righe = 0 Then
                                 ColonneOK(colonne + 1) = True
                             End If
                         Else
@@ -169,7 +181,7 @@ Partial Public Class UCWPF_SuperListView
             End If
             Exit Sub
         Catch ex As Exception
-
+            Messaggio(ex.Message, "", True, False, False)
         End Try
     End Sub
 
@@ -240,13 +252,12 @@ Partial Public Class UCWPF_SuperListView
                                         ' DoEvents keeps the window responsive while many rows are
                                         ' summed.
                                         DoEvents()
-                                        ' Summing stops at the first non-numeric value and keeps
-                                        ' the partial total; if the first value is not numeric,
+                                        ' Non-numeric values are skipped; if no value is numeric,
                                         ' Tot stays empty and the column gets no line.
                                         If IsNumericByType(CurRowView.Item(CampoDB)) Then
                                             TmpTOT = TmpTOT + Conv(CurRowView.Item(CampoDB), VariantType.Double, "")
                                         Else
-                                            Exit For
+                                            Continue For
                                         End If
                                         ' The format gives thousands separators and two decimals
                                         ' in the current culture, e.g. 1234.5 as "1,234.50", then
@@ -298,6 +309,7 @@ Partial Public Class UCWPF_SuperListView
                     ' reload.
                     If fsave <> "" Then data.WriteXml(fsave, XmlWriteMode.WriteSchema)
                 Catch ex As Exception
+                    Messaggio(ex.Message, "", True, False, False)
 
                 End Try
             ' "Excel2" goes through the HTML export but with a .XLS default name.
@@ -352,7 +364,7 @@ Partial Public Class UCWPF_SuperListView
                 End Try
 
         End Select
-        ' Export errors are swallowed, so the wait cursor is reset after every case, and also for
+        ' Export errors are caught, so the wait cursor is reset after every case, and also for
         ' an unknown Tipo.
         Win.Cursor = Nothing
 
@@ -417,11 +429,10 @@ Partial Public Class UCWPF_SuperListView
 
             For Each col In Wpfgv.Columns
                 If col.Width > 0 Then
-                    numColArr = 0
+                    numColArr = -1
                     Try
-                        ' A header with no entry in _cEleFieldName_FromHeader's matching table
-                        ' column keeps numColArr at 0, so that cell is taken from the first table
-                        ' column.
+                        ' A header with no matching table column keeps numColArr at -1, so
+                        ' reading that cell fails and the placeholder below is written.
                         numColArr = _cNumeroColonna.Item(col.Header)
                     Catch ex As Exception
 
@@ -446,13 +457,15 @@ Partial Public Class UCWPF_SuperListView
                             Case Else
                                 It = Conv(rw.Item(numColArr), VariantType.String, "")
                                 ' Double quotes become single quotes and ";" becomes "," so the
-                                ' ";" separator stays unambiguous; only CR+LF pairs become
-                                ' "<br/>", so a lone CR or LF stays in the field.
+                                ' ";" separator stays unambiguous; CR+LF pairs and a lone CR or
+                                ' LF become "<br/>".
                                 It = It.Replace("""", "'")
 
                                 It = It.Replace(";", ",")
                                 It = It.Replace(Chr(9), " ")
                                 It = It.Replace(Chr(13) & Chr(10), "<br/>")
+                                It = It.Replace(Chr(13), "<br/>")
+                                It = It.Replace(Chr(10), "<br/>")
 
                         End Select
                     Catch ex As Exception
