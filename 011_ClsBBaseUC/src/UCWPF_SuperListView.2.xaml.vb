@@ -77,7 +77,7 @@ Partial Public Class UCWPF_SuperListView
             myGridTemplate.Triggers.Add(dt)
 
             '---------------------------------
-            ListView1.Resources.Add("R1", myGridTemplate)
+            ListView1.Resources("R1") = myGridTemplate
             '----------------------------
         End If
 
@@ -515,7 +515,7 @@ Partial Public Class UCWPF_SuperListView
                             End Try
                         End If
 
-                    Else
+                    ElseIf v7 IsNot Nothing Then
                         Dim myleft As Integer = ileft
                         Dim myright As Integer = iright
                         Dim mytop As Integer = itop
