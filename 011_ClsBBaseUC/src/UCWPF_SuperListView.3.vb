@@ -34,7 +34,7 @@ Partial Public Class UCWPF_SuperListView
         For Each Colonne In Wpfgv.Columns
             If Colonne.Width > 0 Then
                 s.Append(cCellOpen.ToString)
-                s.Append(Colonne.Header)
+                s.Append(System.Net.WebUtility.HtmlEncode(Convert.ToString(Colonne.Header)))
                 s.Append(cCellClose.ToString)
             End If
         Next
@@ -56,7 +56,7 @@ Partial Public Class UCWPF_SuperListView
                 Catch ex As Exception
 
                 End Try
-                Dim Width As Int32 = Colonne.Width
+                Dim Width As Int32 = If(Double.IsNaN(Colonne.Width), 0, Colonne.Width)
                 Dim sValue As String
                 Try
                     ' A DBNull value falls to Case Else. If anything in the conversion throws, the
@@ -133,7 +133,7 @@ Partial Public Class UCWPF_SuperListView
                 ' skipped.
                 If Colonne.Width > 0 Then
                     s.Append(cCellOpenHTML.ToString)
-                    s.Append(sValue)
+                    s.Append(System.Net.WebUtility.HtmlEncode(sValue))
                     s.Append(cCellCloseHTML.ToString)
                 End If
 
@@ -155,13 +155,11 @@ Partial Public Class UCWPF_SuperListView
 
     ''' <summary>
     ''' Writes the visible columns to an Excel file through the helper library. An empty Stream does
-    ''' nothing. An existing file at that path is deleted first.
+    ''' nothing. An existing file at that path is deleted once the library is loaded.
     ''' </summary>
     Public Sub ExportToExcel2000(Optional ByVal Stream As String = "")
 
         If Stream = "" Then Exit Sub
-
-        IOKill(Stream, True)
 
         Dim oExcel As Object = Nothing
 
@@ -182,6 +180,7 @@ Partial Public Class UCWPF_SuperListView
             Exit Sub
         End Try
 
+        IOKill(Stream, True)
         oExcel.OpenFile(Stream)
         Carica_cNumeroColonna()
 
@@ -317,10 +316,10 @@ Partial Public Class UCWPF_SuperListView
         Next
 
         Try
-            ' A write failure is ignored, and Close is still called afterwards.
+            ' A write failure is reported, and Close is still called afterwards.
             oExcel.Excel_ScriviFoglio(Stream, "", Foglio)
         Catch ex As Exception
-
+            Messaggio(ex.Message, "", True, False, False)
         End Try
 
         oExcel.Close(True)
