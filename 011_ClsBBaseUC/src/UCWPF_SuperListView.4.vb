@@ -16,7 +16,6 @@ Partial Public Class UCWPF_SuperListView
 
     Public Sub ExportToExcel(Optional ByVal Stream As String = "")
         If Stream = "" Then Exit Sub
-        IOKill(Stream)
 
         Dim Oggetto As Object = Nothing
         Const ClassNameDll As String = "IxleTro"
@@ -38,6 +37,7 @@ Partial Public Class UCWPF_SuperListView
             Messaggio("IxleTro.dll mancante o non compatibile.")
             Exit Sub
         End Try
+        IOKill(Stream)
         ' Any failure from here on is not caught, so an error while opening the file leaves the
         ' method without closing anything.
         Oggetto.OpenFile(Stream, True)
@@ -288,8 +288,11 @@ Partial Public Class UCWPF_SuperListView
         FieldName = DB_NomeCampo_GetFieldName(FieldName)
         Try
             ' A duplicate key throws and is ignored, so the first mapping for a caption or field
-            ' name is kept.
+            ' name is kept; each Add is tried on its own.
             _cEleFieldName_FromHeader.Add(FieldName, Caption,,)
+        Catch ex As Exception
+        End Try
+        Try
             _cEleHeader_FromFieldName.Add(Caption, FieldName,,)
         Catch ex As Exception
 
