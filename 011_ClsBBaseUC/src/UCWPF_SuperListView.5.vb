@@ -50,7 +50,7 @@ Partial Public Class UCWPF_SuperListView
 
 		' A width of 250 acts as the default request and is replaced by a width for the data type,
 		' e.g. a Double gets 120. Any other width is kept as given.
-		If Width = 250 Then
+		If Width = 250 AndAlso Type IsNot Nothing Then
 			Select Case Type.ToString
 				Case "System.Double"
 					Width = 120
@@ -88,10 +88,13 @@ Partial Public Class UCWPF_SuperListView
 		FieldName = DB_NomeCampo_GetFieldName(FieldName)
 
 		' VB Collection keys are case-insensitive and a duplicate key throws, which is swallowed
-		' here. The first column to claim a caption or field name keeps it, and if the first Add
-		' fails the second is skipped.
+		' here. The first column to claim a caption or field name keeps it, and each Add is
+		' tried on its own.
 		Try
 			_cEleFieldName_FromHeader.Add(FieldName, Caption)
+		Catch ex As Exception
+		End Try
+		Try
 			_cEleHeader_FromFieldName.Add(Caption, FieldName)
 		Catch ex As Exception
 		End Try
