@@ -195,6 +195,9 @@ Partial Public Class UCWPF_SuperListView
         Try
             ' Handlers are attached to the ListView, so key, check and uncheck events bubbling up
             ' from the cell controls all arrive here.
+            ListView1.RemoveHandler(UIElement.KeyUpEvent, New RoutedEventHandler(AddressOf TextBox_Modified))
+            ListView1.RemoveHandler(ToggleButton.CheckedEvent, New RoutedEventHandler(AddressOf CheckBox_Checked))
+            ListView1.RemoveHandler(ToggleButton.UncheckedEvent, New RoutedEventHandler(AddressOf CheckBox_UnChecked))
             ListView1.AddHandler(UIElement.KeyUpEvent, New RoutedEventHandler(AddressOf TextBox_Modified))
             ListView1.AddHandler(ToggleButton.CheckedEvent, New RoutedEventHandler(AddressOf CheckBox_Checked))
             ListView1.AddHandler(ToggleButton.UncheckedEvent, New RoutedEventHandler(AddressOf CheckBox_UnChecked))
