@@ -235,7 +235,7 @@ Partial Public Class UCWPF_SuperListView
             xE1.ManagedInternalError("", Me.GetType.ToString, 99, "Il Datatrigger non contiene il nome del campo da associare (Datatrigger ignorato).", Nothing, False)
             Exit Sub
         End If
-        If iTrigger.Value = Nothing Then
+        If iTrigger.Value Is Nothing Then
             Dim xE1 As New Errore
             xE1.ManagedInternalError("", Me.GetType.ToString, 99, "Il Datatrigger non contiene il valore del campo da associare (Datatrigger ignorato).", Nothing, False)
             Exit Sub
