@@ -43,7 +43,7 @@ Partial Public Class UCWPF_SuperText
 
 #Region "Sub"
     ''' <summary>
-    ''' SetControl only ever sets _OpenDialog and _Execute to True, never back to False. A second
+    ''' SetControl only ever sets _Execute to True, never back to False. A second
     ''' call with SimpleText keeps whatever an earlier call enabled.
     ''' </summary>
     Public Sub SetControl(Optional TypeText As TypeOfText = TypeOfText.File,
@@ -61,6 +61,7 @@ Partial Public Class UCWPF_SuperText
         Me.BtnExe.Visibility = Windows.Visibility.Hidden
 
 
+        _OpenDialog = False
         If _TypeText = TypeOfText.File Then
             _OpenDialog = True
             Me.BtnSearch.Visibility = Windows.Visibility.Visible
@@ -96,7 +97,7 @@ Partial Public Class UCWPF_SuperText
 
         If Me.BtnExe.Visibility = Windows.Visibility.Hidden Then
             Dim M As Windows.Thickness = Me.TxtBase.Margin
-            M.Right = 23
+            M.Right = If(Me.BtnSearch.Visibility = Windows.Visibility.Hidden, 0, 23)
             Me.TxtBase.Margin = M
             ' With Exe hidden, Search moves to the right edge, into the slot Exe used.
             M = Me.BtnSearch.Margin
@@ -152,6 +153,7 @@ Partial Public Class UCWPF_SuperText
 
 
         Catch ex As Exception
+            Messaggio(ex.Message, "", True, False, False)
         End Try
     End Sub
 
