@@ -35,7 +35,7 @@ Public Class UCWPF_Time
         ' Valid hours are 0 to 23. Anything else clears the box instead of clamping it.
         If ora < 0 Or ora > 23 Then
             Txt_Ora.Text = ""
-        Else
+        ElseIf Txt_Ora.Text <> ConvNSConZero(ora, 2) Then
             Txt_Ora.Text = Conv(ora, VariantType.String, "")
         End If
 
@@ -47,7 +47,7 @@ Public Class UCWPF_Time
         ' Valid minutes are 0 to 59. Anything else clears the box.
         If Minuto < 0 Or Minuto > 59 Then
             Txt_Minuto.Text = ""
-        Else
+        ElseIf Txt_Minuto.Text <> ConvNSConZero(Minuto, 2) Then
             Txt_Minuto.Text = Conv(Minuto, VariantType.String, "")
         End If
 
