@@ -128,10 +128,10 @@ Partial Public Class UCWPF_SuperListView : Inherits UserControl
                 Try
                     St = St & c & " - " & _cEleHeader_FromFieldName(ele.FieldName_Qty) & vbCrLf
                     If _cEleHeader_FromFieldName(ele.FieldName_Qty) = "CONSEGNATA" Then IndexColSel = c
-                    c += 1
                 Catch ex As Exception
 
                 End Try
+                c += 1
             Next
 again:
             c = [Global].Conv(Wpf_InputBox(St, [Global].Traduci("Esplosione Quantità"), IndexColSel), VariantType.Integer)
@@ -333,7 +333,7 @@ again:
                 Dim Testo As String = ""
                 ' Pixel width becomes a character count at 8 px per character, for example 100 px
                 ' gives 12 characters.
-                Dim Larghezza As Integer = CInt(Int(Colonna.Width / 8))
+                Dim Larghezza As Integer = If(Double.IsNaN(Colonna.Width), 0, CInt(Int(Colonna.Width / 8)))
                 Try
                     If Print_Colo_IsNumeric(Colonna) Then
                         ' Only numeric columns add to Totali. If the value fails to convert, the
@@ -385,7 +385,7 @@ again:
                 If TotaleRighe = "" Then TotaleRighe = " Totale Righe : " & NumRighe
                 Dim Totale As Double = [Global].Conv(Totali(Col), VariantType.Double)
                 Dim TestoTotale As String = ""
-                Dim LarghezzaTotale As Integer = CInt(Int(Colonna.Width / 8))
+                Dim LarghezzaTotale As Integer = If(Double.IsNaN(Colonna.Width), 0, CInt(Int(Colonna.Width / 8)))
                 If Print_Colo_IsNumeric(Colonna) Then
                     If Print_Colo_IsDouble(Colonna) Then
                         TestoTotale = String.Format(GBL_FORMAT_DOUBLE_S, Totale)
@@ -421,7 +421,7 @@ again:
             Dim Colonna As New GridViewColumn
             For Each Colonna In Wpfgv.Columns
                 Dim Intestazione As String = Colonna.Header
-                Dim Larghezza As Integer = CInt(Int(Colonna.Width / 8))
+                Dim Larghezza As Integer = If(Double.IsNaN(Colonna.Width), 0, CInt(Int(Colonna.Width / 8)))
                 If Print_Colo_IsNumeric(Colonna) Then
                     Intestazione = ConvSSFixedLength(Intestazione, Larghezza, True)
                 Else
