@@ -23,6 +23,8 @@ Partial Public Class UCWPF_MenuBar
 
     Private TipoGestione As TypeOfMenuBar = TypeOfMenuBar.Standard
     Private SalvaM1 As MenuItem = Nothing
+    Private BtnNewWidth As Double
+    Private BtnNewMargin As Thickness
 
     Public AbortExit As Boolean = False
     Public DisableClose As Boolean = False
@@ -33,6 +35,8 @@ Partial Public Class UCWPF_MenuBar
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        BtnNewWidth = BtnNew.Width
+        BtnNewMargin = BtnNew.Margin
 
     End Sub
     Private Sub UCWPF_MenuBar_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
@@ -115,6 +119,8 @@ Partial Public Class UCWPF_MenuBar
         BtnOpen.Visibility = Windows.Visibility.Visible
         If TipoGestione = TypeOfMenuBar.Manager Then
             BtnNew.Visibility = Windows.Visibility.Visible
+            BtnNew.Width = BtnNewWidth
+            BtnNew.Margin = BtnNewMargin
         Else
             BtnNew.Visibility = Windows.Visibility.Hidden
             ' Hidden still reserves layout space, so width and margin are zeroed to close the gap
@@ -216,7 +222,7 @@ Partial Public Class UCWPF_MenuBar
                         Try
                             ' Setting DialogResult throws when the window was not opened as a
                             ' dialog, so the error is ignored and the close still runs.
-                            win.DialogResult = False
+                            If DisableClose = False Then win.DialogResult = False
                         Catch ex As Exception
 
                         End Try
