@@ -230,7 +230,7 @@ Public Class RentaRen
                         Case "PC_PIANOCEE" : SetComboBox_ContoCEE(ActionObject)
                         Case "TA_CONTOCORRENTE" : SetComboBox_ContoCorrente(ActionObject)
                         Case "CA_ANAG" : SetComboBox_Dipendente(ActionObject)
-                        Case "TA_CRM_TIPOASSISTENZA" : SetComboBox_CRM_TIPOCONTATTO(ActionObject)
+                        Case "TA_CRM_TIPOASSISTENZA" : SetComboBox_Table(ActionObject, "TA_CRM_TIPOASSISTENZA", "TA_DESCRI", "TA_COD")
                         Case "TA_CRM_TIPOCONTATTO" : SetComboBox_CRM_TIPOCONTATTO(ActionObject)
                         Case "TA_CRM_TIPODIFETTO" : SetComboBox_CRM_TIPODIFETTO(ActionObject)
                         Case "TA_CRM_TIPOLAVORAZIONI" : SetComboBox_CRM_TIPOLAVORAZIONI(ActionObject)
