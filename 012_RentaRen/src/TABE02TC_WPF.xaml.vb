@@ -62,8 +62,7 @@ Partial Public Class TaglieColoriWindow
         If pk = "* NUOVO *" Then
             pk = Wpf_InputBox("Inserire il Codice", "", "", False)
             If pk = "" Then
-                ComboBoxTC_Taglie.SelectedItem = Nothing
-                ComboBoxTC_Colori.SelectedItem = Nothing
+                GoSelezionaTC()
                 Exit Sub
             End If
         End If
