@@ -105,9 +105,9 @@ Partial Public Class BankAccountWindow
         [Global].BindControl(Direction, ClsObj.CC.Cab, TxtCAB, 5, "", "TA_CAB")
         [Global].BindControl(Direction, ClsObj.CC.NumCC, TxtConto, 12, "", "TA_NUMCC")
         [Global].BindControl(Direction, ClsObj.Comm_RIBA_Att, TxtRIBAAtt, 0, "", "TA_COMM_RIBA_ATT")
-        [Global].BindControl(Direction, ClsObj.Comm_RIBA_Pass, TxtRIBAPass, 0, "", "TA_COMM_BON_ATT")
+        [Global].BindControl(Direction, ClsObj.Comm_RIBA_Pass, TxtRIBAPass, 0, "", "TA_COMM_RIBA_PASS")
         [Global].BindControl(Direction, ClsObj.Comm_Bon_Att, TxtBBAtt, 0, "", "TA_COMM_BON_ATT")
-        [Global].BindControl(Direction, ClsObj.Comm_Bon_Pass, TxtBBPass, 0, "", "TA_COMM_RIBA_PASS")
+        [Global].BindControl(Direction, ClsObj.Comm_Bon_Pass, TxtBBPass, 0, "", "TA_COMM_BON_PASS")
         [Global].BindControl(Direction, ClsObj.Comm_RID_Att, TxtRIDAtt, 0, "", "TA_COMM_RID_ATT")
         [Global].BindControl(Direction, ClsObj.Comm_RID_Pass, TxtRIDPass, 0, "", "TA_COMM_RID_PASS")
         If (Direction = [Global].GlobalIOMode.Save) Then
