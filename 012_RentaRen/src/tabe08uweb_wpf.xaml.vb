@@ -81,8 +81,8 @@ Partial Public Class ServiceUserWindow
 
         AttuaConnString = [Global].APPLICATION_DBCONNSTRING
 
-        User = GetStringBetween(AttuaConnString, "USER=", ";")
-        Password = GetStringBetween(AttuaConnString, "PASSWORD=", ";")
+        User = GetStringBetween(AttuaConnString & ";", "USER=", ";")
+        Password = GetStringBetween(AttuaConnString & ";", "PASSWORD=", ";")
 
         TmpConnString = [Global].APPLICATION_DBCONNSTRING
         TmpUser = TxtCod.Text
@@ -293,8 +293,10 @@ Partial Public Class ServiceUserWindow
 
                             ' Keep the trailing ";" in both strings so "PASSWORD=AB;" cannot match
                             ' inside "PASSWORD=ABC;".
-                            [Global].APPLICATION_DBCONNSTRING = [Global].APPLICATION_DBCONNSTRING.Replace("PASSWORD=" & Conv(AttuaPassword, VariantType.String) & ";", _
+                            ApCloudServiceConnString = ApCloudServiceConnString.Replace("PASSWORD=" & Conv(AttuaPassword, VariantType.String) & ";", _
                                                                                                "PASSWORD=" & Conv(ClsObj.Password, VariantType.String) & ";")
+                            If Right([Global].APPLICATION_DBCONNSTRING, 1) <> ";" Then ApCloudServiceConnString = ApCloudServiceConnString.Substring(0, ApCloudServiceConnString.Length - 1)
+                            [Global].APPLICATION_DBCONNSTRING = ApCloudServiceConnString
 
                             ' Save the configuration so the next start uses the new password.
                             Call SaveConfig()
