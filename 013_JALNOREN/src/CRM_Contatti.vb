@@ -202,13 +202,14 @@ Public Class CRM_Contatti
         ' holds the old date and time. The key must therefore not be updated before this statement
         ' is built.
         Temp = "UPDATE " & Me.Table & " SET CRM_DATA = " & DBFunct.CSQL(DataNew, ConvSQL.Data) & ", CRM_ORA = " & DBFunct.CSQL(OraNew) & _
-            ", CRM_NOTE_POST = " & DBFunct.CSQL(Note) & " + CRM_NOTE_POST " & Me.GeneraWherePK(False)
+            ", CRM_NOTE_POST = " & If(DBFunct.GetTipo_IsMySqlLike, "CONCAT(" & DBFunct.CSQL(Note) & ", CRM_NOTE_POST) ", DBFunct.CSQL(Note) & " + CRM_NOTE_POST ") & Me.GeneraWherePK(False)
 
         ' A result of 0 is taken as success. Only then does the in-memory key move to the new date
         ' and time. Otherwise the instance still points to the old row.
         If DBFunct.ExecuteSQL(Temp) = 0 Then
             Me._Chiave.Data = DataNew
             Me._Chiave.Ora = OraNew
+            Me.Note_Post = Note & Me.Note_Post
             Return True
         Else
             Return False
