@@ -252,6 +252,9 @@ Public Class NonConformita
         ' operation.
         If MyBase.DBCLASS_ULTERR = 0 Then
             SpedisciEmail()
+            Read_RifCliente = RifCliente
+            Read_NoteSoluz = NoteSoluz
+            Read_NoteRiapert = NoteRiapert
         End If
         Return MyBase.Salva_Stop(MyBase.DBCLASS_ULTERR)
     End Function
@@ -262,7 +265,7 @@ Public Class NonConformita
             Exit Sub
         End If
         ' No mail is sent unless at least one of the three note fields differs from the snapshot
-        ' taken when the record was loaded.
+        ' taken when the record was loaded or last saved.
         If Conv(RifCliente, VariantType.String) = Conv(Read_RifCliente, VariantType.String) Then
             If Conv(NoteSoluz, VariantType.String) = Conv(Read_NoteSoluz, VariantType.String) Then
                 If Conv(NoteRiapert, VariantType.String) = Conv(Read_NoteRiapert, VariantType.String) Then
@@ -316,7 +319,7 @@ Public Class NonConformita
             End If
             '--------------------
             Dim Testo As String = "E' stata aggiornata la scheda 'Difetto di Produzione' cod."
-            ' The record counts as new only when all three note snapshots were empty at load time.
+            ' The record counts as new only when all three note snapshots were empty at load or last save.
             If Conv(Me.Read_RifCliente, VariantType.String) = "" Then
                 If Conv(Me.Read_NoteSoluz, VariantType.String) = "" Then
                     If Conv(Me.Read_NoteRiapert, VariantType.String) = "" Then
