@@ -161,8 +161,8 @@ Partial Public Class ServiceTicketWindow
         End If
 
         Call ClsB_Base.Global.BindControl(Direction, ClsObj.Dipendente, ComboDipendente, 20, "", "CRM_DIPENDENTE")
-        Call ClsB_Base.Global.BindControl(Direction, ClsObj.NomeContatto, TxtContatto, 30, "", "CRM_TIPOASS")
-        Call ClsB_Base.Global.BindControl(Direction, ClsObj.TipoAss, ComboTipoContCRM, 5, "", "CRM_NOMECONTATTO")
+        Call ClsB_Base.Global.BindControl(Direction, ClsObj.NomeContatto, TxtContatto, 30, "", "CRM_NOMECONTATTO")
+        Call ClsB_Base.Global.BindControl(Direction, ClsObj.TipoAss, ComboTipoContCRM, 5, "", "CRM_TIPOASS")
         Call ClsB_Base.Global.BindControl(Direction, ClsObj.Art, LinkTableArt, 18, "", "CRM_CODART")
         Call ClsB_Base.Global.BindControl(Direction, ClsObj.Matricola, TxtMatricola, 30, "", "CRM_MATRICOLA")
         Call ClsB_Base.Global.BindControl(Direction, ClsObj.Ricontattare, CheckBoxContattare, 0, "", "CRM_RICONTATTARE")
