@@ -372,6 +372,7 @@ Public Class VehicleListWindow
                 Dim Print As Printer
                 Dim DBC As DBClass
                 Dim Primo As Boolean
+                Dim Errori As Boolean = False
 
                 Print = Nothing
                 DBC = New DBClass()
@@ -473,7 +474,7 @@ Public Class VehicleListWindow
 
                         End If
                     Catch ex As Exception
-
+                        Errori = True
                     End Try
 
 
@@ -487,9 +488,13 @@ Public Class VehicleListWindow
 
                 Me.Cursor = Nothing
 
-            End If
+                If Errori Then
+                    [Global].Messaggio("Operazione fallita", "", True, False, False)
+                Else
+                    [Global].Messaggio("Operazione eseguita correttamente", "", True, False, False)
+                End If
 
-            [Global].Messaggio("Operazione eseguita correttamente", "", True, False, False)
+            End If
 
         Catch ex As Exception
             [Global].Messaggio("Operazione fallita", "", True, False, False)
