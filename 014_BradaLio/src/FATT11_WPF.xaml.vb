@@ -100,6 +100,7 @@ Partial Public Class SalesInvoiceListWindow
             Catch ex As Exception
             End Try
 
+            Tipo_Estrazione = ""
             If Cliente_Format <> "" Then
                 K = K & " AND TF_CLIFAT = " & CSQL(Cliente_Format, ConvSQL.Stringa, False)
                 Tipo_Estrazione = Tipo_Estrazione + ", Cod.Cliente " + Conv(Cliente_Format, VariantType.String)
@@ -110,7 +111,6 @@ Partial Public Class SalesInvoiceListWindow
             K = K & " AND TF_DATAFAT_ES BETWEEN " & CSQL(Conv(Me.DateTimeDaDataDoc.DateValue, VariantType.Date), ConvSQL.Data, False)
             K = K & " AND " & CSQL(Conv(Me.DateTimeADataDoc.DateValue, VariantType.Date), ConvSQL.Data, False)
 
-            Tipo_Estrazione = ""
             Tipo_Estrazione = Tipo_Estrazione + " dal " + Conv(Me.DateTimeDaDataDoc.DateValue, VariantType.String)
             Tipo_Estrazione = Tipo_Estrazione + " al " + Conv(Me.DateTimeADataDoc.DateValue, VariantType.String)
 
@@ -304,6 +304,8 @@ Partial Public Class SalesInvoiceListWindow
             Me.Cursor = Nothing
 
         Catch ex As Exception
+            LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+            Me.Cursor = Nothing
             Messaggio(Traduci("Operazione fallita") + " : " + Stato, "", True)
             NoErr = False
         End Try
