@@ -153,7 +153,7 @@ Public Class OrderRequestWindow
         UC_ListWiew.AddColumn("COD", 85, "Codice", GetType(String), True, "", Nothing, Nothing, "", True)
         Dim LarghezzaDesc As Integer = 220
         If Gea.GBL_VARIANTI Then LarghezzaDesc = 170
-        UC_ListWiew.AddColumn("DESC", 200, "Descrizione", GetType(String), True, "", Nothing, Nothing, "", True)
+        UC_ListWiew.AddColumn("DESC", LarghezzaDesc, "Descrizione", GetType(String), True, "", Nothing, Nothing, "", True)
         If Gea.GBL_VARIANTI Then UC_ListWiew.AddColumn("VAR", 30, "Variante", GetType(String), True, "", Nothing, Nothing, "", True)
         UC_ListWiew.AddColumn("QTA", 60, "Qta", GetType(Single), True, "", Nothing, Nothing, "{0:n2}", True)
 
