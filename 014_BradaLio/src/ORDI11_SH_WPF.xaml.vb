@@ -113,6 +113,8 @@ Public Class OrderListWindow
         ' When this is set, the result is only the agent restriction plus the ordering.
         If Not IgnoraFiltriSelezione Then
 
+            Tipo_Estrazione = ""
+
             ' CLIENTI
             Try
                 ' Se non è presente lo vede può darsi che sia un'agente e allora faccio vedere il primo che trova....
@@ -129,7 +131,6 @@ Public Class OrderListWindow
             ' DATE
             SELEZ += " AND TO_DATAORD BETWEEN " & DBFunct.CSQL(Conv(DateTimeDaDataDoc.DateValue, VariantType.Date), 3)
             SELEZ += " AND " & DBFunct.CSQL(Conv(DateTimeADataDoc.DateValue, VariantType.Date), 3)
-            Tipo_Estrazione = ""
             Tipo_Estrazione += " dal " + Conv(DateTimeDaDataDoc.DateValue, VariantType.String)
             Tipo_Estrazione += " al " + Conv(DateTimeADataDoc.DateValue, VariantType.String)
 
