@@ -142,6 +142,7 @@ Partial Public Class OrderRequestListWindow
 
         ' The always-true condition lets every filter below be appended with a plain " AND".
         Where = "WHERE 0 = 0"
+        Tipo_Estrazione = ""
 
 
         ' ......... CLIENTE
@@ -159,7 +160,6 @@ Partial Public Class OrderRequestListWindow
         ' ......... DATA
         Where = Where & " AND TO_DATAORD BETWEEN " & CSQL([Global].Conv(DateTimeDaDataDoc.DateValue, VariantType.Date, ""), ClsB_Base.ConvSQL.Date, False)
         Where = Where & " AND " & CSQL([Global].Conv(DateTimeADataDoc.DateValue, VariantType.Date, ""), ClsB_Base.ConvSQL.Date, False)
-        Tipo_Estrazione = ""
         Tipo_Estrazione += " dal "
         Tipo_Estrazione += [Global].Conv(DateTimeDaDataDoc.DateValue, VariantType.String, "")
         Tipo_Estrazione += " al "
