@@ -147,8 +147,8 @@ Partial Public Class PrintSettingsForm
         BindControl(Direction, ClsObj.Descri, TxtDescri, 100, , "DESCFIELDNAME")
         BindControl(Direction, ClsObj.TIPOCAMPO, ComboTIPOCAMPO, 1, , "TYPE")
         BindControl(Direction, ClsObj.POSX_IN, TxtPOSX_IN, 0, , "POSX_IN")
-        BindControl(Direction, ClsObj.POSX_END, TxtPOSX_END, 0, , "POSY_IN")
-        BindControl(Direction, ClsObj.POSY_IN, TxtPOSY_IN, 0, , "POSX_END")
+        BindControl(Direction, ClsObj.POSX_END, TxtPOSX_END, 0, , "POSX_END")
+        BindControl(Direction, ClsObj.POSY_IN, TxtPOSY_IN, 0, , "POSY_IN")
         BindControl(Direction, ClsObj.POSY_END, TxtPOSY_END, 0, , "POSY_END")
 
         BindControl(Direction, ClsObj.LENGTH, TxtLength, 0, , "LENGTH")
