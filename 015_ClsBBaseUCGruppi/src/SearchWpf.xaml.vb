@@ -70,7 +70,7 @@ Public Class SearchWpf
             ' Each label takes the header at the same index as its matching field name. Any
             ' exception here is swallowed, including a Nothing array, and the labels keep the
             ' default XAML text.
-            For I = 0 To iDescHeader.Count
+            For I = 0 To iDescHeader.Count - 1
                 If iNomeCampi(I) = iCodeFieldName Then
                     LabelCod.Text = (iDescHeader(I))
                 End If
@@ -252,7 +252,7 @@ Public Class SearchWpf
                             ' slots as NomeCampi, and values are written by matching index. The
                             ' caller sees them through the shared array. A failure part-way is
                             ' swallowed and leaves the slots already filled.
-                            ValueRitorno(J) = tmpDRV.Item(Conv(NomeCampi(J), VariantType.String))
+                            ValueRitorno(J) = Conv(tmpDRV.Item(Conv(NomeCampi(J), VariantType.String)), VariantType.String)
                         End If
                     Next J
                 End If
