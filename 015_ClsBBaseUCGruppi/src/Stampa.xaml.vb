@@ -118,7 +118,7 @@ Partial Public Class TABE09_WPF
         Msg &= Traduci("Rieseguendo la stampa saranno ripristinate le impostazioni di base") & vbCrLf
         Msg &= Traduci("Si vuole procedere ?")
         ' The second button is the default, so pressing Enter does not delete.
-        If GlobalF35.Wpf_MessageBox(Msg, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult)) = Forms.DialogResult.Yes Then
+        If GlobalF35.Wpf_MessageBox(Msg, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = Forms.DialogResult.Yes Then
             Dim Sql As String = "DELETE FROM TA_STAMPE WHERE FNAME = " & CSQL(ClassName, ConvSQL.CHAR_CV) & " AND NAMEOFPRINT = " & CSQL(NameOfPrint, ConvSQL.CHAR_CV)
 
             Dim NumRighe As Integer = ExecuteSQL(Sql)
