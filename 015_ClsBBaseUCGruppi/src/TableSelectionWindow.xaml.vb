@@ -34,6 +34,7 @@ Public Class TABE00_WPF
             ListBoxTable.SelectedIndex = 0
             ApriTabella()
             btnCancel_Click(Me, Nothing)
+            Exit Sub
         End If
 
         Dim n As Integer = 0
@@ -179,6 +180,7 @@ Public Class TABE00_WPF
         Catch ex As Exception
             ' Any failure while opening returns False, as does the early exit when nothing is
             ' selected.
+            MessageBox.Show(ex.Message)
             Return False
         End Try
     End Function
