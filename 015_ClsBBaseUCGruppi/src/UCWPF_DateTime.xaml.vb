@@ -13,6 +13,7 @@ Partial Public Class UCWPF_DateTime
     Private Sub UCWPF_DateTime_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' Forwards the inner date control's change as this control's DateChanged. Editing the hour
         ' or minute never raises it.
+        RemoveHandler UC_Data.DateChanged, AddressOf Data_DateChanged
         AddHandler UC_Data.DateChanged, AddressOf Data_DateChanged
     End Sub
     Private Sub Data_DateChanged(ByVal Data As Date) 'Quando cambia la data del controllo data
@@ -54,6 +55,7 @@ Partial Public Class UCWPF_DateTime
     Private Sub Txt_Ora_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles Txt_Ora.TextChanged
 
         If TextChangedDisabled = True Then Return 'Disabilita gli eventi
+        If Txt_Ora.Text = "" Then Return
         Dim Ora As Integer = Conv(Txt_Ora.Text, VariantType.Integer)
         ' An out-of-range value is cleared and selected, so the next key replaces it.
         If Ora < 0 Or Ora > 23 Then
@@ -66,6 +68,7 @@ Partial Public Class UCWPF_DateTime
     End Sub
     Private Sub Txt_Minuto_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles Txt_Minuto.TextChanged
         If TextChangedDisabled = True Then Exit Sub 'Disabilita gli eventi
+        If Txt_Minuto.Text = "" Then Exit Sub
         Dim Minuto As Integer = Conv(Txt_Minuto.Text, VariantType.Integer)
         If Minuto < 0 Or Minuto > 59 Then
             Txt_Minuto.Text = ""
