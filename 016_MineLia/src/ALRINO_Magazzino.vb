@@ -408,6 +408,7 @@ Module ALRINO_Magazzino
                 DBDestDb = Nothing
 
                 DBDestDb = New DBReader(Nothing, Nothing, StrSql)
+                Try
                 Dim I As Long = 0
                 Do While DBDestDb.Read
                     I += 1
@@ -545,8 +546,10 @@ Module ALRINO_Magazzino
                     End Try
 
                 Loop
+                Finally
                 DBDestDb.Close()
                 DBDestDb = Nothing
+                End Try
             End If
 
             If EliminaMovPrec = True Then
@@ -585,8 +588,8 @@ Module ALRINO_Magazzino
         End Try
 
         ' Only a close over all warehouses updates the global closing date. This step runs after
-        ' the Try, so it also happens when the work above returned 213.
-        If Conv(SoloMagaz, VariantType.String, "") = "" Then
+        ' the Try, and is skipped when the work above returned 213.
+        If Errore = 0 AndAlso Conv(SoloMagaz, VariantType.String, "") = "" Then
 
             GBL_DATACH_MAGAZ = CType(Conv(AData, VariantType.Date, ""), Date)
             ChiusuraMagazzino_SalvaDataChiusuraMagazzino()
