@@ -76,15 +76,22 @@ Public Class InventoryListWindow
 
     End Sub
     Public Sub LV_Selection_Click(DRV As System.Data.DataRowView)
+        Dim Codice As String = ""
         Try
-            Dim Codice As String = Conv(DRV("MM_COD"), VariantType.String)
-            GestioneRecord(Codice, False)
+            Codice = Conv(DRV("MM_COD"), VariantType.String)
 
         Catch ex As Exception
-            ' Any error lands here, most often when the MM_COD column is not among the user's
+            ' Reading the code lands here when it fails, most often when the MM_COD column is not among the user's
             ' visible columns.
             Messaggio("Selezionare la colonna Codice da 'Lista Valori da Visualizzare' per potere eseguire questa funzione")
+            Return
 
+        End Try
+
+        Try
+            GestioneRecord(Codice, False)
+        Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
 
     End Sub
