@@ -190,7 +190,8 @@ Public Class StockValuationWindow
         ' The range is applied only when "Da Cod." is filled. Both bounds are inclusive.
         If DaCod <> "" Then
             Wh = Wh & " AND (MM_CODART >= " & CSQL(DaCod, ConvSQL.Numerico)
-            Wh = Wh & " AND MM_CODART <= " & CSQL(ACod, ConvSQL.Numerico) & ") "
+            If ACod <> "" Then Wh = Wh & " AND MM_CODART <= " & CSQL(ACod, ConvSQL.Numerico)
+            Wh = Wh & ") "
             Tipo_Estrazione = Tipo_Estrazione + ", Range Cod.Prodotti " + Conv(DaCod, VariantType.String) + " - " + Conv(ACod, VariantType.String)
         End If
 
@@ -387,11 +388,11 @@ Public Class StockValuationWindow
             End If
 
         Catch ex As Exception
-
+            Call Messaggio(ex.Message)
         End Try
 
-        ' Also reached after a failed extraction, because the Catch above is empty, so the cursor
-        ' is restored in both cases.
+        ' Also reached after a failed extraction, because the Catch above only shows the message,
+        ' so the cursor is restored in both cases.
         CheckBoxAggCosto.Visibility = Windows.Visibility.Visible
         Me.Cursor = Nothing
 
