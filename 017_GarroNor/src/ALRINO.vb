@@ -977,6 +977,7 @@ Public Module ALRINO
                 Case "MAN"
 
                     myVal = Global.ClsB_Base.GlobalF35.Wpf_InputBox("Inserire il Lotto principale", "Inserimento Lotti")
+                    If myVal = "" Then myVal = "?"
 
                 Case "STD"
 
@@ -1221,7 +1222,7 @@ Public Module ALRINO
     Public Function VerificaSeP7M_EstraiXML(ByVal NomeFileXML As String) As String
         If UCase(Right(NomeFileXML, 3)) = "P7M" Then
             Dim NomeFileP7M As String = NomeFileXML
-            NomeFileXML = NomeFileP7M.Replace(".p7m", ".xml")
+            NomeFileXML = Left(NomeFileP7M, Len(NomeFileP7M) - 3) & "xml"
             DorroVo.Security.ExtractXmlFromP7M(NomeFileP7M, NomeFileXML)
             If Not ClsB_Base.IO.IOExist(NomeFileXML) Then
                 Messaggio("File non valido per questa operazione")
