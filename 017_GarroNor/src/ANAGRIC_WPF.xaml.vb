@@ -129,7 +129,7 @@ Partial Public Class ANAGRIC_WPF
             Dim DRV As Data.DataRowView = UC_ListWiew.ListView1.SelectedItem
             LV_SelectionChanged(DRV)
             ClsB_Base.Global.GBL_W_CODICE_MODIFICATO = ClsB_Base.Global.Conv(DRV("AN_COD"), VariantType.String, "")
-            Me.DialogResult = True
+            If TextOut Is Nothing AndAlso ClsB_Base.Global.GBL_W_CODICE_MODIFICATO <> "" Then Me.DialogResult = True
         Else
             ClsB_Base.Global.Messaggio("Selezionare la riga da gestire", "", True, False, False)
 
