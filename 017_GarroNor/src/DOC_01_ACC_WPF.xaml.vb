@@ -170,6 +170,8 @@ Partial Public Class DOC_01_ACC_WPF
 
                 End If
             End If
+        Else
+            If TEXTBOX_Accessori IsNot Nothing Then TEXTBOX_Accessori.Text = ""
         End If
         DialogResult = True
     End Sub
