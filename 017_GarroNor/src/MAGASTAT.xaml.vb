@@ -89,7 +89,7 @@ Public Class MAGASTAT
                 End If
             End With
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
     Public Sub CaricaStatistiche()
