@@ -153,10 +153,10 @@ Public Class SelectDocument_WPF
 
         Call CreaBarraMenu()
 
-        ' PreparaFGo may ask for a document number in vision mode before the list is loaded.
-        Call PreparaFGo()
-
+        ' PreparaFGo may ask for a document number in vision mode after the list is loaded.
         Call FGo()
+
+        Call PreparaFGo()
 
     End Sub
 
@@ -817,7 +817,7 @@ Public Class SelectDocument_WPF
                 End If
 
                 If ValoreFiltroJolly2 <> "" Then
-                    sWhere &= " AND (DO_MA_JOLLY2 LIKE " & CSQL(ValoreFiltroJolly2, ConvSQL.Text) & ") "
+                    sWhere &= " AND (DO_MA_JOLLY2 LIKE " & CSQL(ValoreFiltroJolly2, ConvSQL.Text, True) & ") "
                 End If
                 '-------------------------------------------------------------------
 
