@@ -249,9 +249,16 @@ Public Class UCWPF_Documenti_CliFor
             Dim OAnagRead As LormeTo.AnagRead = LormeTo.Gea.GetAnagRead(Cod)
             UC_DatiAnag1.SetDatiAnag(OAnagRead.DatiAnag)
 
-            ' The panel is filled before the Exist check, so an unknown code still updates it, but
-            ' the combo is not reloaded.
-            If OAnagRead.Exist = False Then Exit Sub
+            ' The panel is filled before the Exist check, so an unknown code still updates it, and
+            ' the combo is emptied and hidden instead of reloaded.
+            If OAnagRead.Exist = False Then
+                ComboDest.Items.Clear()
+                ElencoIndAlt = New Collection()
+                LabelDest.Visibility = Windows.Visibility.Hidden
+                ComboDest.Visibility = Windows.Visibility.Hidden
+                TextCodSedeOp.Visibility = Windows.Visibility.Hidden
+                Exit Sub
+            End If
 
             CodAnagXIndAlt = Cod
         Else
@@ -289,6 +296,7 @@ Public Class UCWPF_Documenti_CliFor
 
                 Dim ODBRead As New ClsB_Base.DBReader
                 ODBRead.Open("", Nothing, "SELECT * FROM AN_INDALT WHERE AN_COD = " & ClsB_Base.DBFunct.CSQL(CodAnagXIndAlt))
+                Try
                 Do Until ODBRead.Read() = False
                     Dim IndAlt As LormeTo.Anag_IndAlt = Nothing
                     IndAlt.CodSedeOp = ClsB_Base.Conv(ODBRead.FieldValue("AN_CODSEDEOP"), VariantType.String, "")
@@ -296,9 +304,10 @@ Public Class UCWPF_Documenti_CliFor
                     IndAlt.DatiAnag.RagSoc2 = ClsB_Base.Conv(ODBRead.FieldValue("AN_RAGSOC2"), VariantType.String, "")
                     IndAlt.DatiAnag.Indi = ClsB_Base.Conv(ODBRead.FieldValue("AN_INDI"), VariantType.String, "")
                     IndAlt.DatiAnag.Indi2 = ClsB_Base.Conv(ODBRead.FieldValue("AN_INDI2"), VariantType.String, "")
-                    ' CLng of an empty CAP string throws. The Catch then logs, and no further
-                    ' addresses are loaded.
-                    IndAlt.DatiAnag.CAP = CLng(ClsB_Base.Conv(ODBRead.FieldValue("AN_CAP"), VariantType.String, ""))
+                    ' An empty or non-numeric CAP string is read as 0.
+                    Dim CapVal As Long = 0
+                    Long.TryParse(Trim(ClsB_Base.Conv(ODBRead.FieldValue("AN_CAP"), VariantType.String, "")), CapVal)
+                    IndAlt.DatiAnag.CAP = CapVal
                     IndAlt.DatiAnag.Zip = ClsB_Base.Conv(ODBRead.FieldValue("AN_ZIP"), VariantType.String, "")
                     ' When AN_ZIP is empty, Zip falls back to CAP formatted with width 5.
                     If ClsB_Base.Conv(IndAlt.DatiAnag.Zip, VariantType.String, "") = "" Then IndAlt.DatiAnag.Zip = ClsB_Base.ConvNSConZero(IndAlt.DatiAnag.CAP, 5)
@@ -332,7 +341,9 @@ Public Class UCWPF_Documenti_CliFor
 
                 Loop
 
-                ODBRead.Close()
+                Finally
+                    ODBRead.Close()
+                End Try
                 ODBRead = Nothing
             End If
 
