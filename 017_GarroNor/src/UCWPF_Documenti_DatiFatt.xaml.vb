@@ -158,14 +158,13 @@ Partial Public Class UCWPF_Documenti_DatiFatt
                     TmpStr = Conv(GetGBL_ESENZ_SUFATTUREATTIVE, VariantType.String, "")
                 End If
                 ' Setting this text fires Txt_PercIVA_TextChanged, so filling from the record
-                ' raises SpeseChanged unless EventDisabled is set. The discount box does the same,
-                ' but only when SCONTOBASE is positive, and otherwise keeps its previous text.
+                ' raises SpeseChanged unless EventDisabled is set. The discount box does the same.
                 Me.TxtPercIVA.Text = TmpSingle
                 SetComboBox_Value(Me.ComboEsenz, TmpStr)
                 'Valuta
                 SetComboBox_Value(Me.ComboDivisa, DR_ANAG.VALUTA)
                 'Sconto Standard
-                If DR_ANAG.SCONTOBASE > 0 Then Me.TxtScontoAgg.Text = DR_ANAG.SCONTOBASE
+                Me.TxtScontoAgg.Text = DR_ANAG.SCONTOBASE
             Else
                 'Condizioni di pagamento
                 SetComboBox_Value(Me.Combo_Pagam, DR_ANAG.Pagam_F)
@@ -179,7 +178,7 @@ Partial Public Class UCWPF_Documenti_DatiFatt
                 'Valuta
                 SetComboBox_Value(Me.ComboDivisa, DR_ANAG.VALUTA_F)
                 'Sconto Standard
-                If DR_ANAG.SCONTOBASE > 0 Then Me.TxtScontoAgg.Text = DR_ANAG.SCONTOBASE
+                Me.TxtScontoAgg.Text = DR_ANAG.SCONTOBASE
             End If
         End If
 
