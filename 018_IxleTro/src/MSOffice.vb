@@ -100,9 +100,9 @@ Public Class MSOffice
         Try
 
 
-            ' The template is opened read-only so replacements never change it unless it is saved
-            ' explicitly.
-            Dim doc2 = OBJWORD.Documents.Open(FileName:=FileName, ReadOnly:=True)
+            ' The template is opened read-only so replacements never change it, unless the save
+            ' name is the template itself.
+            Dim doc2 = OBJWORD.Documents.Open(FileName:=FileName, ReadOnly:=(Conv(FileName, VariantType.String, "") <> Conv(SaveFileName, VariantType.String, "")))
             Dim doc = doc2
 
             OBJWORD.Visible = False
@@ -258,9 +258,8 @@ Public Class MSOffice
             If Not IOExist(SaveFileName) Then
                 WBook = OBJEXCEL.Workbooks.Add()
             Else
-                ' An existing target is not opened itself. The new workbook is based on the file
-                ' this instance was opened with.
-                WBook = OBJEXCEL.Workbooks.Add(FileName)
+                ' The new workbook is based on the existing target file, so its sheets are kept.
+                WBook = OBJEXCEL.Workbooks.Add(SaveFileName)
             End If
 
             If WorkSheetName <> "" Then
@@ -531,7 +530,7 @@ Public Class MSOffice
         Dim ProjectNumber As Long = 1
         Dim PrjDoc = OBJPROJECT.Projects(ProjectNumber)
         For Each eTask In PrjDoc.Tasks
-            If Conv(eTask.Name, VariantType.String, "") = PrjName Then
+            If eTask IsNot Nothing AndAlso Conv(eTask.Name, VariantType.String, "") = PrjName Then
                 ' Only the first task with this name is checked, and later duplicates are ignored.
                 ' There is no Try here, so COM errors reach the caller.
                 If eTask.Status = 0 Then Return True
@@ -574,8 +573,8 @@ Public Class MSOffice
             Dim NewTask = PrjDoc.Tasks.Add
 
             NewTask.Name = PrjName
-            NewTask.ActualStart = DataIniz.Date
-            NewTask.ActualFinish = DataFin.Date
+            NewTask.Start = DataIniz.Date
+            NewTask.Finish = DataFin.Date
             NewTask.Estimated = False
             NewTask.Notes = Note
 
@@ -666,7 +665,7 @@ Public Class MSOffice
                                 ' report 0 hours, while today and later keep the default from
                                 ' above.
                                 Project_GetTask_PlannerJob_Error = True
-                                If DataLav.Date < Now Then
+                                If DataLav.Date < Now.Date Then
                                     OreLavorativeTask = 0
                                 End If
                             End Try
