@@ -677,6 +677,8 @@ Class PurchaseInvoiceListWindow
             Me.Cursor = Nothing
 
         Catch ex As Exception
+            [Global].LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+            Me.Cursor = Nothing
             [Global].Messaggio([Global].Traduci("Operazione fallita", [Global].GlobalLanguage.ENG) & " : " & sDelta)
         End Try
 
