@@ -173,7 +173,7 @@ Public Class PurchaseInvoiceEntry
         ' The document year always comes from the document date, not from the registration date.
         NumDoc.Anno = [Global].Conv(DateTimeDataDoc.DateValue.Year, VariantType.Integer, "")
 
-        Dim ImportoTot As Single = [Global].Conv(TxtTotFatt.Text, VariantType.Double, "")
+        Dim ImportoTot As Double = [Global].Conv(TxtTotFatt.Text, VariantType.Double, "")
 
         ' This runs only when a positive total was typed. The result is total plus withholdings
         ' minus the three taxable amounts. For example, 102 + 20 - 100 = 22. A zero or empty total
