@@ -71,8 +71,9 @@ Friend Class TCPSrv
             tcpListener = New TcpListener(ipAddress, 8005)
             tcpListener.Start()
             Console.WriteLine("Waiting for connection...")
+            Dim tcpClient As TcpClient = Nothing
             Try
-                Dim tcpClient As TcpClient = tcpListener.AcceptTcpClient()
+                tcpClient = tcpListener.AcceptTcpClient()
                 networkStream = tcpClient.GetStream
                 Console.WriteLine("Connection accepted.")
                 While (True)
@@ -98,6 +99,7 @@ Friend Class TCPSrv
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
             Finally
+                If tcpClient IsNot Nothing Then tcpClient.Close()
                 tcpListener.Stop()
             End Try
 
@@ -190,7 +192,7 @@ Friend Class TCPSrv
                                     .StopBit
                 End With
                 Return ReturnMessage
-            ElseIf message.Equals("disconnect") Then
+            ElseIf message.StartsWith("disconnect") Then
                 'cerrar puerto asignado por importante, alguna vez se ha quedado abierto
                 If cRS232.IsOpen Then cRS232.Close()
                 Return "Bye"
