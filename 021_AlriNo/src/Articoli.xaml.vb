@@ -298,7 +298,7 @@ Partial Public Class ArticleEditWindow
 
 
             Catch ex As Exception
-
+                Messaggio(Traduci("Attenzione !!", 98, True, True, False) & " " & ex.Message, "", True, False, False)
             End Try
         End If
 
