@@ -1687,6 +1687,9 @@ Riprova_007:
                 If WResult = 0 Then
                     APPLICATION_DBCONNSTRING = "Provider=Microsoft.Jet.OleDb.4.0;Data Source=" & NewDBName & ";"
                     APPLICATION_DBNAME = NewDBName
+                Else
+                    Messaggio(DB_Vuoti_Zip & vbCrLf & "Operazione fallita")
+                    Exit Sub
                 End If
             Else
                 If IOExist(NewDB) = True Then
@@ -1701,6 +1704,7 @@ Riprova_007:
                         APPLICATION_DBNAME = NewDBNameSQL
                     Else
                         Messaggio(DB_Vuoti_Zip & "," & NewDB & " " & Traduci("mancanti"))
+                        Exit Sub
                     End If
                 End If
             End If
