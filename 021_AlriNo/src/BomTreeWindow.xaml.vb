@@ -60,8 +60,9 @@ Public Class BomTreeWindow
 
     Private Sub ClickTreeDB(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Try
-            ' With no node selected, trv is Nothing and the catch ends the click silently.
+            ' With no node selected, trv is Nothing and the click ends silently.
             Dim trv As TreeViewItem = TreeViewDB.SelectedItem
+            If trv Is Nothing Then Exit Sub
             ' A node with a missing or empty Tag converts to "" and opens nothing.
             Dim cod_id As String = Conv(trv.Tag, VariantType.String, "")
             If cod_id <> "" Then
@@ -72,6 +73,7 @@ Public Class BomTreeWindow
                 callForm.ShowDialog()
             End If
         Catch ex As Exception
+            MessageBox.Show(Me, ex.Message, Me.Title, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Sub
 
