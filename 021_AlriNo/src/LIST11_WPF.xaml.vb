@@ -694,7 +694,7 @@ Partial Public Class PriceListWindow2
         Dim Desc As String = Traduci("Attenzione !!") + " " + Traduci("Sta per essere creato il listino n.") & NLISTINO_Arrivo & " " + Traduci("copiando i prezzi dal listino n.") & NLISTINO_Partenza & vbCrLf
         Desc += Traduci("Se esiste già, verranno sovrascritti tutti i prezzi contenuti nel listino degli articoli visualizzati") + vbCrLf
         Desc += Traduci("Si vuole procedere ?") + vbCrLf
-        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult))
+        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
         If RIS <> Forms.DialogResult.Yes Then
             Exit Sub
         End If
@@ -766,7 +766,7 @@ Partial Public Class PriceListWindow2
         Desc += vbCrLf
         Desc += Traduci("Si vuole procedere ?") + vbCrLf
         Dim RIS As Forms.DialogResult
-        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult))
+        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
         If RIS <> Forms.DialogResult.Yes Then
             Exit Sub
         End If
@@ -804,7 +804,7 @@ Partial Public Class PriceListWindow2
         Desc += vbCrLf
         Desc += Traduci("Si vuole procedere ?") + vbCrLf
         Dim RIS As Forms.DialogResult
-        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult))
+        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
         If RIS <> Forms.DialogResult.Yes Then
             Exit Sub
         End If
@@ -840,7 +840,7 @@ Partial Public Class PriceListWindow2
         Desc += vbCrLf
         Desc += Traduci("Si vuole procedere ?") + vbCrLf
         Dim RIS As Forms.DialogResult
-        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult))
+        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
         If RIS <> Forms.DialogResult.Yes Then
             Exit Sub
         End If
@@ -869,7 +869,7 @@ Partial Public Class PriceListWindow2
         Desc += Traduci("Stanno per essere modificati gli sconti su tutte le righe visualizzate") + vbCrLf
         Desc += Traduci("Si vuole procedere ?") + vbCrLf
         Dim RIS As Forms.DialogResult
-        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult))
+        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
         If RIS <> Forms.DialogResult.Yes Then
             Exit Sub
         End If
@@ -898,7 +898,7 @@ Partial Public Class PriceListWindow2
         Desc += Traduci("Stanno per essere modificate le provvigioni su tutte le righe visualizzate") + vbCrLf
         Desc += Traduci("Si vuole procedere ?") + vbCrLf
         Dim RIS As Forms.DialogResult
-        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult))
+        RIS = GlobalF35.Wpf_MessageBox(Desc, Me.Title, Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
         If RIS <> Forms.DialogResult.Yes Then
             Exit Sub
         End If
