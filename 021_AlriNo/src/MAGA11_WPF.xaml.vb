@@ -122,6 +122,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
             End If
             GestioneRecord(Cod, False)
         Catch ex As Exception
+            Messaggio(ex.Message)
         End Try
     End Sub
 
@@ -368,7 +369,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
         Dim SEL As String = ""
 
 
-        For Each DRV As System.Data.DataRowView In UC_ListWiew.ListView1.Items
+        For Each DRV As System.Data.DataRowView In UC_ListWiew.ListView1.SelectedItems.Cast(Of Object)().ToList()
             DoEvents()
 
             Try
