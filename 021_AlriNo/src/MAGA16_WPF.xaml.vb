@@ -156,7 +156,7 @@ Public Class AlternativeCodesWindow
         sCampoCodice = (LinkTableCodArt.TxtCod.Text)
         If (sCampoCodice <> "") Then
             strSEL &= " AND MA_CODBASE = " & CSQL(sCampoCodice, ConvSQL.Stringa, False)
-            ListKey.CliFor = sCampoCodice
+            ListKey.CodArt = sCampoCodice
         End If
 
         ' ORDER BY must stay last, so any new filter has to be appended above this line.
