@@ -189,13 +189,13 @@ Partial Public Class AssemblyProductListWindow
         End If
 
         Dim MyDRV As System.Data.DataRowView
-        Dim MA_COD As Long
+        Dim MA_COD As String
 
         Try
             ' This checks the first row for the MA_COD column. An empty list or a hidden code
             ' column ends here with the message.
             MyDRV = Me.UC_ListWiew.ListView1.Items(0)
-            MA_COD = CONV(MyDRV("MA_COD"), VariantType.Long, "")
+            MA_COD = CONV(MyDRV("MA_COD"), VariantType.String, "")
         Catch ex As Exception
             Messaggio("Selezionare la colonna Codice da 'Lista Valori da Visualizzare' per potere eseguire questa funzione", "", True, False, False)
             Exit Sub
