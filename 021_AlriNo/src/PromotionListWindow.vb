@@ -89,7 +89,7 @@ Public Class PromotionListWindow
             End If
             Call GestioneRecord(CP, False)
         Catch ex As Exception
-
+            Call Messaggio(ex.Message, "", True, False, False)
         End Try
 
     End Sub
