@@ -375,26 +375,32 @@ Partial Public Class SettingsWindow
             If TxtListe_Famiglia.Text = "" Then
                 Dim Obj As Int32 = 0
                 Dim Mydb As DBReader = New DBReader
-                Mydb.Open("", Nothing, "SELECT MA_FAMIGLIA FROM MA_ANAG GROUP BY MA_FAMIGLIA")
-                While Mydb.Read
-                    If Conv(Mydb.FieldValue("MA_FAMIGLIA"), VariantType.String) <> "" Then
-                        Obj += 1
-                        TxtListe_Famiglia.Text += Conv(Mydb.FieldValue("MA_FAMIGLIA"), VariantType.String) & vbCrLf
-                    End If
-                End While
-                Mydb.Close()
+                Try
+                    Mydb.Open("", Nothing, "SELECT MA_FAMIGLIA FROM MA_ANAG GROUP BY MA_FAMIGLIA")
+                    While Mydb.Read
+                        If Conv(Mydb.FieldValue("MA_FAMIGLIA"), VariantType.String) <> "" Then
+                            Obj += 1
+                            TxtListe_Famiglia.Text += Conv(Mydb.FieldValue("MA_FAMIGLIA"), VariantType.String) & vbCrLf
+                        End If
+                    End While
+                Finally
+                    Mydb.Close()
+                End Try
                 Mydb = Nothing
                 ' The MA_ANAG query found no non-blank family, so TA_FAMIGLIA is used as a
                 ' fallback. Blank descriptions are not filtered on this path and come through as
                 ' empty lines.
                 If Obj = 0 Then
                     Dim Mydb2 As DBReader = New DBReader
-                    Mydb2.Open("", Nothing, "SELECT * FROM TA_FAMIGLIA")
-                    While Mydb2.Read
-                        Obj += 1
-                        TxtListe_Famiglia.Text += Conv(Mydb2.FieldValue("TA_DESCRI"), VariantType.String) & vbCrLf
-                    End While
-                    Mydb2.Close()
+                    Try
+                        Mydb2.Open("", Nothing, "SELECT * FROM TA_FAMIGLIA")
+                        While Mydb2.Read
+                            Obj += 1
+                            TxtListe_Famiglia.Text += Conv(Mydb2.FieldValue("TA_DESCRI"), VariantType.String) & vbCrLf
+                        End While
+                    Finally
+                        Mydb2.Close()
+                    End Try
                     Mydb2 = Nothing
                 End If
                 Messaggio("Famiglie importate : " & Obj)
