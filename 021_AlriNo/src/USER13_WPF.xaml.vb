@@ -54,11 +54,17 @@ Public Class ProfiliWindow
     Sub LV_Selection_Click(ByVal DRV As DataRowView)
         ' A row without the AN_PROFILO column throws here, which is why the message asks the user
         ' to show the Codice column.
+        Dim Codice As String = ""
         Try
-            Dim Codice As String = ClsB_Base.Global.Conv(DRV("AN_PROFILO"), VariantType.String, "")
-            GestioneRecord(Codice, False)
+            Codice = ClsB_Base.Global.Conv(DRV("AN_PROFILO"), VariantType.String, "")
         Catch ex As Exception
             ClsB_Base.Global.Messaggio("Selezionare la colonna Codice da 'Lista Valori da Visualizzare' per potere eseguire questa funzione", "", True, False, False)
+            Exit Sub
+        End Try
+        Try
+            GestioneRecord(Codice, False)
+        Catch ex As Exception
+            ClsB_Base.Global.Messaggio(ex.Message, "", True, False, False)
         End Try
     End Sub
 
