@@ -203,7 +203,9 @@ Public Class DeliveryNoteWindow
             End If
 
         Catch ex As Exception
-            ' errore...non errore.
+            ' errore nella gestione della riga
+            Me.Opacity = 1
+            Wpf_MessageBox(ex.Message, Me.Title, Forms.MessageBoxButtons.OK, MessageBoxImage.None, MessageBoxResult.None, False, False)
         End Try
 
     End Sub
