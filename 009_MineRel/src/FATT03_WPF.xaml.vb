@@ -236,7 +236,8 @@ Public Class CommissionHistoryWindow
 
 
         Catch ex As Exception
-
+            Me.Opacity = 1
+            Messaggio(ex.Message, "", True, False, False)
         End Try
 
 
