@@ -404,6 +404,7 @@ Public Class MovimentiBancari
             End If
             mys.Add(TA_COD, TA_CAUS_CSV_RICONCILIAZIONE_BANCARIA)
         Loop
+        DBRead.Close()
 
         Dim Ris As Integer = 0
         Dim AL_CSV As ArrayList = New ArrayList
@@ -578,6 +579,7 @@ NextI:
                 If RiconciliazioneAutomatica_Stato = StatoRiconciliazione_Automatica Then RiconciliazioneAutomatica_Stato = StatoRiconciliazione_DaVerificare
                 If RiconciliazioneAutomatica_Stato = "" Then RiconciliazioneAutomatica_Stato = StatoRiconciliazione_Automatica
             Loop
+            DBRead.Close()
 
         Catch ex As Exception
         End Try
