@@ -78,7 +78,7 @@ Partial Public Module AddIn_ImportaDati
     ''' end.
     ''' </summary>
     Public Function EsportaFatture_FILCONAD(ByVal NomeFileExp As String, ByVal ID_DITTA As String, ByVal DaData As Date, ByVal AData As Date, ByVal TipoTracciato As String, Optional ByVal DaNum As Long = 0, Optional ByVal ANum As Long = 99999999, Optional ByVal LabelEstr As Object = Nothing) As Boolean
-        Dim objDBR As DBReader
+        Dim objDBR As DBReader = Nothing
         Dim Testo As String
         Dim ArrList As ArrayList
         Dim ClsDDTC As DDTClienti
@@ -432,6 +432,7 @@ Partial Public Module AddIn_ImportaDati
             Return True
 
         Catch ex As Exception
+            If objDBR IsNot Nothing Then objDBR.Close()
             Dim ClsErrore As New Errore
             ClsErrore.UnExpectedError(ErrInt.NoCast, Traduci("Operazione fallita"), ex, True)
 
