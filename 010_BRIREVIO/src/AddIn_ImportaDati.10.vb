@@ -25,6 +25,7 @@ Partial Public Module AddIn_ImportaDati
     ''' </summary>
     Public Function EsportaFatture_Altri(ByVal NomeFileExp As String, ByVal DaData As Date, ByVal AData As Date, Optional ByVal AnchePagamenti As Boolean = False, Optional NomeFileExp_Pagam As String = "", Optional DaNum As Long = 0, Optional ANum As Long = 99999999, Optional ByVal LabelEstr As Object = Nothing) As Boolean
         Dim ColStr As New ArrayList
+        Dim MyReader As DBReader = Nothing
 
         Try
             ColStr.Clear()
@@ -88,7 +89,7 @@ Partial Public Module AddIn_ImportaDati
 
             Query += " ORDER BY TF_DATAFAT_ES, TF_TIPO_ES, TF_NUMERO_ES"
 
-            Dim MyReader As New DBReader(Nothing, Nothing, Query, False, Nothing, True)
+            MyReader = New DBReader(Nothing, Nothing, Query, False, Nothing, True)
 
             Dim IdDoc As Long
 
@@ -400,6 +401,7 @@ Partial Public Module AddIn_ImportaDati
 
             Return True
         Catch ex As Exception
+            If MyReader IsNot Nothing Then MyReader.Close()
             Dim Err As New Errore
             Err.UnExpectedError(ErrInt.Stream_Nowrite, Traduci("Operazione fallita"), ex, True)
             ' On any failure the rows gathered so far are still written to NomeFileExp, and False
