@@ -86,7 +86,7 @@ Partial Public Class UCWPF_MenuBarPopup
         End If
         BarraMenu.Items.Add(Wpf_SetMenuItem("Conferma", AddressOf BtnOK_Click, "", "", AddressOf BtnOK_Click, VMid1, KeyOK, ModifierKeys.None, Key.None))
 
-        BarraMenu.Items.Add(Wpf_SetMenuItem("Uscita", AddressOf BtnCancel_Click, "exit.png", "", AddressOf BtnCancel_Click, VMid1, "ESC", ModifierKeys.None, Key.None))
+        BarraMenu.Items.Add(Wpf_SetMenuItem("Uscita", AddressOf BtnCancel_Click, "exit.png", "", AddressOf BtnExit_ESC_Click, VMid1, "ESC", ModifierKeys.None, Key.None))
 
         BarraMenu.Items.Add(New Controls.Separator())
 
@@ -128,7 +128,7 @@ Partial Public Class UCWPF_MenuBarPopup
                         Try
                             ' This throws when the window was not shown as a dialog, so the error
                             ' is swallowed and closing still goes on.
-                            VMid1.DialogResult = False
+                            If Not DisableClose Then VMid1.DialogResult = False
                         Catch ex As Exception
                         End Try
 
