@@ -936,7 +936,7 @@ Partial Public Class DataGridManager
         Dim Dgd As FieldDataGrid = Nothing
         For Each Dgd In Visible_FieldsDataGrid
             HTMLCode.Append(StartHeaderColumnTag.ToString)
-            HTMLCode.Append(Dgd.Description)
+            HTMLCode.Append(System.Net.WebUtility.HtmlEncode(Dgd.Description))
             HTMLCode.Append(EndHeaderColumnTag.ToString)
         Next
         HTMLCode.Append(EndHeaderRowTag.ToString)
@@ -954,7 +954,7 @@ Partial Public Class DataGridManager
                 For COLONNA = 0 To MAX_colonne - 1
                     Str = Conv(GetCellValue(RIGA, COLONNA), VariantType.String, "")
                     HTMLCode.Append(StartBodyCellTag.ToString)
-                    HTMLCode.Append(Str)
+                    HTMLCode.Append(System.Net.WebUtility.HtmlEncode(Str))
                     HTMLCode.Append(EndBodyCellTag.ToString)
                 Next
             Else
@@ -1011,7 +1011,7 @@ Partial Public Class DataGridManager
                     End Try
 
                     HTMLCode.Append(StartBodyCellTag.ToString)
-                    HTMLCode.Append(SVal)
+                    HTMLCode.Append(System.Net.WebUtility.HtmlEncode(SVal))
                     HTMLCode.Append(EndBodyCellTag.ToString)
                 Next
             End If
