@@ -1150,6 +1150,10 @@ Public Class PurchaseInvoiceWindow
             Exit Sub
         End If
 
+        If Numero_OLD = 0 Then
+            Numero_OLD = Me.ClsObj.Numero
+        End If
+
         Me.KeyID = Numero_OLD
 
         Me.CaricaControlli()
@@ -1210,6 +1214,10 @@ Public Class PurchaseInvoiceWindow
 
 
         Me.Cursor = System.Windows.Input.Cursors.Wait
+
+        If n = 0 Then
+            n = Me.ClsObj.Numero
+        End If
 
         Dim NDoc As Long
 
