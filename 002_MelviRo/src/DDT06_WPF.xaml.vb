@@ -290,6 +290,8 @@ Partial Public Class MaintenanceFeesWindow
                 Me.Cursor = Nothing
             End If
         Catch ex As Exception
+            LabelEstr_SetText(UC_MenuBar.LabelEstr, "")
+            Me.Cursor = Nothing
             Messaggio(Traduci("Operazione fallita") & " : " & ScadenzaDes)
         End Try
         Try
