@@ -758,6 +758,8 @@ Partial Public Class OrderListWindow
       End If
 
     Catch ex As Exception
+      [Global] . LabelEstr_SetText ( UC_MenuBar.LabelEstr , "" , True )
+      Me . Cursor = Nothing
       [Global].Messaggio( [Global] . Traduci("Operazione fallita", [Global].GlobalLanguage.Italiano, True, True, False) & " : " & sLOGDocErroreDOC, "", True, False, False )
     End Try
 
