@@ -179,7 +179,8 @@ Partial Public Class InventoryManagementWindow
             ClsObj.RefreshListView_Righe()
 
         Catch ex As Exception
-
+            Me.Opacity = 1
+            Messaggio(ex.Message)
         End Try
     End Sub
 
@@ -255,7 +256,7 @@ Partial Public Class InventoryManagementWindow
 
         If Direction = GlobalIOMode.ControlToClass Then
             'Confermo se salvare?
-            Dim newClsConti As Conti = New Conti(KeyCod)
+            Dim newClsConti As Inventario = New Inventario(KeyCod)
             If ChiediConferma Then
                 Dim Mess As String
                 Mess = Traduci("Si vuole salvare la registrazione ?")
