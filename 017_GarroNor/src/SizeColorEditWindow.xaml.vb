@@ -118,6 +118,8 @@ Partial Public Class SizeColorEditWindow
             End If
             ClsObj.RefreshListView_Righe(True, False)
         Catch ex As Exception
+            Me.Opacity = 1
+            Messaggio(ex.Message)
         End Try
     End Sub
 
