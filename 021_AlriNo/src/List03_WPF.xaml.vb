@@ -133,6 +133,7 @@ Public Class PromotionWindow
             End If
 
         Catch ex As Exception
+            GlobalF35.Wpf_MessageBox(ex.Message, Me.Title, Forms.MessageBoxButtons.OK, MessageBoxImage.Error, MessageBoxResult.None, False, False)
         End Try
     End Sub
 
@@ -364,7 +365,7 @@ Public Class PromotionWindow
 
     Public Sub LV_Selection_Click_NRiga(NRiga As Integer)
         ' The flag blocks a second click from opening another row dialog while one is open.
-        ' ListView_Row_KeyManagement swallows every exception, so the flag is always set back.
+        ' ListView_Row_KeyManagement catches every exception, so the flag is always set back.
         If Not ClsObj.ListView_Row_EventRowClickEnabled Then Exit Sub
         ClsObj.ListView_Row_EventRowClickEnabled = False
         ListView_Row_KeyManagement([Global].GlobalManagementFunction.Change, NRiga)
