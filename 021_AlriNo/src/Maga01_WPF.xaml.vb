@@ -294,6 +294,8 @@ Partial Public Class ArticleEditWindow
                 ClsObj.RefreshListView_Distinta(True, False)
             End If
         Catch ex As System.Exception
+            Me.Opacity = 1
+            Messaggio(ex.Message)
         End Try
 
     End Sub
@@ -362,6 +364,8 @@ Partial Public Class ArticleEditWindow
                 ClsObj.RefreshListView_Cicli(True, False)
             End If
         Catch ex As System.Exception
+            Me.Opacity = 1
+            Messaggio(ex.Message)
         End Try
 
     End Sub
