@@ -185,7 +185,8 @@ Partial Public Class ProfileManagementWindow
       ClsObj.RefreshListView_Righe(True)
 
     Catch ex As Exception
-
+      Me.Opacity = 1
+      Wpf_MessageBox(ex.Message)
     End Try
 
   End Sub
