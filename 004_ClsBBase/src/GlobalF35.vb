@@ -1341,6 +1341,8 @@ Public Module GlobalF35
             ' casts MessageBoxResult back to Forms.DialogResult. It depends on the two enums
             ' sharing numeric values: OK=1, Cancel=2, Yes=6, No=7 for results, and OK=0,
             ' OKCancel=1, YesNoCancel=3, YesNo=4 for buttons.
+            ' Callers pass Forms.MessageBoxDefaultButton.Button2 (256), which is not a result: it is the No of their YesNo.
+            If defaultRes = CType(Forms.MessageBoxDefaultButton.Button2, MessageBoxResult) Then defaultRes = MessageBoxResult.No
             Return CType(System.Windows.MessageBox.Show(Msg, Header, TipoForm, icon, defaultRes), Forms.DialogResult)
         Else
             ' The custom box receives neither icon nor defaultRes. Those two parameters have an
