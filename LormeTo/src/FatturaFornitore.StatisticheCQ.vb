@@ -12,7 +12,7 @@ Imports ClsB_Base.UtilityLayerFarmacie
 Imports ClsB_Base.PhLite_DB
 #End Region
 
-#Region " FatturaFornitore (11/13): Statistiche CQ "
+#Region " FatturaFornitore: Statistiche CQ "
 Partial Public Class FatturaFornitore
 	Inherits Documenti
 
