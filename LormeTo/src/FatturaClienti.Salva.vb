@@ -123,7 +123,7 @@ Partial Public Class FatturaClienti
             ' above.
             SQLcl = SQLcl & " WHERE TF_NUMERO = " & CSQL(W_Numero, ConvSQL.Intero, False)
 
-            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, CInt(ExecuteSQL(SQLcl, DBC_Command, "", DBC_CN, False, False, 0, -1, False, Nothing, "", True, False)))
+            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ExecuteSQL(SQLcl, DBC_Command, "", DBC_CN, False, False, 0, -1, False, Nothing, "", True, False))
 
             If DBCLASS_ULTERR > 0 Then ErroreValidazione("Totali Fattura non salvati. Il database può essere danneggiato.", "")
             '---------------------------------------------------------------------
