@@ -76,7 +76,7 @@ Partial Public Class FatturaClienti
         nNR = 0
         ' Writes one RiferimentoNumeroLinea per listed line number. An empty list writes none, and
         ' the block then applies without line references.
-        For Each NR In CType(RigaNumEs_ElencoNR, ArrayList)
+        For Each NR In RigaNumEs_ElencoNR
             nNR = NR
             myXmlTextWriter.WriteElementString("RiferimentoNumeroLinea", nNR)
         Next
