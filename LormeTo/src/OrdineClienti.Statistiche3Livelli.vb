@@ -139,13 +139,13 @@ Partial Public Class OrdineClienti
 
             If CodCli <> "" Then
                 SQLCommand += "" & _
-                        " AND " & Table & ".TO_CLIFAT = " & " " & CStr(CSQL(CodCli))
+                        " AND " & Table & ".TO_CLIFAT = " & " " & CSQL(CodCli)
                 Titolo &= ", Cliente " & CSQL(CodCli)
             End If
 
             If CodArt <> "" Then
                 SQLCommand += "" & _
-                        " AND " & Table_Details_Righe & ".DO_ART = " & " " & CStr(CSQL(CodArt))
+                        " AND " & Table_Details_Righe & ".DO_ART = " & " " & CSQL(CodArt)
                 Titolo &= ", Art." & CSQL(CodArt)
             End If
 
