@@ -65,6 +65,6 @@ Public Class NoleggioOptionals
         'Funzione personale di validazione classe
         ValidateOnError = False
         ValidateError = ""
-        If ValidateOnError = True Then Return DBClass.SalvaValidateResult.ERROR Else Return CType(0, DBClass.SalvaValidateResult)
+        If ValidateOnError = True Then Return DBClass.SalvaValidateResult.ERROR Else Return 0
     End Function
 End Class
