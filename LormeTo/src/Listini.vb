@@ -53,10 +53,10 @@ Public Class Listino_PrezziXQta
             cmdSQL &= ClausolaWhere()
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 214
+                Return ErrInt.DbDeleteFailed
             End If
         Catch ex As Exception
-            Return 214
+            Return ErrInt.DbDeleteFailed
         End Try
 
         Dim myPrezzo As Listino_PrezziXQta_Struct
@@ -159,10 +159,10 @@ Public Class Listino_ProvvXSconti
             cmdSQL &= ClausolaWhere()
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 214
+                Return ErrInt.DbDeleteFailed
             End If
         Catch ex As Exception
-            Return 214
+            Return ErrInt.DbDeleteFailed
         End Try
 
         Dim myPrezzo As Listino_ProvvXSconti_Struct
