@@ -77,7 +77,7 @@ Public Class Listino_PrezziXQta
             ' An insert failure returns 212 and the remaining tiers are not written.
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 212
+                Return ErrInt.DbInsertFailed
             End If
         Next
         Return 0
@@ -179,7 +179,7 @@ Public Class Listino_ProvvXSconti
 
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 212
+                Return ErrInt.DbInsertFailed
             End If
         Next
         Return 0
