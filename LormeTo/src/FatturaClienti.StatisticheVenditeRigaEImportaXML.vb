@@ -371,8 +371,7 @@ Partial Public Class FatturaClienti
         Dim Descri As String = "Rif.Fattura N." + Conv(Num_Es.Serie, VariantType.String) + Conv(Num_Es.Numero, VariantType.String) + " del " + Conv(Num_Es.Data, VariantType.String)
 
         '***** CREA il movimento Assemblaggio 
-        Dim nAss As Long = Documenti_CreaAssemblaggio(Me, Conv(Num_Es.Data, VariantType.Date), Magaz, Descri, Progetto, cPF)
-        Return nAss
+        Return Documenti_CreaAssemblaggio(Me, Conv(Num_Es.Data, VariantType.Date), Magaz, Descri, Progetto, cPF)
 
     End Function
 
