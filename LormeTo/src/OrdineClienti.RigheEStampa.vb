@@ -26,8 +26,7 @@ Partial Public Class OrdineClienti
     Public Function CreaStringaQtaRim() As String
         ' Remaining quantity is ordered minus delivered; gift quantities are not taken into
         ' account.
-        Dim sstr As String = "(DO_QTA - DO_QTACONS) AS QTARIM" 'NO accesso qta omaggi
-        Return sstr
+        Return "(DO_QTA - DO_QTACONS) AS QTARIM" 'NO accesso qta omaggi
     End Function
 
     Public Sub LoadOrdiniCliente_Righe(Optional ByVal NumInp As Long = 0, Optional ByVal EleCampi As String = "*")
