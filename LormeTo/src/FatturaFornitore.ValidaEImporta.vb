@@ -505,8 +505,8 @@ Partial Public Class FatturaFornitore
     End Function
 
     ''' <summary>
-    ''' Returns InsertError if building or adding the row throws, otherwise ClsB_NoError. The row
-    ''' references the order and carries no DDT reference.
+    ''' Returns ErrInt.DbInsertFailed if building or adding the row throws, otherwise ErrInt.NoErr.
+    ''' The row references the order and carries no DDT reference.
     ''' </summary>
     Public Function AggiungiRigaDaRigaOrdine(ByVal Ordine As OrdineClienti, ByVal RigaOrdine As OrdiniCliente_Riga, ByVal QtaCons As GEA_Quantita) As Long
 
