@@ -663,11 +663,11 @@ Public Class Maga_Reflection
     ''' Qta_TC set.
     ''' </summary>
     Function GetQtaFromTC(ByVal QTA_TC As String) As Single
-        Dim TotCaricoG_QuantitaBursehot As New GEA_Quantita
+        Dim Quantita As New GEA_Quantita
 
-        TotCaricoG_QuantitaBursehot.Qta_TC = QTA_TC
+        Quantita.Qta_TC = QTA_TC
 
-        Return Gea.GEAQTA_GetQtaFromTC(TotCaricoG_QuantitaBursehot)
+        Return Gea.GEAQTA_GetQtaFromTC(Quantita)
 
     End Function
 
