@@ -477,7 +477,7 @@ Partial Public Class Maga
     Public Sub CaricaTreeView_DistintaBase(ByVal Nodi As System.Windows.Forms.TreeNodeCollection, Optional ByVal Livello As Integer = 0, Optional ByVal CodPadri() As String = Nothing)
         Dim D As Maga_DistintaBase
         For Each D In DistintaBases
-            Dim fff As New Maga(D.CodFiglio)
+            Dim MagaFiglio As New Maga(D.CodFiglio)
             ' CodPadri holds the codes from the root down to the current level.
             If CodPadri Is Nothing Then
                 ReDim CodPadri(Livello)
@@ -496,8 +496,8 @@ Partial Public Class Maga
                     Exit Sub
                 End If
             Next
-            Dim Nodo1 As New System.Windows.Forms.TreeNode(Conv(fff.UnMis1, VariantType.String) & " " & Conv(D.Qta, VariantType.String) & " - " & Conv(D.Descri, VariantType.String) & " (" & Conv(D.CodFiglio, VariantType.String) & ")")
-            fff.CaricaTreeView_DistintaBase(Nodo1.Nodes, Livello + 1, CodPadri)
+            Dim Nodo1 As New System.Windows.Forms.TreeNode(Conv(MagaFiglio.UnMis1, VariantType.String) & " " & Conv(D.Qta, VariantType.String) & " - " & Conv(D.Descri, VariantType.String) & " (" & Conv(D.CodFiglio, VariantType.String) & ")")
+            MagaFiglio.CaricaTreeView_DistintaBase(Nodo1.Nodes, Livello + 1, CodPadri)
             Nodi.Add(Nodo1)
         Next
     End Sub
@@ -549,7 +549,7 @@ Partial Public Class Maga
     Private Sub CaricaTreeViewWpf_DistintaBase_Ricorsivo(ByVal TVI As System.Windows.Controls.TreeViewItem, Optional ByVal Livello As Integer = 0, Optional ByVal CodPadri() As String = Nothing)
         Dim D As Maga_DistintaBase
         For Each D In DistintaBases
-            Dim fff As New Maga(D.CodFiglio)
+            Dim MagaFiglio As New Maga(D.CodFiglio)
             ClsB_Base.Form.DoEvents()
 
             If CodPadri Is Nothing Then
@@ -567,7 +567,7 @@ Partial Public Class Maga
                 End If
             Next
 
-            Dim testo As String = Conv(fff.UnMis1, VariantType.String) & " " & Conv(D.Qta, VariantType.String) _
+            Dim testo As String = Conv(MagaFiglio.UnMis1, VariantType.String) & " " & Conv(D.Qta, VariantType.String) _
             & " - " & Conv(D.Descri, VariantType.String) & " (" & Conv(D.CodFiglio, VariantType.String) & ")"
 
             Dim TV1 As New System.Windows.Controls.TreeViewItem
@@ -576,7 +576,7 @@ Partial Public Class Maga
             ' Set only when at least one child exists, so leaf items stay collapsed.
             TVI.IsExpanded = True
 
-            fff.CaricaTreeViewWpf_DistintaBase_Ricorsivo(TV1, Livello + 1, CodPadri)
+            MagaFiglio.CaricaTreeViewWpf_DistintaBase_Ricorsivo(TV1, Livello + 1, CodPadri)
             TVI.Items.Add(TV1)
 
         Next
