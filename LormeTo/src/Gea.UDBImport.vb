@@ -55,7 +55,7 @@ Partial Public Module Gea
             Return False
         End If
 
-        Dim Boh As Boolean = False
+        Dim Eseguito As Boolean = False
 
         ' An empty connection string means the application's own basic database.
         If ConnectionString = "" Then ConnectionString = FindBasicConnectionString()
@@ -559,7 +559,7 @@ Partial Public Module Gea
             End If
             ' The result becomes True only here, after the whole table loop and the closing of the
             ' connection.
-            Boh = True
+            Eseguito = True
         Catch ex As Exception
             If cn IsNot Nothing Then ChiudiConnection(cn)
             Messaggio("Operazione fallita", "", True, False, False)
@@ -587,6 +587,6 @@ Partial Public Module Gea
         ' This call is made on every run, whatever the outcome.
         GNWebService_WriteLog("UDB_Import", "AggiornoDB")
 
-        Return Boh
+        Return Eseguito
     End Function
 End Module
