@@ -114,7 +114,7 @@ Partial Public Module Gea
                             Dim NOME_CAMPO As String = RColumn("COLUMN_NAME")
                             Debug.Print(NOME_TABELLA & " " & NOME_CAMPO)
 
-                            ' An unhandled DATA_TYPE only shows a message at 227, and the column
+                            ' An unhandled DATA_TYPE only shows a message in the Case Else below, and the column
                             ' is still created with this INT default.
                             Dim TIPO_CAMPO As String = "INT"
                             Dim LUNGHEZZA_CAMPO As String = Conv(RColumn("CHARACTER_MAXIMUM_LENGTH"), VariantType.String, "")
@@ -349,7 +349,7 @@ Partial Public Module Gea
                                     SqlIndice = SqlIndice & ", " & NOME_CAMPO
                                 End If
                                 ' Every column of any primary-key index is collected here. In
-                                ' update mode, at 371, these columns form the WHERE clause and all
+                                ' update mode, further down, these columns form the WHERE clause and all
                                 ' other columns form the SET list.
                                 If RIndex("PRIMARY_KEY") Then
                                     Dim xx As Integer = LIST_INDEXES.Length
@@ -491,7 +491,7 @@ Partial Public Module Gea
                                                 Dim bPresente As Boolean = False
                                                 ' An existence check by key costs one extra SELECT
                                                 ' per row. It reads only the first data column,
-                                                ' taken at 348.
+                                                ' the one SqlFields holds.
                                                 Dim SqlSelect As String = "SELECT " & SqlFields & " FROM " & NOME_TABELLA & " " & SqlWhere
                                                 Dim OBJ = New DBReader(Nothing, cn, SqlSelect, False, Nothing, True)
                                                 If OBJ.Read Then
@@ -573,7 +573,7 @@ Partial Public Module Gea
         ' path above.
         IOFileRename(cFileCOLUMNS, cFileCOLUMNS & ".OK")
         Try
-            ' SetTIPODB was switched to the target connection at 55. It is set back from the basic
+            ' SetTIPODB was switched to the target connection above. It is set back from the basic
             ' connection string here, so code running after the import does not keep using the
             ' imported database's type.
             CN_GlobalConnection = Nothing
