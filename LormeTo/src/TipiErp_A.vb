@@ -25,7 +25,6 @@ Public Enum GEA_SetLinkTable As Integer
     SoloClifor = Anag   ' customers and suppliers
 End Enum
 
-''' <summary>How the commissions of a period are grouped.</summary>
 ''' <summary>What an invoice row's reference (DF_RIFRICFISC) points at: 0 a delivery note, 1 another invoice/receipt.</summary>
 Public Enum VenditaCorrispettivo As Integer
     Documento = 0
