@@ -284,8 +284,7 @@ Public Class RateiRisconti : Inherits DBClass
     End Sub
     Public Function ImportoAnno(ByVal DataChiusura As Date) As Double
         ' This is the share of Importo that falls in the year of DataChiusura.
-        Dim RIT As Double = CalcolaImportoCompetenza(Conv(Importo, VariantType.Double), Conv(DataComp_In, VariantType.Date), Conv(DataComp_Fin, VariantType.Date), Conv(DataChiusura.Year, VariantType.Long))
-        Return RIT
+        Return CalcolaImportoCompetenza(Conv(Importo, VariantType.Double), Conv(DataComp_In, VariantType.Date), Conv(DataComp_Fin, VariantType.Date), Conv(DataChiusura.Year, VariantType.Long))
     End Function
     ''' <summary>
     ''' Posts two entries for the part of Importo outside the closing year: one on the closing date
