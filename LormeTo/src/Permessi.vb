@@ -147,7 +147,7 @@ Inherits DBClass
 
 		If Admin Then
 			Messaggio("L'utente amministratore non può essere eliminato", "", True, False, False)
-			Return 3
+			Return ErrInt.NoValidate
 		End If
 
 		Return MyBase.Elimina()

@@ -79,7 +79,7 @@ Partial Public Class WWW_Permessi
         _Oper = CodInput
         If Oper = "ADMIN" Then
             ClsB_Base.Global.Messaggio("L'utente 'ADMIN' non può essere eliminato", "", True, False, False)
-            Return 3
+            Return ErrInt.NoValidate
         End If
         Return MyBase.Elimina()
     End Function
