@@ -3,7 +3,7 @@ Imports ClsB_Base.Global
 Imports ClsB_Base.Form
 
 ''' <summary>
-''' Members of Gea that the entities and the modules above call and that stood nowhere: the
+''' Members of Gea that the entities and the modules above call: the
 ''' cached readers of the tables (the lists GetXxx_List that the entities refresh on save), the
 ''' quantity and amount helpers and the combo boxes filled from their tables.
 ''' </summary>
