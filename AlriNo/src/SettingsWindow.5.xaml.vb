@@ -1,4 +1,0 @@
-Partial Public Class SettingsWindow
-    Inherits System.Windows.Window
-
-End Class
