@@ -166,7 +166,7 @@ Partial Public Module AddIn_ImportaDati
                 Loop
                 Rec.Close()
                 Rec = Nothing
-                DirectCast(AnagRicerca, DBClass).Close()
+                AnagRicerca.Close()
                 AnagRicerca = Nothing
 
             Else
@@ -181,7 +181,7 @@ Partial Public Module AddIn_ImportaDati
             End If
             Finally
                 If Rec IsNot Nothing Then Rec.Close()
-                If AnagRicerca IsNot Nothing Then DirectCast(AnagRicerca, DBClass).Close()
+                If AnagRicerca IsNot Nothing Then AnagRicerca.Close()
                 If ConnImport IsNot Nothing Then ConnImport.Close()
             End Try
 
