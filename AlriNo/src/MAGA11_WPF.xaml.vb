@@ -228,7 +228,7 @@ Partial Public Class ArticleListWindow : Inherits System.Windows.Window
             SELEZ = ComponiSELEZ(False)
 
             If CheckBoxGiac.IsChecked Then
-                SELEZ += " AND (MM_MOV.MM_DATAMOV is null or MM_MOV.MM_DATAMOV >= " & CSQL(CDate(Gea.GetGBL_DATACH_MAGAZ()).AddDays(1)) & ") "
+                SELEZ += " AND (MM_MOV.MM_DATAMOV is null or MM_MOV.MM_DATAMOV >= " & CSQL(Gea.GetGBL_DATACH_MAGAZ().AddDays(1)) & ") "
                 If CheckBoxGiac_MAGAZ.IsChecked Then SELEZ += " AND (MM_MOV.MM_MAGAZ is null or MM_MOV.MM_MAGAZ = " & CSQL(Gea.GBL_MAGAZ) & " ) "
                 If CheckBoxGiac_Finito.IsChecked Then SELEZ += " AND (MM_MOV.MM_VAR is null or MM_MOV.MM_VAR = " & CSQL("") & " ) "
             End If
