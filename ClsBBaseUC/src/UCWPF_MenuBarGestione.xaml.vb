@@ -418,8 +418,7 @@ Public Class UCWPF_MenuBarGestione
                 Dim S As String = Cont.GetType.BaseType.ToString
                 Select Case S
                     Case "System.Windows.Window"
-                        Dim Wnd As Window = Cont
-                        Return Wnd
+                        Return Cont
                     Case Else
                         Cont = Cont.Parent
                 End Select
