@@ -495,8 +495,7 @@ Partial Public Class CustomerOrderWindow
         ' dialog returns Nothing.
         Dim Result As Boolean? = ClsSign.ShowDialog()
         If Result = True Then
-            Dim TmpSign As Byte() = ClsSign.GetSign
-            Return TmpSign
+            Return ClsSign.GetSign
         Else
             Return Nothing
         End If
