@@ -108,7 +108,7 @@ Partial Public Class InvoiceExportWindow
 
     '*****************************************************
     Private Sub ComboBoxTipoEstr_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles ComboBoxTipoEstr.SelectionChanged
-        Dim TeamSystemBool As String = ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, VariantType.String, "")
+        Dim TipoEstr As String = ClsB_Base.Global.Conv(ComboBoxTipoEstr.SelectedItem, VariantType.String, "")
 
         ' Resets everything to the Standard layout first, then the checks below override it per
         ' layout. Keep the resets before the checks.
@@ -122,11 +122,11 @@ Partial Public Class InvoiceExportWindow
         ' when switching layouts.
         PanelID_Ditta.Visibility = Windows.Visibility.Hidden
 
-        If TeamSystemBool = "Team System" Then
+        If TipoEstr = "Team System" Then
             SuperTextFileName.TextBase = ClsB_Base.Global.GetPath_Export("") + "\EXP_FATT.TXT"
             PanelFilePagam.Visibility = Windows.Visibility.Hidden
         End If
-        If TeamSystemBool = "Team System MULTI" Then
+        If TipoEstr = "Team System MULTI" Then
             SuperTextFileName.TextBase = ClsB_Base.Global.GetPath_Export("") + "\EXP_FATT.TXT"
             PanelFilePagam.Visibility = Windows.Visibility.Hidden
             PanelID_Ditta.Visibility = Windows.Visibility.Visible
@@ -134,7 +134,7 @@ Partial Public Class InvoiceExportWindow
         End If
 
         ' FILCONAD and Realco share the same panels and the same export routine.
-        If TeamSystemBool = "FILCONAD" Or TeamSystemBool = "Realco" Then
+        If TipoEstr = "FILCONAD" Or TipoEstr = "Realco" Then
             SuperTextFileName.TextBase = ClsB_Base.Global.GetPath_Export("") + "\EXP_FATT.TXT"
             ChkTeamSystem_AnchePagam.Visibility = Windows.Visibility.Hidden
             PanelFilePagam.Visibility = Windows.Visibility.Hidden
