@@ -264,7 +264,7 @@ Partial Public Class DBClass
 
     Protected Function DeleteRecord(Optional ByVal DescErrore As String = "Registrazione non eliminata.") As Integer
         If VerifyAuthorization = True AndAlso IsDBUpdatable() = False Then
-            Return 261
+            Return ErrInt.ModifyDBNotAllowed
         End If
 
         Dim SELECT_Sql As String = ""
@@ -275,16 +275,16 @@ Partial Public Class DBClass
             DBCLASS_ULTERR = ExecuteSQL(SELECT_Sql, DBC_Command, "", DBC_CN, False, False, RowCount, -1L, False, Nothing, "", True, False)
             If DBCLASS_ULTERR > 0 Then
                 ErroreValidazione(DescErrore, "")
-                Return 214
+                Return ErrInt.DbDeleteFailed
             End If
             If RowCount > 1 Then
                 ErroreValidazione(DescErrore & vbCrLf & "Si è tentato di eliminare " & RowCount & " registrazioni. " & Traduci("Operazione non consentita", GlobalLanguage.Unknown, True, True, False), "")
-                Return 210
+                Return ErrInt.DbCommandFailed
             End If
         Else
             'Errore Formale
             ErroreValidazione(DescErrore, "")
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         Pulisci_Variable_CollectionTable(Table)
@@ -305,7 +305,7 @@ Partial Public Class DBClass
         GBL_WORKING_MONITOR += "     DbClass.WriteRecord Starting" & vbCrLf
 
         If VerifyAuthorization = True AndAlso IsDBUpdatable() = False Then
-            Return 261
+            Return ErrInt.ModifyDBNotAllowed
         End If
 
         DBCLASS_ULTERR = Salva_SettaProprietaClasse() 'Porta le proprietà dentro le liste List nella classe
@@ -392,7 +392,7 @@ Partial Public Class DBClass
         UpdateString2 = Conv(GeneraWherePK(True), VariantType.String, "")
 
         If Conv(UpdateString2, VariantType.String, "") = "" Then
-            Return 213
+            Return ErrInt.DbUpdateFailed
         End If
         UpdateString1 += UpdateString2
 
@@ -433,7 +433,7 @@ Partial Public Class DBClass
                     DBFunct.ExecuteSQL_MostraMessaggio(Errore, "", "")
 
                     ErroreValidazione(ErrInsert, "")
-                    Return 213
+                    Return ErrInt.DbUpdateFailed
 
                 End If
             End If
@@ -448,7 +448,7 @@ Partial Public Class DBClass
                     DBFunct.ExecuteSQL_MostraMessaggio(Errore, "", "")
 
                     ErroreValidazione(ErrInsert, "")
-                    Return 212
+                    Return ErrInt.DbInsertFailed
 
                 End If
             End If
