@@ -58,7 +58,7 @@ Public Class DBReader
         Catch ex As Exception
             Dim Err As New Errore
             Err.UnExpectedError(ErrInt.DbConnectionNotOpen, "", Nothing, True)
-            Err.ManagedInternalError(, Me.GetType.ToString, 202, "")
+            Err.ManagedInternalError(, Me.GetType.ToString, ErrInt.DbConnectionNotOpen, "")
         End Try
         If Not IsOpenConnection(_CN) = True Then
             Dim Err As New Errore
@@ -66,7 +66,7 @@ Public Class DBReader
             Dim Msg = ""
             Msg &= "  ConnString = " & FindBasicConnectionString() & CRLF
             Msg = Msg + "        ( " + "APPLICATION_DBNAME = " + Conv(APPLICATION_DBNAME, VariantType.String) + " ) " + CRLF
-            Err.ManagedInternalError(, Me.GetType.ToString, 202, Msg)
+            Err.ManagedInternalError(, Me.GetType.ToString, ErrInt.DbConnectionNotOpen, Msg)
             ' Once this is set, Read always returns False and no query is run.
             bConnessioneNonValida = True
         Else
@@ -96,7 +96,7 @@ Public Class DBReader
                 FoundError = True
                 If TracciaGliErrori Then
                     Dim Err As New Errore
-                    Err.ManagedInternalError(, Me.GetType.ToString, 211, "Query failed : " & _QueryString & CRLF & CRLF & ex.Message)
+                    Err.ManagedInternalError(, Me.GetType.ToString, ErrInt.DbSelectFailed, "Query failed : " & _QueryString & CRLF & CRLF & ex.Message)
                 End If
             End Try
         End If
@@ -215,7 +215,7 @@ Public Class DBReader
                 FoundError = True
                 If TracciaGliErrori Then
                     Dim Err As New Errore
-                    Err.ManagedInternalError(, Me.GetType.ToString, 211, "Query failed : " & _QueryString & CRLF & CRLF & ex.Message)
+                    Err.ManagedInternalError(, Me.GetType.ToString, ErrInt.DbSelectFailed, "Query failed : " & _QueryString & CRLF & CRLF & ex.Message)
                 End If
             End Try
         End If
@@ -240,7 +240,7 @@ Public Class DBReader
                 If TracciaGliErrori Then
                     Dim Err As New Errore
                     Err.UnExpectedError(ErrInt.DbSelectFailed, "", Nothing, True)
-                    Err.ManagedInternalError(, Me.GetType.ToString & ".Read", 211, "Read failed or EOF")
+                    Err.ManagedInternalError(, Me.GetType.ToString & ".Read", ErrInt.DbSelectFailed, "Read failed or EOF")
                 End If
                 ' Leaving here returns False, so a loop over Read ends on a failed read.
                 Exit Function
