@@ -395,7 +395,7 @@ Partial Public Class DBClass
             ' method opened the transaction itself.
             If CommandsResult > 0 Then
                 ErroreValidazione("Fallito inserimento righe di dettaglio")
-                RetVal = 272
+                RetVal = ErrInt.DbTransactionInsertFailed
                 If WE_APRONO = True Then Rollback()
                 Exit Try
             Else
@@ -403,12 +403,12 @@ Partial Public Class DBClass
             End If
 
         Catch ex As Exception '<<--- Se avviene qualche altro errore lo tratteremo qui
-            RetVal = 272
+            RetVal = ErrInt.DbTransactionInsertFailed
             If WE_APRONO = True Then Rollback()
 
 
             Dim L As New Errore
-            L.ManagedInternalError("WriteRecordsDetails_WriteDetails", Me.GetType.ToString, 1, "Si è verificato un errore durante il salvataggio delle righe" & vbCrLf & "Point : " & Point & vbCrLf & ex.Message, Nothing, False)
+            L.ManagedInternalError("WriteRecordsDetails_WriteDetails", Me.GetType.ToString, ErrInt.Generic, "Si è verificato un errore durante il salvataggio delle righe" & vbCrLf & "Point : " & Point & vbCrLf & ex.Message, Nothing, False)
         Finally
         End Try
 
