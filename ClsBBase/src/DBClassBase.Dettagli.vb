@@ -379,7 +379,7 @@ Partial Public Class DBClass
 
                     ' Any other operation code is reported as an internal error with code 99.
                     Dim Err As New Errore
-                    Err.ManagedInternalError("", Me.GetType.ToString, 99, "CASISTICA NON CONSENTITA" & TIPO.ToString)
+                    Err.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "CASISTICA NON CONSENTITA" & TIPO.ToString)
 
             End Select
 
@@ -405,7 +405,7 @@ Partial Public Class DBClass
             ' and no SQL is run.
             If sWhere = "" Then
                 ErroreValidazione(DescErrore & vbCrLf & "Si è tentato di eliminare la tabella " & Tabella & ". " & Traduci("Operazione non consentita"))
-                Return 210
+                Return ErrInt.DbCommandFailed
             End If
 
             ' sWhere is appended verbatim, so it must include the WHERE keyword itself.
@@ -418,12 +418,12 @@ Partial Public Class DBClass
             If DBCLASS_ULTERR > 0 Then
                 Dim LogErrore As New Log("Fallita " & SQL, Log.LogType.LTError)
                 ErroreValidazione(DescErrore)
-                Return 224
+                Return ErrInt.DbDeleteDetailsFailed
             End If
 
         Catch
             ErroreValidazione(DescErrore)
-            Return 224
+            Return ErrInt.DbDeleteDetailsFailed
         End Try
 
     End Function
