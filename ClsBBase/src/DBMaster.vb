@@ -1273,7 +1273,7 @@ Partial Public Class DBMaster
 
         ' 20080128
         If VerifyAuthorization Then
-            If Not DBFunct.IsDBUpdatable Then Return 261
+            If Not DBFunct.IsDBUpdatable Then Return ErrInt.ModifyDBNotAllowed
         End If
 
         ClearCollection(UltimoRecordGestito_PK)
@@ -1471,7 +1471,7 @@ Partial Public Class DBMaster
 
         ' 20080128
         If VerifyAuthorization Then
-            If Not DBFunct.IsDBUpdatable Then Return 261
+            If Not DBFunct.IsDBUpdatable Then Return ErrInt.ModifyDBNotAllowed
         End If
 
         Dim MsgErr As String
