@@ -640,8 +640,8 @@ Partial Public Class DataGridManager
             End If
         Catch Ex As Exception
             Dim EJ As New Errore
-            EJ.ManagedInternalError("", Me.GetType.ToString, 210, Ex.Message, Nothing, False)
-            WriteMaster = 210
+            EJ.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbCommandFailed, Ex.Message, Nothing, False)
+            WriteMaster = ErrInt.DbCommandFailed
         End Try
 
 
@@ -813,7 +813,7 @@ Partial Public Class DataGridManager
                     If FieldDG.IsFormula Then
                         If I = 0 Then
                             Dim Ez As New Errore
-                            Ez.ManagedInternalError("", Me.GetType.ToString, 99, "Formato campo formula " & FieldDG.FieldName & " (" & FieldDG.Description & ") non valido. Deve essere nel formato '(formula) as nomecampo'", Nothing, False)
+                            Ez.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Formato campo formula " & FieldDG.FieldName & " (" & FieldDG.Description & ") non valido. Deve essere nel formato '(formula) as nomecampo'", Nothing, False)
                         End If
                         Dim TCol As DataColumn
                         TCol = _DBM.DS.Tables(_DBM.IT).Columns(Campo)
@@ -900,7 +900,7 @@ Partial Public Class DataGridManager
                 Catch ex As Exception
                     ' A failing field is logged and the loop goes on.
                     Dim EK As New Errore
-                    EK.ManagedInternalError("", Me.GetType.ToString, 99, "Column not found : " & FieldDG.FieldName & " (" & FieldDG.Description & ")" & vbCrLf & vbCrLf & ex.Message, Nothing, False)
+                    EK.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Column not found : " & FieldDG.FieldName & " (" & FieldDG.Description & ")" & vbCrLf & vbCrLf & ex.Message, Nothing, False)
                 End Try
             Next
         End If
@@ -1108,7 +1108,7 @@ Partial Public Class DataGridManager
             Next
         Catch ex As Exception
             Dim EJ As New Errore
-            EJ.ManagedInternalError("", Me.GetType.ToString, 99, ex.Message, Nothing, False)
+            EJ.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, ex.Message, Nothing, False)
         End Try
 
     End Sub
@@ -1142,7 +1142,7 @@ Partial Public Class DataGridManager
 
         If UBound(ColJoinMaster) <> UBound(ColJoinDetail) Then
             Dim Em As New Errore
-            Em.ManagedInternalError("", Me.GetType.ToString, 99, "Records join field number incorrect. This must be same", Nothing, False)
+            Em.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Records join field number incorrect. This must be same", Nothing, False)
             Exit Sub
         End If
 
