@@ -181,7 +181,7 @@ Partial Public Class DBClass
             If bShowTotal Then Messaggio(Traduci("Registrazioni importate") & " : " & tot)
         Catch ex As Exception
             ' On failure the function still returns the count of rows imported up to that point.
-            Dim k As New Errore : k.ManagedInternalError("", Me.GetType.ToString, 212, "L'importazione dei dati è fallita", Nothing, False)
+            Dim k As New Errore : k.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbInsertFailed, "L'importazione dei dati è fallita", Nothing, False)
 
         End Try
         Me.SetIgnoreLinkTableMaster(IgnoreLinkTableMaster_Salva)
@@ -248,7 +248,7 @@ Partial Public Class DBClass
             If bMsgFine Then Messaggio("Operazione eseguita correttamente")
 
         Catch ex As Exception
-            Dim k As New Errore : k.ManagedInternalError("", Me.GetType.ToString, 211, "L'esportazione dei dati è fallita" & vbCrLf & "Estrarre un minor numero di righe e riprovare", Nothing, False)
+            Dim k As New Errore : k.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbSelectFailed, "L'esportazione dei dati è fallita" & vbCrLf & "Estrarre un minor numero di righe e riprovare", Nothing, False)
             If bMsgFine Then Messaggio(Traduci("Operazione fallita"))
         End Try
         Return tot
