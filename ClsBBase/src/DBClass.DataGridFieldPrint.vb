@@ -572,7 +572,7 @@ Partial Public Class DBClass
                     ' On the web, an error is logged, but a plain Printer is still created.
                     If IsWebProject() Then
                         Dim myerrore As New Errore
-                        Call myerrore.ManagedInternalError("", Me.GetType.ToString, 99, "Deve essere settato l'oggetto 'PrinterOffice' con la funzione 'SetPrinterOffice'. Stampa fallita", Nothing, False)
+                        Call myerrore.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Deve essere settato l'oggetto 'PrinterOffice' con la funzione 'SetPrinterOffice'. Stampa fallita", Nothing, False)
                     End If
 
                     Printer = New Printer(PrintType, False)
