@@ -696,7 +696,7 @@ Partial Public Class DBClass
         If Printer Is Nothing Then
             Dim j As New Errore
 
-            j.ManagedInternalError("", Me.GetType.ToString, 99, "Stampa_DbClassEseguiStampa fallita, deve essere specificato esplicitamente l'oggetto Printer", Nothing, False)
+            j.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Stampa_DbClassEseguiStampa fallita, deve essere specificato esplicitamente l'oggetto Printer", Nothing, False)
         Else
 
             '
