@@ -438,7 +438,7 @@ Partial Public Class DBClass
             TrattaListaCampi(TipoTrattaCampi.SetDefault)
         Catch ex As Exception
             Dim Err As New Errore
-            Err.ManagedInternalError("", Me.GetType.ToString, 99, _
+            Err.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, _
                                      "La proprietà del campo successivo a " & UltimoCampoTrattato & _
                                      " non può essere inizializzata. Probabilmente c'è un errore nella funzione TrattaListaCampi", _
                                      Nothing, False)
