@@ -453,7 +453,7 @@ Partial Public Class DBClass
                 Case Else
                     Dim MyErr As New Errore
                     'CASISTICA NON CONSENTITA
-                    MyErr.ManagedInternalError("", Me.[GetType].ToString, 99, "CASISTICA NON CONSENTITA : " & TIPO.ToString, Nothing, False)
+                    MyErr.ManagedInternalError("", Me.[GetType].ToString, ErrInt.Developer, "CASISTICA NON CONSENTITA : " & TIPO.ToString, Nothing, False)
 
             End Select
             '.END SELECT
@@ -468,7 +468,7 @@ Partial Public Class DBClass
 
         Catch ex As Exception
             Dim E As New Errore
-            E.ManagedInternalError("", Me.[GetType].ToString, 99, "Parametri impostati non correttamente sul campo " & FIELDNAME, Nothing, False)
+            E.ManagedInternalError("", Me.[GetType].ToString, ErrInt.Developer, "Parametri impostati non correttamente sul campo " & FIELDNAME, Nothing, False)
         End Try
     End Sub
 
