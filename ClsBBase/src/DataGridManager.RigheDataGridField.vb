@@ -184,7 +184,7 @@ Partial Public Class DataGridManager
             End If
         Catch ex As Exception
             Dim ET As New Errore
-            ET.ManagedInternalError("", Me.GetType.ToString, 99, "Create Field failed : " & TabName & "." & FieldName & " (" & Description & ")" & vbCrLf & vbCrLf & ex.Message, Nothing, False)
+            ET.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Create Field failed : " & TabName & "." & FieldName & " (" & Description & ")" & vbCrLf & vbCrLf & ex.Message, Nothing, False)
         End Try
 
 
