@@ -101,9 +101,6 @@ Partial Public Module DBFunct
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Downloads the database file NomeDB from the service into FileDest: 0 when done, 1 when not.
-    ''' </summary>
     ''' <summary>Sends a file to the company's public files on the service; 0 when sent.</summary>
     Public Function WS_UTL_UploadFile_AppDeskTop(ByVal NF As String, ByVal NomeFile As String, ByVal NomeDB As String) As Long
         Try
@@ -115,6 +112,9 @@ Partial Public Module DBFunct
         End Try
     End Function
 
+    ''' <summary>
+    ''' Downloads the database file NomeDB from the service into FileDest: 0 when done, 1 when not.
+    ''' </summary>
     Public Function WS_UTL_DownloadFile(ByVal NomeDB As String, ByVal FileDest As String, Optional ByVal NOT_USED As Boolean = False) As Long
         Try
             Dim B As Byte() = GetServizioDatabase().UTL_DownloadFile(GetLoginDataService(), "", NomeDB)
