@@ -410,12 +410,12 @@ Partial Public Class DBClass
                                 ' named SCONOSCIUTO. A hyphen inside a name also counts as a minus
                                 ' here.
                                 If InStr(Item_X, "+") > 0 Or InStr(Item_X, "-") > 0 Or InStr(Item_X, "*") > 0 Or InStr(Item_X, "/") > 0 Then
-                                    SQL = SQL & "SUM(" & DBFunct.DB_NomeCampo_SenzaFormulaAS(CType(Item_X, String), True) & ") "
+                                    SQL = SQL & "SUM(" & DBFunct.DB_NomeCampo_SenzaFormulaAS(Item_X, True) & ") "
                                     Dim XX As Integer
                                     XX = InStr(Item_X, " AS ")
 
                                     If XX > 0 Then
-                                        SQL = SQL & Mid(CType(Item_X, String), XX + 1)
+                                        SQL = SQL & Mid(Item_X, XX + 1)
                                     Else
                                         SQL = SQL & " AS SCONOSCIUTO"
                                     End If
@@ -690,7 +690,7 @@ Partial Public Class DBClass
         End If
         If Printer Is Nothing Then
             If Me.PrinterOffice Is Nothing = False Then
-                Printer = DirectCast(Me.PrinterOffice, Object)
+                Printer = Me.PrinterOffice
             End If
         End If
         If Printer Is Nothing Then
