@@ -443,24 +443,24 @@ Public Class Cespite
     ''' An empty object is created for the current details table, and its type name selects which
     ''' field list to use.
     ''' </summary>
-    Protected Overrides Sub TrattaDettagliListaCampi(ByVal TIPO As DBClass.TipoTrattaCampi, ByRef CurCespiteect As Object, Optional ByVal ValueType As String = "")
+    Protected Overrides Sub TrattaDettagliListaCampi(ByVal TIPO As DBClass.TipoTrattaCampi, ByRef CurrentObject As Object, Optional ByVal ValueType As String = "")
         'Torna nothing se deve trattare una tabella non definita nella classe. (Non la tratta)
 
         If ValueType = "" Then
-            If CurCespiteect Is Nothing Then
+            If CurrentObject Is Nothing Then
                 Select Case CurrentTableDatails
                     Case Table_Details_Ammortamenti
                         Dim curAmmor As Cespite_Ammortamento
-                        CurCespiteect = curAmmor
+                        CurrentObject = curAmmor
                     Case Table_Details_Variazioni
                         Dim curVaria As Cespite_Variazione
-                        CurCespiteect = curVaria
+                        CurrentObject = curVaria
                     Case Else
                         ErroreGestito(Me.NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
 
-            If CurCespiteect Is Nothing = False Then ValueType = CurCespiteect.GetType.ToString
+            If CurrentObject Is Nothing = False Then ValueType = CurrentObject.GetType.ToString
         End If
 
         ' Only the part after the first dot is compared. With more than one dot in the type name
@@ -474,7 +474,7 @@ Public Class Cespite
 
         Select Case ValueType_2
             Case "Cespite_Ammortamento"
-                Dim curAmm As Cespite_Ammortamento : curAmm = CurCespiteect
+                Dim curAmm As Cespite_Ammortamento : curAmm = CurrentObject
                 CurrentTableDatails = Me.Table_Details_Ammortamenti
 
                 ' New depreciation rows default to December 31 of the current year, with the
@@ -490,9 +490,9 @@ Public Class Cespite
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AA", curAmm.Valore_AA, CDbl(AmmProf.ValAA), 20, "Valore Amm.Anticipato")
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_RIFMOVCONT", curAmm.RIFMOVCONT, 0, 10, "")
 
-                CurCespiteect = curAmm
+                CurrentObject = curAmm
             Case "Cespite_Variazione"
-                Dim curVar As Cespite_Variazione : curVar = CurCespiteect
+                Dim curVar As Cespite_Variazione : curVar = CurrentObject
 
                 CurrentTableDatails = Me.Table_Details_Variazioni
 
@@ -501,7 +501,7 @@ Public Class Cespite
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DESCRI", curVar.Descri, CStr(""), 40, "Descrizione")
 
 
-                CurCespiteect = curVar
+                CurrentObject = curVar
             Case Else
                 MyBase.TrattaDettagliListaCampi_TabellaBase(TIPO)
         End Select
@@ -571,7 +571,7 @@ Public Class Cespite
         Return MyBase.Elimina()
     End Function
 
-    Protected Overrides Function Salva_ValidaClasseDettagli(ByVal Tabella As String, ByVal Riga As Integer, ByVal CurCespiteect As Object) As Integer
+    Protected Overrides Function Salva_ValidaClasseDettagli(ByVal Tabella As String, ByVal Riga As Integer, ByVal CurrentObject As Object) As Integer
         Me.ValidateOnError = False : Me.ValidateError = ""
         Me.CurrentTableDatails = Tabella
 
@@ -580,8 +580,8 @@ Public Class Cespite
 
         Select Case Tabella
             Case Me.Table_Details_Ammortamenti
-                curPren = CurCespiteect
-                If CurCespiteect Is Nothing And Riga > 0 Then
+                curPren = CurrentObject
+                If CurrentObject Is Nothing And Riga > 0 Then
                     curPren = Me.Ammortamentis(Riga)
                 End If
         End Select
