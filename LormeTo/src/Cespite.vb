@@ -189,15 +189,15 @@ Public Class Cespite
         TrattaCampi(TIPO, ListFields, "CE_IMPORTO_ACQ", Me.Importo_Acq, 0, 10, "Importo Acquisto", , , , , "{0:n2}")
         TrattaCampi(TIPO, ListFields, "CE_TIPODOC_ACQ", Me.Fatt_Acq.Serie, "", 1, "Serie Fatt.Acq.")
         TrattaCampi(TIPO, ListFields, "CE_NUMDOC_ACQ", Me.Fatt_Acq.Numero, 0, 10, "Numero Fatt.Acq.")
-        TrattaCampi(TIPO, ListFields, "CE_DATADOC_ACQ", Me.Fatt_Acq.Data, CDate(Now), 10, "Data Fatt.Acq.")
-        TrattaCampi(TIPO, ListFields, "CE_BENE_IMMATERALE", Me.BeneImmateriale, CBool(False), 10, "Bene Immateriale")
+        TrattaCampi(TIPO, ListFields, "CE_DATADOC_ACQ", Me.Fatt_Acq.Data, Now, 10, "Data Fatt.Acq.")
+        TrattaCampi(TIPO, ListFields, "CE_BENE_IMMATERALE", Me.BeneImmateriale, False, 10, "Bene Immateriale")
 
         TrattaCampi(TIPO, ListFields, "CE_CONTOCESP", Me.ContoCesp, "", 9, "Conto Cespite")
         TrattaCampi(TIPO, ListFields, "CE_CESPRIF", Me.CespRif, "", 5, "Cod.Cespite Riferimento")
 
         TrattaCampi(TIPO, ListFields, "CE_CATEGORIA", Me.Categoria, "", 3, "Cod.Categoria")
         TrattaCampi(TIPO, ListFields, "TA_DESCRI", Me.Categoria_Desc, "", 30, "Categoria", "TA_CATEGCESP", "", True)
-        TrattaCampi(TIPO, ListFields, "CE_AMMORTIZZATO", Me.Ammortizzato, CBool(False), 18, "Ammortizzato/Dismesso")
+        TrattaCampi(TIPO, ListFields, "CE_AMMORTIZZATO", Me.Ammortizzato, False, 18, "Ammortizzato/Dismesso")
         TrattaCampi(TIPO, ListFields, "CE_VALOREDAAMMORTIZZARE", Me.ValoreDaAmmortizzare, 0, 10, "Val.Tot.Ammortamento", , , , , "{0:n2}")
         TrattaCampi(TIPO, ListFields, "CE_VALOREANCORADAAMMORTIZZARE", Me.ValoreAncoraDaAmmortizzare, 0, 10, "Da Amm./Non Amm.", , , , , "{0:n2}")
 
@@ -483,11 +483,11 @@ Public Class Cespite
                 ADaData = Conv("31/12/" + CStr(Year(Now)), VariantType.Date)
                 Dim AmmProf As Cespite_CalcolaAmmortamento = Me.CalcolaAmmortamento(ADaData)
 
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DATA", curAmm.Data, CDate(ADaData), 10, "Data Ammortamento")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AO", curAmm.PERC_AO, CSng(AmmProf.PercAO), 12, "%Amm.Ord.")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AO", curAmm.Valore_AO, CDbl(AmmProf.ValAO), 20, "Valore Amm.Ordinario")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AA", curAmm.PERC_AA, CSng(AmmProf.PercAA), 12, "%Amm.Ant.")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AA", curAmm.Valore_AA, CDbl(AmmProf.ValAA), 20, "Valore Amm.Anticipato")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DATA", curAmm.Data, ADaData, 10, "Data Ammortamento")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AO", curAmm.PERC_AO, AmmProf.PercAO, 12, "%Amm.Ord.")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AO", curAmm.Valore_AO, AmmProf.ValAO, 20, "Valore Amm.Ordinario")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AA", curAmm.PERC_AA, AmmProf.PercAA, 12, "%Amm.Ant.")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AA", curAmm.Valore_AA, AmmProf.ValAA, 20, "Valore Amm.Anticipato")
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_RIFMOVCONT", curAmm.RIFMOVCONT, 0, 10, "")
 
                 CurrentObject = curAmm
@@ -498,7 +498,7 @@ Public Class Cespite
 
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DATA", curVar.Data, Conv("31/12/" + CStr(Year(Now)), VariantType.Date), 10, "Data Variazione")
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VARIAZ", curVar.Variazione, 0, 20, "Variazione Valore")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DESCRI", curVar.Descri, CStr(""), 40, "Descrizione")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DESCRI", curVar.Descri, "", 40, "Descrizione")
 
 
                 CurrentObject = curVar
