@@ -285,7 +285,7 @@ Partial Public Class Anag
         End Select
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
         Return 0
     End Function
