@@ -416,7 +416,7 @@ Partial Public Class Anag
             End If
         End If
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
