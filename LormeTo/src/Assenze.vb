@@ -48,7 +48,7 @@ Public Class Assenze
         ValidateError = ""
 
         'Ritorno positivo dell'esito della validazione
-        If ValidateOnError = True Then Return 3 'Ci sono errori di validazione
+        If ValidateOnError = True Then Return ErrInt.NoValidate 'Ci sono errori di validazione
     End Function
 
     'Metodo per eliminare l'oggetto dalla tabella
