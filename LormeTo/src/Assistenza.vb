@@ -480,7 +480,7 @@ Public Class Assistenza
         End If
 
         If Me.ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
 
         End If
