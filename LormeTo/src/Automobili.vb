@@ -149,7 +149,7 @@ Public Class Automobili
         End If
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
     ''' <summary>
