@@ -213,7 +213,7 @@ Public Class TabellaCD
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
@@ -323,7 +323,7 @@ Public Class PianoCEE
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
@@ -512,7 +512,7 @@ Public Class Esenzione
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
