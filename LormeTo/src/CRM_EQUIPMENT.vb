@@ -166,7 +166,7 @@ Public Class CRM_Equipment
         If Conv(Me.CodArt, VariantType.String) = "" Then ErroreValidazione("Articolo obbligatorio")
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
         End If
     End Function
