@@ -121,7 +121,7 @@ Public Class CausaleCBI
 
         'Se non è andato tutto bene sollevo errore
         If Me.ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
             Return 0
         End If
