@@ -138,7 +138,7 @@ Public Class CausaleContabilita
 
         'Se non è andato tutto bene sollevo errore
         If Me.ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
             Return 0
         End If
