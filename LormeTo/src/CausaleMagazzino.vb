@@ -175,7 +175,7 @@ Public Class CausaleMagazzino
         If Not Normalizza(ERR) Then ErroreValidazione(ERR)
         If ValidateOnError Then
             ' Three is returned as a blocking error and zero lets the save go on.
-            Return 3 ' Errore Bloccante
+            Return ErrInt.NoValidate ' Errore Bloccante
         Else
             Return 0
         End If
