@@ -241,7 +241,7 @@ Public Class Cespite
             ErroreValidazione("Inserire il valore di acquisto")
         End If
 
-        If Me.ValidateOnError Then Return 3
+        If Me.ValidateOnError Then Return ErrInt.NoValidate
     End Function
     Public Function AssegnaProgr() As String
         Me._Codice = LeggiScriviTabellaProgressivi("TA_PRGEST", "AE", True)
@@ -587,7 +587,7 @@ Public Class Cespite
         End Select
 
 
-        If Me.ValidateOnError Then Return 3
+        If Me.ValidateOnError Then Return ErrInt.NoValidate
     End Function
     ''' <summary>
     ''' The supplier and category joins supply the AN_RAGSOC and TA_DESCRI fields.
