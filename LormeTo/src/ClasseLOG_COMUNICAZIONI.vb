@@ -137,7 +137,7 @@ Public Class Comunicazioni
         End If
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
         Return 0
     End Function
