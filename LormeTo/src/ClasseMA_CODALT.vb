@@ -90,7 +90,7 @@ Public Class CodiciArticoliClFor
 
         If ValidateOnError Then
 
-            Return 3
+            Return ErrInt.NoValidate
         End If
         Return 0
     End Function
