@@ -164,7 +164,7 @@ Public Class Conti
         End If
 
         ' With no validation error the function returns 0.
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
 
     End Function
 
@@ -342,7 +342,7 @@ Public Class Conti
                 End If
         End Select
 
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
 
     End Function
 
