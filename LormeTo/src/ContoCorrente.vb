@@ -154,7 +154,7 @@ Public Class ContoCorrente
         If ClsB_Base.Global.ControllaIBAN(CC.IBAN) = False Then ErroreValidazione("Cod.IBAN non corretto (non deve contenere spazi)")
 
         'Ritorno positivo dell'esito della validazione
-        If ValidateOnError = True Then Return 3 'Ci sono errori di validazione
+        If ValidateOnError = True Then Return ErrInt.NoValidate 'Ci sono errori di validazione
     End Function
 
     'Metodo base che setta alcune proprietà specifiche della classe (eseguito dopo la validazione degli ulteriori dati)
