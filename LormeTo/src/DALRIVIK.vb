@@ -124,7 +124,7 @@ Public Class DALRIVIK
         ValidateError = ""
 
         'Ritorno positivo dell'esito della validazione
-        If ValidateOnError = True Then Return 3 'Ci sono errori di validazione
+        If ValidateOnError = True Then Return ErrInt.NoValidate 'Ci sono errori di validazione
     End Function
 
 End Class
