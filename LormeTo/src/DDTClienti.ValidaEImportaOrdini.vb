@@ -103,7 +103,7 @@ Partial Public Class DDTClienti
         ' Each ErroreValidazione call above is checked here through ValidateOnError, so all
         ' failing checks are collected before 3 is returned instead of 0.
         If ValidateOnError Then
-            RetVal = 3
+            RetVal = ErrInt.NoValidate
         End If
         Return RetVal
     End Function
@@ -136,7 +136,7 @@ Partial Public Class DDTClienti
                 End If
         End Select
         If ValidateOnError Then
-            RetVal = 3
+            RetVal = ErrInt.NoValidate
         End If
         Return RetVal
     End Function
