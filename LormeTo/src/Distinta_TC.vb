@@ -526,7 +526,7 @@ Public Class Distinta_TC
         End Select
 
         If ValidateOnError Then
-            Salva_ValidaClasseDettagli = 3
+            Salva_ValidaClasseDettagli = ErrInt.NoValidate
             Exit Function
         End If
 
