@@ -130,7 +130,7 @@ Public Class Conti
             ValidateOnError = False
             ValidateError = ""
             Me.ErroreValidazione("Codice mancante")
-            DBCLASS_ULTERR = 3
+            DBCLASS_ULTERR = ErrInt.NoValidate
             Return Me.Salva_Stop(DBCLASS_ULTERR)
         End If
 
