@@ -774,7 +774,7 @@ Prosegui:
         RegioneRiferimento = True
 
         Dim MMS As OrdineClienti = Nothing
-        Dim KKK As Long = 0
+        Dim NumOrdPrec As Long = 0
         Dim BRecNN As Integer = 0
 
         For Each Fat_Riga1 As DDTCliente_Riga In Me.DDTCliente_Righe
@@ -816,7 +816,7 @@ Prosegui:
                 ' Comparing a number with Nothing tests it against zero, so lines with no order
                 ' number get no OrderLineReference.
                 If Fat_Riga.NumOrd <> Nothing Then
-                    If Fat_Riga.NumOrd = KKK Then
+                    If Fat_Riga.NumOrd = NumOrdPrec Then
 
                     Else
                         MMS = New OrdineClienti(Numero:=Fat_Riga.NumOrd)
