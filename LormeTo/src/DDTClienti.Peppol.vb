@@ -775,7 +775,7 @@ Prosegui:
 
         Dim MMS As OrdineClienti = Nothing
         Dim NumOrdPrec As Long = 0
-        Dim BRecNN As Integer = 0
+        Dim NumRigaDDT As Integer = 0
 
         For Each Fat_Riga1 As DDTCliente_Riga In Me.DDTCliente_Righe
 
@@ -785,10 +785,10 @@ Prosegui:
             RegioneRiferimento = True
 
             ' Line IDs run 1, 2, 3... in DDTCliente_Righe order.
-            BRecNN = BRecNN + 1
+            NumRigaDDT = NumRigaDDT + 1
 
             writer.WriteStartElement("cac:DespatchLine")
-            writer.WriteElementString("cbc:ID", BRecNN)
+            writer.WriteElementString("cbc:ID", NumRigaDDT)
 
             ' CAMPI QUANTITA
             Dim QTAPERI As Single = Conv(Fat_Riga.Prodotto.Qta.Qta, VariantType.Single)
