@@ -773,7 +773,7 @@ Prosegui:
 
         RegioneRiferimento = True
 
-        Dim MMS As OrdineClienti = Nothing
+        Dim Ordine As OrdineClienti = Nothing
         Dim NumOrdPrec As Long = 0
         Dim NumRigaDDT As Integer = 0
 
@@ -819,13 +819,13 @@ Prosegui:
                     If Fat_Riga.NumOrd = NumOrdPrec Then
 
                     Else
-                        MMS = New OrdineClienti(Numero:=Fat_Riga.NumOrd)
+                        Ordine = New OrdineClienti(Numero:=Fat_Riga.NumOrd)
                     End If
 
-                    If MMS.Exist = True Then
+                    If Ordine.Exist = True Then
                         ' The reference is written only when the order exists and carries the
                         ' customer's reference VsRif, which becomes the order ID.
-                        If Conv(MMS.VsRif, VariantType.String) <> "" Then
+                        If Conv(Ordine.VsRif, VariantType.String) <> "" Then
 
                             writer.WriteStartElement("cac:OrderLineReference")
 
@@ -841,7 +841,7 @@ Prosegui:
                             RegioneRiferimento = True
 
                             writer.WriteStartElement("cbc:ID")
-                            writer.WriteString(Conv(MMS.VsRif, VariantType.String))
+                            writer.WriteString(Conv(Ordine.VsRif, VariantType.String))
                             writer.WriteEndElement()
 
                             writer.WriteEndElement()
