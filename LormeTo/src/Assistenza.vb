@@ -317,13 +317,13 @@ Public Class Assistenza
 
                 Else
 
-                    Dim RdsmA As LormeTo.MagaRead = Gea.GetMagaRead(CodArt)
-                    If RdsmA.Exist = False Then
+                    Dim MaRead As LormeTo.MagaRead = Gea.GetMagaRead(CodArt)
+                    If MaRead.Exist = False Then
                         X = X & DesArt & vbCrLf
                     Else
 
-                        DesArt = ClsB_Base.Conv(RdsmA.Descri, VariantType.String)
-                        Dim iDesAgg As String = ClsB_Base.Conv(RdsmA.DesAgg, VariantType.String)
+                        DesArt = ClsB_Base.Conv(MaRead.Descri, VariantType.String)
+                        Dim iDesAgg As String = ClsB_Base.Conv(MaRead.DesAgg, VariantType.String)
                         If Cli.Lingua <> Global.ClsB_Base.GlobalLanguage.Undefined Then
                             Gea.TraduzioneDescrizioneArticoli(Cli.Lingua, CodArt, DesArt, iDesAgg)
                         End If
@@ -336,7 +336,7 @@ Public Class Assistenza
                         DesArt = DesArt & " (" & CodArt & CodVar & ")"
                         X = X & DesArt & vbCrLf
 
-                        If RdsmA.DesAggInDoc Then
+                        If MaRead.DesAggInDoc Then
                             X = X & iDesAgg & vbCrLf
                         End If
 
