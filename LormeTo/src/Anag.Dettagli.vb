@@ -10,9 +10,6 @@ Partial Public Class Anag
 
 
 
-    ''' <summary>
-    ''' When True, HasIVAxCassa returns False whatever the global setting.
-    ''' </summary>
 
 
 #Region "Verificare se esiste già l'Anag. con stesso C.Fiscale"

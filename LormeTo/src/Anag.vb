@@ -95,6 +95,9 @@ Partial Public Class Anag : Inherits DBClass
     Public MEZZO As GEA_TrasportoACuraDel
     Public LISTPREF As Boolean
     Public SplitPayment As Boolean
+    ''' <summary>
+    ''' When True, HasIVAxCassa returns False whatever the global setting.
+    ''' </summary>
     Public IVAXCASSA_NO As Boolean
     Public IgnoraCtrlPIVA As Boolean
     Public MAIRIGHEACORPO As Boolean
