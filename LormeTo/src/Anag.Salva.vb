@@ -214,11 +214,6 @@ Partial Public Class Anag
     End Function
 
     ''' <summary>
-    ''' IsValidate clears this flag. The duplicate VAT/tax code checks and the web service check run
-    ''' only when it is set.
-    ''' </summary>
-
-    ''' <summary>
     ''' Only a result of 3 counts as invalid.
     ''' </summary>
     Public Function IsValidate() As Boolean

@@ -186,6 +186,10 @@ Partial Public Class Anag : Inherits DBClass
     Private Anag_Marketing_LV As Object = Nothing
     Public Anag_Marketing_LV_SoloCampi() As String = Nothing
 
+    ''' <summary>
+    ''' IsValidate clears this flag. The duplicate VAT/tax code checks and the web service check run
+    ''' only when it is set.
+    ''' </summary>
     Private Salva_ValidaClasse_EseguiTuttiControlli As Boolean = True
 
     <CLSCompliant(False)>
