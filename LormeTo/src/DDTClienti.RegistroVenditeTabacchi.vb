@@ -232,8 +232,7 @@ Partial Public Class DDTClienti
 #Region "CROCE E DELIZIA NELL'EXPORT DAL GEA A PEPPOL"
     Public Function Crea_E_DDT_Peppol_Date(DataIn As Date) As String
         'yyyy-MM-dd
-        Dim Dt As String = CStr(Year(DataIn)) + "-" + ConvNSConZero(Month(DataIn), 2) + "-" + ConvNSConZero(Microsoft.VisualBasic.DateAndTime.Day(DataIn), 2)
-        Return Dt
+        Return CStr(Year(DataIn)) + "-" + ConvNSConZero(Month(DataIn), 2) + "-" + ConvNSConZero(Microsoft.VisualBasic.DateAndTime.Day(DataIn), 2)
     End Function
 
     Public Function Crea_E_DDT_Peppol_Numeri(Value As Double, Optional nDec As Integer = 2) As String
@@ -246,8 +245,7 @@ Partial Public Class DDTClienti
     Public Function Crea_E_DDT_Peppol_Importi(Value As Double, Optional nDec As Integer = 2) As String
         ' Amounts always carry at least two decimals, so an nDec of 0 or 1 is raised to 2.
         If nDec < 2 Then nDec = 2
-        Dim Dt As String = ConvNSFormat(Value, nDec, 0, False, True, False, True)
-        Return Dt
+        Return ConvNSFormat(Value, nDec, 0, False, True, False, True)
     End Function
 #End Region
 
