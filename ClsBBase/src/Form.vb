@@ -55,7 +55,7 @@ Partial Public Module Form
         SetForm_Niddle(F)
         SetForm_GotFocusOnControlTopLeft(F)
 
-        Dim LgForm1 As New Log(GBLUSER_NAME & " Open Form (" & F.Name & ")", Log.LogType.LTInfo, "", #1/1/1900#, "")
+        Dim OpenFormLog As New Log(GBLUSER_NAME & " Open Form (" & F.Name & ")", Log.LogType.LTInfo, "", #1/1/1900#, "")
 
         F.Cursor = FSavedCursor
 
@@ -324,13 +324,13 @@ Partial Public Module Form
         ' are enabled.
         If VerifyUser And GetAPPLICATION_FORMPERMIT_ENABLED() Then
             If Conv(HttpContext.Current.Session("USER_NAME"), VariantType.String, "") = "" Then
-                Dim LgForm2 As New Log("Identification required for IP " & HttpContext.Current.Request.ServerVariables("REMOTE_ADDR"), Log.LogType.LTInfo, "", #1/1/1900#, "")
+                Dim IdentificationRequiredLog As New Log("Identification required for IP " & HttpContext.Current.Request.ServerVariables("REMOTE_ADDR"), Log.LogType.LTInfo, "", #1/1/1900#, "")
                 ' Redirect ends the response by default, so the permission check below is not
                 ' reached for anonymous users.
                 HttpContext.Current.Response.Redirect("Password.aspx")
             End If
             If Not IsFormPermit(GetPageName(P), HttpContext.Current.Request.QueryString("mod"), FormPermit_Verify.AllowEnter) Then
-                Dim LgForm3 As New Log(P.Session("USER_NAME") + " ACCESS DENIED at form " + GetPageName(P), Log.LogType.LTInfo, "", #1/1/1900#, "")
+                Dim AccessDeniedLog As New Log(P.Session("USER_NAME") + " ACCESS DENIED at form " + GetPageName(P), Log.LogType.LTInfo, "", #1/1/1900#, "")
                 ErroreGestito(GetPageName(P), "SetPage", 11, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & " : L'utente potrebbe non avere i requisiti necessari per accedere alla pagina.", Nothing)
             End If
         End If
@@ -394,7 +394,7 @@ Partial Public Module Form
         ' Must come after the read above, since it overwrites the session value used to find
         ' the previous page.
         P.Session("SetPage_PreviousPage") = sQueryString
-        Dim LgForm4 As New Log(P.Session("USER_NAME") + " Open Form (" + sQueryString + ")", Log.LogType.LTInfo, "", #1/1/1900#, "")
+        Dim OpenPageLog As New Log(P.Session("USER_NAME") + " Open Form (" + sQueryString + ")", Log.LogType.LTInfo, "", #1/1/1900#, "")
 
     End Sub
 
