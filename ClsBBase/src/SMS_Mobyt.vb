@@ -213,8 +213,7 @@ Public Class Sms_Mobyt
                 Return Nothing
             End If
             Using sr As System.IO.StreamReader = New System.IO.StreamReader(resp.GetResponseStream())
-                Dim risultato As String = sr.ReadToEnd().Trim()
-                Return risultato
+                Return sr.ReadToEnd().Trim()
             End Using
         End Using
     End Function
