@@ -584,7 +584,7 @@ Partial Public Module [Global]
         ''' <summary>The address for an envelope, five lines: names, street lines, "CAP Town (Prov)".</summary>
         Public Function IndirizzoPerBuste() As String
             Dim CapTxt As String = Conv(Zip, VariantType.String, "")
-            If CapTxt = "" And Conv(CAP, VariantType.Long, "") > 0 Then CapTxt = CLng(CAP).ToString("00000")
+            If CapTxt = "" And Conv(CAP, VariantType.Long, "") > 0 Then CapTxt = CAP.ToString("00000")
             Dim Citta As String = Trim(CapTxt & " " & Conv(Com, VariantType.String, ""))
             If Conv(Prov, VariantType.String, "") <> "" Then Citta &= " (" & Prov & ")"
             Return Conv(RagSoc, VariantType.String, "") & vbCrLf & Conv(RagSoc2, VariantType.String, "") & vbCrLf &
