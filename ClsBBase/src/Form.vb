@@ -331,7 +331,7 @@ Partial Public Module Form
             End If
             If Not IsFormPermit(GetPageName(P), HttpContext.Current.Request.QueryString("mod"), FormPermit_Verify.AllowEnter) Then
                 Dim AccessDeniedLog As New Log(P.Session("USER_NAME") + " ACCESS DENIED at form " + GetPageName(P), Log.LogType.LTInfo, "", #1/1/1900#, "")
-                ErroreGestito(GetPageName(P), "SetPage", 11, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & " : L'utente potrebbe non avere i requisiti necessari per accedere alla pagina.", Nothing)
+                ErroreGestito(GetPageName(P), "SetPage", ErrInt.NoPermission, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & " : L'utente potrebbe non avere i requisiti necessari per accedere alla pagina.", Nothing)
             End If
         End If
 
