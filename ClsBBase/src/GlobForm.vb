@@ -62,7 +62,7 @@ Public Module GlobForm
                 If Not Form.IsFormPermit(F.Name, "", FormPermit_Verify.AllowEnter) Then
                     ' Built only for the denied-access entry. The variable is not read afterwards.
                     Dim Logg As New ClsB_Base.Log(GBLUSER_NAME & " ACCESS DENIED at form " & F.Name, Log.LogType.LTInfo, "", #1/1/1900#, "")
-                    ErroreGestito(F.Name, "LanciaFormInMDI", 11, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & " : L'utente " & GBLUSER_NAME & " potrebbe non avere i requisiti necessari per accedere alla funzione.", Nothing)
+                    ErroreGestito(F.Name, "LanciaFormInMDI", ErrInt.NoPermission, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & " : L'utente " & GBLUSER_NAME & " potrebbe non avere i requisiti necessari per accedere alla funzione.", Nothing)
                     Exit Sub
                 End If
             End If
@@ -129,7 +129,7 @@ Public Module GlobForm
 
                 If Not Form.IsFormPermit(F.Name, "", FormPermit_Verify.AllowEnter) Then
                     Dim Logg As New ClsB_Base.Log(GBLUSER_NAME & " ACCESS DENIED at form " & F.Name, Log.LogType.LTInfo, "", #1/1/1900#, "")
-                    ErroreGestito(F.Name, "LanciaForm", 11, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & vbCrLf & "L'utente " & GBLUSER_NAME & " potrebbe non avere i requisiti necessari per accedere alla funzione.", Nothing)
+                    ErroreGestito(F.Name, "LanciaForm", ErrInt.NoPermission, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & vbCrLf & "L'utente " & GBLUSER_NAME & " potrebbe non avere i requisiti necessari per accedere alla funzione.", Nothing)
                     Exit Sub
                 End If
             End If
@@ -178,7 +178,7 @@ Public Module GlobForm
                 ' The Window's Name is checked with the same permission call used for forms.
                 If Not Form.IsFormPermit(F.Name, "", FormPermit_Verify.AllowEnter) Then
                     Dim Logg As New ClsB_Base.Log(GBLUSER_NAME & " ACCESS DENIED at form " & F.Name, Log.LogType.LTInfo, "", #1/1/1900#, "")
-                    ErroreGestito(F.Name, "LanciaWindow", 11, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & vbCrLf & "L'utente " & GBLUSER_NAME & " potrebbe non avere i requisiti necessari per accedere alla funzione.", Nothing)
+                    ErroreGestito(F.Name, "LanciaWindow", ErrInt.NoPermission, Traduci("Accesso non autorizzato", GlobalLanguage.Unknown, True, True, False) & vbCrLf & "L'utente " & GBLUSER_NAME & " potrebbe non avere i requisiti necessari per accedere alla funzione.", Nothing)
                     Exit Sub
                 End If
             End If
