@@ -28,7 +28,7 @@ Public Class FtpCommand
 		Dim Err As New Errore
 		' Each failure is sent to both Errore routines. Exception types not caught by the
 		' callers still propagate.
-		Err.ManagedInternalError("", Me.ToString, 903, ex.Message & " " & MsgPlus, Nothing, False)
+		Err.ManagedInternalError("", Me.ToString, ErrInt.Stream_Nowrite, ex.Message & " " & MsgPlus, Nothing, False)
 		Err.UnExpectedError(ErrInt.Stream_Nowrite, ex.Message & " " & MsgPlus, Nothing, True, False)
 	End Sub
 
