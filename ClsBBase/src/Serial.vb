@@ -67,7 +67,7 @@ Public Module Serial
         Catch ex As Exception
             ' The caller gets no exception, only Txt, which is "" when the port will not open.
             Dim objErr As New Errore
-            objErr.ManagedInternalError("", "ComunicazioneSeriale", 1201, "Operazione fallita : " + StrOut + " (" + GBL_SERIAL_PORTNAME + "," + Conv(GBL_SERIAL_BAUDRATE, VariantType.String, "") + ")", Nothing, False)
+            objErr.ManagedInternalError("", "ComunicazioneSeriale", ErrInt.Comm_Generic, "Operazione fallita : " + StrOut + " (" + GBL_SERIAL_PORTNAME + "," + Conv(GBL_SERIAL_BAUDRATE, VariantType.String, "") + ")", Nothing, False)
         End Try
 
         ComunicazioneSeriale = Txt
