@@ -702,7 +702,7 @@ Re_Igs:
     Public Function IOWriteBinaryFile(ByVal FileName As String, ByVal Arr() As Byte, Optional ByVal bAPPEND As Boolean = False) As Integer
         Try
             '***************
-            If Arr Is Nothing Then Return 903
+            If Arr Is Nothing Then Return ErrInt.Stream_Nowrite
             '**************
             Dim x As Long
             Dim fs As FileStream = IOGetStream(FileName, IOMode.Output, bAPPEND)
@@ -716,7 +716,7 @@ Re_Igs:
             fs.Close()
             Return 0
         Catch
-            Return 903
+            Return ErrInt.Stream_Nowrite
         End Try
 
     End Function
@@ -760,7 +760,7 @@ Re_Igs:
             End If
             Return 0
         Catch
-            Return 903
+            Return ErrInt.Stream_Nowrite
         End Try
     End Function
     Public Function IOWriteTextFile_Append(ByVal FileName As String, ByVal Stringa As String) As Integer
@@ -776,7 +776,7 @@ Re_Igs:
             fs.Close()
             Return 0
         Catch ex As Exception
-            Return 903
+            Return ErrInt.Stream_Nowrite
         End Try
     End Function
 #End Region
