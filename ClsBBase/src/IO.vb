@@ -1628,13 +1628,13 @@ Re_Igs:
                     sMsg = sMsg & "  - Settare Cartella " & xx & vbCrLf
                     Messaggio(sMsg)
                     ' 102 means the expected PDF did not appear or an exception occurred.
-                    Return 102
+                    Return ErrInt.IO_OutputNotWrite
                 End If
                 IOFileCopy(NomeFileTemp, NomeFileOut)
             End If
             Return 0
         Catch ex As Exception
-            Return 102
+            Return ErrInt.IO_OutputNotWrite
         End Try
     End Function
     Public Function IoConv_JpegToPDF(ByVal NomeFileIn As String, ByVal NomeFileOut As String) As Long
@@ -1644,7 +1644,7 @@ Re_Igs:
             ' 0 means only that the converter was started; the output file is not checked.
             Return 0
         Catch ex As Exception
-            Return 102
+            Return ErrInt.IO_OutputNotWrite
         End Try
     End Function
     Public Sub PrintFile(ByVal NomeFile As String, Optional ByVal AskPrinter As Boolean = True)
