@@ -117,7 +117,7 @@ Public Module Grafica
 
             Image_Compression = 0
         Catch
-            Return 102
+            Return ErrInt.IO_OutputNotWrite
         Finally
             If Not mySourceBm Is Nothing Then mySourceBm.Dispose()
             If Not mySourceImage Is Nothing Then mySourceImage.Dispose()
