@@ -53,7 +53,7 @@ Public Class XMLXPathReader
         Catch ex As Exception
             Dim objErr As New Errore
             objErr.UnExpectedError(ErrInt.IO_InputNotFound, "", Nothing, True, False)
-            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".Open", 101, FileName & " not found or not valid format", Nothing, False)
+            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".Open", ErrInt.IO_InputNotFound, FileName & " not found or not valid format", Nothing, False)
         End Try
 
         Try
@@ -72,7 +72,7 @@ Public Class XMLXPathReader
         Catch ex As Exception
             Dim objErr As New Errore
             objErr.UnExpectedError(ErrInt.Stream_NoRead, "", Nothing, True, False)
-            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".Open", 902, _QueryString & " QueryString Not Valid for " & _FileName, Nothing, False)
+            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".Open", ErrInt.Stream_NoRead, _QueryString & " QueryString Not Valid for " & _FileName, Nothing, False)
         End Try
 
         ' When True, each matched node is itself the value, and FieldValue returns its whole text
@@ -103,7 +103,7 @@ Public Class XMLXPathReader
         Catch ex As Exception
             Dim objErr As New Errore
             objErr.UnExpectedError(ErrInt.Stream_NoRead, "", Nothing, True, False)
-            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".FieldValue", 902, "Element " + Conv(FieldName, VariantType.String, "") + " not found on " + _FileName + " filtered by " + _QueryString, Nothing, False)
+            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".FieldValue", ErrInt.Stream_NoRead, "Element " + Conv(FieldName, VariantType.String, "") + " not found on " + _FileName + " filtered by " + _QueryString, Nothing, False)
         End Try
 
         Return ("")
@@ -117,7 +117,7 @@ Public Class XMLXPathReader
         Catch ex As Exception
             Dim objErr As New Errore
             objErr.UnExpectedError(ErrInt.Stream_NoRead, "", Nothing, True, False)
-            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".Read", 902, "Read failed or EOF on " & _FileName & " filtered by " & _QueryString, Nothing, False)
+            objErr.ManagedInternalError("", Me.[GetType]().ToString() & ".Read", ErrInt.Stream_NoRead, "Read failed or EOF on " & _FileName & " filtered by " & _QueryString, Nothing, False)
         End Try
     End Function
 End Class
