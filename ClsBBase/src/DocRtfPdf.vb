@@ -90,7 +90,7 @@ Public Class DocRtfPdf
 
         Catch ex As Exception
             Dim K As New Errore
-            K.ManagedInternalError("", Me.GetType.ToString, 1, "Apertura/Creazione del Documento non riuscita." & vbCrLf & _
+            K.ManagedInternalError("", Me.GetType.ToString, ErrInt.Generic, "Apertura/Creazione del Documento non riuscita." & vbCrLf & _
                                                                 "Il documento potrebbe già essere aperto in modo esclusivo.")
         End Try
     End Sub
