@@ -30,7 +30,7 @@ Public Class ListView_Module
             If oXML.XmlError Then
                 Buff = FileName & ".ROV"
                 Dim Er As New Errore
-                Er.ManagedInternalError("", Me.GetType.ToString, 1, "Il File " & FileName & " è danneggiato e sarà rinominato in " & Buff & vbCrLf & vbCrLf & "Sarà ripristinta la configurazione standard. Se in seguito a nuova personalizzazione il problema persiste verificare di inserire solo lettere e numeri. I valori di larghezza della colonna devono essere numeri interi. Non usare punto/virgola come separatori decimali/migliaia e non usare altri caratteri speciali. ")
+                Er.ManagedInternalError("", Me.GetType.ToString, ErrInt.Generic, "Il File " & FileName & " è danneggiato e sarà rinominato in " & Buff & vbCrLf & vbCrLf & "Sarà ripristinta la configurazione standard. Se in seguito a nuova personalizzazione il problema persiste verificare di inserire solo lettere e numeri. I valori di larghezza della colonna devono essere numeri interi. Non usare punto/virgola come separatori decimali/migliaia e non usare altri caratteri speciali. ")
                 IOFileCopy(FileName, Buff)
                 IOFileCopy(FileName.Replace(".XML", ".XSD"), Buff.Replace(".XML", ".XSD"))
                 IOKill(FileName)
@@ -44,7 +44,7 @@ Public Class ListView_Module
         Catch ex As Exception
             Buff = ""
             Dim ErC As New Errore
-            ErC.ManagedInternalError("", Me.GetType.ToString, 1, "Impossibile caricare il file " & FileName & vbCrLf & vbCrLf & ex.Message)
+            ErC.ManagedInternalError("", Me.GetType.ToString, ErrInt.Generic, "Impossibile caricare il file " & FileName & vbCrLf & vbCrLf & ex.Message)
         End Try
 
     End Sub
