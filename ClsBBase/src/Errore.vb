@@ -255,7 +255,7 @@ Public Class Errore
         msgErrStr = msgErrStr & vbCrLf
         ' Code 202 gets a wait-and-retry hint, then repeats the code, function and page on one
         ' line.
-        If ErroreInt = 202 Then
+        If ErroreInt = ErrInt.DbConnectionNotOpen Then
             msgErrStr = msgErrStr & Traduci("Potrebbe essere in corso un aggiornamento di tabelle.") & vbCrLf
             msgErrStr = msgErrStr & Traduci("Si prega di attendere qualche secondo prima di continuare.") & vbCrLf
             msgErrStr = msgErrStr & vbCrLf
@@ -284,7 +284,7 @@ Public Class Errore
                     Dim ErrorePresenteSuScript As Boolean = True
                     ' Code 202 in web pages without a label returns here, so nothing is shown,
                     ' logged or sent to the central service.
-                    If ErroreInt = 202 Then Return
+                    If ErroreInt = ErrInt.DbConnectionNotOpen Then Return
                     Messaggio(msgErrStr)
                 Else
                     ' LabelValidate is late-bound and receives the untranslated MsgErr without the
