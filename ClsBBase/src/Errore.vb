@@ -262,7 +262,7 @@ Public Class Errore
             msgErrStr = msgErrStr & ErroreInt & " - " & LoadDescError(ErroreInt) & " " & Traduci("nella funzione") & " " & Funzione & " " & PageName & vbCrLf
             msgErrStr = msgErrStr & vbCrLf
         End If
-        If ErroreInt = 211 Then
+        If ErroreInt = ErrInt.DbSelectFailed Then
             msgErrStr = msgErrStr & Traduci("Potrebbe essere necessario disattivare dalle impostazioni la gestione delle TRANSAZIONI e la creazione di QUERY COMPLESSE.") & vbCrLf
 
             msgErrStr = msgErrStr & vbCrLf
