@@ -309,14 +309,12 @@ Partial Public Module Form
     End Function
     Public Function GetCurrentPage() As System.Web.UI.Page
         ' Throws InvalidCastException when the current handler is not a Page.
-        Dim objPage As System.Web.UI.Page = DirectCast(System.Web.HttpContext.Current.Handler, System.Web.UI.Page)
-        Return objPage
+        Return DirectCast(System.Web.HttpContext.Current.Handler, System.Web.UI.Page)
     End Function
     Public Function GetCurrentURL() As String
         Dim objRequest As System.Web.HttpRequest = System.Web.HttpContext.Current.Request
 
-        Dim strUrl As String = objRequest.Url.ToString()
-        Return strUrl
+        Return objRequest.Url.ToString()
     End Function
 
     Public Sub SetPage_GN1(ByVal P As Page, Optional ByVal VerifyUser As Boolean = True, Optional ByVal DefaultButton As Object = Nothing)
