@@ -477,7 +477,7 @@ Partial Public Class BilancioChiusure
                     ' The balancing line is the absolute difference of assets and liabilities.
                     ' For example, 1000 and 800 give 200, and 800 and 1000 also give 200, so
                     ' the sign and the side it belongs to are not shown.
-                    Dim Parig As Double = CDbl(Me.StaBil_Totali_ATT) - CDbl(Me.StaBil_Totali_PASS)
+                    Dim Parig As Double = Me.StaBil_Totali_ATT - Me.StaBil_Totali_PASS
                     If Parig < 0 Then
                         Parig = Parig * -1
                     End If
@@ -485,7 +485,7 @@ Partial Public Class BilancioChiusure
                     ValoreGuadagno = Conv(ConvNSFormat(Parig, 2, 0, True, True, False, False), VariantType.String, "")
                 Case "R"
                     'INIZIO AGGIUNTA PERDITA/UTILE D'ESERCIZIO
-                    Dim ValoreRealeRC As Double = CDbl(Me.StaBil_Totali_COSTI) - CDbl(Me.StaBil_Totali_RICAVI)
+                    Dim ValoreRealeRC As Double = Me.StaBil_Totali_COSTI - Me.StaBil_Totali_RICAVI
                     Dim DescrGuadagno As String = "Perdita d'esercizio"
                     If ValoreRealeRC < 0 Then
                         DescrGuadagno = "Utile d'esercizio"
