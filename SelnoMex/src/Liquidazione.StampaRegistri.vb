@@ -115,7 +115,7 @@ Partial Public Class Liquidazione
     If wLiq.Exist Then
       DaData_Output = wLiq.DaData.Date
     Else
-      DaData_Output = CDate(DataLiqPrec_Output).Date.AddDays(1)
+      DaData_Output = DataLiqPrec_Output.Date.AddDays(1)
     End If
   End Sub
 
@@ -216,7 +216,7 @@ Partial Public Class Liquidazione
         wSQL = wSQL & " WHERE TA_COD BETWEEN " & CSQL("WA", ConvSQL.Stringa, False)
         wSQL = wSQL & " AND " & CSQL("XZ", ConvSQL.Stringa, False)
         Dim wRet As Integer
-        wRet = CInt(ExecuteSQL(wSQL, Nothing, "", Nothing, False, False, 0, -1, False, Nothing, "", True, False))
+        wRet = ExecuteSQL(wSQL, Nothing, "", Nothing, False, False, 0, -1, False, Nothing, "", True, False)
       End If
     End If
 
