@@ -139,7 +139,7 @@ Partial Public Class Contab_StampeElenchi
         MovCnt = New MovimentoContabilita(NumReg)
         For Each M2 As MovimentiContabilita_Riga In MovCnt.MovimentiContabilita_Righe
           Dim M As MovimentiContabilita_Riga
-          M = CType(M2, MovimentiContabilita_Riga)
+          M = M2
 
           ' When the centre's amount is net Avere, the counterpart is the registration line with
           ' the largest net Dare, and the reverse below. If the two sides are equal, no
