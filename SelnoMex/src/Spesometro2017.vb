@@ -155,12 +155,12 @@ Module Spesometro2017
                ' exclusion overrides the accounted and credit-note check. Forced inclusion
                ' overrides all of them, and forced exclusion is applied last, so it overrides
                ' forced inclusion.
-               If ClsB_Base.Global.Conv(wEscludiDaSpesometro, VariantType.Boolean) = True Then OKx = CBool(False)
-               If wOKTFATTURACONT_Da_GBL_PAR = False And wOKNOTACREDITO = False Then OKx = CBool(False)
-               If wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR = True Then OKx = CBool(False)
+               If ClsB_Base.Global.Conv(wEscludiDaSpesometro, VariantType.Boolean) = True Then OKx = False
+               If wOKTFATTURACONT_Da_GBL_PAR = False And wOKNOTACREDITO = False Then OKx = False
+               If wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR = True Then OKx = False
 
-               If wFatturaForzataPassaDaSpesometro = True Then OKx = CBool(True)
-               If wFatturaForzataNonPassaDaSpesometro = True Then OKx = CBool(False)
+               If wFatturaForzataPassaDaSpesometro = True Then OKx = True
+               If wFatturaForzataNonPassaDaSpesometro = True Then OKx = False
 
                If OKx = True Then
 
@@ -361,14 +361,14 @@ Module Spesometro2017
                Dim OK1 As Boolean = True
                Dim c As LormeTo.TipoFatture = Gea.GetTipoFat(ClsB_Base.Global.Conv(r.FieldValue("TF_TIPO"), VariantType.String))
                If Year(DaDataReg) >= 2019 Then OK1 = c.INCLUDIINSPESOMETRO
-               If ClsB_Base.Global.Conv(wEscludiDaSpesometro1, VariantType.Boolean) = True Then OK1 = CBool(False)
-               If wOKTFATTURACONT_Da_GBL_PAR1 = False And wOKNOTACREDITO1 = False Then OK1 = CBool(False)
-               If wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR1 = True Then OK1 = CBool(False)
+               If ClsB_Base.Global.Conv(wEscludiDaSpesometro1, VariantType.Boolean) = True Then OK1 = False
+               If wOKTFATTURACONT_Da_GBL_PAR1 = False And wOKNOTACREDITO1 = False Then OK1 = False
+               If wOKTFATTURACONT_Da_GBL_CORRISPETTIVI_PAR1 = True Then OK1 = False
 
                ' Same precedence as for issued invoices: forced exclusion is checked last and
                ' always wins.
-               If wFatturaForzataPassaDaSpesometro = True Then OK1 = CBool(True)
-               If wFatturaForzataNonPassaDaSpesometro = True Then OK1 = CBool(False)
+               If wFatturaForzataPassaDaSpesometro = True Then OK1 = True
+               If wFatturaForzataNonPassaDaSpesometro = True Then OK1 = False
 
                If OK1 = True Then
                   Dim data_ok As Boolean = True
@@ -421,7 +421,7 @@ Module Spesometro2017
                   ' A TD01 document from a supplier with a non-zero foreign flag of "1" is
                   ' reported as TD11 if the invoice is for services, and as TD10 otherwise.
                   If wTD = "TD01" And w_ITES1 = "1" Then
-                     If CBool(fatture3.FattServizi) Then
+                     If fatture3.FattServizi Then
                         wTD = "TD11"
                      Else
                         wTD = "TD10"
@@ -997,9 +997,7 @@ Module Spesometro2017
       myXmlTextWriter.WriteEndElement() 'DatiRiepilogo
    End Sub
    Public Function Spesometro_2017_Importi(ByVal Value As Double) As String
-      Dim ImportoStr As String
-      ImportoStr = ClsB_Base.Global.ConvNSFormat(Value, 2, 0, False, True, False, True)
-      Return (ImportoStr)
+      Return ClsB_Base.Global.ConvNSFormat(Value, 2, 0, False, True, False, True)
    End Function
    Public Function Spesometro_2017_Date(ByVal DataIn As Date) As String
       Dim DataOut As String
