@@ -221,10 +221,10 @@ Partial Public Class Contab_StampeElenchi
                         ' State 1 means the invoice is dated before the period. State 2 means
                         ' it belongs to the period and was paid within it. State 3 means it
                         ' belongs to the period but is unpaid or was paid outside it.
-                        If CDate(RifData) < DaData Then
+                        If RifData < DaData Then
                             STATO = "1"
                         Else
-                            If ImportoPagato = 0 Or CDate(DataDocumento) < DaData Or CDate(DataDocumento) > AData Then
+                            If ImportoPagato = 0 Or DataDocumento < DaData Or DataDocumento > AData Then
                                 STATO = "3"
                             Else
                                 STATO = "2"
@@ -234,7 +234,7 @@ Partial Public Class Contab_StampeElenchi
                         ' state 2 and "22%" give "0222%".
                         Dim KEY2 As String = ""
                         KEY2 += CStr(fatt)
-                        KEY2 += CStr(STATO)
+                        KEY2 += STATO
                         KEY2 += Key
                         Dim TotImpon As Double = 0
                         Dim TotImpos As Double = 0
@@ -272,8 +272,8 @@ Partial Public Class Contab_StampeElenchi
                         Else
                             Rows += ConvSSFixedLength("", 98)
                         End If
-                        Rows += ConvNSFormat(CDbl(IND), 2, 13) + " "
-                        Rows += ConvNSFormat(CDbl(IMPON), 2, 13) + " "
+                        Rows += ConvNSFormat(IND, 2, 13) + " "
+                        Rows += ConvNSFormat(IMPON, 2, 13) + " "
                         Rows += ConvSSFixedLength(Conv(Key, VariantType.String), 6) + " "
                         q.AddRow(Rows)
 
@@ -300,8 +300,8 @@ Partial Public Class Contab_StampeElenchi
             q.AddRow(strRow)
             strRow = ConvSSFixedLength("", 88)
             strRow += "Totali    "
-            strRow += ConvNSFormat(CDbl(TOTOKIMP), 2, 13) + " "
-            strRow += ConvNSFormat(CDbl(TOTOKIVA), 2, 13) + " "
+            strRow += ConvNSFormat(TOTOKIMP, 2, 13) + " "
+            strRow += ConvNSFormat(TOTOKIVA, 2, 13) + " "
             q.AddRow(strRow)
 
         Next
@@ -348,19 +348,19 @@ Partial Public Class Contab_StampeElenchi
             ' cycle still gets a line, with zeros, in the other.
             For Each Key In AliqueAttive
                 Dim Rows As String = ""
-                Dim lineKey As String = CStr(Key)
+                Dim lineKey As String = Key
                 ' The " ind." label is built only when the rate text is two characters plus
                 ' "%". For example, "22%I40" becomes "22% ind.40%", while "4%I50" is printed
                 ' as is.
-                If Mid(CStr(Key), 4, 1) = "I" Then
-                    lineKey = Mid(CStr(Key), 1, 3) & " ind." & Mid(CStr(Key), 5) & "%"
+                If Mid(Key, 4, 1) = "I" Then
+                    lineKey = Mid(Key, 1, 3) & " ind." & Mid(Key, 5) & "%"
                 End If
-                If Mid(CStr(Key), 1, 1) = "E" Then
+                If Mid(Key, 1, 1) = "E" Then
                     ' If the exemption code is not found, the raw key is printed, "E"
                     ' included.
-                    Dim ES As Esenzione = Gea.GetEsenz(Mid(CStr(Key), 2))
+                    Dim ES As Esenzione = Gea.GetEsenz(Mid(Key, 2))
                     If ES.Exist Then
-                        lineKey = Mid(CStr(Key), 2) & " " & ES.Descrizione
+                        lineKey = Mid(Key, 2) & " " & ES.Descrizione
                     End If
                 End If
                 Rows += ConvSSFixedLength(lineKey, 20) + " "
@@ -369,7 +369,7 @@ Partial Public Class Contab_StampeElenchi
                     Dim KEY2 As String = ""
                     KEY2 += CStr(fatt)
                     KEY2 += CStr(Stato)
-                    KEY2 += CStr(Key)
+                    KEY2 += Key
                     Dim TotImpon As Double = 0
                     Dim TotImpos As Double = 0
                     ' A combination that never occurred prints as zero.
@@ -377,8 +377,8 @@ Partial Public Class Contab_StampeElenchi
                         TotImpon = CollTotali.Item(KEY2)
                         TotImpos = CollTotaliPag.Item(KEY2)
                     End If
-                    Rows += ConvNSFormat(CDbl(TotImpon), 2, 15) + " "
-                    Rows += ConvNSFormat(CDbl(TotImpos), 2, 15) + " "
+                    Rows += ConvNSFormat(TotImpon, 2, 15) + " "
+                    Rows += ConvNSFormat(TotImpos, 2, 15) + " "
                 Next
                 q.AddRow(Rows)
             Next
