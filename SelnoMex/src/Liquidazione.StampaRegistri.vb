@@ -62,11 +62,11 @@ Partial Public Class Liquidazione
       ErroreValidazione(Traduci("Dati di testata/dettagli non corrispondenti", GlobalLanguage.Italiano, True, True, False), "su IVA Corrispettivi")
     End If
 
-    ' Returns 3 when ValidateOnError is True after the checks, otherwise 0.
+    ' Returns NoValidate (3) when ValidateOnError is True after the checks, otherwise NoErr (0).
     If ValidateOnError Then
-      Return 3
+      Return ErrInt.NoValidate
     Else
-      Return 0
+      Return ErrInt.NoErr
     End If
 
   End Function
