@@ -225,7 +225,7 @@ Public Class AccrualsDeferralsWindow
         Dim Mess As String
         Mess = Traduci("Saranno generati i movimenti contabili di chiusura e riapertura per ratei e risconti al", GlobalLanguage.Corrente, True, True, False) + " " + Conv(DateTimeDataChiusura.DateValue, VariantType.String, "") + vbCrLf
         Mess &= Traduci("Si vuole procedere ?", GlobalLanguage.Corrente, True, True, False)
-        If GlobalF35.Wpf_MessageBox(Mess, "Chiusura Ratei/Risconti", System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, CType(256, MessageBoxResult), False, False) <> System.Windows.Forms.DialogResult.Yes Then
+        If GlobalF35.Wpf_MessageBox(Mess, "Chiusura Ratei/Risconti", System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxImage.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2, False, False) <> System.Windows.Forms.DialogResult.Yes Then
             Exit Sub
         End If
 
