@@ -615,7 +615,7 @@ Partial Public Class BilancioChiusure
                                     ' A failed write is counted separately from a failed
                                     ' calculation. In both cases the account is left out of
                                     ' MC_BILANCIO.
-                                    ClsB_Base.Global.ErroreImprevisto(212, "Fallita scrittura del Codice " & CodPianoDeiConti)
+                                    ClsB_Base.Global.ErroreImprevisto(ErrInt.DbInsertFailed, "Fallita scrittura del Codice " & CodPianoDeiConti)
                                     Chiusura_REGSALTATE = Chiusura_REGSALTATE + 1
                                 End Try
 
@@ -624,7 +624,7 @@ Partial Public Class BilancioChiusure
                         Catch ex As Exception
                             ' A failed account is counted and skipped, and the loop carries on
                             ' with the next row.
-                            ClsB_Base.Global.ErroreImprevisto(212, "Fallito calcolo del Codice " & CodPianoDeiConti)
+                            ClsB_Base.Global.ErroreImprevisto(ErrInt.DbInsertFailed, "Fallito calcolo del Codice " & CodPianoDeiConti)
                             Chiusura_REGSALTATE = Chiusura_REGSALTATE + 1
                         End Try
 
@@ -693,7 +693,7 @@ Partial Public Class BilancioChiusure
             Return 0
 
         Catch ex As Exception
-            Call ClsB_Base.Global.ErroreGestito("", "Estrazione Bilancio", 212, "Estrazione Bilancio fallita.")
+            Call ClsB_Base.Global.ErroreGestito("", "Estrazione Bilancio", ErrInt.DbInsertFailed, "Estrazione Bilancio fallita.")
 
             Chiusura_REGSALTATE = Chiusura_REGSALTATE + 1
 
