@@ -237,7 +237,7 @@ Partial Public Class Contab_StampeElenchi
             Catch ex As Exception
                 ' The error is reported, but printing still runs with whatever rows were already
                 ' added.
-                [Global].ErroreGestito(NomePagina, "Stampa Partitario", 6, "Errore di impostazione stampa", Nothing)
+                [Global].ErroreGestito(NomePagina, "Stampa Partitario", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
             End Try
 
 
