@@ -304,7 +304,7 @@ Partial Public Class Contab_StampeElenchi
         Catch ex As Exception
             ' The error is reported, but execution continues. The rows added before the failure
             ' are still printed below.
-            ClsB_Base.Global.ErroreGestito(NomePagina, "Stampa Schede", 6, "Errore di impostazione stampa", Nothing)
+            ClsB_Base.Global.ErroreGestito(NomePagina, "Stampa Schede", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
         End Try
         ' Printing runs after both the normal path and the error path.
         Me.Stampa_DbClassEseguiStampa(PrinterObj, False, True, False, True)
