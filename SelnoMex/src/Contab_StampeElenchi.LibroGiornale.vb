@@ -217,7 +217,7 @@ Partial Public Class Contab_StampeElenchi
             ' After this error the partial document is still printed. In a final run, nothing
             ' is saved.
             ErroreStampa = True
-            ErroreGestito(NomePagina, "Stampa Libro Giornale", 6, "Errore di impostazione stampa", Nothing)
+            ErroreGestito(NomePagina, "Stampa Libro Giornale", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
         End Try
 
         'qua si esegue la stampa realmente
