@@ -247,7 +247,7 @@ Partial Public Class Contab_StampeElenchi
         DBCnt = Nothing
       End Try
     Catch Ex As Exception
-      ClsB_Base.[Global].ErroreGestito(NomePagina, "Stampa Prima Nota Per DALRIVIK", 6,
+      ClsB_Base.[Global].ErroreGestito(NomePagina, "Stampa Prima Nota Per DALRIVIK", ErrInt.NoPrinter,
                           "Errore di impostazione stampa")
     End Try
 
