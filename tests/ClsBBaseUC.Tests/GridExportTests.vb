@@ -1,5 +1,5 @@
 ' The grid export runs on a WinForms DataGridView: under Mono it needs an X display (e.g. Xvfb, DISPLAY set).
-Public Class ControlsMendTests
+Public Class GridExportTests
 
     <Fact>
     Public Sub HtmlExport_EscapesMarkupInColumnHeader()

@@ -4,7 +4,7 @@ Imports System.Reflection
 ''' <summary>
 ''' Tests of the mends to the TCP server of the serial port, through a client on the local machine.
 ''' </summary>
-Public Class TcpMendTests
+Public Class TcpServerTests
 
     <Fact>
     Public Sub Disconnect_EndsTheClientsConnection()

@@ -1,7 +1,7 @@
 Imports GarroNor
 
 ''' <summary>Faults of the library's jobs below the windows, one test each.</summary>
-Public Class AlrinoMendTests
+Public Class SignedInvoiceTests
 
     ''' <summary>DER element: tag, short length, value.</summary>
     Private Function Der(ByVal Tag As Byte, ByVal Value As Byte()) As Byte()
@@ -18,7 +18,7 @@ Public Class AlrinoMendTests
         Dim OidSigned As Byte() = {&H6, 9, &H2A, &H86, &H48, &H86, &HF7, &HD, 1, 7, 2}
         Dim Encap As Byte() = Der(&H30, OidData.Concat(Der(&HA0, Der(&H4, System.Text.Encoding.UTF8.GetBytes(Xml)))).ToArray)
         Dim Signed As Byte() = Der(&H30, (New Byte() {2, 1, 1}).Concat(Der(&H31, {})).Concat(Encap).Concat(Der(&H31, {})).ToArray)
-        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "AlrinoMendTests")
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "SignedInvoiceTests")
         System.IO.Directory.CreateDirectory(Dir)
         Dim P7M As String = System.IO.Path.Combine(Dir, "IT01234567890_00001.xml.P7M")
         System.IO.File.WriteAllBytes(P7M, Der(&H30, OidSigned.Concat(Der(&HA0, Signed)).ToArray))

@@ -1,4 +1,4 @@
-Public Class OfficeMendTests
+Public Class OfficeExportTests
     Implements IDisposable
 
     Private ReadOnly Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "ixletro_" & Guid.NewGuid.ToString("N"))

@@ -1,6 +1,6 @@
 ''' <summary>Faults of the CRM contact class (CRM_Contatti) on erp_jalnoren.</summary>
 <Collection("erp_jalnoren")>
-Public Class CrmMendTests
+Public Class AppointmentTests
 
     Public Sub New()
         TestDb.NewDatabase()

@@ -1,6 +1,6 @@
 ''' <summary>Customer invoices built from other documents keep what their rows carry.</summary>
 <Collection("erp_lormeto")>
-Public Class CustomerInvoiceMendTests
+Public Class CustomerInvoiceTests
 
     Public Sub New()
         TestDb.NewDatabase()

@@ -1,6 +1,6 @@
 ''' <summary>Customer orders and payment terms, on MariaDB, through the entities' own methods.</summary>
 <Collection("erp_lormeto")>
-Public Class CustomerOrderMendTests
+Public Class CustomerOrderTests
 
     Public Sub New()
         TestDb.NewDatabase()

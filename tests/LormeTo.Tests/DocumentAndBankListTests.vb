@@ -1,6 +1,6 @@
 ''' <summary>Delivery notes, documents and bank lists of the part, on plain input, through the entities' own methods.</summary>
 <Collection("erp_lormeto")>
-Public Class DeliveryNoteMendTests
+Public Class DocumentAndBankListTests
 
     Public Sub New()
         TestDb.NewDatabase()

@@ -1,6 +1,6 @@
 ''' <summary>Supplier invoices and the helpers they use, on the faults mended for issue 31.</summary>
 <Collection("erp_lormeto")>
-Public Class PurchaseInvoiceMendTests
+Public Class PurchaseInvoiceTests
 
     Public Sub New()
         TestDb.NewDatabase()

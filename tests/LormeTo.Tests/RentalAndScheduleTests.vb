@@ -1,6 +1,6 @@
 ''' <summary>Rental objects' prices and the instalments list, saved and read back.</summary>
 <Collection("erp_lormeto")>
-Public Class ScheduleAndCommissionMendTests
+Public Class RentalAndScheduleTests
 
     Public Sub New()
         TestDb.NewDatabase()

@@ -1,6 +1,6 @@
 ''' <summary>Articles, price lists, lots and stock values on MariaDB, through the entities' own methods.</summary>
 <Collection("erp_lormeto")>
-Public Class StockMendTests
+Public Class StockTests
 
     Public Sub New()
         TestDb.NewDatabase()

@@ -3,7 +3,7 @@ Imports MineRel
 ''' <summary>
 ''' The actual revenue and cost of a budget, on invoices of which only some carry a stored euro amount.
 ''' </summary>
-Public Class BudgetMendTests
+Public Class BudgetTests
 
     Public Sub New()
         TestDb.NewDatabase()

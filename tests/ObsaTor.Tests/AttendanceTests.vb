@@ -2,7 +2,7 @@
 ''' Cases for the attendance mends of issue 31, through the month card, on the MariaDB test database.
 ''' </summary>
 <Collection("db")>
-Public Class AttendanceMendTests
+Public Class AttendanceTests
 
     <Fact>
     Public Sub Month_LeaveDaysDividedByTheMinutesOfThatMonth()

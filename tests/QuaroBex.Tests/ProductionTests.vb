@@ -1,6 +1,6 @@
 ''' <summary>Production and stock jobs on MariaDB: the cases the mends of issue 31 put right.</summary>
 <Collection("erp_quarobex")>
-Public Class ProductionMendTests
+Public Class ProductionTests
 
     Public Sub New()
         TestDb.NewDatabase()
