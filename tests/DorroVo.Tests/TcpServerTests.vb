@@ -2,7 +2,7 @@ Imports System.Net.Sockets
 Imports System.Reflection
 
 ''' <summary>
-''' Tests of the mends to the TCP server of the serial port, through a client on the local machine.
+''' The TCP server of the serial port (TCPSrv), through a client on the local machine.
 ''' </summary>
 Public Class TcpServerTests
 

@@ -1,6 +1,6 @@
 Imports GarroNor
 
-''' <summary>Faults of the library's jobs below the windows, one test each.</summary>
+''' <summary>A signed e-invoice (.p7m) unwrapped to its XML by the library's job below the windows.</summary>
 Public Class SignedInvoiceTests
 
     ''' <summary>DER element: tag, short length, value.</summary>

@@ -1,4 +1,4 @@
-''' <summary>Faults of the CRM contact class (CRM_Contatti) on erp_jalnoren.</summary>
+''' <summary>Appointments of the CRM contact class (CRM_Contatti) moved to another date, on erp_jalnoren.</summary>
 <Collection("erp_jalnoren")>
 Public Class AppointmentTests
 

@@ -1,4 +1,4 @@
-''' <summary>Supplier invoices and the helpers they use, on the faults mended for issue 31.</summary>
+''' <summary>Supplier invoices and the helpers they use: reverse charge, credit note types, delivery notes in boxes.</summary>
 <Collection("erp_lormeto")>
 Public Class PurchaseInvoiceTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Cases for the attendance mends of issue 31, through the month card, on the MariaDB test database.
+''' The attendance month card (PresenzeMese) and its payroll export, on the MariaDB test database.
 ''' </summary>
 <Collection("db")>
 Public Class AttendanceTests

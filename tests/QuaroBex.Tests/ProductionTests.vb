@@ -1,4 +1,4 @@
-''' <summary>Production and stock jobs on MariaDB: the cases the mends of issue 31 put right.</summary>
+''' <summary>Production and stock jobs on MariaDB: requirements, stock allocations, the production plan, reorders and the plan's XML export.</summary>
 <Collection("erp_quarobex")>
 Public Class ProductionTests
 
