@@ -418,7 +418,7 @@ Partial Public Class TableEditWindow
             Catch ex As Exception
                 ' Any error is logged, the cursor is restored and the save counts as failed.
                 Dim Errore As New Errore
-                Errore.ManagedInternalError("", Me.GetType.ToString, 213, ex.Message, Nothing)
+                Errore.ManagedInternalError("", Me.GetType.ToString, ErrInt.SaveDB, ex.Message, Nothing)
                 Cursor = Nothing
                 Return False
             End Try
