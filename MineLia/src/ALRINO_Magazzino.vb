@@ -584,7 +584,7 @@ Module ALRINO_Magazzino
             ProgressBar_SetValue(ProgressBar, 0, False)
         Catch ex As Exception
             ' Any failure returns 213. Success returns 0.
-            Errore = 213
+            Errore = ErrInt.SaveDB
         End Try
 
         ' Only a close over all warehouses updates the global closing date. This step runs after
