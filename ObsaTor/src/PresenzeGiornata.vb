@@ -866,7 +866,7 @@ Public Class PresenzeGiornata
         Catch ex As Exception
             Dim NewErr As New ClsB_Base.Errore
 
-            NewErr.ManagedInternalError("", Me.GetType.ToString, 211, "Errore sulla lettura del cartellino. " & DescrizioneOggettoDBClass)
+            NewErr.ManagedInternalError("", Me.GetType.ToString, ClsB_Base.ErrInt.DbSelectFailed, "Errore sulla lettura del cartellino. " & DescrizioneOggettoDBClass)
         End Try
     End Sub
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -1154,7 +1154,7 @@ Public Class PresenzeGiornata
         Catch ex As Exception
             Dim NewErr As New ClsB_Base.Errore
 
-            NewErr.ManagedInternalError("", Me.GetType.ToString, 211, "Errore sulla lettura del Tempi di Lavorazione. " & DescrizioneOggettoDBClass)
+            NewErr.ManagedInternalError("", Me.GetType.ToString, ClsB_Base.ErrInt.DbSelectFailed, "Errore sulla lettura del Tempi di Lavorazione. " & DescrizioneOggettoDBClass)
         End Try
     End Sub
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -1246,7 +1246,7 @@ Public Class PresenzeGiornata
         Catch ex As Exception
             Dim NewErr As New ClsB_Base.Errore
 
-            NewErr.ManagedInternalError("", Me.GetType.ToString, 211, "Errore sulla lettura dele assenze. " & DescrizioneOggettoDBClass)
+            NewErr.ManagedInternalError("", Me.GetType.ToString, ClsB_Base.ErrInt.DbSelectFailed, "Errore sulla lettura dele assenze. " & DescrizioneOggettoDBClass)
         End Try
     End Sub
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -1317,7 +1317,7 @@ Public Class PresenzeGiornata
         Catch ex As Exception
             Dim NewErr As New ClsB_Base.Errore
 
-            NewErr.ManagedInternalError("", Me.GetType.ToString, 211, "Errore sulla lettura delle compensazioni. " & DescrizioneOggettoDBClass)
+            NewErr.ManagedInternalError("", Me.GetType.ToString, ClsB_Base.ErrInt.DbSelectFailed, "Errore sulla lettura delle compensazioni. " & DescrizioneOggettoDBClass)
         End Try
     End Sub
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -1384,7 +1384,7 @@ Public Class PresenzeGiornata
         Catch ex As Exception
             Dim NewErr As New ClsB_Base.Errore
 
-            NewErr.ManagedInternalError("", Me.GetType.ToString, 211, "Errore sulla lettura delle TempiPianazioni. " & DescrizioneOggettoDBClass)
+            NewErr.ManagedInternalError("", Me.GetType.ToString, ClsB_Base.ErrInt.DbSelectFailed, "Errore sulla lettura delle TempiPianazioni. " & DescrizioneOggettoDBClass)
         End Try
     End Sub
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
