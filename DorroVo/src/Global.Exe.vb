@@ -25,11 +25,11 @@ Public Module Zip
 
 		If VerificaPresenzaSharpZipLib() = False Then Return 932
 		If File.Exists(FileName) Then	'Se il file di destinazione già esiste...
-			Return 934
+			Return ErrInt.ZipFile_AlreadyExist
 		End If
 
 		If Directory.Exists(Path) = False Then
-			Return 942
+			Return ErrInt.Directory_NotFound
 		End If
 
 
@@ -187,7 +187,7 @@ Public Module Zip
 
 		If VerificaPresenzaSharpZipLib() = False Then Return 932
 		If File.Exists(FileName) Then	'Se il file di destinazione già esiste...
-			Return 934
+			Return ErrInt.ZipFile_AlreadyExist
 		End If
 		If Not File.Exists(strFileToZip) Then	'Se il file da zippare non esiste...
 			Return 902
@@ -243,7 +243,7 @@ Public Module Zip
 	Public Function Unzip(ByVal FileName As String, Optional ByVal PathDest As String = "", Optional ByVal iPassword As String = "") As Integer
 
 		If VerificaPresenzaSharpZipLib() = False Then Return 932
-		If File.Exists(FileName) = False Then Return 932
+		If File.Exists(FileName) = False Then Return ErrInt.ZipFile_NotFound
 
 		If PathDest = "" Then
 			PathDest = Path.GetDirectoryName(FileName)
