@@ -1614,8 +1614,7 @@ Public Class PresenzeGiornata
                     Next ' FINE CICLO SUL FLUSSO DI STAMPA
 
                 Case Else
-                    Dim RV1 As String = "Tipo Flusso non gestito"
-                    Return RV1
+                    Return "Tipo Flusso non gestito"
 
             End Select
 
@@ -2237,16 +2236,14 @@ Public Class PresenzeGiornata
         Try
 
             If ClsB_Base.IO.IOExist(ClsB_Base.Global.Conv(FileCSV, VariantType.String)) = False Then
-                Dim RM2 As String = ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.vbItaliano, True, True, False) + vbCrLf + ClsB_Base.Global.Conv(FileCSV, VariantType.String)
-                Return RM2
+                Return ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.vbItaliano, True, True, False) + vbCrLf + ClsB_Base.Global.Conv(FileCSV, VariantType.String)
             End If
 
             '''''''''''''''''''''''''''''''''''''''''''''''''''' CONTROLLO DATA
             If wInputMese >= 1 And wInputMese <= 12 Then
                 ' OK
             Else
-                Dim RM1 As String = "Mese non valido"
-                Return RM1
+                Return "Mese non valido"
             End If
 
             ' The month and year given here are the fallback for headers whose own month or year
@@ -2254,8 +2251,7 @@ Public Class PresenzeGiornata
             If wInputAnno >= 2000 And wInputAnno <= 2100 Then
                 ' OK
             Else
-                Dim RA1 As String = "Anno non valido"
-                Return RA1
+                Return "Anno non valido"
             End If
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ClsB_Base.Global.ProgressBar_SetValue(ProgressBar1, (0), True)
@@ -2587,8 +2583,7 @@ Public Class PresenzeGiornata
 
 
             If ClsB_Base.IO.IOExist(ClsB_Base.Global.Conv(FileCSV, VariantType.String)) = False Then
-                Dim RM2 As String = ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.vbItaliano, True, True, False) + vbCrLf + ClsB_Base.Global.Conv(FileCSV, VariantType.String)
-                Return RM2
+                Return ClsB_Base.Global.Traduci("File non trovato", ClsB_Base.Global.GlobalLanguage.vbItaliano, True, True, False) + vbCrLf + ClsB_Base.Global.Conv(FileCSV, VariantType.String)
             End If
 
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -2648,8 +2643,7 @@ Public Class PresenzeGiornata
                     ' A date before 1 January 2018 is taken as a misread header and stops the
                     ' import before anything is saved.
                     If CurrentDATA.Date < New Date(2018, 1, 1) Then
-                        Dim RM21 As String = "Errore riconoscimento della data" & vbCrLf & "Il separatore di colonne potrebbe non essere ';' oppure " & vbCrLf & "la data presente nella riga2-col.3 non è nel nel formato GG/MM/AA"
-                        Return RM21
+                        Return "Errore riconoscimento della data" & vbCrLf & "Il separatore di colonne potrebbe non essere ';' oppure " & vbCrLf & "la data presente nella riga2-col.3 non è nel nel formato GG/MM/AA"
                     End If
                 ElseIf RigaFLX >= 4 Then
 
@@ -2816,8 +2810,7 @@ Public Class PresenzeGiornata
             ClsB_Base.Global.ProgressBar_SetValue(ProgressBar1, (0), False)
 
             ' Counts the rows saved, not the rows in the file.
-            Dim RM3 As String = "Righe timbrature importate : " & ContatoreRec
-            Return RM3
+            Return "Righe timbrature importate : " & ContatoreRec
 
         Catch
 
