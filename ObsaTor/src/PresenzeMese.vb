@@ -2384,8 +2384,7 @@ Public Class PresenzeMese
         Try
 
             If Mese < 1 Or Mese > 12 Then
-                Dim Tmp As String = "Mese non valido"
-                Return Tmp
+                Return "Mese non valido"
 
             End If
 
