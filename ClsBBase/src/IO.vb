@@ -702,7 +702,7 @@ Re_Igs:
     Public Function IOWriteBinaryFile(ByVal FileName As String, ByVal Arr() As Byte, Optional ByVal bAPPEND As Boolean = False) As Integer
         Try
             '***************
-            If Arr Is Nothing Then Return 903
+            If Arr Is Nothing Then Return ErrInt.Stream_Nowrite
             '**************
             Dim x As Long
             Dim fs As FileStream = IOGetStream(FileName, IOMode.Output, bAPPEND)
@@ -716,7 +716,7 @@ Re_Igs:
             fs.Close()
             Return 0
         Catch
-            Return 903
+            Return ErrInt.Stream_Nowrite
         End Try
 
     End Function
@@ -760,7 +760,7 @@ Re_Igs:
             End If
             Return 0
         Catch
-            Return 903
+            Return ErrInt.Stream_Nowrite
         End Try
     End Function
     Public Function IOWriteTextFile_Append(ByVal FileName As String, ByVal Stringa As String) As Integer
@@ -776,7 +776,7 @@ Re_Igs:
             fs.Close()
             Return 0
         Catch ex As Exception
-            Return 903
+            Return ErrInt.Stream_Nowrite
         End Try
     End Function
 #End Region
@@ -1628,13 +1628,13 @@ Re_Igs:
                     sMsg = sMsg & "  - Settare Cartella " & xx & vbCrLf
                     Messaggio(sMsg)
                     ' 102 means the expected PDF did not appear or an exception occurred.
-                    Return 102
+                    Return ErrInt.IO_OutputNotWrite
                 End If
                 IOFileCopy(NomeFileTemp, NomeFileOut)
             End If
             Return 0
         Catch ex As Exception
-            Return 102
+            Return ErrInt.IO_OutputNotWrite
         End Try
     End Function
     Public Function IoConv_JpegToPDF(ByVal NomeFileIn As String, ByVal NomeFileOut As String) As Long
@@ -1644,7 +1644,7 @@ Re_Igs:
             ' 0 means only that the converter was started; the output file is not checked.
             Return 0
         Catch ex As Exception
-            Return 102
+            Return ErrInt.IO_OutputNotWrite
         End Try
     End Function
     Public Sub PrintFile(ByVal NomeFile As String, Optional ByVal AskPrinter As Boolean = True)

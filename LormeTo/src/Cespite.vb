@@ -189,15 +189,15 @@ Public Class Cespite
         TrattaCampi(TIPO, ListFields, "CE_IMPORTO_ACQ", Me.Importo_Acq, 0, 10, "Importo Acquisto", , , , , "{0:n2}")
         TrattaCampi(TIPO, ListFields, "CE_TIPODOC_ACQ", Me.Fatt_Acq.Serie, "", 1, "Serie Fatt.Acq.")
         TrattaCampi(TIPO, ListFields, "CE_NUMDOC_ACQ", Me.Fatt_Acq.Numero, 0, 10, "Numero Fatt.Acq.")
-        TrattaCampi(TIPO, ListFields, "CE_DATADOC_ACQ", Me.Fatt_Acq.Data, CDate(Now), 10, "Data Fatt.Acq.")
-        TrattaCampi(TIPO, ListFields, "CE_BENE_IMMATERALE", Me.BeneImmateriale, CBool(False), 10, "Bene Immateriale")
+        TrattaCampi(TIPO, ListFields, "CE_DATADOC_ACQ", Me.Fatt_Acq.Data, Now, 10, "Data Fatt.Acq.")
+        TrattaCampi(TIPO, ListFields, "CE_BENE_IMMATERALE", Me.BeneImmateriale, False, 10, "Bene Immateriale")
 
         TrattaCampi(TIPO, ListFields, "CE_CONTOCESP", Me.ContoCesp, "", 9, "Conto Cespite")
         TrattaCampi(TIPO, ListFields, "CE_CESPRIF", Me.CespRif, "", 5, "Cod.Cespite Riferimento")
 
         TrattaCampi(TIPO, ListFields, "CE_CATEGORIA", Me.Categoria, "", 3, "Cod.Categoria")
         TrattaCampi(TIPO, ListFields, "TA_DESCRI", Me.Categoria_Desc, "", 30, "Categoria", "TA_CATEGCESP", "", True)
-        TrattaCampi(TIPO, ListFields, "CE_AMMORTIZZATO", Me.Ammortizzato, CBool(False), 18, "Ammortizzato/Dismesso")
+        TrattaCampi(TIPO, ListFields, "CE_AMMORTIZZATO", Me.Ammortizzato, False, 18, "Ammortizzato/Dismesso")
         TrattaCampi(TIPO, ListFields, "CE_VALOREDAAMMORTIZZARE", Me.ValoreDaAmmortizzare, 0, 10, "Val.Tot.Ammortamento", , , , , "{0:n2}")
         TrattaCampi(TIPO, ListFields, "CE_VALOREANCORADAAMMORTIZZARE", Me.ValoreAncoraDaAmmortizzare, 0, 10, "Da Amm./Non Amm.", , , , , "{0:n2}")
 
@@ -241,7 +241,7 @@ Public Class Cespite
             ErroreValidazione("Inserire il valore di acquisto")
         End If
 
-        If Me.ValidateOnError Then Return 3
+        If Me.ValidateOnError Then Return ErrInt.NoValidate
     End Function
     Public Function AssegnaProgr() As String
         Me._Codice = LeggiScriviTabellaProgressivi("TA_PRGEST", "AE", True)
@@ -443,24 +443,24 @@ Public Class Cespite
     ''' An empty object is created for the current details table, and its type name selects which
     ''' field list to use.
     ''' </summary>
-    Protected Overrides Sub TrattaDettagliListaCampi(ByVal TIPO As DBClass.TipoTrattaCampi, ByRef CurCespiteect As Object, Optional ByVal ValueType As String = "")
+    Protected Overrides Sub TrattaDettagliListaCampi(ByVal TIPO As DBClass.TipoTrattaCampi, ByRef CurrentObject As Object, Optional ByVal ValueType As String = "")
         'Torna nothing se deve trattare una tabella non definita nella classe. (Non la tratta)
 
         If ValueType = "" Then
-            If CurCespiteect Is Nothing Then
+            If CurrentObject Is Nothing Then
                 Select Case CurrentTableDatails
                     Case Table_Details_Ammortamenti
                         Dim curAmmor As Cespite_Ammortamento
-                        CurCespiteect = curAmmor
+                        CurrentObject = curAmmor
                     Case Table_Details_Variazioni
                         Dim curVaria As Cespite_Variazione
-                        CurCespiteect = curVaria
+                        CurrentObject = curVaria
                     Case Else
                         ErroreGestito(Me.NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
 
-            If CurCespiteect Is Nothing = False Then ValueType = CurCespiteect.GetType.ToString
+            If CurrentObject Is Nothing = False Then ValueType = CurrentObject.GetType.ToString
         End If
 
         ' Only the part after the first dot is compared. With more than one dot in the type name
@@ -474,7 +474,7 @@ Public Class Cespite
 
         Select Case ValueType_2
             Case "Cespite_Ammortamento"
-                Dim curAmm As Cespite_Ammortamento : curAmm = CurCespiteect
+                Dim curAmm As Cespite_Ammortamento : curAmm = CurrentObject
                 CurrentTableDatails = Me.Table_Details_Ammortamenti
 
                 ' New depreciation rows default to December 31 of the current year, with the
@@ -483,25 +483,25 @@ Public Class Cespite
                 ADaData = Conv("31/12/" + CStr(Year(Now)), VariantType.Date)
                 Dim AmmProf As Cespite_CalcolaAmmortamento = Me.CalcolaAmmortamento(ADaData)
 
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DATA", curAmm.Data, CDate(ADaData), 10, "Data Ammortamento")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AO", curAmm.PERC_AO, CSng(AmmProf.PercAO), 12, "%Amm.Ord.")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AO", curAmm.Valore_AO, CDbl(AmmProf.ValAO), 20, "Valore Amm.Ordinario")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AA", curAmm.PERC_AA, CSng(AmmProf.PercAA), 12, "%Amm.Ant.")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AA", curAmm.Valore_AA, CDbl(AmmProf.ValAA), 20, "Valore Amm.Anticipato")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DATA", curAmm.Data, ADaData, 10, "Data Ammortamento")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AO", curAmm.PERC_AO, AmmProf.PercAO, 12, "%Amm.Ord.")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AO", curAmm.Valore_AO, AmmProf.ValAO, 20, "Valore Amm.Ordinario")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_PERC_AA", curAmm.PERC_AA, AmmProf.PercAA, 12, "%Amm.Ant.")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VALORE_AA", curAmm.Valore_AA, AmmProf.ValAA, 20, "Valore Amm.Anticipato")
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_RIFMOVCONT", curAmm.RIFMOVCONT, 0, 10, "")
 
-                CurCespiteect = curAmm
+                CurrentObject = curAmm
             Case "Cespite_Variazione"
-                Dim curVar As Cespite_Variazione : curVar = CurCespiteect
+                Dim curVar As Cespite_Variazione : curVar = CurrentObject
 
                 CurrentTableDatails = Me.Table_Details_Variazioni
 
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DATA", curVar.Data, Conv("31/12/" + CStr(Year(Now)), VariantType.Date), 10, "Data Variazione")
                 Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_VARIAZ", curVar.Variazione, 0, 20, "Variazione Valore")
-                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DESCRI", curVar.Descri, CStr(""), 40, "Descrizione")
+                Call TrattaDettagliCampi(TIPO, ListFields_Details, "CE_DESCRI", curVar.Descri, "", 40, "Descrizione")
 
 
-                CurCespiteect = curVar
+                CurrentObject = curVar
             Case Else
                 MyBase.TrattaDettagliListaCampi_TabellaBase(TIPO)
         End Select
@@ -571,7 +571,7 @@ Public Class Cespite
         Return MyBase.Elimina()
     End Function
 
-    Protected Overrides Function Salva_ValidaClasseDettagli(ByVal Tabella As String, ByVal Riga As Integer, ByVal CurCespiteect As Object) As Integer
+    Protected Overrides Function Salva_ValidaClasseDettagli(ByVal Tabella As String, ByVal Riga As Integer, ByVal CurrentObject As Object) As Integer
         Me.ValidateOnError = False : Me.ValidateError = ""
         Me.CurrentTableDatails = Tabella
 
@@ -580,14 +580,14 @@ Public Class Cespite
 
         Select Case Tabella
             Case Me.Table_Details_Ammortamenti
-                curPren = CurCespiteect
-                If CurCespiteect Is Nothing And Riga > 0 Then
+                curPren = CurrentObject
+                If CurrentObject Is Nothing And Riga > 0 Then
                     curPren = Me.Ammortamentis(Riga)
                 End If
         End Select
 
 
-        If Me.ValidateOnError Then Return 3
+        If Me.ValidateOnError Then Return ErrInt.NoValidate
     End Function
     ''' <summary>
     ''' The supplier and category joins supply the AN_RAGSOC and TA_DESCRI fields.

@@ -130,7 +130,7 @@ Public Class Conti
             ValidateOnError = False
             ValidateError = ""
             Me.ErroreValidazione("Codice mancante")
-            DBCLASS_ULTERR = 3
+            DBCLASS_ULTERR = ErrInt.NoValidate
             Return Me.Salva_Stop(DBCLASS_ULTERR)
         End If
 
@@ -164,7 +164,7 @@ Public Class Conti
         End If
 
         ' With no validation error the function returns 0.
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
 
     End Function
 
@@ -342,7 +342,7 @@ Public Class Conti
                 End If
         End Select
 
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
 
     End Function
 

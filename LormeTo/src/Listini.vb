@@ -53,10 +53,10 @@ Public Class Listino_PrezziXQta
             cmdSQL &= ClausolaWhere()
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 214
+                Return ErrInt.DbDeleteFailed
             End If
         Catch ex As Exception
-            Return 214
+            Return ErrInt.DbDeleteFailed
         End Try
 
         Dim myPrezzo As Listino_PrezziXQta_Struct
@@ -77,7 +77,7 @@ Public Class Listino_PrezziXQta
             ' An insert failure returns 212 and the remaining tiers are not written.
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 212
+                Return ErrInt.DbInsertFailed
             End If
         Next
         Return 0
@@ -159,10 +159,10 @@ Public Class Listino_ProvvXSconti
             cmdSQL &= ClausolaWhere()
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 214
+                Return ErrInt.DbDeleteFailed
             End If
         Catch ex As Exception
-            Return 214
+            Return ErrInt.DbDeleteFailed
         End Try
 
         Dim myPrezzo As Listino_ProvvXSconti_Struct
@@ -179,7 +179,7 @@ Public Class Listino_ProvvXSconti
 
             myErr = ExecuteSQL(cmdSQL)
             If myErr Then
-                Return 212
+                Return ErrInt.DbInsertFailed
             End If
         Next
         Return 0
