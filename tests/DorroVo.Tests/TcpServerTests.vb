@@ -14,6 +14,9 @@ Public Class TcpServerTests
         Dim Flags As BindingFlags = BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
         Srv.GetMethod("StartServer", Flags).Invoke(Nothing, Nothing)
         CType(Srv.GetField("tServer", Flags).GetValue(Nothing), Threading.Thread).IsBackground = True
+        ' A second client stays connected while the server is stopped: once it is accepted, the
+        ' server no longer builds the listener for the next client, which the stop would race
+        Dim Again As New TcpClient()
         Try
             Using Client As New TcpClient()
                 For i As Integer = 1 To 50
@@ -32,8 +35,17 @@ Public Class TcpServerTests
                 Assert.True(S.Read(Buf, 0, Buf.Length) > 0)
                 Assert.Equal(0, S.Read(Buf, 0, Buf.Length))
             End Using
+            For i As Integer = 1 To 50
+                Try
+                    Again.Connect("127.0.0.1", 8005)
+                    Exit For
+                Catch ex As SocketException
+                    Threading.Thread.Sleep(100)
+                End Try
+            Next
         Finally
             Srv.GetMethod("StopServer", Flags, Nothing, Type.EmptyTypes, Nothing).Invoke(Nothing, Nothing)
+            Again.Close()
         End Try
     End Sub
 
