@@ -1951,7 +1951,7 @@ Riprova_007:
                 Dim XLog As New Log("Start " & FormCmd & " in " & NomeAddIn)
             Catch ex As Exception
                 Dim EL As New Errore
-                EL.ManagedInternalError("", Me.GetType.ToString, 99, "Comando non eseguito. Potrebbe essere necessario ricompilare l'applicazione. " & vbCrLf & ex.Message)
+                EL.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Comando non eseguito. Potrebbe essere necessario ricompilare l'applicazione. " & vbCrLf & ex.Message)
             End Try
         End If
 
