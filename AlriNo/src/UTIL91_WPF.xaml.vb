@@ -454,7 +454,7 @@ Public Class ImportDataWindow : Inherits System.Windows.Window
 
     Catch ex As Exception
       Dim Errore As New ClsB_Base.Errore
-      Call Errore.ManagedInternalError("", Me.GetType().ToString, 212, ClsB_Base.Global.Traduci("Operazione fallita", 98, True, True, False), Nothing, False)
+      Call Errore.ManagedInternalError("", Me.GetType().ToString, ErrInt.DbInsertFailed, ClsB_Base.Global.Traduci("Operazione fallita", 98, True, True, False), Nothing, False)
     End Try
 
 
