@@ -457,7 +457,7 @@ Public Class ImportDataWindow
             ' Any exception during the import sections is reported through Errore with code 212,
             ' and sections after the failing one are not run.
             Dim E1 As Errore = New Errore()
-            E1.ManagedInternalError("", MyClass.GetType.ToString, 212, [Global].Traduci("Operazione fallita", [Global].GlobalLanguage.Corrente, True, True, False), Nothing, False)
+            E1.ManagedInternalError("", MyClass.GetType.ToString, ErrInt.DbInsertFailed, [Global].Traduci("Operazione fallita", [Global].GlobalLanguage.Corrente, True, True, False), Nothing, False)
         End Try
 
         ' Reached both after the summary and after a reported error, so the cursor is reset in
