@@ -78,12 +78,12 @@ Partial Public Class DBClass
             Next
             If OneOrMoreErrors Then
                 ValidateError = CurrentErr
-                Return DBClassErrore(3)
+                Return DBClassErrore(ErrInt.NoValidate)
             End If
         Catch ex As Exception
             ' CurrentField is set only in the write phase, so here it is always empty.
             ErroreValidazione("Non è stato possibile verificare i dati sulla riga di dettaglio n. " & Conv(I, VariantType.String, "") & ", campo " & Conv(CurrentField, VariantType.String, ""))
-            Return DBClassErrore(3)
+            Return DBClassErrore(ErrInt.NoValidate)
         End Try
 
         ' The label is cleared so that errors in the write phase are not tied to the last
@@ -190,7 +190,7 @@ Partial Public Class DBClass
             Errore = Errore & "- Gestione delle transazioni non consentita " & vbCrLf
 
             ErroreValidazione(Errore)
-            Return DBClassErrore(272)
+            Return DBClassErrore(ErrInt.DbTransactionInsertFailed)
         End Try
 
 
@@ -227,7 +227,7 @@ Partial Public Class DBClass
             Dim Log As New Errore
             Log.UnExpectedError(ErrInt.DbCommandFailed, Errore, Nothing, True, False)
 
-            Return DBClassErrore(272)
+            Return DBClassErrore(ErrInt.DbTransactionInsertFailed)
         End If
 
 
