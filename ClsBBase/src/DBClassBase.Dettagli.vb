@@ -572,7 +572,7 @@ Partial Public Class DBClass
         ' OVERRIDE IN DBCLASSROW
         ValidateOnError = False
         ValidateError = ""
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
         Return 0
     End Function
 
