@@ -635,7 +635,7 @@ Partial Public Class DBClass
         '@ RITORNARE >> NA = NON SO; -1=non so; 1=ok; 3 = ritorna con eccezione
         Dim VarResult As Boolean = False
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
