@@ -590,15 +590,15 @@ Partial Public Class DataGridManager
         '            nella DataDefinition e visibili.
 
         If _DBM.DS.HasChanges = False Then
-            WriteMaster = 1102 'NO DATASET CHANGES
+            WriteMaster = ErrInt.DataGrid_NoWriteMaster 'NO DATASET CHANGES
             Exit Function
         End If
         If _MasterTable = "" Then
-            WriteMaster = 1103 'MASTER TABLE NOT DEFINED
+            WriteMaster = ErrInt.DataGrid_NoMasterTable 'MASTER TABLE NOT DEFINED
             Exit Function
         End If
         If IsDBUpdatable() = False Then
-            WriteMaster = 261 'DATABASE NON AGGIORNABILE
+            WriteMaster = ErrInt.ModifyDBNotAllowed 'DATABASE NON AGGIORNABILE
             Exit Function
         End If
         'RESETTA CAMPI VUOTI DELL'ULTIMAINSERT PER NON FARLI SALVARE
