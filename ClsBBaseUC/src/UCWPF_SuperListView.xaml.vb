@@ -232,12 +232,12 @@ Partial Public Class UCWPF_SuperListView
 
         If Conv(iTrigger.FieldName, VariantType.String, "") = "" Then
             Dim xE1 As New Errore
-            xE1.ManagedInternalError("", Me.GetType.ToString, 99, "Il Datatrigger non contiene il nome del campo da associare (Datatrigger ignorato).", Nothing, False)
+            xE1.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Il Datatrigger non contiene il nome del campo da associare (Datatrigger ignorato).", Nothing, False)
             Exit Sub
         End If
         If iTrigger.Value Is Nothing Then
             Dim xE1 As New Errore
-            xE1.ManagedInternalError("", Me.GetType.ToString, 99, "Il Datatrigger non contiene il valore del campo da associare (Datatrigger ignorato).", Nothing, False)
+            xE1.ManagedInternalError("", Me.GetType.ToString, ErrInt.Developer, "Il Datatrigger non contiene il valore del campo da associare (Datatrigger ignorato).", Nothing, False)
             Exit Sub
         End If
 
