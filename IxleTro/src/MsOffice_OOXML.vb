@@ -1148,7 +1148,7 @@ Partial Public Class MsOffice_OOXML
     ''' <remarks></remarks>
     Public Function Word_ReplaceTextAndSave(ByVal CollReplaceText As Collection) As Long
         ' Returns 0 on success, and 102 when no document is open or anything fails.
-        If OBJWORD Is Nothing Then Return 102
+        If OBJWORD Is Nothing Then Return ClsB_Base.ErrInt.IO_OutputNotWrite
         Try
             ' The Using block disposes OBJWORD, so this instance cannot make further edits after
             ' the call.
@@ -1184,12 +1184,12 @@ Partial Public Class MsOffice_OOXML
                 Try
                     mainPart.Document.Save()
                 Catch ex As Exception
-                    Return 102
+                    Return ClsB_Base.ErrInt.IO_OutputNotWrite
                 End Try
             End Using
             Return 0
         Catch ex As Exception
-            Return 102
+            Return ClsB_Base.ErrInt.IO_OutputNotWrite
         End Try
     End Function
 
