@@ -201,7 +201,7 @@ Public Class CRM_Assistenze
 
         If ValidateOnError = True Then
 
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ErrInt.NoValidate
         Else
             Salva_ValidaClasse = 0
         End If
