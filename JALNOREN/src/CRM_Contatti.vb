@@ -174,7 +174,7 @@ Public Class CRM_Contatti
         If Me.ValidateOnError Then
             ' Returns 3 when validation fails. Otherwise the function ends without a Return and
             ' gives 0.
-            Return 3
+            Return ErrInt.NoValidate
         Else
         End If
 
