@@ -162,7 +162,7 @@ Public Class CRM_Lavorazioni
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
