@@ -209,7 +209,7 @@ Public Class NonConformita
         '--------------------------------------
         If ValidateOnError Then
             ' Returns 3 on any validation error. Otherwise the function returns the default 0.
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
@@ -245,7 +245,7 @@ Public Class NonConformita
             Me._IdNonConf = AssegnaProgr()
         End If
         If _IdNonConf = "" Or _IdNonConf = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
         Call MyBase.Salva_Start(NoVerify, DBM, LabelValidate)
         ' The email is sent only after a successful save, and before Salva_Stop closes the
@@ -424,7 +424,7 @@ Public Class TipoNonConformita
         ValidateError = ""
         '--------------------------------------
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 
@@ -433,7 +433,7 @@ Public Class TipoNonConformita
     ''' </summary>
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         If _Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
     End Function
 
