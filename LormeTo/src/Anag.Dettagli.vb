@@ -164,7 +164,7 @@ Partial Public Class Anag
                         CurrentObject = New Anag_Marketing
 
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails) & ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails) & ")")
 
                 End Select
             End If
