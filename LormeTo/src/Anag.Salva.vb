@@ -159,7 +159,7 @@ Partial Public Class Anag
             CMDR.Close()
             CMDR = Nothing
             If Trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 ErroreValidazione(Traduci("Cancellazione impossibile. L'anagrafica possiede Fatture."))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
@@ -172,7 +172,7 @@ Partial Public Class Anag
             CMDR.Close()
             CMDR = Nothing
             If Trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 ErroreValidazione(Traduci("Cancellazione impossibile. L'anagrafica possiede Documenti di Trasporto."))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
@@ -185,7 +185,7 @@ Partial Public Class Anag
             CMDR.Close()
             CMDR = Nothing
             If Trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 ErroreValidazione(Traduci("Cancellazione impossibile. L'anagrafica possiede Ordini."))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
@@ -199,7 +199,7 @@ Partial Public Class Anag
             CMDR.Close()
             CMDR = Nothing
             If Trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 ErroreValidazione(Traduci("Cancellazione impossibile. L'anagrafica possiede Documenti Passivi."))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
@@ -450,7 +450,7 @@ Partial Public Class Anag
             _Codice = AssegnaProgr()
         End If
         If _Codice = "" Or _Codice = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
         AllineamentoCapZIP()
         ' A blank IBAN is rebuilt from the ABI, CAB and account number.
