@@ -558,7 +558,7 @@ Public Class Assistenza
 
                 If NUMREC_UPDATE > 1 Then
                     Me.ErroreValidazione(Msg & "Si è tentato di aggiornare " & CStr(NUMREC_UPDATE) & " registrazioni. " & Traduci("Operazione non consentita", Global.ClsB_Base.GlobalLanguage.Language98))
-                    AggiornaData = 210
+                    AggiornaData = ErrInt.DbCommandFailed
                 Else
 
                 End If
@@ -568,7 +568,7 @@ Public Class Assistenza
         Else
 
             Me.ErroreValidazione(Msg)
-            AggiornaData = 210
+            AggiornaData = ErrInt.DbCommandFailed
 
         End If
 
