@@ -159,7 +159,7 @@ Public Class Automobili
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
 
         If _Targa = "" Or _Targa = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         Else
             ' False keeps due dates that were entered by hand and are still later than the last
             ' check.
