@@ -333,7 +333,7 @@ Public Class PianoCEE
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         'Codice Obbligatorio
         If _Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
     End Function
 
@@ -522,7 +522,7 @@ Public Class Esenzione
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         'Codice Obbligatorio
         If _Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
     End Function
 
