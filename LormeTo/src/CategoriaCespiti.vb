@@ -141,7 +141,7 @@ Public Class CategoriaCespiti
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' An empty code returns 210, distinct from the validation result 3.
         If Me._Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
     End Function
 
