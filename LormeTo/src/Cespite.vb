@@ -257,7 +257,7 @@ Public Class Cespite
         End If
 
         If Me._Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
     End Function
@@ -456,7 +456,7 @@ Public Class Cespite
                         Dim curVaria As Cespite_Variazione
                         CurrentObject = curVaria
                     Case Else
-                        ErroreGestito(Me.NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ErroreGestito(Me.NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
 
