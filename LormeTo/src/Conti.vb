@@ -172,7 +172,7 @@ Public Class Conti
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
 
         ' Returns 210 when the code is empty, otherwise 0.
-        If _Codice = "" Then Return 210
+        If _Codice = "" Then Return ErrInt.DbCommandFailed
 
     End Function
 
@@ -197,7 +197,7 @@ Public Class Conti
             MyRDR = Nothing
 
             If Fl_Trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 Me.ErroreValidazione(Traduci("Cancellazione impossibile. Il conto possiede movimenti contabili.", 98))
                 Return Me.DBClassErrore(DBCLASS_ULTERR)
             End If
@@ -288,7 +288,7 @@ Public Class Conti
                     Case Table_Details_RipXCDC
                         CurrentObject = New Conti_RipXCDC()
                     Case Else
-                        [Global].ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails) & ")")
+                        [Global].ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails) & ")")
                 End Select
             End If
 
