@@ -166,7 +166,7 @@ Public Class ContoCorrente
         'Se viene ripristinata un Contro Corrente, il codice può anche essere vuoto
         If _Codice = "" Then
             'Se non ho indicato il codice
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         'Se non ho indicato IBAN, provo a calcolarlo
