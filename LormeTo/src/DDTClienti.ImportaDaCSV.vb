@@ -336,7 +336,7 @@ Partial Public Class DDTClienti
                 Dim myErr As ClsB_Base.Errore = New ClsB_Base.Errore
                 ' Errors are logged with the current line number and the import continues with the
                 ' next line.
-                myErr.ManagedInternalError("", Me.GetType().ToString(), 212, ClsB_Base.Traduci("Operazione fallita") & " Errore sulla riga " & i)
+                myErr.ManagedInternalError("", Me.GetType().ToString(), ErrInt.DbInsertFailed, ClsB_Base.Traduci("Operazione fallita") & " Errore sulla riga " & i)
             End Try
         End While
 
