@@ -232,7 +232,7 @@ Partial Public Class DDTClienti
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         If W_Numero = 0 Then
             W_Numero = AssegnaProgr()
-            If W_Numero = 0 Then Return 210
+            If W_Numero = 0 Then Return ErrInt.DbCommandFailed
         End If
 
         'Allineamento Cap-ZIP
@@ -370,7 +370,7 @@ Partial Public Class DDTClienti
                 If Me.RifMovMag = 0 Then
                     'AVVISO E SALVO LO STESSO
                     ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino", GlobalLanguage.MovMag_NonGenerato, True, True, False), "")
-                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                 Else
 
                     Dim CausaleMag As CausaleMagazzino = Gea.GetCausaleMagazzino(Me.Causale)
@@ -549,7 +549,7 @@ Partial Public Class DDTClienti
         W_Numero = NumInp
 
         If Stampata Then
-            DBCLASS_ULTERR = 214
+            DBCLASS_ULTERR = ErrInt.DbDeleteFailed
             ErroreValidazione("Cancellazione impossibile. Il documento risulta stampato e non sarà possibile eliminarlo se prima non si esegua 'Annulla Stampa'", "")
             Return DBClassErrore(DBCLASS_ULTERR)
         Else
