@@ -27,7 +27,7 @@ Partial Public Class DDTClienti
                         ' When the table is unknown the error is reported and CurrentObject stays
                         ' Nothing. ValueType then stays empty, so the Select below falls through
                         ' to the base table handling.
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String, "") + ")", Nothing)
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String, "") + ")", Nothing)
                 End Select
             End If
             If Not (CurrentObject Is Nothing) Then
