@@ -372,7 +372,7 @@ Partial Public Class DDTClienti
             End If
 
         Catch ex As Exception
-            DBCLASS_ULTERR = 213
+            DBCLASS_ULTERR = ErrInt.SaveDB
             Dim Errore As New ClsB_Base.Errore
             Errore.UnExpectedError(1, "Importazione Ordini fallita", Nothing, True, False)
         End Try
