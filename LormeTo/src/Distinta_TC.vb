@@ -451,7 +451,7 @@ Public Class Distinta_TC
                     Case Table_Details_DistBase_Gen
                         CurrentObject = New Distinta_TC_DistBase_Gen
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
             If Not CurrentObject Is Nothing Then
