@@ -474,7 +474,7 @@ Partial Public Class Documenti
 			' exception returns 213.
 			Return (DBCLASS_ULTERR)
 		Catch ex As Exception
-			Return 213
+			Return ErrInt.SaveDB
 		End Try
 	End Function
 
