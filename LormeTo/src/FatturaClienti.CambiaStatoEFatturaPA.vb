@@ -364,14 +364,14 @@ Partial Public Class FatturaClienti
             End If
 
             If Salva(bSaltaControlliValidazione, Nothing, Nothing, 0, True, 0, True) Then
-                Return 212
+                Return ErrInt.DbInsertFailed
             End If
 
             Return 0
 
         Catch ex As Exception
 
-            Return 212
+            Return ErrInt.DbInsertFailed
 
         End Try
 
