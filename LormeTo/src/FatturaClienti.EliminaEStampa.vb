@@ -50,7 +50,7 @@ Partial Public Class FatturaClienti
         '****************************************
         If Stampata Then
             '* Non può eliminare, è in stampa ...
-            DBCLASS_ULTERR = 214
+            DBCLASS_ULTERR = ErrInt.DbDeleteFailed
             ErroreValidazione("Cancellazione impossibile. Il documento risulta stampato e non sarà possibile eliminarlo se prima non si esegua 'Annulla Stampa'")
             Return DBClassErrore(DBCLASS_ULTERR)
         End If
