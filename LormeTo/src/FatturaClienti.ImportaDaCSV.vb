@@ -539,7 +539,7 @@ Partial Public Class FatturaClienti
                 ' remaining D lines of that block are passed over because the outer loop acts only
                 ' on T lines.
                 Dim MyErr As New ClsB_Base.Errore
-                MyErr.ManagedInternalError("", Me.GetType.ToString, 212, Traduci("Operazione fallita") + " Errore sulla riga " & j)
+                MyErr.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbInsertFailed, Traduci("Operazione fallita") + " Errore sulla riga " & j)
             End Try
         Loop While j <= NumRec
 
