@@ -125,7 +125,7 @@ Partial Public Class FatturaClienti
             ' code 210.
             If sWhere = "" Then
                 ErroreValidazione(DescErrore & vbCrLf & "Si è tentato di eliminare la tabella " & Tabella & ". " & Traduci("Operazione non consentita", GlobalLanguage.Glb_Lng_Warning, True, True, False), "")
-                Return 210
+                Return ErrInt.DbCommandFailed
             End If
 
             ' GROUP BY gives one row per distinct linked document, so a document referenced by
@@ -192,7 +192,7 @@ Partial Public Class FatturaClienti
 
         Catch ex As Exception
             ErroreValidazione(DescErrore, "")
-            Return 224
+            Return ErrInt.DbDeleteDetailsFailed
         End Try
     End Function
 
@@ -603,7 +603,7 @@ Partial Public Class FatturaClienti
 
         Catch ex As Exception
             If DBR IsNot Nothing Then DBR.Close()
-            ErroreGestito(NomePagina, "Stampa Riepilogo Contributi Conai", 6, "Errore di impostazione stampa", Nothing)
+            ErroreGestito(NomePagina, "Stampa Riepilogo Contributi Conai", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
         End Try
 
         ' Printing runs even after a caught error, so a report can come out with only the rows
