@@ -154,7 +154,7 @@ Partial Public Class FatturaClienti
                 ' Otherwise nothing is posted and error 212 is added.
                 If (RifMovCont = 0 Or RifMovCont2 = 0) Then
                     ErroreValidazione(Traduci("Non è stato possibile generare il movimento contabile", LINGUA, True, True, False) & " (Manca Progressivo di riferimento)", "")
-                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                 Else
                     Try
                         ' Scrittura Movimento Contabilita'
@@ -557,7 +557,7 @@ Partial Public Class FatturaClienti
 
                     Catch ex As Exception
                         ErroreValidazione(Traduci("Non è stato possibile generare il movimento contabile", LINGUA, True, True, False), "")
-                        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                     End Try
                 End If
             End If
@@ -569,7 +569,7 @@ Partial Public Class FatturaClienti
             If Stampata = True And bMovMag = True And DBCLASS_ULTERR = 0 Then
                 If RifMovMag = 0 Then
                     ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino", LINGUA, True, True, False) & " (Manca Progressivo di riferimento)", "")
-                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                 Else
                     Try
                         Dim bAlmenUnRigoDaSalvare As Boolean = False
@@ -622,7 +622,7 @@ Partial Public Class FatturaClienti
 
                     Catch ex As Exception
                         ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino", LINGUA, True, True, False), "")
-                        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                        DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                     End Try
                 End If
             End If
