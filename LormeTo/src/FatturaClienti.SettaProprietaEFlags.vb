@@ -5,7 +5,7 @@ Partial Public Class FatturaClienti
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         If W_Numero = 0 Then W_Numero = AssegnaProgr()
         ' 210 is returned when no progressive number could be assigned.
-        If W_Numero = 0 Then Return 210
+        If W_Numero = 0 Then Return ErrInt.DbCommandFailed
         'NON SERVE MA LO METTO PER CHIAREZZA
         CLERK_TARGA = UCase(CLERK_TARGA)
         CLERK_TARGA = CLERK_TARGA.Replace(" ", "")
