@@ -38,7 +38,7 @@ Partial Public Class FatturaClienti
                         Dim MM As FattureCliente_Riga = Nothing
                         CurrentObject = MM
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")", Nothing)
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")", Nothing)
                 End Select
             End If
             If CurrentObject IsNot Nothing Then
