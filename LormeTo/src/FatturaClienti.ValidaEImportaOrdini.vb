@@ -128,7 +128,7 @@ Partial Public Class FatturaClienti
         ' Returning here keeps the updatability check and the database lookup from running while
         ' earlier checks have already failed.
         If ValidateOnError Then
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ErrInt.NoValidate
             Exit Function
         End If
 
@@ -194,7 +194,7 @@ Partial Public Class FatturaClienti
 
         End Try
         If ValidateOnError Then
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ErrInt.NoValidate
             Exit Function
         End If
     End Function
@@ -308,7 +308,7 @@ Partial Public Class FatturaClienti
         End Select
 
         If ValidateOnError Then
-            Salva_ValidaClasseDettagli = 3
+            Salva_ValidaClasseDettagli = ErrInt.NoValidate
             Exit Function
         End If
     End Function
@@ -488,7 +488,7 @@ Partial Public Class FatturaClienti
 
         Catch ex As Exception
             'GESTIONE ERRORE
-            DBCLASS_ULTERR = 213
+            DBCLASS_ULTERR = ErrInt.SaveDB
             Dim xErr As New Errore
             xErr.UnExpectedError(ErrInt.Errore, "Importazione Ordini fallita", Nothing, True, False)
         End Try
