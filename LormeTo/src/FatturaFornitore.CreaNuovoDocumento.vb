@@ -87,7 +87,7 @@ Partial Public Class FatturaFornitore
         If W_Numero = 0 Then W_Numero = AssegnaProgr()
 
         If W_Numero = 0 Then
-            Return 210
+            Return ErrInt.DbCommandFailed
 
         End If
 
