@@ -445,7 +445,7 @@ Partial Public Class FatturaFornitore
 				End If
 			Catch ex As Exception
 				Dim Errore As New ClsB_Base.Errore
-				Errore.ManagedInternalError("", MyBase.GetType.ToString, 212, Traduci("Operazione fallita") & " Errore sulla riga " & conta)
+				Errore.ManagedInternalError("", MyBase.GetType.ToString, ErrInt.DbInsertFailed, Traduci("Operazione fallita") & " Errore sulla riga " & conta)
 			End Try
 		Loop
 
