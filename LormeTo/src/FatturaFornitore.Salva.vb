@@ -94,7 +94,7 @@ Partial Public Class FatturaFornitore
             ' carries on.
             If RifMovCont = 0 Then
                 Me.ErroreValidazione(Traduci("Non è stato possibile generare il movimento contabile") + " (Manca Progressivo di riferimento)")
-                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
             Else
                 Try
                     Dim MultiCausaliDare As String = 0
@@ -443,7 +443,7 @@ Partial Public Class FatturaFornitore
 
                 Catch ex As Exception
                     Me.ErroreValidazione(Traduci("Non è stato possibile generare il movimento contabile"))
-                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                 End Try
             End If
         End If
@@ -466,7 +466,7 @@ Partial Public Class FatturaFornitore
         If bMovMag And DBCLASS_ULTERR = 0 Then  'INIZIO MOVIMENTO DI MAGAZZINO
             If RifMovMag = 0 Then
                 Me.ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino") + " (Manca Progressivo di riferimento)")
-                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
             Else
                 Try
                     REM Vediamo se è carico e scarico
@@ -550,7 +550,7 @@ Partial Public Class FatturaFornitore
 
                 Catch ex As Exception
                     Me.ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino"))
-                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                 End Try
             End If
             'FINE SCRITTURA MAGAZZINO
