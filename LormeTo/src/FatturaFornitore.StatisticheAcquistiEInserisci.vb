@@ -371,7 +371,7 @@ Partial Public Class FatturaFornitore
             ' A True result from Salva is treated as failure. It returns 212 before any VAT
             ' check.
             If Me.Salva(iNoVerify, Nothing, Nothing, 0, True) Then
-                Return 212
+                Return ErrInt.DbInsertFailed
             End If
 
             ' TotImpos was set to the passed tax total before Valorizza and Salva, so any
@@ -417,7 +417,7 @@ Partial Public Class FatturaFornitore
             Return 0
 
         Catch ex As Exception
-            Return 212
+            Return ErrInt.DbInsertFailed
         End Try
 
 
