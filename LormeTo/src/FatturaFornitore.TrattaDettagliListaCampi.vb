@@ -22,7 +22,7 @@ Partial Public Class FatturaFornitore
                         Dim NuovaRiga As New FattureFornitore_Riga
                         CurrentObject = NuovaRiga
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, ("Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String, "") + ")"), Nothing)
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, ("Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String, "") + ")"), Nothing)
                 End Select
             End If
             If Not CurrentObject Is Nothing Then
