@@ -114,7 +114,7 @@ Public Class GED_Documenti
 
         ' 3 signals a validation failure and 0 means the record may be saved.
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
             Return 0
         End If
