@@ -346,7 +346,7 @@ Public Class ImballoSSCC
         If W_SSCC = "" Then
             ' Other transport types must already carry a code; without one the save stops with
             ' error 210. On success the function ends without Return and so yields 0.
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
         Operatore = GetSiglaOperatore()
         DataUltMod = Now
@@ -372,7 +372,7 @@ Public Class ImballoSSCC
         '
         If ValidateOnError Then
             ' 3 reports a validation failure; success falls through and returns 0.
-            Return 3
+            Return ErrInt.NoValidate
         End If
         '
     End Function
@@ -442,7 +442,7 @@ Public Class ImballoSSCC
                         Dim Row As New Imballi_Riga
                         CurrentObject = Row
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String, "") + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String, "") + ")")
                 End Select
             End If
             If CurrentObject IsNot Nothing Then
@@ -838,7 +838,7 @@ Public Class ImballoSSCC
         Catch ex As Exception
             ' Any exception marks the whole import as failed. The Salva below still runs, and the
             ' rollback then undoes it along with the orders.
-            DBCLASS_ULTERR = 213
+            DBCLASS_ULTERR = ErrInt.SaveDB
             Dim errore As New ClsB_Base.Errore
             errore.UnExpectedError(ClsB_Base.ErrInt.UnExpectedError, "Importazione Ordini fallita")
         End Try
