@@ -127,12 +127,12 @@ Public Class Inventario
         End If
 
         ' Returns 3 on a validation error, otherwise the Integer default 0.
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
     End Function
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' A missing or "*INS*" code returns 210 without touching DataUltMod.
         If _Codice = "" Or _Codice = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         Else
             DataUltMod = Now
         End If
@@ -270,7 +270,7 @@ Public Class Inventario
             ' movement is built.
             If Me.RifMovMag = 0 Then
                 ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino") & " (Manca Progressivo di riferimento)")
-                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
             Else
                 Try
                     'Creazione con Class
@@ -318,12 +318,12 @@ Public Class Inventario
                     MagaMovMag.Salva(, , , , True)
                 Catch movErr As Exception
                     ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino"))
-                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
                 End Try
             End If
         Catch ex As Exception
             ErroreValidazione(Traduci("Non è stato possibile generare il movimento di magazzino"))
-            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, 212)
+            DBCLASS_ULTERR = SommaErrore(DBCLASS_ULTERR, ErrInt.DbInsertFailed)
             Return False
         End Try
         ' True is returned even when creating or saving the movement itself fails. Those failures
@@ -412,7 +412,7 @@ Public Class Inventario
                         CurrentObject = New Inventario_Riga
                     Case Else
                         'Tabella dettagli speciali
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails) + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails) + ")")
                 End Select
             End If
             If CurrentObject IsNot Nothing Then ValueType = CurrentObject.GetType.ToString
@@ -484,7 +484,7 @@ Public Class Inventario
             Case Else
                 'Generico
         End Select
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
     End Function
 
 #Region "Table: MM_INVENTARIO_D"
