@@ -287,7 +287,7 @@ Public Class Listino_ProvvAgente_XSconto
     Protected Overrides Function Salva_ValidaClasse() As Integer
         ValidateOnError = False
         ValidateError = ""
-        If ValidateOnError = True Then Return 3
+        If ValidateOnError = True Then Return ErrInt.NoValidate
 
     End Function
     Public Function Elimina(Optional ByVal LabelValidate As Object = Nothing) As Integer
