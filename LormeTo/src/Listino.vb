@@ -512,7 +512,7 @@ Public Class Listino
         End If
 
         If Me.ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
             Return Nothing
         End If
