@@ -269,7 +269,7 @@ Public Class LottiAcquisto
 
         '------------------------------------------------------------------------------
 
-        If ValidateOnError = True Then Return (3)
+        If ValidateOnError = True Then Return (ErrInt.NoValidate)
 
 
     End Function
