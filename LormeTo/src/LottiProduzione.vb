@@ -158,13 +158,13 @@ Public Class LottiProduzione
         'Setta la descrizione dell'oggetto chiamante 
         DescrizioneOggettoDBClass = "Anagrafica Prodotto Codice " & _Codice
 
-        Return If(ValidateOnError, 3, 0)
+        Return If(ValidateOnError, ErrInt.NoValidate, 0)
     End Function
 
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' Saving is refused with 210 when the key is empty or still the "*INS*" marker.
         If _Codice = "" Or _Codice = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         Else
             DataUltMod = Now
         End If
@@ -325,7 +325,7 @@ Public Class LottiProduzione
             If CurrentObject Is Nothing Then
                 Select Case CurrentTableDatails
                     Case Table_Details_DistintaBase : CurrentObject = New Maga_DistBaseLotti
-                    Case Else : ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String, "") & ")", Nothing)
+                    Case Else : ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String, "") & ")", Nothing)
                 End Select
             End If
             ' ValueType becomes the runtime type's full name, which is why two namespaces are
@@ -390,7 +390,7 @@ Public Class LottiProduzione
 
         End Select
 
-        Return If(ValidateOnError, 3, 0)
+        Return If(ValidateOnError, ErrInt.NoValidate, 0)
     End Function
 
 #Region "Distinta Base"
