@@ -571,7 +571,7 @@ Partial Public Class Maga
 
             ' A setup failure is reported, but the print below still runs with the rows added
             ' so far.
-            Call [Global].ErroreGestito(NomePagina, "Stampa " & Tit & " Per Taglie", 6, "Errore di impostazione stampa", Nothing)
+            Call [Global].ErroreGestito(NomePagina, "Stampa " & Tit & " Per Taglie", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
         End Try
 
         ' 
