@@ -356,7 +356,7 @@ Partial Public Class Maga
 
         Catch ex As Exception
             Dim Mex As New Errore()
-            Mex.ManagedInternalError("", Me.GetType.ToString, 211, "Giacenza non calcolata Art." & _Codice & " var." & Variante & " Magaz." & Magazzino, Nothing, False)
+            Mex.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbSelectFailed, "Giacenza non calcolata Art." & _Codice & " var." & Variante & " Magaz." & Magazzino, Nothing, False)
         End Try
 
         ' Result order is [0] stock, [1] loads, [2] unloads. For example, loads 10 and unloads 4
@@ -435,7 +435,7 @@ Partial Public Class Maga
 
         Catch ex As Exception
             Dim Mex As New Errore()
-            Mex.ManagedInternalError("", Me.GetType.ToString, 211, "Giacenza non calcolata Art." & _Codice & " var." & Variante & " Magaz." & Magazzino, Nothing, False)
+            Mex.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbSelectFailed, "Giacenza non calcolata Art." & _Codice & " var." & Variante & " Magaz." & Magazzino, Nothing, False)
         End Try
 
         Dim RisultatiF(2) As String
