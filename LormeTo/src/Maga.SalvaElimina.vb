@@ -104,7 +104,7 @@ Partial Public Class Maga
 
         ' 3 marks a validation failure; otherwise the function returns 0, the Integer default.
         If ValidateOnError Then
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ErrInt.NoValidate
         End If
     End Function
 
@@ -196,7 +196,7 @@ Partial Public Class Maga
         ' code is available.
         If (_Codice = "" Or _Codice = "*INS*") Then
             'Codice non disponibile
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         Try
@@ -434,7 +434,7 @@ Partial Public Class Maga
             dbread.Close()
             dbread = Nothing
             If trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 ErroreValidazione(Traduci("Cancellazione impossibile. L'articolo possiede movimenti di magazzino.", GlobalLanguage.CurrentLanguage))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
@@ -448,7 +448,7 @@ Partial Public Class Maga
             dbread.Close()
             dbread = Nothing
             If trovato Then
-                DBCLASS_ULTERR = 214
+                DBCLASS_ULTERR = ErrInt.DbDeleteFailed
                 ErroreValidazione(Traduci("Cancellazione impossibile. L'articolo è presente su almeno una distinta base.", GlobalLanguage.CurrentLanguage))
                 Return DBClassErrore(DBCLASS_ULTERR)
             End If
