@@ -52,7 +52,7 @@ Partial Public Class Maga
                     Case "MA_DCICLO"
                         CurrentObject = New Maga_CicliLavorazione
                     Case Else
-                        [Global].ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")", Nothing)
+                        [Global].ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")", Nothing)
                 End Select
             End If
             If Not CurrentObject Is Nothing Then
@@ -144,7 +144,7 @@ Partial Public Class Maga
         ' Returns 3 when a rule fails; otherwise the function ends without a value and VB returns
         ' 0.
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
         End If
     End Function
