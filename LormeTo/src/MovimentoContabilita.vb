@@ -442,7 +442,7 @@ Public Class MovimentoContabilita
         If W_Numero = 0 Then
             ' 210 stops the save when no entry number could be obtained. Every other path reaches
             ' End Function and returns 0.
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
         '*** FINE CALCOLO CHIAVI ***
 
@@ -557,7 +557,7 @@ Public Class MovimentoContabilita
 
         If ValidateOnError Then
             'Errore validazione segnalo
-            Return 3
+            Return ErrInt.NoValidate
         Else
 
         End If
@@ -621,7 +621,7 @@ Public Class MovimentoContabilita
 
         If ValidateOnError Then
             'Errore validazione segnalo
-            Return 3
+            Return ErrInt.NoValidate
         Else
 
         End If
@@ -939,7 +939,7 @@ Public Class MovimentoContabilita
                     Case Table_Details_Righe ' Riga Movimento Contabile
                         CurrentObject = New MovimentiContabilita_Riga()
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & CurrentTableDatails & ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & CurrentTableDatails & ")")
 
                 End Select
             End If
@@ -1422,7 +1422,7 @@ Public Class MovimentoContabilita
 
         If ValidateOnError Then
             'Errore validazione segnalo
-            Return 3
+            Return ErrInt.NoValidate
         Else
 
         End If
@@ -1576,7 +1576,7 @@ Public Class MovimentoContabilita
             ' If any entry write failed, the closing date is not moved and 1 is
             ' returned. Entries already written are not removed here.
             If Chiusura_REGSALTATE > 0 Then
-                ErroreGestito("", "Chiusura Contabile Periodo", 212, "Fallita chiusura contabile di " & Chiusura_REGSALTATE & " conti.")
+                ErroreGestito("", "Chiusura Contabile Periodo", ErrInt.DbInsertFailed, "Fallita chiusura contabile di " & Chiusura_REGSALTATE & " conti.")
                 Return 1
             End If
 
@@ -1596,7 +1596,7 @@ Public Class MovimentoContabilita
             Return 0
         Catch ex As Exception
             ' On any exception the closing date and GBL_DATACH_CONTAB stay unchanged.
-            ErroreGestito("", "Chiusura Contabile Periodo", 212, "Fallita chiusura contabile.")
+            ErroreGestito("", "Chiusura Contabile Periodo", ErrInt.DbInsertFailed, "Fallita chiusura contabile.")
             Return 1
         End Try
 
@@ -1675,7 +1675,7 @@ Public Class MovimentoContabilita
             End If
 
         Catch ex As Exception
-            ErroreImprevisto(212, "Fallita Scrittura del Codice " & CONTO & " (Causale " & Causale & ")")
+            ErroreImprevisto(ErrInt.DbInsertFailed, "Fallita Scrittura del Codice " & CONTO & " (Causale " & Causale & ")")
             Chiusura_REGSALTATE += 1
         End Try
 
@@ -1730,7 +1730,7 @@ Public Class MovimentoContabilita
             Return 0
         Catch ex As Exception
             ' The deletes already executed are not undone when a later step fails.
-            Return 214
+            Return ErrInt.DbDeleteFailed
 
         End Try
 
