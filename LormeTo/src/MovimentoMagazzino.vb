@@ -300,7 +300,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
 
         ' If no number could be assigned, saving stops with 210 before anything is written.
         If Me.W_Numero = 0 Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         ' An empty warehouse defaults to the main warehouse.
@@ -345,7 +345,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
 
         If Me.ValidateOnError Then
             ' 3 is a blocking error. With no error the function ends and returns 0.
-            Return 3 ' Errore bloccante
+            Return ErrInt.NoValidate ' Errore bloccante
         Else
 
         End If
@@ -413,7 +413,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
         'Verifiche*****************************************************
 
         If Me.ValidateOnError Then
-            Return 3 ' Errore bloccante
+            Return ErrInt.NoValidate ' Errore bloccante
         Else
 
         End If
@@ -600,7 +600,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
                         Dim WCurrentRow As New MovimentiMagazzino_Riga
                         CurrentObject = WCurrentRow
                     Case Else
-                        ErroreGestito(Me.NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & [Global].Conv(Me.CurrentTableDatails, VariantType.String) & ")")
+                        ErroreGestito(Me.NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & [Global].Conv(Me.CurrentTableDatails, VariantType.String) & ")")
                 End Select
             End If
             If Not CurrentObject Is Nothing Then
@@ -1156,7 +1156,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
             End If
         Catch ex As Exception
             ' Any exception during the import sets 213, so the transaction is rolled back below.
-            Me.DBCLASS_ULTERR = 213
+            Me.DBCLASS_ULTERR = ErrInt.SaveDB
             Dim Errore As New Errore
             Errore.UnExpectedError(ErrInt.ERR_SOFTWARE_ERROR, "Importazione Ordini fallita")
         End Try
@@ -1492,7 +1492,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
             RR.Close()
             RR = Nothing
         Catch ex As Exception
-            ErroreGestito(Me.NomePagina, "Stampa Schede", 6, "Errore di impostazione stampa")
+            ErroreGestito(Me.NomePagina, "Stampa Schede", ErrInt.NoPrinter, "Errore di impostazione stampa")
         End Try
 
         '************************************************************
@@ -1854,7 +1854,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
             RR.Close()
             RR = Nothing
         Catch ex As Exception
-            ErroreGestito(Me.NomePagina, "Registro Carico Scarico", 6, "Errore di impostazione stampa")
+            ErroreGestito(Me.NomePagina, "Registro Carico Scarico", ErrInt.NoPrinter, "Errore di impostazione stampa")
         End Try
 
         ' The semicolon file is written only when a name is given. It holds one block per printed
@@ -2178,7 +2178,7 @@ Public Class MovimentoMagazzino : Inherits ClsB_Base.DBClass
 
             Catch ex As Exception
                 Dim Errore As New ClsB_Base.Errore
-                Errore.ManagedInternalError("", Me.[GetType]().ToString(), 212, [Global].Traduci("Operazione fallita") & " Errore sulla riga " & xRead)
+                Errore.ManagedInternalError("", Me.[GetType]().ToString(), ErrInt.DbInsertFailed, [Global].Traduci("Operazione fallita") & " Errore sulla riga " & xRead)
             End Try
 
         Loop
