@@ -183,14 +183,14 @@ Public Class Nazioni
         Me.ValidateOnError = False
         Me.ValidateError = ""
 
-        If Me.ValidateOnError = True Then Return 3
+        If Me.ValidateOnError = True Then Return ErrInt.NoValidate
 
     End Function
 
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
 
         ' An empty key makes saving fail with 210. Otherwise the Integer default of 0 is returned.
-        If Me._Codice = "" Then Return 210
+        If Me._Codice = "" Then Return ErrInt.DbCommandFailed
 
     End Function
 
