@@ -74,7 +74,7 @@ Public Class NoleggioSconti
         Me.ValidateOnError = False
         Me.ValidateError = ""
 
-        If Me.ValidateOnError = True Then Return 3
+        If Me.ValidateOnError = True Then Return ErrInt.NoValidate
 
     End Function
 
