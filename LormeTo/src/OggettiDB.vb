@@ -152,7 +152,7 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
         ' Returns 3 on a validation error. Otherwise the function ends without Return and
         ' yields 0.
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
 
 
@@ -251,7 +251,7 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
                 If CurrentTableDatails = Table_Details_ProfiliUtente_Riga Then
                     CurrentObject = New ProfiliUtente_Riga
                 Else
-                    ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")")
+                    ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")")
                 End If
             End If
 
@@ -322,7 +322,7 @@ Public Class ProfiliUtente : Inherits ClsB_Base.DBClass
         End Select
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
 
     End Function
@@ -494,7 +494,7 @@ Public Class ImballoTab : Inherits ClsB_Base.DBClass
 
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
 
     End Function
