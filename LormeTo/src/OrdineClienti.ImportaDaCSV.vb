@@ -349,7 +349,7 @@ Partial Public Class OrdineClienti
                 ' inside the detail loop, the outer loop resumes after that line, and the order's
                 ' remaining detail lines are skipped because they do not start with "T".
                 Dim ObjError As New Errore
-                ObjError.ManagedInternalError("", Me.GetType.ToString, 212, Traduci("Operazione fallita", GlobalLanguage.GCS_Italiano) & " Errore sulla riga " & x)
+                ObjError.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbInsertFailed, Traduci("Operazione fallita", GlobalLanguage.GCS_Italiano) & " Errore sulla riga " & x)
             End Try
         Loop
 
