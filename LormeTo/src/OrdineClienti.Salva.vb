@@ -45,7 +45,7 @@ Partial Public Class OrdineClienti
         End If
 
         If W_Numero = 0 Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         ' The plate is stored upper case with all spaces removed, e.g. "ab 12 cd" becomes
@@ -148,7 +148,7 @@ Partial Public Class OrdineClienti
 
         ' Returns 3 when any check above reported an error.
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
 
         End If
@@ -233,7 +233,7 @@ Partial Public Class OrdineClienti
         End Select
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
 
         End If
