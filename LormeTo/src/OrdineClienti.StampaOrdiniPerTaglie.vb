@@ -178,7 +178,7 @@ Partial Public Class OrdineClienti
             '_____________________________
         Catch ex As Exception
             ' After an error the print still runs below, with whatever rows were already added.
-            ErroreGestito(NomePagina, "Stampa Ordini Per Taglie", 6, "Errore di impostazione stampa", Nothing)
+            ErroreGestito(NomePagina, "Stampa Ordini Per Taglie", ErrInt.NoPrinter, "Errore di impostazione stampa", Nothing)
         End Try
         '_____________________________
         Call Stampa_DbClassEseguiStampa(Printer, False, True, False, True)
