@@ -25,7 +25,7 @@ Partial Public Class OrdineClienti
                         obj.SetDefault()
                         CurrentObject = obj
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")", Nothing)
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")", Nothing)
                 End Select
             End If
             If Not CurrentObject Is Nothing Then
