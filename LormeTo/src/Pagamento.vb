@@ -157,7 +157,7 @@ Public Class Pagamento
         '---------
         If ValidateOnError = True Then
             'EVENTO DI VALIDAZIONE NON SUPERATO
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ErrInt.NoValidate
         End If
     End Function
 
@@ -167,7 +167,7 @@ Public Class Pagamento
         If GGPag > 59 Then GGPag = 30  'Non si possono indicare più d 30 + 1 mese
         If _Codice = "" Then
             ' A save without a code returns error 210.
-            Salva_SettaProprietaClasse = 210
+            Salva_SettaProprietaClasse = ErrInt.DbCommandFailed
         Else
         End If
     End Function
