@@ -117,7 +117,7 @@ Inherits DBClass
 		'verifica gea/personal che l'utente non sia ADMIN
 		If _Oper = "" Or _Oper = "*INS*" Then
 			' Chiave Primaria
-			Return 210
+			Return ErrInt.DbCommandFailed
 		ElseIf Profilo = "ADMIN" Then
 			Admin = True
 		End If
@@ -302,7 +302,7 @@ Inherits DBClass
         If Not Admin And Not VerificaSeEsisteAdmin() Then ErroreValidazione("L'utente deve essere un amministratore", "")
 
         ' Termina, se esce con 0 le validazioni sono superate
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
 
     End Function
 
