@@ -87,7 +87,7 @@ Public Class ProgrCont
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 #End Region
