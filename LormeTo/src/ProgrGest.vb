@@ -86,7 +86,7 @@ Public Class ProgrGest
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 #End Region
