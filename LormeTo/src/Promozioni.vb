@@ -155,7 +155,7 @@ Public Class Promozioni
         DescrizioneOggettoDBClass = "Anagrafica Promozione " & "Codice " & _Codice
 
         If Me.ValidateOnError Then
-            Return 3 '' OPPURE : DBCLASS_ULTERR (Mettendo solo 3 verifica il BASE!)
+            Return ErrInt.NoValidate '' OPPURE : DBCLASS_ULTERR (Mettendo solo 3 verifica il BASE!)
         End If
     End Function
 
@@ -164,7 +164,7 @@ Public Class Promozioni
         ' An empty code or the marker "*INS*" stops the save with 210; otherwise the function
         ' returns the default 0.
         If _Codice = "" Or _Codice = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         'Tratto le Date di sistema
@@ -226,7 +226,7 @@ Public Class Promozioni
                         CurrentObject = New Promozioni_Righe
 
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
 
@@ -329,7 +329,7 @@ Public Class Promozioni
         End Select
 
         If Me.ValidateOnError Then
-            Return 3 '' OPPURE : DBCLASS_ULTERR (Mettendo solo 3 verifica il BASE!)
+            Return ErrInt.NoValidate '' OPPURE : DBCLASS_ULTERR (Mettendo solo 3 verifica il BASE!)
         End If
     End Function
 
