@@ -195,7 +195,7 @@ Public Class Provvigioni
         ' Operatore, Data Ult.Modifica = Adesso Operatore, Creazione
         If W_Numero = 0 Then
             ' Crea Impostazione Creazione Oggetto
-            Return 210
+            Return ErrInt.DbCommandFailed
         Else
             ' In caso di modifica, aggiorna Operatore = LoggedOperatore e Data.ultmod = ora
             Operatore = GetSiglaOperatore()
@@ -222,7 +222,7 @@ Public Class Provvigioni
         End If
         If ValidateOnError Then
             ' Returns 3 when validation failed and 0 otherwise.
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
     Protected Overrides Function Salva_ValidaClasseDettagli(ByVal Tabella As String, ByVal Riga As Integer, ByVal CurrentObject As Object) As Integer
@@ -244,7 +244,7 @@ Public Class Provvigioni
         End Select
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
 #End Region
@@ -405,7 +405,7 @@ Public Class Provvigioni
                         Dim W_Provvigioni_Riga As New Provvigioni_Riga
                         CurrentObject = W_Provvigioni_Riga
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
             If Not CurrentObject Is Nothing Then
