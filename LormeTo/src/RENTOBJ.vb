@@ -114,7 +114,7 @@ Public Class RentObj
     Protected Overrides Function Salva_ValidaClasse() As Integer
         ValidateOnError = False
         ValidateError = ""
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
     End Function
 
     Public Function AssegnaProgr() As String
@@ -131,7 +131,7 @@ Public Class RentObj
 
         ' 210 means no code could be assigned. Otherwise the function ends with no Return and
         ' yields 0.
-        If _Codice = "" Then Return 210
+        If _Codice = "" Then Return ErrInt.DbCommandFailed
     End Function
 
     Protected Overrides Sub TrattaDettagliListaCampi(ByVal TIPO As TipoTrattaCampi, ByRef CurrentObject As Object, Optional ByVal ValueType As String = "")
@@ -142,7 +142,7 @@ Public Class RentObj
                 If CurrentTableDatails = Table_Details_Prezzi Then
                     CurrentObject = NuovoPrezzo
                 Else
-                    ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")", Nothing)
+                    ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")", Nothing)
                 End If
             End If
             ' The Select below matches the runtime type name, so renaming RentObj_Prezzi or its
@@ -226,7 +226,7 @@ Public Class RentObj
                 Dim TempCurrentObject = CType(CurrentObject, RentObj_Prezzi)
                 If CurrentObject Is Nothing And Riga > 0 Then TempCurrentObject = CType(Prezzis.Item(Riga), RentObj_Prezzi)
         End Select
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
     End Function
 
     Public Sub LoadPrezzi(Optional ByVal CodInput As String = "")
