@@ -33,7 +33,7 @@ Public Class Quotazioni : Inherits DBClass
         ValidateError = ""
         If _Codice = "" Then ErroreValidazione("Codice Materia Prima mancante")
         If Quotazione = 0 Then ErroreValidazione("Valore mancante")
-        If ValidateOnError = True Then Return 3
+        If ValidateOnError = True Then Return ErrInt.NoValidate
     End Function
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
     End Function
@@ -161,7 +161,7 @@ Public Class RateiRisconti : Inherits DBClass
         If Conto = "" Then ErroreValidazione("Conto mancante")
         If Importo = 0 Then ErroreValidazione("Inserire l'importo")
         ' With no errors, the function ends without a Return and so gives 0.
-        If ValidateOnError = True Then Return 3
+        If ValidateOnError = True Then Return ErrInt.NoValidate
     End Function
     Function AssegnaProgr() As String
         _Codice = LeggiScriviTabellaProgressivi("TA_PRGEST", "AF")
@@ -176,7 +176,7 @@ Public Class RateiRisconti : Inherits DBClass
             _Codice = AssegnaProgr()
         End If
         If _Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
     End Function
 
