@@ -122,7 +122,7 @@ Public Class Rent
         If RentObj = "" Then ErroreValidazione(GBL_RENTOBJ & " mancante")
 
         If ValidateOnError Then
-            Return 3 'Errore Invalid Class
+            Return ErrInt.NoValidate 'Errore Invalid Class
         Else
             Return 0
         End If
@@ -146,7 +146,7 @@ Public Class Rent
         End If
 
         If W_Numero = Nothing Then
-            Return 210  'Errore chiave primaria non trovata
+            Return ErrInt.DbCommandFailed  'Errore chiave primaria non trovata
         Else
 
             Operatore = GetSiglaOperatore()
