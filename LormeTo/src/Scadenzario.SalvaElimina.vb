@@ -132,7 +132,7 @@ Partial Public Class Scadenzario
             If Me.RifMovCont = 0 Then
                 ' A zero result is recorded as error 212 on DBCLASS_ULTERR through SommaErrore.
                 Me.ErroreValidazione(Traduci("Non è stato possibile generare il movimento contabile") & " (Manca Progressivo di riferimento)")
-                Me.DBCLASS_ULTERR = SommaErrore(Me.DBCLASS_ULTERR, 212)
+                Me.DBCLASS_ULTERR = SommaErrore(Me.DBCLASS_ULTERR, ErrInt.DbInsertFailed)
             End If
 
             Try
@@ -363,7 +363,7 @@ Partial Public Class Scadenzario
                 ' Any failure while building or saving the entry is reported as the same error
                 ' 212.
                 Me.ErroreValidazione(Traduci("Non è stato possibile generare il movimento contabile"))
-                Me.DBCLASS_ULTERR = SommaErrore(Me.DBCLASS_ULTERR, 212)
+                Me.DBCLASS_ULTERR = SommaErrore(Me.DBCLASS_ULTERR, ErrInt.DbInsertFailed)
             End Try
         End If
 
@@ -558,7 +558,7 @@ Partial Public Class Scadenzario
         If Me.ValidateOnError Then
             ' Returning 3 signals a validation failure. The messages are collected through
             ' ErroreValidazione.
-            Return 3
+            Return ErrInt.NoValidate
         Else
         End If
 
