@@ -178,7 +178,7 @@ Public Class Sconti
         'Non va effettuata validazione
 
         If Me.ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
         Return 0
     End Function
