@@ -170,7 +170,7 @@ Public Class TaglieColori
         End If
 
         If Me.ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
         Return 0
     End Function
@@ -249,7 +249,7 @@ Public Class TaglieColori
                         Dim Det As New TaglieColori_Riga
                         CurrentObject = Det
                     Case Else
-                        ClsB_Base.Global.ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + ClsB_Base.Global.Conv(Me.CurrentTableDatails, VariantType.String, "") + ")", Nothing)
+                        ClsB_Base.Global.ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + ClsB_Base.Global.Conv(Me.CurrentTableDatails, VariantType.String, "") + ")", Nothing)
                 End Select
             End If
 
