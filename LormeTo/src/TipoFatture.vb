@@ -159,7 +159,7 @@ Public Class TipoFatture
         ValidateOnError = False
         ValidateError = ""
 
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
         Return 0
     End Function
 
