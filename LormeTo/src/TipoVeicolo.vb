@@ -79,7 +79,7 @@ Public Class TipoVeicolo
         ValidateOnError = False
         ValidateError = ""
 
-        If ValidateOnError = True Then Return 3
+        If ValidateOnError = True Then Return ErrInt.NoValidate
 
         Return 0
     End Function
