@@ -178,14 +178,14 @@ Public Class Turni
         ValidateOnError = False
         ValidateError = ""
 
-        If ValidateOnError = True Then Return 3
+        If ValidateOnError = True Then Return ErrInt.NoValidate
 
         Return 0
     End Function
 
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' A shift without a code is refused with 210 before any time is converted.
-        If _Codice = "" Then Return 210
+        If _Codice = "" Then Return ErrInt.DbCommandFailed
 
         ' On save the text is the source. Each Date is parsed from its text, then the text is
         ' rewritten from that Date so both columns hold the same form. Keep this order: formatting
