@@ -100,14 +100,14 @@ Public Class Valuta
         If Arrotondamento > 1 Then ErroreValidazione("Il valore di arrotontamento non può essere superiore a 1")
         If Cambio <= 0 Then ErroreValidazione("Inserire il valore del cambio (come comunemente comunicato, EUR/Divisa)")
 
-        If ValidateOnError = True Then Return 3
+        If ValidateOnError = True Then Return ErrInt.NoValidate
 
         Return 0
     End Function
 
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' A record with no code is refused with 210.
-        If _Codice = "" Then Return 210
+        If _Codice = "" Then Return ErrInt.DbCommandFailed
 
         Return 0
     End Function
