@@ -357,7 +357,7 @@ Public Class WWW_Clienti
         End If
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
 
     End Function
@@ -378,7 +378,7 @@ Public Class WWW_Clienti
 
         ' 210 means numbering gave no code, so the save cannot go on.
         If _Codice = "" Or _Codice = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
         DataUltMod = Now
 
