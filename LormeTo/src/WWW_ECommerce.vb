@@ -287,7 +287,7 @@ Public Class WWW_ECommerce
     ''' </summary>
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         If W_Numero = 0 Then W_Numero = AssegnaProgr()
-        If W_Numero = 0 Then Return 210
+        If W_Numero = 0 Then Return ErrInt.DbCommandFailed
 
         Operatore = GetSiglaOperatore()
         DataUltMod = Now()
@@ -313,7 +313,7 @@ Public Class WWW_ECommerce
             Call ErroreValidazione("Cliente mancante")
         End If
 
-        If ValidateOnError Then Return 3
+        If ValidateOnError Then Return ErrInt.NoValidate
     End Function
 
     ''' <summary>
@@ -403,7 +403,7 @@ Public Class WWW_ECommerce
                     Dim Riga As New WWW_ECommerce_Riga
                     CurrentObject = Riga
                 Else
-                    Call ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")")
+                    Call ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")")
                 End If
             End If
             If CurrentObject IsNot Nothing Then ValueType = CurrentObject.GetType.ToString
