@@ -67,7 +67,7 @@ Partial Public Class WWW_Permessi
 
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         If _Oper = "" Or _Oper = "*INS*" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         If Profilo = "ADMIN" Then
@@ -222,7 +222,7 @@ Partial Public Class WWW_Permessi
 
 
         If ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
     End Function
     Private Function VerificaSeEsisteAdmin() As Boolean
