@@ -301,7 +301,7 @@ Public Class Budget
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
 
     End Function
