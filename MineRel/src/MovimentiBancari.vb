@@ -112,7 +112,7 @@ Public Class MovimentiBancari
 
 
         If Me.ValidateOnError = True Then
-            Return 3
+            Return ErrInt.NoValidate
         Else
             ' mettere qui eventuali controlli di congruenze per abilitare il salvataggio
         End If
