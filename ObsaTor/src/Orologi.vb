@@ -115,7 +115,7 @@ Public Class Orologi
         ValidateError = ""
 
         If ValidateOnError Then
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ClsB_Base.ErrInt.NoValidate
         End If
 
     End Function
