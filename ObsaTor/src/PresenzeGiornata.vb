@@ -426,7 +426,7 @@ Public Class PresenzeGiornata
         ValidateOnError = False
         ValidateError = ""
         If ValidateOnError Then
-            Return 3
+            Return ClsB_Base.ErrInt.NoValidate
         End If
         Return 0
     End Function
@@ -434,7 +434,7 @@ Public Class PresenzeGiornata
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' A day without an employee code cannot be saved.
         If _Codice = "" Then
-            Return 210
+            Return ClsB_Base.ErrInt.DbCommandFailed
         End If
         Return 0
     End Function
@@ -458,7 +458,7 @@ Public Class PresenzeGiornata
                     Case Table_Details_TempiPian
                         CurrentObject = New PresenzeGiornata_TempiPian
                     Case Else
-                        ClsB_Base.Global.ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + ClsB_Base.Global.Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ClsB_Base.Global.ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ClsB_Base.ErrInt.Developer, "Tabella dettagli non definita (" + ClsB_Base.Global.Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
 
