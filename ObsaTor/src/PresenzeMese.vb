@@ -765,7 +765,7 @@ Public Class PresenzeMese
         ValidateError = ""
 
         If ValidateOnError Then
-            Return 3
+            Return ErrInt.NoValidate
         End If
 
         Return 0
@@ -775,7 +775,7 @@ Public Class PresenzeMese
     Protected Overrides Function Salva_SettaProprietaClasse() As Integer
         ' Saving without an employee code is refused with code 210.
         If _Codice = "" Then
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
         Return 0
 
