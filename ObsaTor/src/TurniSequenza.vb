@@ -127,12 +127,12 @@ Public Class TurniSequenza
   Protected Overrides Function Salva_ValidaClasse() As Integer
     ValidateOnError = False
     ValidateError = ""
-    If ValidateOnError = True Then Return 3
+    If ValidateOnError = True Then Return ErrInt.NoValidate
   End Function
 
   Protected Overrides Function Salva_SettaProprietaClasse() As Integer
     ' A sequence without a code is refused with 210; any other case returns 0.
-    If _Codice = "" Then Return 210
+    If _Codice = "" Then Return ErrInt.DbCommandFailed
   End Function
 
   <System.CLSCompliant(False)>
