@@ -249,7 +249,7 @@ Public Class Lavorazioni
         End If
 
         If ValidateOnError = True Then
-            Salva_ValidaClasse = 3
+            Salva_ValidaClasse = ClsB_Base.ErrInt.NoValidate
             Exit Function
         Else
         End If
@@ -280,7 +280,7 @@ Public Class Lavorazioni
                 ' A missing reference number and an exception while building the movement both
                 ' report error 212, so callers cannot tell them apart by code.
                 ErroreValidazione(ClsB_Base.Global.Traduci("Non è stato possibile generare il movimento di magazzino", 98) & " (Manca Progressivo di riferimento)")
-                DBCLASS_ULTERR = ClsB_Base.Global.SommaErrore(DBCLASS_ULTERR, 212)
+                DBCLASS_ULTERR = ClsB_Base.Global.SommaErrore(DBCLASS_ULTERR, ClsB_Base.ErrInt.DbInsertFailed)
             Else
                 Try
                     Dim W_ClsMM As LormeTo.MovimentoMagazzino
@@ -339,7 +339,7 @@ Public Class Lavorazioni
                     W_ClsMM.Salva(True, , , , True) 'In questo modo succede solo se c'è il GRANT
                 Catch ex As Exception
                     ErroreValidazione(ClsB_Base.Global.Traduci("Non è stato possibile generare il movimento di magazzino", 98))
-                    DBCLASS_ULTERR = ClsB_Base.Global.SommaErrore(DBCLASS_ULTERR, 212)
+                    DBCLASS_ULTERR = ClsB_Base.Global.SommaErrore(DBCLASS_ULTERR, ClsB_Base.ErrInt.DbInsertFailed)
                 End Try
             End If
 
@@ -408,7 +408,7 @@ Public Class Lavorazioni
                         Dim DCL As New Lavorazioni_Riga()
                         CurrentObject = DCL
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ClsB_Base.ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
 
