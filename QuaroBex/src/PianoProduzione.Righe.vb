@@ -19,7 +19,7 @@ Partial Class PianoProduzione
                     Case Table_Details_Righe
                         CurrentObject = New PianiProduzione_Riga
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" & Conv(CurrentTableDatails, VariantType.String) & ")")
                         Exit Sub
                 End Select
             End If
