@@ -196,7 +196,7 @@ Partial Public Class PianoProduzione
         End If
         If W_Numero = 0 Then
             'errore assegnazione numeratore
-            Return 210
+            Return ErrInt.DbCommandFailed
         End If
 
         'Tratta Campi su Aggiungi
