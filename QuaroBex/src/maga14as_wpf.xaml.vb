@@ -287,7 +287,7 @@ Partial Public Class ProductionAssemblyWindow
     Catch ex As Exception
       Dim Errore As New Errore
       ' Any exception ends the run with this generic message. No movement is reported as created.
-      Errore.ManagedInternalError("", Me.GetType.ToString, 212, "Movimento non generato")
+      Errore.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbInsertFailed, "Movimento non generato")
     End Try
   End Sub
   '-----------------------------------------------------------------------------------
