@@ -253,7 +253,7 @@ Partial Public Class ProductionCyclesWindow
             Dim Errore As ClsB_Base.Errore
             Errore = New ClsB_Base.Errore
             ' Any exception during validation or creation is reported as a movement not generated.
-            Errore.ManagedInternalError("", Me.GetType.ToString, 212, "Movimento non generato" & vbCrLf & ex.Message, Nothing, False)
+            Errore.ManagedInternalError("", Me.GetType.ToString, ErrInt.DbInsertFailed, "Movimento non generato" & vbCrLf & ex.Message, Nothing, False)
 
         End Try
 
