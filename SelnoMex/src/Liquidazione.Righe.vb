@@ -14,7 +14,7 @@ Partial Public Class Liquidazione
                     Case Table_Details_Righe
                         CurrentObject = New Liquidazione_Riga
                     Case Else
-                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", 99, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
+                        ErroreGestito(NomePagina, "TrattaDettagliListaCampi", ErrInt.Developer, "Tabella dettagli non definita (" + Conv(CurrentTableDatails, VariantType.String) + ")")
                 End Select
             End If
             If Not CurrentObject Is Nothing Then ValueType = CurrentObject.GetType.ToString
