@@ -88,7 +88,7 @@ Public Class RateiRisconti
         ' Empty or "*INS*" marks a new entry, which takes the next number of the "AF" counter.
         If _Codice = "" Or _Codice = "*INS*" Then _Codice = AssegnaProgr()
         ' 210 is returned when the counter gives no code, so nothing is saved without a key.
-        If _Codice = "" Then Return 210
+        If _Codice = "" Then Return ErrInt.DbCommandFailed
 
         Return 0
     End Function
