@@ -264,7 +264,7 @@ Partial Public Class Maga
             ' The error is logged and not rethrown. Execution continues, so the notes, barcodes
             ' and printing still happen on a partial sheet.
             Dim oErr As New Errore
-            oErr.ManagedInternalError("", Me.GetType().ToString(), 6, "Stampa scheda lavorazione fallita")
+            oErr.ManagedInternalError("", Me.GetType().ToString(), ErrInt.NoPrinter, "Stampa scheda lavorazione fallita")
         End Try
         '-------------------------------------------------------------------------------------------------------------------NOTE-------------------------------------------------------------------------------------------------------------------
         j = NOTE
