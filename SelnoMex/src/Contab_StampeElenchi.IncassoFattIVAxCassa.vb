@@ -37,7 +37,7 @@ Partial Public Class Contab_StampeElenchi
         Call IncassoPagamFattIVAxCassa_Stampa_Testata(PrintReport_Obj, False)
 
         ' Both limits move back one year. A period of 1 Jan to 31 Mar 2023 takes collections in
-        ' the period on invoices dated after 1 Jan 2022, plus instalments on invoices dated 1 Jan
+        ' the period on invoices dated from 1 Jan 2022, plus instalments on invoices dated 1 Jan
         ' to 31 Mar 2022 that are unpaid or collected after 31 Mar 2023.
         dataOPComp = DaData.AddYears(-1)
         Dim dataOldComp As Date
@@ -50,8 +50,8 @@ Partial Public Class Contab_StampeElenchi
         SQL = "SELECT SC_SCADENZIARIO.*, TF_DATAFAT_ES, TF_IMPONVAL, TF_IMPOSVAL, TF_RITACC, TF_RITENASARCO " & SQL
         SQL &= " WHERE ( "
         SQL &= " (SC_DATAEFFPAG Between " & CSQL(DaData, ConvSQL.Date, False) & " And  " & CSQL(AData, ConvSQL.Date, False) & ") "
-        ' Strict comparison, while the Between of the second group includes dataOPComp.
-        SQL &= " AND TF_DATAFAT_ES > " & CSQL(dataOPComp, ConvSQL.Date, False) & " "
+        ' Includes dataOPComp, as the Between of the second group does.
+        SQL &= " AND TF_DATAFAT_ES >= " & CSQL(dataOPComp, ConvSQL.Date, False) & " "
         SQL &= " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Attive, ConvSQL.INTEGER_CV, False)
         SQL &= " AND SC_IVAXCASSA = " & CSQL(True, ConvSQL.Boolean, False)
         SQL &= " AND SC_IVAINSOSPENSIONE = " & CSQL(False, ConvSQL.Boolean, False)
