@@ -247,6 +247,7 @@ Partial Public Class PurchaseLotWindow2
         Else
             lotto.LoadGridWpf(UC_ListWiew, strWHERE, SoloCampi, LoadCollectionManager)
         End If
+        UC_ListWiew.Visibility = Windows.Visibility.Visible
 
         If UC_ListWiew.ListView1.Items.Count >= 1 Then
             Dim DRV As DataRowView = UC_ListWiew.ListView1.Items(0)
