@@ -67,18 +67,18 @@ Partial Public Class PianoProduzione
                                 WSQL = WSQL & " WHERE DO_NUMERO = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.RifOrd, ClsB_Base.ConvSQL.Table_Number, False)
                                 WSQL = WSQL & " AND DO_ART = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.Art, ClsB_Base.ConvSQL.Stringa, False)
                                 WSQL = WSQL & " AND DO_QTA = " & ClsB_Base.DBFunct.CSQL(ss_QTA, ClsB_Base.ConvSQL.Table_Decimal, False)
-                                Dim Wrec As Long = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
 
-                                ' When the first update changed rows, it is run again with the
-                                ' order lot and delivery date added. If that still changes rows,
-                                ' the user is warned to set the quantity by hand, since the order
-                                ' may hold several lines that match.
-                                If Wrec Then
-                                    WSQL = WSQL & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Stringa, False)
-                                    WSQL = WSQL & " AND DO_DATAPCONS = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.DataConsegnaOrdine, ClsB_Base.ConvSQL.Table_Date, False)
-                                    Wrec = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
-                                    If Wrec Then Call ClsB_Base.Global.Messaggio(WSegnalAttenzione, "", True, False, False)
-                                End If
+                                ' The order line is updated by its lot and delivery date too; only
+                                ' when no line has them is it updated by article and quantity alone.
+                                ' An update that reaches more than one line fails (at most 1 row),
+                                ' and the user is warned to set the quantity by hand, since the
+                                ' order holds several lines that match.
+                                Dim WSQL_Lotto As String = WSQL
+                                WSQL_Lotto = WSQL_Lotto & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Stringa, False)
+                                WSQL_Lotto = WSQL_Lotto & " AND DO_DATAPCONS = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.DataConsegnaOrdine, ClsB_Base.ConvSQL.Table_Date, False)
+                                Dim Wrec As Long = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL_Lotto, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
+                                If Wrec = 0 And W_Esito = 0 Then Wrec = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
+                                If Wrec Then Call ClsB_Base.Global.Messaggio(WSegnalAttenzione, "", True, False, False)
                                 Try
                                     ' The key is the order number, so adding the same order again
                                     ' throws. That error is swallowed, which leaves each order in
@@ -98,13 +98,12 @@ Partial Public Class PianoProduzione
                                 WSQL = WSQL & " WHERE DO_NUMERO = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.RifOrd, ClsB_Base.ConvSQL.Table_Number, False)
                                 WSQL = WSQL & " AND DO_ART = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.Art, ClsB_Base.ConvSQL.Stringa, False)
                                 WSQL = WSQL & " AND DO_QTA = " & ClsB_Base.DBFunct.CSQL(ss_QTA, ClsB_Base.ConvSQL.Table_Decimal, False)
-                                Dim Wrec As Long = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
-                                If Wrec Then
-                                    WSQL = WSQL & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Stringa, False)
-                                    WSQL = WSQL & " AND DO_DATAPCONS = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.DataConsegnaOrdine, ClsB_Base.ConvSQL.Table_Date, False)
-                                    Wrec = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
-                                    If Wrec Then Call ClsB_Base.Global.Messaggio(WSegnalAttenzione, "", True, False, False)
-                                End If
+                                Dim WSQL_Lotto As String = WSQL
+                                WSQL_Lotto = WSQL_Lotto & " AND DO_LOTTO1 = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.LottoOrdine, ClsB_Base.ConvSQL.Stringa, False)
+                                WSQL_Lotto = WSQL_Lotto & " AND DO_DATAPCONS = " & ClsB_Base.DBFunct.CSQL(PianiProduzione_Riga.DataConsegnaOrdine, ClsB_Base.ConvSQL.Table_Date, False)
+                                Dim Wrec As Long = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL_Lotto, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
+                                If Wrec = 0 And W_Esito = 0 Then Wrec = CLng(ClsB_Base.DBFunct.ExecuteSQL(WSQL, DBC_Command, "", DBC_CN, False, False, W_Esito, 1, False, Nothing, "", False, False))
+                                If Wrec Then Call ClsB_Base.Global.Messaggio(WSegnalAttenzione, "", True, False, False)
                                 ' Clearing the flag makes the check on AggiornareQtaPronta skip
                                 ' this row on a later call.
                                 If W_Esito = 1 Then PianiProduzione_Riga.AggiornareQtaPronta = False

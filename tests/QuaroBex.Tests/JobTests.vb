@@ -73,6 +73,27 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Plan_Saved_ShowsInProductionOnlyTheOrderLineOfItsLot()
+        Gea.GBL_MAGAZ = "MAG01"
+        TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ'), ('C1', 'Gamba', 'PZ')")
+        TestDb.Scalar("INSERT INTO MA_DISTINTA (MA_COD, MA_PROGR, MA_CODFIGLIO, MA_DESCRI, MA_QTA) VALUES ('P1', 1, 'C1', 'Gamba', 4)")
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_DATAORD) VALUES (101, 'OR', '2025-05-02')")
+        TestDb.Scalar("INSERT INTO OR_DETTAGLIO (DO_NUMERO, DO_PROGR, DO_ART, DO_QTA, DO_LOTTO1, DO_DATAPCONS) VALUES (101, 1, 'P1', 2, 'L1', '2025-06-10'), (101, 2, 'P1', 2, 'L2', '2025-06-20')")
+        ' Two tables planned for the order line of lot L2.
+        Dim R As PianiProduzione_Simula_RigaOrdCli = OrderRow(101, 2)
+        R.LottoOrdine = "L2"
+        R.DataConsegnaOrdine = New Date(2025, 6, 20)
+        Dim PP As New PianoProduzione
+        PP.DataMov = New Date(2025, 5, 5)
+        PP.Simula_SetUp()
+        PP.Simula_AggiungiArtDaProdurre(R)
+        PP.Simula_Esegui("", True)
+        Assert.Equal(0, PP.Salva(True, , , , True))
+        Assert.Equal(2.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 101 AND DO_PROGR = 2")))
+        Assert.Equal(0.0, Convert.ToDouble(TestDb.Scalar("SELECT DO_QTALAN FROM OR_DETTAGLIO WHERE DO_NUMERO = 101 AND DO_PROGR = 1")))
+    End Sub
+
+    <Fact>
     Public Sub StockAllocation_ToACustomerOrder_CountsAsLaunchedOnItsLine()
         TestDb.Scalar("INSERT INTO MA_ANAG (MA_COD, MA_DESCRI, MA_UNMIS1) VALUES ('P1', 'Tavolo', 'PZ')")
         TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_CLIFAT, TO_DATAORD) VALUES (201, 'OR', 'C0001', '2025-05-02')")
