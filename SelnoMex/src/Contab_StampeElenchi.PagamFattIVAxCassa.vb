@@ -46,7 +46,7 @@ Partial Public Class Contab_StampeElenchi : Inherits DBClass
         Dim SQLSel As String = "SELECT SC_SCADENZIARIO.*, TF_IMPONVAL, TF_IMPOSVAL, TF_RITACC, TF_RITENASARCO, AN_RAGSOC " & SQL
         SQLSel = SQLSel & " WHERE ( "
         SQLSel = SQLSel & " (SC_DATAEFFPAG Between " & CSQL(DaData, ConvSQL.Data) & " And  " & CSQL(AData, ConvSQL.Data) & ") "
-        SQLSel = SQLSel & " AND TF_DATAFAT_ES > " & CSQL(DaDataEs, ConvSQL.Data) & " "
+        SQLSel = SQLSel & " AND TF_DATAFAT_ES >= " & CSQL(DaDataEs, ConvSQL.Data) & " "
         SQLSel = SQLSel & " AND SC_TIPO = " & CSQL(GEA_TipoScadenze.Passive, ConvSQL.Numero)
         SQLSel = SQLSel & " AND (SC_IVAXCASSA = " & CSQL(True, ConvSQL.Booleano) & ") "
         SQLSel = SQLSel & " AND (SC_IMPPAGATO <> 0) "

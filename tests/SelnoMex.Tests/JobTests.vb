@@ -258,6 +258,23 @@ Public Class JobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub CashVat_PaymentInThePeriodOfAPurchaseInvoiceDatedOneYearBeforeItsStart()
+        ' The same on purchases: supplier invoice of 01/01/2024 (100 + 22), paid on 15/02/2025
+        TestDb.Exec("INSERT INTO FF_TFAT (TF_NUMERO, TF_FORN, TF_NUMERO_ES, TF_DATAFAT_ES, TF_IMPONVAL, TF_IMPOSVAL, TF_VALUTA, TF_IVAXCASSA) VALUES (1, 'F0001', 1, '2024-01-01', 100, 22, 'EUR', 1)")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_IMPORTO, SC_IMPPAGATO, SC_DATAEFFPAG, SC_VALUTA, SC_RIFFATTFORN, SC_IVAXCASSA) " &
+                    "VALUES ('1', 'F0001', '2024-01-31', 'F', 1, '2024-01-01', 122, 122, '2025-02-15', 'EUR', 1, 1)")
+        Gea.GBL_GESTIONE_IVAXCASSA = True
+        Try
+            Dim St As New Global.SelnoMex.Contab_StampeElenchi
+            St.StampaRegIva_DifferenzeLIQIVA_FattPassive(False, New Date(2025, 1, 1), New Date(2025, 3, 31))
+
+            Assert.Equal(22.0, St.CalcoloIVASOSP_Imposta, 2)
+        Finally
+            Gea.GBL_GESTIONE_IVAXCASSA = False
+        End Try
+    End Sub
+
     Private Sub DueIncassi()
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
