@@ -116,10 +116,12 @@ Public Class ContoCorrente
         'Assegno il codice
         If CodInput <> "" Then _Codice = CodInput
 
+        'Inizializzo le proprietà
+        Salva_Start(NoVerify, DBM, LabelValidate)
+
         'Aggiorno l'elenco in memoria di tutti gli oggetti appartenenti a questa classe
         Try
-            ' This runs before Salva_Start, so DBCLASS_ULTERR here holds the value from before
-            ' this save.
+            ' This runs after Salva_Start, so the cache is updated only when this save succeeded.
             If DBCLASS_ULTERR = 0 Then
                 ' Removing any existing entry first keeps Add from meeting the same key twice. The
                 ' cached item is this object itself.
@@ -129,9 +131,6 @@ Public Class ContoCorrente
         Catch ex As Exception
             Dim a As String = ""
         End Try
-
-        'Inizializzo le proprietà
-        Salva_Start(NoVerify, DBM, LabelValidate)
 
         Return Salva_Stop(DBCLASS_ULTERR) 'Ritorna il Codice di Errore
     End Function

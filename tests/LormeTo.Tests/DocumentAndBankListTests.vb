@@ -62,4 +62,14 @@ Public Class DocumentAndBankListTests
         Assert.Equal(1, D.GetElencoScadenze().Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Length)
     End Sub
 
+    <Fact>
+    Public Sub BankAccount_RefusedSaveIsNotKeptInTheList()
+        ' A bank account without its branch is refused; the accounts list reads the table, where nothing was written
+        Dim C As New ContoCorrente("")
+        C.CC.Banca = "Banca Test"
+        C.CC.Abi = "3069" : C.CC.Cab = "9400" : C.CC.NumCC = "1234"
+        Assert.Equal(3, C.Salva(False, Nothing, Nothing, "002"))
+        Assert.Equal("", Gea.GetContoCorrente("002").CC.Banca)
+    End Sub
+
 End Class
