@@ -63,7 +63,7 @@ Partial Public Class DDTClienti
 
 
             ' F O R   Document1 
-            Dim Document1 As New DDTClienti
+            Dim Document1 As DDTClienti = Nothing
             Dim DataChiaveBolla As Date, NumeroDDTPrecedente As Long
             DataChiaveBolla = Now()
             NumeroDDTPrecedente = 0
