@@ -8,7 +8,7 @@ Partial Public Class Maga
     <CLSCompliant(False)>
     Public Sub UCWPF_SLV_ElencoSottoScorta(WhereClause As String, UC_ListWiew As UCWPF_SuperListView,
                                            Optional ByVal SoloSottoscorta As Boolean = True,
-                                           Optional DataIn As Date = #12/31/2100#, Optional DataFin As Date = #1/1/1900#,
+                                           Optional DataIn As Date = #1/1/1900#, Optional DataFin As Date = #12/31/2100#,
                                            Optional Magazzino As String = "", Optional ByVal Window As Object = Nothing)
 
         ' A new load on the same window changes its ProcessNumber. The loop compares against this
@@ -43,8 +43,7 @@ Partial Public Class Maga
         ' Taglia ultima virgola
         sSQL = Mid(sSQL, 1, Len(sSQL) - 2)
         sSQL &= " FROM MM_MOV INNER JOIN " & Table & " ON MM_MOV.MM_CODART = " & Table & ".MA_COD "
-        ' Both bounds are inclusive. With the default arguments DataIn is later than DataFin, so
-        ' no movements match unless the caller passes a range.
+        ' Both bounds are inclusive. With the default arguments every movement matches.
         sSQL &= " WHERE MM_DATAMOV BETWEEN " & CSQL(Conv(DataIn, VariantType.Date, ""), ConvSQL.Data, False) & " AND " & CSQL(Conv(DataFin, VariantType.Date, ""), ConvSQL.Data, False)
         If Magazzino <> "" Then sSQL &= " AND MM_MAGAZ = " & CSQL(Magazzino, ConvSQL.Stringa, False)
         If SoloSottoscorta = True Then
