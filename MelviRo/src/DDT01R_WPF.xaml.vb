@@ -140,6 +140,7 @@ Public Class DocumentLineEntryWindow
 
             If Art <> "" Then
                 Dim mRiga As Documenti_Riga = SetProdotto(Art, Qta)
+                mRiga.Lotto = Lotto
                 Select Case TipoDoc
                     Case GEA_TipoDocumento.DDTClienti
                         DDT.AggiungiRigaDaProdotto(mRiga)
