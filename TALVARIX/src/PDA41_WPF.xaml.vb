@@ -433,12 +433,18 @@ Public Class InventoryWindow
 
                 Next
                 'Salva
-                objTestMovMagaz.Salva(True, Nothing, Nothing, 0, True)
+                If objTestMovMagaz.Salva(True, Nothing, Nothing, 0, True) > 0 Then
+                    Me.Cursor = Nothing
+                    [Global].Messaggio("Creazione movimento di magazzino fallito", "", True, False, False)
+                    Exit Sub
+                End If
 
             Catch ex As Exception
 
                 Dim errore As New Errore
                 errore.UnExpectedError(ErrInt.Generic, "Creazione movimento di magazzino fallito", Nothing, True, True)
+                Me.Cursor = Nothing
+                Exit Sub
 
             End Try
 
