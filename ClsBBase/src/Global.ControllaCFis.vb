@@ -486,22 +486,29 @@ Partial Module [Global]
 
         Dim client As New System.Net.Sockets.TcpClient
         Try
-            Dim NS As System.Net.Sockets.NetworkStream = Nothing
+            Dim NS As System.IO.Stream = Nothing
             Dim Risposta As String
             Dim c As String()
             Dim Numero As String
             Dim i As Integer
+            Dim Porta As Integer = GetCOMPANY_POP3PORT()
+            If Porta = 0 Then Porta = 110
 
             Try
-                ' This is plain POP3 on port 110. A connection failure is logged and the method
-                ' carries on.
-                client.Connect(hostPOP3, 110)
+                ' POP3 on the port of the settings, 110 when none is set. A connection failure is
+                ' logged and the method carries on.
+                client.Connect(hostPOP3, Porta)
             Catch ex As Exception
-                Ritorno = Ritorno & "Errore nella connessione all'host: " & hostPOP3 & " (porta 110)" & vbCrLf & "L'errore riportato è: " & ex.Message & vbCrLf & "Controlla e riprova" & vbCrLf
+                Ritorno = Ritorno & "Errore nella connessione all'host: " & hostPOP3 & " (porta " & Porta & ")" & vbCrLf & "L'errore riportato è: " & ex.Message & vbCrLf & "Controlla e riprova" & vbCrLf
             End Try
 
             Try
                 NS = client.GetStream() ' il metodo GetStream permette di inviare e ricevere i dati
+                ' 995 is POP3 over TLS: the session, user and password included, runs inside it.
+                If Porta = 995 Then
+                    NS = New System.Net.Security.SslStream(NS)
+                    CType(NS, System.Net.Security.SslStream).AuthenticateAsClient(hostPOP3)
+                End If
                 Risposta = ReadMail_GetResponse(client, NS)
             Catch ex As Exception
                 Ritorno = Ritorno & "Si è verificato un errore!" & vbCrLf

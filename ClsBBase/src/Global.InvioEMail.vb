@@ -114,7 +114,7 @@ Partial Public Module [Global]
         '-----------------------------------------
         'retValue(0) sarà il messaggio di stato
     End Function
-    Private Function ReadMail_GetResponse(ByVal TcpC As TcpClient, ByRef NetStream As NetworkStream) As String
+    Private Function ReadMail_GetResponse(ByVal TcpC As TcpClient, ByRef NetStream As System.IO.Stream) As String
         Dim sRes As String
         Dim bStr(TcpC.ReceiveBufferSize) As Byte
 
@@ -122,7 +122,7 @@ Partial Public Module [Global]
         sRes = ConvByteArrayStr(bStr)
         Return sRes
     End Function
-    Private Function ReadMail_SendCommand(ByVal TcpC As TcpClient, ByRef NetStream As NetworkStream, ByVal sToSend As String) As String
+    Private Function ReadMail_SendCommand(ByVal TcpC As TcpClient, ByRef NetStream As System.IO.Stream, ByVal sToSend As String) As String
 
         Dim bToSend As Byte()
 

@@ -360,4 +360,35 @@ Public Class GlobalTests
         ' A list that cannot be written, here under a file taken for a folder, reports the failure
         Assert.Equal(903, IOWriteTextFile(System.IO.Path.Combine(Cartella, "a.txt", "b.txt"), New ArrayList From {"riga"}))
     End Sub
+
+    ' A POP3 server on a free local port: "+OK" to every line, an empty mailbox to STAT.
+    Private Shared Function ServerPOP3() As System.Net.Sockets.TcpListener
+        Dim L As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        L.Start()
+        L.AcceptTcpClientAsync().ContinueWith(
+            Sub(A)
+                Using C As System.Net.Sockets.TcpClient = A.Result, R As New StreamReader(C.GetStream()), W As New StreamWriter(C.GetStream())
+                    W.AutoFlush = True
+                    W.Write("+OK" & vbCrLf)
+                    Dim Riga As String = R.ReadLine()
+                    Do While Riga IsNot Nothing
+                        W.Write(If(Riga = "stat", "+OK 0 0", "+OK") & vbCrLf)
+                        Riga = R.ReadLine()
+                    Loop
+                End Using
+            End Sub)
+        Return L
+    End Function
+
+    <Fact>
+    Public Sub ReadMail_UsesThePOP3PortOfTheSettings()
+        Dim L As System.Net.Sockets.TcpListener = ServerPOP3()
+        Try
+            COMPANY_POP3PORT = CType(L.LocalEndpoint, System.Net.IPEndPoint).Port
+            Assert.Contains("Utente correttamente collegato", ReadMail("mario", "segreta", "127.0.0.1")(0))
+        Finally
+            COMPANY_POP3PORT = 110
+            L.Stop()
+        End Try
+    End Sub
 End Class
