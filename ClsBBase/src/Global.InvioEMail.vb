@@ -36,19 +36,21 @@ Partial Public Module [Global]
         msg = ""
         Try
 
-            Dim nStream As NetworkStream = Nothing
+            Dim nStream As System.IO.Stream = Nothing
             Dim sResponse As String
             Dim tclient As New TcpClient
             Dim sSplit() As String
             Dim lc As Integer
             Dim sState As String
+            Dim Porta As Integer = GetCOMPANY_POP3PORT()
+            If Porta = 0 Then Porta = 110
 
-            'connect via TCP to the POP3 server
+            'connect via TCP to the POP3 server, on the port of the settings (110 when none is set)
             '===================================
             Try
-                tclient.Connect(hostPOP3, 110)
+                tclient.Connect(hostPOP3, Porta)
             Catch ex As Exception
-                msg = msg & "Errore nella connessione all'host: " & hostPOP3 & " (porta 110)" & vbCrLf _
+                msg = msg & "Errore nella connessione all'host: " & hostPOP3 & " (porta " & Porta & ")" & vbCrLf _
                     & "L'errore riportato è: " & ex.Message & vbCrLf _
                     & "Controlla e riprova" & vbCrLf
             End Try
@@ -57,6 +59,11 @@ Partial Public Module [Global]
             '============================================
             Try
                 nStream = tclient.GetStream
+                ' 995 is POP3 over TLS: the session, user and password included, runs inside it.
+                If Porta = 995 Then
+                    nStream = New System.Net.Security.SslStream(nStream)
+                    CType(nStream, System.Net.Security.SslStream).AuthenticateAsClient(hostPOP3)
+                End If
                 sResponse = ReadMail_GetResponse(tclient, nStream)
             Catch ex As Exception
                 msg = msg & "Si è verificato un errore!" & vbCrLf

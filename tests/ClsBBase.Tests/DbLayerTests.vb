@@ -391,4 +391,16 @@ Public Class GlobalTests
             L.Stop()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DeleteMail_UsesThePOP3PortOfTheSettings()
+        Dim L As System.Net.Sockets.TcpListener = ServerPOP3()
+        Try
+            COMPANY_POP3PORT = CType(L.LocalEndpoint, System.Net.IPEndPoint).Port
+            Assert.Contains("Utente correttamente collegato", DeleteMail("mario", "segreta", "127.0.0.1")(0))
+        Finally
+            COMPANY_POP3PORT = 110
+            L.Stop()
+        End Try
+    End Sub
 End Class
