@@ -272,6 +272,7 @@ Public Module Zip
 				Else
 					If Mid(strDirectory, 2, 1) = ":" Then
 						'Vuol dire che all'interno del file zip è riportato un percorso con disco
+						blnDentroDestinazione = PercorsoInterno(PathDest, strDirectory)
 					Else
 						strDirectory = PathDest & "\" & strDirectory
 						blnDentroDestinazione = PercorsoInterno(PathDest, strDirectory)

@@ -45,6 +45,27 @@ Public Class ZipTests
     End Sub
 
     <Fact>
+    Public Sub Unzip_EntryWithADrivePath_WritesNothingOutsideTheDestination()
+        ' An archive made elsewhere that kept the drive in its entry names
+        Dim z = Path.Combine(Cartella, "disco.zip")
+        Using S As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(z))
+            S.NameTransform = Nothing
+            S.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry("C:/Dati/a.txt"))
+            S.Write(New Byte() {65}, 0, 1)
+        End Using
+        Dim Lavoro = Path.Combine(Cartella, "lavoro")
+        Directory.CreateDirectory(Lavoro)
+        Dim Prima = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Lavoro
+        Try
+            DorroVo.Zip.Unzip(z, Path.Combine(Cartella, "dst"))
+        Finally
+            Environment.CurrentDirectory = Prima
+        End Try
+        Assert.Empty(Directory.GetFileSystemEntries(Lavoro))
+    End Sub
+
+    <Fact>
     Public Sub Unzip_MissingFile_Returns932()
         Assert.Equal(932, DorroVo.Zip.Unzip(Path.Combine(Cartella, "nessuno.zip"), Cartella))
     End Sub
