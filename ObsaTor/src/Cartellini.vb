@@ -76,9 +76,10 @@ Module Cartellini
                     Case "SR"
                         Dim Gio As PresenzeGiornata = New PresenzeGiornata(CodCcp, DataOp)
                         If Gio.IsInServizio Then
-                            ' A register page holds 46 rows; the counter restarts so the header is
-                            ' written again at row 1.
+                            ' A register page holds 46 rows; a new page starts and the counter
+                            ' restarts so the header is written again at row 1.
                             If CountPagina >= 46 Then
+                                oPrinter.AddAfterPage()
                                 CountPagina = 0
                             End If
                             CountPagina += 1

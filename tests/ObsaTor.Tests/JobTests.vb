@@ -92,6 +92,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub DailyRegister_MoreThan46EmployeesGoOnASecondPage()
+        NewDatabase()
+        For N As Integer = 1 To 47
+            AddEmployee("D" & N.ToString("00"), N.ToString("0000000"))
+        Next
+        System.IO.File.Delete("OFFICE.pdf")
+
+        Cartellini.OperazioniMultipleSuCartellini("", Giorno, "SR")
+
+        Assert.Equal(2, New iTextSharp.text.pdf.PdfReader("OFFICE.pdf").NumberOfPages)
+    End Sub
+
+    <Fact>
     Public Sub ShiftSequence_DaysReadBackInOrder_WithGapsEmpty()
         NewDatabase()
         For Each G As Integer In {1, 3}
