@@ -273,7 +273,7 @@ Partial Public Module AddIn_ImportaDati
 
             ' The invoice file is written before any payment is read, so it stays complete even if
             ' the payments part fails.
-            IOWriteTextFile(NomeFileExp, ColStr)
+            If IOWriteTextFile(NomeFileExp, ColStr) <> ErrInt.NoErr Then Throw New Exception("File non scritto: " & NomeFileExp)
 
             '================================================================================
             'PAGAMENTI
@@ -392,7 +392,7 @@ Partial Public Module AddIn_ImportaDati
                 MyReader.Close()
                 MyReader = Nothing
 
-                IOWriteTextFile(NomeFileExp_Pagam, ColStr)
+                If IOWriteTextFile(NomeFileExp_Pagam, ColStr) <> ErrInt.NoErr Then Throw New Exception("File non scritto: " & NomeFileExp_Pagam)
             End If
             '================================================================================
 

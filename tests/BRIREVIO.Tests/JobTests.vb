@@ -108,6 +108,15 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub InvoiceExport_FileThatCannotBeWrittenIsAFailure()
+        ' TOOLS39 "Standard": the file name chosen is a folder, so no file can be written there
+        Dim Cartella As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "brirevio_" & Guid.NewGuid.ToString("N"))
+        System.IO.Directory.CreateDirectory(Cartella)
+
+        Assert.False(AddIn_ImportaDati.EsportaFatture_Altri(Cartella, #3/1/2026#, #3/31/2026#))
+    End Sub
+
+    <Fact>
     Public Sub AdminConsole_FillingEmptyValuesDatesInvoicesAndTotalsTheirInstalments()
         ' ConsAmm "Valorizza Null": an invoice without its last-instalment date takes the invoice
         ' date, and the instalment totals per invoice are built while there are none yet
