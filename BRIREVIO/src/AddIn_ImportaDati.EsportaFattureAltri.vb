@@ -26,6 +26,7 @@ Partial Public Module AddIn_ImportaDati
     Public Function EsportaFatture_Altri(ByVal NomeFileExp As String, ByVal DaData As Date, ByVal AData As Date, Optional ByVal AnchePagamenti As Boolean = False, Optional NomeFileExp_Pagam As String = "", Optional DaNum As Long = 0, Optional ANum As Long = 99999999, Optional ByVal LabelEstr As Object = Nothing) As Boolean
         Dim ColStr As New ArrayList
         Dim MyReader As DBReader = Nothing
+        Dim FileFattureScritto As Boolean = False
 
         Try
             ColStr.Clear()
@@ -274,6 +275,7 @@ Partial Public Module AddIn_ImportaDati
             ' The invoice file is written before any payment is read, so it stays complete even if
             ' the payments part fails.
             If IOWriteTextFile(NomeFileExp, ColStr) <> ErrInt.NoErr Then Throw New Exception("File non scritto: " & NomeFileExp)
+            FileFattureScritto = True
 
             '================================================================================
             'PAGAMENTI
@@ -404,9 +406,9 @@ Partial Public Module AddIn_ImportaDati
             If MyReader IsNot Nothing Then MyReader.Close()
             Dim Err As New Errore
             Err.UnExpectedError(ErrInt.Stream_Nowrite, Traduci("Operazione fallita"), ex, True)
-            ' On any failure the rows gathered so far are still written to NomeFileExp, and False
-            ' is returned after the error is reported.
-            IOWriteTextFile(NomeFileExp, ColStr)
+            ' On a failure before the invoice file is written, the invoice rows gathered so far are
+            ' still written to NomeFileExp; False is returned after the error is reported.
+            If Not FileFattureScritto Then IOWriteTextFile(NomeFileExp, ColStr)
 
             Return False
         End Try

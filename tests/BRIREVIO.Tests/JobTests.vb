@@ -117,6 +117,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub InvoiceExport_PaymentsFileNotWrittenLeavesTheInvoiceFile()
+        ' TOOLS39 "Standard" with payments: the payments file name chosen is a folder
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_DATAEFFPAG, SC_IMPORTO, SC_IMPPAGATO) " &
+                    "VALUES ('0', 'C0001', '2026-03-31', 'F', 15, '2026-02-28', '2026-03-10', 122, 122)")
+        Dim F As String = System.IO.Path.GetTempFileName()
+        Dim Cartella As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "brirevio_" & Guid.NewGuid.ToString("N"))
+        System.IO.Directory.CreateDirectory(Cartella)
+
+        Assert.False(AddIn_ImportaDati.EsportaFatture_Altri(F, #3/1/2026#, #3/31/2026#, True, Cartella))
+        Assert.StartsWith("NUMERO;DATA;", System.IO.File.ReadAllText(F))
+    End Sub
+
+    <Fact>
     Public Sub AdminConsole_FillingEmptyValuesDatesInvoicesAndTotalsTheirInstalments()
         ' ConsAmm "Valorizza Null": an invoice without its last-instalment date takes the invoice
         ' date, and the instalment totals per invoice are built while there are none yet
