@@ -135,8 +135,8 @@ Partial Public Module AddIn_ImportaDati
                 Dim NumeroRighe As Integer = 0
 
 
-                ' Any error while exporting one invoice is caught and dropped, and the export goes
-                ' on with the next invoice. Lines already added for that invoice stay in ArrList.
+                ' Any error while exporting one invoice ends the export as a failure below; the
+                ' lines already added, for that invoice too, are still written there.
                 Try
 
                     ' These values are reset for every invoice, so ContatoreLinee restarts from 1
@@ -417,7 +417,7 @@ Partial Public Module AddIn_ImportaDati
                     objDBR1 = Nothing
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
             Loop
