@@ -78,7 +78,7 @@ Partial Public Module AddIn_ImportaDati
             Contatore = 0
             CNCube = DBFunct.ApriConnection_NotGNDB([CSTR])
             REC = New DBReader(Nothing, CNCube, "", False, Nothing, True)
-            REC.Open("", CNCube, "SELECT * FROM ANST0000  where 0 = 1", False, Nothing)
+            REC.Open("", CNCube, "SELECT * FROM ANST0000", False, Nothing)
             While REC.Read
                 DBFunct.SetTIPODB(DBFunct.FindBasicConnectionString)
 
