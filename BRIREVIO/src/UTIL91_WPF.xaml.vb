@@ -188,8 +188,12 @@ Public Class ImportDataWindow
                                   "_" + [Global].ConvD_AAMMGG(Now) + "_" + [Global].ConvD_OOMMSS(Now) + ".CSV"
 
                     ' The rename takes the file out of the polled folder, so the next pass does
-                    ' not import it again.
-                    Call IOFileRename(filePath, newFileName)
+                    ' not import it again; a file that cannot be moved stops the polling.
+                    If Not IOFileRename(filePath, newFileName) Then
+                        Me.Cursor = Nothing
+                        [Global].Messaggio("Impossibile spostare il file " & filePath & " in " & newFileName, "", True, False, False)
+                        Exit Sub
+                    End If
                 Next item
 
             Catch ex As Exception
