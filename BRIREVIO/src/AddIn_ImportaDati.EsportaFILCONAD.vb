@@ -33,7 +33,7 @@ Partial Public Module AddIn_ImportaDati
             DatiAnag = ClsAnag.DatiAnagSL
         End If
         '--- Ragione Sociale
-        Riga &= ConvSSFixedLength(Conv(ClsAnag.DatiAnag.RagSoc, VariantType.String, "") + " " + Conv(ClsAnag.DatiAnag.RagSoc, VariantType.String, ""), 32)
+        Riga &= ConvSSFixedLength(Conv(ClsAnag.DatiAnag.RagSoc, VariantType.String, "") + " " + Conv(ClsAnag.DatiAnag.RagSoc2, VariantType.String, ""), 32)
         '--- Indirizzo
         Riga &= ConvSSFixedLength(Conv(DatiAnag.Indi, VariantType.String, "") + " " + Conv(DatiAnag.Indi2, VariantType.String, ""), 30)
         '--- Cap

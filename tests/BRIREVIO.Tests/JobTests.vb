@@ -130,6 +130,17 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub InvoiceExport_TeamSystemMultiGivesTheCustomerNameAndItsSecondLine()
+        ' TOOLS39 "Team System MULTI": the invoice record carries the customer's name, first and second line
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_RAGSOC2) VALUES ('C0001', 'ROSSI', 'SPA')")
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_NUMERO_ES, TF_DATAFAT_ES, TF_CLIFAT) VALUES (7, 7, '2026-03-10', 'C0001')")
+        Dim F As String = System.IO.Path.GetTempFileName()
+
+        Assert.True(AddIn_ImportaDati.EsportaFatture_TeamSystemMULTI(F, "1234530", #3/1/2026#, #3/31/2026#))
+        Assert.StartsWith("123453000000" & "ROSSI SPA".PadRight(32), System.IO.File.ReadAllText(F))
+    End Sub
+
+    <Fact>
     Public Sub AdminConsole_FillingEmptyValuesDatesInvoicesAndTotalsTheirInstalments()
         ' ConsAmm "Valorizza Null": an invoice without its last-instalment date takes the invoice
         ' date, and the instalment totals per invoice are built while there are none yet
