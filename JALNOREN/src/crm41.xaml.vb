@@ -153,7 +153,7 @@ Public Class ProductionDefectsWindow
 
         'ALRINO OGGETTO NC
         Item = TxtOggettoRic.Text
-        If Item <> "" Then
+        If Trim(Item) <> "" Then
             ff &= " AND ("
             Dim Descri As String
             Dim Lng, K1 As Integer
@@ -171,6 +171,7 @@ Public Class ProductionDefectsWindow
                 End If
 
                 If Conv(Item, VariantType.String) <> "" Then
+                    If Not ff.EndsWith("(") Then ff &= " OR "
                     ff &= " (CA_RIFCLIENTE LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True)
                     ff &= " OR CA_NOTE_SOLUZ LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True)
                     ff &= " OR CA_NOTE_RIAP LIKE " & DBFunct.CSQL(Item, ConvSQL.CHAR_CV, True) & ") "
@@ -179,7 +180,6 @@ Public Class ProductionDefectsWindow
                 If K1 = 0 Then
                     Exit While
                 End If
-                ff = ff + " OR "
             End While
             ff = ff & ")"
         End If
