@@ -747,7 +747,7 @@ Public Class AnagListWindow
 		End If
 
 		Dim DRV As DataRowView
-		Dim Cod As Long
+		Dim Cod As String
 
 		Try
 			ListaSEL = UC_ListWiew.ListView1.SelectedItems
@@ -929,7 +929,7 @@ Public Class AnagListWindow
 		End If
 
 		Dim DRV As DataRowView
-		Dim Cod As Long
+		Dim Cod As String
 
 		Try
 			ListaSEL = UC_ListWiew.ListView1.SelectedItems
