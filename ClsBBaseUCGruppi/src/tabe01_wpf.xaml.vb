@@ -305,8 +305,9 @@ Partial Public Class TableEditWindow
                                     Dim DRW_new As DataRow
                                     Dim Alfa As Integer = 0
 
-                                    For Each DRW_new In DsClassChanged.Tables(Me.NTab).Rows
+                                    For Each DRW_new In DSClass.Tables(Me.NTab).Rows
                                         Alfa += 1
+                                        If DRW_new.RowState = DataRowState.Deleted Then Continue For
                                         ' A True result from DataRow_Save means the row failed.
                                         ' The failure is reported but does not stop the loop or
                                         ' make FSave return False.
