@@ -349,11 +349,11 @@ Partial Public Class TableEditWindow
                                         For Each Rec_Field In DsClassChanged.Tables(Me.NTab).Columns
                                             Dim colName As String = [Global].Conv(Rec_Field.ColumnName, VariantType.String)
                                             If colName <> "" Then
-                                                Dim value As String = DRW_new(colName)
+                                                Dim value As String = [Global].Conv(DRW_new(colName), VariantType.String)
                                                 SQLInsFields &= [Global].Conv(colName, VariantType.String) & ", "
-                                                ' Every value is quoted as text, whatever the column
-                                                ' type.
-                                                SQLInsValues &= CSQL(value, ConvSQL.CHAR_CV) & ", "
+                                                ' Every value but a null is quoted as text, whatever
+                                                ' the column type.
+                                                SQLInsValues &= If(IsDBNull(DRW_new(colName)), "NULL", CSQL(value, ConvSQL.CHAR_CV)) & ", "
                                             End If
                                         Next
                                         'tolgo l'ultima virgola
