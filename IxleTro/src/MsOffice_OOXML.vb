@@ -1052,15 +1052,15 @@ Partial Public Class MsOffice_OOXML
 
         ' If the worksheet does not contain a row with the specified row index, insert one.
         Dim row As Row
-        ' A missing row is appended after all existing rows, so rows appear in the file in the
-        ' order they are first written.
+        ' Rows must be in row order, so a missing row goes before the first existing row with a
+        ' higher index, or at the end when there is none.
         If sheetData.Elements(Of Row)().Where(Function(r) r.RowIndex.Value = rowIndex).Count() <> 0 Then
             row = sheetData.Elements(Of Row)().Where(Function(r) r.RowIndex.Value = rowIndex).First()
         Else
             row = New Row() With {
                 .RowIndex = CType(rowIndex, UInt32Value)
             }
-            sheetData.Append(row)
+            sheetData.InsertBefore(row, sheetData.Elements(Of Row)().FirstOrDefault(Function(r) r.RowIndex.Value > rowIndex))
         End If
 
         ' If there is not a cell with the specified column name, insert one.  

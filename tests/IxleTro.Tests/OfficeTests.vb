@@ -79,6 +79,20 @@ Public Class OfficeTests
     End Sub
 
     <Fact>
+    Public Sub Excel_SetCellValue_LowerRowWrittenLater_KeepsRowsInOrder()
+        Dim F As String = System.IO.Path.Combine(Dir, "ordine.xlsx")
+        Dim X As New MsOffice_OOXML(F, True)
+        Assert.True(X.Excel_SetCellValue("dieci", 10, 1))
+        Assert.True(X.Excel_SetCellValue("tre", 3, 1))
+        X.Close()
+
+        Using D = SpreadsheetDocument.Open(F, False)
+            Dim Righe = D.WorkbookPart.WorksheetParts.First.Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Row)()
+            Assert.Equal({3UI, 10UI}, Righe.Select(Function(r) r.RowIndex.Value))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConvertFile_XLSX2CSV_WritesRowsAndTrimsEmptyColumns()
         Dim F As String = System.IO.Path.Combine(Dir, "listino.xlsx")
         Dim AL As New ArrayList From {"Articolo;Prezzo", "A1;10", "A2;20"}
