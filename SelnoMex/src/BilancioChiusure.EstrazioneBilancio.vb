@@ -218,8 +218,8 @@ Partial Public Class BilancioChiusure
 
                     ' Pass 2 lists chart accounts in the range that have no MC_BILANCIO row yet,
                     ' with zero totals. Only accounts in ListaConti_DALRIVIK are processed, so their
-                    ' amounts come entirely from the per-posting adjustments, where the date and
-                    ' causale filters are applied.
+                    ' amounts come entirely from the per-posting adjustments, where the causale
+                    ' filters and the dates of the spread lines are applied.
                     strSQL = strSQL & "SELECT PC_PIANOCONTI.PC_COD AS DM_CODPC, PC_DESCR, PC_CODCEE_D, PC_CODCEE_A, 0 AS IMPDARE, 0 AS IMPAVERE "
                     strSQL = strSQL & "FROM PC_PIANOCONTI LEFT JOIN MC_BILANCIO ON PC_PIANOCONTI.PC_COD = MC_BILANCIO.BI_CODPC "
                     strSQL = strSQL & "WHERE MC_BILANCIO.BI_CODPC IS NULL "
@@ -285,7 +285,6 @@ Partial Public Class BilancioChiusure
                                 APECH_STR = APECH_STR & " WHERE DM_CODPC = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CHAR_CV)
                                 APECH_STR = APECH_STR & " AND DM_DALRIVIK_IMPO <> " & ClsB_Base.DBFunct.CSQL("", ClsB_Base.ConvSQL.CHAR_CV)
                                 APECH_STR = APECH_STR & " AND (DM_CODPC = " & ClsB_Base.DBFunct.CSQL(CodPianoDeiConti, ClsB_Base.ConvSQL.CHAR_CV) & ") "
-                                APECH_STR = APECH_STR & " AND (DM_DATACOMP Between " & strDataIN & " And " & strDataFI & ") "
                                 ' SaltaCausaleDiApertura
                                 If SALTAAPERTURA Then
                                     APECH_STR = APECH_STR & " AND DM_CAUSALE <> " & CSQL(Gea.GetGBL_CAUSCONT_APERTURA(), ClsB_Base.ConvSQL.CHAR_CV)

@@ -275,6 +275,19 @@ Public Class JobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Balance_SpreadPerYearTakesTheShareOfAPostingFromAnotherYear()
+        ' CONT14 with the spread per year: a cost of 100 booked on 01/12/2024, spread 40 to 2024 and
+        ' 60 to 2025 on centre CDC1, gives 60 in the balance of 2025
+        TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR) VALUES ('600100001', 'Affitti')")
+        TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_DATAREG, DM_DATACOMP, DM_DALRIVIK_IMPO) VALUES (1, 1, '600100001', 100, '2024-12-01', '2024-12-01', @p0)",
+                    "31/12/2024;CDC1;40" & vbCrLf & "30/06/2025;CDC1;60")
+        Dim Bil As New Global.SelnoMex.BilancioChiusure
+        Assert.Equal(0, Bil.EstrazioneBilancio("", "zzzzzzzzz", New Date(2025, 1, 1), New Date(2025, 12, 31), "", "", False, False, False, False, False, Nothing))
+
+        Assert.Equal(60.0, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '600100001'")), 2)
+    End Sub
+
     Private Sub DueIncassi()
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
