@@ -126,6 +126,7 @@ Partial Public Class Contab_StampeElenchi
                 If ValutaScad <> Gea.GetGBL_EURO() Or ImportoPagato < ImponScad + ImposScad - SC_RITACC - SC_RITENA Then
                     If ValutaScad <> Gea.GetGBL_EURO() Then
                         ImportoPagato = Gea.ConvertiValutaEuro(ImportoPagato, ValutaScad)
+                        ImportoScad = Gea.ConvertiValutaEuro(ImportoScad, ValutaScad)
                         ImponScad = Gea.ConvertiValutaEuro(ImponScad, ValutaScad)
                         ImposScad = Gea.ConvertiValutaEuro(ImposScad, ValutaScad)
                     End If

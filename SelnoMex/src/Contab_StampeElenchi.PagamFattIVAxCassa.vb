@@ -111,6 +111,7 @@ Partial Public Class Contab_StampeElenchi : Inherits DBClass
                 If Valuta <> GetGBL_EURO() Or ImpPagRata < ImpTotImpon + ImpTotImpos - ImpTotRitAcc - ImpTotRitEnasarco Then
                     If Valuta <> GetGBL_EURO() Then
                         ImpPagRata = ConvertiValutaEuro(ImpPagRata, Valuta)
+                        ImpRata = ConvertiValutaEuro(ImpRata, Valuta)
                         ImpTotImpon = ConvertiValutaEuro(ImpTotImpon, Valuta)
                         ImpTotImpos = ConvertiValutaEuro(ImpTotImpos, Valuta)
                     End If

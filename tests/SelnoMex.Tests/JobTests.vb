@@ -276,6 +276,29 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub CashVat_UnpaidForeignCurrencyInstalmentCountedInEuro()
+        ' Invoices of 01/02/2024 in USD (1 EUR = 2 USD) of 200 + 44, their instalment of 244 unpaid:
+        ' sales and purchases each count 100 + 22 in euro
+        TestDb.Exec("INSERT INTO TA_VALUTA (TA_COD, TA_DESCRI, TA_CAMBIO) VALUES ('USD', 'Dollaro', 2)")
+        TestDb.Exec("INSERT INTO FA_TFAT (TF_NUMERO, TF_TIPO, TF_CLIFAT, TF_NUMERO_ES, TF_DATAFAT_ES, TF_IMPONVAL, TF_IMPOSVAL, TF_VALUTA, TF_IVAXCASSA) VALUES (1, 'F', 'C0001', 1, '2024-02-01', 200, 44, 'USD', 1)")
+        TestDb.Exec("INSERT INTO FF_TFAT (TF_NUMERO, TF_FORN, TF_NUMERO_ES, TF_DATAFAT_ES, TF_IMPONVAL, TF_IMPOSVAL, TF_VALUTA, TF_IVAXCASSA) VALUES (1, 'F0001', 1, '2024-02-01', 200, 44, 'USD', 1)")
+        TestDb.Exec("INSERT INTO SC_SCADENZIARIO (SC_TIPO, SC_CLIFOR, SC_DATASCAD, SC_TIPODOC, SC_NUMDOC, SC_DATADOC, SC_IMPORTO, SC_VALUTA, SC_RIFFATT, SC_RIFFATTFORN, SC_IVAXCASSA) " &
+                    "VALUES ('0', 'C0001', '2024-03-31', 'F', 1, '2024-02-01', 244, 'USD', 1, 0, 1), ('1', 'F0001', '2024-03-31', 'F', 1, '2024-02-01', 244, 'USD', 0, 1, 1)")
+        Gea.GBL_GESTIONE_IVAXCASSA = True
+        Try
+            Dim St As New Global.SelnoMex.Contab_StampeElenchi
+            St.StampaRegIva_DifferenzeLIQIVA_FattAttive(False, New Date(2025, 1, 1), New Date(2025, 3, 31))
+            Assert.Equal(22.0, St.CalcoloIVASOSP_Imposta, 2)
+            Assert.Equal(100.0, St.CalcoloIVASOSP_Impon, 2)
+            St.StampaRegIva_DifferenzeLIQIVA_FattPassive(False, New Date(2025, 1, 1), New Date(2025, 3, 31))
+            Assert.Equal(22.0, St.CalcoloIVASOSP_Imposta, 2)
+            Assert.Equal(100.0, St.CalcoloIVASOSP_Impon, 2)
+        Finally
+            Gea.GBL_GESTIONE_IVAXCASSA = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Balance_SpreadPerYearTakesTheShareOfAPostingFromAnotherYear()
         ' CONT14 with the spread per year: a cost of 100 booked on 01/12/2024, spread 40 to 2024 and
         ' 60 to 2025 on centre CDC1, gives 60 in the balance of 2025
