@@ -38,6 +38,7 @@ Partial Public Class Contab_StampeElenchi
 
                 bCodiceDa = DaCod
                 bCodiceA = ACod
+                If bCodiceA = "" Then bCodiceA = "zzzzzzzzz"
 
                 ' If either bound is given, the code range is used and bClienti and bFornitori are
                 ' ignored.

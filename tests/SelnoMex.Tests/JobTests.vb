@@ -311,6 +311,19 @@ Public Class JobTests
         Assert.Equal(60.0, CDbl(TestDb.Exec("SELECT BI_IMPDARE FROM MC_BILANCIO WHERE BI_CODPC = '600100001'")), 2)
     End Sub
 
+    <Fact>
+    Public Sub Ledger_FromAStartingCodeWithNoEndPrintsTheAccountsFromIt()
+        ' CONT13P "Partitario": only the starting account filled in
+        DueIncassi()
+        System.IO.File.Delete("OFFICE.pdf")
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        St.Stampa_Partitario("500100001", "", New Date(2025, 1, 1), New Date(2025, 12, 31), False)
+
+        Dim Testo As String = System.Text.Encoding.GetEncoding(1252).GetString(New iTextSharp.text.pdf.PdfReader("OFFICE.pdf").GetPageContent(1))
+        Assert.Contains("500100001", Testo)
+        Assert.DoesNotContain("010100001", Testo)
+    End Sub
+
     Private Sub DueIncassi()
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_ATTIVITA) VALUES ('010100001', 'Cassa', 1)")
         TestDb.Exec("INSERT INTO PC_PIANOCONTI (PC_COD, PC_DESCR, PC_RICAVO) VALUES ('500100001', 'Ricavi', 1)")
