@@ -315,6 +315,10 @@ Partial Public Class DDTClienti
 
 			NumOrd = Conv(rs.FieldValue("TO_NUMERO"), VariantType.Long, "")
 
+			' An error on one order removes the rows already added for it, restores its charges
+			' and lists it in the warnings; the next order is still read.
+			Dim NumRigheDDT As Integer = DDTCliente_Righe.Count
+			Dim SpImb_Prec As Double = SpImb, SpTrasp_Prec As Double = SpTrasp, SpMontaggio_Prec As Double = SpMontaggio
 			Try
 				w_Ordine = New OrdineClienti(NumOrd, True, Nothing, Nothing, Nothing, Nothing)
 				If w_Ordine.Exist Then
@@ -448,7 +452,11 @@ Partial Public Class DDTClienti
 				End If
 
 			Catch ex As Exception
-
+				Do While DDTCliente_Righe.Count > NumRigheDDT
+					DDTCliente_Righe.Remove(DDTCliente_Righe.Count)
+				Loop
+				SpImb = SpImb_Prec : SpTrasp = SpTrasp_Prec : SpMontaggio = SpMontaggio_Prec
+				ImportazioneOrdini_Warning = ImportazioneOrdini_Warning & "Ord.n." + Conv(NumOrd, VariantType.String, "") + " : non importato - " + ex.Message + vbCrLf
 			End Try
 
 		Loop
