@@ -108,8 +108,8 @@ Partial Public Class Maga
             iArt_Divise = [Global].Conv([Global].CampoMemoRigaColonna(rigaarticolo, 1, 4, ";"), VariantType.String)
             iArt_DbClass = Me
             ' A row for this same item, compared ignoring case, reuses the loaded instance instead
-            ' of reloading it.
-            If UCase(iArt_Codice) = UCase(_Codice) Then
+            ' of reloading it, unless its price is -1, which needs the item's prices loaded.
+            If UCase(iArt_Codice) = UCase(_Codice) And iArt_Prezzo <> -1 Then
                 iArt_DbClass = Me
             Else
                 ' A price of -1 means "use the item's own selling price", printed in the currency

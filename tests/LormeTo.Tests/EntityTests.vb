@@ -394,6 +394,18 @@ Public Class EntityTests
     End Sub
 
     <Fact>
+    Public Sub ArticleLabel_OfTheOpenArticle_PriceMinusOneTakesItsSalePrice()
+        ' MAGA11 "Etichette" passes "code;-1;0;": -1 asks for the article's own sale price, here on the article already loaded
+        Dim M As New Maga
+        M.Descri = "VITE M8"
+        M.PrezzoVendita.Prezzo = 12.5
+        Assert.Equal(0, M.Salva(True, Nothing, Nothing, "VM8", False, True))
+        Dim Pdf As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "lormeto_etichetta_articolo.pdf")
+        Call New Maga("VM8").StampaEtichette("S", New Collection From {"VM8;-1;1;"}, True, Pdf, False)
+        Assert.Contains("12,50", TestoPdf(Pdf))
+    End Sub
+
+    <Fact>
     Public Sub CommissionStatement_PrintedToPdf_ShowsItsRowValues()
         ' FATT13 "Stampa" of an agent's settlement with one invoice line
         TestDb.Scalar("INSERT INTO FA_TPROVV (TF_NUMERO, TF_AGENTE) VALUES (1, 'A1')")
