@@ -263,8 +263,9 @@ Partial Public Class Scadenzario
             Catch ex As Exception
             End Try
         Catch ex As Exception
-            ' Any failure in the loop is reported here, but execution goes on to print the partial
-            ' list and, if Errori is still empty, to generate files from what was added so far.
+            ' Any failure in the loop is reported here and added to Errori, so the partial list is
+            ' still printed but no files are generated from a partial batch.
+            Errori.Add(ex.Message)
             Dim E As New Errore
             E.ManagedInternalError("", "StampaEffetti", ErrInt.Generic, "Fallita Stampa effetti e generazione file CBI, consultare il file di log per maggior informazioni")
         End Try
