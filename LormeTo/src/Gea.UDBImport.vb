@@ -146,10 +146,11 @@ Partial Public Module Gea
                                         Case TipoComandiSQL.SqlDeveloper
                                             TIPO_CAMPO = "INTEGER"
                                             ' Any Integer column whose name contains CONTATORE, in
-                                            ' any case, becomes the engine's counter-style type.
+                                            ' any case, stays a plain integer, as on MySQL, so the
+                                            ' explicit values the program writes into it are taken.
                                             ' The test is on a substring, so any name containing
                                             ' that word is affected.
-                                            If InStr(UCase(NOME_CAMPO), "CONTATORE") > 0 Then TIPO_CAMPO = "TIMESTAMP"
+                                            If InStr(UCase(NOME_CAMPO), "CONTATORE") > 0 Then TIPO_CAMPO = "INT"
                                         Case TipoComandiSQL.MySQL
                                             TIPO_CAMPO = "INT(11)"
                                             ' On MySQL an Integer counter column becomes an
