@@ -176,11 +176,8 @@ Public Class ImportDataWindow
                     ' The third argument is False here, while the manual import passes True.
                     mm.ImportaDaCSV(filePath, LabelCounterMovMag, False)
 
-                    newFileName = filePath
-
-                    ' String.Replace is case-sensitive, so the path is moved under Backup only
-                    ' when it starts with the folder text exactly as typed.
-                    newFileName = newFileName.Replace(params, FileOutDir)
+                    ' The file name is put under Backup whatever form the listed path takes.
+                    newFileName = FileOutDir + "\" + IOFileProperty_Name(filePath)
                     ' Drops the last four characters (".csv") and appends date and time, so
                     ' "Backup\Prod.csv" becomes "Backup\Prod_" + date + "_" + time + ".CSV"; the
                     ' same name processed again in another second gets a different target.
