@@ -140,6 +140,12 @@ Public Class DocumentLineEntryWindow
 
             If Art <> "" Then
                 Dim mRiga As Documenti_Riga = SetProdotto(Art, Qta)
+                ' An empty Art means the item could not be read or priced; nothing is saved.
+                If mRiga.Art = "" Then
+                    Messaggio("Articolo " & Art & " non elaborato" & vbCrLf & "Documento non salvato", "", True, False, False)
+                    Me.Cursor = Nothing
+                    Exit Sub
+                End If
                 mRiga.Lotto = Lotto
                 Select Case TipoDoc
                     Case GEA_TipoDocumento.DDTClienti
@@ -260,7 +266,8 @@ Public Class DocumentLineEntryWindow
     End Function
 
     ''' <summary>
-    ''' If SetProdotto2 throws, the caller gets a new Documenti_Riga without SetDefault applied.
+    ''' If SetProdotto2 throws, the caller gets a new Documenti_Riga without SetDefault applied
+    ''' and with an empty Art.
     ''' </summary>
     Private Function SetProdotto(Codice As String, Qta As Double) As Documenti_Riga
         Dim Riga As New Documenti_Riga
@@ -273,8 +280,8 @@ Public Class DocumentLineEntryWindow
 
     Private Function SetProdotto2(Codice As String, Qta As Double, TipoListino As GEA_TipoListino, CliFor As String, Valuta As String) As Documenti_Riga
         Dim Riga As New Documenti_Riga
-        ' Defaults are set before any field is filled. An exception part-way through returns a
-        ' partly filled line.
+        ' Defaults are set before any field is filled. An exception part-way through is passed on,
+        ' so that no partly filled line is returned.
         Riga.SetDefault()
 
         Try
@@ -328,6 +335,7 @@ Public Class DocumentLineEntryWindow
             Riga.Pre = Listino.Pre
 
         Catch ex As Exception
+            Throw
         End Try
 
         Return Riga
