@@ -298,7 +298,9 @@ Public Module Zip
 							End If
 						End While
 					Catch ex As Exception
-						Dim aaa As String = ""
+						objFileStream.Close()
+						File.Delete(strDirectory & "\" & strFileName)
+						Return 1
 					End Try
 
 					objFileStream.Close()

@@ -66,6 +66,21 @@ Public Class ZipTests
     End Sub
 
     <Fact>
+    Public Sub Unzip_EntryFailingItsCrc_ReturnsAnErrorAndLeavesNoFile()
+        Dim f = Path.Combine(Cartella, "doc.txt")
+        File.WriteAllText(f, "alpha alpha alpha")
+        Dim z = Path.Combine(Cartella, "rotto.zip")
+        Assert.Equal(0, DorroVo.Zip.ZipFile(z, f, 0))
+        ' One byte of the stored data changed: the entry no longer matches its CRC
+        Dim b = File.ReadAllBytes(z)
+        b(Text.Encoding.ASCII.GetString(b).IndexOf("alpha")) = AscW("A"c)
+        File.WriteAllBytes(z, b)
+
+        Assert.Equal(1, DorroVo.Zip.Unzip(z, Path.Combine(Cartella, "dst")))
+        Assert.False(File.Exists(Path.Combine(Cartella, "dst", "doc.txt")))
+    End Sub
+
+    <Fact>
     Public Sub Unzip_MissingFile_Returns932()
         Assert.Equal(932, DorroVo.Zip.Unzip(Path.Combine(Cartella, "nessuno.zip"), Cartella))
     End Sub
