@@ -263,8 +263,9 @@ Public Class InventoryWindow
         Dim wQtaDiff As Single = [Global].Conv(wQtaInv, VariantType.Single, "") - [Global].Conv(wGiacenza(0).Qta, VariantType.Single, "")
         Dim wQtaDiff_TC As String = Gea.GEAQTA_Sottrae([Global].Conv(wQtaInv_TC, VariantType.String, ""), [Global].Conv(wGiacenza(0).Qta_TC, VariantType.String, ""))
 
-        ' A count that matches the stock adds nothing, so only real differences are posted.
-        If wQtaDiff = 0 Then Exit Sub
+        ' A count that matches the stock adds nothing, so only real differences are posted. With
+        ' the same total, a count split otherwise by size/colour still leaves a positive cell.
+        If wQtaDiff = 0 And Gea.GEAQTA_GetQtaFromTC(Gea.GEAQTA_Operazione("SOLOPOSITIVI", wQtaDiff_TC, "")) = 0 Then Exit Sub
 
         Dim nuovariga As DataRow
         ' Every selection adds a new row; selecting the same article and variant twice gives two
@@ -397,7 +398,7 @@ Public Class InventoryWindow
                     Dim wQtaCar As New GEA_Quantita
                     Dim wQtaScar As New GEA_Quantita
 
-                    ' A positive difference becomes a load, and zero or negative becomes an unload
+                    ' A positive difference becomes a load, and a negative one becomes an unload
                     ' with the sign flipped. The TC string is multiplied by -1 as well, e.g. -2
                     ' becomes an unload of 2.
                     If [Global].Conv(Row("QTA_DIFFINV"), VariantType.Single, "") > 0 Then
@@ -405,6 +406,13 @@ Public Class InventoryWindow
                         wQtaCar.Qta_TC = [Global].Conv(Row("QTA_DIFFINV_TC"), VariantType.String, "")
                         wQtaScar.Qta = 0
                         wQtaScar.Qta_TC = ""
+                    ElseIf [Global].Conv(Row("QTA_DIFFINV"), VariantType.Single, "") = 0 Then
+                        ' Same total, other split by size/colour: the cells found over stock are
+                        ' loaded and those found short are unloaded.
+                        wQtaCar.Qta_TC = Gea.GEAQTA_Operazione("SOLOPOSITIVI", [Global].Conv(Row("QTA_DIFFINV_TC"), VariantType.String, ""), "")
+                        wQtaCar.Qta = Gea.GEAQTA_GetQtaFromTC(wQtaCar.Qta_TC)
+                        wQtaScar.Qta_TC = Gea.GEAQTA_Operazione("SOLOPOSITIVI", Gea.GEAQTA_Moltiplica([Global].Conv(Row("QTA_DIFFINV_TC"), VariantType.String, ""), -1), "")
+                        wQtaScar.Qta = Gea.GEAQTA_GetQtaFromTC(wQtaScar.Qta_TC)
                     Else
                         wQtaCar.Qta = 0
                         wQtaCar.Qta_TC = ""
