@@ -475,6 +475,7 @@ Class ProductReorderWindow
                                                      VAR, CodMa)(0)
 
                         QtaTCMin = Gea.GEAQTA_Sottrae(MA.GIACMIN.Qta_TC, QtaTCMin)
+                        Mancanti.Qta_TC = QtaTCMin
 
                     End If
 
