@@ -352,7 +352,7 @@ Partial Public Class StockMovementsWindow
 
         If Me.ComboBoxTipoEstr.SelectedItem = Traduci("Valore (Costo)") Then
             ' This mode takes its filters as separate arguments, and SELEZ is not used here.
-            ALRINO.MovMagValoreCosto_Estrai_Wpf("", UC_ListWiew, ClsB_Base.Form.GetComboBox_Value(ComboCausale, True), DateTimeDaDataDoc.DateValue, DateTimeADataDoc.DateValue, LinkTableMagaz.TxtCod.Text, LinkTableMagazProvDest.TxtCod.Text)
+            ALRINO.MovMagValoreCosto_Estrai_Wpf("", UC_ListWiew, ClsB_Base.Form.GetComboBox_Value(ComboCausale, True), If(CheckIgnoraFiltroDate.IsChecked = True, #1/1/1900#, DateTimeDaDataDoc.DateValue), If(CheckIgnoraFiltroDate.IsChecked = True, #12/31/2100#, DateTimeADataDoc.DateValue), LinkTableMagaz.TxtCod.Text, LinkTableMagazProvDest.TxtCod.Text)
             UC_ListWiew.SetGrigliaAttiva()
 
         Else
@@ -361,7 +361,7 @@ Partial Public Class StockMovementsWindow
                 If LinkTableArticolo.TxtCod.Text = "" Then
                     Messaggio("Articolo obbligatorio")
                 Else
-                    ALRINO.MovMagArticoloConGiacenza_Estrai_Wpf("", UC_ListWiew, Me.ComboBoxTipoEstr.SelectedItem, DateTimeDaDataDoc.DateValue, DateTimeADataDoc.DateValue, LinkTableMagaz.TxtCod.Text, LinkTableArticolo.TxtCod.Text, ClsB_Base.Form.GetComboBox_Value(ComboVariante, True))
+                    ALRINO.MovMagArticoloConGiacenza_Estrai_Wpf("", UC_ListWiew, Me.ComboBoxTipoEstr.SelectedItem, If(CheckIgnoraFiltroDate.IsChecked = True, #1/1/1900#, DateTimeDaDataDoc.DateValue), If(CheckIgnoraFiltroDate.IsChecked = True, #12/31/2100#, DateTimeADataDoc.DateValue), LinkTableMagaz.TxtCod.Text, LinkTableArticolo.TxtCod.Text, ClsB_Base.Form.GetComboBox_Value(ComboVariante, True))
                     ValorizzaCarScar()
                     UC_ListWiew.SetGrigliaAttiva()
                 End If
