@@ -101,7 +101,7 @@ Partial Public Class PaymentScheduleWindow
     Private Sub BtnSelez_Click(sender As Object, e As RoutedEventArgs) Handles BtnSelez_Up.Click
 
         Dim DataPag As Date = [Global].Conv(Me.DT_DataDoc.DateValue, VariantType.Date, "")
-        Dim ImpPags As Single = [Global].Arrotonda([Global].Conv(Me.TextImporto.Text, VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
+        Dim ImpPags As Double = [Global].Arrotonda([Global].Conv(Me.TextImporto.Text, VariantType.Double, ""), Gea.GBL_ARROTONDAMENTO_EURO, False)
 
         ' The check runs after rounding, so an amount that rounds to zero is refused too.
         If ImpPags = 0 Then
