@@ -93,11 +93,17 @@ Public Module Zip
 		Next
 
 		'Comprime ricorsivamente le directory presente in quella da zippare
-		For Each strDirectory As String In astrDirs
+		Try
+			For Each strDirectory As String In astrDirs
 
-			strmZipOutputStream = ZipDirectory_Recursive(strmZipOutputStream, strDirectory, strDiskPartenza)
+				strmZipOutputStream = ZipDirectory_Recursive(strmZipOutputStream, strDirectory, strDiskPartenza)
 
-		Next
+			Next
+		Catch ex As Exception
+			strmZipOutputStream.Close()
+			File.Delete(FileName)
+			Return ErrInt.ZipFile_NotCreate
+		End Try
 
 		strmZipOutputStream.Finish()
 		strmZipOutputStream.Close()
@@ -166,6 +172,7 @@ Public Module Zip
 
 		Catch ex As Exception
 
+			Throw
 
 		End Try
 

@@ -81,6 +81,20 @@ Public Class ZipTests
     End Sub
 
     <Fact>
+    Public Sub ZipDirectory_LockedFileInASubfolder_ReturnsNotCreate()
+        Dim src = Path.Combine(Cartella, "src")
+        Directory.CreateDirectory(Path.Combine(src, "sub"))
+        File.WriteAllText(Path.Combine(src, "a.txt"), "alpha")
+        File.WriteAllText(Path.Combine(src, "sub", "b.txt"), "beta")
+        Dim z = Path.Combine(Cartella, "dir.zip")
+
+        Using Bloccato As New FileStream(Path.Combine(src, "sub", "b.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Assert.Equal(CInt(ErrInt.ZipFile_NotCreate), DorroVo.Zip.ZipDirectory(z, src))
+        End Using
+        Assert.False(File.Exists(z))
+    End Sub
+
+    <Fact>
     Public Sub Unzip_MissingFile_Returns932()
         Assert.Equal(932, DorroVo.Zip.Unzip(Path.Combine(Cartella, "nessuno.zip"), Cartella))
     End Sub
