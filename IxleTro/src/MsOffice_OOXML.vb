@@ -1167,10 +1167,9 @@ Partial Public Class MsOffice_OOXML
                         Dim OldString As String = item.OldString
                         Dim Newstring As String = item.NewString
                         ' Replacement works on the raw XML of the main part, so a placeholder
-                        ' split across runs or formatting is not found. NewString goes into the
-                        ' XML unescaped, so it has to be valid XML text, without a bare "<" or
-                        ' "&".
-                        docText = docText.Replace(OldString, Newstring)
+                        ' split across runs or formatting is not found. NewString is escaped as
+                        ' XML text, so a "<" or "&" in it is written as such.
+                        docText = docText.Replace(OldString, System.Security.SecurityElement.Escape(Newstring))
                     Catch ex As Exception
                     End Try
                 Next

@@ -55,6 +55,24 @@ Public Class OfficeTests
     End Sub
 
     <Fact>
+    Public Sub Docx_ReplacementWithAmpersand_KeepsDocumentReadable()
+        Dim F As String = System.IO.Path.Combine(Dir, "ditta.docx")
+        Using D = WordprocessingDocument.Create(F, DocumentFormat.OpenXml.WordprocessingDocumentType.Document)
+            D.AddMainDocumentPart().Document = New W.Document(New W.Body(New W.Paragraph(New W.Run(New W.Text("Spett. [NOME]")))))
+        End Using
+        Dim Coll As New Collection
+        Coll.Add(New OFFICE_WORD_ReplaceText With {.OldString = "[NOME]", .NewString = "Rossi & Figli <srl>"})
+
+        Dim X As New MsOffice_OOXML(F, True)
+        Assert.Equal(0L, X.Word_ReplaceTextAndSave(Coll))
+        X.Close()
+
+        Using D = WordprocessingDocument.Open(F, False)
+            Assert.Equal("Spett. Rossi & Figli <srl>", D.MainDocumentPart.Document.Body.InnerText)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Word_ReplaceTextAndSave_WithoutDocument_Returns102()
         Assert.Equal(102L, New MsOffice_OOXML().Word_ReplaceTextAndSave(New Collection))
     End Sub
