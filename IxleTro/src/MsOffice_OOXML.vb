@@ -406,11 +406,12 @@ Partial Public Class MsOffice_OOXML
                     W_NewCell.CellValue = New CellValue(ValCella)
                 Case VariantType.Date
                     W_NewCell = E_InsertCellInWorksheet(W_CellAddress, Row, wsPart)
-                    ' Dates are stored as OLE Automation serial day numbers, which Date.FromOADate
-                    ' reverses on reading.
-                    Dim W_GetDate As String = CDate(ClsB_Base.Global.Conv(ValCella, TypeCol, "")).ToOADate().ToString()
+                    ' Dates are stored as OLE Automation serial day numbers with a dot, in a
+                    ' cell without a type: the date format 14 makes E_IsDateCell read it back
+                    ' through Date.FromOADate.
+                    Dim W_GetDate As String = CDate(ClsB_Base.Global.Conv(ValCella, TypeCol, "")).ToOADate().ToString(System.Globalization.CultureInfo.InvariantCulture)
                     W_NewCell.CellValue = New CellValue(W_GetDate)
-                    W_NewCell.DataType = CellValues.Date
+                    W_NewCell.DataType = Nothing
                 Case Else
                     W_SharedIndexString = E_InsertSharedStringItem(Convert.ToString(ValCella), shareStringPart)
                     W_NewCell = E_InsertCellInWorksheet(W_CellAddress, Row, wsPart)

@@ -97,6 +97,26 @@ Public Class OfficeTests
     End Sub
 
     <Fact>
+    Public Sub Excel_SetCellValue_Date_StoredAsSerialNumber()
+        Dim F As String = System.IO.Path.Combine(Dir, "data.xlsx")
+        Dim Cultura = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("it-IT")
+        Try
+            Dim X As New MsOffice_OOXML(F, True)
+            Assert.True(X.Excel_SetCellValue("2024-03-15 12:00", 1, 1, "", VariantType.Date))
+            X.Close()
+        Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
+
+        Using D = SpreadsheetDocument.Open(F, False)
+            Dim Cella = D.WorkbookPart.WorksheetParts.First.Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Cell)().First
+            Assert.Null(Cella.DataType)
+            Assert.Equal("45366.5", Cella.CellValue.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Excel_SetCellValue_LowerRowWrittenLater_KeepsRowsInOrder()
         Dim F As String = System.IO.Path.Combine(Dir, "ordine.xlsx")
         Dim X As New MsOffice_OOXML(F, True)
