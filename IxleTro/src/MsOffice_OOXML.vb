@@ -768,18 +768,19 @@ Partial Public Class MsOffice_OOXML
             Catch ex As Exception
             End Try
 
-            ' The forced type is written onto the cell itself, so it stays on that cell in the
-            ' open document.
-            If CVForce <> CellValues.Boolean Then theCell.DataType = CVForce
+            ' The type to read by is kept apart from the cell, so a read leaves the stored type
+            ' of a workbook open for editing as it was.
+            Dim W_DataType As EnumValue(Of CellValues) = theCell.DataType
+            If CVForce <> CellValues.Boolean Then W_DataType = CVForce
 
-            ' E_IsDateCell returns True only for cells with no DataType, so a forced type is never
+            ' E_IsDateCell looks only at cells with no DataType, and a forced type is never
             ' replaced here.
-            If E_IsDateCell(theCell) = True Then theCell.DataType = CellValues.Date
+            If W_DataType Is Nothing AndAlso E_IsDateCell(theCell) = True Then W_DataType = CellValues.Date
 
             ' Cells with no DataType are returned as stored, with dots turned into commas, which
             ' reverses the swap in Excel_SetCellValue: "3.5" reads as "3,5".
-            If theCell.DataType IsNot Nothing Then
-                Select Case theCell.DataType.Value
+            If W_DataType IsNot Nothing Then
+                Select Case W_DataType.Value
                     ' Stringa
                     Case CellValues.SharedString
                         Dim stringTable As Object = OBJWORKBOOK.GetPartsOfType(Of SharedStringTablePart)().FirstOrDefault()

@@ -117,6 +117,23 @@ Public Class OfficeTests
     End Sub
 
     <Fact>
+    Public Sub Excel_GetCellValue_ForcedTypeInEditableWorkbook_LeavesCellType()
+        Dim F As String = System.IO.Path.Combine(Dir, "lettura.xlsx")
+        Dim X As New MsOffice_OOXML(F, True)
+        Assert.True(X.Excel_SetCellValue("Totale", 1, 1, "", VariantType.String))
+        Assert.True(X.Excel_SetCellValue("0", 1, 2, "", VariantType.Double))
+        X.Close()
+
+        X = New MsOffice_OOXML(F, True)
+        X.Excel_GetCellValue(1, 2, "", VariantType.String)
+        X.Close()
+
+        X = New MsOffice_OOXML(F, False)
+        Assert.Equal("0", X.Excel_GetCellValue(1, 2))
+        X.Close()
+    End Sub
+
+    <Fact>
     Public Sub Excel_SetCellValue_LowerRowWrittenLater_KeepsRowsInOrder()
         Dim F As String = System.IO.Path.Combine(Dir, "ordine.xlsx")
         Dim X As New MsOffice_OOXML(F, True)
