@@ -35,6 +35,8 @@ Public Module MsOffice_OOXML_Module
           End Try
 
           If S <> "" And S <> "01/01/1900" Then LinHasData = True
+          ' A value holding the separator is quoted, with its own quotes doubled.
+          If S.Contains(";") Then S = """" & S.Replace("""", """""") & """"
           Lin += S & ";"
 
         Next

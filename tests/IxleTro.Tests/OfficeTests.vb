@@ -160,6 +160,19 @@ Public Class OfficeTests
     End Sub
 
     <Fact>
+    Public Sub ConvertFile_XLSX2CSV_QuotesValueHoldingSeparator()
+        Dim F As String = System.IO.Path.Combine(Dir, "clienti.xlsx")
+        Dim X As New MsOffice_OOXML(F, True)
+        Assert.True(X.Excel_SetCellValue("Rossi; Bianchi", 1, 1))
+        Assert.True(X.Excel_SetCellValue("Milano", 1, 2))
+        X.Close()
+
+        Assert.Equal(0, MsOffice_OOXML_Module.ConvertFile_XLSX2CSV(F))
+        Dim Lines = System.IO.File.ReadAllLines(System.IO.Path.ChangeExtension(F, ".CSV"))
+        Assert.Equal("""Rossi; Bianchi"";Milano;", Lines(0))
+    End Sub
+
+    <Fact>
     Public Sub MSOffice_WordReplaceText_SavesReplacedCopy()
         Dim F As String = System.IO.Path.Combine(Dir, "modello.doc")
         System.IO.File.WriteAllText(F, "Gentile [NOME], ordine [NUM]")
