@@ -809,9 +809,10 @@ Partial Public Class MsOffice_OOXML
                         End If
                         ' Data
                     Case CellValues.Date
-                        ' Shown in the current culture's short date form. A non-numeric value
-                        ' throws to the caller.
-                        value = Date.FromOADate(Double.Parse(value)).ToShortDateString
+                        ' The serial number has a dot, as stored in the file, and is shown in the
+                        ' current culture's short date form. A non-numeric value throws to the
+                        ' caller.
+                        value = Date.FromOADate(Double.Parse(value, System.Globalization.CultureInfo.InvariantCulture)).ToShortDateString
                 End Select
             Else
                 ' non imposto il formato della cella: valore interpretato in automatico

@@ -105,6 +105,9 @@ Public Class OfficeTests
             Dim X As New MsOffice_OOXML(F, True)
             Assert.True(X.Excel_SetCellValue("2024-03-15 12:00", 1, 1, "", VariantType.Date))
             X.Close()
+            X = New MsOffice_OOXML(F, False)
+            Assert.Equal(New Date(2024, 3, 15).ToShortDateString, X.Excel_GetCellValue(1, 1))
+            X.Close()
         Finally
             System.Threading.Thread.CurrentThread.CurrentCulture = Cultura
         End Try
