@@ -26,9 +26,8 @@ Partial Public Class Contab_StampeElenchi
 
         'se ProgrPag = -1 allora cerca nella tabella TA_PRCONT il prg pagina del libro giornale
         If ProgrPag = -1 Then
-            ' Counters are read under the year of DaDataComp but saved under the year of the last
-            ' printed row. For a range from December into January, they are read from the old year
-            ' and saved to the new one.
+            ' Counters are read and saved under the year of DaDataComp, the year of the page
+            ' headings, so a range from December into January is counted in full in the old year.
             ProgrPag = Conv(LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GP", Year(DaDataComp), ""), VariantType.String, "")
         End If
         StaLib_ProgrPag = ProgrPag
@@ -231,10 +230,10 @@ Partial Public Class Contab_StampeElenchi
                 ProgrAvere = Arrotonda(ProgrAvere, GBL_ARROTONDAMENTO_EURO, False)
                 ' "GG" is stored under year 0, so it keeps a single value across all years.
                 LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GG", 0, Conv(DataUltimoPrinc, VariantType.String, ""))
-                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GP", Year(DataUltimoPrinc), Conv(StaLib_ProgrPag, VariantType.String, ""))
-                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", Year(DataUltimoPrinc), Conv(ProgrRiga, VariantType.String, ""))
-                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GD", Year(DataUltimoPrinc), Conv(ProgrDare, VariantType.String, ""))
-                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GA", Year(DataUltimoPrinc), Conv(ProgrAvere, VariantType.String, ""))
+                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GP", Year(DaDataComp), Conv(StaLib_ProgrPag, VariantType.String, ""))
+                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", Year(DaDataComp), Conv(ProgrRiga, VariantType.String, ""))
+                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GD", Year(DaDataComp), Conv(ProgrDare, VariantType.String, ""))
+                LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GA", Year(DaDataComp), Conv(ProgrAvere, VariantType.String, ""))
 
                 ' Marks every header dated in the range, including those whose rows were all zero
                 ' and were not printed.

@@ -145,6 +145,21 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Journal_PrintFromDecemberIntoJanuaryKeepsItsProgressivesInTheStartYear()
+        ' CONT31: an entry of 10/12/2024 and one of 10/01/2025 printed together, from 01/12/2024
+        For N As Integer = 1 To 2
+            Dim Data As Date = If(N = 1, New Date(2024, 12, 10), New Date(2025, 1, 10))
+            TestDb.Exec("INSERT INTO MC_TMOV (TM_NUMERO, TM_DATAREG, TM_DATACOMP) VALUES (@p0, @p1, @p1)", N, Data)
+            TestDb.Exec("INSERT INTO MC_DMOV (DM_NUMERO, DM_PROGR, DM_CODPC, DM_IMPDARE, DM_DATAREG, DM_DATACOMP) VALUES (@p0, 1, '010100001', 100, @p1, @p1)", N, Data)
+        Next
+        Dim St As New Global.SelnoMex.Contab_StampeElenchi
+        Assert.Equal(0, St.Stampa_LibroGiornale(New Date(2024, 12, 1), New Date(2025, 1, 31), 0, 0, 0, 0, 90, False, True))
+
+        Assert.Equal("2", Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", 2024))
+        Assert.Equal("", Gea.LeggiScriviTabellaProgressivi_NoSomma("TA_PRCONT", "GR", 2025))
+    End Sub
+
+    <Fact>
     Public Sub Closing_EntriesRefusedWithoutLicence()
         ' CONT51 "Chiusura": the year's balance, then the closing and opening entries, which the
         ' journal refuses to save without a licence valid at their date
