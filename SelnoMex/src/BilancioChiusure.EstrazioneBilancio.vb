@@ -14,7 +14,8 @@ Partial Public Class BilancioChiusure
 
     ''' <summary>
     ''' Rebuilds MC_BILANCIO from MC_DMOV and then generates the CEE statement. It returns 0 when
-    ''' the run completes and 213 when an unexpected error reaches the outer Catch.
+    ''' the run completes and 213 when an unexpected error, one in the CEE statement included,
+    ''' reaches the outer Catch.
     ''' Chiusura_REGSALTATE counts accounts that could not be calculated or written, and it can be
     ''' above 0 even when the return value is 0.
     ''' </summary>
@@ -679,7 +680,7 @@ Partial Public Class BilancioChiusure
                     ClsB_Base.Global.Messaggio(Msg, "")
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
 

@@ -290,7 +290,7 @@ Partial Public Class BilancioChiusure
                           "Estrazione Bilancio CEE", _
                           ErrInt.DbInsertFailed, _
                           "Estrazione Bilancio CEE fallita.")
-            Return
+            Throw
         End Try
 
     End Sub
