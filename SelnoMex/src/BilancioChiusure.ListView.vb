@@ -275,10 +275,11 @@ Partial Public Class BilancioChiusure
 
 
         Catch ex As Exception
-
+            Dim LogErrore As Log = New Log("Fallito caricamento ListView Bilancio. " & ex.Message, Log.LogType.LTError, "", New Date(599266080000000000L), "")
+            Exit Sub
         End Try
-        ' Logged after normal completion and after caught exceptions, but not after the early Exit
-        ' Sub.
+        ' Logged after normal completion only: a caught exception logs the error above instead,
+        ' and the early Exit Sub logs nothing.
         Dim LogEstrazione As Log = New Log("Caricata ListView Bilancio.", Log.LogType.LTInfo, "", New Date(599266080000000000L), "")
 
     End Sub
