@@ -87,6 +87,7 @@ Public Class DBReader
                         End If
                     Else
                         _TableName = QueryString
+                        _QueryString = ""
                     End If
                     If Not _CN Is Nothing Then
                         NewQS()
@@ -118,6 +119,7 @@ Public Class DBReader
         End Get
         Set(ByVal Value As String)
             _TableName = Value
+            _QueryString = ""
             NewQS()
         End Set
     End Property
@@ -187,6 +189,8 @@ Public Class DBReader
                 ' -1 means not yet counted, so GetMaxRows runs its count again for the new
                 ' query.
                 Rows = -1
+                ' The reader of the previous query is closed, so the connection can run the new one.
+                If Not dr Is Nothing Then dr.Close()
                 Dim mCMD As Object
                 If _CMD Is Nothing Then
                     mCMD = ApriCommand(_QueryString, _CN, Nothing)

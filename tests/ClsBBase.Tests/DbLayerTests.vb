@@ -194,6 +194,23 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub DBReader_ReadsTheTableNameSetAfterAQuery()
+        Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('N1', 'uno')"))
+        DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_NOTE")
+        DBFunct.ExecuteSQL("CREATE TABLE T_NOTE (NT_TESTO VARCHAR(20))")
+        Try
+            Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_NOTE VALUES ('nota')"))
+            Dim R As New DBReader(, , "SELECT * FROM T_ARTICOLI")
+            R.TableName = "T_NOTE"
+            Assert.True(R.Read)
+            Assert.Equal("nota", R.GetFieldValue("NT_TESTO"))
+            R.Close()
+        Finally
+            DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_NOTE")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Elimina_ReportsADeleteTheDatabaseRefuses()
         Assert.Equal(0, New ArticoloProva().Salva("U1"))
         DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
