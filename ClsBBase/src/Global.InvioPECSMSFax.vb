@@ -123,7 +123,7 @@ Partial Public Module [Global]
                     Dim Allegati(2) As String
                     Allegati(1) = APPLICATION_FAX_CERTIFICATO_SICUREZZA
                     Allegati(2) = AttachFile
-                    InvioEMail(COMPANY_EMAIL, "faxgratis@faxator.com", Conv(FaxNumber), "", Allegati)
+                    If InvioEMail(COMPANY_EMAIL, "faxgratis@faxator.com", Conv(FaxNumber), "", Allegati) <> ErrInt.NoErr Then Return False
                 Case "ALTRI"
                     Dim RecInfo(8) As String
                     RecInfo(0) = "[INFO]"

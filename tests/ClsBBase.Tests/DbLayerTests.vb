@@ -398,6 +398,37 @@ Public Class GlobalTests
     End Function
 
     <Fact>
+    Public Sub InvioFax_ByMail_ReportsAMailThatIsNotSent()
+        Dim Cartella As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "clsbbase_fax")
+        Directory.CreateDirectory(Cartella)
+        Dim Pdf As String = System.IO.Path.Combine(Cartella, "ordine.pdf")
+        File.WriteAllText(Pdf, "%PDF-1.4")
+        ' A local port no server listens on: the mail cannot be sent
+        Dim L As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        L.Start()
+        Dim Porta As Integer = CType(L.LocalEndpoint, System.Net.IPEndPoint).Port
+        L.Stop()
+        Try
+            APPLICATION_ISWEBSERVICE = True
+            APPLICATION_FAX_FOLDER = Cartella
+            APPLICATION_FAX_PRODUCT = "FAXATOR"
+            APPLICATION_FAX_CERTIFICATO_SICUREZZA = Pdf
+            COMPANY_EMAIL = "ufficio@prova.example"
+            COMPANY_SMTP = "127.0.0.1"
+            COMPANY_SMTPPORT = Porta
+            Assert.False(InvioFax("02 123-456", "Rossi Srl", "Ordine 7", "Vedi allegato", "", Pdf))
+        Finally
+            APPLICATION_ISWEBSERVICE = False
+            APPLICATION_FAX_FOLDER = ""
+            APPLICATION_FAX_PRODUCT = ""
+            APPLICATION_FAX_CERTIFICATO_SICUREZZA = ""
+            COMPANY_EMAIL = ""
+            COMPANY_SMTP = ""
+            COMPANY_SMTPPORT = 25
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReadMail_UsesThePOP3PortOfTheSettings()
         Dim L As System.Net.Sockets.TcpListener = ServerPOP3()
         Try
