@@ -431,7 +431,8 @@ Partial Public Module [Global]
             sXmlSend = sXmlSend.Replace("VATNUMBER", PIVA)
             sXmlSend = sXmlSend.Replace("MEMBERSTATECODE", "")
             sXmlSend = sXmlSend.Replace("NUMBER", "")
-            Dim sXmlReceive As String = WB.UploadString("http://ec.europa.eu/taxation_customs/vies/services/checkVatTestService.wsdl", sXmlSend)
+            WB.Headers(HttpRequestHeader.ContentType) = "text/xml; charset=utf-8"
+            Dim sXmlReceive As String = WB.UploadString("https://ec.europa.eu/taxation_customs/vies/services/checkVatService", sXmlSend)
             If InStr(LCase(sXmlReceive), "<ns2:valid>true</ns2:valid>") > 0 Then
                 Try
                     Dim ip1 As Integer = InStr(LCase(sXmlReceive), "<ns2:name>")
