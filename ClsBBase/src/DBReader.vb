@@ -146,6 +146,8 @@ Public Class DBReader
                     _QueryString = _TableName
                 End If
             End If
+            ' Kept for the next load, which parses the table name back from it.
+            _QueryString_NoOrderBy = _QueryString
         Else
             Dim PosFrom As Integer = 0
             Dim PosWhere As Integer = 0

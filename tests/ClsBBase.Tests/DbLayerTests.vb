@@ -174,6 +174,17 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub DBMaster_OnATableName_RefreshesItsRows()
+        Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A1', 'uno')"))
+        Dim M As New DBMaster(Nothing, Nothing, "T_ARTICOLI")
+        Assert.True(M.Read)
+        Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A2', 'due')"))
+        M.Refresh()
+        Assert.Equal(2, M.MaxRows)
+        M.Close()
+    End Sub
+
+    <Fact>
     Public Sub DBMaster_ReadsAndUpdatesTheRowsOfAQuery()
         Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('A1', 'uno'), ('A2', 'due')"))
         Dim M As New DBMaster(Nothing, Nothing, "SELECT * FROM T_ARTICOLI ORDER BY AR_COD")
