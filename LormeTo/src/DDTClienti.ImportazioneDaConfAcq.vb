@@ -361,6 +361,9 @@ Partial Public Class DDTClienti
                         End If
 
                     Catch ex As Exception
+                        StrRes = InfoBolla & " : " & ex.Message
+                        Dim g4 As New Log(StrRes, Log.LogType.GeneraleGea, FileLogDDT)
+                        ErrWrite = True
                     End Try
                     'creo lo spazio per la riga successiva
                     NumeroRpc = 0
@@ -383,9 +386,9 @@ Partial Public Class DDTClienti
             End If
 
             If SetTransaction Then
-                ' Notes whose save or row insert failed by return code are still committed along
-                ' with the rest. Only an exception reaching the outer handler rolls everything
-                ' back.
+                ' Notes whose save or row insert failed, by return code or by exception, are logged
+                ' and still committed along with the rest. Only an exception reaching the outer
+                ' handler rolls everything back.
                 ConnDip.Commit()
             End If
             ' APRE IL FILE DI LOG SE C'è QUALCOSA DI NON INSERITO
