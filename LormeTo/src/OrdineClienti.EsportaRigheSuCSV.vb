@@ -79,12 +79,13 @@ Partial Public Class OrdineClienti
         ' Every row, the header included, ends with ";", so each line has a trailing empty field.
         CSVLista.Add(Riga)
         Dim R As OrdiniCliente_Riga
+        Dim RigheNonEsportate As Long = 0
         ' A failure while enumerating the lines stops the loop, but the header and any rows
         ' already collected are still written.
         Try
             For Each R In OrdiniCliente_Righe
                 ' A line that throws is dropped entirely, because it is added only at the end of
-                ' this block. The export then goes on with the next line.
+                ' this block. It is counted and the export then goes on with the next line.
                 Try
                     Dim QtaDaRic As Single
 
@@ -233,7 +234,7 @@ Partial Public Class OrdineClienti
 
                     CSVLista.Add(Riga)
                 Catch ex As Exception
-
+                    RigheNonEsportate += 1
                 End Try
             Next
         Catch ex As Exception
@@ -241,8 +242,8 @@ Partial Public Class OrdineClienti
         End Try
 
         ' The file is written even when there are no lines, containing the header only. The result
-        ' is always 0.
+        ' is the number of lines left out, 0 when every line was written.
         IOWriteTextFile(FileCSV, CSVLista, False, False)
-        Return 0
+        Return RigheNonEsportate
     End Function
 End Class

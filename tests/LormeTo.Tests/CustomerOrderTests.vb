@@ -34,4 +34,17 @@ Public Class CustomerOrderTests
         Assert.Equal(1L, Convert.ToInt64(TestDb.Scalar("SELECT COUNT(*) FROM AN_UTENTE WHERE AN_OPER = 'ADMIN'")))
     End Sub
 
+    <Fact>
+    Public Sub OrderLinesToCsv_ALineLeftOut_IsReportedToTheCaller()
+        ' "Esporta Righe Ordine su file CSV" of two lines, the second one with no note at all
+        Dim O As New OrdineClienti
+        Dim R As New OrdiniCliente_Riga
+        R.SetDefault()
+        R.Prodotto.Art = "A1" : R.Prodotto.Qta.Qta = 2
+        O.OrdiniCliente_Righe.Add(R)
+        R.Prodotto.Note = Nothing
+        O.OrdiniCliente_Righe.Add(R)
+        Assert.Equal(1L, O.EsportaRighe_SuCSV(System.IO.Path.GetTempFileName()))
+    End Sub
+
 End Class
