@@ -829,7 +829,9 @@ Prosegui:
 
                             writer.WriteStartElement("cac:OrderLineReference")
 
-                            Dim RigaOrdine = 0
+                            ' The DDT line keeps no order line number, so the mandatory LineID
+                            ' carries "NA", the value for an order line that is not identified.
+                            Dim RigaOrdine = "NA"
                             If RigaOrdine <> Nothing Then
                                 writer.WriteStartElement("cbc:LineID")
                                 writer.WriteString(Conv(RigaOrdine, VariantType.String))

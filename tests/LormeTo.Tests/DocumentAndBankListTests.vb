@@ -72,4 +72,21 @@ Public Class DocumentAndBankListTests
         Assert.Equal("", Gea.GetContoCorrente("002").CC.Banca)
     End Sub
 
+    <Fact>
+    Public Sub DespatchAdvice_LineFromAnOrderCarriesTheOrderLineId()
+        ' "E-DDT Peppol" of a delivery note whose line comes from the customer's order PO-7
+        TestDb.Scalar("INSERT INTO OR_TESTATA (TO_NUMERO, TO_TIPO, TO_VSRIF) VALUES (1, 'OR', 'PO-7')")
+        Dim D As New DDTClienti
+        D.Num_Es.Data = New Date(2026, 3, 2)
+        Dim R As New DDTCliente_Riga
+        R.SetDefault()
+        R.Prodotto.DescrArt = "Carta A4"
+        R.Prodotto.Qta.Qta = 4
+        R.NumOrd = 1
+        D.DDTCliente_Righe.Add(R)
+        Dim Xml As String = System.IO.Path.GetTempFileName()
+        D.Crea_E_DDT_Peppol(Xml)
+        Assert.Matches("<cac:OrderLineReference>\s*<cbc:LineID>\S+</cbc:LineID>\s*<cac:OrderReference>\s*<cbc:ID>PO-7</cbc:ID>", System.IO.File.ReadAllText(Xml))
+    End Sub
+
 End Class
