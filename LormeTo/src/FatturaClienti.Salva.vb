@@ -471,7 +471,7 @@ Partial Public Class FatturaClienti
                             Dim PagX As Pagamento = GetPagam(Pagam)
                             If PagX.Modalita = "RB" Then
                                 ' This reuses RifMovCont2, the same reference as the split-payment
-                                ' movement. When both apply, this one is saved after it.
+                                ' movement. When both apply, its entries are added to that movement.
                                 Dim MovCont2 As New MovimentoContabilita(RifMovCont2, True, Nothing, Me, Nothing, Nothing, Nothing)
 
                                 '20100218
@@ -481,7 +481,7 @@ Partial Public Class FatturaClienti
                                 MovCont2.NumDoc = Num_Es
                                 MovCont2.NumProt = Num_Es
                                 MovCont2.Causale = GetGBL_CAUSCONT_RIBA()
-                                ClearCollection(MovCont2.MovimentiContabilita_Righe)
+                                If bMovCont2 = False Then ClearCollection(MovCont2.MovimentiContabilita_Righe)
 
                                 ' Righe PostIt
                                 Dim MovCont_Riga2 As New MovimentiContabilita_Riga
