@@ -242,9 +242,10 @@ Partial Public Module POPOLA_CRM_COMMERCIALE
             Next
 
         Catch ex As Exception
-            ' A failure while listing or reading files stops reading, but the rows gathered so far
-            ' are still written out.
-            Dim s As String = ""
+            ' A failure while listing or reading files stops the run: nothing is inserted or
+            ' written, so no partial year is stored as if complete.
+            Messaggio("Errore su " + NomeCart + ": " + ex.Message, "", True, False, False)
+            Exit Sub
         End Try
         ' Sorting makes the CSV lines and the inserts follow key order.
         cursore.Sort()
