@@ -267,7 +267,7 @@ Partial Public Class DDTClienti
                             If Not Document1 Is Nothing Then
                                 ' A result above zero means the save failed. The failure is logged
                                 ' and the run continues with the next note.
-                                If Document1.Salva(ConfermaValori, , , , , MoviventareMagazzino) > 0 Then ' l'estate = true - gestione movimento magazzino
+                                If Document1.Salva(ConfermaValori, , , , True, MoviventareMagazzino) > 0 Then ' l'estate = true - gestione movimento magazzino
                                     ' InfoBolla still describes the previous note here, because it
                                     ' is only updated after this save.
                                     StrRes = InfoBolla & "Non è stato salvato il DDT"
@@ -376,7 +376,7 @@ Partial Public Class DDTClienti
             If Not Document1 Is Nothing Then
                 ' The last note is saved here, because notes are otherwise saved only when the key
                 ' changes.
-                If Document1.Salva(ConfermaValori, , , , , MoviventareMagazzino) > 0 Then ' l'estate = true - gestione movimento magazzino
+                If Document1.Salva(ConfermaValori, , , , True, MoviventareMagazzino) > 0 Then ' l'estate = true - gestione movimento magazzino
                     StrRes = InfoBolla & "Non è stato salvato il DDT"
                     Dim g As New Log(StrRes, Log.LogType.GeneraleGea, FileLogDDT)
                     ErrWrite = True
