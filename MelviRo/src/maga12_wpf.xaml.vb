@@ -361,7 +361,7 @@ Partial Public Class StockMovementsWindow
                 If LinkTableArticolo.TxtCod.Text = "" Then
                     Messaggio("Articolo obbligatorio")
                 Else
-                    ALRINO.MovMagArticoloConGiacenza_Estrai_Wpf("", UC_ListWiew, Me.ComboBoxTipoEstr.SelectedItem, If(CheckIgnoraFiltroDate.IsChecked = True, #1/1/1900#, DateTimeDaDataDoc.DateValue), If(CheckIgnoraFiltroDate.IsChecked = True, #12/31/2100#, DateTimeADataDoc.DateValue), LinkTableMagaz.TxtCod.Text, LinkTableArticolo.TxtCod.Text, ClsB_Base.Form.GetComboBox_Value(ComboVariante, True))
+                    ALRINO.MovMagArticoloConGiacenza_Estrai_Wpf(SELEZ, UC_ListWiew, Me.ComboBoxTipoEstr.SelectedItem, If(CheckIgnoraFiltroDate.IsChecked = True, #1/1/1900#, DateTimeDaDataDoc.DateValue), If(CheckIgnoraFiltroDate.IsChecked = True, #12/31/2100#, DateTimeADataDoc.DateValue), LinkTableMagaz.TxtCod.Text, LinkTableArticolo.TxtCod.Text, ClsB_Base.Form.GetComboBox_Value(ComboVariante, True))
                     ValorizzaCarScar()
                     UC_ListWiew.SetGrigliaAttiva()
                 End If
