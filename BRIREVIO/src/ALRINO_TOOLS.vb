@@ -130,7 +130,7 @@ Module ALRINO_TOOLS
       End If
       ' The marker can come anywhere inside the block, so the flag is only acted on at the closing
       ' tag.
-      Dim IIdxNuovo As Integer = InStr(Riga, "<DESCRIPTION>NUOVO*")
+      Dim IIdxNuovo As Integer = InStr(Riga, "<DESCRIPTION>NUOVO")
       If IIdxNuovo > 0 Then COLONNA_NUOVA = True
 
       '          <Columns>

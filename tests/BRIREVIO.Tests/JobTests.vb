@@ -59,6 +59,24 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub StructureExport_ColumnMarkedNuovoWithoutAsteriskIsInTheLightFiles()
+        ' UTIL90 export: a column whose description starts with NUOVO and goes on with the version
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "brirevio_nuovo")
+        System.IO.Directory.CreateDirectory(Dir)
+        ClsB_Base.Global.APPLICATION_PATH = Dir
+        System.IO.File.WriteAllLines(System.IO.Path.Combine(Dir, "LIST_COLUMNS.XML"), {"<DocumentElement>",
+            "<Columns>", "<TABLE_NAME>AN_ANAG</TABLE_NAME>", "<COLUMN_NAME>AN_WEB</COLUMN_NAME>", "<DESCRIPTION>NUOVO 5.2</DESCRIPTION>", "</Columns>",
+            "</DocumentElement>"})
+        System.IO.File.WriteAllLines(System.IO.Path.Combine(Dir, "LIST_TABLES.XML"), {"<DocumentElement>",
+            "<Tables>", "<TABLE_NAME>AN_ANAG</TABLE_NAME>", "</Tables>", "</DocumentElement>"})
+
+        ALRINO_TOOLS.UDB_Export_VerLight()
+
+        Assert.Contains("<COLUMN_NAME>AN_WEB</COLUMN_NAME>", System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LIST_COLUMNS_LIGHT.XML")))
+        Assert.Contains("<TABLE_NAME>AN_ANAG</TABLE_NAME>", System.IO.File.ReadAllText(System.IO.Path.Combine(Dir, "LIST_TABLES_LIGHT.XML")))
+    End Sub
+
+    <Fact>
     Public Sub StructureImport_StaysBehindThePremiumCheck()
         ' UTIL90 import: with both list files there, redefining the database's structure is a
         ' premium function; without a confirmed licence it is refused before the database is touched
