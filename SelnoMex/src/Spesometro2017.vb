@@ -461,10 +461,10 @@ Module Spesometro2017
 
                      ' For reverse-charge invoices, the amount that
                      ' EscludiDaReverseCharge_GetValue returns becomes the normal summary line.
-                     ' The rest is reported separately with Natura N6.x. Example: a row of 1000
+                     ' The rest is reported separately with Natura N6. Example: a row of 1000
                      ' with 220 tax, where the call returns 400 and 88, gives a main line of
-                     ' 400/88 and an N6.x line of 600/132. If the call returns zero for both, the
-                     ' whole row stays in the N6.x amounts, unrounded.
+                     ' 400/88 and an N6 line of 600/132. If the call returns zero for both, the
+                     ' whole row stays in the N6 amounts, unrounded.
                      If RevCharge = True Then
 
                         pImponINDED = pImpon
@@ -487,12 +487,12 @@ Module Spesometro2017
                         Spesometro_2017_ScriviDatiRiepilogo(myXmlTextWriter, pImpon, CurDocValoriva3.PercIVA, pImpostaIva, "")
                      End If
 
-                     ' Only a positive remainder produces the N6.x line. A zero or negative
+                     ' Only a positive remainder produces the N6 line. A zero or negative
                      ' remainder writes nothing.
                      If pImponINDED > 0 Or pImposINDED > 0 Then
 
                         SolaEsenzione = True
-                        Spesometro_2017_ScriviDatiRiepilogo(myXmlTextWriter, pImponINDED, CurDocValoriva3.PercIVA, pImposINDED, "N6.x")
+                        Spesometro_2017_ScriviDatiRiepilogo(myXmlTextWriter, pImponINDED, CurDocValoriva3.PercIVA, pImposINDED, "N6")
 
                      End If
 

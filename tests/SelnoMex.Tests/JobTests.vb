@@ -115,6 +115,23 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub VatCommunication_ReverseChargePurchaseCarriesAValidNature()
+        ' CONT38 "Spesometro": a reverse-charge purchase invoice of 100 at 22% into the XML of
+        ' received invoices, its summary with the reverse-charge nature N6 of the DAT20 list
+        TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP, AN_PIVA, AN_NAZ) VALUES ('F0001', 'BIANCHI SRL', '20100', '01234567890', 'ITA')")
+        TestDb.Exec("INSERT INTO FF_TFAT (TF_NUMERO, TF_FORN, TF_NUMERO_ES, TF_DATAFAT_ES, TF_DATAFAT, TF_REVERSE_CHARGE, TF_SPESOMETRO_INCLUDI_SEMPRE) VALUES (1, 'F0001', 5, '2018-03-10', '2018-03-12', 1, 1)")
+        TestDb.Exec("INSERT INTO FF_DFAT (DF_NUMERO, DF_PROGR, DF_QTA, DF_PREZZO, DF_PERCIVA) VALUES (1, 1, 2, 50, 22)")
+        Dim Dir As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "erp_selnomex_spesometro")
+        If System.IO.Directory.Exists(Dir) Then System.IO.Directory.Delete(Dir, True)
+
+        Assert.Equal(0, Global.SelnoMex.Spesometro2017.Spesometro_2017(Dir, New Date(2018, 1, 1), New Date(2018, 3, 31), "RSSMRA80A01H501U", "1", 1000, False, True, Nothing))
+
+        Dim Xml As String = System.IO.File.ReadAllText(System.IO.Directory.GetFiles(Dir, "*.XML")(0))
+        Assert.Contains("<ImponibileImporto>100.00</ImponibileImporto>", Xml)
+        Assert.Contains("<Natura>N6</Natura>", Xml)
+    End Sub
+
+    <Fact>
     Public Sub PaymentSchedule_SelectedInstalmentsPaidAtTheGivenDate()
         ' SCAD12 (its collections import closes instalments this way): the open instalment paid on 20/03/2025
         TestDb.Exec("INSERT INTO AN_ANAG (AN_COD, AN_RAGSOC, AN_CAP) VALUES ('C0001', 'ROSSI SRL', '20100')")
