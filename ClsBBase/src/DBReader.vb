@@ -237,8 +237,8 @@ Public Class DBReader
             'ADO DB .... 
             Try
                 ' Reset on every row so duplicate-name lookups in GetFieldValue start again
-                ' from the first columns.
-                LastOrdinalRead = 0
+                ' from the first columns; -1 lets column 0 be picked.
+                LastOrdinalRead = -1
 
                 bTmp = dr.Read()
             Catch ex As Exception

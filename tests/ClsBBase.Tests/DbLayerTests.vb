@@ -222,6 +222,16 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub DBReader_ReadsEachOfTwoColumnsOfTheSameName()
+        Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('D1', 'uno'), ('D2', 'due')"))
+        Dim R As New DBReader(, , "SELECT A.AR_DESCRI, B.AR_DESCRI FROM T_ARTICOLI A, T_ARTICOLI B WHERE A.AR_COD = 'D1' AND B.AR_COD = 'D2'")
+        Assert.True(R.Read)
+        Assert.Equal("uno", R.GetFieldValue("A.AR_DESCRI"))
+        Assert.Equal("due", R.GetFieldValue("B.AR_DESCRI"))
+        R.Close()
+    End Sub
+
+    <Fact>
     Public Sub Elimina_ReportsADeleteTheDatabaseRefuses()
         Assert.Equal(0, New ArticoloProva().Salva("U1"))
         DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
