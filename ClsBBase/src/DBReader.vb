@@ -308,7 +308,8 @@ Public Class DBReader
         End If
     End Function
     Public Function GetFieldValue_SQL(ByVal FieldName As Object, Optional ByVal bLIKE As Boolean = False) As String
-        Return ConvertSQL(GetFieldValue(FieldName), dr(FieldName).GetType.ToString, bLIKE)
+        Dim Valore As Object = FieldValue(FieldName)
+        Return ConvertSQL(Valore, Valore.GetType.ToString, bLIKE)
     End Function
     ''' <summary>
     ''' Several forms of the name are tried in turn: the full name when the flag is on, the name

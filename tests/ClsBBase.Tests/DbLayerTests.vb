@@ -232,6 +232,27 @@ Public Class DbLayerTests
     End Sub
 
     <Fact>
+    Public Sub DBReader_GetFieldValue_SQL_ReadsANameWithItsTableAndThroughTheService()
+        Assert.Equal(0, DBFunct.ExecuteSQL("INSERT INTO T_ARTICOLI (AR_COD, AR_DESCRI) VALUES ('Q1', 'l''uno')"))
+        Dim R As New DBReader(, , "SELECT A.AR_DESCRI FROM T_ARTICOLI A")
+        Assert.True(R.Read)
+        Assert.Equal("'l''uno'", R.GetFieldValue_SQL("A.AR_DESCRI"))
+        R.Close()
+        ' The same database through the stand-in of the DB web service on this machine
+        CN_GlobalConnectionString = "WS;SERVICE=http://127.0.0.1/DbService.asmx; TIPODB=S;NOMEDB=erp_clsbbase;USER=erp;PASSWORD=erp;"
+        Try
+            R = New DBReader(, , "SELECT AR_DESCRI FROM T_ARTICOLI")
+            Assert.True(R.Read)
+            Assert.Equal("'l''uno'", R.GetFieldValue_SQL("AR_DESCRI"))
+            R.Close()
+        Finally
+            CN_GlobalConnectionString = MARIADB
+            DBFunct.WS_ServizioDatabase = Nothing
+            DBFunct.WS_LoginDataService = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Elimina_ReportsADeleteTheDatabaseRefuses()
         Assert.Equal(0, New ArticoloProva().Salva("U1"))
         DBFunct.ExecuteSQL("DROP TABLE IF EXISTS T_USI")
