@@ -184,7 +184,7 @@ Public Class DBReader
         If WS_IsWebService Then
             WS_Dataset = New DBMaster(Nothing, Nothing, "", False, Nothing, TracciaGliErrori)
             WS_Dataset.TracciaGliErrori = TracciaGliErrori
-            WS_Dataset.Open("", Nothing, QueryString, False, Nothing)
+            WS_Dataset.Open("", Nothing, QueryString, IsStoredProcedure, SPPar)
 
         Else
             Try
