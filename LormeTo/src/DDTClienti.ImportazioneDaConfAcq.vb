@@ -123,7 +123,7 @@ Partial Public Class DDTClienti
                     ' layout never carries over from the previous record.
                     Dim GBL_NumeroDDT2 As Long : GBL_NumeroDDT2 = 0
                     Dim GBL_NumeroDDTExt As String : GBL_NumeroDDTExt = ""
-                    Dim GBL_DataDDT As Date : GBL_DataDDT = Now()
+                    Dim GBL_DataDDT As Date : GBL_DataDDT = Now.Date
                     Dim GBL_Magaz As String : GBL_Magaz = ""
                     Dim GBL_CliFor As String = ""
                     Dim GBL_ClifDest As String = ""
@@ -225,7 +225,7 @@ Partial Public Class DDTClienti
 
 
                     ' configurazioni
-                    If Conv(GBL_DataDDT, VariantType.Date) < Conv("01/01/1980", VariantType.Date) Then GBL_DataDDT = Now()
+                    If Conv(GBL_DataDDT, VariantType.Date) < Conv("01/01/1980", VariantType.Date) Then GBL_DataDDT = Now.Date
                     If Conv(GBL_Magaz, VariantType.String) = "" Then GBL_Magaz = GetGBL_MAGAZ()
                     If Conv(GBL_Causale, VariantType.String) = "" Then GBL_Causale = GetGBL_CAUSALI_VENDITA()
 
