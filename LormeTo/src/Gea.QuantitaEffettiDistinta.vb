@@ -464,7 +464,7 @@ Partial Public Module Gea
 
             Mov.MovimentiContabilita_Righe.Add(MovRiga)
 
-            Mov.Salva(True, Nothing, Nothing, 0, True)
+            If Mov.Salva(True, Nothing, Nothing, 0, True) > 0 Then ris = 0
 
         Catch ex As Exception
             ' The failure is logged and 0 is returned, so callers can detect that no movement was

@@ -123,6 +123,18 @@ Public Class DocumentRowsTests
     End Sub
 
     <Fact>
+    Public Sub PaymentInALockedPeriod_GivesNoMovementNumber()
+        ' an advance on an invoice of 2 March 2026, with accounting locked up to 31 March 2026
+        BehindTheLicenceCheck()
+        Gea.GBL_DATABLOCCO_CONTAB = New Date(2026, 3, 31)
+        Try
+            Assert.Equal(0L, Gea.Contabilita_CreaMovC_Pagamento(Cliente(), New Date(2026, 3, 2), 100, "Anticipo"))
+        Finally
+            Gea.GBL_DATABLOCCO_CONTAB = #12/31/1999#
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OrderExportedAndImportedAsXml_KeepsBothLines()
         ' UTIL91 "Importa Ordini" of a file written by the export, into a database without the order
         BehindTheLicenceCheck()
